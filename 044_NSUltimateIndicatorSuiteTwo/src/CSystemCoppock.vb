@@ -1,0 +1,122 @@
+Imports System.Drawing
+
+'*******************************************************************************
+' Coppock
+'*******************************************************************************
+Public Class CSystemCoppock
+    Inherits CallaRo.CSystemBase
+
+
+#Region " WarmupPeriod "
+    ''' <summary>
+    ''' The warmup is the largest of the three periods, the same bar where signal generation starts.
+    ''' </summary>
+    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+
+        ' Set Lookback Periods
+        Return CInt(Math.Max(Math.Max(afMaxParm(0), afMaxParm(1)), afMaxParm(2)))
+
+    End Function
+#End Region
+
+#Region " CreateSignals "
+    ''' <summary>
+    ''' This generates signals only. With bPlot False, oPlot is Nothing and is never touched.
+    ''' </summary>
+    Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
+        ' Create Signals
+        Me.RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False)
+    End Sub
+#End Region
+
+#Region " CreatePlot "
+    ''' <summary>
+    ''' This covers the full data range and draws the indicator as well.
+    ''' </summary>
+    Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
+
+        ' Create Signals And Plots
+        Me.RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True)
+    End Sub
+#End Region
+
+#Region " RunSignals "
+    ''' <summary>
+    ''' Signals are added to oSignals. Nothing is plotted unless bPlot is True.
+    ''' </summary>
+    Private Sub RunSignals( _
+                ByVal lStartRec As Integer, _
+                ByVal lEndRec As Integer, _
+                ByVal oDP As CallaRo.CNSDPBase, _
+                ByVal oSignals As CallaRo.CSignalsBase, _
+                ByVal oIndicators As CallaRo.CIndicatorLibBase, _
+                ByVal oPlot As CallaRo.CSystemPlotBase, _
+                ByVal bPlot As Boolean _
+                                                )
+
+        ' Create New Indicators
+        Dim oSSF As CIndicatorCoppock = New CIndicatorCoppock
+
+        ' Set Indicator Parameters
+        oSSF.ParameterValue(0) = Me.mafParamValue(0)
+        oSSF.ParameterValue(1) = Me.mafParamValue(1)
+        oSSF.ParameterValue(2) = Me.mafParamValue(2)
+
+        ' Create Indicators
+        Dim afLongIndicator As Single()
+        Dim afShortIndicator As Single()
+        Dim lCurrent As Integer
+
+        ' Get Total Records
+        Dim lTotalRecs As Integer = lEndRec - lStartRec + 1
+
+        ' Warmup period 
+        If (lTotalRecs <= 0) Then Return
+
+        ' Validate Parameters
+        If (CInt(Me.mafParamValue(0)) <= 1) Then Return
+        If (CInt(Me.mafParamValue(1)) <= 1) Then Return
+        If (CInt(Me.mafParamValue(2)) <= 1) Then Return
+
+        Dim bDummy As Boolean
+
+        ' Get Entry Filter Data
+        If Not oSSF.GetEntryFilterData(oDP, oIndicators, afLongIndicator, afShortIndicator, bDummy) Then
+            Return
+        End If
+
+        ' Create Signals
+        For lCurrent = CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2))) To lEndRec
+
+            ' If Coppock Crosses Zero Line Then 
+            If ((afLongIndicator(lCurrent) > 0) AndAlso (afLongIndicator(lCurrent - 1) < 0)) Then
+
+                ' Add Buy Signal
+                oSignals.AddSignalToPlot(CallaRo.enuSignals.eBuy, lCurrent, afLongIndicator(lCurrent), CallaRo.enuPCDChartZone.ePriceChart)
+
+            ElseIf ((afLongIndicator(lCurrent) < 0) AndAlso (afLongIndicator(lCurrent - 1) > 0)) Then
+
+                ' Add Sell Short Signal
+                oSignals.AddSignalToPlot(CallaRo.enuSignals.eSell, lCurrent, afLongIndicator(lCurrent), CallaRo.enuPCDChartZone.ePriceChart)
+
+            End If
+        Next lCurrent
+
+        If (bPlot) Then
+
+            ' Display Indicator
+            oPlot.PlotFullIndicator(lStartRec, lEndRec, afLongIndicator, Me.manLineColor(0), Me.manLineStyle(0), Me.manLineWidth(0), afLongIndicator, afLongIndicator)
+
+            ' Plot Vote Lines
+            oPlot.PlotFullSignals(oSignals, afLongIndicator, afLongIndicator)
+
+            ' Auto Scale Graph
+            oPlot.PlotFullScaleAuto(afLongIndicator, afLongIndicator)
+
+        End If
+
+
+    End Sub
+#End Region
+
+End Class

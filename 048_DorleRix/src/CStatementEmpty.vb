@@ -1,0 +1,33 @@
+Friend Class CStatementEmpty
+    Inherits CStatementLiteral
+
+    Public Sub New()
+
+        MyBase.New("")
+
+    End Sub
+
+    ''' <summary>
+    ''' Emits only the comment, with no indentation or line break, yet still reports one line-number
+    ''' entry.
+    ''' </summary>
+    Public Overrides Function GenerateCode( _
+        nIndent As Integer, _
+        ByRef anSourceLineNumbers() As Integer) As String
+
+        ReDim anSourceLineNumbers(0)
+        anSourceLineNumbers(0) = SourceLineNumber
+
+        Return Comment
+
+    End Function
+
+    Public Overrides Function Clone() As CExprBase
+
+        Dim oClone As CStatementBase = New CStatementEmpty
+        InternalClone(oClone)
+        Return oClone
+
+    End Function
+
+End Class

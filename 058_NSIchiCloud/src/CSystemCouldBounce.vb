@@ -1,0 +1,116 @@
+Option Explicit On
+Option Strict On
+Imports CallaRo
+
+''' <summary>
+''' Signals a bounce off a band of span A plus or minus ATR times parameter 4. Parameters 0 to 3 go
+''' to CIchiCloud and parameter 5 is the look-back. Buys are only considered when span A is above
+''' span B, and sells only when it is below.
+''' </summary>
+Public Class CSystemCouldBounce
+    Inherits CSystemBase
+
+    ''' <summary>
+    ''' Parameter 4 is a multiplier rather than a period, so it is left out of the warmup.
+    ''' </summary>
+    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+        Return Math.Max(CInt(ParameterValue(5)), Math.Max(CInt(ParameterValue(0)), Math.Max(CInt(ParameterValue(1)), Math.Max(CInt(ParameterValue(2)), CInt(ParameterValue(3))))))
+    End Function
+
+    Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+        Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False)
+    End Sub
+
+    Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+        Call RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True)
+    End Sub
+
+    Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As IOTSignals, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As IOTSystemPlot, ByVal bPlot As Boolean)
+        Dim lCnt As Integer
+        Dim bNeedMoreData As Boolean
+        Dim afMovAvg() As Single
+        Dim aLow() As Single
+        Dim aHigh() As Single
+        Dim fATR As Single
+        Dim oIchi As New CIchiCloud
+        Dim afSpanA() As Single
+        Dim afSpanB() As Single
+        Dim afLowLimit() As Single
+        Dim afHighLimit() As Single
+        Dim afTop() As Single
+        Dim afBot() As Single
+        Dim afUpperCloudLimit() As Single
+        Dim afLowerCloudLimit() As Single
+
+        If lStartRec > lEndRec OrElse lEndRec < 0 Then Exit Sub
+
+        oIchi.ParameterValue(0) = CInt(ParameterValue(0))
+        oIchi.ParameterValue(1) = CInt(ParameterValue(1))
+        oIchi.ParameterValue(2) = CInt(ParameterValue(2))
+        oIchi.ParameterValue(3) = CInt(ParameterValue(3))
+
+        ReDim afSpanA(oDP.NumRec - 1)
+        ReDim afSpanB(oDP.NumRec - 1)
+        ReDim afTop(oDP.NumRec - 1)
+        ReDim afBot(oDP.NumRec - 1)
+        ReDim afHighLimit(oDP.NumRec - 1)
+        ReDim afLowLimit(oDP.NumRec - 1)
+        ReDim afUpperCloudLimit(oDP.NumRec - 1)
+        ReDim afLowerCloudLimit(oDP.NumRec - 1)
+
+        If oIchi.GetEntryFilterData(oDP, oIndicators, afSpanA, afSpanB, bNeedMoreData) = False Then Exit Sub
+
+        afMovAvg = oDP.ArrClose
+        aLow = oDP.ArrLow
+        aHigh = oDP.ArrHigh
+
+        ' Starts at 0 regardless of lStartRec because the look-back below needs earlier bars.
+        ' Example: span A 100, ATR 2 and multiplier 0.5 give a band of 99 to 101. afTop is
+        ' positive when the low is above the band, and afBot is positive when the high is below
+        ' it.
+        For lCnt = 0 To lEndRec
+            fATR = oDP.ATR(lCnt) * ParameterValue(4)
+            afHighLimit(lCnt) = afSpanA(lCnt) + fATR
+            afLowLimit(lCnt) = afSpanA(lCnt) - fATR
+
+            afTop(lCnt) = aLow(lCnt) - afHighLimit(lCnt)
+            afBot(lCnt) = afLowLimit(lCnt) - aHigh(lCnt)
+        Next
+
+        If bPlot = True Then
+            oPlot.PlotPriceIndicator(lStartRec, lEndRec, afSpanA, manLineColor(0), manLineStyle(0), manLineWidth(0))
+            oPlot.PlotPriceIndicator(lStartRec, lEndRec, afSpanB, manLineColor(1), manLineStyle(1), manLineWidth(1))
+            oPlot.PlotPriceIndicator(lStartRec, lEndRec, afHighLimit, manLineColor(2), manLineStyle(2), manLineWidth(2))
+            oPlot.PlotPriceIndicator(lStartRec, lEndRec, afLowLimit, manLineColor(3), manLineStyle(3), manLineWidth(3))
+        End If
+
+
+        ' A positive highest afTop means at least one bar in the look-back had its low above the
+        ' band.
+        If oIndicators.indHighestHigh(0, oDP.NumRec, afTop, CInt(ParameterValue(5)), afUpperCloudLimit) = False Then Exit Sub
+        If oIndicators.indLowestLow(0, oDP.NumRec, afBot, CInt(ParameterValue(5)), afLowerCloudLimit) = False Then Exit Sub
+
+        For lCnt = Math.Max(1, lStartRec) To lEndRec
+            fATR = oDP.ATR(lCnt) * ParameterValue(4)
+            ' Equal spans give no signal.
+            If afSpanA(lCnt) > afSpanB(lCnt) Then ' in uptrend
+                ' AndAlso binds tighter than OrElse, giving two alternatives. Either a recent bar
+                ' was above the band and the close moved from at or below the band to above it, or
+                ' the previous low was above the band, the current low touches it and the close
+                ' stays above. The previous bar's band is rebuilt with the current bar's ATR.
+                If ((afUpperCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) <= (afSpanA(lCnt - 1) + fATR)) AndAlso (afMovAvg(lCnt) > afHighLimit(lCnt))) OrElse
+                    (aLow(lCnt - 1) > (afSpanA(lCnt - 1) + fATR)) AndAlso (aLow(lCnt) <= afHighLimit(lCnt)) AndAlso (afMovAvg(lCnt) > afHighLimit(lCnt)) Then
+                    ' The buy mark is placed at span B.
+                    oSignals.AddSignalToPlot(enuSignals.InsBuy, lCnt, afSpanB(lCnt), enuPCDChartZone.PriceZone)
+                End If
+            ElseIf afSpanA(lCnt) < afSpanB(lCnt) Then 'in downtrend
+                ' Mirror of the buy test for the lower band.
+                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) >= (afSpanB(lCnt - 1) - fATR)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt))) OrElse
+                    (aHigh(lCnt - 1) < (afSpanB(lCnt - 1) - fATR)) AndAlso (aHigh(lCnt) >= afLowLimit(lCnt)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt)) Then
+                    oSignals.AddSignalToPlot(enuSignals.InsSell, lCnt, afSpanA(lCnt), enuPCDChartZone.PriceZone)
+                End If
+            End If
+        Next
+    End Sub
+
+End Class

@@ -1,0 +1,107 @@
+Imports CallaRo
+Imports SeldaTiaThree
+Imports JalmeRo
+Imports JalmeRo.CPatternPlotManager
+
+''' <summary>
+''' Support and resistance system. Parameter 0 picks a pattern code, 1 to 3 switch pattern terms on,
+''' and 4 is the strength handed to RunSignals.
+''' </summary>
+Public Class CSystemPATSAR5
+    Inherits CSystemBase
+
+    Dim moPattern As New CPatternSupportResistance3
+
+    Public Overrides ReadOnly Property AdvisorText() As String
+        Get
+            Return "a Support and Resistance Pattern"
+        End Get
+    End Property
+
+
+    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+        Return 0
+    End Function
+
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Return True
+    End Function
+
+
+    Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+        Dim nSignalType As Integer, nStartIndex As Integer, nEndIndex As Integer, nPatternType As String, nPatternTerm As enuPatternTerm, nPatternSTR As Integer
+        Dim oStrength As enuPatternPower, saPatterns() As String
+
+        ' Both CreateSignals and CreatePlot set pattern parameter 11 to -1 before each run, so
+        ' signals and plot scan with the same setting.
+        moPattern.ParameterValue(11) = -1
+
+        nSignalType = 0
+        nStartIndex = 1000
+        nEndIndex = 1000
+
+        saPatterns = moPattern.GetAllPatternCodes
+
+        nPatternType = ""
+        ' Parameter 0 is a one-based index into the pattern codes. 0 leaves the type empty; 2
+        ' picks saPatterns(1). ValidParameters accepts any value, so a value above the code count
+        ' raises an index error here.
+        If ParameterValue(0) > 0 Then nPatternType = saPatterns(CInt(ParameterValue(0)) - 1)
+
+        nPatternTerm = 0
+        ' Each nonzero flag adds its term value. With all three flags at 0 the term stays 0.
+        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED
+        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_POSITIVE
+        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_NEGATIVE
+
+        nPatternSTR = ParameterValue(4)
+        ' The Single parameter is rounded to Integer, half to even, so 2.5 becomes strength 2.
+        oStrength = nPatternSTR
+
+        RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, oStrength, nSignalType, nStartIndex, nPatternType, nPatternTerm)
+
+    End Sub
+
+    Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+        Dim naSignals() As CPatternBase.TypePatternResult, i As Integer, j As Integer, nSignalType As Integer, nStartIndex As Integer, nEndIndex As Integer
+        Dim nPatternType As String, nPatternTerm As enuPatternTerm, nPatternSTR As Integer, oStrength As enuPatternPower, saPatterns() As String
+
+        ' PlotSignals draws with moPattern, so this system's line colour, style and width are
+        ' copied to it first.
+        For i = 0 To NumLines - 1
+            moPattern.LineColor(i) = LineColor(i)
+            moPattern.LineStyle(i) = LineStyle(i)
+            moPattern.LineWidth(i) = LineWidth(i)
+        Next i
+
+        moPattern.ParameterValue(11) = -1
+
+        nSignalType = 0
+        nStartIndex = 1000
+        nEndIndex = 1000
+
+        saPatterns = moPattern.GetAllPatternCodes
+
+        nPatternType = ""
+        If ParameterValue(0) > 0 Then nPatternType = saPatterns(CInt(ParameterValue(0)) - 1)
+
+        nPatternTerm = 0
+        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED
+        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_POSITIVE
+        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_NEGATIVE
+
+        nPatternSTR = ParameterValue(4)
+        oStrength = nPatternSTR
+
+        ' The plot always covers every record, from 0 to NumRec - 1.
+        naSignals = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, oStrength, nSignalType, nStartIndex, nPatternType, nPatternTerm)
+
+        PlotSignals(naSignals, oDP, oSignals, oIndicators, oPlot, True, moPattern)
+
+    End Sub
+    Public Overrides Sub CalculateSystemMeasurements(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal nIndex As Integer, ByRef afMeasurement() As Single)
+
+    End Sub
+
+End Class

@@ -1,0 +1,62 @@
+Option Explicit On
+Option Strict On
+
+Imports CallaRo.enuSignals
+Imports CallaRo.enuPCDChartZone
+
+Public Class CSystemClassicSqueeze
+	Inherits CallaRo.CSystemBase
+
+	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+		' Warmup covers parameters 0, 2, 3 and 5, which keeps i minus parameter 3 non-negative in
+		' the loop.
+		Return CInt(Math.Max(Math.Max(Me.ParameterValue(0), Me.ParameterValue(2)), Math.Max(Me.ParameterValue(3), Me.ParameterValue(5))))
+	End Function
+
+	Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
+		RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False)
+	End Sub
+
+	Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
+		RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True)
+	End Sub
+
+	Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase, ByVal bPlot As Boolean)
+
+		Dim oBandwidth As CBBBandwidth
+		Dim afBandwidth() As Single
+		Dim afClose() As Single
+		Dim afHighest() As Single
+		Dim afLowest() As Single
+		Dim i As Integer
+
+		' Parameters 0 and 1 become bandwidth periods and deviations. Plotting happens inside
+		' BBBandwidth when bPlot is set.
+		oBandwidth = New CBBBandwidth()
+		oBandwidth.ParameterValue(0) = Me.ParameterValue(0)
+		oBandwidth.ParameterValue(1) = Me.ParameterValue(1)
+		oBandwidth.ArrLineStyle(0) = Me.ArrLineStyle(0)
+		oBandwidth.ArrLineColor(0) = Me.ArrLineColor(0)
+		oBandwidth.ArrLineWidth(0) = Me.ArrLineWidth(0)
+		If Not oBandwidth.BBBandwidth(oDP, oIndicators, afBandwidth, CType(oPlot, CallaRo.CSystemPlotExBase), bPlot) Then Exit Sub
+
+		afClose = oDP.ArrClose()
+		If Not oIndicators.indHighestHigh(0, oDP.NumRec, oDP.ArrHigh(), CInt(Me.ParameterValue(5)), afHighest) Then Exit Sub
+		If Not oIndicators.indLowestLow(0, oDP.NumRec, oDP.ArrLow(), CInt(Me.ParameterValue(5)), afLowest) Then Exit Sub
+		' Bars are judged independently, so every qualifying bar signals.
+		For i = Math.Max(WarmupPeriod(Nothing), lStartRec) To lEndRec
+			' The squeeze is tested on the previous bar's bandwidth against parameter 4 times
+			' ATREx at bar i minus parameter 3, so ATR 2 and multiplier 1.5 give 3.
+			If afBandwidth(i - 1) < Me.ParameterValue(4) * oDP.ATREx(i - CInt(Me.ParameterValue(3)), CInt(Me.ParameterValue(2))) Then
+				' Breakouts are compared with the channel ending on the previous bar, so the
+				' current bar's own high or low cannot block them.
+				If afClose(i) > afHighest(i - 1) Then
+					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZone1)
+				ElseIf afClose(i) < afLowest(i - 1) Then
+					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZone1)
+				End If
+			End If
+		Next i
+	End Sub
+
+End Class

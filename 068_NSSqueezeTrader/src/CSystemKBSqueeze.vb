@@ -1,0 +1,86 @@
+Option Explicit On
+Option Strict On
+
+Imports CallaRo.enuSignals
+Imports CallaRo.enuPCDChartZone
+
+Public Class CSystemKBSqueeze
+	Inherits CallaRo.CSystemBase
+
+	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+		' Warmup is the largest of the period parameters 0, 2, 3, 5 and 6. The widths 1 and 4 are
+		' left out. For example, 20, 20, 14, 12 and 3 give 20.
+		Return CInt(Math.Max(Me.ParameterValue(0), Math.Max(Math.Max(Me.ParameterValue(2), Me.ParameterValue(3)), Math.Max(Me.ParameterValue(5), Me.ParameterValue(6)))))
+	End Function
+
+	Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
+		RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False)
+	End Sub
+
+
+	Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
+		RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True)
+	End Sub
+
+	Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase, ByVal bPlot As Boolean)
+
+		Dim oSqueeze As CKBSqueeze
+		Dim afBolUp() As Single
+		Dim afBolDown() As Single
+		Dim afKCUp() As Single
+		Dim afKCDown() As Single
+		Dim afMomentumSMA() As Single
+		Dim i As Integer
+		Dim bHasSqueeze As Boolean
+		Dim bHadSqueeze As Boolean
+		Dim afClose() As Single
+
+		' KBSqueeze reads parameters and line settings from its own instance, so they are copied
+		' onto it before the call.
+		oSqueeze = New CKBSqueeze
+		oSqueeze.ParameterValue(0) = ParameterValue(0)
+		oSqueeze.ParameterValue(1) = ParameterValue(1)
+		oSqueeze.ParameterValue(2) = ParameterValue(2)
+		oSqueeze.ParameterValue(3) = ParameterValue(3)
+		oSqueeze.ParameterValue(4) = ParameterValue(4)
+		oSqueeze.ParameterValue(5) = ParameterValue(5)
+		oSqueeze.ParameterValue(6) = ParameterValue(6)
+		' Six line settings, indices 0 to 5, supply the squeeze dot colours and the histogram
+		' colours.
+		For i = 0 To 5
+			oSqueeze.ArrLineStyle(i) = ArrLineStyle(i)
+			oSqueeze.ArrLineColor(i) = ArrLineColor(i)
+			oSqueeze.ArrLineWidth(i) = ArrLineWidth(i)
+		Next i
+
+		If Not oSqueeze.KBSqueeze(oDP, oIndicators, afBolUp, afBolDown, afKCUp, afKCDown, afMomentumSMA, CType(oPlot, CallaRo.CSystemPlotExBase), bPlot) Then Exit Sub
+
+		afClose = oDP.ArrClose()
+
+		' The loop never starts before the warmup. bHadSqueeze starts False, so if the first bar
+		' is already released it signals at once.
+		For i = Math.Max(WarmupPeriod(Nothing), lStartRec) To lEndRec
+
+			'has squeeze
+			bHasSqueeze = (afBolUp(i) >= afKCUp(i) AndAlso afBolDown(i) <= afKCDown(i))
+
+			'squeeze release
+			If bHasSqueeze AndAlso Not bHadSqueeze Then
+
+				' Direction follows the centred momentum average, and zero or below counts as
+				' short.
+				If afMomentumSMA(i) > 0 Then
+					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZone1)
+				Else
+					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZone1)
+				End If
+			End If
+
+			' Carried forward so that only the first bar of each release signals, not every bar
+			' while it lasts.
+			bHadSqueeze = bHasSqueeze
+
+		Next i
+	End Sub
+
+End Class

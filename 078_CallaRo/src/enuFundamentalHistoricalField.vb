@@ -1,0 +1,35 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+
+<Guid("72AEE0C0-AD31-496D-8431-1B6520379AFA")> _
+Public Enum enuFundamentalHistoricalField
+    ''' <summary>
+    ''' NotSet is 0. The real fields run from First (1) to Last (16), so loops can go from First to
+    ''' Last.
+    ''' </summary>
+    enuNotSet = 0
+    enuFirst = 1
+    enuBasicEPS = enuFirst
+    enuNetIncome
+    enuOperatingIncome
+    enuCashAndEquivalents
+    enuFreeCashFlow
+    enuNetCashFromOperatingActivities
+    enuTotalDebtEquityRatio
+    enuOperatingProfit
+    enuOperatingIncomeBeforeDepreciation
+    enuGrossMargin
+    enuLTMProfitMarginFromTotalOperations
+    enuEarningsDate
+    enuEarningsEstimate
+    enuDaysToEarnings
+    enuZacksRank
+    enuZacksIndustryRank
+    ''' <summary>
+    ''' Last must be moved whenever a field is added after ZacksIndustryRank, or loops will miss the
+    ''' new field.
+    ''' </summary>
+    enuLast = enuZacksIndustryRank
+End Enum

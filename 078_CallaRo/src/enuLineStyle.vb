@@ -1,0 +1,18 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+
+<Guid("7E7966AB-29E6-435C-811F-E15327758CDD")> _
+Public Enum enuLineStyle
+    ''' <summary>
+    ''' First and Last are aliases for Solid and DashDotDot, so the valid styles run from 0 to 4.
+    ''' </summary>
+    enuLineStyleFirst = 0
+    enuLineStyleSolid = enuLineStyleFirst
+    enuLineStyleDash = 1
+    enuLineStyleDot = 2
+    enuLineStyleDashDot = 3
+    enuLineStyleDashDotDot = 4
+    enuLineStyleLast = enuLineStyleDashDotDot
+End Enum

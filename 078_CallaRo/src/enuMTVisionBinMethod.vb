@@ -1,0 +1,8 @@
+''' <summary>
+''' Auto is 0, so an unset bin method selects Auto.
+''' </summary>
+Public Enum enuMTVisionBinMethod
+    enuAuto = 0
+    enuEqualSize = 1
+    enuCustom = 2
+End Enum

@@ -1,0 +1,51 @@
+Partial Public Class ctlOmniScans
+    Inherits CallaRo.ctlVB6UserControlBase
+
+    Friend WithEvents mnuAddTechFormulaRule As System.Windows.Forms.MenuItem
+    Friend WithEvents cmdCloneList As System.Windows.Forms.Button
+    Friend WithEvents mnuLibrary As System.Windows.Forms.ContextMenu
+    Friend WithEvents Splitter1 As System.Windows.Forms.Splitter
+    Friend WithEvents pnlStartingPopulation As System.Windows.Forms.Panel
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents lblCountHeader As System.Windows.Forms.Label
+    Friend WithEvents lblSymbolListsHeader As System.Windows.Forms.Label
+    Friend WithEvents mnuFolderMenu As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnuFolder_NewFolder As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_DeleteFolder As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_RenameFolder As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem8 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuListMenu As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnuSeparator2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuEditCriteriaRule As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_ListMaintenance As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_BackupLists As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_RestoreLists As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_ListMaintenance As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_BackupLists As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_RestoreLists As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem7 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_AddScanList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_AddStaticList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_AddScanList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_AddStaticList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_AddGroup As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_CloneList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_RenameList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_MoveList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_MoveToNew As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_Import As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_Export As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_MoveSeparator As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_SaveSymbolsAs As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_ConvertToStatic As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_ConvertToGroup As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_AddGroupList As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_SaveAsSeparator As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_ImportSeparator As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_RestoreListsManual As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuList_RestoreListsAuto As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_RestoreListsManual As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFolder_RestoreListsAuto As System.Windows.Forms.MenuItem
+End Class

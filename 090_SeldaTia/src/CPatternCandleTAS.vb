@@ -1,0 +1,559 @@
+Imports CallaRo
+
+''' <summary>
+''' CPatternCandleTAS checks each record for enuCandleType.TasukiBull through the three-bar
+''' bullish routine and then for enuCandleType.TasukiBear through the three-bar bearish routine.
+''' The two parameters only shape the point-and-figure data and are checked in ValidParameters.
+''' </summary>
+Public Class CPatternCandleTAS
+    Inherits CPatternBase
+
+    ''' <summary>
+    ''' The parameter arrays run in parallel, with box size at index 0 and reversal boxes at
+    ''' index 1. The find methods read mafParamValue by those positions.
+    ''' </summary>
+    Public Sub New()
+
+        Dim ParamNames() As String = {"Box size", "Reversal boxes"}
+        Dim ParamTypes() As enuParamType = {enuParamType.Reversal, enuParamType.Boxes}
+        ' Defaults are 0.2 for box size and 3 reversal boxes, bounded to 0.01..100 and 1..100
+        ' by the next two arrays.
+        Dim ParamDefaults() As Single = {0.2, 3}
+        Dim ParamMinimums() As Single = {0.01, 1}
+        Dim ParamMaximums() As Single = {100, 100}
+
+        Dim msParams() As String = {"Shorts", "Longs"}
+        ' Red at index 0 belongs to Shorts and LimeGreen at index 1 to Longs. The plot methods
+        ' pick index 1 for a Bullish signal and 0 otherwise, so this order must match
+        ' msParams.
+        Dim manLineColors() As System.Drawing.Color = {Drawing.Color.Red, Drawing.Color.LimeGreen}
+        ' An upper bound of 1 gives two entries, both the default enuLineStyle value.
+        Dim manLineStyles(1) As enuLineStyle
+        Dim manLineWidths() As Short = {1, 1}
+        Dim groups() As String = {"Type", "Shape", "Size", "Bar Increment"}
+        ' defaults and deciles each hold five entries and travel together into
+        ' InitializeDefaultStrengthSettings.
+        Dim defaults() As Integer = {1, 3, 6, 8, 10}
+        Dim deciles() As Single = {0.0, 1.0, 2.0, 4.0, 5.0}
+        Dim desc As String = "Candlestick patterns were first used by the Japanese to illustrate changes in " & _
+                                "supply and demand.  These patterns are made up of one to five bars of data and " & _
+                                "indicate a shift in market psychology."
+
+        ' The count 2 equals the length of each of the three parameter arrays.
+        Call InitializeParameters(2, _
+                                  ParamNames, _
+                                  ParamTypes, _
+                                  ParamDefaults)
+
+        Call InitializeParameterDisplaySettings(ParamMinimums, _
+                                                ParamMaximums)
+
+        Call InitializeDisplaySettings(2, _
+                                       msParams, _
+                                       manLineColors, _
+                                       manLineStyles, _
+                                       manLineWidths)
+
+        Call InitializeDescription(CType(0, enuDataType), _
+                                   "Candles", _
+                                   "CNTAS", _
+                                   desc)
+
+        ' Taking the count from groups.Length keeps the two arguments in step.
+        Call InitializeSystemMeasurements(groups.Length, groups)
+
+        Call InitializeDefaultStrengthSettings(defaults, deciles)
+
+    End Sub
+
+    ''' <summary>
+    ''' Both parameters must be strictly above zero. A failure sets only sErrorDescription and
+    ''' does not say which parameter was at fault.
+    ''' </summary>
+    Public Overrides Function ValidParameters(
+                                ByRef sErrorDescription As String) As Boolean
+
+        If mafParamValue(0) > 0.0 And mafParamValue(1) > 0.0 Then
+            Return True
+        Else
+            sErrorDescription = "Not all parameters are set!"
+            Return False
+        End If
+
+    End Function
+
+    Default Public Overrides ReadOnly Property PatternDescription(
+                                                sKey As String) As String
+        Get
+            ' The description is looked up by key in the shared lookup.
+            Return modPatternUtils.GetDescription(sKey)
+        End Get
+    End Property
+
+    Public Overrides Function PatternDescriptionFromCode(
+                                        sCode As String) As String
+        Return "Dummy Description"
+    End Function
+
+    Public Overrides Function GetAllPatternCodes() As String()
+        ' The one code "All" covers both tasuki formations.
+        Return {"All"}
+    End Function
+
+    Public Overrides Function GetPatternCodeFromKey(
+                               sKey As String) As String
+        ' Keys double as codes and are returned unchanged.
+        Return sKey
+    End Function
+
+    ''' <summary>
+    ''' FindPatterns scans nStartRec to nEndRec and returns tResults. It returns Nothing when
+    ''' the point-and-figure calculation yields neither columns nor boxes.
+    ''' </summary>
+    Public Overrides Function FindPatterns(
+                               oDP As CNSDPBase,
+                               oIndicatorLib As CIndicatorLibBase,
+                               atPrevResults() As TypePatternResult,
+                               nStartRec As Integer,
+                               nEndRec As Integer) As TypePatternResult()
+
+        Dim tPatterns() As TypePatternData
+        Dim tResults() As TypePatternResult
+        Dim nCount As Integer
+        Dim x As Integer
+        Dim Dir() As enuDirection
+        Dim atBoxStarts() As Integer
+        Dim atBoxEnds() As Integer
+        Dim oCalcs As CCalculationsBase
+        ' Params is positional: 2, box size, reversal boxes, bars to run. CInt rounds the
+        ' reversal count half to even, so 2.5 becomes 2 and 3.5 becomes 4.
+        Dim Params() As Single = {2, _
+                                  mafParamValue(0), _
+                                  CInt(mafParamValue(1)), _
+                                  mnNumBarsToRun}
+        Dim atColumns() As CPNFColumn
+        Dim atBoxes() As CPNFBox
+        Dim nNumColumns As Integer
+        Dim nNumBoxRecs As Integer
+        Dim afArray()() As Single
+        Dim fOpen As Single
+        Dim fClose As Single
+        Dim fHigh As Single
+        Dim fLow As Single
+        Dim fBodyTop As Single
+        Dim fBodyBottom As Single
+        Dim fHL As Single
+        Dim fOC As Single
+        Dim fCL As Single
+        Dim fOH As Single
+        Dim fBodyLength As Single
+
+        '***********************
+        '** new code per bug #238.  Replace OTD with PNF data
+        '***************************************************
+        Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
+
+        ' The cast above needs oDP to be a COTDPBase or a type derived from it, otherwise
+        ' InvalidCastException is raised. oOTD supplies the ArrTBO values used by the gap
+        ' check.
+        oCalcs = oOTD.GetDPCalculation(enuDPCalculationType.PointAndFigure,
+                                       enuTerm.Intermediate,
+                                       Params)
+        ' Right after this call the column and box counts decide whether to go on. PnFToBar
+        ' then runs over records 0 to nEndRec, and Dir goes from it to both pattern routines.
+        oCalcs.PointAndFigureData(atColumns,
+                                  nNumColumns,
+                                  atBoxes,
+                                  nNumBoxRecs,
+                                  afArray)
+        '***************************************************
+
+        If nNumColumns = 0 And nNumBoxRecs = 0 Then
+            ' Nothing is returned only if both counts are zero; either one nonzero lets the
+            ' scan continue.
+            Return Nothing
+        Else
+            If oDP Is Nothing Then
+                Return Nothing
+            ElseIf oDP.NumRec = 0 Then
+                Return Nothing
+            Else
+
+                '********************************
+                '** create box structers
+                Call PnFToBar(Dir,
+                              atBoxStarts,
+                              atBoxEnds,
+                              atColumns,
+                              atBoxes,
+                              0,
+                              nEndRec)
+
+            End If
+
+        End If
+
+        ' for each candle pattern
+        For x = Math.Max(nStartRec, 5) To nEndRec
+
+            '**********************************************************************
+            '** BugFix 12/2018.  Candle Patterns should only be found for OTD
+            '** or higher recors.  If we are graphing a PNF, then the OTD records
+            '** associated with the PNF will not be consecutive, but have gaps
+            '** in them (because the PNF records are straight up, not time based)
+            '** so, if the current OTD record is not consecutive with the previous one
+            '** then reject the candle record.  We only keep candle patterns that fully
+            '** contain data based on actual OTD values
+            If oOTD.ArrTBO(x) - oOTD.ArrTBO(x - 5) > 5 Then
+                ' x starts at 5 or more so that x - 5 is a valid index; nStartRec 0 gives a
+                ' first x of 5. The record is dropped when ArrTBO rises by more than 5 over
+                ' the six records x-5 to x. For example, 40 to 45 is kept and 40 to 48 is
+                ' dropped. After this, CandleMeasurements takes fClose before fOpen and fOH
+                ' before fOC by position.
+                Continue For
+            End If
+            '***********************************************************************
+
+            'get the OHLC for the current record & measure the candle
+            Call CandleMeasurements(oDP.ArrOpen,
+                                    oDP.ArrClose,
+                                    oDP.ArrHigh,
+                                    oDP.ArrLow,
+                                    fClose,
+                                    fOpen,
+                                    fHigh,
+                                    fLow,
+                                    fBodyLength,
+                                    fBodyTop,
+                                    fBodyBottom,
+                                    fHL,
+                                    fOH,
+                                    fOC,
+                                    fCL,
+                                    x)
+
+            'look for three candle patterns
+            Call ThreeBarBullishPatterns(x,
+                                         oDP,
+                                         Dir,
+                                         fClose,
+                                         fOH,
+                                         fBodyTop,
+                                         fOpen,
+                                         fBodyBottom,
+                                         fHigh,
+                                         fHL,
+                                         Me.msName,
+                                         Me.NumMeasurements,
+                                         enuCandleType.TasukiBull,
+                                         tPatterns,
+                                         tResults,
+                                         nCount,
+                                         False)
+
+            ' The bearish check receives the same measurements of record x and the same
+            ' tPatterns, tResults and nCount as the bullish check just above.
+            Call ThreeBarBearishPatterns(x,
+                                         oDP,
+                                         Dir,
+                                         fClose,
+                                         fOH,
+                                         fBodyTop,
+                                         fOpen,
+                                         fBodyBottom,
+                                         fHigh,
+                                         fHL,
+                                         Me.msName,
+                                         Me.NumMeasurements,
+                                         enuCandleType.TasukiBear,
+                                         tPatterns,
+                                         tResults,
+                                         nCount,
+                                         False)
+
+        Next
+
+        ' tResults starts as Nothing and holds only what the pattern routines store in it, so
+        ' callers must allow for Nothing.
+        Return tResults
+
+    End Function
+
+    ''' <summary>
+    ''' FindAllPatterns repeats the FindPatterns scan over every record and returns tPatterns
+    ''' instead of tResults.
+    ''' </summary>
+    Public Overrides Function FindAllPatterns(
+                              oDP As CNSDPBase,
+                              oIndicatorLib As CIndicatorLibBase
+                              ) As TypePatternData()
+
+        Dim tPatterns() As TypePatternData
+        Dim tResults() As TypePatternResult
+        Dim nCount As Integer
+        Dim x As Integer
+        Dim Dir() As enuDirection
+        Dim atBoxStarts() As Integer
+        Dim atBoxEnds() As Integer
+        Dim oCalcs As CCalculationsBase
+        ' This uses the same positional layout and rounding, so 2.5 reversal boxes becomes 2.
+        Dim Params() As Single = {2, _
+                                  mafParamValue(0), _
+                                  CInt(mafParamValue(1)), _
+                                  mnNumBarsToRun}
+        Dim atColumns() As CPNFColumn
+        Dim atBoxes() As CPNFBox
+        Dim nNumColumns As Integer
+        Dim nNumBoxRecs As Integer
+        Dim afArray()() As Single
+        Dim fOpen As Single
+        Dim fClose As Single
+        Dim fHigh As Single
+        Dim fLow As Single
+        Dim fBodyTop As Single
+        Dim fBodyBottom As Single
+        Dim fHL As Single
+        Dim fOC As Single
+        Dim fCL As Single
+        Dim fOH As Single
+        Dim fBodyLength As Single
+
+        '***********************
+        '** new code per bug #238.  Replace OTD with PNF data
+        '***************************************************
+        Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
+
+        ' oDP must be a COTDPBase; its ArrTBO is read for every x.
+        oCalcs = oOTD.GetDPCalculation(enuDPCalculationType.PointAndFigure,
+                                       enuTerm.Intermediate,
+                                       Params)
+
+        oCalcs.PointAndFigureData(atColumns,
+                                  nNumColumns,
+                                  atBoxes,
+                                  nNumBoxRecs,
+                                  afArray)
+        '***************************************************
+
+        If nNumColumns = 0 And nNumBoxRecs = 0 Then
+            ' Nothing is returned only when the calculation yields neither columns nor boxes.
+            Return Nothing
+        Else
+            If oDP Is Nothing Then
+                Return Nothing
+            ElseIf oDP.NumRec = 0 Then
+                Return Nothing
+            Else
+
+                '********************************
+                '** create box structers
+                Call PnFToBar(Dir,
+                              atBoxStarts,
+                              atBoxEnds,
+                              atColumns,
+                              atBoxes,
+                              0,
+                              oDP.NumRec - 1)
+
+            End If
+
+        End If
+
+        ' for each candle pattern
+        For x = 5 To oDP.NumRec - 1
+
+            '******************************************************************
+            '** BugFix 12/2018.  Candle Patterns should only be found for structured
+            '** data or higher records.  If PNF, then we need consecutive records.  Otherwise
+            '** the insert silly data.
+            '*****************************************************************************
+            If oOTD.ArrTBO(x) - oOTD.ArrTBO(x - 5) > 5 Then
+                ' The loop starts at 5 for the x - 5 lookup. A series of 5 or fewer records
+                ' never enters the loop and leaves tPatterns as Nothing. A rise in ArrTBO of 6
+                ' or more across six records skips x.
+                Continue For
+            End If
+
+            'get the OHLC for the current record & measure the candle
+            Call CandleMeasurements(oDP.ArrOpen,
+                                    oDP.ArrClose,
+                                    oDP.ArrHigh,
+                                    oDP.ArrLow,
+                                    fClose,
+                                    fOpen,
+                                    fHigh,
+                                    fLow,
+                                    fBodyLength,
+                                    fBodyTop,
+                                    fBodyBottom,
+                                    fHL,
+                                    fOH,
+                                    fOC,
+                                    fCL,
+                                    x)
+
+            'look for three candle patterns
+            Call ThreeBarBullishPatterns(x,
+                                         oDP,
+                                         Dir,
+                                         fClose,
+                                         fOH,
+                                         fBodyTop,
+                                         fOpen,
+                                         fBodyBottom,
+                                         fHigh,
+                                         fHL,
+                                         Me.msName,
+                                         Me.NumMeasurements,
+                                         enuCandleType.TasukiBull,
+                                         tPatterns,
+                                         tResults,
+                                         nCount,
+                                         False)
+
+            ' The bearish tasuki check runs right after the bullish one, on the same
+            ' measurements and output arrays.
+            Call ThreeBarBearishPatterns(x,
+                                         oDP,
+                                         Dir,
+                                         fClose,
+                                         fOH,
+                                         fBodyTop,
+                                         fOpen,
+                                         fBodyBottom,
+                                         fHigh,
+                                         fHL,
+                                         Me.msName,
+                                         Me.NumMeasurements,
+                                         enuCandleType.TasukiBear,
+                                         tPatterns,
+                                         tResults,
+                                         nCount,
+                                         False)
+
+        Next
+
+        ' This is Nothing when no routine stored a match, which PlotAllPatterns tests for.
+        Return tPatterns
+
+    End Function
+
+    ''' <summary>
+    ''' PlotAllPatterns reruns the full scan on every call and frames each match from its first
+    ''' to its last record, between the fLow and fHigh that GetExtremes returns.
+    ''' </summary>
+    Public Overrides Sub PlotAllPatterns(
+                              oDP As CNSDPBase,
+                              oIndicatorLib As CIndicatorLibBase,
+                              oPlot As CSystemPlotBase)
+
+        Dim atPatterns() As TypePatternData
+        Dim x As Integer
+        Dim nIndex As Integer
+        Dim fHigh As Single
+        Dim fLow As Single
+        Dim nLowRec As Integer
+        Dim nHighRec As Integer
+
+        If oDP Is Nothing Then
+            Exit Sub
+        ElseIf oDP.NumRec = 0 Then
+            Exit Sub
+        End If
+        ' FindAllPatterns handles its own empty cases by returning Nothing.
+        atPatterns = FindAllPatterns(oDP, oIndicatorLib)
+        If Not atPatterns Is Nothing Then
+            If atPatterns.Length >= 0 Then
+                For x = 0 To atPatterns.Length - 1
+                    With atPatterns(x)
+                        ' Bullish picks index 1 (Longs, LimeGreen) and any other sign picks 0
+                        ' (Shorts, red). IIf returns Object, so CInt converts it.
+                        nIndex = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0))
+                        Call GetExtremes(oDP,
+                                         .nStartRec,
+                                         .nEndRec,
+                                         fHigh,
+                                         fLow,
+                                         nLowRec,
+                                         nHighRec)
+                        ' The rectangle's span and height both come from the match's own
+                        ' records.
+                        Call oPlot.PlotPriceEngulfRect(.nStartRec,
+                                                      .nEndRec,
+                                                      fLow,
+                                                      fHigh,
+                                                      manLineColor(nIndex),
+                                                      manLineStyle(0),
+                                                      manLineWidth(0))
+                    End With
+                Next
+            End If
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' PlotSpecificPattern frames nStartRec to nEndRec as given. tResult contributes only its
+    ''' direction, so the caller supplies the span.
+    ''' </summary>
+    Public Overrides Sub PlotSpecificPattern(
+                              oDP As CNSDPBase,
+                              oIndicatorLib As CIndicatorLibBase,
+                              oPlot As CSystemPlotBase,
+                              tResult As TypePatternResult,
+                              nStartRec As Integer,
+                              nEndRec As Integer)
+
+        Dim nIndex As Integer
+        Dim fHigh As Single
+        Dim fLow As Single
+        Dim nLowRec As Integer
+        Dim nHighRec As Integer
+
+        If oDP Is Nothing Then
+            Exit Sub
+        ElseIf oDP.NumRec = 0 Then
+            Exit Sub
+        End If
+        ' Bullish gives 1 and anything else gives 0, and nIndex also selects the style and
+        ' width here.
+        nIndex = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0))
+        Call GetExtremes(oDP,
+                         nStartRec,
+                         nEndRec,
+                         fHigh,
+                         fLow,
+                         nLowRec,
+                         nHighRec)
+        Call oPlot.PlotPriceEngulfRect(nStartRec,
+                                      nEndRec,
+                                      fLow,
+                                      fHigh,
+                                      manLineColor(nIndex),
+                                      manLineStyle(nIndex),
+                                      manLineWidth(nIndex))
+
+    End Sub
+
+
+    ''' <summary>
+    ''' No parameter index is editable; every index returns False.
+    ''' </summary>
+    Public Overrides ReadOnly Property ParameterEditable(
+                              nIndex As Integer) As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Function CalculateSystemMeasurements(
+                                nStartRec As Integer,
+                                nEndRec As Integer,
+                                oDP As CNSDPBase,
+                                oSignals As CSignalsBase,
+                                oIndicators As CIndicatorLibBase,
+                                nIndex As Integer) As Single()
+        Return Nothing
+    End Function
+
+End Class		'End Candle Pattern Class

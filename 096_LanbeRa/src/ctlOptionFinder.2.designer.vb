@@ -1,0 +1,52 @@
+Partial Class ctlOptionFinder
+    Inherits CallaRo.ctlBase
+
+    Friend WithEvents tabOptionAreas As System.Windows.Forms.TabControl
+    Friend WithEvents tpOptionFinder As System.Windows.Forms.TabPage
+    Friend WithEvents scMain As System.Windows.Forms.SplitContainer
+    Friend WithEvents fraPositions As System.Windows.Forms.GroupBox
+    Friend WithEvents tdbPositions As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents fraOptionPlans As System.Windows.Forms.GroupBox
+    Friend WithEvents chkAutoSelect As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPlansShow As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbRankBy As System.Windows.Forms.ComboBox
+    Friend WithEvents tdbPlans As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents lblRankBy As System.Windows.Forms.Label
+    Friend WithEvents tabMain As System.Windows.Forms.TabControl
+    Friend WithEvents tabCurves As System.Windows.Forms.TabPage
+    Friend WithEvents ctlVolatilitySlider As ctlVolatilitySlider
+    Friend WithEvents ctlProfitCurves As ctlProfitCurves
+    Friend WithEvents tabPrices As System.Windows.Forms.TabPage
+    Friend WithEvents tdbPrices As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents chkApplyFilters As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdSettings As System.Windows.Forms.Button
+    Friend WithEvents ttMain As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdTrade As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents cmdRunFinder As System.Windows.Forms.Button
+    Friend WithEvents cmdTradePlan As System.Windows.Forms.Button
+    Friend WithEvents tpOtionGrid As System.Windows.Forms.TabPage
+    Friend WithEvents pnlOptionGrid As System.Windows.Forms.Panel
+    Friend WithEvents cmdTradeGrid As System.Windows.Forms.Button
+    Friend WithEvents cmdCancelGrid As System.Windows.Forms.Button
+    Friend WithEvents scCurves As System.Windows.Forms.SplitContainer
+    Friend WithEvents optExpiration As System.Windows.Forms.RadioButton
+    Friend WithEvents optPoint As System.Windows.Forms.RadioButton
+    Friend WithEvents optDouble As System.Windows.Forms.RadioButton
+    Friend WithEvents optRange As System.Windows.Forms.RadioButton
+    Friend WithEvents fraSizing As System.Windows.Forms.GroupBox
+    Friend WithEvents txtMaxMargin As System.Windows.Forms.TextBox
+    Friend WithEvents lblMaxMargin As System.Windows.Forms.Label
+    Friend WithEvents txtMaxRisk As System.Windows.Forms.TextBox
+    Friend WithEvents lblMaxRisk As System.Windows.Forms.Label
+    Friend WithEvents cmdMarginCalculator As System.Windows.Forms.Button
+    Friend WithEvents mnuPosition As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnuConfigurePosition As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuPrices As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnuConfigurePrices As System.Windows.Forms.MenuItem
+    Friend WithEvents fraUnderlier As System.Windows.Forms.GroupBox
+    Friend WithEvents txtUnderlierQuantity As System.Windows.Forms.TextBox
+    Friend WithEvents lblUnderlierQuantity As System.Windows.Forms.Label
+    Friend WithEvents cmdResetUnderlier As System.Windows.Forms.Button
+    Friend WithEvents cmdSellUnderlier As System.Windows.Forms.Button
+End Class

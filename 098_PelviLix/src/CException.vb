@@ -1,0 +1,32 @@
+Imports System
+Imports CallaRo
+
+''' <summary>
+''' Adds no members. Every constructor passes its arguments unchanged to CExceptionBase.
+''' </summary>
+Public Class CException
+    Inherits CExceptionBase
+
+#Region "Constructors"
+
+    Public Sub New(ByVal sMessage As String)
+        MyBase.New(sMessage)
+    End Sub
+
+
+    Public Sub New(ByVal sMessage As String, ByVal oInnerException As Exception)
+        MyBase.New(sMessage, oInnerException)
+    End Sub
+
+    Public Sub New(nErrorCode As Integer, sMessage As String)
+        MyBase.New(nErrorCode, sMessage)
+    End Sub
+
+    Public Sub New(nErrorCode As Integer, sMessage As String, oInnerException As Exception)
+        MyBase.New(nErrorCode, sMessage, oInnerException)
+    End Sub
+
+
+#End Region
+
+End Class

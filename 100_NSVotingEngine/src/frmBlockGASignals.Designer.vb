@@ -1,0 +1,52 @@
+Partial Class frmBlockGASignals
+    Inherits CallaRo.frmBase
+
+    Friend WithEvents optDynamic As System.Windows.Forms.RadioButton
+    Friend WithEvents lstDynamicStep As System.Windows.Forms.ComboBox
+    Friend WithEvents optStatic As System.Windows.Forms.RadioButton
+    Friend WithEvents fraTrain As System.Windows.Forms.GroupBox
+    Friend WithEvents txtUniqueness As System.Windows.Forms.TextBox
+    Friend WithEvents chkUniqueness As System.Windows.Forms.CheckBox
+    Friend WithEvents tpLastDate As System.Windows.Forms.DateTimePicker
+    Friend WithEvents tabGrids As System.Windows.Forms.TabControl
+    Friend WithEvents tabGenes As System.Windows.Forms.TabPage
+    Friend WithEvents tabFilters As System.Windows.Forms.TabPage
+    Friend WithEvents lblctlAIDataFilters As System.Windows.Forms.Label
+    Friend WithEvents chkFrequencyDomain As System.Windows.Forms.CheckBox
+    Friend WithEvents txtMaxHits As System.Windows.Forms.TextBox
+    Friend WithEvents chkMaxHits As System.Windows.Forms.CheckBox
+    Friend WithEvents lblIgnoreBars As System.Windows.Forms.Label
+    Public WithEvents txtConsecutiveBars As System.Windows.Forms.TextBox
+    Friend WithEvents chkCombineHits As System.Windows.Forms.CheckBox
+    Public WithEvents txtLastDate As System.Windows.Forms.TextBox
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents optViewShort As System.Windows.Forms.RadioButton
+    Friend WithEvents optViewLong As System.Windows.Forms.RadioButton
+    Friend WithEvents cmdLoadInputs As System.Windows.Forms.Button
+    Friend WithEvents chkAutomaticTuning As System.Windows.Forms.CheckBox
+    Friend WithEvents fraAutoReplaceInputs As System.Windows.Forms.GroupBox
+    Friend WithEvents txtNumInputReplacement As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtNumMaxInputs As System.Windows.Forms.TextBox
+    Friend WithEvents chkAutoInputs As System.Windows.Forms.CheckBox
+    Friend WithEvents chkUploadInputStats As System.Windows.Forms.CheckBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents optFilterAny As System.Windows.Forms.RadioButton
+    Friend WithEvents optFilterAll As System.Windows.Forms.RadioButton
+    Friend WithEvents pnlAutoReplaceInputs As System.Windows.Forms.Panel
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents txtMinEC As System.Windows.Forms.TextBox
+    Friend WithEvents chkMinEC As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDynamicLockTrainedPeriods As System.Windows.Forms.CheckBox
+    Public WithEvents txtMaxGenes As System.Windows.Forms.TextBox
+    Friend WithEvents chkMaxGenesEnabled As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdInternalValidationSettings As System.Windows.Forms.Button
+    Friend WithEvents chkInternalValidation As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdTuningSettings As System.Windows.Forms.Button
+    Friend WithEvents optCombineExit As System.Windows.Forms.RadioButton
+    Friend WithEvents optCombineBars As System.Windows.Forms.RadioButton
+    Friend WithEvents lblctlAITarget As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,49 @@
+Partial Class frmITSMethodEditor
+    Inherits CallaRo.frmBase
+
+    Friend WithEvents tabMethod As System.Windows.Forms.TabControl
+    Friend WithEvents tabTradeFiltering As System.Windows.Forms.TabPage
+    Friend WithEvents tabTradeRanking As System.Windows.Forms.TabPage
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents cmdSaveAs As System.Windows.Forms.Button
+    Friend WithEvents cmdSave As System.Windows.Forms.Button
+    Friend WithEvents cmdFilterAdd As System.Windows.Forms.Button
+    Friend WithEvents fraParameters As System.Windows.Forms.GroupBox
+    Friend WithEvents cmdFilterDeleteParam As System.Windows.Forms.Button
+    Friend WithEvents cmdFilterAddParam As System.Windows.Forms.Button
+    Friend WithEvents tdbFilterParameters As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents cmdFilterDelete As System.Windows.Forms.Button
+    Friend WithEvents fraConditions As System.Windows.Forms.GroupBox
+    Friend WithEvents ctlFilterLibraryShort As PelviLix.ctlDropDownButton
+    Friend WithEvents ctlFilterLibraryLong As PelviLix.ctlDropDownButton
+    Friend WithEvents lblLongCondition As System.Windows.Forms.Label
+    Friend WithEvents txtFilterLongCondition As System.Windows.Forms.TextBox
+    Friend WithEvents cmdFilterEditShort As System.Windows.Forms.Button
+    Friend WithEvents txtFilterShortCondition As System.Windows.Forms.TextBox
+    Friend WithEvents lblShortCondition As System.Windows.Forms.Label
+    Friend WithEvents cmdFilterEditLong As System.Windows.Forms.Button
+    Friend WithEvents cmdRankerAdd As System.Windows.Forms.Button
+    Friend WithEvents fraRankParameters As System.Windows.Forms.GroupBox
+    Friend WithEvents cmdRankerParameterDelete As System.Windows.Forms.Button
+    Friend WithEvents cmdRankerAddParameter As System.Windows.Forms.Button
+    Friend WithEvents tdbRankerParameters As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents cmdRankerDelete As System.Windows.Forms.Button
+    Friend WithEvents tdbRankers As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents fraRankingConditions As System.Windows.Forms.GroupBox
+    Friend WithEvents ctlRankerLibraryShort As PelviLix.ctlDropDownButton
+    Friend WithEvents ctlRankerLibraryLong As PelviLix.ctlDropDownButton
+    Friend WithEvents lblRankingLong As System.Windows.Forms.Label
+    Friend WithEvents txtRankerLongCondition As System.Windows.Forms.TextBox
+    Friend WithEvents cmdRankerEditShort As System.Windows.Forms.Button
+    Friend WithEvents txtRankerShortCondition As System.Windows.Forms.TextBox
+    Friend WithEvents lblRankingShort As System.Windows.Forms.Label
+    Friend WithEvents cmdRankerEditLong As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents tdbFilters As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents tdbMarketState As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents tabAllocation As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents tdbSimMethodParameters As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents mnuNamedFormulas As System.Windows.Forms.ContextMenu
+    Friend WithEvents grpAllocationRatios As System.Windows.Forms.GroupBox
+End Class
