@@ -266,12 +266,6 @@ Public Enum enuPrice
     enuOpenInterest
     enuAdjustedClose '' used only for saving data to DTS  (enuPrice vs idPrice have different meanings !!!)
 End Enum
-<Guid("777DBC08-5D7E-4D03-8BDD-9C5D6D99E118")>
-Public Enum enuPriceScalePosition
-    enuPriceScaleRight
-    enuPriceScaleLeft
-End Enum
-
 <Guid("F4FB3418-0BD5-48AA-BCFF-C8E0E0CA6B79")>
 Public Enum enuPriceUnit
     enuPriceUnitNone = 0

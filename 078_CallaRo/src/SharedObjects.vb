@@ -7,7 +7,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing
 
 #Region "Common"
-Public Delegate Sub ColumnSizeEventHandler(ByVal sender As Object, ByVal e As ColumnSizeEventArgs)
 #End Region
 #Region "Alerts"
 ''' <summary>

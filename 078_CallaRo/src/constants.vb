@@ -161,27 +161,6 @@ Public Enum enumAddRemove
     enuChangeItem = 2
 End Enum
 ''' <summary>
-''' There are no explicit values: Blackness is 0 and Whiteness is 14. Inserting or reordering a
-''' member renumbers everything after it.
-''' </summary>
-Public Enum enuPCDDrawMode
-    enuPCDDMModeBlackness
-    enuPCDDMModeNotMergePen
-    enuPCDDMModeMaskNotPen
-    enuPCDDMModeNotCopyPen
-    enuPCDDMModeMaskPenNot
-    enuPCDDMModeMergePenNot
-    enuPCDDMModeNotMaskPen
-    enuPCDDMModeMergeNotPen
-    enuPCDDMModeMaskPen
-    enuPCDDMModeNotXorPen
-    enuPCDDMModeNoop
-    enuPCDDMModeMergeNot
-    enuPCDDMModeCopyPen
-    enuPCDDMModeMergePen
-    enuPCDDMModeWhiteness
-End Enum
-''' <summary>
 ''' Numbered implicitly from 0, so declaration order fixes the values.
 ''' </summary>
 Public Enum enumCmd
@@ -644,16 +623,6 @@ End Enum
 Public Enum enuOTLineType
     enuOTLineTypeMin
     enuOTLineTypeMax
-End Enum
-Public Enum enuService
-    enuServiceRealtime
-    enuServiceIntraday
-End Enum
-Public Enum enuPatternPower
-    enuPatternPowerOff
-    enuPatternPowerLow
-    enuPatternPowerMedium
-    enuPatternPowerHigh
 End Enum
 Public Enum enumAutoFibonacciMode
     enumAutoFibonacci

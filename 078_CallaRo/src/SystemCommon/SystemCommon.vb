@@ -58,7 +58,6 @@ Namespace SystemCommon
 End Namespace
 
 #Region "Delegates"
-    Public Delegate Sub ScrollbarEventHandler(ByVal sender As Object, ByVal e As ScrollbarEventArgs)
 #End Region ' Delegates
 
 #Region "Enumerations"
