@@ -13,61 +13,61 @@ Public MustInherit Class COTDPBase
     ''' Each bar carries both a Date and a TBO value, and the TBO passed here should match what
     ''' ConvertDateToTBO gives for the profile's periodicity and compression.
     ''' </summary>
-    Public MustOverride Sub AddBar(ByVal dDate As Date, ByVal lTBO As Integer, ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByVal fVolume As Single, ByVal fOpenInt As Single, ByVal bLastBar As Boolean)
-    Public MustOverride Function AddBarsToDP(ByVal nNumBars As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As Date, ByRef afOpenInt() As Single, ByVal bAdjustDailyData As Boolean, ByVal bUseRawData As Boolean) As Integer
+    Public MustOverride Sub AddBar(ByVal dDate As Date, ByVal lTBO As Integer, ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByVal fVolume As Single, ByVal fOpenInt As Single, ByVal bLastBar As Boolean) Implements IOTDP.AddBar
+    Public MustOverride Function AddBarsToDP(ByVal nNumBars As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As Date, ByRef afOpenInt() As Single, ByVal bAdjustDailyData As Boolean, ByVal bUseRawData As Boolean) As Integer Implements IOTDP.AddBarsToDP
     Public MustOverride Sub AddCalculation(ByVal oCalculation As CCalculationsBase)
-    Public MustOverride Function CalculationExist(ByVal sIdentifier As String) As Boolean
+    Public MustOverride Function CalculationExist(ByVal sIdentifier As String) As Boolean Implements IOTDP.CalculationExist
     ''' <summary>
     ''' These two conversions map between a bar's Date and its TBO value for a given periodicity and
     ''' compression. FindRecordByTBO, ArrTBO and the TBO property all work in TBO units.
     ''' </summary>
-    Public MustOverride Function ConvertDateToTBO(ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
-    Public MustOverride Function ConvertTBOToDate(ByVal lTBO As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
-    Public MustOverride ReadOnly Property Dirty() As Boolean
+    Public MustOverride Function ConvertDateToTBO(ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IOTDP.ConvertDateToTBO
+    Public MustOverride Function ConvertTBOToDate(ByVal lTBO As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date Implements IOTDP.ConvertTBOToDate
+    Public MustOverride ReadOnly Property Dirty() As Boolean Implements IOTDP.Dirty
     ''' <summary>
     ''' IOTDP callers reach these two overloads through Copy2 and Copy1 below, not directly.
     ''' </summary>
     Public MustOverride Function Copy() As IOTDP
     Public MustOverride Function Copy(ByVal nNumRec As Integer) As IOTDP
-    Public MustOverride ReadOnly Property ArrTBO() As Integer()
-    Public MustOverride Function FindRecordByTBO(ByVal lTBO As Integer) As Integer
+    Public MustOverride Overrides ReadOnly Property ArrTBO() As Integer() Implements IOTDP.ArrTBO
+    Public MustOverride Function FindRecordByTBO(ByVal lTBO As Integer) As Integer Implements IOTDP.FindRecordByTBO
     Public MustOverride Function GetCalculation(ByVal sIdentifier As String) As CCalculationsBase
-    Public MustOverride Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
+    Public MustOverride Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
     ''' <summary>
     ''' The trailing Boolean is not part of IOTDP.Initialize, so calls made through the interface
     ''' always pass True for it.
     ''' </summary>
-    Public MustOverride Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dTickSize As Double, ByVal oTimeframe As IPeriod, ByVal oTradePeriod As INSTradePeriodPC, ByVal oDPMgr As IOTDPMgr, ByVal oCOTCmdtyData As CCOTCommodityDataBase, ByVal oSeasonalityData As CSeasonalityBase, ByVal bSetTradePeriodDP As Boolean)
+    Public MustOverride Overrides Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dTickSize As Double, ByVal oTimeframe As IPeriod, ByVal oTradePeriod As INSTradePeriodPC, ByVal oDPMgr As IOTDPMgr, ByVal oCOTCmdtyData As CCOTCommodityDataBase, ByVal oSeasonalityData As CSeasonalityBase, ByVal bSetTradePeriodDP As Boolean)
     Public MustOverride Sub RemoveCalculation(ByVal oCalculation As CCalculationsBase)
-    Public MustOverride Sub RemoveCalculations(ByVal bIncludeNative As Boolean)
-    Public MustOverride Property TBO(ByVal nRec As Integer) As Integer
-    Public MustOverride ReadOnly Property TradePeriodPC() As INSTradePeriodPC
-    Public MustOverride Sub UpdateCalculations(ByVal lStartRec As Integer)
+    Public MustOverride Sub RemoveCalculations(ByVal bIncludeNative As Boolean) Implements IOTDP.RemoveCalculations
+    Public MustOverride Overrides Property TBO(ByVal nRec As Integer) As Integer Implements IOTDP.TBO
+    Public MustOverride Overrides ReadOnly Property TradePeriodPC() As INSTradePeriodPC Implements IOTDP.TradePeriodPC
+    Public MustOverride Sub UpdateCalculations(ByVal lStartRec As Integer) Implements IOTDP.UpdateCalculations
     ''' <summary>
     ''' The arrays are passed ByRef, so an implementation may replace the caller's array reference
     ''' rather than only read it.
     ''' </summary>
-    Public MustOverride Sub SetArrTBO(ByRef alTBO() As Integer)
-    Public MustOverride Sub SetDate(ByVal nRec As Integer, ByRef dDate As Date)
-    Public MustOverride Sub SetPrice(ByVal nRec As Integer, ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByVal fVolume As Single, ByVal fOpenInt As Single)
-    Public MustOverride Sub SetPriceArr(ByVal lNumRec As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As Date, ByRef afOpenInt() As Single)
-    Public MustOverride Sub SetNumRec(ByVal lNumRec As Integer)
+    Public MustOverride Sub SetArrTBO(ByRef alTBO() As Integer) Implements IOTDP.SetArrTBO
+    Public MustOverride Sub SetDate(ByVal nRec As Integer, ByRef dDate As Date) Implements IOTDP.SetDate
+    Public MustOverride Sub SetPrice(ByVal nRec As Integer, ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByVal fVolume As Single, ByVal fOpenInt As Single) Implements IOTDP.SetPrice
+    Public MustOverride Overrides Sub SetPriceArr(ByVal lNumRec As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As Date, ByRef afOpenInt() As Single) Implements IOTDP.SetPriceArr
+    Public MustOverride Sub SetNumRec(ByVal lNumRec As Integer) Implements IOTDP.SetNumRec
     Public MustOverride Sub ProcessDP(ByVal bCalcTBO As Boolean, ByVal bValidate As Boolean, ByVal lStartRec As Integer, ByVal bTraceData As Boolean)
     Public MustOverride Function COTCmdtyData() As CCOTCommodityDataBase
     Public MustOverride Function SeasonalityData() As CSeasonalityBase
-    Public MustOverride Function GetSymbolObject() As LandeBex
-    Public MustOverride Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+    Public MustOverride Overrides Function GetSymbolObject() As LandeBex Implements IOTDP.GetSymbolObject
+    Public MustOverride Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTDP.SetSymbol
     Public MustOverride Sub UpdateCOTData(ByVal oCOTData As CCOTCommodityDataBase)
-    Public MustOverride Function GetPivotPointForDate(ByVal dMarketDate As Date, ByVal nPivotPointType As enuPivotPointType) As Integer
+    Public MustOverride Overrides Function GetPivotPointForDate(ByVal dMarketDate As Date, ByVal nPivotPointType As enuPivotPointType) As Integer Implements IOTDP.GetPivotPointForDate
     Public MustOverride Function GetDPMgr() As IOTDPMgr
     Public MustOverride Sub AdjustDPDataWithPriceModifier(ByVal fPriceModifier As Single)
     Public MustOverride Function ReduceDataByEndDate(ByVal dEndDate As Date) As Boolean
     Public MustOverride Function ReduceDataByStartDate(ByVal dStartDate As Date) As Boolean
-    Public MustOverride Function CreateChildDP(ByVal nUpperPeriodicity As enuPeriodicity, ByVal nUpperCompression As Short, ByVal nUpperBasePeriodicity As enuPeriodicity, ByVal nUpperBaseCompression As Short, ByVal nOffset As Integer, ByVal bDatesToUpperInterval As Boolean) As CNSDPBase
+    Public MustOverride Overrides Function CreateChildDP(ByVal nUpperPeriodicity As enuPeriodicity, ByVal nUpperCompression As Short, ByVal nUpperBasePeriodicity As enuPeriodicity, ByVal nUpperBaseCompression As Short, ByVal nOffset As Integer, ByVal bDatesToUpperInterval As Boolean) As CNSDPBase
     Public MustOverride Function CreateAlignedDP(ByVal nUpperPeriodicity As enuPeriodicity, ByVal nUpperCompression As Short, ByVal nUpperBasePeriodicity As enuPeriodicity, ByVal nUpperBaseCompression As Short, ByVal nTimeframeMode As enuHigherTimeframesMethod) As CNSDPBase
     ' Initial size of this DP
     Public MustOverride Property InitialSize() As Integer Implements IOTDP.InitialSize
-    Public MustOverride ReadOnly Property LastUpdated() As Date
+    Public MustOverride Overrides ReadOnly Property LastUpdated() As Date Implements IOTDP.LastUpdated
 
 #Region "Interface Properties"
 
@@ -270,7 +270,7 @@ Public MustInherit Class COTDPBase
     End Function
 
     ' Returns an array of float representing the selected financial data
-    Public Shadows Function ArrFundamentalsSingle(ByVal nFundamental As enuFundamentalHistoricalField) As Single()
+    Public Shadows Function ArrFundamentalsSingle(ByVal nFundamental As enuFundamentalHistoricalField) As Single() Implements IOTDP.ArrFundamentalsSingle
         Return CType(Me, CNSDPBase).ArrFundamentalsSingle(nFundamental)
     End Function
 

@@ -1,0 +1,17 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' The platform's globals that the libraries share: set by CBaseLib.InitError/InitSDK and by the
+''' program that loads the libraries.
+''' </summary>
+Public Module modMain
+
+    Public goMouse As INSMouse
+    Public goProcess As IOTProcessStatus
+    Public goIOTDPMgr As IOTDPMgr
+    Public gdelCreatePlottable As DelegateCreatePlottable
+    Public gdelLoadPlottableStrategyBlock As DelegateLoadPlottableStrategyBlock
+    Public gnInternetTimeOut As Integer
+
+End Module

@@ -1,0 +1,105 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+
+''' <summary>
+''' The program's error log. InitError names the folder and file; every Log, Trace and error
+''' call appends a time-stamped line there. Exceptions whose type (and error number) were added
+''' with AddFilterException only set the ErrorOccurred flag. ErrorOccurred is reset once read.
+''' </summary>
+Public Module modOTError
+
+    Public gbKillingApplication As Boolean
+    Public gbExitingApplication As Boolean
+    Public SilentReport As Boolean
+
+    Private msLogFile As String = ""
+    Private mbErrorOccurred As Boolean
+    Private moTaskException As Exception
+    Private ReadOnly moFilters As New List(Of KeyValuePair(Of String, Integer))
+    Private ReadOnly moLock As New Object
+
+    Public Sub InitError(ByVal sPath As String, ByVal sLogFile As String)
+        If sPath <> "" AndAlso Not Directory.Exists(sPath) Then Directory.CreateDirectory(sPath)
+        msLogFile = Path.Combine(sPath, sLogFile)
+    End Sub
+
+    Public ReadOnly Property LogFile() As String
+        Get
+            Return msLogFile
+        End Get
+    End Property
+
+    Public Sub Log(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
+        WriteLine("", sFormat, aoArgs)
+    End Sub
+
+    Public Sub TraceInfo(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
+        WriteLine("Info: ", sFormat, aoArgs)
+    End Sub
+
+    Public Sub TraceVerbose(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
+        WriteLine("Verbose: ", sFormat, aoArgs)
+    End Sub
+
+    Public Sub TraceWarning(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
+        WriteLine("Warning: ", sFormat, aoArgs)
+    End Sub
+
+    Public Sub AddFilterException(ByVal sExceptionTypeName As String, Optional ByVal nErrorNr As Integer = 0)
+        moFilters.Add(New KeyValuePair(Of String, Integer)(sExceptionTypeName, nErrorNr))
+    End Sub
+
+    Public Sub LogException(ByVal ex As Exception, Optional ByVal bReport As Boolean = False)
+        LogError(ex, 0, ex.Message, bReport)
+    End Sub
+
+    Public Sub LogError(ByVal ex As Exception, ByVal nErrorNr As Integer, ByVal sDescription As String, Optional ByVal bReport As Boolean = False)
+        mbErrorOccurred = True
+        moTaskException = ex
+        If ex IsNot Nothing Then
+            For Each oFilter As KeyValuePair(Of String, Integer) In moFilters
+                If oFilter.Key = ex.GetType().FullName AndAlso (oFilter.Value = 0 OrElse oFilter.Value = nErrorNr) Then Exit Sub
+            Next
+        End If
+        WriteLine("Error: ", "{0} ({1}) {2}", New Object() {sDescription, nErrorNr, If(ex Is Nothing, "", ex.ToString())})
+        If bReport Then Report(sDescription)
+    End Sub
+
+    Public Sub Report(ByVal sMessage As String)
+        WriteLine("Report: ", sMessage, Nothing)
+        If Not SilentReport Then MsgBox(sMessage, MsgBoxStyle.Exclamation)
+    End Sub
+
+    Public Function ErrorOccurred() As Boolean
+        ErrorOccurred = mbErrorOccurred
+        mbErrorOccurred = False
+    End Function
+
+    Public Sub ResetError()
+        mbErrorOccurred = False
+    End Sub
+
+    Public Function TaskErrorOccurred() As Boolean
+        Return moTaskException IsNot Nothing
+    End Function
+
+    Public Function TaskException() As Exception
+        Return moTaskException
+    End Function
+
+    Public Sub ResetTaskError()
+        moTaskException = Nothing
+    End Sub
+
+    Private Sub WriteLine(ByVal sLevel As String, ByVal sFormat As String, ByVal aoArgs() As Object)
+        If msLogFile = "" Then Exit Sub
+        Dim sText As String = sFormat
+        If aoArgs IsNot Nothing AndAlso aoArgs.Length > 0 Then sText = String.Format(sFormat, aoArgs)
+        SyncLock moLock
+            File.AppendAllText(msLogFile, Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & sLevel & sText & Environment.NewLine)
+        End SyncLock
+    End Sub
+
+End Module
