@@ -20,21 +20,21 @@ Public MustInherit Class CGraphBase
         End Set
     End Property
     ' Responds to a double click on the owner object
-    Public Overridable Function DblClick(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+    Public Overridable Function DblClick(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean Implements IOTGraph.DblClick
         ' To be overriden in inherited classes
         DblClick = False
     End Function
     ' Responds to a delete request on the owner object
-    Public Overridable Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+    Public Overridable Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean Implements IOTGraph.Delete
         ' To be overriden in inherited classes
         Delete = False
     End Function
     ' Edits the settings of this graph object
-    Public Overridable Function DoSettings(ByVal oParent As Object) As Boolean
+    Public Overridable Function DoSettings(ByVal oParent As Object) As Boolean Implements IOTGraph.DoSettings
         ' To be overriden in inherited classes
         DoSettings = False
     End Function
-    Public Overridable Property GraphScale() As Integer
+    Public Overridable Property GraphScale() As Integer Implements IOTGraph.GraphScale
         Get
             Return mlScale
         End Get
@@ -48,33 +48,33 @@ Public MustInherit Class CGraphBase
         IsOutdated = False
     End Function
     ' Responds to a key down on the owner object
-    Public Overridable Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean
+    Public Overridable Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraph.KeyDown
         ' To be overriden in inherited classes
         KeyDown = False
     End Function
     ' Responds to a mouse move on the owner object
-    Public Overridable Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+    Public Overridable Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean Implements IOTGraph.MouseMove
         ' To be overriden in inherited classes
         MouseMove = False
     End Function
     ' Responds to a mouse Scroll on the owner object
-    Public Overridable Function MouseScroll(ByVal bScrollUp As Boolean, ByVal nKey As Short, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single) As Boolean
+    Public Overridable Function MouseScroll(ByVal bScrollUp As Boolean, ByVal nKey As Short, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single) As Boolean Implements IOTGraph.MouseScroll
         ' To be overriden in inherited classes
         MouseScroll = False
     End Function
 
     ' Refresh the content of the picture owner object
-    Public Overridable Sub Refresh()
+    Public Overridable Sub Refresh() Implements IOTGraph.Refresh
         ' To be overriden in inherited classes
     End Sub
     ' Returns the optional picture object associated to this plottable object
-    Public Overridable ReadOnly Property PictureObject() As IOTPicture
+    Public Overridable ReadOnly Property PictureObject() As IOTPicture Implements IOTGraph.PictureObject
         Get
             Return Nothing
         End Get
     End Property
     ' Terminate all references
-    Public Overridable Sub Terminate()
+    Public Overridable Sub Terminate() Implements IOTGraph.Terminate
         ' To be overriden in inherited classes
     End Sub
 
@@ -236,24 +236,24 @@ Public MustInherit Class CGraphBase
 #End Region
 
   
-    Public MustOverride ReadOnly Property IsEmpty() As Boolean
+    Public MustOverride ReadOnly Property IsEmpty() As Boolean Implements IOTGraph.IsEmpty
 
-    Public MustOverride Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-    Public MustOverride Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-    Public MustOverride ReadOnly Property Name() As String
-    Public MustOverride Function GetProperties(ByVal nPropId As Short) As Object
-    Public MustOverride Sub SetProperties(ByVal nPropId As Short, ByVal oValue As Object)
-    Public MustOverride Property Selected() As Boolean
+    Public MustOverride Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean Implements IOTGraph.MouseDown
+    Public MustOverride Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean Implements IOTGraph.MouseUp
+    Public MustOverride ReadOnly Property Name() As String Implements IOTGraph.Name
+    Public MustOverride Function GetProperties(ByVal nPropId As Short) As Object Implements IOTGraph.GetProperties
+    Public MustOverride Sub SetProperties(ByVal nPropId As Short, ByVal oValue As Object) Implements IOTGraph.SetProperties
+    Public MustOverride Property Selected() As Boolean Implements IOTGraph.Selected
     Public MustOverride Function GetSettings() As Byte()
     Public MustOverride Sub SetSettings(ByVal oValue As Byte())
-    Public MustOverride Function GetTag() As Object
-    Public MustOverride Sub SetTag(ByVal oValue As Object)
-    Public MustOverride ReadOnly Property Type() As enuGraphType
+    Public MustOverride Function GetTag() As Object Implements IOTGraph.GetTag
+    Public MustOverride Sub SetTag(ByVal oValue As Object) Implements IOTGraph.SetTag
+    Public MustOverride ReadOnly Property Type() As enuGraphType Implements IOTGraph.Type
     Public MustOverride Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-    Public MustOverride Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
+    Public MustOverride Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer) Implements IOTGraph.Draw
 
 
-    Public Overridable Property HiddenEx() As Boolean
+    Public Overridable Property HiddenEx() As Boolean Implements IOTGraph.HiddenEx
         Get
             Return mbHidden
         End Get

@@ -134,7 +134,7 @@ Public MustInherit Class CIndicatorLibBase
    ''' This member is named differently from the interface member it implements. Calls through
    ''' INSIndicatorLib must use indMovingUpSideCrossOverCount.
    ''' </summary>
-   Public MustOverride Function indMACrossOverCount(ByVal lStartRec As Integer, ByVal nNumRec As Integer, ByRef afClose() As Single, ByVal lPeriod As Integer, ByVal lLookBack As Integer, ByRef afMAXOverCountValues() As Single) As Boolean Implements INSIndicatorLib.indMovingUpSideCrossOverCount
+   Public MustOverride Function indMACrossOverCount(ByVal lStartRec As Integer, ByVal nNumRec As Integer, ByRef afClose() As Single, ByVal lPeriod As Integer, ByVal lLookBack As Integer, ByRef afMAXOverCountValues() As Single) As Boolean Implements INSIndicatorLib.indMACrossOverCount
    ''' <summary>
    ''' The period count comes before the values array, and the result is the return value, not a
    ''' ByRef argument.

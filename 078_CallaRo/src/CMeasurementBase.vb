@@ -118,10 +118,13 @@ Public MustInherit Class CMeasurementBase
         End Get
     End Property
 
-    Private ReadOnly Property INSMeasure_Parameter(ByVal nParameter As Short) As Single Implements INSMeasure.Parameter
+    Private Property INSMeasure_Parameter(ByVal nParameter As Short) As Single Implements INSMeasure.Parameter
         Get
             Return Me(nParameter)
         End Get
+        Set(ByVal fValue As Single)
+            Me(nParameter) = fValue
+        End Set
     End Property
 
     Private Function INSMeasure_Transform(ByVal oDP As INSDP, _

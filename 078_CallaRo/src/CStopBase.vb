@@ -200,31 +200,31 @@ Public MustInherit Class CStopBase
 
   End Sub
 
-  Public ReadOnly Property StopLossType() As Boolean
+  Public ReadOnly Property StopLossType() As Boolean Implements INorriVo.StopLossType
     Get
       Return mbStopLossType
     End Get
   End Property
 
-  Public ReadOnly Property PriceBased() As Boolean
+  Public ReadOnly Property PriceBased() As Boolean Implements INorriVo.PriceBased
     Get
       Return mbPriceBased
     End Get
   End Property
 
-  Public ReadOnly Property AlwaysBelow() As Boolean
+  Public ReadOnly Property AlwaysBelow() As Boolean Implements INorriVo.AlwaysBelow
     Get
       Return mbAlwaysBelow
     End Get
   End Property
 
-  Public ReadOnly Property AlwaysAbove() As Boolean
+  Public ReadOnly Property AlwaysAbove() As Boolean Implements INorriVo.AlwaysAbove
     Get
       Return mbAlwaysAbove
     End Get
   End Property
 
-  Public Property UseClosePrice() As Boolean
+  Public Property UseClosePrice() As Boolean Implements INorriVo.UseClosePrice
     Get
       Return mbUseClosePrice
     End Get
@@ -254,7 +254,7 @@ Public MustInherit Class CStopBase
     End Get
   End Property
 
-  Public Property Unit() As enuPriceUnit
+  Public Property Unit() As enuPriceUnit Implements INorriVo.Unit
     Get
       Return mnUnit
     End Get
@@ -281,7 +281,7 @@ Public MustInherit Class CStopBase
     End Set
   End Property
 
-  Public ReadOnly Property TermUsed() As Boolean
+  Public ReadOnly Property TermUsed() As Boolean Implements INorriVo.TermUsed
     Get
       Return mbTermUsed
     End Get

@@ -14,7 +14,7 @@ Public MustInherit Class CStopInfoBase
   Public MustOverride Sub AddStop(ByVal oStop As CStopBase)
 
 
-  Public MustOverride ReadOnly Property NumStops() As Integer
+  Public MustOverride ReadOnly Property NumStops() As Integer Implements INSStopInfo.NumStops
 
 
   ''' <summary>

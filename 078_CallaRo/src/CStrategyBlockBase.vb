@@ -45,7 +45,7 @@ Public MustInherit Class CStrategyBlockBase
                                     ByVal nIndex As Integer, _
                                     ByVal bSaveSettings As Boolean)
 
-  Public MustOverride ReadOnly Property AcceptsMultipleConnections() As Boolean
+  Public MustOverride ReadOnly Property AcceptsMultipleConnections() As Boolean Implements INSStrategyBlock.AcceptsMultipleConnections
 
 
   ''' <summary>
@@ -94,27 +94,27 @@ Public MustInherit Class CStrategyBlockBase
                                     ByVal lRec As Integer, _
                                     ByVal sStrategyPath As String)
 
-  Public MustOverride Sub DeleteSettings(ByVal sPath As String)
+  Public MustOverride Sub DeleteSettings(ByVal sPath As String) Implements INSStrategyBlock.DeleteSettings
 
-  Public MustOverride Function Description() As String
+  Public MustOverride Function Description() As String Implements INSStrategyBlock.Description
 
   Public MustOverride Function EditSettings(ByVal sProfileName As String, _
                       ByVal sPath As String, _
-                      ByVal delAddBlock As DelegateAddStrategyMakerBlock) As Boolean
+                      ByVal delAddBlock As DelegateAddStrategyMakerBlock) As Boolean Implements INSStrategyBlock.EditSettings
 
   Public MustOverride Function EditSettingsEx(ByVal sProfileName As String, _
                       ByVal sPath As String, _
                       ByVal delAddParam As DelegateAddStrategyFinderParameter, _
                       ByVal delAddBlock As DelegateAddStrategyMakerBlock) As Boolean
 
-  Public MustOverride ReadOnly Property HasFilters() As Boolean
-  Public MustOverride ReadOnly Property HasTracks() As Boolean
-  Public MustOverride ReadOnly Property HasVote() As Boolean
+  Public MustOverride ReadOnly Property HasFilters() As Boolean Implements INSStrategyBlock.HasFilters
+  Public MustOverride ReadOnly Property HasTracks() As Boolean Implements INSStrategyBlock.HasTracks
+  Public MustOverride ReadOnly Property HasVote() As Boolean Implements INSStrategyBlock.HasVote
 
   Public MustOverride Sub LoadSettings(ByVal sStrategyPath As String, _
                        ByVal sProfilePath As String, _
                        ByVal sResultsPath As String, _
-                       ByVal sStrategyPassWord As String)
+                       ByVal sStrategyPassWord As String) Implements INSStrategyBlock.LoadSettings
 
   <System.CLSCompliant(False)> _
   Public MustOverride Sub LoadSettings(ByVal sStrategyPath As String, _
@@ -122,11 +122,11 @@ Public MustInherit Class CStrategyBlockBase
                        ByVal sResultsPath As String, _
                        ByVal sStrategyPassWord As String, _
                        ByVal oDB As DAO.Database, _
-                       ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+                       ByVal oADOConn As System.Data.OleDb.OleDbConnection) Implements INSStrategyBlock.LoadSettings
 
-  Public MustOverride Function LongDescription() As String
+  Public MustOverride Function LongDescription() As String Implements INSStrategyBlock.LongDescription
 
-  Public MustOverride Function Name() As String
+  Public MustOverride Function Name() As String Implements INSStrategyBlock.Name
 
   Public MustOverride Sub Plot(ByVal sUniqueId As String, _
                                ByVal sName As String, _
@@ -143,7 +143,7 @@ Public MustInherit Class CStrategyBlockBase
                                ByRef tSettings As TypeAnalyzeSettings)
 
   Public MustOverride Sub SaveSettings(ByVal sPath As String, _
-                                       ByVal bReSave As Boolean)
+                                       ByVal bReSave As Boolean) Implements INSStrategyBlock.SaveSettings
   Public MustOverride Sub SetTimeFrames(ByVal nNumPCs As Short, _
                                         ByRef anPeriodicity() As enuPeriodicity, _
                                         ByRef anCompression() As Short)
@@ -177,14 +177,14 @@ Public MustInherit Class CStrategyBlockBase
     Return Nothing
   End Function
 
-  Public Overridable Function UsesOptions() As Boolean
+  Public Overridable Function UsesOptions() As Boolean Implements INSStrategyBlock.UsesOptions
     Return (False)
   End Function
 
   ''' <summary>
   ''' Unlike the other defaults, this one is True.
   ''' </summary>
-  Public Overridable Function MechanicalExits() As Boolean
+  Public Overridable Function MechanicalExits() As Boolean Implements INSStrategyBlock.MechanicalExits
     Return True
   End Function
 
@@ -201,7 +201,7 @@ Public MustInherit Class CStrategyBlockBase
     End Set
   End Property
 
-  Public Overridable ReadOnly Property Trainable() As enuAITrain
+  Public Overridable ReadOnly Property Trainable() As enuAITrain Implements INSStrategyBlock.Trainable
     Get
       Return enuAITrain.enuAITrainNone
     End Get
@@ -432,7 +432,7 @@ Public MustInherit Class CStrategyBlockBase
   Public Overridable Sub VBAScriptChangedFinalCall() Implements IOTVBAScriptNotify.VBAScriptChangedFinalCall
   End Sub
 
-  Public Overridable Sub DelegatesUpdated(nCompileType As enuVBACompileProject)
+  Public Overridable Sub DelegatesUpdated(nCompileType As enuVBACompileProject) Implements IOTVBAScriptNotify.DelegatesUpdated
   End Sub
 
 #End Region

@@ -32,7 +32,7 @@ Public MustInherit Class CSystemBase
         masSystemMeasurements = asMeasurementNames
     End Sub
 
-    Public Overridable ReadOnly Property AdvisorText() As String
+    Public Overridable ReadOnly Property AdvisorText() As String Implements IOTSystem.AdvisorText
         Get
             ' Name must have at least one character, or Chars(0) throws. Only uppercase vowels
             ' pick "an", so a name starting with a lowercase vowel gets "a".

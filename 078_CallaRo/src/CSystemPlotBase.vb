@@ -44,10 +44,9 @@ Public MustInherit Class CSystemPlotBase
     Public MustOverride Sub PlotFullText(ByVal lRecord As Integer, ByVal fValue As Single, ByVal sText As String, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal oColor As Object, ByRef oFont As Object, ByVal nFormat As enuTextFormat) Implements IOTSystemPlot.PlotFullText
     Public MustOverride Sub PlotFullText(ByVal lRecord As Integer, ByVal fValue As Single, ByVal sText As String, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single) Implements IOTSystemPlot.PlotFullText
     ''' <summary>
-    ''' PlotFullHeatmap has no Implements clause. It is reachable only through a reference typed as
-    ''' this class or a subclass, not through IOTSystemPlot.
+    ''' Unlike the other Full members, PlotFullHeatmap takes its limits as two Singles, not scale arrays.
     ''' </summary>
-    Public MustOverride Sub PlotFullHeatmap(ByVal fValue As Single, ByVal fMinValue As Single, ByVal fMaxValue As Single, ByVal nNumLines As Integer, ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef alLineColor() As Integer)
+    Public MustOverride Sub PlotFullHeatmap(ByVal fValue As Single, ByVal fMinValue As Single, ByVal fMaxValue As Single, ByVal nNumLines As Integer, ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef alLineColor() As Integer) Implements IOTSystemPlot.PlotFullHeatmap
 
     Public MustOverride Sub PlotPriceIndicator(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef afValues() As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlot.PlotPriceIndicator
 
@@ -56,9 +55,9 @@ Public MustInherit Class CSystemPlotBase
 
     ''' <summary>
     ''' This member takes record positions as Single rather than Integer, unlike PlotPriceLine. A
-    ''' caller can therefore pass a position between two records. It is not part of IOTSystemPlot.
+    ''' caller can therefore pass a position between two records.
     ''' </summary>
-    Public MustOverride Sub PlotPriceLineExEx(ByVal fStartRecord As Single, ByVal fStartValue As Single, ByVal fEndRecord As Single, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
+    Public MustOverride Sub PlotPriceLineExEx(ByVal fStartRecord As Single, ByVal fStartValue As Single, ByVal fEndRecord As Single, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlot.PlotPriceLineExEx
 
     Public MustOverride Sub PlotPriceMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As enuLineStyle, ByRef anLineWidth() As Short) Implements IOTSystemPlot.PlotPriceMultiPolyLine
 
@@ -204,7 +203,7 @@ Partial Public MustInherit Class CSystemPlotExBase
         End Set
     End Property
 
-    Public Property ProgID() As String
+    Public Property ProgID() As String Implements IOTSystemPlotEx.ProgID
         Get
             Return (msProgID)
         End Get

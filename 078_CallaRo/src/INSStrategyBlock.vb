@@ -85,5 +85,9 @@ Public Interface INSStrategyBlock
     Function MechanicalExits() As Boolean
     Function NoOptimization() As Boolean
 	  Function UsesOptions() As Boolean
+    Property BlockReadOnly() As Boolean
+    ReadOnly Property Setup() As String
+    ReadOnly Property ChartTemplate() As String
+    Property BlockChecked() As Boolean
 
 	End Interface

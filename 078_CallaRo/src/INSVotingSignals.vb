@@ -200,5 +200,6 @@ Public Interface INSVotingSignals
     Sub SetCountry(ByVal sCountry As String)
     Sub SetExchange(ByVal sExchange As String)
     Sub SetSymbolType(ByVal SymbolType As enuSymbolType)
+    ReadOnly Property ChildSignals(ByVal nIndex As Integer) As INSVotingSignals
 
 End Interface

@@ -14,4 +14,6 @@ Public Interface IOTSystem
     ''' afMeasurement is ByRef, so the implementation may resize or replace the caller's array.
     ''' </summary>
     Sub CalculateSystemMeasurements(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As INSDP, ByVal oSignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal nIndex As Integer, ByRef afMeasurement() As Single)
+    ReadOnly Property MeasurementName(ByVal nIndex As Integer) As String
+    Function GetMeasurementIndex(ByVal sMeasurementName As String) As Integer
 End Interface
