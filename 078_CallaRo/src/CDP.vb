@@ -306,8 +306,12 @@ Public Class CDP
 
 #Region "Calculations"
 
+    ' The classes of the calculations that GetDPCalculation makes, by enuDPCalculationType
+    Private Shared ReadOnly masCalculationClasses() As String = {"", "GartaRa.CCalc_DPVolatility", "GartaRa.CCalc_DPTrendLines", "GartaRa.CCalc_DPZigZags", "GartaRa.CCalc_DPMedian", "GartaRa.CCalc_SimpleMovAvg", "GartaRa.CCalc_DPCOTData", "GartaRa.CCalc_PointAndFigure", "GartaRa.CCalc_DPSWLevels", "GartaRa.CCalc_EquityCurve", "GartaRa.CCalc_OptionP_LCurves", "GartaRa.CCalc_WildersPivots", "GartaRa.CCalc_DynamicTarget"}
+    Private ReadOnly moNative As New List(Of CCalculationsBase)
+
     Public Overrides Sub AddCalculation(ByVal oCalculation As CCalculationsBase)
-        If Not moCalculations.Contains(oCalculation) Then moCalculations.Add(oCalculation)
+        If Not CalculationExist(oCalculation.UniqueID) Then moCalculations.Add(oCalculation)
         oCalculation.Calculate(Me, 0)
     End Sub
 
@@ -316,29 +320,46 @@ Public Class CDP
     End Function
 
     Public Overrides Function GetCalculation(ByVal sIdentifier As String) As CCalculationsBase
-        For Each oCalc As CCalculationsBase In moCalculations
-            If oCalc.Identifier = sIdentifier Then Return oCalc
-        Next
-        Return Nothing
+        Return moCalculations.Find(Function(oCalc) oCalc.UniqueID = sIdentifier)
     End Function
 
     Public Overrides Sub RemoveCalculation(ByVal oCalculation As CCalculationsBase)
-        moCalculations.Remove(oCalculation)
+        moCalculations.RemoveAll(Function(oCalc) oCalc.UniqueID = oCalculation.UniqueID)
     End Sub
 
     Public Overrides Sub RemoveCalculations(ByVal bIncludeNative As Boolean)
-        moCalculations.RemoveAll(Function(oCalc) bIncludeNative OrElse Not oCalc.Native)
+        moCalculations.RemoveAll(Function(oCalc) bIncludeNative OrElse Not moNative.Contains(oCalc))
+        If bIncludeNative Then moNative.Clear()
     End Sub
 
+    ' Recalculates from lStartRec on, in update order (some calculations read others)
     Public Overrides Sub UpdateCalculations(ByVal lStartRec As Integer)
-        For Each oCalc As CCalculationsBase In moCalculations
+        For Each oCalc As CCalculationsBase In moCalculations.OrderBy(Function(o) o.UpdateOrder).ToList()
             oCalc.Calculate(Me, lStartRec)
         Next
         mbDirty = False
     End Sub
 
+    ' The calculation of the given type, term and parameters on these data, made once and kept
     Public Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
-        Return Nothing
+        Dim oType As Type = Nothing
+        For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+            oType = oAssembly.GetType(masCalculationClasses(nType))
+            If oType IsNot Nothing Then Exit For
+        Next
+        If oType Is Nothing Then Return Nothing
+        Dim oCalc As CCalculationsBase = CType(Activator.CreateInstance(oType), CCalculationsBase)
+        oCalc.Term = nTerm
+        If afParam IsNot Nothing Then
+            For n As Integer = 0 To Math.Min(afParam.Length, oCalc.NumParameters) - 1
+                oCalc.ParameterValue(n) = afParam(n)
+            Next
+        End If
+        Dim oKept As CCalculationsBase = GetCalculation(oCalc.UniqueID)
+        If oKept IsNot Nothing Then Return oKept
+        moNative.Add(oCalc)
+        AddCalculation(oCalc)
+        Return oCalc
     End Function
 
     ' The bar of the peak or trough of the given kind at or before dMarketDate; -1 when none
