@@ -8,6 +8,10 @@ Public MustInherit Class CSystemPlotBase
 
 #Region "IOTSystemPlot derived Methods"
 
+    Public MustOverride ReadOnly Property Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer
+
+    Public MustOverride ReadOnly Property PlotType() As enuPlotType
+
     ''' <summary>
     ''' Most array parameters here are ByRef, so an override can replace the caller's array variable
     ''' as well as change its elements. The WithColors members further down take their arrays ByVal,

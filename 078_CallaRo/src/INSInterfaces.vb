@@ -1,6 +1,5 @@
 Option Explicit On
 Imports System.Runtime.InteropServices
-Imports dao = Microsoft.Office.Interop.Access.Dao 'microsoft dao library
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 

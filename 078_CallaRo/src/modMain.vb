@@ -13,5 +13,7 @@ Public Module modMain
     Public gdelCreatePlottable As DelegateCreatePlottable
     Public gdelLoadPlottableStrategyBlock As DelegateLoadPlottableStrategyBlock
     Public gnInternetTimeOut As Integer
+    Public goIDataServer As IDataServer
+    Public goExistingErrorMsg As frmMsgBox
 
 End Module

@@ -1,0 +1,445 @@
+// Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
+// members that the project's code calls (098 PelviLix CGrid.vb), under the names the callers spell,
+// and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
+// split, and keeps its selected rows in the DataGridView's row selection.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace C1.Win.C1TrueDBGrid.BaseGrid
+{
+    /// <summary>The grid's base class; here a DataGridView.</summary>
+    public class Frame : DataGridView
+    {
+    }
+}
+
+namespace C1.Win.C1TrueDBGrid
+{
+    public enum MultiSelectEnum { None }
+    public enum MarqueeEnum { NoMarquee }
+    public enum RowSizingEnum { None }
+    public enum FlatModeEnum { Standard }
+    public enum RowTypeEnum { DataRow }
+    public enum SortDirEnum { None, Ascending, Descending }
+
+    public class C1TrueDBGrid : BaseGrid.Frame
+    {
+        private bool allowSort = true;
+        private bool extendRightColumn;
+        private RowSizingEnum allowRowSizing = RowSizingEnum.None;
+        private readonly SplitCollection splits;
+
+        public C1TrueDBGrid()
+        {
+            SelectionMode = DataGridViewSelectionMode.FullRowSelect;
+            base.MultiSelect = true;          // SelectedRows can hold any rows; MultiSelect below is the grid's own setting
+            AllowUserToAddRows = false;
+            AllowUserToResizeRows = false;
+            EnableHeadersVisualStyles = false; // so that HeadingStyle's colours show
+            splits = new SplitCollection(new Split(this));
+            Columns = new C1DataColumnCollection(this);
+            SelectedRows = new SelectedRowCollection(this);
+        }
+
+        /// <summary>The grid's columns by data field or caption.</summary>
+        public new C1DataColumnCollection Columns { get; }
+
+        /// <summary>Indexes of the selected rows; adding or removing one selects or unselects that row.</summary>
+        public new SelectedRowCollection SelectedRows { get; }
+
+        /// <summary>The grid's one split.</summary>
+        public SplitCollection Splits => splits;
+
+        public new MultiSelectEnum MultiSelect { get; set; } = MultiSelectEnum.None;
+        public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.NoMarquee;
+        public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
+        public bool FilterBar { get; set; }
+
+        public bool AllowSort
+        {
+            get => allowSort;
+            set { allowSort = value; ApplyColumnModes(); }
+        }
+
+        public bool ExtendRightColumn
+        {
+            get => extendRightColumn;
+            set { extendRightColumn = value; ApplyColumnModes(); }
+        }
+
+        public bool RecordSelectors
+        {
+            get => RowHeadersVisible;
+            set => RowHeadersVisible = value;
+        }
+
+        public RowSizingEnum AllowRowSizing
+        {
+            get => allowRowSizing;
+            set { allowRowSizing = value; AllowUserToResizeRows = value != RowSizingEnum.None; }
+        }
+
+        public int RowHeight
+        {
+            get => RowTemplate.Height;
+            set => RowTemplate.Height = value;
+        }
+
+        /// <summary>The current row.</summary>
+        public int Row
+        {
+            get => CurrentCell != null ? CurrentCell.RowIndex : 0;
+            set
+            {
+                if (value < 0 || value >= Rows.Count) return;
+                int col = CurrentCell != null ? CurrentCell.ColumnIndex : FirstVisibleColumn();
+                if (col >= 0) CurrentCell = Rows[value].Cells[col];
+            }
+        }
+
+        /// <summary>The current row, as an index into the data source.</summary>
+        public int Bookmark
+        {
+            get => Row;
+            set => Row = value;
+        }
+
+        /// <summary>The row shown at the top.</summary>
+        public int FirstRow
+        {
+            get => Math.Max(0, FirstDisplayedScrollingRowIndex);
+            set
+            {
+                if (Rows.Count == 0) return;
+                FirstDisplayedScrollingRowIndex = Math.Max(0, Math.Min(value, Rows.Count - 1));
+            }
+        }
+
+        /// <summary>How many rows are shown, the last one perhaps in part.</summary>
+        public int VisibleRows => DisplayedRowCount(true);
+
+        public ScrollBar VScrollBar => VerticalScrollBar;
+
+        public void ScrollGrid(int columns, int rows)
+        {
+            FirstRow += rows;
+            if (columns != 0 && ColumnCount > 0)
+                FirstDisplayedScrollingColumnIndex = Math.Max(0, Math.Min(FirstDisplayedScrollingColumnIndex + columns, ColumnCount - 1));
+        }
+
+        /// <summary>The cell under the point (client coordinates).</summary>
+        public bool CellContaining(int x, int y, out int row, out int col)
+        {
+            HitTestInfo hit = HitTest(x, y);
+            row = hit.RowIndex;
+            col = hit.ColumnIndex;
+            return hit.Type == DataGridViewHitTestType.Cell;
+        }
+
+        /// <summary>The row under the y coordinate, or -1.</summary>
+        public int RowContaining(int y)
+        {
+            int first = FirstDisplayedScrollingRowIndex;
+            if (first < 0) return -1;
+            for (int i = first; i < first + DisplayedRowCount(true) && i < Rows.Count; i++)
+            {
+                Rectangle r = GetRowDisplayRectangle(i, false);
+                if (y >= r.Top && y < r.Bottom) return i;
+            }
+            return -1;
+        }
+
+        // The grid does not group rows, so every row is a data row and there is nothing to expand.
+        public void ExpandGroupRow(int row) { }
+        public void CollapseGroupRow(int row) { }
+
+        protected override void OnColumnAdded(DataGridViewColumnEventArgs e)
+        {
+            base.OnColumnAdded(e);
+            e.Column.SortMode = allowSort ? DataGridViewColumnSortMode.Automatic : DataGridViewColumnSortMode.Programmatic;
+        }
+
+        protected override void OnDataBindingComplete(DataGridViewBindingCompleteEventArgs e)
+        {
+            base.OnDataBindingComplete(e);
+            FitLastColumn();
+        }
+
+        protected override void OnColumnWidthChanged(DataGridViewColumnEventArgs e)
+        {
+            base.OnColumnWidthChanged(e);
+            FitLastColumn();
+        }
+
+        protected override void OnSizeChanged(EventArgs e)
+        {
+            base.OnSizeChanged(e);
+            FitLastColumn();
+        }
+
+        private void ApplyColumnModes()
+        {
+            foreach (DataGridViewColumn c in base.Columns)
+                c.SortMode = allowSort ? DataGridViewColumnSortMode.Automatic : DataGridViewColumnSortMode.Programmatic;
+            FitLastColumn();
+        }
+
+        private bool fitting;
+
+        /// <summary>ExtendRightColumn: the last column takes the width that the others leave.</summary>
+        private void FitLastColumn()
+        {
+            if (!extendRightColumn || fitting) return;
+            List<DataGridViewColumn> visible = GridColumns.Where(c => c.Visible).OrderBy(c => c.DisplayIndex).ToList();
+            if (visible.Count == 0) return;
+            DataGridViewColumn last = visible[visible.Count - 1];
+            // room is kept for the vertical scroll bar, so that the columns never need a horizontal one
+            int width = ClientSize.Width
+                - (BorderStyle == BorderStyle.Fixed3D ? 4 : BorderStyle == BorderStyle.FixedSingle ? 2 : 0)
+                - (RowHeadersVisible ? RowHeadersWidth : 0)
+                - SystemInformation.VerticalScrollBarWidth
+                - visible.Take(visible.Count - 1).Sum(c => c.Width);
+            if (width <= last.MinimumWidth || width == last.Width) return;
+            fitting = true;
+            try { last.Width = width; }
+            finally { fitting = false; }
+        }
+
+        private int FirstVisibleColumn()
+        {
+            DataGridViewColumn c = GridColumns.Where(col => col.Visible).OrderBy(col => col.DisplayIndex).FirstOrDefault();
+            return c != null ? c.Index : -1;
+        }
+
+        /// <summary>The grid's column with that data field, name or caption (letter case ignored).</summary>
+        internal DataGridViewColumn FindColumn(string name)
+        {
+            foreach (DataGridViewColumn c in base.Columns)
+                if (string.Equals(c.DataPropertyName, name, StringComparison.OrdinalIgnoreCase)
+                    || string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase)
+                    || string.Equals(c.HeaderText, name, StringComparison.OrdinalIgnoreCase))
+                    return c;
+            throw new ArgumentException("No column named '" + name + "'.", nameof(name));
+        }
+
+        internal IEnumerable<DataGridViewColumn> GridColumns => base.Columns.Cast<DataGridViewColumn>();
+
+        internal int DataRowCount => Rows.Count - (NewRowIndex >= 0 ? 1 : 0);
+    }
+
+    public class SplitCollection : IEnumerable
+    {
+        private readonly Split split;
+        internal SplitCollection(Split split) { this.split = split; }
+
+        public int Count => 1;
+
+        public Split this[int index]
+        {
+            get
+            {
+                if (index != 0) throw new ArgumentOutOfRangeException(nameof(index));
+                return split;
+            }
+        }
+
+        public IEnumerator GetEnumerator() { yield return split; }
+    }
+
+    /// <summary>A view of the grid's columns and rows; the grid has this one.</summary>
+    public class Split
+    {
+        private readonly C1TrueDBGrid grid;
+
+        internal Split(C1TrueDBGrid grid)
+        {
+            this.grid = grid;
+            DisplayColumns = new C1DisplayColumnCollection(grid);
+            Rows = new ViewRowCollection(grid);
+        }
+
+        public string Name { get; set; } = "Split0";
+
+        /// <summary>The split's size; the one split fills the grid whatever it holds.</summary>
+        public int SplitSize { get; set; }
+
+        public C1DisplayColumnCollection DisplayColumns { get; }
+
+        public ViewRowCollection Rows { get; }
+    }
+
+    public class C1DisplayColumnCollection : IEnumerable
+    {
+        private readonly C1TrueDBGrid grid;
+        internal C1DisplayColumnCollection(C1TrueDBGrid grid) { this.grid = grid; }
+
+        public int Count => grid.ColumnCount;
+
+        public C1DisplayColumn this[int index] => new C1DisplayColumn(grid, grid.GridColumns.ElementAt(index));
+
+        public C1DisplayColumn this[string name] => new C1DisplayColumn(grid, grid.FindColumn(name));
+
+        public IEnumerator GetEnumerator() => grid.GridColumns.Select(c => new C1DisplayColumn(grid, c)).ToList().GetEnumerator();
+    }
+
+    /// <summary>How a column is shown: a view of one DataGridView column.</summary>
+    public class C1DisplayColumn
+    {
+        private readonly DataGridViewColumn column;
+
+        internal C1DisplayColumn(C1TrueDBGrid grid, DataGridViewColumn column)
+        {
+            this.column = column;
+            DataColumn = new C1DataColumn(grid, column);
+        }
+
+        public string Name => column.HeaderText;
+
+        public int Width
+        {
+            get => column.Width;
+            set => column.Width = value;
+        }
+
+        public bool Locked
+        {
+            get => column.ReadOnly;
+            set => column.ReadOnly = value;
+        }
+
+        public Style Style => new Style(column.DefaultCellStyle);
+
+        public Style HeadingStyle => new Style(column.HeaderCell.Style);
+
+        public C1DataColumn DataColumn { get; }
+    }
+
+    /// <summary>A column's data: a view of one DataGridView column.</summary>
+    public class C1DataColumn
+    {
+        private readonly C1TrueDBGrid grid;
+        private readonly DataGridViewColumn column;
+
+        internal C1DataColumn(C1TrueDBGrid grid, DataGridViewColumn column)
+        {
+            this.grid = grid;
+            this.column = column;
+        }
+
+        public object CellValue(int row) => grid.Rows[row].Cells[column.Index].Value;
+
+        /// <summary>The sort mark shown in the column's heading (the data is sorted by its source).</summary>
+        public SortDirEnum SortDirection
+        {
+            get
+            {
+                switch (column.HeaderCell.SortGlyphDirection)
+                {
+                    case SortOrder.Ascending: return SortDirEnum.Ascending;
+                    case SortOrder.Descending: return SortDirEnum.Descending;
+                    default: return SortDirEnum.None;
+                }
+            }
+            set
+            {
+                foreach (DataGridViewColumn c in grid.GridColumns)
+                    c.HeaderCell.SortGlyphDirection = SortOrder.None;
+                column.HeaderCell.SortGlyphDirection =
+                    value == SortDirEnum.Ascending ? SortOrder.Ascending :
+                    value == SortDirEnum.Descending ? SortOrder.Descending : SortOrder.None;
+            }
+        }
+    }
+
+    public class C1DataColumnCollection
+    {
+        private readonly C1TrueDBGrid grid;
+        internal C1DataColumnCollection(C1TrueDBGrid grid) { this.grid = grid; }
+
+        public C1DataColumn this[string name] => new C1DataColumn(grid, grid.FindColumn(name));
+    }
+
+    /// <summary>Colours of a column's cells or heading.</summary>
+    public class Style
+    {
+        private readonly DataGridViewCellStyle style;
+        internal Style(DataGridViewCellStyle style) { this.style = style; }
+
+        public Color BackColor
+        {
+            get => style.BackColor;
+            set => style.BackColor = value;
+        }
+
+        public Color ForeColor
+        {
+            get => style.ForeColor;
+            set => style.ForeColor = value;
+        }
+    }
+
+    public class ViewRowCollection
+    {
+        private readonly C1TrueDBGrid grid;
+        internal ViewRowCollection(C1TrueDBGrid grid) { this.grid = grid; }
+
+        public int Count => grid.DataRowCount;
+
+        public ViewRow this[int index]
+        {
+            get
+            {
+                if (index < 0 || index >= Count) throw new ArgumentOutOfRangeException(nameof(index));
+                return new ViewRow();
+            }
+        }
+    }
+
+    public class ViewRow
+    {
+        public RowTypeEnum RowType => RowTypeEnum.DataRow;
+    }
+
+    /// <summary>The selected rows' indexes, lowest first, read from and written to the DataGridView's selection.</summary>
+    public class SelectedRowCollection
+    {
+        private readonly C1TrueDBGrid grid;
+        internal SelectedRowCollection(C1TrueDBGrid grid) { this.grid = grid; }
+
+        private List<int> Indexes()
+        {
+            List<int> rows = new List<int>();
+            foreach (DataGridViewRow r in ((DataGridView)grid).SelectedRows)
+                rows.Add(r.Index);
+            rows.Sort();
+            return rows;
+        }
+
+        public int Count => ((DataGridView)grid).SelectedRows.Count;
+
+        public int this[int index] => Indexes()[index];
+
+        public int IndexOf(int row) => Indexes().IndexOf(row);
+
+        public int Add(int row)
+        {
+            grid.Rows[row].Selected = true;
+            return IndexOf(row);
+        }
+
+        public void RemoveAt(int index) => grid.Rows[Indexes()[index]].Selected = false;
+    }
+
+    public class BeforeColUpdateEventArgs : EventArgs
+    {
+        public BeforeColUpdateEventArgs(C1DisplayColumn column) { Column = column; }
+
+        public C1DisplayColumn Column { get; }
+
+        public bool Cancel { get; set; }
+    }
+}

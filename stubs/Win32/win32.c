@@ -1,0 +1,444 @@
+/*
+ * Stand-in for the Windows API calls that this project's code declares with
+ * `Declare ... Lib "kernel32"` / `Lib "user32"`, written for this project so that
+ * those calls run under Mono on Linux (see Win32.dllmap.config for the mapping).
+ *
+ * kernel32: the INI-file (private profile) functions, doing real reads and writes
+ * of the file with Windows' semantics: sections and keys matched without regard
+ * to letter case, the first of duplicate sections/keys wins, blanks around keys
+ * and values dropped, one pair of enclosing quotes dropped from a value, default
+ * value with trailing blanks dropped, null-separated lists ended by a double null,
+ * Windows' buffer-size rules and return values, the path used as given with
+ * backslashes turned into '/'. Lines starting with ';' are comments. Files are
+ * written with CRLF line ends. Strings are the bytes Mono passes (UTF-8).
+ * On failure the error is left in errno, which Mono hands to Err.LastDllError:
+ * access errors as 5 (ERROR_ACCESS_DENIED), a missing folder as 3.
+ *
+ * user32: plain stand-ins for the window calls; each does nothing and returns 0.
+ */
+#include <errno.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+#include <strings.h>
+
+#define EXPORT __attribute__((visibility("default")))
+
+/* ---------- the file as a list of lines ---------- */
+
+typedef struct {
+    char **lines;
+    int n, cap;
+} ini_t;
+
+static char *fix_path(const char *path)
+{
+    char *p = strdup(path), *c;
+    for (c = p; *c; c++)
+        if (*c == '\\') *c = '/';
+    return p;
+}
+
+static void ini_insert(ini_t *ini, int at, char *line)
+{
+    if (ini->n == ini->cap) {
+        ini->cap = ini->cap ? ini->cap * 2 : 32;
+        ini->lines = realloc(ini->lines, ini->cap * sizeof(char *));
+    }
+    memmove(ini->lines + at + 1, ini->lines + at, (ini->n - at) * sizeof(char *));
+    ini->lines[at] = line;
+    ini->n++;
+}
+
+static void ini_delete(ini_t *ini, int from, int to)
+{
+    int i;
+    for (i = from; i < to; i++) free(ini->lines[i]);
+    memmove(ini->lines + from, ini->lines + to, (ini->n - to) * sizeof(char *));
+    ini->n -= to - from;
+}
+
+static void ini_free(ini_t *ini)
+{
+    ini_delete(ini, 0, ini->n);
+    free(ini->lines);
+}
+
+/* Reads the file; a missing file gives no lines. */
+static void ini_load(const char *file, ini_t *ini)
+{
+    char *path = fix_path(file), *data = NULL, *p, *e;
+    FILE *f = fopen(path, "rb");
+    long len = 0;
+
+    memset(ini, 0, sizeof(*ini));
+    free(path);
+    if (!f) return;
+    fseek(f, 0, SEEK_END);
+    len = ftell(f);
+    fseek(f, 0, SEEK_SET);
+    data = malloc(len + 1);
+    len = (long)fread(data, 1, len, f);
+    fclose(f);
+    data[len] = 0;
+    for (p = data; p < data + len; p = e + 1) {
+        e = strchr(p, '\n');
+        if (!e) e = data + len;
+        *e = 0;
+        if (e > p && e[-1] == '\r') e[-1] = 0;
+        ini_insert(ini, ini->n, strdup(p));
+    }
+    free(data);
+}
+
+static void set_error(int err)
+{
+    if (err == EACCES || err == EPERM || err == EROFS) errno = 5;   /* ERROR_ACCESS_DENIED */
+    else if (err == ENOENT || err == ENOTDIR) errno = 3;            /* ERROR_PATH_NOT_FOUND */
+    else errno = err;
+}
+
+/* Writes the file back; returns 1, or 0 with the error set. */
+static int ini_save(const char *file, ini_t *ini)
+{
+    char *path = fix_path(file);
+    FILE *f = fopen(path, "wb");
+    int i, ok;
+
+    free(path);
+    if (!f) { set_error(errno); return 0; }
+    for (i = 0; i < ini->n; i++) fprintf(f, "%s\r\n", ini->lines[i]);
+    ok = fclose(f) == 0;
+    if (!ok) set_error(errno);
+    return ok;
+}
+
+/* ---------- reading lines ---------- */
+
+static const char *skip_blanks(const char *s)
+{
+    while (*s == ' ' || *s == '\t') s++;
+    return s;
+}
+
+static size_t trim_len(const char *s, size_t len)
+{
+    while (len && (s[len - 1] == ' ' || s[len - 1] == '\t')) len--;
+    return len;
+}
+
+/* A "[name]" line: gives the trimmed name. */
+static int is_section(const char *line, const char **name, size_t *len)
+{
+    const char *s = skip_blanks(line), *e;
+    if (*s != '[') return 0;
+    s = skip_blanks(s + 1);
+    e = strchr(s, ']');
+    if (!e) e = s + strlen(s);
+    *name = s;
+    *len = trim_len(s, e - s);
+    return 1;
+}
+
+/* A "key=value" line (a line without '=' is a key with an empty value). */
+static int is_key(const char *line, const char **key, size_t *klen, const char **val, size_t *vlen)
+{
+    const char *s = skip_blanks(line), *eq;
+    if (*s == 0 || *s == ';' || *s == '[') return 0;
+    eq = strchr(s, '=');
+    *key = s;
+    *klen = trim_len(s, eq ? (size_t)(eq - s) : strlen(s));
+    if (eq) {
+        *val = skip_blanks(eq + 1);
+        *vlen = trim_len(*val, strlen(*val));
+        if (*vlen >= 2 && ((*val)[0] == '"' || (*val)[0] == '\'') && (*val)[*vlen - 1] == (*val)[0]) {
+            (*val)++;
+            *vlen -= 2;
+        }
+    } else {
+        *val = s + *klen;
+        *vlen = 0;
+    }
+    return 1;
+}
+
+static int same(const char *a, size_t alen, const char *b)
+{
+    return alen == strlen(b) && strncasecmp(a, b, alen) == 0;
+}
+
+/* Index of the section's header line, or -1. */
+static int find_section(ini_t *ini, const char *app)
+{
+    const char *name;
+    size_t len;
+    int i;
+    for (i = 0; i < ini->n; i++)
+        if (is_section(ini->lines[i], &name, &len) && same(name, len, skip_blanks(app)))
+            return i;
+    return -1;
+}
+
+/* Index of the line after the section's last line. */
+static int section_end(ini_t *ini, int sec)
+{
+    const char *name;
+    size_t len;
+    int i;
+    for (i = sec + 1; i < ini->n; i++)
+        if (is_section(ini->lines[i], &name, &len)) break;
+    return i;
+}
+
+static int find_key(ini_t *ini, int sec, const char *key)
+{
+    const char *k, *v;
+    size_t kl, vl;
+    int i, end = section_end(ini, sec);
+    for (i = sec + 1; i < end; i++)
+        if (is_key(ini->lines[i], &k, &kl, &v, &vl) && same(k, kl, skip_blanks(key)))
+            return i;
+    return -1;
+}
+
+/* ---------- filling the caller's buffer ---------- */
+
+/* One string: cut to size - 1 characters; returns the characters copied. */
+static unsigned put_string(char *buf, unsigned size, const char *s, size_t len)
+{
+    if (!buf || size == 0) return 0;
+    if (len > size - 1) len = size - 1;
+    memcpy(buf, s, len);
+    buf[len] = 0;
+    return (unsigned)len;
+}
+
+typedef struct {
+    char *buf;
+    unsigned size, pos;
+    int full;
+} list_t;
+
+/* Adds one entry to a null-separated list that ends with a double null. When the
+ * buffer is too small the list is cut, ended by two nulls, and counts size - 2. */
+static void list_add(list_t *l, const char *s, size_t len)
+{
+    if (l->full || !l->buf) return;
+    if (l->size < 2) { l->full = 1; return; }
+    if (l->pos + len + 2 > l->size) {
+        len = l->size - 2 - l->pos;
+        memcpy(l->buf + l->pos, s, len);
+        l->buf[l->size - 2] = 0;
+        l->buf[l->size - 1] = 0;
+        l->pos = l->size - 2;
+        l->full = 1;
+        return;
+    }
+    memcpy(l->buf + l->pos, s, len);
+    l->pos += len;
+    l->buf[l->pos++] = 0;
+}
+
+static unsigned list_end(list_t *l)
+{
+    if (!l->buf || l->size == 0) return 0;
+    if (l->size < 2) { l->buf[0] = 0; return 0; }
+    if (!l->full) l->buf[l->pos] = 0;
+    if (l->pos == 0) l->buf[1] = 0;
+    return l->pos;
+}
+
+/* ---------- kernel32 ---------- */
+
+EXPORT unsigned GetPrivateProfileStringA(const char *app, const char *key, const char *def,
+                                         char *buf, unsigned size, const char *file)
+{
+    ini_t ini;
+    list_t l = { buf, size, 0, 0 };
+    const char *name, *k, *v;
+    size_t len, kl, vl;
+    unsigned n;
+    int i, sec, end;
+
+    if (!file) { errno = 87; return 0; }
+    ini_load(file, &ini);
+    if (!app) {
+        for (i = 0; i < ini.n; i++)
+            if (is_section(ini.lines[i], &name, &len)) list_add(&l, name, len);
+        ini_free(&ini);
+        return list_end(&l);
+    }
+    sec = find_section(&ini, app);
+    if (!key) {
+        if (sec >= 0)
+            for (i = sec + 1, end = section_end(&ini, sec); i < end; i++)
+                if (is_key(ini.lines[i], &k, &kl, &v, &vl)) list_add(&l, k, kl);
+        ini_free(&ini);
+        return list_end(&l);
+    }
+    i = sec >= 0 ? find_key(&ini, sec, key) : -1;
+    if (i >= 0) {
+        is_key(ini.lines[i], &k, &kl, &v, &vl);
+        n = put_string(buf, size, v, vl);
+    } else {
+        if (!def) def = "";
+        n = put_string(buf, size, def, trim_len(def, strlen(def)));
+    }
+    ini_free(&ini);
+    return n;
+}
+
+EXPORT unsigned GetPrivateProfileIntA(const char *app, const char *key, int def, const char *file)
+{
+    ini_t ini;
+    const char *k, *v;
+    size_t kl, vl;
+    unsigned n = (unsigned)def;
+    int sec, i;
+
+    if (!app || !key || !file) return n;
+    ini_load(file, &ini);
+    sec = find_section(&ini, app);
+    if (sec >= 0 && (i = find_key(&ini, sec, key)) >= 0) {
+        is_key(ini.lines[i], &k, &kl, &v, &vl);
+        n = (unsigned)strtol(v, NULL, 10);
+    }
+    ini_free(&ini);
+    return n;
+}
+
+EXPORT unsigned GetPrivateProfileSectionNamesA(char *buf, unsigned size, const char *file)
+{
+    return GetPrivateProfileStringA(NULL, NULL, NULL, buf, size, file);
+}
+
+/* The section's "key=value" lines (comments left out), as a null-separated list. */
+EXPORT unsigned GetPrivateProfileSectionA(const char *app, char *buf, unsigned size, const char *file)
+{
+    ini_t ini;
+    list_t l = { buf, size, 0, 0 };
+    const char *k, *v;
+    size_t kl, vl;
+    int i, sec, end;
+
+    if (!app || !file) { errno = 87; return 0; }
+    ini_load(file, &ini);
+    sec = find_section(&ini, app);
+    if (sec >= 0)
+        for (i = sec + 1, end = section_end(&ini, sec); i < end; i++)
+            if (is_key(ini.lines[i], &k, &kl, &v, &vl)) {
+                const char *s = skip_blanks(ini.lines[i]);
+                list_add(&l, s, trim_len(s, strlen(s)));
+            }
+    ini_free(&ini);
+    return list_end(&l);
+}
+
+static char *join(const char *a, const char *sep, const char *b)
+{
+    char *s = malloc(strlen(a) + strlen(sep) + strlen(b) + 1);
+    strcpy(s, a);
+    strcat(s, sep);
+    strcat(s, b);
+    return s;
+}
+
+/* Adds the section's header at the end of the file; returns the header's index. */
+static int add_section(ini_t *ini, const char *app)
+{
+    char *header = malloc(strlen(app) + 3);
+    sprintf(header, "[%s]", app);
+    ini_insert(ini, ini->n, header);
+    return ini->n - 1;
+}
+
+/* Where a new line of the section goes: after its last line that is not blank. */
+static int insert_point(ini_t *ini, int sec)
+{
+    int end = section_end(ini, sec);
+    while (end > sec + 1 && *skip_blanks(ini->lines[end - 1]) == 0) end--;
+    return end;
+}
+
+/* key NULL deletes the section, value NULL deletes the key; otherwise the key is set,
+ * and the section and the file are made where missing. */
+EXPORT int WritePrivateProfileStringA(const char *app, const char *key, const char *value, const char *file)
+{
+    ini_t ini;
+    int sec, i, ok = 1, changed = 0;
+
+    if (!app && !key && !value) return 1;   /* "flush the cache": nothing is cached */
+    if (!app || !file) { errno = 87; return 0; }
+    ini_load(file, &ini);
+    sec = find_section(&ini, app);
+    if (!key) {
+        if (sec >= 0) { ini_delete(&ini, sec, section_end(&ini, sec)); changed = 1; }
+    } else if (!value) {
+        if (sec >= 0 && (i = find_key(&ini, sec, key)) >= 0) { ini_delete(&ini, i, i + 1); changed = 1; }
+    } else {
+        if (sec < 0) sec = add_section(&ini, app);
+        if ((i = find_key(&ini, sec, key)) >= 0) {
+            free(ini.lines[i]);
+            ini.lines[i] = join(key, "=", value);
+        } else {
+            ini_insert(&ini, insert_point(&ini, sec), join(key, "=", value));
+        }
+        changed = 1;
+    }
+    if (changed) ok = ini_save(file, &ini);
+    ini_free(&ini);
+    return ok;
+}
+
+/* Replaces all the lines of the section with the entries of data ("key=value",
+ * each ended by a null, the list by a double null); data NULL deletes the section. */
+EXPORT int WritePrivateProfileSectionA(const char *app, const char *data, const char *file)
+{
+    ini_t ini;
+    int sec, at, ok;
+    const char *p;
+
+    if (!app || !file) { errno = 87; return 0; }
+    ini_load(file, &ini);
+    sec = find_section(&ini, app);
+    if (!data) {
+        if (sec < 0) { ini_free(&ini); return 1; }
+        ini_delete(&ini, sec, section_end(&ini, sec));
+    } else {
+        if (sec < 0) sec = add_section(&ini, app);
+        ini_delete(&ini, sec + 1, insert_point(&ini, sec));
+        at = sec + 1;
+        for (p = data; *p; p += strlen(p) + 1)
+            ini_insert(&ini, at++, strdup(p));
+    }
+    ok = ini_save(file, &ini);
+    ini_free(&ini);
+    return ok;
+}
+
+/* The same functions under the names without the "A" (Declare Auto, or no Alias). */
+EXPORT unsigned GetPrivateProfileString(const char *, const char *, const char *, char *, unsigned, const char *)
+    __attribute__((alias("GetPrivateProfileStringA")));
+EXPORT unsigned GetPrivateProfileInt(const char *, const char *, int, const char *)
+    __attribute__((alias("GetPrivateProfileIntA")));
+EXPORT unsigned GetPrivateProfileSectionNames(char *, unsigned, const char *)
+    __attribute__((alias("GetPrivateProfileSectionNamesA")));
+EXPORT unsigned GetPrivateProfileSection(const char *, char *, unsigned, const char *)
+    __attribute__((alias("GetPrivateProfileSectionA")));
+EXPORT int WritePrivateProfileString(const char *, const char *, const char *, const char *)
+    __attribute__((alias("WritePrivateProfileStringA")));
+EXPORT int WritePrivateProfileSection(const char *, const char *, const char *)
+    __attribute__((alias("WritePrivateProfileSectionA")));
+
+/* ---------- user32: no windows to work on here; each returns 0 ---------- */
+
+EXPORT int GetWindowRect(int hwnd, void *rect) { return 0; }
+EXPORT int GetClientRect(int hwnd, void *rect) { return 0; }
+EXPORT int SetWindowPos(int hwnd, int after, int x, int y, int cx, int cy, int flags) { return 0; }
+EXPORT int SetParent(int child, int parent) { return 0; }
+EXPORT int GetParent(int hwnd) { return 0; }
+EXPORT int SetWindowLongA(int hwnd, int index, int value) { return 0; }
+EXPORT int GetWindowLongA(int hwnd, int index) { return 0; }
+EXPORT int EnableWindow(int hwnd, int enable) { return 0; }
+EXPORT int IsWindowVisible(int hwnd) { return 0; }
+EXPORT int GetDesktopWindow(void) { return 0; }

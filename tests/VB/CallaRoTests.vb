@@ -1,0 +1,97 @@
+Imports System.IO
+Imports CallaRo
+Imports Xunit
+
+' 078_CallaRo: the data profile, the error log, the text lookup and the system base's rules.
+Public Class CallaRoTests
+
+    ' Daily bars on weekdays from Monday 6 Jan 2020; bar n has High = 10 + n, Low = 8 + n, Close = 9 + n
+    Friend Shared Function MakeDP(Optional ByVal nBars As Integer = 5) As CDP
+        Dim afOpen(nBars - 1) As Single, afHigh(nBars - 1) As Single, afLow(nBars - 1) As Single
+        Dim afClose(nBars - 1) As Single, afVolume(nBars - 1) As Single, adDate(nBars - 1) As Date
+        For n As Integer = 0 To nBars - 1
+            afOpen(n) = 9 + n : afHigh(n) = 10 + n : afLow(n) = 8 + n : afClose(n) = 9 + n
+            afVolume(n) = 1000 : adDate(n) = #1/6/2020#.AddDays((n \ 5) * 7 + n Mod 5)
+        Next
+        Dim oDP As New CDP
+        oDP.Initialize("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, Nothing, Nothing, Nothing, Nothing, Nothing, False)
+        oDP.SetPriceArr(nBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, Nothing)
+        Return oDP
+    End Function
+
+    <Fact>
+    Public Sub DataProfileHoldsTheBarsAndFindsDates()
+        Dim oDP As CDP = MakeDP()
+        Assert.Equal(5, oDP.NumRec)
+        Assert.Equal(11.0F, oDP.Close(2))
+        Assert.Equal(2, oDP.FindRecordByDate(#1/8/2020#))
+        ' A date between bars gives the bar before it; a date before the first bar gives -1
+        Assert.Equal(2, oDP.FindRecordByDate(#1/8/2020 3:00:00 PM#))
+        Assert.Equal(-1, oDP.FindRecordByDate(#1/1/2020#))
+        ' True range of every bar after the first is max(H, prevC) - min(L, prevC) = 2
+        Assert.Equal(2.0F, oDP.ATREx(4, 3))
+        Assert.Equal(2.0F, oDP.ATR(4))
+        ' Consecutive trading days have consecutive time-bar offsets
+        Assert.Equal(oDP.TBO(0) + 1, oDP.TBO(1))
+    End Sub
+
+    <Fact>
+    Public Sub ChildProfileGathersBarsIntoWeeks()
+        Dim oDP As CDP = MakeDP(10)
+        Dim oWeekly As CNSDPBase = oDP.AddChildDP(enuPeriodicity.enuPeriodWeekly, 1, 0, False)
+        Assert.Equal(2, oWeekly.NumRec)
+        Assert.Equal(9.0F, oWeekly.Open(0))
+        Assert.Equal(14.0F, oWeekly.High(0))
+        Assert.Equal(13.0F, oWeekly.Close(0))
+        Dim oFound As CNSDPBase = Nothing
+        Assert.True(oDP.TryGetChildDP(enuPeriodicity.enuPeriodWeekly, 1, 0, oFound))
+        Assert.Same(oWeekly, oFound)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorLogWritesToTheFileItNames()
+        Dim sPath As String = Path.Combine(Path.GetTempPath(), "CallaRoTests" & Guid.NewGuid().ToString("N"))
+        modOTError.InitError(sPath, "OT.log")
+        modOTError.Log("Loaded {0} bars", 5)
+        modOTError.SilentReport = True
+        modOTError.LogException(New InvalidOperationException("boom"))
+        Dim sLog As String = File.ReadAllText(Path.Combine(sPath, "OT.log"))
+        Assert.Contains("Loaded 5 bars", sLog)
+        Assert.Contains("boom", sLog)
+        Assert.True(modOTError.ErrorOccurred())
+        ' Reading the flag resets it
+        Assert.False(modOTError.ErrorOccurred())
+        ' A filtered exception type only sets the flag
+        modOTError.AddFilterException(GetType(ArgumentException).FullName)
+        modOTError.LogException(New ArgumentException("filtered"))
+        Assert.True(modOTError.ErrorOccurred())
+        Assert.DoesNotContain("filtered", File.ReadAllText(Path.Combine(sPath, "OT.log")))
+    End Sub
+
+    <Fact>
+    Public Sub TextLookupPutsInTheArguments()
+        Assert.Equal("Loading: a.txt: 12", modLocalize.TL("Loading: %1: %2", "a.txt", 12))
+        Assert.Equal("No arguments", modLocalize.TL("No arguments"))
+    End Sub
+
+    Private Class CountingSystem
+        Inherits CSystemBase
+        Public nCalls As Integer
+        Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+        End Sub
+        Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+            nCalls += 1
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub SystemBaseSkipsAnEmptyRange()
+        Dim oSystem As New CountingSystem
+        Dim oIOTSystem As IOTSystem = oSystem
+        oIOTSystem.CreateSignals(3, 2, MakeDP(), Nothing, Nothing)
+        Assert.Equal(0, oSystem.nCalls)
+        oIOTSystem.CreateSignals(0, 4, MakeDP(), Nothing, Nothing)
+        Assert.Equal(1, oSystem.nCalls)
+    End Sub
+
+End Class
