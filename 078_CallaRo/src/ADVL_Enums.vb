@@ -44,6 +44,7 @@ Public Enum enuPCDGraphMode
     enuGraphModeSineWave
     enuGraphModeSupResAlert
     enuGraphModeEightsAlert
+    eztOneScreen = 35
 End Enum
 
 <Guid("C19DA019-D237-4FD7-A49F-5307BA714B10")>
@@ -82,6 +83,38 @@ Public Enum enuPCDPalette
     enuPalSysConfirmEntry
     enuPalSysConfirmExit
     enuPalSysBlue
+    Analytic = enuPalGridlines
+    Black_and_Gray = enuPalGridlines
+    DarkBlue = enuPalGridlines
+    [Default] = enuPalGridlines
+    Description = enuPalGridlines
+    ecsIndicatorPalette = enuPalGridlines
+    enuDarkWhite = enuPalGridlines
+    enuPCDPaletteGreen = enuPalSigLong
+    enuPCDPaletteLightGray = enuPalGridlines
+    enuPCDPaletteRed = enuPalSigShort
+    GeneralCol2 = enuPalGridlines
+    Grid = enuPalGridlines
+    Indicator = enuPalGridlines
+    kFullScaleCustom = enuPalGridlines
+    Light = enuPalGridlines
+    mxdPCDPaletteColor = enuPalGridlines
+    NEUTRAL = enuPalGridlines
+    npalINDICATOR = enuPalGridlines
+    Oscillator = enuPalGridlines
+    PCD_PALETTE_INDICATORS = enuPalGridlines
+    pcdGridLines = enuPalGridlines
+    pcdStrategyDIRECTIONAL = enuPalGridlines
+    RESISTANCE_SUPPORT = enuPalGridlines
+    RSI = enuPalGridlines
+    ScaleLine = enuPalGridlines
+    Standard = enuPalGridlines
+    SupportsResists = enuPalGridlines
+    SystemPlot = enuPalSysplot1
+    TSF_SHORT = enuPalGridlines
+    UpDownStreams = enuPalGridlines
+    White = enuPalGridlines
+    xcSeparatePane = enuPalGridlines
 End Enum
 
 Public Enum enuPairRatioDateType
@@ -100,6 +133,173 @@ Public Enum enuParamType
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    am_EnumList = enuParamTypeEnum
+    AnyValue = enuParamTypeFloat
+    AnyValueNotZero = enuParamTypeFloat
+    Bool = enuParamTypeBoolean
+    [Boolean] = enuParamTypeBoolean
+    Boxes = enuParamTypeFloat
+    CCIPeriod = enuParamTypePeriod
+    Choice = enuParamTypeEnum
+    cndLength = enuParamTypeInteger
+    cndPercent_1 = enuParamTypeFloat
+    Custom = enuParamTypeFloat
+    Def = enuParamTypeFloat
+    [Default] = enuParamTypeFloat
+    [Double] = enuParamTypeFloat
+    eBar = enuParamTypeInteger
+    eDisplayEnum = enuParamTypeEnum
+    eFixed = enuParamTypeFloat
+    eInteger = enuParamTypeInteger
+    eLong = enuParamTypeInteger
+    enuBackTestPeriod = enuParamTypePeriod
+    enuBoolean = enuParamTypeBoolean
+    enuDollar = enuParamTypeFloat
+    enuFundamentalHistorical = enuParamTypeEnum
+    enuInteger = enuParamTypeInteger
+    Enumeration = enuParamTypeEnum
+    Enumerator = enuParamTypeEnum
+    enuNumPeriods = enuParamTypePeriod
+    enuParamCombo = enuParamTypeEnum
+    enuParamInt = enuParamTypeInteger
+    enuParamLong = enuParamTypeInteger
+    enuPeriod = enuParamTypePeriod
+    enuShare = enuParamTypeFloat
+    enuSingle = enuParamTypeFloat
+    enuString = enuParamTypeString
+    enuValue = enuParamTypeFloat
+    enuWarmup = enuParamTypePeriod
+    ePercent = enuParamTypeFloat
+    ePPTInteger = enuParamTypeInteger
+    ePPTList = enuParamTypeEnum
+    ePPTString = enuParamTypeString
+    ePrice = enuParamTypeFloat
+    eptInteger = enuParamTypeInteger
+    eptNumeric = enuParamTypeFloat
+    ePTOptionList = enuParamTypeEnum
+    eREAL = enuParamTypeFloat
+    eSingle = enuParamTypeFloat
+    etSingle = enuParamTypeFloat
+    etTimeSpan = enuParamTypeString
+    fAny = enuParamTypeFloat
+    FixedPricePercentage = enuParamTypePlot
+    FldNumeric = enuParamTypeFloat
+    FldPercent = enuParamTypeFloat
+    Float = enuParamTypeFloat
+    Fractional = enuParamTypeFloat
+    General = enuParamTypeFloat
+    gn_DOUBLE = enuParamTypeFloat
+    gn_LONG = enuParamTypeInteger
+    gnPARAM_STRING = enuParamTypeString
+    GreaterThanOne = enuParamTypeFloat
+    GreaterThanOrEqualToZero = enuParamTypeFloat
+    GreaterThanZero = enuParamTypeFloat
+    Indicator = enuParamTypeFloat
+    INDICATOR_PARAM = enuParamTypeFloat
+    INPUT_TEXT_POSITIVE = enuParamTypeFloat
+    Int = enuParamTypeInteger
+    [Integer] = enuParamTypeInteger
+    Integer_Renamed = enuParamTypeInteger
+    IntegerEnum = enuParamTypeEnum
+    IntegerNumber = enuParamTypeInteger
+    IntegerType = enuParamTypeInteger
+    IntegerValue = enuParamTypeInteger
+    ipInteger = enuParamTypeInteger
+    kFlat = enuParamTypeFloat
+    kPeriod = enuParamTypePeriod
+    kTypeDaysToExpiration = enuParamTypeInteger
+    LENGTH = enuParamTypeInteger
+    Level = enuParamTypeFloat
+    lInteger = enuParamTypeInteger
+    List = enuParamTypeEnum
+    list_value = enuParamTypeEnum
+    [Long] = enuParamTypeInteger
+    LONG_PARAM = enuParamTypeInteger
+    LookBack = enuParamTypePeriod
+    maximum_bars_value = enuParamTypeInteger
+    mcFloat = enuParamTypeFloat
+    mcInteger = enuParamTypeInteger
+    metrLongIntervalATR = enuParamTypePeriod
+    metrLongintervalOscillator = enuParamTypePeriod
+    mxdParamTypeString = enuParamTypeString
+    NATURALNUMBER = enuParamTypeInteger
+    nCrossCheck = enuParamTypeBoolean
+    nDualCheck = enuParamTypeBoolean
+    None = enuParamTypeFloat
+    NonNegativeInt = enuParamTypeInteger
+    Normal = enuParamTypeFloat
+    nptPERIOD = enuParamTypePeriod
+    NSBContext = enuParamTypePlot
+    nspEnum = enuParamTypeEnum
+    ntBoolean = enuParamTypeBoolean
+    ntInt = enuParamTypeInteger
+    ntInteger = enuParamTypeInteger
+    Number = enuParamTypeFloat
+    Numeric = enuParamTypeFloat
+    NumericBars = enuParamTypeInteger
+    NumericInput = enuParamTypeFloat
+    NumericTrends = enuParamTypeInteger
+    OnOff = enuParamTypeBoolean
+    Other = enuParamTypeFloat
+    PARAM_INTEGER = enuParamTypeInteger
+    PERCENT = enuParamTypeFloat
+    Percentage = enuParamTypeFloat
+    PERCENTOSC = enuParamTypeFloat
+    PercentPd = enuParamTypePeriod
+    Period = enuParamTypePeriod
+    Period_Max = enuParamTypePeriod
+    period_value = enuParamTypePeriod
+    Periods = enuParamTypePeriod
+    pmtBOOLEAN = enuParamTypeBoolean
+    pmtDEPRECATED = enuParamTypeEnum
+    pmtRANGE = enuParamTypeEnum
+    pmtSELECT = enuParamTypeEnum
+    pmtSELECT2 = enuParamTypeEnum
+    pmtSELECT3 = enuParamTypeEnum
+    pmtTEXT = enuParamTypeString
+    Point = enuParamTypeFloat
+    POSITIONS_PER_BAR = enuParamTypeInteger
+    PositiveInteger = enuParamTypeInteger
+    Price = enuParamTypeFloat
+    PriceBasedParam = enuParamTypeFloat
+    PriceUnits = enuParamTypeFloat
+    prmBoolean = enuParamTypeBoolean
+    prmSystem = enuParamTypePlot
+    ptExchangeIntl = enuParamTypeString
+    ptInteger = enuParamTypeInteger
+    ptList = enuParamTypeEnum
+    ptLookbackPeriods = enuParamTypePeriod
+    ptNumber = enuParamTypeFloat
+    ptSequence = enuParamTypePeriod
+    ptString = enuParamTypeString
+    Real = enuParamTypeFloat
+    RealValue = enuParamTypeFloat
+    Reversal = enuParamTypeFloat
+    [Short] = enuParamTypeInteger
+    SIGNAL_BOUNDARY = enuParamTypeFloat
+    [Single] = enuParamTypeFloat
+    SINGLE_PARAM = enuParamTypeFloat
+    SingleType = enuParamTypeFloat
+    SingleValue = enuParamTypeFloat
+    Slope = enuParamTypeFloat
+    standard = enuParamTypeFloat
+    Str = enuParamTypeString
+    [String] = enuParamTypeString
+    Symbol = enuParamTypeString
+    SYMBOL_REFERENCE = enuParamTypeString
+    tEnumerated = enuParamTypeEnum
+    TEXT = enuParamTypeString
+    TrueFalse = enuParamTypeBoolean
+    tString = enuParamTypeString
+    TypeRealNumber = enuParamTypeFloat
+    TypeWholeNumber = enuParamTypeInteger
+    UDouble = enuParamTypeFloat
+    UINT = enuParamTypeInteger
+    Unused = enuParamTypeFloat
+    Value = enuParamTypeFloat
+    WholeNumber = enuParamTypeInteger
+    WholeNumber_Positive = enuParamTypeInteger
+    YesNo = enuParamTypeBoolean
 End Enum
 <Guid("19309B1E-87F5-4725-8E3B-DE5352B231A1")>
 Public Enum enuPatternDirection
@@ -115,6 +315,11 @@ Public Enum enuPatternDirection
     enuShortDistant = -6
     enuNone = -7
     enuBoth = -8
+    enuPatternDirectionBearish = enuShortCurrent
+    enuPatternDirectionBoth = enuBoth
+    enuPatternDirectionBullish = enuLongCurrent
+    enuPatternDirectionLong = enuLongCurrent
+    enuPatternDirectionShort = enuShortCurrent
 End Enum
 
 <Guid("998A7440-CBBF-4D51-BBC2-C96E2BAEF0D7")>
@@ -129,6 +334,16 @@ Public Enum enuPatternPower
     enuPatternPower3 = 3
     enuPatternPower4 = 4
     enuPatternPower5 = 5
+    enuFive = enuPatternPower5
+    enuOne = enuPatternPower1
+    enuPatternPower_NONE = enuPatternPowerOff
+    enuPriceReversalWeak = enuPatternPower5
+    enuPriceStrong = enuPatternPower1
+    Five = enuPatternPower5
+    Four = enuPatternPower4
+    Three = enuPatternPower3
+    Two = enuPatternPower2
+    Unknown = enuPatternPowerOff
 End Enum
 
 <Guid("F5EAD0BD-B925-4EAF-8736-5E6FC6F36E3D")>
@@ -154,6 +369,128 @@ Public Enum enuPeriodicity
     enuPeriodQuarterly
     enuPeriodYearly
     enuPeriodAll = &HFF
+    Custom = 256
+    enuPeriodicity_Calculated = 257
+    BarDaily = enuPeriodDaily
+    Block5min = enuPeriodMinutes
+    cnsNPClosingData = enuPeriodDaily
+    Daily = enuPeriodDaily
+    DailykEODIntraday = enuPeriodDaily
+    day = enuPeriodDaily
+    Day1 = enuPeriodDaily
+    DAY_ = enuPeriodDaily
+    DAY_1 = enuPeriodDaily
+    Days = enuPeriodDaily
+    dbIntraday = enuPeriodMinutes
+    dbSecI = enuPeriodTicks
+    ebcMinute = enuPeriodMinutes
+    ebcTick = enuPeriodTicks
+    eDaily = enuPeriodDaily
+    eEndOfDay = enuPeriodDaily
+    eMinute = enuPeriodMinutes
+    enuAnnual = enuPeriodYearly
+    enuDaily = enuPeriodDaily
+    enuDailyPeriodicity = enuPeriodDaily
+    enuEOD = enuPeriodDaily
+    enuFDS_CONTINUOUS = enuPeriodDaily
+    enuHour = enuPeriodMinutes
+    enuIntraday = enuPeriodMinutes
+    enuMinute = enuPeriodMinutes
+    enuMinutes = enuPeriodMinutes
+    enuMonthly = enuPeriodMonthly
+    enuNone = enuPeriodInvalid
+    enuPeriodicity_Day = enuPeriodDaily
+    enuPeriodicity_Minute = enuPeriodMinutes
+    enuPeriodicity_NotDefined = enuPeriodInvalid
+    enuPeriodicity_Quarter = enuPeriodQuarterly
+    enuPeriodicity_Week = enuPeriodWeekly
+    enuPeriodicity_Year = enuPeriodYearly
+    enuPeriodicityDaily = enuPeriodDaily
+    enuPeriodicityEOD = enuPeriodDaily
+    enuPeriodicityIntraday = enuPeriodMinutes
+    enuPeriodicityMinutes = enuPeriodMinutes
+    enuPeriodicityTick = enuPeriodTicks
+    enuPeriodicityUnknown = enuPeriodInvalid
+    enuQuarterly = enuPeriodQuarterly
+    enuTradingPeriodDaily = enuPeriodDaily
+    enuUnknown = enuPeriodInvalid
+    enuv0PeriodicityInvalid = enuPeriodInvalid
+    enuWeekly = enuPeriodWeekly
+    enuYearly = enuPeriodYearly
+    ePeriodicityHour1 = enuPeriodMinutes
+    FourMonth = enuPeriodMonthly
+    HEIKINASHI = enuPeriodHeikinAshi
+    Intraday = enuPeriodMinutes
+    Intraday15Second = enuPeriodTicks
+    KAGI = enuPeriodKagi
+    lIntraday = enuPeriodMinutes
+    MinMaxAuto = enuPeriodAll
+    Minute = enuPeriodMinutes
+    MINUTELY = enuPeriodMinutes
+    Minutes = enuPeriodMinutes
+    MONTHLY = enuPeriodMonthly
+    mxdPeriodicityIntraday = enuPeriodMinutes
+    N_A = enuPeriodInvalid
+    nCI = enuPeriodInvalid
+    NOT_SPECIFIED = enuPeriodInvalid
+    NTB_BREAK_EVEN = enuPeriodHeikinAshi
+    nWeekly = enuPeriodWeekly
+    ONE_MIN = enuPeriodMinutes
+    ONE_MINUTE = enuPeriodMinutes
+    pcDay = enuPeriodDaily
+    pcInvalid = enuPeriodInvalid
+    pcMinute = enuPeriodMinutes
+    pcNone = enuPeriodInvalid
+    PER_DAILY = enuPeriodDaily
+    PER_I = enuPeriodMinutes
+    PERIOD_UNDEFINED = enuPeriodInvalid
+    PERIODICITY_DAILY = enuPeriodDaily
+    POINTANDFIGURE = enuPeriodPointAndFigure
+    PRICEBREAK = enuPeriodThreeLineBreak
+    ptInvalid = enuPeriodInvalid
+    Quarterly = enuPeriodQuarterly
+    RANGEBAR = enuPeriodRange
+    RENKO = enuPeriodRenko
+    rigAll = enuPeriodAll
+    rigD = enuPeriodDaily
+    rigF = enuPeriodPointAndFigure
+    rigH = enuPeriodHeikinAshi
+    rigKg = enuPeriodKagi
+    rigL3B = enuPeriodThreeLineBreak
+    rigM = enuPeriodMinutes
+    rigNone = enuPeriodInvalid
+    rigO = enuPeriodMonthly
+    rigQ = enuPeriodQuarterly
+    rigR = enuPeriodRange
+    rigRK = enuPeriodRenko
+    rigS = enuPeriodVolume
+    rigT = enuPeriodTicks
+    rigW = enuPeriodWeekly
+    rigY = enuPeriodYearly
+    SingleDay = enuPeriodDaily
+    T_DAILY = enuPeriodDaily
+    T_INTRADAY_MINUTE = enuPeriodMinutes
+    T_INTRADAY_TICK = enuPeriodTicks
+    T_UNDEF = enuPeriodInvalid
+    T_WEEKLY = enuPeriodWeekly
+    ThreeMonth = enuPeriodQuarterly
+    Tick = enuPeriodTicks
+    TR_DAILY = enuPeriodDaily
+    TR_MONTHLY = enuPeriodMonthly
+    TR_QUARTERLY = enuPeriodQuarterly
+    TR_TICK = enuPeriodTicks
+    TR_WEEKLY = enuPeriodWeekly
+    TR_YEARLY = enuPeriodYearly
+    TwoMonth = enuPeriodMonthly
+    Unassigned = enuPeriodInvalid
+    Undefined = enuPeriodInvalid
+    Unknown = enuPeriodInvalid
+    VOLUMEBASED = enuPeriodVolume
+    Week = enuPeriodWeekly
+    Weekly = enuPeriodWeekly
+    Weekly_ = enuPeriodWeekly
+    WeeklyPeriod = enuPeriodWeekly
+    Yearly = enuPeriodYearly
 
 End Enum
 <Guid("ADEF3F05-B4A7-4A1B-A63A-64A38B3FA7BC")>
@@ -175,6 +512,8 @@ Public Enum enuPivotPointType
     enuPeak
     enuValley
     enuAny
+    H4 = enuPeak
+    L4 = enuValley
 End Enum
 
 <Guid("E5F627C3-25DE-43DC-910F-C59BCF3A2E57")>
@@ -213,6 +552,20 @@ Public Enum enuPlotType
     ''' it keeps equalling that count.
     ''' </summary>
     enuNumPlotTypes
+    Booleans = enuPlotTypeFilter
+    enuCustom = enuPlotTypeFilter
+    EnumIndicatorPlot = enuPlotTypeIndicator
+    EnumMeasurementPlot = enuPlotTypeMeasurement
+    EnumPatternPlot = enuPlotTypePatterns
+    EnumStopPlot = enuPlotTypeStops
+    EnumSystemPlot = enuPlotTypeSystem
+    enuPCDPatterns = enuPlotTypePatterns
+    enuPlotPane = enuPlotTypeSystem
+    enuPlotPattern = enuPlotTypePatterns
+    enuPricePlot = enuPlotTypeSystem
+    ePlotSystem = enuPlotTypeSystem
+    PlotTypeOrders = enuPlotTypeTradePlans
+    tradePlans = enuPlotTypeTradePlans
 End Enum
 
 <Guid("C59241B6-7839-4AD3-ABCC-C76A691A9EC1")>
@@ -243,12 +596,29 @@ Public Enum enuPortSimCompareField
     ''' outside enuStart..enuEnd until enuEnd is moved to it.
     ''' </summary>
     enuEnd = enuStrategy
+    NUM_ENUM_VALUES = 17
+    eEntryPriority = 18
+    eExit = 19
+    eExitPriority = 20
+    eOrderCounter = 21
+    eTradeId = 22
+    AvgGainLossPercent = enuBTAvgProfitPerTrade
+    enuADV = enuAdvisor
+    enuBTHitRate = enuBTHR
+    enuBTTotalDaysInTrade = enuBTNumDaysInTrade
+    enuSignalDirection = enuLongShort
+    GainLoss = enuBTNetProfit
+    MovingAverageDollarGain = enuBTAvgProfitPerTrade
+    ProfitPercent = enuBTAPR
 End Enum
 
 <Guid("90A53942-5FD8-4651-8919-71A7938EE7E1")>
 Public Enum enuPositionUnit
     enuDollars
     enuShares
+    Dollar = enuDollars
+    DOLLARS = enuDollars
+    Shares = enuShares
 End Enum
 
 <Guid("0462FA97-3A44-4FCB-AAB5-9906A0A08527")>
@@ -265,6 +635,16 @@ Public Enum enuPrice
     enuVolume
     enuOpenInterest
     enuAdjustedClose '' used only for saving data to DTS  (enuPrice vs idPrice have different meanings !!!)
+    Close = enuClose
+    High = enuHigh
+    HighPrice = enuHigh
+    lClose = enuClose
+    lOpen = enuOpen
+    Low = enuLow
+    LowPrice = enuLow
+    Open = enuOpen
+    OpenInt = enuOpenInterest
+    Volume = enuVolume
 End Enum
 <Guid("F4FB3418-0BD5-48AA-BCFF-C8E0E0CA6B79")>
 Public Enum enuPriceUnit
@@ -273,6 +653,66 @@ Public Enum enuPriceUnit
     enuPriceUnitPercent = 2
     enuPriceUnitPoints = 3
     enuPriceUnitPip = 4
+    ABSOLUTE = enuPriceUnitPoints
+    AbsoluteCurrencyValue = enuPriceUnitPoints
+    ATR = enuPriceUnitATR
+    ATRMultiple = enuPriceUnitATR
+    ATRUnit = enuPriceUnitATR
+    cndDollars = enuPriceUnitPoints
+    Currency = enuPriceUnitPoints
+    CurrencyPrice = enuPriceUnitPoints
+    DOLLAR = enuPriceUnitPoints
+    Dollars = enuPriceUnitPoints
+    eDollars = enuPriceUnitPoints
+    eDollarsPerShare = enuPriceUnitPoints
+    EntryUnitsFixed = enuPriceUnitPoints
+    enuATR = enuPriceUnitATR
+    enuPercent = enuPriceUnitPercent
+    enuPips = enuPriceUnitPip
+    enuPoints = enuPriceUnitPoints
+    enuPriceUnitPercentage = enuPriceUnitPercent
+    enuPriceUnits = enuPriceUnitPoints
+    ePercent = enuPriceUnitPercent
+    eptATR = enuPriceUnitATR
+    eptDollar = enuPriceUnitPoints
+    eptPercent = enuPriceUnitPercent
+    eptPIP = enuPriceUnitPip
+    eUnitPrice = enuPriceUnitPoints
+    FixedValue = enuPriceUnitPoints
+    mcATR = enuPriceUnitATR
+    mcPercent = enuPriceUnitPercent
+    mcPIP = enuPriceUnitPip
+    mcPoints = enuPriceUnitPoints
+    MonetaryUnit = enuPriceUnitPoints
+    mxdPriceUnitAmount = enuPriceUnitPoints
+    NA = enuPriceUnitNone
+    None = enuPriceUnitNone
+    Pct = enuPriceUnitPercent
+    Perc = enuPriceUnitPercent
+    Percent = enuPriceUnitPercent
+    Percentage = enuPriceUnitPercent
+    PercentUnit = enuPriceUnitPercent
+    Pip = enuPriceUnitPip
+    Pips = enuPriceUnitPip
+    PIPUnit = enuPriceUnitPip
+    Point = enuPriceUnitPoints
+    Points = enuPriceUnitPoints
+    PointUnit = enuPriceUnitPoints
+    PointValue = enuPriceUnitPoints
+    Price = enuPriceUnitPoints
+    PRICE_UNIT = enuPriceUnitPoints
+    PRICE_UNIT_ATR_MULTIPLE = enuPriceUnitATR
+    PRICE_UNIT_PERCENTAGE = enuPriceUnitPercent
+    PRICE_UNIT_PIPS = enuPriceUnitPip
+    PRICEVAL_PCNT = enuPriceUnitPercent
+    PRICEVAL_PCNT_ATR = enuPriceUnitATR
+    PRICEVAL_UNITS = enuPriceUnitPoints
+    primePoint = enuPriceUnitPoints
+    Pts = enuPriceUnitPoints
+    puOption = enuPriceUnitPoints
+    Tick = enuPriceUnitPoints
+    TICKS = enuPriceUnitPoints
+    UNDEFINED = enuPriceUnitNone
 End Enum
 
 <Guid("D0010726-4FFE-4605-B4F1-A2B2A50B205C")>
@@ -312,6 +752,18 @@ Public Enum enuProfileMode
     enuEOD
     enuRT
     enuTest
+    Analysis = enuEOD
+    EndOfDay = enuEOD
+    enuEndOfDay = enuEOD
+    enuTestMode = enuTest
+    gnENDOFDAY_PROFILE = enuEOD
+    gnREALTIME_PROFILE = enuRT
+    gnTEST_PROFILE = enuTest
+    PROFILE_MODE_OLD = enuEOD
+    RealTime = enuRT
+    RealTimeAuto = enuRT
+    RealTimeVisibleChartsOnly = enuRT
+    Runtime = enuRT
 End Enum
 
 <Guid("4005C3B8-0223-4CA4-A4C3-2637A6C76757")>
@@ -323,6 +775,11 @@ Public Enum enuProfileType
     enuStocks
     enuFutures
     enuFunds
+    OmniMarket = 3
+    Futures = enuFutures
+    PROFILE_TYPE_FUND = enuFunds
+    PROFILE_TYPE_FUTURES = enuFutures
+    PROFILE_TYPE_STOCK = enuStocks
 End Enum
 
 
@@ -401,6 +858,7 @@ Public Enum enuReleaseType
     AUTOBUILD
     PRERELEASE
     OFFICIALRELEASE
+    enuReleaseDevelopment = AUTOBUILD
 End Enum
 <Guid("FC657745-D74F-442D-90E1-56583BF32262")>
 Public Enum enuReportTypes
@@ -426,6 +884,38 @@ Public Enum enuReportTypes
     enuTradesStatsReport
     enuConsensusReport
     enuPatternReport
+    ConsensusReport = enuConsensusReport
+    emAccount = enuPortfolioAccountSummary
+    emClosedPositions = enuPortfolioClosedPositions
+    emOpenOrders = enuPortfolioOrdersPending
+    emOpenPositions = enuPortfolioOpenPositions
+    emScheduleD = enuPortfolioScheduleD
+    emTransaction = enuPortfolioTransactionHistory
+    enuCrystalReport = enuStrategyPerformanceSummary
+    enuPerformanceDetailReport = enuStrategyPerformanceDetail
+    enuStrategyReport = enuStrategyPerformanceSummary
+    GARuleSummary = enuGARuleSummary
+    PatternReport = enuPatternReport
+    PortfolioAccountSummary = enuPortfolioAccountSummary
+    PortfolioClosedPositionsDetail = enuPortfolioClosedPositions
+    PortfolioClosedPositionsSummary = enuPortfolioClosedPositions
+    PortfolioOpenPositions = enuPortfolioOpenPositions
+    PortfolioOrdersPending = enuPortfolioOrdersPending
+    ScheduleD = enuPortfolioScheduleD
+    StrategyPerformance = enuStrategyPerformanceDetail
+    StrategyPerformanceSummary = enuStrategyPerformanceSummary
+    StrategyPortfolioSimulation = enuStrategyPortfolioSimulation
+    SymbolPerformance = enuSymbolPerformanceDetail
+    SymbolPerformanceSummary = enuSymbolPerformanceSummary
+    SymbolPortfolioSimulation = enuSymbolPortfolioSimulation
+    SystemsPerformance = enuSystemsPerformance
+    SystemsSummary = enuSystemsSummary
+    TradeReport = enuTradeReport
+    TradeStatistics = enuTradesStatsReport
+    VOTELINE = enuVoteLineReport
+    VOTELINE_SUMMARY = enuVoteLineSummary
+    VoteLineReport = enuVoteLineReport
+    VoteLineSummary = enuVoteLineSummary
 End Enum
 <Guid("DEBEE121-31FB-4F26-96E1-2FF9B4FB53E8")>
 Public Enum enuScanList
@@ -434,6 +924,10 @@ Public Enum enuScanList
     enuScanListMySymbols
     enuScanListSpecific
     enuScanListFocusList
+    SCAN_ACTIVE_LIST = enuScanListCurrent
+    SCAN_LAST_ACTIVE_LIST = enuScanListCurrent
+    SCAN_OMNI_SCANS = enuScanListAll
+    SCAN_PRIMARY_LIST = enuScanListMySymbols
 End Enum
 
 <Guid("F030094E-5364-4C81-8AC4-965669014A34")>
@@ -443,6 +937,11 @@ Public Enum enuSeasonalityFloatingPeriod
     enuMonthly
     enuWeekly
     enuDaily
+    fiftyDays = enuMonthly
+    oneHundredEightyDaysOrMore = enuYearly
+    oneHundredTwentyDays = enuQuarterly
+    tenDays = enuDaily
+    twentyDays = enuWeekly
 End Enum
 
 
@@ -456,6 +955,14 @@ Public Enum enuSeasonalityPeriodicity
     enuSeasonalityDayOfWeek
     enuSeasonalityHourOfWeek
     enuSeasonalityHourOfDay
+    DayOfMonth = enuSeasonalityDayOfMonth
+    DayOfWeek = enuSeasonalityDayOfWeek
+    HourOfDay = enuSeasonalityHourOfDay
+    HourOfWeek = enuSeasonalityHourOfWeek
+    MonthOfYear = enuSeasonalityMonthly
+    QuarterOfYear = enuSeasonalityQuarterly
+    WeekOfQuarter = enuSeasonalityWeekOfQuarter
+    WeekOfYear = enuSeasonalityWeekOfYear
 End Enum
 <Guid("7520C5E7-D014-448D-8391-3C7C24FD1741")>
 Public Enum enuSectorPlacement
@@ -480,6 +987,9 @@ Public Enum enuSignalAlertDirections
     Both
     SigLong
     SigShort
+    BuyAndSell = Both
+    BuyOnly = SigLong
+    SellOnly = SigShort
 End Enum
 <Guid("4FE99F29-7723-4A99-BC44-1A0BD2767F9E")>
 Public Enum enuSignals
@@ -506,6 +1016,137 @@ Public Enum enuSignals
 
     enuSignalsPartialBuy = &H10000000
     enuSignalsPartialSell = &H20000000
+    Fulcrum = &H8
+    AdvisorBuy = enuSignalsLong
+    AdvisorSell = enuSignalsShort
+    all = SignalsOnly
+    am_Long = enuSignalsLong
+    am_Short = enuSignalsShort
+    AvalancheDown = enuSignalsShort
+    AvalancheUp = enuSignalsLong
+    Bearish = enuSignalsShort
+    Bearish_Crossover = enuSignalsShort
+    Bought = enuSignalsLong
+    Bullish = enuSignalsLong
+    Bullish_Crossover = enuSignalsLong
+    BUY = enuSignalsLong
+    BuyAtMarket = enuSignalsLong
+    BuyAtPrice = enuSignalsLong
+    BuyAtStop = enuSignalsLong
+    BuyInMarket = enuSignalsLong
+    BuyOpen = enuSignalsLong
+    BuySignal = enuSignalsLong
+    BuyX = enuSignalsLong
+    CandlePatternLong = enuSignalsLong
+    CandlePatternShort = enuSignalsShort
+    CrossesIndicatorValueDown = enuSignalsShort
+    CrossesIndicatorValueUp = enuSignalsLong
+    eBuy = enuSignalsLong
+    eBuyAtClose = enuSignalsLong
+    ecsExitLong = enuSignalsExit
+    ecsExitShort = enuSignalsExit
+    eEnterLong = enuSignalsLong
+    eEnterShort = enuSignalsShort
+    eExit = enuSignalsExit
+    eLongEntry = enuSignalsLong
+    EnterLongStop = enuSignalsLong
+    EnterShortStop = enuSignalsShort
+    enuBuySignal = enuSignalsLong
+    enuExit = enuSignalsExit
+    enuExitTriangle = enuSignalsExit
+    enuFullLongLiquidation = enuSignalsExit
+    enuFullShortLiquidation = enuSignalsExit
+    eNULL = enuSignalsNone
+    enuLong = enuSignalsLong
+    enuNoSignal = enuSignalsNone
+    enuPendingExit = enuSignalsPendingExit
+    enuPendingLong = enuSignalsPendingLong
+    enuPendingShort = enuSignalsPendingShort
+    enuSellSignal = enuSignalsShort
+    enuShort = enuSignalsShort
+    enuShortSignal = enuSignalsShort
+    enuXLong = enuSignalsExit
+    enuXShort = enuSignalsExit
+    eSell = enuSignalsShort
+    eSellShortAtClose = enuSignalsShort
+    eShort = enuSignalsShort
+    eShortEntry = enuSignalsShort
+    [Exit] = enuSignalsExit
+    ExitShortSignal = enuSignalsExit
+    eztSigArrowDot = enuSignalsExit
+    eztSigArrowDown = enuSignalsShort
+    eztSigArrowUp = enuSignalsLong
+    eztSigBuyClose = enuSignalsLong
+    eztSigBuyClose_WHT = enuSignalsLong
+    eztSigNone = enuSignalsNone
+    eztSigSellShort = enuSignalsShort
+    eztSigSellShort_WHT = enuSignalsShort
+    GetOutAtMarket = enuSignalsExit
+    GOLONG = enuSignalsLong
+    GOSHORT = enuSignalsShort
+    InsBuy = enuSignalsLong
+    InsSell = enuSignalsShort
+    kBuy = enuSignalsLong
+    kSell = enuSignalsShort
+    [Long] = enuSignalsLong
+    LONG_SIGNAL = enuSignalsLong
+    LongEntry = enuSignalsLong
+    LongSig = enuSignalsLong
+    MAC_M_LONG = enuSignalsLong
+    MAC_M_SHORT = enuSignalsShort
+    nClose = enuSignalsExit
+    nLongEntry = enuSignalsLong
+    nNoSignal = enuSignalsNone
+    None = enuSignalsNone
+    NoSignal = enuSignalsNone
+    nShortEntry = enuSignalsShort
+    OT_SIG_LONG = enuSignalsLong
+    OT_SIG_SHORT = enuSignalsShort
+    OTL = enuSignalsShort
+    OTU = enuSignalsLong
+    PendingExit = enuSignalsPendingExit
+    PendingLong = enuSignalsPendingLong
+    PendingShort = enuSignalsPendingShort
+    PositionLong = enuSignalsLong
+    PositionShort = enuSignalsShort
+    ReinforcedLong = enuSignalsReinforcingLong
+    ReinforcedShort = enuSignalsReinforcingShort
+    RTM7DN = enuSignalsShort
+    RTM7UP = enuSignalsLong
+    S_LONG = enuSignalsLong
+    S_SHORT = enuSignalsShort
+    SELL = enuSignalsShort
+    SellAtMarket = enuSignalsShort
+    SellAtStop = enuSignalsShort
+    SellInMarket = enuSignalsShort
+    SellShort = enuSignalsShort
+    SellShortAtMarket = enuSignalsShort
+    SellShortAtPrice = enuSignalsShort
+    SellShortAtStop = enuSignalsShort
+    SellShortOpen = enuSignalsShort
+    SellShortSignal = enuSignalsShort
+    SellShortX = enuSignalsShort
+    SellSignal = enuSignalsShort
+    [Short] = enuSignalsShort
+    ShortEntry = enuSignalsShort
+    ShortSig = enuSignalsShort
+    SIG_BUY = enuSignalsLong
+    SIG_CLOSE_ALL_POSITIONS = enuSignalsExit
+    SIG_SELLSHORT = enuSignalsShort
+    sigBuy = enuSignalsLong
+    SIGNAL_LONG_OPEN = enuSignalsLong
+    SIGNAL_SHORT_OPEN = enuSignalsShort
+    SignalsOnly = enuSignalsLong Or enuSignalsShort Or enuSignalsExit
+    sigSell = enuSignalsShort
+    Sold = enuSignalsExit
+    STRongBUY = enuSignalsLong
+    STRongSELL = enuSignalsShort
+    TrendLong = enuSignalsLong
+    TrendShort = enuSignalsShort
+    TurnDown = enuSignalsShort
+    TurnUp = enuSignalsLong
+    VegB = enuSignalsLong
+    VegS = enuSignalsShort
 
 End Enum
 
@@ -515,6 +1156,7 @@ Public Enum enuSimulationPeriod
     enuForwardTest
     enuBoth
     enuDateRange
+    All = enuBoth
 End Enum
 
 <Guid("179DB300-4E42-48AE-A052-2BE372E344D4")>
@@ -564,6 +1206,74 @@ Public Enum enuStops
     enuStopTRADEPLAN = 432
     enuStopGENERATED = 448
     enuStopEndOfData = 496
+    enuStopNone = 0
+    acrProfit = enuStopFixedLoss
+    Asfi7 = enuStopUserDefined
+    BreakEvenStop = enuStopBreakEven
+    CTX1 = enuStopUserDefined
+    EightsExit = enuStopEights
+    en2MACrossover = enuStop2MovAvgXOver
+    ensTrailingProfit = enuStopProfitTrail
+    enuBlockGenerated = enuStopGENERATED
+    enuBreakEven = enuStopBreakEven
+    enuExpiration = enuStopOptionExpiration
+    enuInactivity = enuStopInactivity
+    enuMACrossover = enuStopMovAvgXOver
+    enuMovingAvg = enuStopMovAvgXOver
+    enuNBars = enuStopNBar
+    enuNBarStop = enuStopNBar
+    enuNextPP = enuStopNextPivot
+    enuPivotProfitTarget = enuStopProfitPivot
+    enuPivotStopLoss = enuStopLossPivot
+    enuPivotTrailing = enuStopTrailPivot
+    enuPositionStrike = enuStopOptionStrike
+    enuPosProfitTarget = enuStopPositionFixedProfit
+    enuPosStopLoss = enuStopPositionFixedLoss
+    enuPosTrailingStop = enuStopPositionTrailing
+    enuProfitTarget = enuStopFixedProfit
+    enuRuleOfEights = enuStopEights
+    enuSig_X_All = enuStopReversing
+    enuStopDefault = enuStopSystemDefined
+    enuStopInTrade = enuStopEndOfData
+    enuStopLoss = enuStopFixedLoss
+    enuTime = enuStopTimeBoundary
+    enuTradeplanGenerated = enuStopTRADEPLAN
+    enuTrailingStop = enuStopProfitTrail
+    enuUserDefined = enuStopUserDefined
+    eSigNSP_BreakEvenStop = enuStopBreakEven
+    eStpUser = enuStopUserDefined
+    FIXED_PROFIT_STOP_SIGNAL_EXIT = enuStopFixedProfit
+    FixedLossExit = enuStopFixedLoss
+    FixedLossPivotPoint = enuStopLossPivot
+    FixedProfit = enuStopFixedProfit
+    ikHardStop = enuStopFixedLoss
+    KBSqueeze = enuStopUserDefined
+    LOSS_SIGNAL = enuStopFixedLoss
+    MALoss = enuStop2MovAvgXOver
+    mcExitStop = enuStopUserDefined
+    None = enuStopNone
+    PositionFixedLoss = enuStopPositionFixedLoss
+    PositionFixedProfit = enuStopPositionFixedProfit
+    PositionTrailingProfit = enuStopPositionTrailing
+    PROFIT_TGT_VWAP_BAND = enuStopFixedProfit
+    ProfitTarget = enuStopFixedProfit
+    RelativeMinimum = enuStopUserDefined
+    S_PCT_EX_L = enuStopFixedLoss
+    sgMaxStrikeProfit = enuStopOptionStrike
+    ss_Guppy_CBL = enuStopUserDefined
+    StoNextPP = enuStopNextPivot
+    Stop104_FixedProfitTarget = enuStopFixedProfit
+    Stop320 = enuStopUserDefined
+    STOP_SIGNAL1 = enuStopUserDefined
+    StoPiPoPo = enuStopProfitPivot
+    StopLevel = enuStopProfitTrail
+    StoSMAPT = enuStopFixedProfit
+    StoTimeBnd = enuStopTimeBoundary
+    TimeWinProfit = enuStopProfitTrail
+    TrailingPivotPoint = enuStopTrailPivot
+    TrailingProfitStop = enuStopProfitTrail
+    UserDefined = enuStopUserDefined
+    VWAPBands = enuStopFixedLoss
 End Enum
 <Guid("A4EFA095-9B9D-410E-8765-C90E48A64FD5")>
 Public Enum enuStrategyExitType
@@ -594,6 +1304,15 @@ Public Enum enuSymbolClass
     enuGroup = &H2
     enuETF = &H4
     enuOptionable = &H8
+    enuSymbolClassETF = enuETF
+    enuSymbolClassGroup = enuGroup
+    enuSymbolClassNone = enuInvalid
+    ETF = enuETF
+    Group = enuGroup
+    Parent = enuETF
+    SectorFund = enuDefault
+    Stock = enuDefault
+    Undefined = enuInvalid
 End Enum
 <Guid("347345DB-3985-49BB-9038-F1E9012F36DA")>
 Public Enum enuSymbolCommand
@@ -661,6 +1380,288 @@ Public Enum enuSymbolType
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableEquityV2
+    Bond = 15
+    cALLTYPES = 16
+    CFD = 17
+    DirectInvestment = 18
+    enuEconomicReport = 19
+    enuSwap = 20
+    apForex = enuSymbolTypeForex
+    Basket = enuSymbolTypeComposite
+    CalculatedIndex = enuSymbolTypeIndex
+    CalculatedSeries = enuSymbolTypeComposite
+    CashFuture = enuSymbolTypeFuture
+    CashIndex = enuSymbolTypeIndex
+    cASSETTYPES = cALLTYPES
+    cCurrency = enuSymbolTypeForex
+    CEF = enuSymbolTypeFund
+    CFDCommodities = enuSymbolTypeCommodity
+    cForex = enuSymbolTypeForex
+    cFutures = enuSymbolTypeFuture
+    Commodity = enuSymbolTypeCommodity
+    COMMON_STOCK = enuSymbolTypeStock
+    Composite = enuSymbolTypeComposite
+    ContinuationContract = enuSymbolTypeFuture
+    Continuous = enuSymbolTypeFuture
+    cOption = enuSymbolTypeOption
+    CSH = enuSymbolTypeCommodity
+    cST_Currency = enuSymbolTypeForex
+    cST_Future = enuSymbolTypeFuture
+    cST_Option = enuSymbolTypeOption
+    CURRENCIES = enuSymbolTypeForex
+    Currency = enuSymbolTypeForex
+    CurrencyCrossRate = enuSymbolTypeForex
+    CurrencyPair = enuSymbolTypeForex
+    DERIVATIVE_OPTION = enuSymbolTypeOption
+    DERIVATIVE_WARRANT = enuSymbolTypeOption
+    eForex = enuSymbolTypeForex
+    eFuture = enuSymbolTypeFuture
+    enuAllSymbols = cALLTYPES
+    enuAllSymbolTypes = cALLTYPES
+    enuBond = Bond
+    enuBondFuture = enuSymbolTypeFuture
+    enuCommodity = enuSymbolTypeCommodity
+    enuConstGroup = enuSymbolTypeGroup
+    enuContinuousFutureType = enuSymbolTypeFuture
+    enuContinuousGroup = enuSymbolTypeGroup
+    enuConvertible = Bond
+    enuCurrency = enuSymbolTypeForex
+    enuCustom = cALLTYPES
+    enuCustomGroup = enuSymbolTypeGroup
+    enuDJIndex = enuSymbolTypeIndex
+    enuEqty = enuSymbolTypeStock
+    enuEquitiesOption = enuSymbolTypeOption
+    enuEquity = enuSymbolTypeStock
+    enuEquity_Eu = enuSymbolTypeStock
+    enuEquity_Int = enuSymbolTypeStock
+    enuEquity_US = enuSymbolTypeStock
+    enuETF = enuSymbolTypeFund
+    enuEuroFutures = enuSymbolTypeFuture
+    enuEuroTraded = enuSymbolTypeStock
+    enuFocus = enuSymbolTypeIndex
+    enuForeign = enuSymbolTypeStock
+    enuForeignExchange = enuSymbolTypeForex
+    enuForex = enuSymbolTypeForex
+    enuForexType = enuSymbolTypeForex
+    enuFrax = enuSymbolTypeStock
+    enuFund = enuSymbolTypeFund
+    enuFundType = enuSymbolTypeFund
+    enuFutsTemp = enuSymbolTypeFuture
+    enuFuture = enuSymbolTypeFuture
+    enuFutures = enuSymbolTypeFuture
+    enuFutureType = enuSymbolTypeFuture
+    enuGroup = enuSymbolTypeGroup
+    enuIndex = enuSymbolTypeIndex
+    enuIndexType = enuSymbolTypeIndex
+    enuInvalid = enuSymbolTypeInvalid
+    enuJapanFutures = enuSymbolTypeFuture
+    enuJapanTraded = enuSymbolTypeStock
+    enuKondor = enuSymbolTypeStock
+    enuLKondor = enuSymbolTypeStock
+    eNull = enuSymbolTypeNotSet
+    enuMGStockNumber = enuSymbolTypeStock
+    enuMutualFunds = enuSymbolTypeFund
+    enuNasdaq = enuSymbolTypeStock
+    enuOption = enuSymbolTypeOption
+    enuOptionable = enuSymbolTypeOptionableEquity
+    enuOptionableType = enuSymbolTypeOptionableEquity
+    enuOptionableTypeV2 = enuSymbolTypeOptionableEquityV2
+    enuOptionableV2 = enuSymbolTypeOptionableEquityV2
+    enuOptionsV2 = enuSymbolTypeOptionableEquityV2
+    enuOptionType = enuSymbolTypeOption
+    enuOTC_Bond = Bond
+    enuOTC_Currency = enuSymbolTypeForex
+    enuOTC_Fund = enuSymbolTypeFund
+    enuPreferredStock = enuSymbolTypeStock
+    enuPrimateFuture = enuSymbolTypeFuture
+    enuQuoteGroup = enuSymbolTypeGroup
+    enuSector = enuSymbolTypeIndex
+    enuSpread = enuSymbolTypeStockSpread
+    enuSpreadOption = enuSymbolTypeOption
+    enuStock = enuSymbolTypeStock
+    enuStockIndex = enuSymbolTypeIndex
+    enuStocks = enuSymbolTypeStock
+    enuStockType = enuSymbolTypeStock
+    enuSymbolMG = enuSymbolTypeGroup
+    enuSymbolType_FutureContract = enuSymbolTypeFuture
+    enuSymbolType_OptionContract = enuSymbolTypeOption
+    enuSymbolTypeActive = enuSymbolTypeStock
+    enuSymbolTypeAll = cALLTYPES
+    enuSymbolTypeCDIC = enuSymbolTypeIndex
+    enuSymbolTypeFundamental = enuEconomicReport
+    enuSymbolTypeFutures = enuSymbolTypeFuture
+    enuSymbolTypeIntOption = enuSymbolTypeOption
+    enuSymbolTypeMutualFund = enuSymbolTypeFund
+    enuSymbolTypeMutualFundPlusOptions = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOpt = enuSymbolTypeOption
+    enuSymbolTypeUS = enuSymbolTypeStock
+    enuSymOption = enuSymbolTypeOption
+    enuSymTypSymbol_NOT_SET = enuSymbolTypeNotSet
+    enuTicker = enuSymbolTypeStock
+    enuTicket = enuSymbolTypeStock
+    enuTreasury = Bond
+    enuTrueIndex = enuSymbolTypeIndex
+    enuUndefined = enuSymbolTypeNotSet
+    enuUnknown = enuSymbolTypeInvalid
+    enuUSTraded = enuSymbolTypeStock
+    eOption = enuSymbolTypeOption
+    epcStock = enuSymbolTypeStock
+    Equity = enuSymbolTypeStock
+    eSMARKET_BREADTH = enuSymbolTypeIndex
+    eSpread = enuSymbolTypeStockSpread
+    eStock = enuSymbolTypeStock
+    eSymForex = enuSymbolTypeForex
+    eSymFutures = enuSymbolTypeFuture
+    eSymStock = enuSymbolTypeStock
+    ETF = enuSymbolTypeFund
+    eUnknown = enuSymbolTypeInvalid
+    ExternalStock = enuSymbolTypeStock
+    Forex = enuSymbolTypeForex
+    FST = enuSymbolTypeStock
+    FTImportStock = enuSymbolTypeStock
+    Fund = enuSymbolTypeFund
+    FUT = enuSymbolTypeFuture
+    Future = enuSymbolTypeFuture
+    FutureCash = enuSymbolTypeFuture
+    FutureContinuation = enuSymbolTypeFuture
+    FutureContract = enuSymbolTypeFuture
+    FutureEquity = enuSymbolTypeFuture
+    FutureInd = enuSymbolTypeFuture
+    Futures = enuSymbolTypeFuture
+    FuturesIM = enuSymbolTypeFuture
+    FX = enuSymbolTypeForex
+    FXSpot = enuSymbolTypeForex
+    giCOMMON_DATABASE = cALLTYPES
+    giFUND = enuSymbolTypeFund
+    giFUTURE = enuSymbolTypeFuture
+    giINDEX = enuSymbolTypeIndex
+    gnFUND = enuSymbolTypeFund
+    gnFUTURE = enuSymbolTypeFuture
+    gnSTOCK = enuSymbolTypeStock
+    gnuContinuousContract = enuSymbolTypeFuture
+    gnuFutures = enuSymbolTypeFuture
+    gr_Benchmarks = enuSymbolTypeIndex
+    gr_CBOE = enuSymbolTypeGroup
+    gr_Funds = enuSymbolTypeFund
+    gr_Indices = enuSymbolTypeIndex
+    gr_NASDAQ = enuSymbolTypeGroup
+    gr_NYSE = enuSymbolTypeGroup
+    Group1 = enuSymbolTypeGroup
+    Index = enuSymbolTypeIndex
+    IndexOption = enuSymbolTypeOption
+    INDEXSYMBOL = enuSymbolTypeIndex
+    Indices = enuSymbolTypeIndex
+    Industry = enuSymbolTypeGroup
+    ING = enuSymbolTypeIndex
+    kBonds = Bond
+    kBonds_Con = Bond
+    kCDS = enuSwap
+    kCfd = CFD
+    kDWCfd = CFD
+    kEquityOption = enuSymbolTypeOption
+    kETF = enuSymbolTypeFund
+    kETFL = enuSymbolTypeFund
+    kETFS = enuSymbolTypeFund
+    kETN = enuSymbolTypeFund
+    kFutures = enuSymbolTypeFuture
+    kInterestRate = Bond
+    knSymTypeCommodity = enuSymbolTypeCommodity
+    knSymTypeCompositeIndicator = enuSymbolTypeComposite
+    knSymTypeForex = enuSymbolTypeForex
+    knSymTypeFund = enuSymbolTypeFund
+    knSymTypeFuture = enuSymbolTypeFuture
+    knSymTypeFutureSpread = enuSymbolTypeFutureSpread
+    knSymTypeIndex = enuSymbolTypeIndex
+    knSymTypeIndt = enuSymbolTypeGroup
+    knSymTypeInvalid = enuSymbolTypeInvalid
+    knSymTypeOption = enuSymbolTypeOption
+    knSymtypeSpreadStock = enuSymbolTypeStockSpread
+    knSymTypeStock = enuSymbolTypeStock
+    kOption = enuSymbolTypeOption
+    kOptionStrip = enuSymbolTypeOption
+    kSpotFX = enuSymbolTypeForex
+    kStock = enuSymbolTypeStock
+    mcForexQuantities = enuSymbolTypeForex
+    MTF = enuSymbolTypeFund
+    Mutual_Fund = enuSymbolTypeFund
+    MutualFund = enuSymbolTypeFund
+    MutualFundStock = enuSymbolTypeFund
+    mxdSymbolTypeGroup = enuSymbolTypeGroup
+    mxdSymbolTypeIndex = enuSymbolTypeIndex
+    nINDICES = enuSymbolTypeIndex
+    Notes_Receivable = Bond
+    NOV = enuSymbolTypeStock
+    nsSymIndex = enuSymbolTypeIndex
+    nsSymIndGroup = enuSymbolTypeGroup
+    nsSymMutual = enuSymbolTypeFund
+    nsSymStock = enuSymbolTypeStock
+    nstFut = enuSymbolTypeFuture
+    nstIndex = enuSymbolTypeIndex
+    NSUnknown = enuSymbolTypeInvalid
+    Opt = enuSymbolTypeOption
+    [Option] = enuSymbolTypeOption
+    Option_ = enuSymbolTypeOption
+    Option_ContractIndex = enuSymbolTypeOption
+    Option_on_a_future = enuSymbolTypeOption
+    Optionable = enuSymbolTypeOptionableEquity
+    OptionableSymbol = enuSymbolTypeOptionableEquity
+    OptionableSymbol2 = enuSymbolTypeOptionableEquityV2
+    OptionEquity = enuSymbolTypeOptionableEquity
+    Options = enuSymbolTypeOption
+    OptionSymbol = enuSymbolTypeOption
+    OptionType = enuSymbolTypeOption
+    OT_ALLSYMBOLS = cALLTYPES
+    OT_FUTURE = enuSymbolTypeFuture
+    OT_MARKETINDEX = enuSymbolTypeIndex
+    OT_MUTUALFUND = enuSymbolTypeFund
+    OT_OPTION = enuSymbolTypeOption
+    OT_STOCK = enuSymbolTypeStock
+    PairTrader = enuSymbolTypeStockSpread
+    RatioSpread = enuSymbolTypeStockSpread
+    SCANNABLE = cALLTYPES
+    secOption = enuSymbolTypeOption
+    secStock = enuSymbolTypeStock
+    Security = enuSymbolTypeStock
+    Spread = enuSymbolTypeStockSpread
+    SpreadStock = enuSymbolTypeStockSpread
+    ssContract = enuSymbolTypeOption
+    Statgroup = enuSymbolTypeGroup
+    stBasketOrSpread = enuSymbolTypeStockSpread
+    stContinuous = enuSymbolTypeFuture
+    STK = enuSymbolTypeStock
+    STOCK = enuSymbolTypeStock
+    StockCustom = enuSymbolTypeStock
+    StockIndex = enuSymbolTypeIndex
+    StockOption = enuSymbolTypeOption
+    StockQuote = enuSymbolTypeStock
+    Stocks = enuSymbolTypeStock
+    STOCKSYMBOL = enuSymbolTypeStock
+    stockTicks = enuSymbolTypeStock
+    stOption = enuSymbolTypeOption
+    stPortfolio = enuSymbolTypeComposite
+    Symbol = cALLTYPES
+    SYMBOL_CFD = CFD
+    SYMBOL_FOREX = enuSymbolTypeForex
+    SYMBOL_FUTURES = enuSymbolTypeFuture
+    SYMBOL_INDEX = enuSymbolTypeIndex
+    SYMBOL_NONE = enuSymbolTypeNotSet
+    SYMBOL_STOCK = enuSymbolTypeStock
+    SYMBOL_TYPE_FX = enuSymbolTypeForex
+    SymForex = enuSymbolTypeForex
+    SymFuture = enuSymbolTypeFuture
+    SYMT_CURRENCY = enuSymbolTypeForex
+    SYMT_ETF = enuSymbolTypeFund
+    SYMT_FUND = enuSymbolTypeFund
+    SYMT_FUNDAMENTAL = enuEconomicReport
+    SYMT_STOCK = enuSymbolTypeStock
+    SyntheticFuture = enuSymbolTypeFuture
+    Tbill = Bond
+    tpString = enuSymbolTypeStock
+    TSFund = enuSymbolTypeFund
+    Undefined = enuSymbolTypeNotSet
+    Unknown = enuSymbolTypeInvalid
+    Unspecified = enuSymbolTypeNotSet
+    Warrant = enuSymbolTypeOption
 End Enum
 <Guid("25DF99FE-FF1F-4A72-9296-D59C0BA3020F")>
 Public Enum enuSystemClass
@@ -669,6 +1670,93 @@ Public Enum enuSystemClass
     enuSystemClassTrend
     enuSystemClassPattern
     enuSystemClassDivergence
+    Advanced = enuSystemClassOscillator
+    AlphaNew = enuSystemClassOscillator
+    am_CandlePattern = enuSystemClassPattern
+    BothDirections = enuSystemClassOscillator
+    BREAK = enuSystemClassTrend
+    BreakOut = enuSystemClassTrend
+    Candle = enuSystemClassPattern
+    CandlePattern = enuSystemClassPattern
+    Channel = enuSystemClassTrend
+    CLASS_STOP_AND_REVERSE = enuSystemClassTrend
+    COUNTER_TREND = enuSystemClassTrend
+    CounterTrend = enuSystemClassTrend
+    Crossover = enuSystemClassMovingAverage
+    customNS = enuSystemClassOscillator
+    CustomPatterns = enuSystemClassPattern
+    CYCLE = enuSystemClassOscillator
+    CyclicOld = enuSystemClassOscillator
+    DEBIT = enuSystemClassOscillator
+    Directional = enuSystemClassTrend
+    Divergence = enuSystemClassDivergence
+    DLL = enuSystemClassOscillator
+    eComplex = enuSystemClassOscillator
+    ecsTwoSidedSystem = enuSystemClassOscillator
+    eLongTerm = enuSystemClassOscillator
+    EndSystem = enuSystemClassOscillator
+    enuMoneyManagementClass = enuSystemClassOscillator
+    enuRegular = enuSystemClassOscillator
+    enuSMALine = enuSystemClassMovingAverage
+    ePatterns = enuSystemClassPattern
+    ePATUnknown = enuSystemClassPattern
+    Futures = enuSystemClassOscillator
+    gcPatternSystem = enuSystemClassPattern
+    General = enuSystemClassOscillator
+    GRAPHICAL_REPRESENT = enuSystemClassPattern
+    HybridSystem = enuSystemClassOscillator
+    INDICATOR = enuSystemClassOscillator
+    kIndicator = enuSystemClassOscillator
+    kOscillator = enuSystemClassOscillator
+    kTrendLine = enuSystemClassTrend
+    [Long] = enuSystemClassOscillator
+    LongShortClass = enuSystemClassOscillator
+    Momentum = enuSystemClassOscillator
+    MOMENTUM_OSC = enuSystemClassOscillator
+    nclsDIRECTIONAL = enuSystemClassTrend
+    nclsTRENDING = enuSystemClassTrend
+    NONE = enuSystemClassOscillator
+    Normal = enuSystemClassOscillator
+    NumericalSystem = enuSystemClassOscillator
+    Oscillator = enuSystemClassOscillator
+    Overlay = enuSystemClassMovingAverage
+    PATTERN = enuSystemClassPattern
+    Peakbreeder = enuSystemClassPattern
+    Position = enuSystemClassOscillator
+    PRICE_CHAN_DEPEND = enuSystemClassTrend
+    PriceAndVolume = enuSystemClassOscillator
+    RawAndDerivative = enuSystemClassOscillator
+    Reversal = enuSystemClassTrend
+    ReversalBreakaway = enuSystemClassTrend
+    Rule = enuSystemClassOscillator
+    scBoth = enuSystemClassOscillator
+    scPattern = enuSystemClassPattern
+    SignalGenerator = enuSystemClassOscillator
+    SR = enuSystemClassTrend
+    Standalone = enuSystemClassOscillator
+    Standard = enuSystemClassOscillator
+    Stop_and_Go = enuSystemClassTrend
+    Strategy = enuSystemClassOscillator
+    SWING = enuSystemClassTrend
+    sysPlotting = enuSystemClassOscillator
+    System2 = enuSystemClassOscillator
+    SystemWBounds = enuSystemClassTrend
+    Technical = enuSystemClassOscillator
+    TimingSystem = enuSystemClassOscillator
+    TRADING = enuSystemClassOscillator
+    Trend = enuSystemClassTrend
+    TREND_FOL_LONG_SHORT = enuSystemClassTrend
+    TREND_FOLLOW = enuSystemClassTrend
+    TREND_REVERSAL_SYSTEM = enuSystemClassTrend
+    TrendFollowing = enuSystemClassTrend
+    Trending = enuSystemClassTrend
+    TrendSystem = enuSystemClassTrend
+    Valley = enuSystemClassPattern
+    Volume = enuSystemClassOscillator
+    VolumeBO = enuSystemClassOscillator
+    VolumeSystem = enuSystemClassOscillator
+    Wave = enuSystemClassOscillator
+    Woodies = enuSystemClassOscillator
 End Enum
 <Guid("0018DBB0-FE4D-4731-B4D0-1624F4DC0A3A")>
 Public Enum enuSystemPalette
@@ -723,6 +1811,67 @@ Public Enum enuTerm
     enuTermShort = 0
     enuTermMedium
     enuTermLong
+    ALL_TERMS = 3
+    Active = enuTermNone
+    Bars = enuTermNone
+    Close = enuTermNone
+    CUSTOM = enuTermNone
+    Daily = enuTermNone
+    ecsTermEntry = enuTermNone
+    eLong = enuTermLong
+    eMedium = enuTermMedium
+    enuDailyTerm = enuTermNone
+    enuIntermediateZone = enuTermMedium
+    enuLong = enuTermLong
+    enuLongTerm = enuTermLong
+    enuLongZone = enuTermLong
+    enuLT = enuTermLong
+    enuMedium = enuTermMedium
+    enuMediumTerm = enuTermMedium
+    enuMT = enuTermMedium
+    enuNone = enuTermNone
+    enuShort = enuTermShort
+    enuShortTerm = enuTermShort
+    enuShortZone = enuTermShort
+    enuST = enuTermShort
+    enuTermIntermediate = enuTermMedium
+    enuTermMed = enuTermMedium
+    eShort = enuTermShort
+    eVeryShort = enuTermShort
+    Futures = enuTermNone
+    Intermediate = enuTermMedium
+    kLong = enuTermLong
+    kMedium = enuTermMedium
+    kShort = enuTermShort
+    [Long] = enuTermLong
+    LONG_TERM = enuTermLong
+    LongTerm = enuTermLong
+    LTerm = enuTermLong
+    LTP = enuTermLong
+    Maximum = enuTermLong
+    Medium = enuTermMedium
+    MEDIUM_TERM = enuTermMedium
+    MediumTerm = enuTermMedium
+    NAV = enuTermNone
+    nIntermediate = enuTermMedium
+    nLongTerm = enuTermLong
+    None = enuTermNone
+    Not_Applicable = enuTermNone
+    NotDefined_Term = enuTermNone
+    nShort = enuTermShort
+    Null = enuTermNone
+    [Short] = enuTermShort
+    SHORT_TERM = enuTermShort
+    ShortTerm = enuTermShort
+    STP = enuTermShort
+    Term0 = enuTermShort
+    Term1 = enuTermMedium
+    Term2 = enuTermLong
+    tLong = enuTermLong
+    tMedium = enuTermMedium
+    tNone = enuTermNone
+    tShort = enuTermShort
+    TT_EXIT = enuTermNone
 End Enum
 <Guid("157A9D06-D80B-423E-B4BA-652C8B7BC6D7")>
 Public Enum enuTestPeriod As Byte
@@ -730,6 +1879,15 @@ Public Enum enuTestPeriod As Byte
     enuBackTest
     enuForwardTest
     enuNone
+    ebcAllPeriods = 4
+    SIMULATION = 5
+    BACK_TEST = enuBackTest
+    BACKTEST = enuBackTest
+    BT = enuBackTest
+    enuBestTest = enuBackTest
+    FORWARD_TEST = enuForwardTest
+    FORWARDTEST = enuForwardTest
+    FT = enuForwardTest
 End Enum
 <Guid("480DF394-2EAB-4D91-A218-E703736A504D")>
 Public Enum enuTestPeriodType
@@ -787,6 +1945,20 @@ Public Enum enuTextFormat
     enuTextFormatPathEllipsis = &H4000
     enuTextFormatEndEllipsis = &H8000
     enuTextFormatWordEllipsis = &H40000
+    eztUseNonClientArea = &H1000
+    Bottom = enuTextFormatBottom
+    enuTextLeft = enuTextFormatLeft
+    enuTextRight = enuTextFormatRight
+    eztAlignBottom = enuTextFormatBottom
+    eztAlignCenter = enuTextFormatCenter
+    eztAlignDefault = enuTextFormatLeftTop
+    eztAlignMiddle = enuTextFormatVCenter
+    eztAlignRight = enuTextFormatRight
+    eztDoNoPrefix = enuTextFormatNoPrefix
+    eztTrimEllipsisChar = enuTextFormatEndEllipsis
+    eztTrimEllipsisPath = enuTextFormatPathEllipsis
+    eztTrimEllipsisWord = enuTextFormatWordEllipsis
+    Normal = enuTextFormatLeftTop
 End Enum
 
 
@@ -794,6 +1966,7 @@ End Enum
 Public Enum enuTimeframeMethod
     enuDynamic = 1
     enuPrevBar
+    MTM_Carry = enuDynamic
 End Enum
 
 <Guid("DE39EA7B-E164-43D2-ACC4-38364BA26978")>
@@ -808,6 +1981,13 @@ Public Enum enuTradeTypes
     enuShorts = 1
     enuLongs
     enuBoth
+    Both = enuBoth
+    ebcBothTrades = enuBoth
+    [Long] = enuLongs
+    [Short] = enuShorts
+    TRADE_LONG = enuLongs
+    TRADE_RANGE = enuBoth
+    TRADE_SHORT = enuShorts
 End Enum
 <Guid("7A8D9839-2FCA-4F6E-A306-B3BAF264CE8F")>
 Public Enum enuTradingSession
@@ -816,6 +1996,14 @@ Public Enum enuTradingSession
     enuRTH
     enuPreMarket
     enuPostMarket
+    enuTradingSession_Regular = enuRTH
+    enuTradingSession_RTH = enuRTH
+    enuTradingSessionPostMarket = enuPostMarket
+    enuTradingSessionPreMarket = enuPreMarket
+    PostMarket = enuPostMarket
+    PreMarket = enuPreMarket
+    RegularTradingSession = enuRTH
+    RTH = enuRTH
 End Enum
 
 
@@ -843,6 +2031,8 @@ End Enum
 Public Enum enuUnitType
     enuUnitPrice = 1
     enuUnitReturn
+    PercentPerBar = enuUnitReturn
+    unitPercent = enuUnitReturn
 End Enum
 <Guid("6A6506CA-9E12-4582-857D-4304A19BA4B2")>
 Public Enum enuVBACompileProject
@@ -878,6 +2068,86 @@ Public Enum enuVBACompileProject
     enuCompileITS = 25
     enuCompileWizard = 26
     enuCompileInternalIndicators = 27
+    BicTargets = enuCompileOptionTargets
+    CompileAll = enuCompileAll
+    CompileGlobalFolder = enuCompileGlobal
+    CompileProject_Strategy = enuCompileStrategies
+    CompileSelectedFolder = enuCompileUserDefined
+    DateRange = enuCompileOuterloop
+    eBuildAllProjects = enuCompileAll
+    eFulcrum = enuCompileTradePlans
+    eIndicatorCSUserCode = enuCompileUserDefined
+    eLibrary = enuCompileGlobal
+    eModule = enuCompileGlobal
+    enuAlerts = enuCompileAlerts
+    enuAll = enuCompileAll
+    enuAllCustom = enuCompileAllUserDefined
+    enuBrokerScript = enuCompileTradePlans
+    enuBrokerStepExit = enuCompileTradePlans
+    enuColorChart = enuCompileColorCharts
+    enuColorCharts = enuCompileColorCharts
+    enuCustom = enuCompileUserDefined
+    enuDSSMarketFilter = enuCompileDSSMarketFilters
+    enuDSSSignalRank = enuCompileDSSSignalRanks
+    enuDynamicTrend = enuCompileDynamicTrends
+    enuGlobal = enuCompileGlobal
+    enuGlobalAndCustom = enuCompileAllUserDefinedGlobal
+    enuInternalIndicators = enuCompileInternalIndicators
+    enuITS = enuCompileITS
+    enuITS_Specific = enuCompileITS
+    enuITSMethod = enuCompileITS
+    enuList = enuCompileLists
+    enuLists = enuCompileLists
+    enuNone = enuCompileInvalid
+    enuOmni_Online = enuCompileLists
+    enuOmniVestScans = enuCompileLists
+    enuOptionTargets = enuCompileOptionTargets
+    enuQuickIndicators = enuCompileQuickIndicators
+    enuSetup = enuCompileSetups
+    enuSetups = enuCompileSetups
+    enuStops = enuCompileUserDefined
+    enuStrategies = enuCompileStrategies
+    enuStrategy = enuCompileStrategies
+    enuStrategyVBA = enuCompileStrategies
+    enuStrategyWizard = enuCompileWizard
+    enuTradePlan = enuCompileTradePlans
+    enuTradePlans = enuCompileTradePlans
+    enuTradeScopes = enuCompileTradeScopes
+    enuVBACompileProject_DSSStudies = enuCompileDSSMarketFilters
+    enuVBAProfile = enuCompileGlobal
+    enuVBAScripts = enuCompileGlobal
+    enuVBAStrategies = enuCompileStrategies
+    eQuickIndicator = enuCompileQuickIndicators
+    eReactiveSignals = enuCompileStrategies
+    eResourceFile = enuCompileGlobal
+    eRule = enuCompileStrategies
+    eSystem = enuCompileStrategies
+    eTradePlans = enuCompileTradePlans
+    eVBApcAllIndicators = enuCompileUserDefined
+    eVBApcAllMeasurements = enuCompileUserDefined
+    eVBApcAllStops = enuCompileUserDefined
+    eVBApcGlobal = enuCompileGlobal
+    eVBApcTheAnalyzer = enuCompileGlobal
+    eVBApcVBAEditor = enuCompileGlobal
+    evcpDSSMarketFilter = enuCompileDSSMarketFilters
+    eVoters = enuCompileStrategies
+    NSPModule = enuCompileGlobal
+    OptionFinder = enuCompileOptionTargets
+    ProjectMarketFilters = enuCompileDSSMarketFilters
+    Script = enuCompileGlobal
+    SignalRank = enuCompileDSSSignalRanks
+    Strategy = enuCompileStrategies
+    TradePlanProject = enuCompileTradePlans
+    TradeScopeLibrary = enuCompileTradeScopes
+    VBA = enuCompileGlobal
+    VBA_Indicators = enuCompileUserDefined
+    vbacpAddAndCompileAll = enuCompileAll
+    vbacpAddAndCompileAllProjects = enuCompileAll
+    vbacpCompileAll = enuCompileAll
+    vbacpCompileAllFromCache = enuCompileAll
+    vbacpCompileAllProjects = enuCompileAll
+    vbacpDelAndCompileAll = enuCompileAll
+    VBAGLOBAL = enuCompileGlobal
 End Enum
 <Guid("FB85AB28-6F49-4FB1-A09F-E1FC5B25BF00")>
 Public Enum enuVotingStrategy
@@ -893,6 +2163,8 @@ Public Enum enuZOrder
     enuZOrderMiddle = 1
     enuZOrderFront = 2
     enuZOrderFrontFront = 3
+    eztClientAndFullOverlay = enuZOrderFrontFront
+    eztDeviceBottom = enuZOrderBack
 End Enum
 <Guid("3C9ECDF9-4244-4F48-8930-935BA0B0C910")>
 Public Enum enumNotifyPriority
@@ -903,6 +2175,23 @@ Public Enum enumNotifyPriority
     enuMedium
     enuHighest2
     enuHighest1
+    Customer = enuMedium
+    eChildren = enuMedium
+    enuFilterGuard = enuHighest2
+    enumNormalPriority = enuMedium
+    enumNotifyPriorityModerate = enuMedium
+    eReactiveSignals = enuHighest2
+    eVotingEngine = enuHighest1
+    Highest = enuHighest1
+    HighPriority = enuHighest2
+    Impact = enuHighest2
+    Level3 = enuHighest1
+    LOW = enuLowest
+    Lowest = enuLowest
+    NormalPriority = enuMedium
+    notifyASAP = enuHighest1
+    NP_LOW = enuLowest
+    SysGenReporting = enuLowest
 End Enum
 
 <Guid("EBB97939-AA43-4B0F-9CB7-0AB58BDB99EB")>

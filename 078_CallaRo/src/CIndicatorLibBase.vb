@@ -31,6 +31,34 @@ Public MustInherit Class CIndicatorLibBase
       enuPutCallRatioIndexes
       enuPutCallRatioTotal
       enuVIX
+      AdvanceDeclineLine = enuAdvanceDecline
+      ARMSIndex = enuTRIN
+      BullishPercentIndex = enuBullishPercentIndex
+      HiLoRatio2W = enu2W
+      HiLoRatio4W = enu4W
+      McClellanOscillator = enuMcClellanOscillator
+      McClellanSummationIndex = enuMcClellanSummationIndex
+      Over150DayMA = enuAbove150MA
+      Over200DayMA = enuAbove200MA
+      p_2WHIGH = enu2W
+      p_4WHIGH = enu4W
+      p_AD = enuAdvanceDecline
+      p_ADR = enuTRIN
+      p_BP = enuBullishPercentIndex
+      p_MA150 = enuAbove150MA
+      p_MA200 = enuAbove200MA
+      p_MA50 = enuAbove50MA
+      p_MI = enuMcClellanSummationIndex
+      p_MO = enuMcClellanOscillator
+      p_PCRE = enuPutCallRatioEquities
+      p_PCRI = enuPutCallRatioIndexes
+      p_PCRT = enuPutCallRatioTotal
+      p_VIXEX = enuVIX
+      PercentStocksAbove50dayMA = enuAbove50MA
+      PutCallRatioEquities = enuPutCallRatioEquities
+      PutCallRatioIndexes = enuPutCallRatioIndexes
+      PutCallRatioTotal = enuPutCallRatioTotal
+      VIXIndex = enuVIX
    End Enum
 
    ''' <summary>
@@ -41,6 +69,11 @@ Public MustInherit Class CIndicatorLibBase
       enuNYSE
       enuNASDAQ
       enuAMEX
+      eMB_CBOE = 4
+      eMB_AMEX = enuAMEX
+      eMB_NASDAQ = enuNASDAQ
+      eMB_NYSE = enuNYSE
+      NYSE = enuNYSE
    End Enum
 
    ''' <summary>

@@ -16,6 +16,29 @@ Public MustInherit Class CPatternBase
         enuNone = 0
         enuLong = 1
         enuShort = -1
+        am_Up = enuLong
+        Bearish = enuShort
+        Bottom = enuLong
+        Bull = enuLong
+        Bullish = enuLong
+        Buy = enuLong
+        eLong = enuLong
+        enuSignalSignNegative = enuShort
+        enuSignalSignPositive = enuLong
+        enuSignalSignValid = enuLong
+        ePositive = enuLong
+        fPositive = enuLong
+        [Long] = enuLong
+        Negative = enuShort
+        None = enuNone
+        NOSIGNAL = enuNone
+        Positive = enuLong
+        Sell = enuShort
+        [Short] = enuShort
+        spPOSITIVE = enuLong
+        Top = enuShort
+        UndefinedDirection = enuNone
+        Up = enuLong
     End Enum
 
     ''' <summary>
@@ -26,6 +49,38 @@ Public MustInherit Class CPatternBase
         enuPatternForming = 0
         enuPatternFormed = 1
         enuPatternExpired = 3
+        enuPatternTypeCANDLE = 4
+        enuPatternTypePATTERN = 5
+        enuPatternTypeSIGNAL = 6
+        am_CandlePattern = enuPatternFormed
+        Bounce = enuPatternExpired
+        BREAK = enuPatternFormed
+        Breakout = enuPatternFormed
+        Constructed = enuPatternForming
+        eFormed = enuPatternFormed
+        eForming = enuPatternForming
+        EndType = enuPatternFormed
+        EntryPattern = enuPatternFormed
+        enuDeducted = enuPatternForming
+        enuExpired = enuPatternExpired
+        enuFinalPattern = enuPatternFormed
+        enuFormed = enuPatternFormed
+        enuPatFormed = enuPatternFormed
+        enuPatForming = enuPatternForming
+        enuTypeFormed = enuPatternFormed
+        enuTypeForming = enuPatternForming
+        enuTypeMain = enuPatternFormed
+        Expired = enuPatternExpired
+        FORMING = enuPatternForming
+        InProgress = enuPatternForming
+        OVERAGED = enuPatternExpired
+        ptPOSITIVE = enuPatternFormed
+        Reversal = enuPatternFormed
+        SingleTimeFrame = enuPatternFormed
+        Stable = enuPatternFormed
+        Term1 = enuPatternFormed
+        Trending = enuPatternFormed
+        TypePattern = enuPatternFormed
     End Enum
 
     Private mnNumMeasurements As Integer

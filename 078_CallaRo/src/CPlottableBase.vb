@@ -163,6 +163,7 @@ Public MustInherit Class CPlottableBase
 		Color
 		ColorWidth
 		All
+		ColorWidthStyle = 4
 	End Enum
 
 	''' <summary>

@@ -16,6 +16,13 @@ Public MustInherit Class CSignalsBase : Implements IOTSignals
         enuLongs
         enuShorts
         enuBoth
+        Both = enuBoth
+        DoubleSide = enuBoth
+        LONG_SHORT = enuBoth
+        LongOnly = enuLongs
+        LongsOnly = enuLongs
+        ShortOnly = enuShorts
+        ShortsOnly = enuShorts
     End Enum
 
     ''' <summary>

@@ -35,6 +35,7 @@ Public Interface IAccount
         enuCash = 1
         enuMargin = 2
         enuGame = 3
+        AccountType_Simulation = enuGame
     End Enum
 
     <Guid("B9FE6FDD-E067-4FAE-B1E5-F52D2EC5533A")> _
@@ -42,6 +43,16 @@ Public Interface IAccount
         enuDeposit = 1
         enuWithdrawal = 2
         enuFee = 3
+        kCashInterestEarned = 4
+        kCashInterestPaid = 5
+        DEPOSIT = enuDeposit
+        kCommission = enuFee
+        kTransferCredit = enuDeposit
+        kTransferDebit = enuWithdrawal
+        trDeposit = enuDeposit
+        trFee = enuFee
+        trWithdraw = enuWithdrawal
+        WITHDRAWAL = enuWithdrawal
     End Enum
 
     <Guid("857E34B3-7931-4EBF-A09E-D18B38BE8184")> _
@@ -49,6 +60,12 @@ Public Interface IAccount
         enuTaxable = 1
         enuTaxDeferred = 2
         enuPaper = 3
+        enuTT123 = 4
+        LongCapitalGain = 5
+        Special = 6
+        TaxType_Paper = enuPaper
+        TaxType_Taxable = enuTaxable
+        TaxType_TaxDeferred = enuTaxDeferred
     End Enum
 
 

@@ -81,6 +81,13 @@ Public Interface IFulcrum
     enuFired = 3
     enuInTrade = 4
     enuExpired = 5
+    enuInactive = 0
+    Active = enuActive
+    Armed = enuArmed
+    enuIsActive = enuActive
+    Expired = enuExpired
+    Fired = enuFired
+    InTrade = enuInTrade
   End Enum
 
   <Guid("4BF569F7-1B89-46C2-B969-615BA2BF0026")> _
@@ -88,18 +95,36 @@ Public Interface IFulcrum
     enuLong = 0
     enuShort = 1
     enuBoth = 2
+    Undeterminded = 3
+    DirectWeight = enuLong
+    enuBuy = enuLong
+    enuFulcrumTradeConditionLong = enuLong
+    enuFulcrumTradeConditionShort = enuShort
+    enuSell = enuShort
+    enuSellShort = enuBoth
+    InverseWeight = enuShort
+    [Long] = enuLong
+    LongOrShort = enuBoth
+    [Short] = enuShort
   End Enum
 
   <Guid("955CBDD9-1F13-45EA-AB9E-2D763D4F21C4")> _
   Enum enuFulcrumTradeRule As Integer
     enuLastTradeCrossesLevel = 0
     enuBarClosesThruLevel = 1
+    BarClosesThroughLevel = enuBarClosesThruLevel
+    LastTradeCrossesLevel = enuLastTradeCrossesLevel
+    OnIntraday = enuLastTradeCrossesLevel
   End Enum
 
   <Guid("13D1522F-9C87-4C7D-8C92-FA409A7FB251")> _
   Enum enuFulcrumArmedRule As Integer
     enuLastTradeCrossesLevel = 0
     enuBarClosesThruLevel = 1
+    BarClosesThroughLevel = enuBarClosesThruLevel
+    LastTradeCrossesLevel = enuLastTradeCrossesLevel
+    OnClose = enuBarClosesThruLevel
+    OnIntraday = enuLastTradeCrossesLevel
   End Enum
 
 

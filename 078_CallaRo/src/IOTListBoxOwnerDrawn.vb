@@ -10,6 +10,10 @@ Public Interface IOTListBoxOwnerDrawn
         enuLine
         enuEmpty
         enuEmptyHalf
+        CutLine = enuLine
+        Data = enuText
+        HeaderLine = enuLine
+        UnderLine = enuLine
     End Enum
 
     ''' <summary>

@@ -21,6 +21,56 @@ Public Interface IOrder
         enuSpread
         enuSpreadA
         enuSpreadB
+        eUndefined = -1
+        BUY_OPTION_MARKET = enuCall
+        [CALL] = enuCall
+        CallPut = enuPut
+        Cash = enuStockFuture
+        Combo = enuSpread
+        Contract = enuSpread
+        eEquityOrder = enuStockFuture
+        eMultiLeg = enuSpreadB
+        eOptionCoveredShort = enuPut
+        eOptionNakedShort = enuCall
+        ePrimary = enuPut
+        EquityUnit = enuStockFuture
+        eSpreadLegA = enuSpreadA
+        eSpreadLegB = enuSpreadB
+        eSpreadOrder = enuSpread
+        eStockOrder = enuStockFuture
+        kEquityClass = enuStockFuture
+        kOptionClass = enuCall
+        Normal = enuStockFuture
+        [Option] = enuCall
+        Option_ = enuCall
+        Option_Call = enuCall
+        Option_Put = enuPut
+        OptionBased = enuCall
+        OptionCall = enuCall
+        OptionExit = enuPut
+        OptionPut = enuPut
+        Options = enuCall
+        OptionSpreadBased = enuSpread
+        PairDP1 = enuSpreadA
+        PairDP2 = enuSpreadB
+        PairPrimary = enuSpreadA
+        PairSecondary = enuSpreadB
+        Position = enuSpread
+        PositionExit = enuStockFuture
+        Price1Normal = enuSpreadA
+        Price2Normal = enuSpreadB
+        PUT = enuPut
+        Spread = enuSpread
+        SPREADA = enuSpreadA
+        SPREADB = enuSpreadB
+        Stock = enuStockFuture
+        StockBased = enuStockFuture
+        SYM = enuStockFuture
+        SyntheticOptions = enuPut
+        Underlyer = enuStockFuture
+        Underlyer_as_of_Movement_Index = enuSpreadA
+        Underlyer_as_of_Transaction_Price_Index = enuSpreadB
+        WRITE_OPTION_MARKET = enuPut
     End Enum
 
     ''' <summary>
@@ -62,6 +112,75 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        eMarginInterest = 34
+        enuClosingTrade = 35
+        eOco = 36
+        epcOptionsStrategy = 37
+        Good_Till_Cancelled_Limit_Order = 38
+        Limit_Offset__OnEntry_NonPersistent = 39
+        Market_at__Limit = 40
+        MultiLeg = 41
+        PriceBand = 42
+        SpreadOrder = 43
+        BTC = enuStopMarket
+        Day_Cancel_After = enuMarket
+        epcBuyLimit = enuLimit
+        epcBuyMarket = enuMarket
+        epcBuyStopLimit = enuStopLimit
+        epcBuyStopMarket = enuStopMarket
+        epcSellMarket = enuMarket
+        epcSessionClose = enuMarketClose
+        eSimpleMarketOrder = enuMarket
+        kLimitOrder = enuLimit
+        kStopOrder = enuStopMarket
+        Limit = enuLimit
+        LO = enuLimit
+        Market = enuMarket
+        MARKET_ONOPEN_ORDER = enuMarketOpen
+        MarketOnOpen = enuMarketOpen
+        nMarket = enuMarket
+        NotSet = enuNoOrder
+        NSEOrderTypeAllOrNothing = enuAON
+        NSEOrderTypeBarOnOpen = enuBarOpen
+        NSEOrderTypeConditionalLimit = enuCondOrdLimit
+        NSEOrderTypeConditionalMarket = enuCondOrdMarket
+        NSEOrderTypeDiscReserve = enuReserveDisc
+        NSEOrderTypeDiscretionary = enuDiscretionary
+        NSEOrderTypeHidden = enuHidden
+        NSEOrderTypeLimit = enuLimit
+        NSEOrderTypeLimitOnClose = enuLimitClose
+        NSEOrderTypeLimitOnOpen = enuLimitOpen
+        NSEOrderTypeLimitTrail = enuLimitTrail
+        NSEOrderTypeLimitTTO = enuLimitTTO
+        NSEOrderTypeMarket = enuMarket
+        NSEOrderTypeMarketOnClose = enuMarketClose
+        NSEOrderTypeMarketOnOpen = enuMarketOpen
+        NSEOrderTypeMarketTrail = enuMarketTrail
+        NSEOrderTypeMarketTTO = enuMarketTTO
+        NSEOrderTypeNone = enuNoOrder
+        NSEOrderTypeNormal = enuNormal
+        NSEOrderTypeNOW = enuNOW
+        NSEOrderTypePartial = enuPartial
+        NSEOrderTypePNP = enuPNP
+        NSEOrderTypeReserve = enuReserve
+        NSEOrderTypeReservePEG = enuReservePEG
+        NSEOrderTypeReserveTTO = enuReserveTTO
+        NSEOrderTypeStopLimit = enuStopLimit
+        NSEOrderTypeStopMarket = enuStopMarket
+        NSEOrderTypeStopTrailing = enuStopTrail
+        NSEOrderTypeStopTTO = enuStopTTO
+        NSEOrderTypeThru = enuThru
+        NSEOrderTypeTrailingStop = enuTrailingStop
+        NSEOrderTypeTTO = enuTTOOrder
+        OrderLimit = enuLimit
+        OrderStop = enuStopMarket
+        OrderStopLimit = enuStopLimit
+        OrderTrailingStopLimit = enuTrailingStop
+        Stop_Offset__OnEntry_NonPersistent = enuStopMarket
+        Stop_Offset_Then_Limit_Offset_OnEntry_NonPersistent = enuStopLimit
+        StopOnly = enuStopMarket
+        Trail = enuTrailingStop
+        TT_Protection = enuStopMarket
     End Enum
 
     <Guid("344EF575-8496-4D5E-A069-BB4E0274212C")> _
@@ -75,6 +194,43 @@ Public Interface IOrder
         enuSell
         enuSellShort
         enuCover
+        atSell = enuSell
+        Buy = enuBuy
+        BUY_TO_COVER = enuCover
+        BuyToCover = enuCover
+        Cover = enuCover
+        eCoverShort = enuCover
+        eExitLong = enuSell
+        Entry = enuBuy
+        enuEnterOpenLong = enuBuy
+        enuEnterOpenShort = enuSellShort
+        enuStay = enuNoAction
+        eoaBuy = enuBuy
+        eoaCover = enuCover
+        eoaSell = enuSell
+        eoaShort = enuSellShort
+        kEntry = enuBuy
+        kEntryWithBracket = enuSellShort
+        nBuy = enuBuy
+        nBuyCover = enuCover
+        nSell = enuSell
+        nSellShort = enuSellShort
+        NSEOrderBuy = enuBuy
+        NSEOrderCover = enuCover
+        NSEOrderNone = enuNoAction
+        NSEOrderSell = enuSell
+        NSEOrderShort = enuSellShort
+        OpenLong = enuBuy
+        OpenShort = enuSellShort
+        OrderBuy = enuBuy
+        OrderBuyToCover = enuCover
+        OrderSell = enuSell
+        OrderSellShort = enuSellShort
+        ReverseEntry = enuCover
+        Sell = enuSell
+        SellShort = enuSellShort
+        [Short] = enuSellShort
+        ShortEntry = enuSellShort
     End Enum
 
     <Guid("00ADEF17-C6DE-48F8-9A48-324036ECA802")> _
@@ -89,6 +245,19 @@ Public Interface IOrder
         enuGTC
         enuIOC
         enuOPG
+        Day = enuDay
+        epcDay = enuDay
+        GTC = enuGTC
+        kDay = enuDay
+        None = enuNone
+        NSEOrderTimeInForceDay = enuDay
+        NSEOrderTimeInForceDayNB = enuDayNB
+        NSEOrderTimeInForceDayPlus = enuDayPlus
+        NSEOrderTimeInForceGTC = enuGTC
+        NSEOrderTimeInForceIOC = enuIOC
+        NSEOrderTimeInForceNone = enuNone
+        NSEOrderTimeInForceOPG = enuOPG
+        tifGoodUntilCancel = enuGTC
     End Enum
 
     <Guid("1C5E165D-FD16-4049-BB18-A77B6DEE5AFE")> _
@@ -100,6 +269,34 @@ Public Interface IOrder
         enuOffsetVirtualLevel
         enuOffsetUnitPip
         enuOffsetUnitUnderlierATRs
+        Day = 7
+        Dollars_Option = 8
+        Absolute = enuOffsetUnitNone
+        ATR = enuOffsetUnitATR
+        BasePoint = enuOffsetUnitPoints
+        Dollar = enuOffsetUnitNone
+        Dollars_Share = enuOffsetUnitPoints
+        ELevels = enuOffsetUnitUnderlierATRs
+        ePriceValue = enuOffsetUnitNone
+        Expression = enuOffsetUnitUnderlierATRs
+        Fixed = enuOffsetUnitNone
+        FixedCashAmount = enuOffsetUnitPoints
+        kPercent = enuOffsetUnitPercent
+        kPoints = enuOffsetUnitPoints
+        kPrice = enuOffsetUnitNone
+        Last = enuOffsetUnitNone
+        LevelName = enuOffsetVirtualLevel
+        LevelValue = enuOffsetUnitNone
+        NSEOffsetActualValue = enuOffsetUnitNone
+        NSEOffsetATRs = enuOffsetUnitATR
+        NSEOffsetPct = enuOffsetUnitPercent
+        NSEOffsetPIPs = enuOffsetUnitPip
+        NSEOffsetPoints = enuOffsetUnitPoints
+        NSEOffsetuATR = enuOffsetUnitUnderlierATRs
+        NSEOffsetVirtual = enuOffsetVirtualLevel
+        Percent = enuOffsetUnitPercent
+        Pips = enuOffsetUnitPip
+        PreviousDayAverageSpread = enuOffsetUnitUnderlierATRs
     End Enum
 
     ''' <summary>
@@ -123,6 +320,42 @@ Public Interface IOrder
         enuBidAskSpread
         enuAboveFairValue
         enuBelowFairValue
+        Auto = 15
+        AwayMid = 16
+        NoChange = 17
+        ToMid = 18
+        ToMktDn = 19
+        ToMktUp = 20
+        towardMid = 21
+        Above = enuAboveClose
+        Any = enuAboveClose
+        Ask = enuBelowOpen
+        Below = enuBelowClose
+        Bid = enuAboveClose
+        Cls0ATRCls0 = enuBelowFairValue
+        LockLoss = enuAboveFairValue
+        LockProfit = enuBelowFairValue
+        NSEOffsetAboveFairValue = enuAboveFairValue
+        NSEOffsetAboveHigh = enuAboveHigh
+        NSEOffsetAboveLast = enuAboveClose
+        NSEOffsetAboveOpen = enuAboveOpen
+        NSEOffsetAbovePriorClose = enuAboveClosePrior
+        NSEOffsetAbovePriorFill = enuAbovePriorFill
+        NSEOffsetAbovePriorHigh = enuAboveHighPrior
+        NSEOffsetBelowFairValue = enuBelowFairValue
+        NSEOffsetBelowLast = enuBelowClose
+        NSEOffsetBelowLow = enuBelowLow
+        NSEOffsetBelowOpen = enuBelowOpen
+        NSEOffsetBelowPriorClose = enuBelowClosePrior
+        NSEOffsetBelowPriorFill = enuBelowPriorFill
+        NSEOffsetBelowPriorLow = enuBelowLowPrior
+        NSEOffsetBidAskSpread = enuBidAskSpread
+        Offer = enuBelowClose
+        PercentPrior = enuAboveOpen
+        PreviousAsk = enuAboveClosePrior
+        PreviousBid = enuBelowClosePrior
+        Spread = enuBidAskSpread
+        Up = enuAboveClose
     End Enum
 
     <Guid("D9FFC742-1919-4814-B777-55417EE05A85")> _
@@ -148,6 +381,36 @@ Public Interface IOrder
         enuOrderSubmitted
         enuOrderPendingCancel
         enuOrderExpired
+        Unknown = -1
+        ACTIVE = enuOrderLive
+        EliteOrderReject = enuOrderRejected
+        eoLive = enuOrderLive
+        Filled = enuOrderExecuted
+        None = enuOrderNotSubmitted
+        NSEOrderEventAcknowledged = enuOrderAcknowleged
+        NSEOrderEventCanceled = enuOrderCanceled
+        NSEOrderEventCancelRejected = enuOrderCancelRejected
+        NSEOrderEventEnter = enuOrderEnter
+        NSEOrderEventExecuted = enuOrderExecuted
+        NSEOrderEventExecuting = enuOrderExecuting
+        NSEOrderEventExpired = enuOrderExpired
+        NSEOrderEventLive = enuOrderLive
+        NSEOrderEventNotSubmitted = enuOrderNotSubmitted
+        NSEOrderEventPendingCancel = enuOrderPendingCancel
+        NSEOrderEventPriceUpdate = enuOrderPriceUpdate
+        NSEOrderEventRejected = enuOrderRejected
+        NSEOrderEventRemoved = enuOrderRemoved
+        NSEOrderEventReplacePlaced = enuOrderReplacePlaced
+        NSEOrderEventReplaceRejected = enuOrderReplaceRejected
+        NSEOrderEventStopped = enuOrderStopped
+        NSEOrderEventSubmitted = enuOrderSubmitted
+        OE_OrderFill = enuOrderExecuted
+        OrderFilled = enuOrderExecuted
+        OrderPartialFill = enuOrderExecuting
+        Pending = enuOrderLive
+        Rejected = enuOrderRejected
+        Submitted = enuOrderSubmitted
+        Submitting = enuOrderEnter
     End Enum
 
     Function Clone() As IOrder

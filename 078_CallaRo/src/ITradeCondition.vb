@@ -13,6 +13,63 @@ Imports System.Runtime.InteropServices
         enuVirtual
         enuOrder
         enuBoth
+        Always = enuOrder
+        Both = enuBoth
+        BreakOutCancelCondition = enuBoth
+        BreakOutCondition = enuOrder
+        Conditional = enuOrder
+        ConditionTypeEntry = enuVirtual
+        ConditionTypeExits = enuBoth
+        CONDTYPE_BOTH = enuBoth
+        CONDTYPE_NONE = enuUndefined
+        CONDTYPE_ORDER = enuOrder
+        CONDTYPE_STOP = enuVirtual
+        eEntry = enuOrder
+        eExit = enuBoth
+        eFilter = enuVirtual
+        EnterTradeAndExitTradeOrClause = enuBoth
+        EnterTradeOptional = enuOrder
+        Entry = enuVirtual
+        ENTRY_CONDITION = enuVirtual
+        enuCanAdd = enuBoth
+        enuCanBegin = enuOrder
+        enuNone = enuUndefined
+        eStop = enuVirtual
+        Executes = enuOrder
+        [Exit] = enuBoth
+        EXIT_CONDITION = enuBoth
+        ExitCondition = enuBoth
+        ExitTrade = enuVirtual
+        Expires = enuBoth
+        kMarketOrder = enuOrder
+        kStopOrder = enuVirtual
+        LimitCondition = enuUndefined
+        LimitStopCondition = enuVirtual
+        NoCondition = enuUndefined
+        None = enuUndefined
+        NSEConditionLogical = enuBoth
+        Order = enuOrder
+        OrderCondition = enuOrder
+        PriceBand = enuBoth
+        RealTime = enuVirtual
+        Stability = enuVirtual
+        StartCondition = enuOrder
+        [Stop] = enuVirtual
+        StopCondition = enuVirtual
+        tcBroker = enuBoth
+        tcDisabled = enuUndefined
+        tcOrderEntry = enuOrder
+        tcTradeManagement = enuVirtual
+        TP_IF_PRICE_STOP_BREACHES_RANGE = enuBoth
+        TP_IF_PRICE_STOP_WITHIN_RANGE = enuVirtual
+        tpSimpleEntry = enuOrder
+        tpSimpleManual = enuUndefined
+        tpSimpleNotify = enuBoth
+        tpSimpleStop = enuVirtual
+        TradeConditionEntryStop = enuOrder
+        TradeConditionInvalid = enuUndefined
+        TradeConditionStops = enuVirtual
+        TradeConditionStopsEntryStop = enuBoth
     End Enum
 
     ''' <summary>
@@ -25,6 +82,26 @@ Imports System.Runtime.InteropServices
         enuIndicator
         enuSystem
         enuVBA
+        DotNet = enuVBA
+        eStop = enuStop
+        kBaseStop = enuStop
+        kLimit = enuVBA
+        kOmniScript = enuVBA
+        kVirtualNone = enuNone
+        None = enuNone
+        NoVirtualType = enuNone
+        RealCondition = enuNone
+        [Stop] = enuStop
+        Stop_ = enuStop
+        StopVirtualTime = enuStop
+        Strategy = enuSystem
+        Unknown = enuVBA
+        VBAScript = enuVBA
+        viNone = enuNone
+        VIRTUAL_NONE = enuNone
+        VirtualNone = enuNone
+        VirtualScript = enuVBA
+        vtInHouseStop = enuStop
     End Enum
 
     ''' <summary>

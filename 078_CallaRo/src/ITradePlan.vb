@@ -243,6 +243,19 @@ Public Interface ITradePlan
         enuLongs = 1
         enuShorts = 2
         enuBoth = 3
+        Both = enuBoth
+        BOTH_SIDES = enuBoth
+        BothLongAndShort = enuBoth
+        DIP_LONG = enuLongs
+        DIP_SHORT = enuShorts
+        enuAsBoth = enuBoth
+        enuAsLong = enuLongs
+        enuAsShort = enuShorts
+        enuEntryTypeLong = enuLongs
+        enuEntryTypeShort = enuShorts
+        OpenLongAndOpenShort = enuBoth
+        OpenLongOnly = enuLongs
+        OpenShortOnly = enuShorts
     End Enum
     ''' <summary>
     ''' enuNoError is 1, not 0, so a zero-initialized value is no member and does not mean success;
@@ -256,6 +269,11 @@ Public Interface ITradePlan
         enuNextStepError = 4 'the step being pointed to is invalid (invalid index or steps not in chron order
         enuNoStepsError = 5  'no steps
         enuTradePlanError = 6 'trade plan level error (date, sym, longside)
+        enuNextInvalid = enuNextStepError
+        enuOrdersInvalid = enuOrderError
+        kCycleError = enuNextStepError
+        kNoOrders = enuOrderError
+        ValidationErrNone = enuNoError
     End Enum
 #End Region
 End Interface

@@ -19,6 +19,14 @@ Imports System.Runtime.InteropServices
         enuBasketDollar
         enuSymbolDollar
         enuSymbolPercOfBP
+        AbsoluteMoney = enuBasketDollar
+        AbsoluteMoneyPerTrade = enuSymbolDollar
+        Dollar_Amount_Per_Basket = enuBasketDollar
+        Dollar_Amount_Per_Trade = enuSymbolDollar
+        Percent_of_Buying_Power_Per_Basket = enuBasketPercOfBP
+        Percent_of_Buying_Power_Per_Trade = enuSymbolPercOfBP
+        PercentAccount = enuBasketPercOfBP
+        PercentPerTrade = enuSymbolPercOfBP
     End Enum
 
     ''' <summary>

@@ -14,6 +14,8 @@ Imports System.Runtime.InteropServices
     <Guid("552C581A-6F9A-4346-BD85-0DB7518D2411")> Enum enuOptionsClass
         enuBullishBearish
         enuNeutral
+        AllOptions = enuBullishBearish
+        CallOptions = enuBullishBearish
     End Enum
 
     ''' <summary>
@@ -24,6 +26,25 @@ Imports System.Runtime.InteropServices
         enuStocksFutures
         enuOptions
         enuSpreads
+        DayTradeTemplate = 3
+        enuTemplateTarget_Matrix = 4
+        eEquity = enuStocksFutures
+        enuPairTemplates = enuSpreads
+        enuTemplateTarget_Options = enuOptions
+        eOption = enuOptions
+        eSpread = enuSpreads
+        etMultiLeg = enuOptions
+        etSingleLeg = enuStocksFutures
+        kOption = enuOptions
+        kStock = enuStocksFutures
+        [Option] = enuOptions
+        OptionablesOnly = enuOptions
+        Options = enuOptions
+        PrimaryTarget = enuStocksFutures
+        sdkSpreadMaker = enuSpreads
+        SpreadSyntheticFuture = enuSpreads
+        TemplateTargetOption = enuOptions
+        TemplateTargetSpread = enuSpreads
     End Enum
 
     Sub ToBinary(ByVal oWriter As BinaryWriter)

@@ -34,6 +34,14 @@ Public Interface IOTUtility
     enuIndicators = 1
     enuStops = 2
     enuSystems = 3
+    eStops = enuStops
+    knStops = enuStops
+    scOnNumericParameters = enuStops
+    SDKCollectionStops = enuStops
+    StopPriceSDKCollection = enuStops
+    Stops = enuStops
+    tlStopsShortName = enuStops
+    TradePlanStop = enuStops
   End Enum
 
   Sub RelayBrokerConnection(ByVal bConnection As Boolean)
@@ -332,6 +340,38 @@ Public Interface IOmniScansList
     enuCustomGroup
     enuPairTrader
     enuOmniVest
+    eRealTimeProfileList = 7
+    lstResultsList = 8
+    SnapShot = 9
+    Custom = enuCustomList
+    eAllLists = enuSystemList
+    eFolderList = enuCustomList
+    eGroupManagerList = enuCustomGroup
+    eLinkedList = enuIndustryGroupList
+    enuCriteriaRule = enuSystemList
+    eStatic = enuStaticSymbolList
+    eStaticOnlyList = enuStaticSymbolList
+    eTemplateList = enuStaticSymbolList
+    giCUSTOM_LIST = enuCustomList
+    giINDUSTRY_GROUP = enuIndustryGroupList
+    giOMNIVEST_LIST = enuOmniVest
+    giSTATIC_LIST = enuStaticSymbolList
+    giSYSTEM_LIST = enuSystemList
+    GroupList = enuCustomGroup
+    MySymbols = enuStaticSymbolList
+    None = enuSystemList
+    nsCustList = enuCustomList
+    nsCustomGroup = enuCustomGroup
+    nsIndustryGroup = enuIndustryGroupList
+    nslSymbolList = enuSystemList
+    nsOmniVest = enuOmniVest
+    nsPairTrader = enuPairTrader
+    nsStatList = enuStaticSymbolList
+    nsSysList = enuSystemList
+    ScannableList = enuCustomList
+    SymbolList = enuCustomList
+    System = enuSystemList
+    Top = enuStaticSymbolList
   End Enum
 End Interface
 
@@ -478,6 +518,10 @@ Public Interface IOptionFinderSettings
     enuNeutral
     enuNeutralBullish
     enuNeutralBearish
+    Bearish = enuBearish
+    Bullish = enuBullish
+    LongOrShort = enuNeutral
+    Neutral = enuNeutral
   End Enum
 
   <System.Runtime.InteropServices.Guid("E59217BA-D890-4973-826D-C7FD495BECDC")>
@@ -486,6 +530,12 @@ Public Interface IOptionFinderSettings
     enuRange
     enuDoubleRange
     enuExpiration
+    DoubleRange = enuDoubleRange
+    Expiration = enuExpiration
+    Point = enuPoint
+    PointPrice = enuPoint
+    ProximAttr = enuPoint
+    Range = enuRange
   End Enum
 
   <System.Runtime.InteropServices.Guid("C5DAE329-0091-494D-9A20-3BF0BD717E81")>
@@ -493,6 +543,10 @@ Public Interface IOptionFinderSettings
     enuLeft
     enuCenter
     enuRight
+    Center = enuCenter
+    Left = enuLeft
+    Right = enuRight
+    topleft = enuLeft
   End Enum
 
   Property OptionFinderDirection() As enuOptionFinderDirection
@@ -567,6 +621,7 @@ Public Interface IOptionSearchSettings
     enuRiskPercent
     enuRewardRisk
     enuTotalValue
+    ExpectedProfit = enuGainDollar
   End Enum
   Property SearchObjective As enuOptionSearchObjective
 
@@ -606,6 +661,8 @@ Public Interface IOptionable
     [Default]
     InTheMoney
     Customized
+    SortExpirationDateThenBy = 3
+    SortStrikeThenBy = 4
   End Enum
   ''' <summary>
   ''' enuStrike is 0, so it is the offset kind a variable of this type holds before assignment.
@@ -614,6 +671,9 @@ Public Interface IOptionable
     enuStrike
     enuATR
     enuPoints
+    cOffsetInPct = 3
+    cOffsetInPctVal = cOffsetInPct
+    cOffsetInStrike = enuStrike
   End Enum
   Property SupportsOptions() As Boolean
   ''' <summary>

@@ -41,6 +41,10 @@ Public Interface IAlertManager
         Alert_Active = 0
         Alert_Triggered = 1
         Alert_Expired = 2
+        Active = Alert_Active
+        asEnabled = Alert_Active
+        Hit = Alert_Triggered
+        Pending = Alert_Active
     End Enum
 
     ''' <summary>
@@ -75,6 +79,44 @@ Public Interface IAlertManager
         ALERT_rtPrevClose = 5
         ALERT_rtTradeSize = 10
         ALERT_rtVolume = 8
+        LeadingVotes = 20
+        OrderExecuted = 21
+        OrderRejected = 22
+        PositionActionCompleted = 23
+        PositionEditCompleted = 24
+        PositionExecuted = 25
+        PositionHit = 26
+        Votes = 27
+        WIChange = 28
+        allNewPattern = ALERT_NewPattern
+        allNewPatternAnySymbol = ALERT_NewPatternAnySymbol
+        Ask = ALERT_rtAsk
+        AskSize = ALERT_rtAskSize
+        Bid = ALERT_rtBid
+        BidSize = ALERT_rtBidSize
+        GroupIndividual = ALERT_NewSignalByGroup
+        GroupReference = ALERT_NewSignal
+        High = ALERT_rtHigh
+        High52Week = ALERT_rt52WeekHigh
+        IndicatorAnySymbol = ALERT_IndicatorAnySymbol
+        IndicatorID = ALERT_Indicator
+        Indicators = ALERT_Indicator
+        Last = ALERT_rtLast
+        Low = ALERT_rtLow
+        Low52Week = ALERT_rt52WeekLow
+        NetChange = ALERT_rtNet
+        NewSignal = ALERT_NewSignal
+        NewSignalAnySymbol = ALERT_NewSignalAnySymbol
+        OpenInterest = ALERT_rtOpenInt
+        OpenPrice = ALERT_rtOpen
+        PatternsAll = ALERT_NewPatternAnySymbol
+        PatternsGroup = ALERT_NewPatternByGroup
+        PatternsIndividual = ALERT_NewPattern
+        PercentChange = ALERT_rtNetPct
+        PreviousClose = ALERT_rtPrevClose
+        Signals = ALERT_NewSignalAnySymbol
+        TradeSize = ALERT_rtTradeSize
+        Volume = ALERT_rtVolume
     End Enum
 End Interface
 #End Region

@@ -83,6 +83,19 @@ Public Enum enuCalculationMethod
     ''' </summary>
     enuCalculationMethodNet
     enuCalculationMethodPercent
+    Absolute = enuCalculationMethodNet
+    calcDollar = enuCalculationMethodNet
+    calcPercent = enuCalculationMethodPercent
+    CommissionNoCharge = enuCalculationMethodNet
+    enuCMPercent = enuCalculationMethodPercent
+    enuDollarsPerTrade = enuCalculationMethodNet
+    enuPctOfValue = enuCalculationMethodPercent
+    Fixed = enuCalculationMethodNet
+    Flat = enuCalculationMethodNet
+    kFlat = enuCalculationMethodNet
+    kPerShare = enuCalculationMethodNet
+    Percentage = enuCalculationMethodPercent
+    Relative = enuCalculationMethodPercent
 End Enum
 
 <Guid("35A8BAC6-B48A-411C-BE73-44CDE7802A93")>

@@ -9,6 +9,8 @@ Imports System.Runtime.InteropServices
 Public Enum enuAllocationMode
     enuDefineSingleSymbolAllocation
     enuDefineBuyingPower
+    enuPercentageOfEquity = enuDefineBuyingPower
+    TotalEquity = enuDefineBuyingPower
 End Enum
 
 <Guid("B64B62AC-9332-469B-BC7B-A936EE9BAF08")>
@@ -19,6 +21,17 @@ Public Enum enuCommissionReference
     ''' </summary>
     enuShareContract = 1 'Commanty, Futures, Forex
     enuTrade = 2
+    kBothCrossing = 3
+    MarketValue = 4
+    comContract = enuShareContract
+    comShare = enuShareContract
+    comTrade = enuTrade
+    Dollars = enuTrade
+    enuCRGeneral = enuTrade
+    Share = enuShareContract
+    Shares = enuShareContract
+    Transaction = enuTrade
+    Unit = enuShareContract
 End Enum
 
 <Guid("676F7FF9-176F-4208-8A56-4FDAFE87CEE7")>
@@ -98,6 +111,21 @@ Public Enum enuCalculationType
     enuCalculationTypeAPR = 2
     enuCalculationTypeNetProfit = 3
     enuCalculationTypeAvgPerTrade = 4
+    enuOptNumTrades = 1
+    enuRealTime = 5
+    AnnualROI = enuCalculationTypeAPR
+    AvgPerTrade = enuCalculationTypeAvgPerTrade
+    eAPR = enuCalculationTypeAPR
+    eHitRate = enuCalculationTypeHitRate
+    eNetProfit = enuCalculationTypeNetProfit
+    enuCalcOptimized = enuCalculationTypeNetProfit
+    enuNPP = enuCalculationTypeNetProfit
+    enuOptimizeMaxAPR = enuCalculationTypeAPR
+    enuOptNetProfit = enuCalculationTypeNetProfit
+    enuOptProfitPerTrade = enuCalculationTypeAvgPerTrade
+    eProfitPerTrade = enuCalculationTypeAvgPerTrade
+    TradeNetProfit = enuCalculationTypeNetProfit
+    WinLossRatio = enuCalculationTypeHitRate
 End Enum
 
 <Guid("68204ECB-B070-4237-8EC0-BC6D7C8BBA2B")>
@@ -302,6 +330,27 @@ Public Enum enuAITrain
     enuAITrainNone = 0
     enuAITrainResumeTraining
     enuAITrainFull
+    AIMechanical = enuAITrainResumeTraining
+    AINotSupported = enuAITrainNone
+    AISupported = enuAITrainFull
+    aitLearn = enuAITrainFull
+    Allowed = enuAITrainFull
+    Disabled = enuAITrainNone
+    Disallowed = enuAITrainNone
+    eCanTrain = enuAITrainFull
+    eNoTraining = enuAITrainNone
+    enuAITrainAll = enuAITrainFull
+    enuMultiParamSingle = enuAITrainFull
+    enuNotAITrain = enuAITrainNone
+    enuTrainComplete = enuAITrainResumeTraining
+    enuTrainNotNeeded = enuAITrainNone
+    enuTrainPending = enuAITrainFull
+    Full = enuAITrainFull
+    NONE = enuAITrainNone
+    NoTrain = enuAITrainNone
+    Rebuild = enuAITrainFull
+    Supported = enuAITrainFull
+    Unsupported = enuAITrainNone
 End Enum
 
 <Guid("C9436957-BFDB-4a02-A86D-850DB82304E9")>

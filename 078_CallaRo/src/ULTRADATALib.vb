@@ -14,6 +14,15 @@ Public Enum enuBarPos
     enuBarPosLeft   '0
     enuBarPosMiddle '1
     enuBarPosRight  '2
+    bpLeft = enuBarPosLeft
+    bpRight = enuBarPosRight
+    Center = enuBarPosMiddle
+    CLOSE = enuBarPosRight
+    ClosePlusHalfGap = enuBarPosLeft
+    LeftEdge = enuBarPosLeft
+    OPEN = enuBarPosLeft
+    OpenPlusHalfGap = enuBarPosMiddle
+    yValue = enuBarPosLeft
 End Enum
 
 ''' <summary>
@@ -25,6 +34,9 @@ Public Enum enuBoxStyle
      enuBoxStyleSimple
      enuBoxStyleX
      enuBoxStyleBoth
+     enuSolid = enuBoxStyleSimple
+     Highlighted = enuBoxStyleSimple
+     NoBox = enuBoxStyleNone
  End Enum
  
  <Guid("E6A283F2-D0BB-4DE4-9CD3-CB6E8C96AB60")>
@@ -98,6 +110,11 @@ Public Enum enuBoxStyle
      enuNone = 0
      enuAll = 1
      enuSpecified = 2
+     acAllUsing = 3
+     acAll = enuAll
+     acSelected = enuSpecified
+     anaCustomStrategies = enuSpecified
+     Enabled = enuSpecified
  End Enum
 
  <Guid("FD07AC93-53C6-4707-A6AF-4304D638A4F7")>

@@ -13,4 +13,19 @@ Public Enum enuDPConfirmation
     enuDPConfirmationSector = 2
     enuDPConfirmationGroup = 3
     enuDPConfirmationSubGroup = 4
+    All = enuDPConfirmationTimeFrame
+    Close = enuDPConfirmationTimeFrame
+    Confirmed = enuDPConfirmationTimeFrame
+    Current = enuDPConfirmationTimeFrame
+    Daily = enuDPConfirmationTimeFrame
+    DP_CONFIRM_DEFAULT = enuDPConfirmationTimeFrame
+    eCONFIRMATION_DESIRED = enuDPConfirmationTimeFrame
+    enuClosedBar = enuDPConfirmationTimeFrame
+    enuFDS_CONTINOUS_UNCONFIRMED = enuDPConfirmationTimeFrame
+    Historical = enuDPConfirmationTimeFrame
+    Intraday = enuDPConfirmationTimeFrame
+    Max = enuDPConfirmationTimeFrame
+    None = enuDPConfirmationTimeFrame
+    Standard = enuDPConfirmationTimeFrame
+    UNCONFIRMED = enuDPConfirmationTimeFrame
 End Enum

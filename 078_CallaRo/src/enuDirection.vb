@@ -10,4 +10,8 @@ Imports System.Runtime.InteropServices
 Public Enum enuDirection
     enuDirectionDown = 0
     enuDirectionUp = 1
+    Down = enuDirectionDown
+    enuDown = enuDirectionDown
+    enuUp = enuDirectionUp
+    Up = enuDirectionUp
 End Enum

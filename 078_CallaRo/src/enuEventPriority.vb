@@ -15,4 +15,8 @@ Public Enum enuEventPriority
     enuPriorityNone = 1
     enuPriorityLowest = 1
     enuPriorityMax = 1
+    emImmediately = enuPriorityHighest
+    emLow = enuPriorityLowest
+    enuHigh = enuPriorityHighest
+    enuNormal = enuPriorityNone
 End Enum

@@ -39,4 +39,24 @@ Public Enum enuField
     ''' that no field uses.
     ''' </summary>
     enuFieldAll = &H7FFFFFFF
+    Book = 33554432
+    PatternDate = 67108864
+    Stock = 134217728
+    Ask = enuFieldAsk
+    AskSize = enuFieldAskSize
+    Bid = enuFieldBid
+    BidSize = enuFieldBidSize
+    Close = enuFieldClose
+    High = enuFieldHigh
+    High52Week = enuField52WeekHigh
+    Last = enuFieldLast
+    Low = enuFieldLow
+    Low52Week = enuField52WeekLow
+    NetChange = enuFieldNet
+    Open = enuFieldOpen
+    OpenInterest = enuFieldOpenInt
+    PctChange = enuFieldNetPct
+    PreviousClose = enuFieldPrevClose
+    TradeSize = enuFieldTradeSize
+    Volume = enuFieldVolume
 End Enum

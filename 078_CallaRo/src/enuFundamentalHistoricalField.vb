@@ -32,4 +32,29 @@ Public Enum enuFundamentalHistoricalField
     ''' new field.
     ''' </summary>
     enuLast = enuZacksIndustryRank
+    FHF_ROA = 17
+    CashFlow = enuFreeCashFlow
+    CashFlowPerShare = enuNetCashFromOperatingActivities
+    CashOnHand = enuCashAndEquivalents
+    DebtToEquity = enuTotalDebtEquityRatio
+    EarningsDate = enuEarningsDate
+    EarningsDateBefore = enuEarningsDate
+    EarningsEstimate = enuEarningsEstimate
+    EBIT12 = enuOperatingProfit
+    EBITDA12 = enuOperatingIncomeBeforeDepreciation
+    enuCash_Equivelants = enuCashAndEquivalents
+    enuCashFlowFromOperatingActivities = enuNetCashFromOperatingActivities
+    enuDebtToEquity = enuTotalDebtEquityRatio
+    enuEPS = enuBasicEPS
+    enuEstimatedEPS_Next12Q = enuEarningsEstimate
+    enuLTM_ProfitMargin = enuLTMProfitMarginFromTotalOperations
+    enuOperatingIncome_BeforeDepreciation = enuOperatingIncomeBeforeDepreciation
+    EPS = enuBasicEPS
+    FinancialDaystoEarnings = enuDaysToEarnings
+    GrossMargin12 = enuGrossMargin
+    IndustryRank = enuZacksIndustryRank
+    LTMProfitMargin = enuLTMProfitMarginFromTotalOperations
+    NetIncome = enuNetIncome
+    OperatingIncome = enuOperatingIncome
+    ZacksRank = enuZacksRank
 End Enum

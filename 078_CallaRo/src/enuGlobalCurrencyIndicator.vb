@@ -12,4 +12,20 @@ Public Enum enuGlobalCurrencyIndicator
     enuGlobalCurrencyBase
     enuGlobalCurrencyCounter
     enuGlobalCurrencyNotPresent
+    Base = enuGlobalCurrencyBase
+    Counter = enuGlobalCurrencyCounter
+    Cross = enuGlobalCurrencyNotPresent
+    DefaultCurrentPrimarySymbol = enuGlobalCurrencyBase
+    enuAC2C = enuGlobalCurrencyCounter
+    enuC2AC = enuGlobalCurrencyBase
+    FC = enuGlobalCurrencyNotPresent
+    knCurrencyIndicatorGlobalCurrencyIs1stLeg = enuGlobalCurrencyBase
+    knCurrencyIndicatorGlobalCurrencyNot1stLeg = enuGlobalCurrencyCounter
+    knCurrencyIndicatorNotGlobal = enuGlobalCurrencyNotPresent
+    None = enuInvalid
+    NotSet = enuInvalid
+    NotUSD = enuGlobalCurrencyNotPresent
+    OtherCurrentPrimarySymbol = enuGlobalCurrencyCounter
+    USD = enuGlobalCurrencyBase
+    XXXUSD = enuGlobalCurrencyCounter
 End Enum

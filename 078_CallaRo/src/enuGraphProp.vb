@@ -17,4 +17,10 @@ Public Enum enuGraphProp
     enuGraphPoints = -9994 'Also exist in enumlopeprop , enumfulcrumprop and enumfcastprop
     enuGraphTPExchange = -9993
     enuGraphPropShowAcrossAllTimeframes = -9992
+    enuChartZone = enuGraphPropChartZone
+    enuCompression = enuGraphPropDataCompression
+    enuGPChartZone = enuGraphPropChartZone
+    enuPeriodicity = enuGraphPropDataPeriod
+    enuShowAcrossTimeframes = enuGraphPropShowAcrossAllTimeframes
+    enuTradingPeriodExchange = enuGraphTPExchange
 End Enum

@@ -45,4 +45,7 @@ Public Enum enuGraphType
     enuGraphTypeInsideRange = 33
     enuGraphTypeOutsideRange = 34
     enuGraphTypeSineWave = 35
+    enuGraphSignalWithStops = 36
+    eztgtLegend = 37
+    enuGTPatternPlot = enuGraphTypePatternAssistant
 End Enum

@@ -11,4 +11,7 @@ Public Enum enuGroupVotingMethod
     enuMajority = 1
     enuAll = 2
     enuPercentage = 3
+    All = enuAll
+    Majority = enuMajority
+    Percent = enuPercentage
 End Enum

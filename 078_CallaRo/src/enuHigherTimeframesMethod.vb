@@ -11,4 +11,26 @@ Public Enum enuHigherTimeframesMethod
     enuAlign
     enuUsePreviousBar
     enuUseCurrentBar
+    enuSecondCrossOrNoCross = 4
+    AlignHigherTimeframes = enuAlign
+    AlignSignalTimestamps = enuAlign
+    AlignTimeframeIntervals = enuAlign
+    CarryForward = enuAlign
+    DelayedUpdate = enuUsePreviousBar
+    Dynamic = enuUseCurrentBar
+    eAlign = enuAlign
+    eDetachedDuplicate = enuAlign
+    enuDynamic = enuUseCurrentBar
+    enuStrict = enuUsePreviousBar
+    htmPREVFULLBAR = enuUsePreviousBar
+    htmTRANSPOSENEXT = enuAlign
+    htPartialSum = enuAlign
+    IM_Entering = enuUsePreviousBar
+    IM_Filtering = enuAlign
+    IM_Ignore = enuInvalid
+    None = enuInvalid
+    Previous = enuUsePreviousBar
+    RT_TradingSystem_Filtering_Method = enuAlign
+    UseFormingBar = enuUseCurrentBar
+    UsePreviousFullBar = enuUsePreviousBar
 End Enum

@@ -12,4 +12,6 @@ Public Enum enuLeverageMode
     enuNotSet
     enuIncreaseNumberOfTrades
     enuIncreaseTradeSize
+    enuConstantLeverage = enuIncreaseTradeSize
+    Leverage = enuIncreaseTradeSize
 End Enum

@@ -10,4 +10,7 @@ Imports System.Runtime.InteropServices
 Public Enum enuLineFlags As Short
     B = 22
     BF = 38
+    eztlfClientLine = 0
+    eztlfFilledRectangle = BF
+    eztlfRectangle = B
 End Enum

@@ -11,4 +11,12 @@ Public Enum enuMoneyZoneBoundaries
     enuWeekly 'Sunday-Saturday (US)
     enuMonthly
     enuQuartly
+    Daily = enuDefault
+    Month = enuMonthly
+    MonthBoundaries = enuMonthly
+    PeriodBoundaries = enuDefault
+    PeriodSelection = enuDefault
+    Quarter = enuQuartly
+    QuarterBoundaries = enuQuartly
+    Week = enuWeekly
 End Enum

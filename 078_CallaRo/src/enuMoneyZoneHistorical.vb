@@ -10,4 +10,9 @@ Public Enum enuMoneyZoneHistorical
     enuHistorical = 0
     enuCurrent
     enuAll
+    Current = enuCurrent
+    Developing = enuAll
+    No = enuHistorical
+    None = enuHistorical
+    Yes = enuCurrent
 End Enum

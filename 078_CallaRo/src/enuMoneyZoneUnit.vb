@@ -11,4 +11,7 @@ Public Enum enuMoneyZoneUnit
     enuMoneyZoneUnitTicksPerIncrement
     enuMoneyZoneUnitPointsPerIncrement
     enuMoneyZoneUnitIncrements
+    Bars = enuMoneyZoneUnitNone
+    PriceUnits = enuMoneyZoneUnitPointsPerIncrement
+    Ticks = enuMoneyZoneUnitTicksPerIncrement
 End Enum

@@ -26,4 +26,23 @@ Public Enum enuMousePointers
     enuSizePointer = 5
     enuSizeWE = 9
     enuUpArrow = 10
+    algArrow = enuArrow
+    algBusy = enuArrowHourGlass
+    algContextHelp = enuArrowQuestion
+    algCrosshair = enuCrossHair
+    algCustom = enuCustom
+    algDefault = enuDefault
+    algHourGlass = enuHourGlass
+    algNoArrow = enuUpArrow
+    algNoDrop = enuNoDrop
+    algNormal = enuIBeam
+    algSizeAll = enuSizeAll
+    algSizeNESW = enuSizeNESW
+    algSizeNS = enuSizeNS
+    algSizeNWSE = enuSizeNWSE
+    algSizeWE = enuSizeWE
+    nsCustom = enuCustom
+    nsDefault = enuDefault
+    nsHourglass = enuHourGlass
+    nsNoDrop = enuNoDrop
 End Enum

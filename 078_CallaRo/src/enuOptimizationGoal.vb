@@ -11,4 +11,5 @@ Public Enum enuOptimizationGoal
     enuEndingEquity = 0
     enuMaxAvgAnnualROI_AvgAnnualMDD = 1
     enuMaxTotalReturn_MDD = 2
+    NetGainLoss = enuEndingEquity
 End Enum

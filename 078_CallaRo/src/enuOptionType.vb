@@ -12,4 +12,8 @@ Public Enum enuOptionType
     enuRegular
     enuQuarterly
     enuIntraWeek
+    enuOptionSpecial = 5
+    enuOptionMonthly = enuRegular
+    enuOptionQuarter = enuQuarterly
+    enuOptionWeekly = enuWeekly
 End Enum

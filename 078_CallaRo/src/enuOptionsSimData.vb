@@ -12,4 +12,7 @@ Public Enum enuOptionsSimData
     enuActualLast
     enuActualBidAsk
     enuMeanBidAsk
+    eBidAskMag = enuActualBidAsk
+    eBidAskMid = enuMeanBidAsk
+    kEODData = enuActualLast
 End Enum

@@ -24,4 +24,7 @@ Public Enum enuPCDDrawMode
     enuDrawMergePenNot
     enuDrawMergePen
     enuDrawWhite
+    eztAuxDraw = 17
+    enuCopyPen = enuDrawCopyPen
+    enuNotXORPen = enuDrawNotXorPen
 End Enum
