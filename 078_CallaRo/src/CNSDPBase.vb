@@ -57,41 +57,35 @@ Public MustInherit Class CNSDPBase
 
 #Region "Bars"
 
-    Public ReadOnly Property NumRec() As Integer
+    Public ReadOnly Property NumRec() As Integer Implements INSDP.NumRec
         Get
             Return mlNumRec
         End Get
     End Property
 
-    Public ReadOnly Property ArrOpen() As Single() Implements INSDP.ArrOpen
-        Get
-            Return mafOpen
-        End Get
-    End Property
+    ''' <summary>
+    ''' The bar arrays are functions of the profile (C# plug-ins call oDP.ArrClose()); INSDP reads
+    ''' them as properties through the private members after ArrDate.
+    ''' </summary>
+    Public Function ArrOpen() As Single()
+        Return mafOpen
+    End Function
 
-    Public ReadOnly Property ArrHigh() As Single() Implements INSDP.ArrHigh
-        Get
-            Return mafHigh
-        End Get
-    End Property
+    Public Function ArrHigh() As Single()
+        Return mafHigh
+    End Function
 
-    Public ReadOnly Property ArrLow() As Single() Implements INSDP.ArrLow
-        Get
-            Return mafLow
-        End Get
-    End Property
+    Public Function ArrLow() As Single()
+        Return mafLow
+    End Function
 
-    Public ReadOnly Property ArrClose() As Single() Implements INSDP.ArrClose
-        Get
-            Return mafClose
-        End Get
-    End Property
+    Public Function ArrClose() As Single()
+        Return mafClose
+    End Function
 
-    Public ReadOnly Property ArrVolume() As Single() Implements INSDP.ArrVolume
-        Get
-            Return mafVolume
-        End Get
-    End Property
+    Public Function ArrVolume() As Single()
+        Return mafVolume
+    End Function
 
     Public ReadOnly Property ArrOpenInt() As Single() Implements INSDP.ArrOpenInt
         Get
@@ -105,7 +99,37 @@ Public MustInherit Class CNSDPBase
         End Get
     End Property
 
-    Public ReadOnly Property Open(ByVal lRec As Integer) As Single
+    Private ReadOnly Property INSDP_ArrOpen() As Single() Implements INSDP.ArrOpen
+        Get
+            Return ArrOpen()
+        End Get
+    End Property
+
+    Private ReadOnly Property INSDP_ArrHigh() As Single() Implements INSDP.ArrHigh
+        Get
+            Return ArrHigh()
+        End Get
+    End Property
+
+    Private ReadOnly Property INSDP_ArrLow() As Single() Implements INSDP.ArrLow
+        Get
+            Return ArrLow()
+        End Get
+    End Property
+
+    Private ReadOnly Property INSDP_ArrClose() As Single() Implements INSDP.ArrClose
+        Get
+            Return ArrClose()
+        End Get
+    End Property
+
+    Private ReadOnly Property INSDP_ArrVolume() As Single() Implements INSDP.ArrVolume
+        Get
+            Return ArrVolume()
+        End Get
+    End Property
+
+    Public ReadOnly Property Open(ByVal lRec As Integer) As Single Implements INSDP.Open
         Get
             Return mafOpen(lRec)
         End Get
@@ -222,31 +246,31 @@ Public MustInherit Class CNSDPBase
 
 #Region "Symbol and period"
 
-    Public ReadOnly Property Symbol() As String
+    Public ReadOnly Property Symbol() As String Implements INSDP.Symbol
         Get
             Return msSymbol
         End Get
     End Property
 
-    Public ReadOnly Property Country() As String
+    Public ReadOnly Property Country() As String Implements INSDP.Country
         Get
             Return msCountry
         End Get
     End Property
 
-    Public ReadOnly Property Exchange() As String
+    Public ReadOnly Property Exchange() As String Implements INSDP.Exchange
         Get
             Return msExchange
         End Get
     End Property
 
-    Public ReadOnly Property SymbolType() As enuSymbolType
+    Public ReadOnly Property SymbolType() As enuSymbolType Implements INSDP.SymbolType
         Get
             Return mnSymbolType
         End Get
     End Property
 
-    Public ReadOnly Property TickSize() As Double
+    Public ReadOnly Property TickSize() As Double Implements INSDP.TickSize
         Get
             Return mdTickSize
         End Get
@@ -258,21 +282,21 @@ Public MustInherit Class CNSDPBase
         End Get
     End Property
 
-    Public ReadOnly Property Periodicity() As enuPeriodicity
+    Public ReadOnly Property Periodicity() As enuPeriodicity Implements INSDP.Periodicity
         Get
             If moPeriod Is Nothing Then Return enuPeriodicity.enuPeriodDaily
             Return moPeriod.Periodicity
         End Get
     End Property
 
-    Public ReadOnly Property Compression() As Short
+    Public ReadOnly Property Compression() As Short Implements INSDP.Compression
         Get
             If moPeriod Is Nothing Then Return 1
             Return moPeriod.Compression
         End Get
     End Property
 
-    Public Property ProfitData() As IProfitData
+    Public Property ProfitData() As IProfitData Implements INSDP.ProfitData
         Get
             Return moProfitData
         End Get

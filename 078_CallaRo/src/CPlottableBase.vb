@@ -569,6 +569,10 @@ Public MustInherit Class CPlottableBase
         InitializeDisplaySettings(nNumLines, asLineName, anLineColorDefault, anLineStyleDefault, anLineWidthDefault, Nothing)
     End Sub
 
+    Public Overridable Sub InitializeDisplaySettings(ByVal nNumLines As Integer, ByVal asLineName() As String, ByVal anLineColorDefault() As Color, ByVal anLineStyleDefault() As enuLineStyle)
+        InitializeDisplaySettings(nNumLines, asLineName, anLineColorDefault, anLineStyleDefault, Nothing, Nothing)
+    End Sub
+
     Public Overridable Sub InitializeDisplaySettings(ByVal nNumLines As Integer, ByVal asLineName() As String, ByVal anLineColorDefault() As Color)
         InitializeDisplaySettings(nNumLines, asLineName, anLineColorDefault, Nothing, Nothing, Nothing)
     End Sub

@@ -42,6 +42,19 @@ Public MustInherit Class CSignalsBase : Implements IOTSignals
 
     End Function
 
+    ''' <summary>
+    ''' The form without positions hands on to the one above with none.
+    ''' </summary>
+    Public Overridable Function GetNextTrade(ByVal nStartRec As Integer, _
+                                ByRef nEntryRec As Integer, _
+                                ByRef nExitRec As Integer, _
+                                ByRef nNextEntryRec As Integer, _
+                                ByRef nLastExitRec As Integer, _
+                                ByRef fEntryValue As Single, _
+                                ByRef bLong As Boolean) As Boolean
+        Return GetNextTrade(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong, Nothing)
+    End Function
+
     Public MustOverride Property AcceptableSignals() As enumAcceptableSignals
 
     ''' <summary>
@@ -82,6 +95,17 @@ Public MustInherit Class CSignalsBase : Implements IOTSignals
             ByVal nRec As Integer, ByVal tPatternInfo As TypePatternSystemInfo, _
             ByVal fPlotAtValue As Single, ByVal nZone As enuPCDChartZone) _
             Implements IOTSignals.AddSignalToPlot
+
+    ''' <summary>
+    ''' Without a zone the signal goes to the plottable's own plot (enuChartZoneSystemPlot, the -2
+    ''' that callers pass for "on the indicator").
+    ''' </summary>
+    Public Sub AddSignalToPlot(ByVal nSignal As enuSignals, ByVal nRec As Integer, ByVal fPlotAtValue As Single) _
+            Implements IOTSignals.AddSignalToPlot
+        AddSignalToPlot(nSignal, nRec, fPlotAtValue, enuPCDChartZone.enuChartZoneSystemPlot)
+    End Sub
+
+    Public MustOverride ReadOnly Property LastSignal() As enuSignals Implements IOTSignals.LastSignal
 
     Public MustOverride Function GetNextTradeEx(ByVal nStartRec As Integer, _
                                 ByRef nEntryRec As Integer, _
@@ -144,7 +168,7 @@ Public MustInherit Class CSignalsExBase : Inherits CSignalsBase
             nLastExitRec, fEntryValue, bLong)
     End Function
 
-    Private ReadOnly Property LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
+    Private ReadOnly Property IOTSignalsEx_LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
         Get
             Return LastSignal
         End Get

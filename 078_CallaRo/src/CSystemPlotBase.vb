@@ -8,7 +8,7 @@ Public MustInherit Class CSystemPlotBase
 
 #Region "IOTSystemPlot derived Methods"
 
-    Public MustOverride ReadOnly Property Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer
+    Public MustOverride ReadOnly Property Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer Implements IOTSystemPlot.Palette
 
     Public MustOverride ReadOnly Property PlotType() As enuPlotType
 

@@ -338,6 +338,20 @@ End Interface
     ReadOnly Property SupportsOptions() As Boolean
 
     ReadOnly Property TradePeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+
+    ''' <summary>
+    ''' The profile's own description and bar count, as CNSDPBase has them.
+    ''' </summary>
+    ReadOnly Property NumRec() As Integer
+    ReadOnly Property Symbol() As String
+    ReadOnly Property Country() As String
+    ReadOnly Property Exchange() As String
+    ReadOnly Property SymbolType() As enuSymbolType
+    ReadOnly Property TickSize() As Double
+    ReadOnly Property Periodicity() As enuPeriodicity
+    ReadOnly Property Compression() As Short
+    ReadOnly Property ProfitData() As IProfitData
+    ReadOnly Property Open(ByVal lRec As Integer) As Single
 End Interface
 
 #End Region

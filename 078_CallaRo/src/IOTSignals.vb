@@ -12,6 +12,8 @@ Public Interface IOTSignals
    
     Sub Reset()
     Function GetNextTradeEx(ByVal lStartRec As Integer, ByRef lEntryRec As Integer, ByRef lExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
+    Sub AddSignalToPlot(ByVal nSignal As enuSignals, ByVal lRec As Integer, ByVal fPlotAtValue As Single)
+    ReadOnly Property LastSignal As enuSignals
 End Interface
 
 ''' <summary>

@@ -78,6 +78,7 @@ Public Enum enuPCDChartZone
     eDefaultEndChartZone = enuChartZonePricePlot
     eLeft = enuChartZoneSystemPlot
     enmPriceChartZone = enuChartZonePricePlot
+    enuChartZone1 = enuChartZonePricePlot
     enuChartZonePatterns = enuChartZonePricePlot
     enuPCDChartBottomPane = enuChartZoneVolumePlot
     enuPCDChartIndicatorGroup1Pane1 = enuChartZonePlot1

@@ -36,6 +36,19 @@ Public Class CallaRoTests
     End Sub
 
     <Fact>
+    Public Sub DataProfileAnswersThroughINSDP()
+        Dim oDP As CDP = MakeDP()
+        Dim oI As INSDP = oDP
+        Assert.Equal(5, oI.NumRec)
+        Assert.Equal("TEST", oI.Symbol)
+        Assert.Equal(0.01, oI.TickSize)
+        Assert.Equal(9.0F, oI.Open(0))
+        ' The bar arrays are functions of the profile and properties of INSDP: the same array
+        Assert.Same(oDP.ArrClose(), oI.ArrClose)
+        Assert.Equal(11.0F, oDP.ArrClose(2))
+    End Sub
+
+    <Fact>
     Public Sub ChildProfileGathersBarsIntoWeeks()
         Dim oDP As CDP = MakeDP(10)
         Dim oWeekly As CNSDPBase = oDP.AddChildDP(enuPeriodicity.enuPeriodWeekly, 1, 0, False)
