@@ -1,0 +1,201 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+Imports CallaRo
+
+''' <summary>
+''' The program's start: initialises the error log, finds the plug-in libraries where the program
+''' looks for them (\Dlls\NSIndicators.dll, \Plugins\*.nsl*) and takes typed commands:
+'''   list                                   the libraries and their plottables with parameters
+'''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
+'''                                          runs a system, indicator, stop or pattern on the bars
+'''   show Namespace.Class                   opens that form, or that control on a plain form
+''' </summary>
+Public Module modStart
+
+    ''' <summary>A plottable or library class that the start found: its assembly file</summary>
+    Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+
+    Public Function Main(ByVal asArgs() As String) As Integer
+        Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
+        modOTError.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
+        modOTError.SilentReport = True
+        FindPlugins(sAppPath)
+        Try
+            If asArgs.Length > 0 Then Return RunCommand(asArgs, Console.Out)
+            ' No arguments: typed commands, one a line, until an empty line
+            Dim sLine As String = Console.ReadLine()
+            While Not String.IsNullOrEmpty(sLine)
+                RunCommand(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries), Console.Out)
+                sLine = Console.ReadLine()
+            End While
+            Return 0
+        Catch ex As Exception
+            Console.Error.WriteLine("Error: " & ex.Message)
+            modOTError.LogException(ex)
+            Return 1
+        End Try
+    End Function
+
+    ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
+    Public Sub FindPlugins(ByVal sAppPath As String)
+        Dim colFiles As New List(Of String)
+        Dim sIndicators As String = Path.Combine(sAppPath, "Dlls", "NSIndicators.dll")
+        If File.Exists(sIndicators) Then colFiles.Add(sIndicators)
+        If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
+        For Each sFile As String In colFiles
+            For Each oBaseType As Type In moBaseTypes
+                Dim asNames() As String = Nothing
+                Dim nCount As Short
+                Try
+                    If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
+                        For n As Integer = 0 To nCount - 1
+                            moClasses(asNames(n)) = sFile
+                        Next
+                    End If
+                Catch ex As Exception
+                    modOTError.Log("Start: {0} not loaded: {1}", sFile, ex.Message)
+                End Try
+            Next
+        Next
+    End Sub
+
+    Public Function RunCommand(ByVal asArgs() As String, ByVal oOut As TextWriter) As Integer
+        Select Case asArgs(0).ToLowerInvariant()
+            Case "list"
+                List(oOut)
+            Case "run"
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]")
+                Run(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), oOut)
+            Case "show"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
+                Show(asArgs(1))
+            Case Else
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run or show")
+        End Select
+        Return 0
+    End Function
+
+    ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
+    Public Function CreateObject(ByVal sProgID As String) As Object
+        Dim sFile As String = Nothing
+        If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
+        Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
+    End Function
+
+    Private Sub List(ByVal oOut As TextWriter)
+        For Each sFile As String In moClasses.Values.Distinct()
+            oOut.WriteLine(Path.GetFileName(sFile))
+            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
+                Dim oObject As Object = CreateObject(sProgID)
+                If TypeOf oObject Is CLibraryBase Then
+                    oOut.WriteLine("  Library {0} ""{1}"" ({2})", oObject.LibraryID, oObject.Name, sProgID)
+                End If
+            Next
+            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
+                Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
+                If oPlottable Is Nothing Then Continue For
+                oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), sProgID, oPlottable.ShortName, oPlottable.Name)
+                For n As Integer = 0 To oPlottable.NumParameters - 1
+                    oOut.WriteLine("    {0} = {1}", oPlottable.ParameterName(n), oPlottable.ParameterValue(n))
+                Next
+            Next
+        Next
+    End Sub
+
+    Private Function Kind(ByVal oPlottable As CPlottableBase) As String
+        If TypeOf oPlottable Is CSystemBase Then Return "System"
+        If TypeOf oPlottable Is CIndicatorBase Then Return "Indicator"
+        If TypeOf oPlottable Is CStopBase Then Return "Stop"
+        If TypeOf oPlottable Is CPatternBase Then Return "Pattern"
+        If TypeOf oPlottable Is CStrategyBlockBase Then Return "Block"
+        Return oPlottable.GetType().BaseType.Name
+    End Function
+
+    ''' <summary>Runs a plottable on the bars of a file and prints its result per bar</summary>
+    Public Sub Run(ByVal sProgID As String, ByVal sBarFile As String, ByVal asParams() As String, ByVal oOut As TextWriter)
+        Dim oMgr As New CBarFileDPMgr(Path.GetDirectoryName(Path.GetFullPath(sBarFile)))
+        modMain.goIOTDPMgr = oMgr
+        Dim oDP As CDP = oMgr.LoadBarFile(sBarFile)
+        Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
+        If oPlottable Is Nothing Then Throw New ArgumentException("'" & sProgID & "' is not a plottable")
+        Dim nEntry As Integer = 0
+        Dim bLong As Boolean = True
+        Dim nParam As Integer = 0
+        For Each sParam As String In asParams
+            If sParam.StartsWith("entry=", StringComparison.OrdinalIgnoreCase) Then
+                nEntry = CInt(sParam.Substring(6))
+            ElseIf String.Equals(sParam, "short", StringComparison.OrdinalIgnoreCase) Then
+                bLong = False
+            Else
+                oPlottable.ParameterValue(nParam) = Single.Parse(sParam, Globalization.CultureInfo.InvariantCulture)
+                nParam += 1
+            End If
+        Next
+        Dim oIndicators As New GartaRa.CIndicatorLib
+        Dim oPlot As New ChartPlot.CChartPlot
+        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuPCDChartZonePrice)
+
+        If TypeOf oPlottable Is CSystemBase Then
+            Dim oSignals As New PelviLix.CSignals
+            CType(oPlottable, IOTSystem).CreateSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators)
+            For n As Integer = 0 To oSignals.NumberOfSignals - 1
+                Dim nRec As Integer = oSignals.ArrRecordNumbers(n)
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), oSignals.ArrSignals(n).ToString())
+            Next
+        ElseIf TypeOf oPlottable Is CIndicatorBase Then
+            CType(oPlottable, CIndicatorBase).Plot(oDP, oIndicators, oPlot, Nothing)
+            PrintPlot(oPlot, oDP, oOut)
+        ElseIf TypeOf oPlottable Is CStopBase Then
+            Dim oStop As CStopBase = CType(oPlottable, CStopBase)
+            For n As Integer = nEntry To oDP.NumRec - 1
+                Dim fLevel As Single = 0
+                oStop.CalculateParam(oDP.Close(nEntry), fLevel, oDP, oIndicators, nEntry, n, bLong)
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", n, oDP.Date(n), fLevel)
+            Next
+        ElseIf TypeOf oPlottable Is CPatternBase Then
+            Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
+            If atPatterns IsNot Nothing Then
+                For Each tPattern As CPatternBase.TypePatternData In atPatterns
+                    oOut.WriteLine(tPattern.ToString())
+                Next
+            End If
+        Else
+            Throw New ArgumentException("'" & sProgID & "' is a " & Kind(oPlottable) & ": run takes systems, indicators, stops and patterns")
+        End If
+    End Sub
+
+    Private Sub PrintPlot(ByVal oPlot As ChartPlot.CChartPlot, ByVal oDP As CDP, ByVal oOut As TextWriter)
+        For Each oLine As ChartPlot.CChartPlot.CLine In oPlot.Lines
+            oOut.WriteLine(oLine.Name)
+            For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", oValue.Key, oDP.Date(oValue.Key), oValue.Value)
+            Next
+        Next
+        For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
+            oOut.WriteLine("{0} {1} {2}", oMark.Record, oMark.Name, oMark.Text)
+        Next
+    End Sub
+
+    ''' <summary>Opens a form, or a control on a plain form, until it is closed</summary>
+    Public Sub Show(ByVal sClass As String)
+        Dim oType As Type = Nothing
+        For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+            oType = oAssembly.GetType(sClass)
+            If oType IsNot Nothing Then Exit For
+        Next
+        Dim oObject As Object
+        If oType Is Nothing Then oObject = CreateObject(sClass) Else oObject = Activator.CreateInstance(oType)
+        Dim oForm As Form = TryCast(oObject, Form)
+        If oForm Is Nothing Then
+            Dim oControl As Control = CType(oObject, Control)
+            oForm = New Form With {.Text = sClass, .Width = Math.Max(oControl.Width + 20, 300), .Height = Math.Max(oControl.Height + 40, 200)}
+            oControl.Dock = DockStyle.Fill
+            oForm.Controls.Add(oControl)
+        End If
+        Application.Run(oForm)
+    End Sub
+
+End Module
