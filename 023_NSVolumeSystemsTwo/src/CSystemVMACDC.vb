@@ -11,6 +11,31 @@ Imports CallaRo
 Public Class CSystemVMACDC
     Inherits CSystemBase
 
+    ''' <summary>
+    ''' Three parameters as RunSignals reads them (EMA 9 of a 12/26 volume weighted MACD) and the
+    ''' two lines it plots.
+    ''' </summary>
+    Public Sub New()
+        Dim sDesc As String = "Crossover of the Volume Weighted MACD and its exponential moving average: " & _
+                              "long when the MACD crosses above its average, short when it crosses below."
+        Dim asLineNames() As String = {"VWMACD", "EMA"}
+        Dim aclrLineColor() As Color = {Color.Orange, Color.DarkGray}
+        Dim aenuLineStyle() As enuLineStyle = {enuLineStyle.Solid, enuLineStyle.Dash}
+        Dim asParamName() As String = {"EMA Periods", "Short Periods", "Long Periods"}
+        Dim aenuParamType() As enuParamType = {enuParamType.Int, enuParamType.Int, enuParamType.Int}
+        Dim afDefaultValue() As Single = {9, 12, 26}
+        Dim afOptStartValue() As Single = {3, 6, 14}
+        Dim afOptEndValue() As Single = {21, 20, 50}
+        Dim afOptStepValue() As Single = {2, 2, 4}
+        Dim abUseParam(2) As Boolean
+
+        InitializeSystem(enuSystemClass.Crossover)
+        InitializeDescription("Volume Weighted MACD - Crossover", "VMACD-C", sDesc)
+        InitializeDisplaySettings(2, asLineNames, aclrLineColor, aenuLineStyle, Nothing)
+        InitializeParameters(3, asParamName, aenuParamType, afDefaultValue)
+        InitializeOptimization(afOptStartValue, afOptEndValue, afOptStepValue, abUseParam)
+    End Sub
+
     '**********************************************************************
     ' Purpose: Calculates the warmup period for data plotting
     '

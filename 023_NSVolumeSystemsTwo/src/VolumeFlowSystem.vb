@@ -12,6 +12,31 @@ Imports CallaRo
 Public Class VolumeFlowSystem
     Inherits CSystemBase
 
+    ''' <summary>
+    ''' Three parameters as RunSignals reads them (a 20-period Volume Flow Oscillator smoothed over
+    ''' 5 and over 10) and the two lines it plots.
+    ''' </summary>
+    Public Sub New()
+        Dim sDesc As String = "Crossover of two Volume Flow Oscillators of the same periods: long when the " & _
+                              "short-smoothed line crosses above the long-smoothed one, short when it crosses below."
+        Dim asLineNames() As String = {"Short Smoothed", "Long Smoothed"}
+        Dim aclrLineColor() As Color = {Color.Blue, Color.Aqua}
+        Dim aenuLineStyle() As enuLineStyle = {enuLineStyle.Solid, enuLineStyle.Solid}
+        Dim asParamName() As String = {"Periods", "Short Smoothing", "Long Smoothing"}
+        Dim aenuParamType() As enuParamType = {enuParamType.Int, enuParamType.Int, enuParamType.Int}
+        Dim afDefaultValue() As Single = {20, 5, 10}
+        Dim afOptStartValue() As Single = {10, 2, 6}
+        Dim afOptEndValue() As Single = {50, 10, 30}
+        Dim afOptStepValue() As Single = {5, 1, 2}
+        Dim abUseParam(2) As Boolean
+
+        InitializeSystem(enuSystemClass.Crossover)
+        InitializeDescription("Volume Flow - Crossover", "VFC-C", sDesc)
+        InitializeDisplaySettings(2, asLineNames, aclrLineColor, aenuLineStyle, Nothing)
+        InitializeParameters(3, asParamName, aenuParamType, afDefaultValue)
+        InitializeOptimization(afOptStartValue, afOptEndValue, afOptStepValue, abUseParam)
+    End Sub
+
 '**********************************************************************
 ' Purpose: Calculates the warmup period for data plotting
 '
