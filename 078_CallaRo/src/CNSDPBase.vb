@@ -322,6 +322,12 @@ Public MustInherit Class CNSDPBase
         Return moDPMgr
     End Function
 
+    ' This symbol's daily data (itself when it is daily)
+    Public Function GetDP() As CNSDPBase
+        If Periodicity = enuPeriodicity.enuPeriodDaily AndAlso Compression = 1 Then Return Me
+        Return GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
+    End Function
+
     ' This symbol's index, sector, group ... (nType) or this symbol itself in another periodicity
     Public Function GetDP(ByVal nType As enuDPConfirmation, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CNSDPBase
         If Manager() Is Nothing Then Return Nothing

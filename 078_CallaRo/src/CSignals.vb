@@ -42,6 +42,10 @@ Public MustInherit Class CSignalsBase : Implements IOTSignals
 
     End Function
 
+    Public Overridable Function GetNextTrade(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
+        Return Me.GetNextTradeEx(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong)
+    End Function
+
     Public MustOverride Property AcceptableSignals() As enumAcceptableSignals
 
     ''' <summary>
@@ -144,11 +148,7 @@ Public MustInherit Class CSignalsExBase : Inherits CSignalsBase
             nLastExitRec, fEntryValue, bLong)
     End Function
 
-    Private ReadOnly Property LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
-        Get
-            Return LastSignal
-        End Get
-    End Property
+    Public MustOverride ReadOnly Property LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
 
     Private Sub IOTSignalsEx_Reset() Implements IOTSignalsEx.Reset
         Reset()

@@ -33,4 +33,7 @@ Public Interface IOTListBoxOwnerDrawn
     Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal oColor As Drawing.Color)
     Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal fFontSize As Single, ByVal oColor As Drawing.Color)
     Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal oFont As Drawing.Font, ByVal oColor As Drawing.Color)
+    Property LeftMargin() As Integer
+    Property RightMargin() As Integer
+    Default Property ColumnWidth(ByVal nColumn As Integer) As Integer
 End Interface

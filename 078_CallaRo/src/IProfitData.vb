@@ -128,6 +128,7 @@ Public Interface IProfitData
     ''' Calculates the adjustments per unit based on the slippage, commision and entry/exit fee amounts.
     ''' </summary>
     Sub CalculateAdjustments(ByVal fClose As Single)
+    Function CalculatePriceAdjustment(ByVal fTypicalPrice As Single, ByVal fClose As Single) As Single
 
     ''' <summary>
     ''' Indicates whether to use the margin on transactions.

@@ -67,6 +67,8 @@ Public Interface LandeBex
     Function GetBoolean(ByVal sField As String) As Boolean
     Sub SetBoolean(ByVal sField As String, ByVal bValue As Boolean)
     Function SymbolExistsInFL(ByVal sSymbol As String, ByVal bAdd As Boolean) As Boolean
+    Sub ReleaseFocusList()
+    Sub AcquireFocusList()
     ''' <summary>
     ''' tDPSymbol is ByRef, so the structure passed in can be changed by the call.
     ''' </summary>

@@ -93,6 +93,20 @@ Public Module modOTError
         moTaskException = Nothing
     End Sub
 
+    ' Reports are modal message boxes, closed by the user; no error form stays open to close.
+    Public Sub CloseAllErrorForms()
+    End Sub
+
+    ' Starts the program anew and ends this instance; False where it cannot be restarted.
+    Public Function RestartApp() As Boolean
+        Try
+            Application.Restart()
+            Return True
+        Catch ex As NotSupportedException
+            Return False
+        End Try
+    End Function
+
     Private Sub WriteLine(ByVal sLevel As String, ByVal sFormat As String, ByVal aoArgs() As Object)
         If msLogFile = "" Then Exit Sub
         Dim sText As String = sFormat
