@@ -38,13 +38,6 @@ Public Enum enuCriteriaRuleType
    enuFundamentalField
 End Enum
 
-Public Enum enuEventCategory As Short
-   enuSystem
-   enuCommunication
-   enuSecurity
-   enuOther
-End Enum
-
 Public Enum enuEventClass
    enuNormal
    enuWarning

@@ -346,7 +346,19 @@ Public Class CCommissions
   End Sub
 
   ' -------------------------------------------------------------------------------
-  Public Sub SetCommissions(ByVal oCommissions As ICommissions)
+  Private Sub ICommissions_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements ICommissions.ToBinary
+    ' Writes the layout that ICommissions_FromBinary reads, in the same order and widths.
+    oWriter.Write(mdCommissionStocks) : oWriter.Write(CShort(mnCommissionTypeStocks)) : oWriter.Write(CShort(mnCommissionReferenceStocks))
+    oWriter.Write(mbIncrementalCommissionEnabled) : oWriter.Write(mdIncrementalCommission) : oWriter.Write(CShort(mnIncrementalCommissionType)) : oWriter.Write(mnIncrementalCommissionLimit)
+    oWriter.Write(mbMaxCommissionEnabled) : oWriter.Write(mdMaxCommission) : oWriter.Write(CShort(mnMaxCommissionType))
+    oWriter.Write(mbMinCommissionEnabled) : oWriter.Write(mdMinCommission)
+    oWriter.Write(mdCommissionFunds) : oWriter.Write(CShort(mnCommissionTypeFunds))
+    oWriter.Write(mdCommissionFutures) : oWriter.Write(CShort(mnCommissionTypeFutures)) : oWriter.Write(CShort(mnCommissionReferenceFutures))
+    oWriter.Write(mdCommissionOptionsPerContract) : oWriter.Write(mdCommissionOptionsPerTrade)
+  End Sub
+
+  ' -------------------------------------------------------------------------------
+  Public Sub SetCommissions(ByVal oCommissions As ICommissions) Implements ICommissions.SetCommissions
 
     ' Copies every setting, slippage included. oCommissions must not be Nothing, or the first
     ' property read fails.
@@ -390,7 +402,7 @@ Public Class CCommissions
                                        ByVal nSymbolType As enuSymbolType,
                                        ByVal dQuantity As Double,
                                        ByVal dPrice As Double,
-                                       ByVal bEntry As Boolean) As Double
+                                       ByVal bEntry As Boolean) As Double Implements ICommissions.CalculateCommissions
     Dim dCommission As Double
     Dim dCommissionIncremental As Double
 

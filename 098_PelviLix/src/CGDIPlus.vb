@@ -13,6 +13,60 @@ Partial Public Class CGDIPlus
     Implements IOTPicture
     Implements IOTGraphManager
     
+#Region "Private Members"
+
+    ' Texture handles are the index into matTextures plus this offset, so a handle is never 0.
+    Private Const TEXTUREHANDLEOFFSET As Integer = 1
+
+    ' One drawing buffer: the primitives a graph adds between ClearBuffer calls, and the part of
+    ' them (the draw range) that the next render paints.
+    Private Structure TypeBuffer
+        Dim sName As String, nZOrder As enuZOrder, bUsed As Boolean, bDraw As Boolean, nScale As Integer
+        Dim atLines() As TypeLineBuffer, nNumLines, nMaxNumLines, nDrawStartLine, nDrawNumLines As Integer
+        Dim atPolyLines(), atPolyLinesColors() As TypePolygonBuffer, nNumPolyLines, nNumPolyLinesColor As Integer
+        Dim atStrings(), atClipText() As TypeTextBuffer, nNumStrings, nMaxNumStrings, nDrawStartString, nDrawNumStrings, nNumText As Integer
+        Dim atTextures() As TypeTextureBuffer, nNumTextures As Integer
+        Dim atPolygons() As TypePolygonBuffer, nNumPolygons As Integer
+        Dim atEllipses(), atSineWaves(), atArcs() As TypeShapeBuffer, nNumEllipses, nNumSineWaves, nNumArcs, nDrawStartArc, nDrawNumArcs As Integer
+    End Structure
+    Private Structure TypeLineBuffer
+        Dim fX1, fY1, fX2, fY2 As Single, oColor As Color, nLineStyle As DashStyle, nLineWidth As Integer, nFlags As Short, bXOR As Boolean
+    End Structure
+    ' Polygons and polylines; aoLineColor holds one colour per point for PolyLineWithColors.
+    Private Structure TypePolygonBuffer
+        Dim afX(), afY() As Single, nNumPoints As Integer, oLineColor, oFillColor As Color, aoLineColor() As Color, nLineStyle As DashStyle
+    End Structure
+    ' Text and clipped text (tClipRect).
+    Private Structure TypeTextBuffer
+        Dim sText As String, fX, fY, fWidth, fHeight As Single, nFormat As enuTextFormat, oColor As Color, oFont As Font, tClipRect As RectangleF
+    End Structure
+    Private Structure TypeTextureBuffer
+        Dim nTextureID As Integer, fTU1, fTV1, fTU2, fTV2, fOffsetX, fOffsetY, fX, fY As Single
+    End Structure
+    ' Ellipses, sine waves and arcs, each by its bounding rectangle.
+    Private Structure TypeShapeBuffer
+        Dim oLineColor, oFillColor As Color, nLineStyle As DashStyle, fLeft, fTop, fRight, fBottom, fAmplitude, fFrequency, fStartingAngle, fEndingAngle As Single
+    End Structure
+    Private Structure TypeTexture
+        Dim sPath As String, oTransparentColor As Color, nBitmapPixelSize As Integer, oImage As Image
+    End Structure
+
+    Private moSurface As Control
+    Private moGraphics As Graphics
+    Private moFont As Font
+    Private mcolGraphs As SortedList
+    Private matScales() As TypeUserScale, mnNumScales As Integer
+    Private matBuffers() As TypeBuffer, mnNumBuffers, mnActiveBuffer, mnNonBufferedBuffer As Integer
+    Private matTextures() As TypeTexture, mnNumTextures As Integer
+    Private mbBufferDrawing, mbCrosshairsVisible, mbPrinting As Boolean, mnCrosshairsX As Integer
+    Private mdRenderTime As Double
+    Private mfOnePixelSizeX, mfOnePixelSizeY As Single
+    Private mnGraphMode As enuPCDGraphMode
+    Private mnDrawMode As enuPCDDrawMode
+    Private mnLineStyle As enuLineStyle
+
+#End Region
+
 #Region "Public Members"
 
     ''' <summary>
@@ -112,7 +166,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' The keydown event.
     ''' </summary>
-    Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean
+    Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraphManager.KeyDown
         Dim oGraph As IOTGraph
         Dim bRefresh As Boolean
         ' mcolGraphs is Nothing before Initialize.
@@ -136,7 +190,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' The double click event.
     ''' </summary>
-    Public Function DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean
+    Public Function DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.DoubleClick
         Dim oGraph As IOTGraph
         If mcolGraphs Is Nothing Then
             Exit Function
@@ -152,7 +206,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' The mouse down event.
     ''' </summary>
-    Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean
+    Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
         Dim oGraph As IOTGraph
         Dim bRefresh As Boolean
         If mcolGraphs Is Nothing Then
@@ -173,7 +227,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' The mouse move event.
     ''' </summary>
-    Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean
+    Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseMove
         Dim oGraph As IOTGraph
         Dim bRefresh As Boolean
         If mcolGraphs Is Nothing Then
@@ -193,7 +247,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' The mouse up event.
     ''' </summary>
-    Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean
+    Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseUp
         Dim oGraph As IOTGraph
         Dim bRefresh As Boolean
         If mcolGraphs Is Nothing Then
@@ -1188,7 +1242,7 @@ Partial Public Class CGDIPlus
     ''' <summary>
     ''' Follows the same storage rules as PolyLineWithColors, with one colour for the whole line.
     ''' </summary>
-    Private Sub PolyLine(ByRef afCoorX() As Single, ByRef afCoorY() As Single, ByVal nNumPoints As Integer, ByVal nColor As Integer)
+    Private Sub PolyLine(ByRef afCoorX() As Single, ByRef afCoorY() As Single, ByVal nNumPoints As Integer, ByVal nColor As Integer) Implements CallaRo.IOTPicture.PolyLine, CallaRo.IOTPicture.PolyLineIntoMargin
         Dim nId As Integer
         Dim nPoint As Integer
         If nNumPoints <= 1 Then Exit Sub
@@ -1638,7 +1692,7 @@ Partial Public Class CGDIPlus
     ''' NOT IMPLEMENTED
     ''' </summary>
     ''' <remarks>We have to scales per chart area and I'm leaving the API for future porting</remarks>
-    Public Function SetChartAreaUserScaleFrom(ByVal nGraphZone As enuPCDChartZone, ByVal nFromScale As Integer) As Boolean
+    Public Function SetChartAreaUserScaleFrom(ByVal nGraphZone As enuPCDChartZone, ByVal nFromScale As Integer) As Boolean Implements IOTPicture.SetChartAreaUserScaleFrom
         Throw New NotImplementedException("CGDIPlus does not support IOTPicture.SetChartAreaUserScaleFrom")
     End Function
     ''' <summary>
@@ -1983,7 +2037,7 @@ Partial Public Class CGDIPlus
     Public Function Clip(ByVal nChartZone As CallaRo.enuPCDChartZone, _
                          ByVal fUserX As Single, ByVal fUserY As Single, _
                          ByVal fDevWidth As Single, ByVal fDevHeight As Single, _
-                         ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean
+                         ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean Implements IOTPicture.Clip
         Throw New NotImplementedException("CGDIPlus does not support IOTPicture.Clip")
     End Function
 

@@ -65,6 +65,11 @@ Imports dao
     End Property
 
 #Region "VB6 Emulation Methods"
+    Private Declare Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpApplicationName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
+    Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpApplicationName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
+    Private Declare Function GetPrivateProfileSectionNames Lib "kernel32" Alias "GetPrivateProfileSectionNamesA" (ByVal lpszReturnBuffer As String, ByVal nSize As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
+    Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpAppName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
+
     Public Shared Function LoadStringFromIni(ByVal sPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String) As String
         ' IO read
         Dim sz As String
@@ -1292,7 +1297,7 @@ TRY_TO_OPEN_AGAIN:
     ''' The table rows are deleted first, then Requery stops the recordset from holding the deleted
     ''' rows.
     ''' </summary>
-    Public Sub DeleteSection(ByVal sSection As String)
+    Public Sub DeleteSection(ByVal sSection As String) Implements INSINI.DeleteSection
 
         If mbDatabase = True Then
             Dim sSQL As String
@@ -1368,7 +1373,7 @@ TRY_TO_OPEN_AGAIN:
         Return nNumberParam
     End Function
 
-    Public Sub DeleteItem(ByVal sSection As String, ByVal sItem As String)
+    Public Sub DeleteItem(ByVal sSection As String, ByVal sItem As String) Implements INSINI.DeleteItem
 
         Dim sSQL As String
         Dim acolData As SortedList
@@ -1828,7 +1833,7 @@ TRY_TO_OPEN_AGAIN:
     Public Function CopyTableDataFromExternalDB(ByVal dbDest As Database, _
                                                 ByVal sTable As String, _
                                                 ByVal sSourceName As String, _
-                                                ByVal sSection As String) As Boolean
+                                                ByVal sSection As String) As Boolean Implements INSINI.CopyTableDataFromExternalDB
 
         Dim bFound As Boolean = True
         Dim tblDest As TableDef
@@ -1869,7 +1874,7 @@ TRY_TO_OPEN_AGAIN:
 #Region " Dispose pattern "
     Private mbExternalDatabase As Boolean = False
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Sub Dispose() Implements IDisposable.Dispose, INSINI.Dispose
         ' Do not make this method Overridable (virtual) because a derived 
         ' class should not be able to override this method with a no-op or empty method.
         ' This Dispose method can be called repeatedly, 

@@ -355,7 +355,7 @@ Public Class COrderSupport
     ''' <summary>
     ''' Returns -1, not 0, for a symbol type with no entry.
     ''' </summary>
-    Private ReadOnly Property IOrderSupport_NumOrderTypesForSymbolType(nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.NumOrderTypesForSymbolType
+    Private ReadOnly Property IOrderSupport_NumOrderTypesForSymbolType(nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.NumSupportedOrderTypes
         Get
             If mcolOrderSupportInfo.ContainsKey(nSymbolType) = True Then
                 Dim oOrderSupportInfo As COrderSupportInfo = mcolOrderSupportInfo.Item(nSymbolType)

@@ -5,6 +5,12 @@ Imports CallaRo
 Partial Public Class CPeriod
     Implements System.Collections.IComparer, IComparable, IPeriod, IComparer(Of CPeriod)
 
+    Private mnPeriodicity As enuPeriodicity, mnCompression As Short
+    Private mnBasePeriodicity As enuPeriodicity, mnBaseCompression As Short
+    Private msParameters As String
+    Private mbAnalyzeStrategies, mbAnalyzePatterns As Boolean
+    Private mnLastBars, mnMinRecs As Integer
+
 #Region "Constructor and initialization and termination"
     ''' <summary>
     ''' A new instance has no periodicity and compression 1. The analysis flags are off, the
@@ -64,7 +70,7 @@ Partial Public Class CPeriod
     ''' <param name="nBaseCompression"></param>
     ''' <param name="sParameters"></param>
     ''' <remarks></remarks>
-    Public Sub Initialize(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nBasePeriodicity As enuPeriodicity, ByVal nBaseCompression As Short, ByVal sParameters As String)
+    Public Sub Initialize(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nBasePeriodicity As enuPeriodicity, ByVal nBaseCompression As Short, Optional ByVal sParameters As String = Nothing)
 
         ' Overwrites only the five period fields, so MinRecs, LastBars and the analysis flags
         ' of a reused instance remain as they were.
@@ -994,18 +1000,18 @@ Partial Public Class CPeriod
 
 #Region "Query period type"
 
-    Public ReadOnly Property Intraday() As Boolean
+    Public ReadOnly Property Intraday() As Boolean Implements IPeriod.Intraday
         Get
             Return IsIntradayPeriodicity(mnPeriodicity)
         End Get
     End Property
-    Public ReadOnly Property TimeBased() As Boolean
+    Public ReadOnly Property TimeBased() As Boolean Implements IPeriod.TimeBased
         Get
             Return IsTimeBased(mnPeriodicity)
         End Get
     End Property
 
-    Public ReadOnly Property Calculated() As Boolean
+    Public ReadOnly Property Calculated() As Boolean Implements IPeriod.Calculated
         Get
             Return IsCalculated(mnPeriodicity)
         End Get
@@ -1110,7 +1116,7 @@ Partial Public Class CPeriod
             mbAnalyzePatterns = bAnalyze
         End Set
     End Property
-    Public Property LastBars() As Integer
+    Public Property LastBars() As Integer Implements IPeriod.NumBarsToLoad
         Get
             Return mnLastBars
         End Get
@@ -1179,14 +1185,14 @@ Partial Public Class CPeriod
         End Get
     End Property
 
-    Public ReadOnly Property Parameters() As String
+    Public ReadOnly Property Parameters() As String Implements IPeriod.Parameters
         Get
             Return msParameters
         End Get
     End Property
 
     ' 'vb60
-    Public Property Description() As String
+    Public Property Description() As String Implements IPeriod.Description
         Get
             ' Formatting throws for a calculated period that has no parameters.
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuRegular)
@@ -1216,7 +1222,7 @@ Partial Public Class CPeriod
             CPeriod.GetTimeframe(sDescription, enuCPeriodDescription.enuNiceCaseTL, mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters)
         End Set
     End Property
-    Public Property DescriptionTL() As String
+    Public Property DescriptionTL() As String Implements IPeriod.DescriptionTL
         Get
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuRegularTL)
         End Get
@@ -1226,7 +1232,7 @@ Partial Public Class CPeriod
     End Property
 
     ' 'vb60
-    Public Property ShortDescription() As String
+    Public Property ShortDescription() As String Implements IPeriod.ShortDescription
         Get
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuShort)
         End Get
@@ -1234,7 +1240,7 @@ Partial Public Class CPeriod
             CPeriod.GetTimeframe(sDescription, enuCPeriodDescription.enuShort, mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters)
         End Set
     End Property
-    Public Property ShortDescriptionTL() As String
+    Public Property ShortDescriptionTL() As String Implements IPeriod.ShortDescriptionTL
         Get
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuShortTL)
         End Get
@@ -1244,7 +1250,7 @@ Partial Public Class CPeriod
     End Property
 
     ' 'vb60
-    Public Property XShortDescription() As String
+    Public Property XShortDescription() As String Implements IPeriod.XShortDescription
         Get
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuXShort)
         End Get
@@ -1253,7 +1259,7 @@ Partial Public Class CPeriod
         End Set
     End Property
 
-    Public Property XShortDescriptionTL() As String
+    Public Property XShortDescriptionTL() As String Implements IPeriod.XShortDescriptionTL
         Get
             Return GetDescription(mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression, msParameters, enuCPeriodDescription.enuXShortTL)
         End Get

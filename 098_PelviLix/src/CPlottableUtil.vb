@@ -203,3 +203,11 @@ Public Class CPlottableUtil
         End If
     End Sub
 End Class
+
+''' <summary>
+''' A plottable's timeframe relative to its chart's (see INSPlottable.Timeframe): tfDaily, 0, is
+''' the chart's own.
+''' </summary>
+Public Enum enuTimeframe
+    tfDaily = 0
+End Enum

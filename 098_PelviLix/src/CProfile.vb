@@ -21,6 +21,17 @@ Public Class CProfile
 
 
 #Region "DECLARATIONS"
+    ' Sections and items of the profile's settings (its CIni), tables of its database, and limits.
+    Private Const PROFILE_SECT_DESC As String = "Description", PROFILE_ITEM_DESC As String = "Description", PROFILE_ITEM_TYPE As String = "Type", PROFILE_ITEM_MODE As String = "Mode"
+    Private Const PROFILE_GLOBAL As String = "Global", PROFILE_SECT_GLOBAL As String = "Global", PROFILE_ITEM_CHARTBOOKPAGE As String = "ChartBookPage"
+    Private Const INI_SECT_TASK_LIST As String = "Task List", PERIODSETTINGS_TABLE As String = "PeriodSettings", PAT_STATS_TABLE As String = "PatStats"
+    Private Const PROFILE_SECT_ETFTRADER As String = "ETF Trader", PROFILE_SECT_GROUPTRADER As String = "Group Trader"
+    Private Const PROFILE_VOTING_ITEM_SORTFIELD As String = "SortField", PROFILE_VOTING_ITEM_TOPCHARTS As String = "TopCharts", PROFILE_VOTING_ITEM_LOOPBACK As String = "LoopBack"
+    Private Const PROFILE_VOTING_ITEM_METHOD As String = "VotingMethod", PROFILE_VOTING_ITEM_PERCENT As String = "Percentage", PROFILE_VOTING_ITEM_ANALYZEALL As String = "AnalyzeAll"
+    Private Const PROFILE_VOTING_ITEM_USENEW As String = "UseNewAndReinforced", PROFILE_VOTING_WEIGHTED As String = "WeightedVoting"
+    Private Const PROFILE_ITEM_PLOTGROUPCHART As String = "PlotGroupChart", PROFILE_ITEM_FASTPLOT As String = "FastPlotting", PROFILE_ITEM_PLOTMAINSYMBOLONLY As String = "PlotMainSymbolOnly", PROFILE_ITEM_RUNSTRATEGIESONGROUPS As String = "RunStrategiesOnGroupSymbols"
+    Private Const MAX_PROFILE_LEN As Integer = 30, MAX_STRATEGY_LEN As Integer = 64, LIMITBARSDAILYDEFAULT As Integer = 1000
+
     ''' <summary>
     ''' Default for date settings read from the ini when the key is missing.
     ''' </summary>
@@ -79,7 +90,7 @@ Public Class CProfile
         moDSSSettings = New CProfileDSSSettings
     End Sub
 
-    Public Property Name() As String
+    Public Property Name() As String Implements IWorld.Name
         Get
             Return msProfileName
         End Get
@@ -288,21 +299,21 @@ Public Class CProfile
         End Set
     End Property
 
-    Public ReadOnly Property ProfileMode() As enuProfileMode
+    Public ReadOnly Property ProfileMode() As enuProfileMode Implements IWorld.ProfileMode
         Get
             Initialize(False)
             Return mnProfileMode
         End Get
     End Property
 
-    Public ReadOnly Property IsEODProfile() As Boolean
+    Public ReadOnly Property IsEODProfile() As Boolean Implements IWorld.IsEODProfile
         Get
             Initialize(False)
             Return mnProfileMode = enuProfileMode.gnENDOFDAY_PROFILE
         End Get
     End Property
 
-    Public ReadOnly Property IsRTProfile() As Boolean
+    Public ReadOnly Property IsRTProfile() As Boolean Implements IWorld.IsRTProfile
         Get
             Initialize(False)
             Return mnProfileMode = enuProfileMode.gnREALTIME_PROFILE
@@ -330,7 +341,7 @@ Public Class CProfile
         End Get
     End Property
 
-    Public ReadOnly Property IsTestProfile() As Boolean
+    Public ReadOnly Property IsTestProfile() As Boolean Implements IWorld.IsTestProfile
         Get
             Initialize(False)
             Return (mnProfileMode = enuProfileMode.gnTEST_PROFILE)
@@ -368,13 +379,13 @@ Public Class CProfile
         End Set
     End Property
 
-    Public ReadOnly Property MinPeriodicity() As enuPeriodicity
+    Public ReadOnly Property MinPeriodicity() As enuPeriodicity Implements IWorld.MinPeriodicity
         Get
             Return mnMinPeriodicity
         End Get
     End Property
 
-    Public ReadOnly Property MinCompression() As Int16
+    Public ReadOnly Property MinCompression() As Int16 Implements IWorld.MinCompression
         Get
             Return mnMinCompression
         End Get
@@ -793,7 +804,7 @@ Public Class CProfile
         Dim dBTEndDate As Date, dFinalDate As Date, tTradePeriodPC As INSTradePeriodPC
 
         'If no tp specified, use smallest interval
-        If oTP Is Nothing Then oTP = goTradePeriodMgr.Item(mnMinPeriodicity, mnMinCompression)
+        If oTP Is Nothing Then oTP = goTradePeriodMgr(mnMinPeriodicity, mnMinCompression)
 
         If nLenFT <> 0 Then
             If oTP.IsValidDate(dMarketDate) Then
@@ -821,7 +832,7 @@ Public Class CProfile
     Public Function NextBTDate(ByVal dPrevBTDate As Date) As Date
         Dim oTP As INSTradePeriodPC, dEndDate As Date, dNextDate As Date
 
-        oTP = goTradePeriodMgr.Item(mnUpdatePeriodicity, mnUpdateCompression)
+        oTP = goTradePeriodMgr(mnUpdatePeriodicity, mnUpdateCompression)
 
         'First make sure starting date is a valid trade date
         If Not oTP.IsValidDate(dPrevBTDate) Then oTP.GetDateBounds(dPrevBTDate, dEndDate)
@@ -952,7 +963,7 @@ Public Class CProfile
     ''' with the same defaults, by PlotGroupChart, FastGroupCharts, PlotMainSymbolOnly and
     ''' RunStrategiesOnGroups, so all of them must change together.
     ''' </summary>
-    Public Sub LoadGroupTraderSettings(bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings)
+    Public Sub LoadGroupTraderSettings(bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings) Implements IWorld.LoadGroupTraderSettings
         Dim sSection As String, sDefSortField As String, bSymbolComponents As Boolean, bDefaultPlotGroupSymbolOnly As Boolean
 
         If bETF Then
@@ -988,7 +999,7 @@ Public Class CProfile
 
     End Sub
 
-    Public Sub SaveGroupTraderSettings(bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings)
+    Public Sub SaveGroupTraderSettings(bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings) Implements IWorld.SaveGroupTraderSettings
         Dim sSection As String
 
         If bETF Then
@@ -1025,7 +1036,7 @@ Public Class CProfile
     ''' NOT_SPECIFIED falls back to the profile minimum periodicity, and a Nothing oTP uses its
     ''' default trade period.
     ''' </summary>
-    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nMinPeriodicity As enuPeriodicity, ByVal nMinCompression As Int16, ByRef tSettings As TypeAnalyzeSettings) As Boolean
+    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nMinPeriodicity As enuPeriodicity, ByVal nMinCompression As Int16, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
         Dim dBTEndDate As Date, bChanged As Boolean = False, dMarketDateNow As Date, sActiveListId As String
 
         If nMinPeriodicity = enuPeriodicity.NOT_SPECIFIED Then
@@ -1076,7 +1087,7 @@ Public Class CProfile
     End Function
 #End Region
 
-    Public Function GetProfileSymbols(ByVal bCurrentListOnly As Boolean, ByRef atSymbols() As tSymbol) As Int32
+    Public Function GetProfileSymbols(ByVal bCurrentListOnly As Boolean, ByRef atSymbols() As tSymbol) As Int32 Implements IWorld.GetProfileSymbols
         Dim oSignalWatch As IOTSignalWatch, nSymbols As Int32
 
         oSignalWatch = CType(CreateObject("NS.CCtrlSignalWatch"), IOTSignalWatch)
@@ -1090,7 +1101,7 @@ Public Class CProfile
 
     End Function
 
-    Public Function GetProfileListSymbols(ByVal sList As String, ByRef atSymbols() As tSymbol) As Int32
+    Public Function GetProfileListSymbols(ByVal sList As String, ByRef atSymbols() As tSymbol) As Int32 Implements IWorld.GetProfileListSymbols
 
         Dim oSignalWatch As IOTSignalWatch, nSymbols As Int32
 
@@ -1104,14 +1115,14 @@ Public Class CProfile
         Return nSymbols
     End Function
 
-    Public Function GetAllSymbols(ByRef atSymbols() As tSymbol) As Int32
+    Public Function GetAllSymbols(ByRef atSymbols() As tSymbol) As Int32 Implements IWorld.GetAllSymbols
         Dim oSignalWatch As IOTSignalWatch, nSymbols As Int32
         oSignalWatch = CType(CreateObject("NS.CCtrlSignalWatch"), IOTSignalWatch)
         oSignalWatch.GetListSymbols(oSignalWatch.FLList, True, atSymbols, nSymbols)
         Return nSymbols
     End Function
 
-    Public Function GetMySymbols(ByRef atSymbols() As tSymbol) As Int32
+    Public Function GetMySymbols(ByRef atSymbols() As tSymbol) As Int32 Implements IWorld.GetMySymbols
         Throw New NotImplementedException("GetMySymbols not implemented in CProfile")
     End Function
 
@@ -1255,7 +1266,7 @@ Public Class CProfile
             If sMsg.Length > 0 Then sMsg = Left$(sMsg, sMsg.Length - 2)
             MsgBox(TL("The total test period is longer than the amount of bars loaded." & vbCrLf & _
                       "The number of bars loaded has been adjusted to match the test period and no more than the max " & nLimitBars & " bars. "), _
-                   MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Not enough data"))
+                   MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Not enough data"))
         End If
 
     End Function
@@ -1328,7 +1339,7 @@ Public Class CProfile
         If Not CPeriod.IsTimeBased(nPeriodicity) OrElse CPeriod.IsCalculated(nPeriodicity) Then Return False
 
         ' Convert Start/End dates to Symbol Dates
-        oTP = goTradePeriodMgr.Item(nPeriodicity, nCompression)
+        oTP = goTradePeriodMgr(nPeriodicity, nCompression)
 
         If tSettings.bFloatingBacktest Then
             dCurrentForming = goGlobals.OT_Now
@@ -1381,13 +1392,13 @@ Public Class CProfile
         Throw New NotImplementedException("CProfile.PCAnalyzed is not implemented")
     End Function
 
-    Public ReadOnly Property NumPCS As Integer
+    Public ReadOnly Property NumPCS As Integer Implements IWorld.NumPCS
         Get
             Throw New NotImplementedException("CProfile.NumPCS is not implemented")
         End Get
     End Property
 
-    Public Sub PCByIndex(ByVal nIndex As Integer, ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short, ByRef bAnalyzeStrategies As Boolean, ByRef bAnalyzePatterns As Boolean)
+    Public Sub PCByIndex(ByVal nIndex As Integer, ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short, ByRef bAnalyzeStrategies As Boolean, ByRef bAnalyzePatterns As Boolean) Implements IWorld.PCByIndex
         Throw New NotImplementedException("CProfile.PCByIndex is not implemented")
     End Sub
 
@@ -1399,7 +1410,7 @@ Public Class CProfile
         Throw New NotImplementedException("CProfile.UpdateWorld is not implemented")
     End Sub
 
-    Public Function FindSymbolEx(ByVal sSymbol As String, ByRef sBaseSymbol As String, ByRef sName As String, ByRef sCountry As String, ByRef sExchange As String, ByRef sGroup As String, ByRef nSymbolType As enuSymbolType) As Boolean
+    Public Function FindSymbolEx(ByVal sSymbol As String, ByRef sBaseSymbol As String, ByRef sName As String, ByRef sCountry As String, ByRef sExchange As String, ByRef sGroup As String, ByRef nSymbolType As enuSymbolType) As Boolean Implements IWorld.FindSymbolEx
         Throw New NotImplementedException("CProfile.FindSymbolEx is not implemented")
     End Function
 
@@ -1700,16 +1711,16 @@ Public Class CProfile
         Dim anBadChars() As Char, sBadChars As String, nIndex As Int32, nChar As Int32
 
         If sProfileName.Length = 0 Then
-            MsgBox(TL("Please enter a profile name."), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Invalid profile name"))
+            MsgBox(TL("Please enter a profile name."), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Invalid profile name"))
             Return False
         ElseIf sProfileName.Length > MAX_PROFILE_LEN Then
-            MsgBox(TL("The profile name is too long. The maximum length is %1 characters.", MAX_PROFILE_LEN), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Invalid profile name"))
+            MsgBox(TL("The profile name is too long. The maximum length is %1 characters.", MAX_PROFILE_LEN), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Invalid profile name"))
             Return False
         ElseIf sProfileName.StartsWith("_") Then
-            MsgBox(TL("Profile you create cannot begine with an '_' character!"), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Invalid profile name"))
+            MsgBox(TL("Profile you create cannot begine with an '_' character!"), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Invalid profile name"))
             Return False
         ElseIf System.IO.File.Exists(modAppUtils.UserAppPath & "\PROFILES\" & sProfileName & ".otp") Then
-            MsgBox(TL("A profile by that name already exists. Please select a different profile name."), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Profile already exists!"))
+            MsgBox(TL("A profile by that name already exists. Please select a different profile name."), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Profile already exists!"))
             Return False
         End If
         'We need to check and display a short list of illegal chars here
@@ -1724,20 +1735,20 @@ Public Class CProfile
                     End If
                 Next nChar
 
-                MsgBox(TL("The profile name cannot contain any of the following characters:\n\t\t%1", sBadChars), MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, TL("Invalid characters in profile!"))
+                MsgBox(TL("The profile name cannot contain any of the following characters:\n\t\t%1", sBadChars), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Invalid characters in profile!"))
                 Return False
             End If
         Next
         Return True
     End Function
 
-    Public ReadOnly Property AnalysisComplete As Boolean
+    Public ReadOnly Property AnalysisComplete As Boolean Implements IWorld.AnalysisComplete
         Get
             Return goOTProcessCallback.AnalysisComplete
         End Get
     End Property
 
-    Public ReadOnly Property AnalysisQueueIsEmpty As Boolean
+    Public ReadOnly Property AnalysisQueueIsEmpty As Boolean Implements IWorld.AnalysisQueueIsEmpty
         Get
             Return goOTProcessCallback.AnalysisQueueIsEmpty
         End Get

@@ -46,7 +46,7 @@ Public Class CScaling
     '
     '
     ''===========================================================================
-    Private Shared Sub ScaleCoordinates(ByRef tFromScale As CallaRo.tScale, ByVal bFromScaleIsLog As Boolean, ByRef tToScale As CallaRo.tScale, ByVal bToScaleIsLog As Boolean, ByVal fFromX As Single, ByVal fFromY As Single, ByRef fToX As Single, ByRef fToY As Single)
+    Friend Shared Sub ScaleCoordinates(ByRef tFromScale As CallaRo.tScale, ByVal bFromScaleIsLog As Boolean, ByRef tToScale As CallaRo.tScale, ByVal bToScaleIsLog As Boolean, ByVal fFromX As Single, ByVal fFromY As Single, ByRef fToX As Single, ByRef fToY As Single)
 
         If bToScaleIsLog Then
             'Scale to logarithmic scale

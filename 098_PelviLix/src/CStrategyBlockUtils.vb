@@ -274,7 +274,7 @@ Public Class CStrategyBlockUtils
         If (oDPFrom.NumRec = 0) OrElse (oDPTo.NumRec = 0) Then Return False
 
         ' Swap from Main->Run
-        nStartRecTo = ConvertRecord(oDPFrom, oDPTo, nStartRec, False, False)
+        nStartRecTo = ConvertRecord(DirectCast(oDPFrom, COTDPBase), DirectCast(oDPTo, COTDPBase), nStartRec, False, False)
         ' A start with no counterpart is pulled to the first record rather than failing.
         If nStartRecTo < 0 Then nStartRecTo = 0
 
@@ -283,7 +283,7 @@ Public Class CStrategyBlockUtils
         nEndRec = nStartRec + nNumRec - 1
 
         ' Swap from Main->Run
-        nEndRecTo = ConvertRecord(oDPFrom, oDPTo, nEndRec, False, False)
+        nEndRecTo = ConvertRecord(DirectCast(oDPFrom, COTDPBase), DirectCast(oDPTo, COTDPBase), nEndRec, False, False)
         If nEndRecTo < 0 Then Return False
 
         nStartRec = nStartRecTo
@@ -711,10 +711,10 @@ Public Class CStrategyBlockUtils
         nCount = oResult.LoadResults(nPeriodicity, nCompression, dDate, sResultsName, tResults)
         If nCount = 0 Then
             ' Loop to get previous result from current result
-            oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference("", oResult.Country, oResult.Exchange, tSettings.nUpdatePeriodicity, tSettings.nUpdateCompression)
+            oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference("", oResult.Country, oResult.Exchange, tSettings.nUpdatePeriodicity, tSettings.nUpdateCompression, Nothing, Nothing)
 
             ' Get TradePeriod for processed symbol 
-            oTradePeriodMain = modUtilityMain.goTradePeriodMgr.GetReference("", oResult.Country, oResult.Exchange, modUtilityMain.goProfile.MinPeriodicity, modUtilityMain.goProfile.MinCompression)
+            oTradePeriodMain = modUtilityMain.goTradePeriodMgr.GetReference("", oResult.Country, oResult.Exchange, modUtilityMain.goProfile.MinPeriodicity, modUtilityMain.goProfile.MinCompression, Nothing, Nothing)
 
             dDateTemp = dDate
             ' The walk stops once the span from the candidate date back to the original dDate,
@@ -829,12 +829,12 @@ Public Class CStrategyBlockUtils
             ' Use trade period for selected period
             oTradePeriodNew = modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, _
                       oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, enuPeriodicity.T_INTRADAY_MINUTE, 1, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
-                      nPriceKey, oDP.Periodicity, True)
+                      nPriceKey, oDP.Periodicity, True, Nothing)
         Else
             ' Use trade period for comressed period - for Synthetic period - use Base instead of period
             oTradePeriodNew = modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, _
                     oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
-                    nPriceKey, oDP.Periodicity, True)
+                    nPriceKey, oDP.Periodicity, True, Nothing)
         End If
         ' Date of lower interval on control DP
         dCompressDate = oTradePeriodNew.MakeTradeDate(dAlignToDate)
@@ -944,12 +944,12 @@ Public Class CStrategyBlockUtils
             ' Use trade period for selected period
             oTradePeriodNew = modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, _
                   oDP.Exchange, CallaRo.enuPeriodicity.T_INTRADAY_MINUTE, 1, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
-                  nPriceKey, oDP.Periodicity, True)
+                  nPriceKey, oDP.Periodicity, True, Nothing)
         Else
             ' Use trade period for comressed period - for Synthetic period - use Base instead of period
             oTradePeriodNew = modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, _
                     oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
-                    nPriceKey, oDP.Periodicity, True)
+                    nPriceKey, oDP.Periodicity, True, Nothing)
         End If
         ' Date of lower interval on control DP
         dCompressDate = oTradePeriodNew.MakeTradeDate(dAlignToDate)

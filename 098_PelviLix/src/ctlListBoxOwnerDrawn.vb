@@ -20,7 +20,7 @@ Partial Public Class ctlListBoxOwnerDrawn
     ''' Each row owns its font, so rows are disposed here as well as removed. BeginUpdate holds off
     ''' repainting until the list is empty.
     ''' </summary>
-    Public Sub Clear()
+    Public Sub Clear() Implements CallaRo.IOTListBoxOwnerDrawn.Clear
         Dim pListBoxOwnerDrawn As CListBoxOwnerDrawn
 
         Me.lstOwnerDrawn.BeginUpdate()
@@ -50,15 +50,15 @@ Partial Public Class ctlListBoxOwnerDrawn
     Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String) Implements CallaRo.IOTListBoxOwnerDrawn.Add
         Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, CType(Me.Font.Clone, Font), Me.ForeColor, New String() {sText1, sText2}))
     End Sub
-    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal oColor As System.Drawing.Color)
+    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal oColor As System.Drawing.Color) Implements CallaRo.IOTListBoxOwnerDrawn.Add
         ' Only the style changes; the family and size come from the control's font. The row owns
         ' the new font.
         Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, New Font(Me.Font, nFontStyle), oColor, New String() {sText1, sText2}))
     End Sub
-    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal fFontSize As Single, ByVal oColor As System.Drawing.Color)
+    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal fFontSize As Single, ByVal oColor As System.Drawing.Color) Implements CallaRo.IOTListBoxOwnerDrawn.Add
         Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, New Font(Me.Font.FontFamily, fFontSize, nFontStyle), CType(oColor, Color), New String() {sText1, sText2}))
     End Sub
-    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal oFont As System.Drawing.Font, ByVal oColor As System.Drawing.Color)
+    Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal oFont As System.Drawing.Font, ByVal oColor As System.Drawing.Color) Implements CallaRo.IOTListBoxOwnerDrawn.Add
         ' The caller keeps ownership of oFont; the row disposes only its clone.
         Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, CType(oFont.Clone, Font), CType(oColor, Color), New String() {sText1, sText2}))
     End Sub

@@ -1,13 +1,12 @@
 Imports CallaRo
 
-<System.Runtime.InteropServices.Guid("2C0D3ECC-DB43-4982-B8FB-8F3FB830F433")> _
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 <Microsoft.VisualBasic.ComClass("2C0D3ECC-DB43-4982-B8FB-8F3FB830F433", "7FD09620-798C-4641-BEDE-ECBDAF68255F", "490D7D47-876E-457C-8595-4717FAA50CF3")> _
 Partial Public Class frmDataPeriodsAdd
     Inherits CallaRo.frmBase
 
     Private mbRT As Boolean
     Private mbStrategyWizard As Boolean
+    Private maoPeriods() As CPeriod
 
     ''' <summary>
     ''' Must run before GetPeriod. It fills the base and parameter combos that GetPeriod and the

@@ -336,7 +336,7 @@ Public Module modDBUtils
 		' Output is MM/dd/yyyy HH:mm:ss with a 24-hour clock, the same fixed layout that
 		' DateStringToUS reads back.
 		Return Format(Month(dDate), "00") & "/" & _
-			   Format(Day(dDate), "00") & "/" & _
+			   Format(DateAndTime.Day(dDate), "00") & "/" & _
 			   Format(Year(dDate), "0000") & " " & _
 			   Format(Hour(dDate), "00") & ":" & _
 			   Format(Minute(dDate), "00") & ":" & _
@@ -374,7 +374,7 @@ Public Module modDBUtils
 	'Used to generate date with US format with FULL time (including milliseconds).
 	Public Function DateFormatToUSFull(ByVal dDate As Date) As String
 		Return Format(Month(dDate), "00") & "/" & _
-			   Format(Day(dDate), "00") & "/" & _
+			   Format(DateAndTime.Day(dDate), "00") & "/" & _
 			   Format(Year(dDate), "0000") & " " & _
 			   Format(Hour(dDate), "00") & ":" & _
 			   Format(Minute(dDate), "00") & ":" & _

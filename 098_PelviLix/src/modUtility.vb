@@ -73,9 +73,10 @@ Public Module modUtility
     ''' Only this assembly can assign these fields. Other code reads them through the accessor
     ''' functions below, which return Nothing until the fields are set.
     ''' </summary>
-    Friend moDBEngine As DAO.DBEngine
+    Friend moDBEngine As New DAO.DBEngine
     Friend moDBResults As DAO.Database
     Friend moDBResultsDSS As DAO.Database
+    Friend moConditionsMgr, moConditionsMgrDSS As CConditionManager
 
     ''' <summary>
     ''' VB date literals are always month/day/year, so this is 1 January 1900 regardless of locale.

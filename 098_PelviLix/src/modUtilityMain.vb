@@ -25,6 +25,12 @@ Public Module modUtilityMain
 
 	Public goTradePeriodMgr As ITradePeriodMgr
 
+	Public goProfile As CProfile
+	Public goProfileIni As CIni
+	Public gbAutoTesting As Boolean
+	Public gbDebug As Boolean
+	Public goTraceSwitch As New TraceSwitch("Trace", "Trace level of the program's logs")
+
 
 	''' <summary>
 	'''  market system running

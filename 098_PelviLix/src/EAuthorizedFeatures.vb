@@ -1,0 +1,94 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' The licensable features by their feature numbers, which a licence class registers and asks
+''' the host to authorize one by one. Numbers missing here are registered by number alone.
+''' </summary>
+Public Enum EAuthorizedFeatures
+    MarketModule = 200
+    DayModule = 201
+    IntradayModule = 202
+    StocksModule = 203
+    DraggingModule = 204
+    PatternsModule = 205
+    TimeBoxes2Module = 206
+    FuturesModule = 207
+    MultiSymbolModule = 208
+    StateBuilderModule = 209
+    ChannelBuilderModule = 210
+    ExpectationModule = 211
+    Sessions = 212
+    EMSXClientModule = 213
+    IndiServerModule = 214
+    PairsModule = 215
+    NSP31 = 217
+    NSP32 = 218
+    NSP33 = 219
+    NSP34 = 220
+    NSP35 = 221
+    NSP41 = 222
+    StrategyWizard = 223
+    HotStrategyFinder = 224
+    ITS = 225
+    ATM3 = 226
+    Seasonality = 227
+    MoneyZone = 228
+    MoneyZone2 = 229
+    OmniFunds = 230
+    TradeEqualizer = 231
+    OptionsModule = 232
+    OptionsModule2 = 233
+    OptionsModule3 = 234
+    OptionsModule4 = 235
+    OptionsModule5 = 236
+    DalrizaInternal = 237
+    PairTrader = 238
+    DynamicTarget = 239
+    ProfitView = 240
+    RTM7 = 241
+    RTX3 = 242
+    Seasonality2 = 243
+    StrategyWizard3 = 244
+    StrategyWizard4 = 245
+    StrategyWizard5 = 246
+    TradeThrottle = 247
+    MVX15 = 248
+    XLS19 = 249
+    ConnorsRSI = 250
+    MarketVision = 251
+    AllIndicators = 252
+    ActiveDays = 259
+    Recurring = 260
+    TradeProcessorClient = 266
+    StrategyBuilder = 268
+    PatternRecognition = 269
+    CPRM3 = 270
+    CPRM4 = 271
+    CPRM5 = 272
+    AdvancedCycleTrader = 273
+    ARM2Stocks = 274
+    ARM2Futures = 275
+    ARM2Funds = 276
+    ARM3Stocks = 277
+    ARM3Futures = 278
+    ARM3Funds = 279
+    ARM4Stocks = 280
+    ARM4Futures = 281
+    ARM4Funds = 282
+    XPress = 283
+    XPS = 284
+    Futures = 285
+    RT = 286
+    PRO = 287
+    GXTrader = 288
+    TradeKing = 289
+    GroupTrader = 290
+    GroupTrader3 = 291
+    GroupTrader4 = 292
+    Brokerage = 293
+    TradeCalculator = 294
+    TradeScope = 295
+    TradeScope2 = 296
+    TradeAdvancedChartTypes = 297
+End Enum

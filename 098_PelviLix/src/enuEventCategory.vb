@@ -1,0 +1,6 @@
+Public Enum enuEventCategory As Short
+   enuSystem
+   enuCommunication
+   enuSecurity
+   enuOther
+End Enum
