@@ -251,10 +251,10 @@ Public Enum enuParamType
     period_value = enuParamTypePeriod
     Periods = enuParamTypePeriod
     pmtBOOLEAN = enuParamTypeBoolean
-    pmtDEPRECATED = enuParamTypeEnum
-    pmtRANGE = enuParamTypeEnum
+    pmtDEPRECATED = enuParamTypeInteger
+    pmtRANGE = enuParamTypeFloat
     pmtSELECT = enuParamTypeEnum
-    pmtSELECT2 = enuParamTypeEnum
+    pmtSELECT2 = enuParamTypePeriod
     pmtSELECT3 = enuParamTypeEnum
     pmtTEXT = enuParamTypeString
     Point = enuParamTypeFloat
