@@ -1019,8 +1019,8 @@ Public Module modUtility
         Return n
     End Function
 
-    ' Thread-safe
-    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time")
+    ' Thread-safe. Windows names the zone "Eastern Standard Time", the tz database "America/New_York".
+    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(If(Environment.OSVersion.Platform = PlatformID.Unix, "America/New_York", "Eastern Standard Time"))
 
     ''' <summary>
     ''' Keys match regardless of case under the current culture, so "abc" and "ABC" share one entry.
@@ -1030,7 +1030,7 @@ Public Module modUtility
     Friend gcolDownloadFailures As New Dictionary(Of String, Date)(StringComparer.CurrentCultureIgnoreCase)
 
     ''' <summary>
-    ''' Uses the Windows zone "Eastern Standard Time", which covers both standard and daylight time,
+    ''' Uses the US Eastern zone, which covers both standard and daylight time,
     ''' so the offset from UTC is five hours in winter and four in summer.
     ''' </summary>
     Public Function EasternTime(ByVal dDate As Date) As Date
