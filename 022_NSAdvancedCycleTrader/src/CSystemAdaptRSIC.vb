@@ -24,7 +24,7 @@ Public Class CSystemAdaptRSIC
         Dim abOptChecked() As Boolean = New Boolean(lPARAMS - 1) {}
         Dim afParamStep() As Single = {1.0!, 2, 5.0!, 60.0!}
         Dim afParamStop() As Single = {100, 100, 40.0!, 95.0!}
-        InitializeSystem()
+        InitializeSystem(enuSystemClass.Oscillator)
         InitializeDescription("Adaptive Relative Strength Index Crossover", "ARSI-C", sDESC)
         InitializeDisplaySettings(lDISPPARAMS, lDISPPARAMCHARTS, alDispColors, aenDispStyles, Nothing)
         InitializeParameters(sParamNames.Length, sParamNames, aenParamTypes, afCurParamValue)
