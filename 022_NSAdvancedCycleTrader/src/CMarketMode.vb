@@ -7,6 +7,31 @@ Imports CallaRo
 Public Class CMarketMode
     Inherits CIndicatorBase
 
+    ''' <summary>
+    ''' Four parameters as Plot and ValidParameters read them (the cycle range 6 to 50 of its
+    ''' sibling ARSI, trend level 0.5, no smoothing) and the four lines Plot draws.
+    ''' </summary>
+    Public Sub New()
+        Dim asParameters() As String = {"Min Periods", "Max Periods", "Trend Level", "Smoothing"}
+        Dim aenuParameterTypes() As enuParamType = {enuParamType.Int, enuParamType.Int, enuParamType.enuParamTypeFloat, enuParamType.Int}
+        Dim afDefaultParams() As Single = {6, 50, 0.5, 0}
+        Dim afOptMin() As Single = {2, 6, 0.1, 0}
+        Dim afOptMax() As Single = {22, 100, 2, 20}
+        Dim afOptStep() As Single = {4, 8, 0.1, 2}
+        Dim abOptMin(3) As Boolean
+        Dim afAutoOptMin() As Single = {2, 3, 0.1, 0}
+        Dim afAutoOptMax() As Single = {100, 100, 5, 50}
+        Dim asOutputNames() As String = {"Market Mode", "Trend Up", "Trend Down", "Zero"}
+        Dim anLineColor() As Color = {Color.Blue, Color.Green, Color.Red, Color.DarkGray}
+
+        InitializeIndicator(enuIndicatorType.Oscillator)
+        InitializeDescription("Market Mode", "MMI", "Trend (at or beyond +1 or -1) or cycle (inside the band) mode of the market.")
+        InitializeDisplaySettings(4, asOutputNames, anLineColor)
+        InitializeParameters(asParameters.Length, asParameters, aenuParameterTypes, afDefaultParams)
+        InitializeParameterDisplaySettings(afAutoOptMin, afAutoOptMax, Nothing, Nothing, Nothing, Nothing)
+        InitializeOptimization(afOptMin, afOptMax, afOptStep, abOptMin)
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         ' The default result is False, so every failing branch only has to set the message.
         ValidParameters = False
