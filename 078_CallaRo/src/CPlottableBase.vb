@@ -484,6 +484,10 @@ Public MustInherit Class CPlottableBase
         msAbbreviation = sAbbreviation
     End Sub
 
+    Public Overridable Sub InitializeDescription(ByVal sName As String, ByVal sShortName As String)
+        InitializeDescription(0, sName, sShortName, "")
+    End Sub
+
     Public Overridable Sub InitializeMenuCategory(ByVal sMenuCategory As String)
         msMenuCategory = sMenuCategory
     End Sub
@@ -567,6 +571,10 @@ Public MustInherit Class CPlottableBase
 
     Public Overridable Sub InitializeDisplaySettings(ByVal nNumLines As Integer, ByVal asLineName() As String, ByVal anLineColorDefault() As Color, ByVal anLineStyleDefault() As enuLineStyle, ByVal anLineWidthDefault() As Short)
         InitializeDisplaySettings(nNumLines, asLineName, anLineColorDefault, anLineStyleDefault, anLineWidthDefault, Nothing)
+    End Sub
+
+    Public Overridable Sub InitializeDisplaySettings(ByVal nNumLines As Integer, ByVal asLineName() As String, ByVal anLineColorDefault() As Color, ByVal anLineStyleDefault() As enuLineStyle)
+        InitializeDisplaySettings(nNumLines, asLineName, anLineColorDefault, anLineStyleDefault, Nothing, Nothing)
     End Sub
 
     Public Overridable Sub InitializeDisplaySettings(ByVal nNumLines As Integer, ByVal asLineName() As String, ByVal anLineColorDefault() As Color)

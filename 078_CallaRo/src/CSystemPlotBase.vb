@@ -19,7 +19,7 @@ Public MustInherit Class CSystemPlotBase
     ''' </summary>
     Public MustOverride Sub PlotFullHistogram(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByVal fLevel As Single, ByRef afValues() As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single) Implements IOTSystemPlot.PlotFullHistogram
 
-    Public MustOverride Sub PlotFullIndicator(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef afValues() As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single) Implements IOTSystemPlot.PlotFullIndicator
+    Public MustOverride Sub PlotFullIndicator(ByVal nStart As Integer, ByVal nEnd As Integer, ByRef ref() As Single, ByVal nColor As Integer, ByVal style As enuLineStyle, ByVal Width As Short, ByRef arrLow() As Single, ByRef arrHigh() As Single) Implements IOTSystemPlot.PlotFullIndicator
 
     Public MustOverride Sub PlotFullLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single) Implements IOTSystemPlot.PlotFullLine
 
@@ -31,7 +31,7 @@ Public MustInherit Class CSystemPlotBase
     ''' PlotFullScaleAuto and PlotFullScaleCustom take only the scale arrays and tick data. They are
     ''' the Full-zone calls that deal with the scale itself rather than with a drawn series.
     ''' </summary>
-    Public MustOverride Sub PlotFullScaleAuto(ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single) Implements IOTSystemPlot.PlotFullScaleAuto
+    Public MustOverride Sub PlotFullScaleAuto(ByRef arrLow() As Single, ByRef arrHigh() As Single) Implements IOTSystemPlot.PlotFullScaleAuto
     Public MustOverride Sub PlotFullScaleCustom(ByVal nNumTicks As Short, ByRef afValues() As Single, ByRef asText() As String, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single, ByVal bDefaultLabels As Boolean, ByVal lScaleColor As Integer) Implements IOTSystemPlot.PlotFullScaleCustom
     ''' <summary>
     ''' This declaration has no Implements clause because it takes CSignalsExBase, while the
