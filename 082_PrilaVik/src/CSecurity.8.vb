@@ -14,14 +14,7 @@ Imports CALMEVIA
 
 Partial Public Class CSecurity
 
-    ''' <summary>
-    ''' The key is passed ByRef so a handler can replace the array itself.
-    ''' </summary>
-    Public Delegate Sub AuthorizeXPressEventHandler(ByRef abKey() As Byte, ByVal oSecurityDescriptor As CSecurityDescriptor)
-
     Private Delegate Sub DelegateSystemsAuthorization(ByVal oLibrary As CallaRo.CLibraryBase, ByVal nLibraryID As Integer, ByVal sSysFile As String)
-
-    Public Delegate Sub UpdateSystemsAuthorizationEventHandler(ByVal nLibraryID As Integer, ByVal sSysFile As String, ByVal sName As String)
 
 End Class
 

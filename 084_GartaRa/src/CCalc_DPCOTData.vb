@@ -203,8 +203,7 @@ Imports CallaRo
         Catch ex As Exception
             ' Errors are logged and swallowed. The arrays may be left partly filled, and mnRecs
             ' may still hold the bar count instead of the trimmed count.
-            gClass.EventLog.WriteEntry("An exception was encountered while trying to Calculate " & Name & ": " & ex.ToString, EventLogEntryType.Error, miPROGRAM_INSTANCE_ID)
-            gClass.ErrorLog.log(gsSTOP_LOG_STRING & "An exception was encountered while trying to Calculate " & Name & ": " & ex.ToString)
+            CallaRo.modOTError.LogError(ex, 0, "An exception was encountered while trying to Calculate " & Name)
         End Try
     End Sub
 

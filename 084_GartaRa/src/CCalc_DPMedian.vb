@@ -125,7 +125,7 @@ Public NotInheritable Class CCalc_DPMedian
     Public Overrides Function ArrayType(ByVal nArrayIndex As Integer) As CCalculationsBase.enumCalculationArrayType
         Select Case nArrayIndex
             Case 0
-                Return mftArrayTypeSingle
+                Return enumCalculationArrayType.CalcArray_Single
             Case Else
                 ' Throws a .NET exception, unlike the other members, which use Err.Raise. Callers
                 ' checking Err.Number will not see it the same way.

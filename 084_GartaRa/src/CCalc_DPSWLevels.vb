@@ -11,7 +11,7 @@ Public NotInheritable Class CCalc_DPSWLevels
     ''' Shared by every instance. It is loaded by the first constructor that finds the database
     ''' file. Until then it stays Nothing, and each new instance tries again.
     ''' </summary>
-    Private Shared moSWLevels As CallaRo.CSWLevels
+    Private Shared moSWLevels As CSWLevels
 
     Private mnRecs As Integer    'Current size of all the arrays.
     Private manUseUpperLvl() As Integer
@@ -29,7 +29,7 @@ Public NotInheritable Class CCalc_DPSWLevels
         sSWLevelsDatabase = PelviLix.modAppUtils.AppPath & "\" & SWLEVELSDATABASE
 
         If moSWLevels Is Nothing And PelviLix.modAppUtils.FileExists(sSWLevelsDatabase) = True Then
-            moSWLevels = New CallaRo.CSWLevels(sSWLevelsDatabase, False, True)
+            moSWLevels = New CSWLevels(sSWLevelsDatabase, False, True)
         End If
 
     End Sub
@@ -372,7 +372,7 @@ Public NotInheritable Class CCalc_DPSWLevels
     ''' </summary>
     Private Shared Sub Calc(ByVal sSymbol As String, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal adDates() As Date, ByRef anUseUpperLvl() As Integer, ByRef afUpperLvl() As Single, ByRef anUseLowerLvl() As Integer, ByRef afLowerLvl() As Single, ByRef nRecs As Integer)
 
-        Dim oSWLevels As CallaRo.CSWLevelData
+        Dim oSWLevels As CSWLevelData
         Dim i As Integer
         Dim j As Integer
 

@@ -10,7 +10,6 @@ Imports CallaRo
 ''' to the user for historical data viewing.
 ''' </summary>
 '''=========================================================================
-<System.Runtime.InteropServices.Guid("30684588-F223-496D-AC96-BA966B8E4D2B")> _
 <ComClass("30684588-F223-496D-AC96-BA966B8E4D2B", _
   "797CB8BB-69E8-435C-A7EA-6417945F9A0B")> _
 Public NotInheritable Class CCalc_DPVolatility

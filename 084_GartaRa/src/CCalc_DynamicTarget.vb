@@ -204,13 +204,10 @@ Public NotInheritable Class CCalc_DynamicTarget
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As tTrendLine)
         Err.Raise(E_NOTIMPL)
     End Sub
-    Public Overrides Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
+    Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
         Get
             Err.Raise(E_NOTIMPL)
         End Get
-        Set(ByVal Value As tTrendLine)
-            Err.Raise(E_NOTIMPL)
-        End Set
     End Property
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CPNFBox, ByRef nNumBoxes As Integer, ByRef afData As Single()())

@@ -8,13 +8,6 @@ Imports PelviLix.Common
 Partial Public Class CIndicatorLib
     Inherits CallaRo.CIndicatorLibBase
 
-    ''' <summary>
-    ''' Marks records that carry no computed value, such as warm-up and offset slots. Readers test
-    ''' for this exact value, so it must stay the same while stored outputs or other routines rely
-    ''' on it.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -3.4028235E+38F
-
     ' **** On Balance Volume Indicator ****
     ' typically 75 points recommended
     ' This routine calculates the On Balance Volume Indicator

@@ -1142,10 +1142,4 @@ Partial Public Class CIndicatorLib
     End Function
 
 
-    ''' <summary>
-    ''' This marks a record with no value. It equals Single.MinValue, which the gap counter's range
-    ''' test excludes.
-    ''' </summary>
-    Const FLT_FLOOR As Single = System.Single.MinValue
-
 End Class

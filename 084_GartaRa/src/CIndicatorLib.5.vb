@@ -11,12 +11,6 @@ Partial Public Class CIndicatorLib
     Inherits CIndicatorLibBase
 
 #Region "Members"
-    ''' <summary>
-    ''' Equals Single.MinValue. Written into leading records that have no value, so they differ from
-    ''' a computed 0.
-    ''' </summary>
-    Const FLT_FLOOR As Single = -3.4028235E+38
-
 #End Region
 
     Public Overrides Function indPercentageVolumeOscillator(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afVolume() As Single, ByVal lPeriod1 As Integer, ByVal lPeriod2 As Integer, ByRef afPercentageVolOsc() As Single) As Boolean

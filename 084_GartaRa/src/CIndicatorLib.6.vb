@@ -8,12 +8,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class CIndicatorLib
     Inherits CIndicatorLibBase
 
-    ''' <summary>
-    ''' Stands for a record with no result, such as a zero range, zero volume or too few bars.
-    ''' Consumers compare against it exactly.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -(2 - 2 ^ -23) * 2 ^ 127               'Smallest float value
-
     'LinearRegressionSlope
     Public Overrides Function indLinearRegressionSlope(ByVal nStartRec As Integer, _
                                     ByVal nNumRec As Integer, _

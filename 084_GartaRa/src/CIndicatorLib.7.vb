@@ -5,12 +5,6 @@ Imports System.Math
 Partial Public Class CIndicatorLib
     Inherits CallaRo.CIndicatorLibBase
 
-    ''' <summary>
-    ''' Marks an element as "no value": GetCloseArrays writes it for bars outside the shared date
-    ''' range, and indRaiseToPower writes it where no real power exists. CleanData turns it back
-    ''' into 0 or into the previous value.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = Single.MinValue
 #Region "CLASS METHODS"
 
 #Region "SEASONALITY"

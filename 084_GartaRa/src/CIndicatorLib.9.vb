@@ -7,11 +7,6 @@ Partial Public Class CIndicatorLib
 #Region "Indicators"
 
 
-    ''' <summary>
-    ''' Single's most negative finite value, used as the no-data marker by the code below.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -3.4028235E+38F
-
     Public Overrides Function indWTPivots(ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByRef afMeasure() As Single, ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByVal fPivotSense As Single, ByRef bSignalOK As Boolean, ByRef afATR() As Single) As Boolean
 
         Dim nNumArrayValues, j As Integer

@@ -108,6 +108,36 @@ Partial Public NotInheritable Class CPointAndFigure
 
 #Region "Private Methods"
   ''' <summary>
+  ''' Draws the chart on a scale of box numbers labelled with box prices (PlotPNFScale): each
+  ''' column spreads over nPNFColWidth bars (PNFWidthAndOffset), and each of its boxes is written
+  ''' as "X" (up column) or "O" (down column) at the column's middle bar. nAlignPriceNdx and
+  ''' nAlignPNFNdx put column nAlignPNFNdx on bar nAlignPriceNdx (both 0: the columns fill the
+  ''' chart); a non-zero nRSDP leaves room for two more boxes above the highest on the last bar.
+  ''' </summary>
+  Private Sub PlotPNF(ByVal nStartRec As Integer, ByVal nNumRec As Integer, ByVal oDP As CNSDPBase, ByVal oPlot As CSystemPlotBase, ByVal nAlignPriceNdx As Integer, ByVal nAlignPNFNdx As Integer, ByVal atColumns() As CPNFColumn, ByVal nNumColumns As Integer, ByVal atBoxes() As CPNFBox, ByVal nNumBoxes As Integer, ByVal afData()() As Single, ByVal nRSDP As Integer)
+    Dim nPNFColWidth As Integer
+    Dim nPNFOffset As Integer
+    Dim anMinMaxBox() As Integer = {Integer.MaxValue, Integer.MinValue}
+    Dim afMin() As Single = Nothing
+    Dim afMax() As Single = Nothing
+    Dim nIndex As Integer
+
+    For nIndex = 0 To nNumColumns - 1
+      anMinMaxBox(0) = Math.Min(anMinMaxBox(0), atColumns(nIndex).anBox(0))
+      anMinMaxBox(1) = Math.Max(anMinMaxBox(1), atColumns(nIndex).anBox(1))
+    Next nIndex
+    PNFWidthAndOffset(nNumColumns, nAlignPriceNdx, nAlignPNFNdx, nNumRec, nPNFColWidth, nPNFOffset)
+    PlotPNFScale(nStartRec, nNumRec, oPlot, atColumns, nNumColumns, anMinMaxBox, afMin, afMax, nPNFColWidth, nPNFOffset, nRSDP <> 0, CCalc_PointAndFigure.ResizeMultiplier(ParameterValue(1), oDP))
+
+    For nIndex = 0 To nNumBoxes - 1
+      With atBoxes(nIndex)
+        oPlot.PlotFullText(nPNFOffset + .nColumn * nPNFColWidth + nPNFColWidth \ 2, .nBox + 0.5F, CStr(IIf(.nDirection = enuDirection.enuUp, "X", "O")), afMin, afMax)
+      End With
+    Next nIndex
+
+  End Sub
+
+  ''' <summary>
   ''' Works out how many bars each column spans and how many leading bars come before the first
   ''' column. In the whole-chart case, 100 bars and 9 columns give width 99\9 = 11 and offset 100
   ''' - 99 = 1.

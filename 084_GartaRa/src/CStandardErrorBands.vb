@@ -105,9 +105,8 @@ Public NotInheritable Class CStandardErrorBands
         afDisplayMax(mnPARAM_DISPLACEMENT) = 300
         anNumDecimals(mnPARAM_DISPLACEMENT) = 0
 
-        ' The omitted arguments are positional optional parameters. Only the decimals and the
-        ' drop-down text lists are supplied.
-        InitializeParameterDisplaySettings(afDisplayDefault, afDisplayMax, , anNumDecimals, , asListText)
+        ' Only the decimals and the drop-down text lists are supplied.
+        InitializeParameterDisplaySettings(afDisplayDefault, afDisplayMax, Nothing, anNumDecimals, Nothing, asListText)
 
         ' setup the optimization start, stop, step, and defaults
         InitializeOptimization(afStart, afStop, afStep, abShouldOptimize)

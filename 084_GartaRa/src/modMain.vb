@@ -3,6 +3,8 @@ Module modMain
     Friend Const PROJECT_NAME_SHORT As String = "Indi"
     Friend Const PROJECT_NAMESPACE As String = "GartaRa"
     Friend Const PROJECT_ASSEMBLY_KEY As String = "C:\Dev\BriviNor\VB60\Dlls\Indicators.snk"
+    ''' <summary>COM's "not implemented" error, raised by the members a calculation does not support.</summary>
+    Friend Const E_NOTIMPL As Integer = &H80004001
 
     ''' <summary>
     ''' One instance shared by the whole assembly, since module fields are shared. It stays
