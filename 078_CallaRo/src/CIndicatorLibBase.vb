@@ -69,10 +69,13 @@ Public MustInherit Class CIndicatorLibBase
       enuNYSE
       enuNASDAQ
       enuAMEX
-      eMB_CBOE = 4
-      eMB_AMEX = enuAMEX
+      ' The eMB_ names are those of an alphabetical numbering (AMEX, CBOE, NASDAQ, NYSE = 0..3),
+      ' as indMarketBreadth's symbol prefixes ("$", "$NY", "$NQ", "$AX") and volatility symbols
+      ' (VIX, VXO, VXN, VXD) for the choices Global, NYSE, NASDAQ, AMEX show.
+      eMB_AMEX = enuGlobal
+      eMB_CBOE = enuNYSE
       eMB_NASDAQ = enuNASDAQ
-      eMB_NYSE = enuNYSE
+      eMB_NYSE = enuAMEX
       NYSE = enuNYSE
    End Enum
 
