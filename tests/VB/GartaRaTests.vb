@@ -1,0 +1,182 @@
+Imports System.IO
+Imports CallaRo
+Imports GartaRa
+Imports Xunit
+
+' 084_GartaRa: the indicator engine (CIndicatorLib, partly through libOSIndi.so), a market-breadth
+' indicator and a calculation object, on bars made here; values worked out by hand.
+Public Class GartaRaTests
+
+    Private Const FLT_FLOOR As Single = -3.402823466E+38
+    Private ReadOnly moLib As New CIndicatorLib
+    ' Five bars: true ranges 2, 2, 2, 2, 3
+    Private ReadOnly mafHigh() As Single = {10, 11, 12, 11, 13}
+    Private ReadOnly mafLow() As Single = {8, 9, 10, 9, 10}
+    Private ReadOnly mafClose() As Single = {9, 10, 11, 10, 13}
+
+    Private Shared Sub AssertValues(ByVal afExpected() As Single, ByVal afActual() As Single)
+        Assert.Equal(afExpected.Length, afActual.Length)
+        For n As Integer = 0 To afExpected.Length - 1
+            Assert.Equal(afExpected(n), afActual(n), 3)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SimpleAndExponentialMovingAverages()
+        Dim afSMA() As Single = Nothing, afEMA() As Single = Nothing
+        Assert.True(moLib.indSimpleMovAvg(0, 5, mafClose, 3, afSMA))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 10, 31 / 3.0F, 34 / 3.0F}, afSMA)
+        ' k = 2 / (3 + 1) = 0.5 from the first close: 9, 9.5, 10.25, 10.125, 11.5625
+        Assert.True(moLib.indExpMovAvg(0, 5, mafClose, 3, afEMA))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 10.25, 10.125, 11.5625}, afEMA)
+    End Sub
+
+    <Fact>
+    Public Sub RelativeStrengthIndexSmoothsGainsAndLossesTheWilderWay()
+        ' Changes +1 +1 -1 +2 -1; over 3: gain 2/3, loss 1/3 -> 66.67; then gain 10/9, loss 2/9
+        ' -> 83.33; then gain 20/27, loss 13/27 -> 60.61
+        Dim afRSI() As Single = Nothing
+        Assert.True(moLib.indRelStrengthIndex(0, 6, New Single() {10, 11, 12, 11, 13, 12}, 3, afRSI))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 200 / 3.0F, 250 / 3.0F, 2000 / 33.0F}, afRSI)
+    End Sub
+
+    <Fact>
+    Public Sub MACDIsTheFastLessTheSlowExponentialAverage()
+        ' EMA(2) = 1, 5/3, 29/9, 173/27; EMA(3) = 1, 3/2, 11/4, 43/8
+        Dim afMACD() As Single = Nothing
+        Assert.True(moLib.indMACD(0, 4, New Single() {1, 2, 4, 8}, 2, 3, afMACD))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 29 / 9.0F - 11 / 4.0F, 173 / 27.0F - 43 / 8.0F}, afMACD)
+    End Sub
+
+    <Fact>
+    Public Sub BollingerBandsLieTwoDeviationsAroundTheAverage()
+        ' Windows {1,2,3}, {2,3,4}, {3,4,6}: means 2, 3, 13/3; deviations sqrt(2/3), sqrt(2/3), sqrt(14/9)
+        Dim afUpper() As Single = Nothing, afDev() As Single = Nothing, afMid() As Single = Nothing, afLower() As Single = Nothing
+        Assert.True(moLib.indBollingerBands(0, 5, New Single() {1, 2, 3, 4, 6}, 3, 2, afUpper, afDev, afMid, afLower))
+        Dim fDev As Single = CSng(Math.Sqrt(2 / 3)), fDev4 As Single = CSng(Math.Sqrt(14 / 9))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 2, 3, 13 / 3.0F}, afMid)
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 2 + 2 * fDev, 3 + 2 * fDev, 13 / 3.0F + 2 * fDev4}, afUpper)
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 2 - 2 * fDev, 3 - 2 * fDev, 13 / 3.0F - 2 * fDev4}, afLower)
+    End Sub
+
+    <Fact>
+    Public Sub WildersVolatilitySmoothsTheTrueRange()
+        ' Seed: mean of the first 3 true ranges = 2; then (2 * 2 + 2) / 3 = 2, (2 * 2 + 3) / 3 = 7/3
+        Dim afWVI() As Single = Nothing
+        Assert.True(moLib.indWildersVolatility(0, 5, mafHigh, mafLow, mafClose, 3, afWVI))
+        AssertValues({0, 0, 2, 2, 7 / 3.0F}, afWVI)
+    End Sub
+
+    <Fact>
+    Public Sub StochasticsThroughTheNativeLibrary()
+        ' Raw %K over 3 bars: 75, 100/3, 100; %K slowed over 2: 325/6, 200/3; %D over 2: 725/12
+        Dim afK() As Single = Nothing, afD() As Single = Nothing
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(CIndicatorLib).Assembly.Location), "libOSIndi.so")))
+        Assert.True(moLib.indStochastic(0, 5, mafHigh, mafLow, mafClose, 3, 2, 2, afK, afD))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 325 / 6.0F, 200 / 3.0F}, afK)
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 725 / 12.0F}, afD)
+    End Sub
+
+    <Fact>
+    Public Sub ZigZagConfirmsEachTurnByTheNextOne()
+        ' Highs climb to bar 4, fall to bar 8, climb to bar 12 and fall; lows lie 1 below. With a
+        ' strength of 2 bars, the peak at 4 stands once the valley at 8 has two higher lows after
+        ' it (bar 10), and the valley at 8 once the peak at 12 has two lower highs (bar 14).
+        Dim afHigh() As Single = {2, 3, 4, 5, 6, 5, 4, 3, 2, 3, 4, 5, 6, 5, 4}
+        Dim afLow(14) As Single, anPeaks() As Integer = Nothing, anValleys() As Integer = Nothing
+        For n As Integer = 0 To 14
+            afLow(n) = afHigh(n) - 1
+        Next
+        Assert.True(moLib.indZigZag(0, 15, afHigh, afLow, 2, anPeaks, anValleys))
+        Assert.Equal({-1, -1, -1, -1, -1, -1, -1, -1, -1, -1, 4, 4, 4, 4, 4}, anPeaks)
+        Assert.Equal({-1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, 8}, anValleys)
+    End Sub
+
+    ' The data manager hands out one breadth series for whatever symbol is asked, and keeps the name
+    Private Class CBreadthData
+        Implements IOTDPMgr
+        Public sAsked As String
+        Public Function GetDPExEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean, ByVal bKeepReference As Boolean) As IOTDP Implements IOTDPMgr.GetDPExEx
+            sAsked = sSymbol
+            Dim oDP As CDP = CallaRoTests.MakeDP(5)
+            oDP.SetPriceArr(5, New Single(4) {}, New Single(4) {}, New Single(4) {}, New Single() {100, 150, 120, 90, 200}, New Single(4) {}, oDP.ArrDate, Nothing)
+            Return oDP
+        End Function
+        Public Function GetDPEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean) As IOTDP Implements IOTDPMgr.GetDPEx
+            Return GetDPExEx(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, nPeriodicity, nCompression, bUselDP, False)
+        End Function
+        Public Function GetDataReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean, ByRef oRTData As IOTRTData) As IOTDP Implements IOTDPMgr.GetDataReference
+            Return Nothing
+        End Function
+        Public Sub FreeDataReference(ByVal oRTData As IOTRTData) Implements IOTDPMgr.FreeDataReference
+        End Sub
+        Public Function GetTradePeriod(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements IOTDPMgr.GetTradePeriod
+            Return Nothing
+        End Function
+        Public Sub GetConfirmingSymbolOT(ByVal nType As enuDPConfirmation, ByVal sDPSymbol As String, ByVal sDPCountry As String, ByVal sDPExchange As String, ByVal nDPSymbolType As enuSymbolType, ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String, ByRef nSymbolType As enuSymbolType) Implements IOTDPMgr.GetConfirmingSymbolOT
+        End Sub
+        Public Function GetSymbolObject(ByVal oDP As IOTDP) As LandeBex Implements IOTDPMgr.GetSymbolObject
+            Return Nothing
+        End Function
+        Public Function CreateDP(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oTimeframe As IPeriod) As IOTDP Implements IOTDPMgr.CreateDP
+            Return Nothing
+        End Function
+        Public Function ResolveSymbol(ByRef tSymbolToResolve As tSymbol, ByRef tRefSymbol As tSymbol, ByRef tSymbolResolved As tSymbol) As Boolean Implements IOTDPMgr.ResolveSymbol
+            Return False
+        End Function
+        Public Function InList(ByVal sList As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements IOTDPMgr.InList
+            Return False
+        End Function
+        Public Function GetFundamentalsSingle(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Single() Implements IOTDPMgr.GetFundamentalsSingle
+            Return Nothing
+        End Function
+        Public Function GetFundamentalsDate(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Date() Implements IOTDPMgr.GetFundamentalsDate
+            Return Nothing
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub MarketBreadthReadsTheSeriesOfTheChosenExchange()
+        Dim oData As New CBreadthData, oDP As CDP = CallaRoTests.MakeDP(5)
+        oDP.Initialize("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, Nothing, Nothing, oData, Nothing, Nothing, False)
+        Dim oAD As New CMarketBreadthAD, afLong() As Single = Nothing, afShort() As Single = Nothing
+        oAD.ParameterValue(0) = 1 ' Exchange: NYSE
+        Assert.True(oAD.GetEntryFilterData(oDP, moLib, afLong, afShort, False))
+        Assert.Equal("$NYAD.N", oData.sAsked)
+        AssertValues({100, 150, 120, 90, 200}, afLong)
+        oAD.ParameterValue(0) = 2 ' NASDAQ
+        Assert.True(oAD.GetEntryFilterData(oDP, moLib, afLong, afShort, False))
+        Assert.Equal("$NQAD.N", oData.sAsked)
+    End Sub
+
+    <Fact>
+    Public Sub DataProfileMakesTheMovingAverageCalculation()
+        Dim oDP As CDP = CallaRoTests.MakeDP(5)
+        Dim oCalc As CCalculationsBase = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, enuTerm.Bars, New Single() {3, enuPrice.enuHigh})
+        Assert.IsType(Of CCalc_SimpleMovAvg)(oCalc)
+        ' Highs 10 .. 14 averaged over 3
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 11, 12, 13}, oCalc.ArraySingleData(0))
+    End Sub
+
+    <Fact>
+    Public Sub TooFewBarsForThePeriodFail()
+        Dim afOut() As Single = Nothing, afD() As Single = Nothing
+        Assert.False(moLib.indSimpleMovAvg(0, 5, mafClose, 6, afOut))
+        Assert.False(moLib.indExpMovAvg(0, 5, mafClose, 5, afOut))
+        Assert.False(moLib.indRelStrengthIndex(0, 5, mafClose, 5, afOut))
+        Assert.False(moLib.indBollingerBands(0, 5, mafClose, 5, 2, afOut, afOut, afOut, afOut))
+        Assert.False(moLib.indWildersVolatility(0, 5, mafHigh, mafLow, mafClose, 5, afOut))
+        Assert.False(moLib.indStochastic(0, 5, mafHigh, mafLow, mafClose, 5, 2, 2, afOut, afD))
+    End Sub
+
+    <Fact>
+    Public Sub NoLicenceIsGrantedSoTheLicensedRoutineRefuses()
+        ' The platform's licence service is not there: nothing answers the Authorize events
+        Dim afTSI() As Single = Nothing
+        Assert.Equal(0, moLib.CustomerNumber)
+        moLib.Initialize()
+        Assert.False(moLib.indTSA(CallaRoTests.MakeDP(5), mafClose, 0, 4, 0, True, 5, 0, 0, 0, afTSI))
+        Assert.Null(afTSI)
+    End Sub
+
+End Class
