@@ -86,6 +86,8 @@ Public Class CCustomDataCache
     enuFieldBidTime = 8388608 'To use in RTData  NSLivecontrol
     enuFieldAskTime = 16777216 'To use in RTData  NSLivecontrol
     enuFieldAll = 2147483647
+    Close = enuFieldClose
+    futClosePrice = enuFieldClose
   End Enum
 
   ''' <summary>
