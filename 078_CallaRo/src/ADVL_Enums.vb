@@ -1138,7 +1138,7 @@ Public Enum enuSignals
     SIGNAL_SHORT_OPEN = enuSignalsShort
     SignalsOnly = enuSignalsLong Or enuSignalsShort Or enuSignalsExit
     sigSell = enuSignalsShort
-    Sold = enuSignalsExit
+    Sold = enuSignalsShort
     STRongBUY = enuSignalsLong
     STRongSELL = enuSignalsShort
     TrendLong = enuSignalsLong
