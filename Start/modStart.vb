@@ -95,7 +95,9 @@ Public Module modStart
                 End If
             Next
             For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
+                Dim oObject As Object = CreateObject(sProgID)
+                If TypeOf oObject Is CStrategyBlockBase Then oOut.WriteLine("  Block {0} ""{1}""", sProgID, oObject.Name())
+                Dim oPlottable As CPlottableBase = TryCast(oObject, CPlottableBase)
                 If oPlottable Is Nothing Then Continue For
                 oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), sProgID, oPlottable.ShortName, oPlottable.Name)
                 For n As Integer = 0 To oPlottable.NumParameters - 1
@@ -110,7 +112,6 @@ Public Module modStart
         If TypeOf oPlottable Is CIndicatorBase Then Return "Indicator"
         If TypeOf oPlottable Is CStopBase Then Return "Stop"
         If TypeOf oPlottable Is CPatternBase Then Return "Pattern"
-        If TypeOf oPlottable Is CStrategyBlockBase Then Return "Block"
         Return oPlottable.GetType().BaseType.Name
     End Function
 
@@ -136,14 +137,14 @@ Public Module modStart
         Next
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
-        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuPCDChartZonePrice)
+        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
             Dim oSignals As New PelviLix.CSignals
             CType(oPlottable, IOTSystem).CreateSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators)
             For n As Integer = 0 To oSignals.NumberOfSignals - 1
                 Dim nRec As Integer = oSignals.ArrRecordNumbers(n)
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), oSignals.ArrSignals(n).ToString())
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), SignalName(oSignals.ArrSignals(n)))
             Next
         ElseIf TypeOf oPlottable Is CIndicatorBase Then
             CType(oPlottable, CIndicatorBase).Plot(oDP, oIndicators, oPlot, Nothing)
@@ -166,6 +167,14 @@ Public Module modStart
             Throw New ArgumentException("'" & sProgID & "' is a " & Kind(oPlottable) & ": run takes systems, indicators, stops and patterns")
         End If
     End Sub
+
+    ' The signal's own name (its first member; the later ones are other names for the same value)
+    Private Function SignalName(ByVal nSignal As enuSignals) As String
+        For Each oField As Reflection.FieldInfo In GetType(enuSignals).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If CType(oField.GetValue(Nothing), enuSignals) = nSignal Then Return oField.Name.Replace("enuSignals", "")
+        Next
+        Return nSignal.ToString()
+    End Function
 
     Private Sub PrintPlot(ByVal oPlot As ChartPlot.CChartPlot, ByVal oDP As CDP, ByVal oOut As TextWriter)
         For Each oLine As ChartPlot.CChartPlot.CLine In oPlot.Lines

@@ -174,9 +174,9 @@ Public Class CSystemMFIX
 
         'Create signals
         Dim lRec As Integer
-        ' The first bar checked is lStartRec + lPeriod - 1. For example, start 0 and period 6 give
-        ' bar 5.
-        For lRec = lStartRec + lPeriod - 1 To lEndRec
+        ' The first bar checked is the first money flow index, lStartRec + lPeriod. For example,
+        ' start 0 and period 6 give bar 6.
+        For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
             If sinMoneyFlowIndex(lRec) <= singleLowLevel Then

@@ -158,8 +158,9 @@ Public Class CSystemPRCX
 
         'Create signals
         Dim lRec As Integer
-        ' Signals start at lStartRec + lPeriod - 1. For example, start 0 and period 4 give bar 3.
-        For lRec = lStartRec + lPeriod - 1 To lEndRec
+        ' Signals start at the first rate of change, lStartRec + lPeriod. For example, start 0 and
+        ' period 4 give bar 4.
+        For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
             If sinIndicator(lRec) <= singleLowLevel Then

@@ -11,12 +11,46 @@ Imports CallaRo
 Public Class CSystemSTOX
     Inherits CSystemBase
 
+#Region " Public Methods "
+
+    Public Sub New()
+
+        Const FULL_DESCRIPTION As String = "X-Suite Stochastic System"
+        Dim sDescription As String = "X-Suite STO-X system"
+        Dim drcColors As Color() = New Color() {Drawing.Color.DarkGreen}
+        Dim enuaLineStyles(0) As enuLineStyle
+        Dim sarParamDescriptions As String() = {"K Periods", "D Periods", "Low Level", "High Level"}
+        Dim enuaParamTypes As enuParamType() = {enuParamType.Period, enuParamType.Period, enuParamType.None, enuParamType.None}
+        Dim singlearDefaultParams() As Single = {14, 3, 20, 80}
+        Dim singlearMinParams() As Single = {2, 2, 0, 0}
+        Dim singlearMaxParams() As Single = {21, 9, 100, 100}
+        Dim singlearIncrementParams() As Single = {4, 1, 10, 10}
+        Dim bararOptimizeParams(3) As Boolean
+        Dim singlearMinParamValue() As Single = {2, 2, 0, 0}
+        Dim singlearMaxParamValue() As Single = {100, 100, 100, 100}
+
+        MyBase.InitializeSystem(enuSystemClass.Standard)
+
+        MyBase.InitializeDescription(FULL_DESCRIPTION, "STO-X", sDescription)
+
+        MyBase.InitializeDisplaySettings(1, Nothing, drcColors, enuaLineStyles, Nothing)
+
+        MyBase.InitializeParameters(4, sarParamDescriptions, enuaParamTypes, singlearDefaultParams)
+
+        MyBase.InitializeParameterDisplaySettings(singlearMinParamValue, singlearMaxParamValue, Nothing, Nothing, Nothing, Nothing)
+
+        MyBase.InitializeOptimization(singlearMinParams, singlearMaxParams, singlearIncrementParams, bararOptimizeParams)
+
+    End Sub
+
+#End Region
+
 #Region " CSystemBase Members "
 
 #Region " Public Properties "
 
     ''' <summary>
-    ''' No constructor is shown here. RunSignals reads parameters 0 to 3 as K period, D period, low
+    ''' RunSignals reads parameters 0 to 3 as K period, D period, low
     ''' level and high level.
     ''' </summary>
     Public Overrides ReadOnly Property AdvisorText() As String
@@ -119,7 +153,7 @@ Public Class CSystemSTOX
         Dim sinPctD() As Single
         ' Both %K and %D are computed from record 0 with simple moving average smoothing. Only %D
         ' drives signals and the plot.
-        If Not oIndicators.indStochastic(0, lStartRec + lRecRange, sinArHigh, sinArLow, sinArClose, lKPeriod, lDPeriod, enuPriceMAType.SimpleMA, sinPctK, sinPctD) Then
+        If Not oIndicators.indStochastic(0, lStartRec + lRecRange, sinArHigh, sinArLow, sinArClose, lKPeriod, lDPeriod, lDPeriod, sinPctK, sinPctD) Then
             'False is returned only when no data is provided or parameters are invalid - 
             'we already validated all this, so we do not handle this situation here.
             Exit Sub
@@ -132,8 +166,8 @@ Public Class CSystemSTOX
 
         'Create signals
         Dim lRec As Integer
-        ' Starts after the longer period. For example, start 0 with K 14 and D 3 gives bar 13.
-        For lRec = lStartRec + Math.Max(lKPeriod, lDPeriod) - 1 To lEndRec
+        ' Starts at the first slow %D. For example, start 0 with K 14 and D 3 gives bar 17.
+        For lRec = lStartRec + lKPeriod + 2 * lDPeriod - 3 To lEndRec
 
             'Store values to be plotted
             If sinPctD(lRec) <= singleLowLevel Then

@@ -11,12 +11,46 @@ Imports CallaRo
 Public Class CSystemULTX
     Inherits CSystemBase
 
+#Region " Public Methods "
+
+    Public Sub New()
+
+        Const FULL_DESCRIPTION As String = "X-Suite Ultimate Oscillator System"
+        Dim sDescription As String = "X-Suite ULT-X system"
+        Dim drcColors As Color() = New Color() {Drawing.Color.DarkRed}
+        Dim enuaLineStyles(0) As enuLineStyle
+        Dim sarParamDescriptions As String() = {"Periods 1", "Periods 2", "Periods 3", "Low Level", "High Level"}
+        Dim enuaParamTypes As enuParamType() = {enuParamType.Period, enuParamType.Period, enuParamType.Period, enuParamType.None, enuParamType.None}
+        Dim singlearDefaultParams() As Single = {7, 14, 28, 30, 70}
+        Dim singlearMinParams() As Single = {2, 2, 2, 0, 0}
+        Dim singlearMaxParams() As Single = {14, 28, 56, 100, 100}
+        Dim singlearIncrementParams() As Single = {2, 4, 8, 10, 10}
+        Dim bararOptimizeParams(4) As Boolean
+        Dim singlearMinParamValue() As Single = {2, 2, 2, 0, 0}
+        Dim singlearMaxParamValue() As Single = {100, 100, 100, 100, 100}
+
+        MyBase.InitializeSystem(enuSystemClass.Standard)
+
+        MyBase.InitializeDescription(FULL_DESCRIPTION, "ULT-X", sDescription)
+
+        MyBase.InitializeDisplaySettings(1, Nothing, drcColors, enuaLineStyles, Nothing)
+
+        MyBase.InitializeParameters(5, sarParamDescriptions, enuaParamTypes, singlearDefaultParams)
+
+        MyBase.InitializeParameterDisplaySettings(singlearMinParamValue, singlearMaxParamValue, Nothing, Nothing, Nothing, Nothing)
+
+        MyBase.InitializeOptimization(singlearMinParams, singlearMaxParams, singlearIncrementParams, bararOptimizeParams)
+
+    End Sub
+
+#End Region
+
 #Region " CSystemBase Members "
 
 #Region " Public Properties "
 
     ''' <summary>
-    ''' No constructor is shown here. RunSignals reads parameters 0 to 4 as three periods, then the
+    ''' RunSignals reads parameters 0 to 4 as three periods, then the
     ''' low and high levels.
     ''' </summary>
     Public Overrides ReadOnly Property AdvisorText() As String
