@@ -562,7 +562,7 @@ Public Class CSpectrumIndicator
                 ' floating-point division, so with min 6, max 20 and 100 lines, row 1 is period
                 ' 6.14 and row 50 is period 13. The same expression appears for fMaxPeriod below
                 ' and for fLine in CreatePlot, and all three must stay in step.
-                dAngleSpeed = 2 / (oParam.mnMinPeriod + nRow * (oParam.mnMaxPeriod - oParam.mnMinPeriod) / oParam.mnLines)
+                dAngleSpeed = 1 / (oParam.mnMinPeriod + nRow * (oParam.mnMaxPeriod - oParam.mnMinPeriod) / oParam.mnLines)
                 For nParam = 1 To oParam.mnParamCount - 1
                     dSumReal += adParameters(nParam - 1) * System.Math.Cos(6.28 * dAngleSpeed * nParam)
                     dSumImaginary += adParameters(nParam - 1) * System.Math.Sin(6.28 * dAngleSpeed * nParam)
