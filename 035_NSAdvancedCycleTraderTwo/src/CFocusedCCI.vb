@@ -49,7 +49,7 @@ Public NotInheritable Class CFocusedCCI
             ' Computes over every bar from 0. When the library returns False, with fewer than 7
             ' bars or rejected limits, nothing is drawn.
             If oData.indFocusedCCI(0, .NumRec, mafParamValue(0), mafParamValue(1), .ArrHigh, .ArrLow, .ArrClose, afCCI) Then
-                oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afCCI, manLineColor(0), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afCCI, manLineColor(0), manLineStyle(0), manLineWidth(0), afCCI, afCCI)
                 afScale(0) = 100
                 afScale(1) = 0
                 afScale(2) = -100
@@ -57,7 +57,7 @@ Public NotInheritable Class CFocusedCCI
                 asScaleStrings(0) = "100"
                 asScaleStrings(1) = "0"
                 asScaleStrings(2) = "-100"
-                oPlot.PlotFullScaleCustom(3, afScale, asScaleStrings)
+                oPlot.PlotFullScaleCustom(3, afScale, asScaleStrings, afCCI, afCCI, False, oPlot.Palette(enuPCDPalette.RSI))
             End If
         End With
 

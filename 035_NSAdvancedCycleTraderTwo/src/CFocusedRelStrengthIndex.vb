@@ -62,7 +62,7 @@ Public NotInheritable Class CFocusedRelStrengthIndex
                 Next
                 afHiLineData = oIndicators.indMaxArray(0, .NumRec, afHiLineData, afFRSI)
                 oPlot.PlotFullIndicator(0, .NumRec - 1, afFRSI, manLineColor(0), manLineStyle(0), manLineWidth(0), afHiLine, afHiLineData)
-                oPlot.PlotFullScaleCustom(3, Scales, ScalesText, afHiLine, afHiLineData)
+                oPlot.PlotFullScaleCustom(3, Scales, ScalesText, afHiLine, afHiLineData, False, oPlot.Palette(enuPCDPalette.RSI))
             End If
         End With
 
