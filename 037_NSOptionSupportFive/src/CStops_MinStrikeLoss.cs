@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using CallaRo;
-using CallaRo.INorriVo;
+using static CallaRo.INorriVo;
 
 namespace NSOptionSupportFive
 {
