@@ -13,7 +13,7 @@ Public Class CTheoreticalCall
         Dim sLineDescriptions As [String]() = New [String]() {"Theoretical Call"}
         Dim acLineColors As Color() = New Color() {Color.Silver}
         Dim aeLineStyles As CallaRo.enuLineStyle() = New CallaRo.enuLineStyle(0) {}   'initialized to enuLineStyle.kStyleSolid(0)
-        Dim afLineWidths As [Short]() = New [Short]() {1}
+        Dim afLineWidths As Short() = New Short() {1}
         Dim asParameterNames As [String]() = New [String]() {"Days to Expiration"}
         Dim aeParameterTypes As CallaRo.enuParamType() = New CallaRo.enuParamType() {CallaRo.enuParamType.kTypeDaysToExpiration}
         Dim afParameterDefaultVals As [Single]() = New [Single]() {10F}
