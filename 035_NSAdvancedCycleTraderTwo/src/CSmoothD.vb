@@ -7,6 +7,29 @@ Imports CallaRo
 Public NotInheritable Class CSmoothD
 	Inherits CIndicatorBase
 
+	''' <summary>
+	''' Constructor: Short, Long and Trigger Periods, the two OptiSmooth lengths and the trigger's
+	''' (10, 30 and 5 as the system's warm-up counts them); two lines, SmoothD and its trigger.
+	''' </summary>
+	Public Sub New()
+		Dim asParamNames() As String = {"Short Periods", "Long Periods", "Trigger Periods"}
+		Dim aenuParamTypes() As enuParamType = {enuParamType.Integer, enuParamType.Integer, enuParamType.Integer}
+		Dim afDefaultValues() As Single = {10, 30, 5}
+		Dim afMinValues() As Single = {2, 6, 2}
+		Dim afMaxValues() As Single = {22, 100, 20}
+		Dim afStepValues() As Single = {4, 8, 3}
+		Dim abOptimize() As Boolean = {False, False, False}
+		Dim LineNames() As String = {"SmoothD", "Trigger"}
+		Dim Colors() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.DarkOrange}
+
+		InitializeIndicator(enuIndicatorType.Indicator)
+		InitializeDescription("SmoothD", "SmoothD", "SmoothD")
+		InitializeDisplaySettings(2, LineNames, Colors)
+		InitializeParameters(asParamNames.Length, asParamNames, aenuParamTypes, afDefaultValues)
+		InitializeParameterDisplaySettings(New Single() {2, 3, 2}, New Single() {100, 100, 50})
+		InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)
+	End Sub
+
 
 	''' <summary>
 	''' plot SmoothD

@@ -11,6 +11,30 @@ Public Class CSystemSmoothD
 	Inherits CSystemBase
 
 	''' <summary>
+	''' Constructor
+	''' </summary>
+	Public Sub New()
+		Const sDescription As String = "This system buys when SmoothD crosses above its trigger line and sells when it crosses below.  " &
+			"The periods of SmoothD and its trigger can be optimized."
+		Dim aoLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.DarkOrange}
+		Dim asDisplayBands() As String = {"Short Periods", "Long Periods", "Trigger Periods"}
+		Dim aeDisplayType() As enuParamType = {enuParamType.TypeWholeNumber, enuParamType.TypeWholeNumber, enuParamType.TypeWholeNumber}
+		Dim afMinParamValue() As Single = {10, 30, 5}
+		Dim afMinOptValue() As Single = {2, 6, 2}
+		Dim afMaxOptValue() As Single = {22, 100, 20}
+		Dim afStepOptValue() As Single = {4, 8, 3}
+		Dim abMaximizeOptimization() As Boolean = {False, False, False}
+		Dim aiDisplayStyle(1) As enuLineStyle
+
+		Call InitializeSystem(enuSystemClass.Directional)
+		Call InitializeDescription("SmoothD System", "SmoothD", sDescription)
+		Call InitializeDisplaySettings(2, Nothing, aoLineColor, aiDisplayStyle, Nothing)
+		Call InitializeParameters(asDisplayBands.Length, asDisplayBands, aeDisplayType, afMinParamValue)
+		Call InitializeParameterDisplaySettings(New Single() {1, 2, 1}, New Single() {100, 100, 50}, Nothing, Nothing, Nothing, Nothing)
+		Call InitializeOptimization(afMinOptValue, afMaxOptValue, afStepOptValue, abMaximizeOptimization)
+	End Sub
+
+	''' <summary>
 	''' text for the advisor
 	''' </summary>
 	Public Overrides ReadOnly Property AdvisorText() As String
