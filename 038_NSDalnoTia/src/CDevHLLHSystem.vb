@@ -11,6 +11,31 @@ Imports CallaRo
 Public Class CDevHLLHSystem
     Inherits CallaRo.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        ' Five parameters, read by ValidParameters and bPivotBars in this order: Sensitivity and
+        ' ATR Periods of the WT pivots, Anchor (nonzero: the new pivot must pass the last two),
+        ' Lookback (bars within which the earlier pivot must lie) and Hump (the high-to-low gap in
+        ' multiples of Wilder's volatility).
+        Dim asParamNames() As String = {"Sensitivity", "ATR Periods", "Anchor", "Lookback", "Hump"}
+        Dim anParamTypes() As enuParamType = {enuParamType.SingleValue, enuParamType.Integer, enuParamType.GreaterThanOrEqualToZero, enuParamType.Integer, enuParamType.GreaterThanZero}
+        Dim afParamDefaults() As Single = {1, 14, 0, 5, 1.5}
+        Dim afParamMin() As Single = {0, 1, 0, 1, 0}
+        Dim afParamMax() As Single = {5, 500, 1, 100, 10}
+        Dim afOptMin() As Single = {0, 1, 0, 1, 0}
+        Dim afOptMax() As Single = {5, 500, 1, 100, 10}
+        Dim afOptIncrement() As Single = {1, 1, 1, 1, 0.5}
+        Dim abOptimize(4) As Boolean
+        Dim abParamUsesUnit(4) As Boolean
+
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeDescription(218, "DalnoTia HL/LH System", "WT_HLLH", "Votes buy on a Higher Low and sell on a Lower High")
+        InitializeDisplaySettings(1, New String() {"Pivots"}, New System.Drawing.Color() {System.Drawing.Color.FromArgb(255, 128, 64, 64)}, New enuLineStyle(0) {}, New Short() {1})
+        InitializeParameters(5, asParamNames, anParamTypes, afParamDefaults)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, abParamUsesUnit)
+        InitializeOptimization(afOptMin, afOptMax, afOptIncrement, abOptimize)
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         ' Parameters 2 and 4 are not checked. Parameter 1 must exceed 1 because it is the
         ' volatility period count.

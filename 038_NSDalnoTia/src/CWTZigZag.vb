@@ -10,6 +10,29 @@ Imports CallaRo
 Public Class CWTZigZag
     Inherits CallaRo.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        ' Two parameters, read by ValidParameters and bPivotBars: Sensitivity and ATR Periods of
+        ' the WT pivots. Line 0 draws the pivot segments on the price, line 1 the +1/-1 state.
+        Dim asParamNames() As String = {"Sensitivity", "ATR Periods"}
+        Dim anParamTypes() As enuParamType = {enuParamType.SingleValue, enuParamType.Integer}
+        Dim afParamDefaults() As Single = {1, 14}
+        Dim afParamMin() As Single = {0, 1}
+        Dim afParamMax() As Single = {5, 500}
+        Dim afOptIncrement() As Single = {1, 1}
+        Dim abOptimize(1) As Boolean
+        Dim abParamUsesUnit(1) As Boolean
+
+        ' GetEntryFilterData returns one shared array.
+        SeparateArrays = False
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeDescription(218, "DalnoTia Zig Zag", "WT_ZZ", "Flips between 1 and -1 at each pivot")
+        InitializeDisplaySettings(2, New String() {"Pivots", "Indicator"}, New System.Drawing.Color() {System.Drawing.Color.FromArgb(255, 128, 64, 64), System.Drawing.Color.Blue}, New enuLineStyle(1) {}, New Short() {1, 1})
+        InitializeParameters(2, asParamNames, anParamTypes, afParamDefaults)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, abParamUsesUnit)
+        InitializeOptimization(afParamMin, afParamMax, afOptIncrement, abOptimize)
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         If ParameterValue(0) > 0 And ParameterValue(1) > 1 Then
             ValidParameters = True
