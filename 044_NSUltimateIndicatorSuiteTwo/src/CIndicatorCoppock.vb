@@ -7,6 +7,36 @@ Public Class CIndicatorCoppock
     Inherits CallaRo.CIndicatorBase
 
 
+#Region " New "
+    ''' <summary>
+    ''' All parameter arrays below are index-aligned: the two rate-of-change periods and the weighted
+    ''' average period that GetEntryFilterData reads, 14, 11 and 10 by default.
+    ''' </summary>
+    Public Sub New()
+
+        ' Set To False On Seperate Arrays
+        Me.SeparateArrays = False
+
+        ' Initialize Indicator
+        MyBase.InitializeIndicator(CallaRo.enuIndicatorType.eOscillator)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Coppock", "COP", "Coppock Curve Indicator.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(1, New String(0) {"Coppock"}, New Color(0) {Color.Blue}, New CallaRo.enuLineStyle(0) {}, New Short(0) {1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(3, New String(2) {"ROC Periods One", "ROC Periods Two", "WMA Periods"}, New CallaRo.enuParamType(2) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger}, New Single(2) {14, 11, 10})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(2) {1, 1, 1}, New Single(2) {250, 250, 250}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(2) {2, 2, 2}, New Single(2) {250, 250, 250}, New Single(2) {4, 4, 4}, New Boolean(2) {})
+
+    End Sub
+#End Region
+
 #Region " ValidParameters "
     ''' <summary>
     ''' All three periods must be at least one: ParameterValue(0) and (1) are the two rate-of-change

@@ -7,6 +7,36 @@ Public Class CIndicatorDerivative
     Inherits CallaRo.CIndicatorBase
 
 
+#Region " New "
+    ''' <summary>
+    ''' All parameter arrays below are index-aligned: the RSI period, the two EMA periods and the SMA
+    ''' period that GetEntryFilterData reads, 14, 5, 3 and 9 by default.
+    ''' </summary>
+    Public Sub New()
+
+        ' Set To False On Seperate Arrays
+        Me.SeparateArrays = False
+
+        ' Initialize Indicator
+        MyBase.InitializeIndicator(CallaRo.enuIndicatorType.eOscillator)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Derivative Oscillator", "DER", "Derivative Oscillator Indicator.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(1, New String(0) {"Derivative"}, New Color(0) {Color.Purple}, New CallaRo.enuLineStyle(0) {}, New Short(0) {1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(4, New String(3) {"RSI Periods", "EMA Periods One", "EMA Periods Two", "SMA Periods"}, New CallaRo.enuParamType(3) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger}, New Single(3) {14, 5, 3, 9})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(3) {1, 1, 1, 1}, New Single(3) {250, 250, 250, 250}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(3) {2, 2, 2, 2}, New Single(3) {250, 250, 250, 250}, New Single(3) {4, 4, 4, 4}, New Boolean(3) {})
+
+    End Sub
+#End Region
+
 #Region " Validate Parameters "
     ''' <summary>
     ''' All four periods must be at least one: ParameterValue(0) is the RSI period, (1) and (2) are

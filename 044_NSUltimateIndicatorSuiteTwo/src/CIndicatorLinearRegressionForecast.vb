@@ -7,6 +7,37 @@ Imports System.Drawing
 Public Class CIndicatorLinearRegressionForecast
     Inherits CallaRo.CIndicatorBase
 
+#Region " New "
+    ''' <summary>
+    ''' All parameter arrays below are index-aligned: the SMA and regression periods, the forecast
+    ''' offset in bars and the band multiplier that GetLRFData reads. Line 0 is the forecast, lines 1
+    ''' and 2 the upper and lower bands.
+    ''' </summary>
+    Public Sub New()
+
+        ' Set To False On Seperate Arrays
+        Me.SeparateArrays = False
+
+        ' Initialize Indicator
+        MyBase.InitializeIndicator(CallaRo.enuIndicatorType.enuIndicatorTypePriceEnvelope)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Linear Regression Forecast", "LRF", "Linear Regression Forecast Indicator.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(3, New String(2) {"Linear Regression Forecast", "Upper Band", "Lower Band"}, New Color(2) {Color.Purple, Color.Blue, Color.Red}, New CallaRo.enuLineStyle(2) {}, New Short(2) {1, 1, 1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(4, New String(3) {"SMA Periods", "Regression Periods", "Forecast Periods", "Band Multiplier"}, New CallaRo.enuParamType(3) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eSingle}, New Single(3) {14, 11, 1, 2})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(3) {1, 1, 0, 0}, New Single(3) {250, 250, 50, 10}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(3) {3, 3, 0, 0}, New Single(3) {250, 250, 50, 10}, New Single(3) {4, 4, 1, 0.5}, New Boolean(3) {})
+
+    End Sub
+#End Region
+
 #Region " Validate Parameters "
     ''' <summary>
     ''' The two periods must be at least one. The forecast offset ParameterValue(2) and the band

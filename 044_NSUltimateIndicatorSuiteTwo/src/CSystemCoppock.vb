@@ -7,6 +7,32 @@ Public Class CSystemCoppock
     Inherits CallaRo.CSystemBase
 
 
+#Region " New "
+    ''' <summary>
+    ''' The parameters are those of CIndicatorCoppock, handed on to it in RunSignals.
+    ''' </summary>
+    Public Sub New()
+
+        ' Initialize System
+        MyBase.InitializeSystem(CallaRo.enuSystemClass.enuSystemClassOscillator)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Coppock System", "COP", "Buys when the Coppock curve crosses above zero and sells when it crosses below.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(1, New String(0) {"Coppock"}, New Color(0) {Color.Blue}, New CallaRo.enuLineStyle(0) {}, New Short(0) {1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(3, New String(2) {"ROC Periods One", "ROC Periods Two", "WMA Periods"}, New CallaRo.enuParamType(2) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger}, New Single(2) {14, 11, 10})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(2) {1, 1, 1}, New Single(2) {250, 250, 250}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(2) {2, 2, 2}, New Single(2) {250, 250, 250}, New Single(2) {4, 4, 4}, New Boolean(2) {})
+
+    End Sub
+#End Region
+
 #Region " WarmupPeriod "
     ''' <summary>
     ''' The warmup is the largest of the three periods, the same bar where signal generation starts.

@@ -7,6 +7,32 @@ Public Class CSystemDerivative
     Inherits CallaRo.CSystemBase
 
 
+#Region " New "
+    ''' <summary>
+    ''' The parameters are those of CIndicatorDerivative, handed on to it in RunSignals.
+    ''' </summary>
+    Public Sub New()
+
+        ' Initialize System
+        MyBase.InitializeSystem(CallaRo.enuSystemClass.enuSystemClassOscillator)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Derivative Oscillator System", "DER", "Buys when the Derivative Oscillator crosses above zero and sells when it crosses below.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(1, New String(0) {"Derivative"}, New Color(0) {Color.Purple}, New CallaRo.enuLineStyle(0) {}, New Short(0) {1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(4, New String(3) {"RSI Periods", "EMA Periods One", "EMA Periods Two", "SMA Periods"}, New CallaRo.enuParamType(3) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger}, New Single(3) {14, 5, 3, 9})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(3) {1, 1, 1, 1}, New Single(3) {250, 250, 250, 250}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(3) {2, 2, 2, 2}, New Single(3) {250, 250, 250, 250}, New Single(3) {4, 4, 4, 4}, New Boolean(3) {})
+
+    End Sub
+#End Region
+
 #Region " WarmupPeriod "
     ''' <summary>
     ''' The warmup is the largest of the four periods, the same bar where signal generation starts.

@@ -7,6 +7,33 @@ Public Class CSystemLinearRegressionForecast
     Inherits CallaRo.CSystemBase
 
 
+#Region " New "
+    ''' <summary>
+    ''' The parameters are those of CIndicatorLinearRegressionForecast, handed on to it in RunSignals;
+    ''' lines 0 and 1 are the upper and lower bands.
+    ''' </summary>
+    Public Sub New()
+
+        ' Initialize System
+        MyBase.InitializeSystem(CallaRo.enuSystemClass.enuSystemClassOscillator)
+
+        ' Initialize Description
+        MyBase.InitializeDescription("Linear Regression Forecast System", "LRF", "Sells when the high crosses above the upper forecast band and buys when the low crosses below the lower band.")
+
+        ' Initialize Display Settings
+        MyBase.InitializeDisplaySettings(2, New String(1) {"Upper Band", "Lower Band"}, New Color(1) {Color.Blue, Color.Red}, New CallaRo.enuLineStyle(1) {}, New Short(1) {1, 1})
+
+        ' Initialize Parameters
+        MyBase.InitializeParameters(4, New String(3) {"SMA Periods", "Regression Periods", "Forecast Periods", "Band Multiplier"}, New CallaRo.enuParamType(3) {CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eInteger, CallaRo.enuParamType.eSingle}, New Single(3) {14, 11, 1, 2})
+        ' Initialize parameter Display Settings
+        MyBase.InitializeParameterDisplaySettings(New Single(3) {1, 1, 0, 0}, New Single(3) {250, 250, 50, 10}, Nothing, Nothing, Nothing, Nothing)
+
+        ' Initialize Optimization
+        MyBase.InitializeOptimization(New Single(3) {3, 3, 0, 0}, New Single(3) {250, 250, 50, 10}, New Single(3) {4, 4, 1, 0.5}, New Boolean(3) {})
+
+    End Sub
+#End Region
+
 #Region " WarmupPeriod "
     ''' <summary>
     ''' The warmup includes the forecast offset ParameterValue(2) but not the band multiplier
