@@ -88,8 +88,9 @@ Public Class CSystemDM1
         End If
         
         'Create signals.
-        For lRec = lStartRec + lRSILen - 1 To lEndRec
-            ' Testing starts at lStartRec + lRSILen - 1, e.g. record 107 for a start of 100. Buy
+        For lRec = lStartRec + lRSILen To lEndRec
+            ' Testing starts at lStartRec + lRSILen, e.g. record 108 for a start of 100, the first
+            ' record with an 8-bar RSI (it needs 8 changes, 9 closes). Buy
             ' is tested first, so a bar gets at most one signal.
             If afRSI(lRec) <= lRSILimit Then
                 Call oSignals.AddSignalToPlot(enuSignals.STRongBUY, lRec, afCL(lRec), enuPCDChartZone.XPRICE_ZONE)
