@@ -117,7 +117,7 @@ Public Class CIndicatorCoppock
         Next
 
         ' Calculate Weighted Moving Average
-        If Not oIndicators.indWeightedMovAvg(CInt(Me.ParameterValue(2)), oDP.NumRec, afPeriodSum, CInt(Me.ParameterValue(2)), afCOP) Then
+        If Not oIndicators.indWeightedMovAvg(CInt(Me.ParameterValue(2)), oDP.NumRec - CInt(Me.ParameterValue(2)), afPeriodSum, CInt(Me.ParameterValue(2)), afCOP) Then
             Return False
         End If
 
