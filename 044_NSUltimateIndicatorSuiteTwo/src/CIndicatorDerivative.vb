@@ -123,7 +123,8 @@ Public Class CIndicatorDerivative
 
         ' Calculate the Difference in the EMA2 and SMA
         For lCurrent = Math.Max(Math.Max(Me.ParameterValue(0), Me.ParameterValue(1)), Math.Max(Me.ParameterValue(2), Me.ParameterValue(3))) To lRecent
-            afDerivative(lCurrent) = afEMA2(lCurrent) - afSMA(lCurrent)
+            ' A bar where either average has no value yet (Single.MinValue) stays 0.
+            If afEMA2(lCurrent) <> Single.MinValue AndAlso afSMA(lCurrent) <> Single.MinValue Then afDerivative(lCurrent) = afEMA2(lCurrent) - afSMA(lCurrent)
         Next
 
         ' Fill Output Arrays
