@@ -115,7 +115,8 @@ Public Class CSystemCoppock
         For lCurrent = CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2))) To lEndRec
 
             ' If Coppock Crosses Zero Line Then 
-            If ((afLongIndicator(lCurrent) > 0) AndAlso (afLongIndicator(lCurrent - 1) < 0)) Then
+            ' The bar before must have a value: Single.MinValue marks the average's warm-up.
+            If ((afLongIndicator(lCurrent) > 0) AndAlso (afLongIndicator(lCurrent - 1) < 0) AndAlso (afLongIndicator(lCurrent - 1) <> Single.MinValue)) Then
 
                 ' Add Buy Signal
                 oSignals.AddSignalToPlot(CallaRo.enuSignals.eBuy, lCurrent, afLongIndicator(lCurrent), CallaRo.enuPCDChartZone.ePriceChart)
