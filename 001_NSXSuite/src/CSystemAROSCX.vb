@@ -167,8 +167,9 @@ Public Class CSystemAROSCX
 
         'Create signals
         Dim lRec As Integer
-        ' The first bar is lStartRec + lPeriod - 1. For example, start 0 and period 6 give bar 5.
-        For lRec = lStartRec + lPeriod - 1 To lEndRec
+        ' The first bar is the first oscillator value, lStartRec + lPeriod. For example, start 0 and
+        ' period 6 give bar 6.
+        For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
             If sinAroonOscillator(lRec) <= singleLowLevel Then

@@ -164,8 +164,9 @@ Public Class CSystemULTX
 
         'Create signals
         Dim lRec As Integer
-        ' Starts after the longest period. For example, start 0 with 7, 14 and 28 gives bar 27.
-        For lRec = lStartRec + Math.Max(lPeriod1, Math.Max(lPeriod2, lPeriod3)) - 1 To lEndRec
+        ' Starts at the first oscillator value, after the longest period. For example, start 0 with
+        ' 7, 14 and 28 gives bar 28.
+        For lRec = lStartRec + Math.Max(lPeriod1, Math.Max(lPeriod2, lPeriod3)) To lEndRec
 
             'Store values to be plotted
             If sinUltimateOscillator(lRec) <= singleLowLevel Then
