@@ -362,9 +362,17 @@ Public Class CDP
         Return oCalc
     End Function
 
-    ' The bar of the peak or trough of the given kind at or before dMarketDate; -1 when none
+    ' The bar of the last confirmed peak or valley (of the medium-term pivot points) as of
+    ' dMarketDate; -1 when there is none
     Public Overrides Function GetPivotPointForDate(ByVal dMarketDate As Date, ByVal nPivotPointType As enuPivotPointType) As Integer
-        Return -1
+        Dim nRec As Integer = FindRecordByDate(dMarketDate)
+        Dim oPivots As CCalculationsBase = GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermMedium, Nothing)
+        If nRec < 0 OrElse oPivots Is Nothing Then Return -1
+        Select Case nPivotPointType
+            Case enuPivotPointType.enuPeak : Return oPivots.ArrayIntegerData(0)(nRec)
+            Case enuPivotPointType.enuValley : Return oPivots.ArrayIntegerData(1)(nRec)
+            Case Else : Return Math.Max(oPivots.ArrayIntegerData(0)(nRec), oPivots.ArrayIntegerData(1)(nRec))
+        End Select
     End Function
 
 #End Region

@@ -62,6 +62,24 @@ Public Class CallaRoTests
     End Sub
 
     <Fact>
+    Public Sub PivotPointsComeFromTheZigZagCalculation()
+        ' The pivot calculation is the indicator engine's: load it as the start does
+        Dim oEngine As Type = GetType(GartaRa.CIndicatorLib)
+        ' Up 10 bars, down 10, up 10: the top at bar 9 is confirmed as a peak by the fall after it
+        Dim nBars As Integer = 30
+        Dim afClose(nBars - 1) As Single, afHigh(nBars - 1) As Single, afLow(nBars - 1) As Single, adDate(nBars - 1) As Date
+        For n As Integer = 0 To nBars - 1
+            afClose(n) = 100 + If(n < 10, n, If(n < 20, 18 - n, n - 20)) : afHigh(n) = afClose(n) + 0.5F : afLow(n) = afClose(n) - 0.5F
+            adDate(n) = #1/6/2020#.AddDays(n)
+        Next
+        Dim oDP As New CDP
+        oDP.Initialize("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, Nothing, Nothing, Nothing, Nothing, Nothing, False)
+        oDP.SetPriceArr(nBars, afClose, afHigh, afLow, afClose, afClose, adDate, Nothing)
+        Assert.Equal(-1, oDP.GetPivotPointForDate(adDate(5), enuPivotPointType.enuPeak))
+        Assert.Equal(9, oDP.GetPivotPointForDate(adDate(29), enuPivotPointType.enuPeak))
+    End Sub
+
+    <Fact>
     Public Sub ErrorLogWritesToTheFileItNames()
         Dim sPath As String = Path.Combine(Path.GetTempPath(), "CallaRoTests" & Guid.NewGuid().ToString("N"))
         modOTError.InitError(sPath, "OT.log")
