@@ -1,4 +1,4 @@
-Friend Module modiZonesUtils
+Public Module modiZonesUtils
 
 ''' <summary>
 ''' Computes, for every bar, the current demand level and the open of the latest bearish bar before
