@@ -31,8 +31,8 @@ Public Class CPriceRetracement
         Dim nDisplayMax(1) As Single
         Dim bDisplayAsPercent(1) As Boolean
         Dim anDecimalPlaces(1) As Integer
-        Dim anOptionValues(1, 3) As Integer
-        Dim asOptionNames(1, 3) As String
+        Dim anOptionValues()() As Integer = {New Integer(3) {}, New Integer(3) {}}
+        Dim asOptionNames()() As String = {New String(3) {}, New String(3) {}}
 
 
         sParamNames(0) = "Point"
@@ -68,15 +68,15 @@ Public Class CPriceRetracement
         anDecimalPlaces(1) = 4
 
 
-        anOptionValues(1, 0) = 0
-        anOptionValues(1, 1) = 1
-        anOptionValues(1, 2) = 2
-        anOptionValues(1, 3) = 3
+        anOptionValues(1)(0) = 0
+        anOptionValues(1)(1) = 1
+        anOptionValues(1)(2) = 2
+        anOptionValues(1)(3) = 3
 
-        asOptionNames(1, 0) = "Open"
-        asOptionNames(1, 1) = "Close"
-        asOptionNames(1, 2) = "High"
-        asOptionNames(1, 3) = "Low"
+        asOptionNames(1)(0) = "Open"
+        asOptionNames(1)(1) = "Close"
+        asOptionNames(1)(2) = "High"
+        asOptionNames(1)(3) = "Low"
 
         Me.InitializeIndicator(CallaRo.enuIndicatorType.eINDCustomIndicator)
         InitializeDescription("Price Retracement", "PRT", "")

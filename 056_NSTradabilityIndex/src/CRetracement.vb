@@ -32,8 +32,8 @@ Public Class CRetracement
         Dim nDisplayMax(1) As Single
         Dim bDisplayAsPercent(1) As Boolean
         Dim anDecimalPlaces(1) As Integer
-        Dim anOptionValues(1, 2) As Integer
-        Dim asOptionNames(1, 2) As String
+        Dim anOptionValues()() As Integer = {New Integer(2) {}, New Integer(2) {}}
+        Dim asOptionNames()() As String = {New String(2) {}, New String(2) {}}
 
 
         sParamNames(0) = "Term"
@@ -66,13 +66,13 @@ Public Class CRetracement
         anDecimalPlaces(0) = 3
         anDecimalPlaces(1) = 0
 
-        anOptionValues(0, 0) = enuTerm.eShort
-        anOptionValues(0, 1) = enuTerm.eMedium
-        anOptionValues(0, 2) = enuTerm.eLong
+        anOptionValues(0)(0) = enuTerm.eShort
+        anOptionValues(0)(1) = enuTerm.eMedium
+        anOptionValues(0)(2) = enuTerm.eLong
 
-        asOptionNames(0, 0) = "Short"
-        asOptionNames(0, 1) = "Medium"
-        asOptionNames(0, 2) = "Long"
+        asOptionNames(0)(0) = "Short"
+        asOptionNames(0)(1) = "Medium"
+        asOptionNames(0)(2) = "Long"
 
 
         Me.InitializeIndicator(enuIndicatorType.eINDCustomIndicator)
