@@ -8,6 +8,21 @@ Public Class CSystemZ3SupplyTop
     Inherits CallaRo.CSystemBase
 
     ''' <summary>
+    ''' The five zone parameters that RunSignals reads: pivot sense (in ATRs), ATR periods, pivot
+    ''' tolerance and projection (in bars), excursion (in ATRs).
+    ''' </summary>
+    Public Sub New()
+       Dim asParamName() As String = {"Sensitivity", "ATR Periods", "Pivot Tolerance", "Projection", "Excursion Tolerance"}
+       Dim anParamType() As enuParamType = {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}
+       Dim afParamValue() As Single = {1.5F, 14, 3, 20, 2}
+
+       Call MyBase.InitializeSystem(enuSystemClass.NONE)
+       Call MyBase.InitializeDescription("Z3 Supply Top", "Z3-ST", "Signals when the close crosses the second line of a supply zone")
+       Call MyBase.InitializeDisplaySettings(0)
+       Call MyBase.InitializeParameters(5, asParamName, anParamType, afParamValue)
+    End Sub
+
+    ''' <summary>
     ''' Largest of the five parameters after CInt rounding. For 1.5, 14, 3, 20 and 2 it is 20.
     ''' </summary>
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
