@@ -3,6 +3,17 @@ Imports CallaRo
 Public Class CIndDemand
 	Inherits CIndicatorBase
 
+Public Sub New()
+	Dim asParamName() As String = {"Sensitivity", "ATR Periods", "Pivot Tolerance", "Projection", "Excursion Tolerance"}
+	Dim anParamType() As enuParamType = {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}
+	Dim afParamValue() As Single = {1.5F, 14, 3, 20, 2}
+
+	Call MyBase.InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+	Call MyBase.InitializeDescription("iZones Demand", "iZD", "Demand zones: the low pivot and the rally high before it, kept for the projection bars")
+	Call MyBase.InitializeDisplaySettings(1, New String() {"Demand Zone"})
+	Call MyBase.InitializeParameters(5, asParamName, anParamType, afParamValue)
+End Sub
+
 ''' <summary>
 ''' Parameter 4 may be zero. Every other parameter must be strictly positive.
 ''' </summary>

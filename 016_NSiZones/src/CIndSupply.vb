@@ -3,6 +3,17 @@ Imports CallaRo
 Public Class CIndSupply
 	Inherits CIndicatorBase
 
+Public Sub New()
+	Dim asParamName() As String = {"Sensitivity", "ATR Periods", "Pivot Tolerance", "Projection", "Excursion Tolerance"}
+	Dim anParamType() As enuParamType = {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}
+	Dim afParamValue() As Single = {1.5F, 14, 3, 20, 2}
+
+	Call MyBase.InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+	Call MyBase.InitializeDescription("iZones Supply", "iZS", "Supply zones: the high pivot and the base low before it, kept for the projection bars")
+	Call MyBase.InitializeDisplaySettings(1, New String() {"Supply Zone"})
+	Call MyBase.InitializeParameters(5, asParamName, anParamType, afParamValue)
+End Sub
+
 ''' <summary>
 ''' Parameter 4 may be zero. The other four must be strictly greater than zero.
 ''' </summary>

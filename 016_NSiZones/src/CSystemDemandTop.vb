@@ -5,6 +5,21 @@ Imports System.Runtime.CompilerServices
 Public Class CSystemDemandTop
     Inherits CSystemBase
 
+''' <summary>
+''' The zone indicator's five parameters (copied into it by RunSignals), then the signal period:
+''' the bars over which the zone line must stay unchanged.
+''' </summary>
+Public Sub New()
+    Dim asParamName() As String = {"Sensitivity", "ATR Periods", "Pivot Tolerance", "Projection", "Excursion Tolerance", "Signal Period"}
+    Dim anParamType() As enuParamType = {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}
+    Dim afParamValue() As Single = {1.5F, 14, 3, 20, 2, 1}
+
+    Call MyBase.InitializeSystem(enuSystemClass.NONE)
+    Call MyBase.InitializeDescription("iZones Demand Top", "SD-DT", "Enters at the top of a demand zone")
+    Call MyBase.InitializeDisplaySettings(1, New String() {"Demand Zone"})
+    Call MyBase.InitializeParameters(6, asParamName, anParamType, afParamValue)
+End Sub
+
 Public Overrides ReadOnly Property AdvisorText As String
     Get
         Return "a SD-DT"
