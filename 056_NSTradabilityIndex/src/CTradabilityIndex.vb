@@ -18,6 +18,22 @@ Public Class CTradabilityIndex
     Private Const DEFAULT_TI_LEVEL As Single = 70
 
     ''' <summary>
+    ''' The parameters that the calculations read: the window of the score, the periods of the short
+    ''' and long averages whose crossings it counts, and the tradability level; three lines: the
+    ''' index, its histogram above the level and the level.
+    ''' </summary>
+    Public Sub New()
+        Dim asParamName() As String = {"Periods", "Short Periods", "Long Periods", "Tradability Level"}
+        Dim anParamType() As enuParamType = {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}
+        Dim afParamValue() As Single = {20, 10, 30, DEFAULT_TI_LEVEL}
+
+        MyBase.InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        MyBase.InitializeDescription("Tradability Index", "TI", "Tradability Index")
+        MyBase.InitializeDisplaySettings(3, New String() {"TI", "Histogram", "Level"})
+        MyBase.InitializeParameters(4, asParamName, anParamType, afParamValue)
+    End Sub
+
+    ''' <summary>
     ''' Checks parameters 1 to 3 in order and reports only the first failure. On failure the
     ''' function ends without Return, so it yields False.
     ''' </summary>
