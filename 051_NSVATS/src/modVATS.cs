@@ -80,7 +80,7 @@ namespace NSVATS
                 // Where absolute momentum smooths to zero, as with flat closes, TSI stays 0
                 // instead of dividing by zero. Otherwise the result lies between -100 and 100,
                 // e.g. 2 / 4 gives 50.
-                if (afEMAEMAmomabs[i] != 0)
+                if (afEMAEMAmomabs[i] > 0)
                     afTSI[i] = 100f * afEMAEMAmom[i] / afEMAEMAmomabs[i];
             }
 
