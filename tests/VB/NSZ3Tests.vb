@@ -28,8 +28,8 @@ Public Class NSZ3Tests
         Return afBars
     End Function
 
-    ' Writes the bars (daily from 2024-01-01) and runs the class on them through the start
-    Friend Shared Function RunBars(ByVal sProgID As String, ByVal afBars(,) As Single, ByVal ParamArray asParams() As String) As String()
+    ' Finds the plug-ins once and writes the bars (daily from 2024-01-01) to a bar file
+    Friend Shared Function WriteBars(ByVal afBars(,) As Single) As String
         If Not mbFound Then
             Start.modStart.FindPlugins(StartTests.AppFolder())
             mbFound = True
@@ -40,6 +40,12 @@ Public Class NSZ3Tests
             oLines.Add(String.Format(CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{4},1000", #1/1/2024#.AddDays(n), afBars(n, 0), afBars(n, 1), afBars(n, 2), afBars(n, 3)))
         Next
         File.WriteAllLines(sFile, oLines)
+        Return sFile
+    End Function
+
+    ' Runs the class on the bars through the start
+    Friend Shared Function RunBars(ByVal sProgID As String, ByVal afBars(,) As Single, ByVal ParamArray asParams() As String) As String()
+        Dim sFile As String = WriteBars(afBars)
         Dim oOut As New StringWriter
         Start.modStart.Run(sProgID, sFile, asParams, oOut)
         File.Delete(sFile)
