@@ -505,7 +505,7 @@ Module modGapTraderUtils
 
         ' On intraday bars, find the record at the date MakeCloseDate builds from the trade
         ' date before this bar's.
-        dTrade = oDP.TradePeriod(enuPeriodicity.Daily).MakeCloseDate(oDP.TradePeriod(enuPeriodicity.Daily).PrevTradeDate(oDP.Date(nRec)))
+        dTrade = oDP.TradePeriod(enuPeriodicity.Daily, 1).MakeCloseDate(oDP.TradePeriod(enuPeriodicity.Daily, 1).PrevTradeDate(oDP.Date(nRec)))
 
         nTradeRec = oDP.FindRecordByDate(dTrade)
 
@@ -535,7 +535,7 @@ Module modGapTraderUtils
 
         ' On intraday bars, find the record at the date MakeTradeDate builds from this bar's
         ' date.
-        dTrade = oDP.TradePeriod(enuPeriodicity.Daily).MakeTradeDate(oDP.Date(nRec))
+        dTrade = oDP.TradePeriod(enuPeriodicity.Daily, 1).MakeTradeDate(oDP.Date(nRec))
 
         nTradeRec = oDP.FindRecordByDate(dTrade)
 
