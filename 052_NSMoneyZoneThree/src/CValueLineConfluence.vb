@@ -11,6 +11,11 @@ Imports CallaRo
 Public Class CValueLineConfluence
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeConfluence(Me, "Value Line Confluence", "VL-CONF", "Nearest confluence of recent value lines above (upper) and below (lower) the close.", "Value Line")
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         ' Parameter 0 is the size. Zero or negative is rejected.

@@ -11,6 +11,11 @@ Imports CallaRo
 Public Class CVolumeAtPriceConfluence
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeConfluence(Me, "Volume At Price Confluence", "VAP-CONF", "Nearest confluence of recent volume-at-price levels above (upper) and below (lower) the close.", "Volume At Price")
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         ' Parameter 0 is the size and must be above zero.
