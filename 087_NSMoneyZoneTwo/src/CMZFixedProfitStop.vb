@@ -7,6 +7,16 @@ Imports CallaRo
 ''' </summary>
 Public Class CMZFixedProfitStop : Inherits CStopBase
 
+	Public Sub New()
+		MyBase.New()
+		' A profit stop whose cushion is counted in ATRs.
+		InitializeStop(False, False, enuPriceUnit.ATR, False, True, False, INorriVo.enuEntryCalcOptions.enuEntry, False)
+		' GetMZLevels hands parameters 0 to 3 and 6 to the money zone; GetStop reads 4 (the cushion
+		' in ATRs) and 5 (the ATR period).
+		InitializeMZPlottable(Me, "MZ Fixed Profit Stop", "MZ-FP", "Profit target at the money zone level found at entry, pulled back by an ATR cushion.", {"Profit Target"}, {Drawing.Color.Green}, _
+			{"Cushion", "ATR Period", "Boundary"}, {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum}, {0.5F, 14, 0}, {0, 1, 0}, {10, 100, 3})
+	End Sub
+
 	'-------------------------------------------------------------------------------------
 	Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As INorriVo.TypeExitInfo)
 		'-----------------------------------------------------------------------------------

@@ -6,6 +6,12 @@ Imports CallaRo
 ''' </summary>
 Public Class CSystemMZBounce : Inherits CSystemBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+		InitializeMZSystem(Me, "MZ Bounce", "MZ-BNC", "Long when price dips into the money zone high and turns back up through its trigger; short the mirror at the zone low.")
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		Return 0
 	End Function

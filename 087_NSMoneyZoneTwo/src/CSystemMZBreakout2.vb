@@ -6,6 +6,12 @@ Imports CallaRo
 ''' </summary>
 Public Class CSystemMZBreakout2 : Inherits CSystemBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeSystem(enuSystemClass.enuSystemClassTrend)
+		InitializeMZSystem(Me, "MZ Breakout 2", "MZ-BRK2", "Long when price breaks up through the money zone high and closes beyond its trigger; short the mirror at the zone low.")
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		Return 0
 	End Function

@@ -6,6 +6,12 @@ Imports CallaRo
 ''' </summary>
 Public Class CSystemMZReversal2 : Inherits CSystemBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+		InitializeMZSystem(Me, "MZ Reversal 2", "MZ-REV2", "Long when price drops through the money zone low and reverses up beyond its trigger; short the mirror at the zone high.")
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		Return 0
 	End Function

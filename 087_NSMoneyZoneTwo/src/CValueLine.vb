@@ -6,6 +6,13 @@ Imports CallaRo
 ''' </summary>
 Public Class CValueLine : Inherits CIndicatorBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		' The last parameter caps the number of value-line segments drawn.
+		InitializeMZPlottable(Me, "Value Line", "VL2", "Point of control of each period's profile, held over the next period.", {"Value Line"}, {Drawing.Color.Blue}, {"Boundary", "Max Lines"}, {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, {0, 100}, {0, 1}, {3, 1000})
+	End Sub
+
 	'--------------------------------------------------------------------------------------
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		'----------------------------------------------------------------------------------

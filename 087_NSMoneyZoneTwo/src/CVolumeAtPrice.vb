@@ -6,6 +6,13 @@ Imports CallaRo
 ''' </summary>
 Public Class CVolumeAtPrice : Inherits CIndicatorBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		' The last parameter is the number of volume profiles drawn; line 1 draws them.
+		InitializeMZPlottable(Me, "Volume At Price", "VAP2", "Price of the greatest volume in each period's profile, held over the next period.", {"Volume At Price", "Volume Profile"}, {Drawing.Color.Blue, Drawing.Color.Gray}, {"Boundary", "Histograms"}, {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, {0, 1}, {0, 0}, {3, 100})
+	End Sub
+
 	'--------------------------------------------------------------------------------------
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		'--------------------------------------------------------------------------------------
