@@ -392,7 +392,7 @@ Module modStops
 		ElseIf (nUnit = enuPriceUnit.Pip) AndAlso (oDP.SymbolType = enuSymbolType.FOREX) Then
 			' Pip units apply only to FOREX symbols. For any other symbol type they fall through
 			' and fLevel is taken as a price.
-			fLevelPriceUnit = fEntryValue * CSng(oDP.ProfitData.Pip)
+			fLevelPriceUnit = fLevel * CSng(oDP.ProfitData.Pip)
 
 		Else
 			fLevelPriceUnit = fLevel
