@@ -93,28 +93,31 @@ Module modGapTraderSessions
     End Sub
 
     ''' <summary>
-    ''' When the session of bar nRec opened: from the symbol's trade calendar, or, where there is
-    ''' none (bars read from a file), at that day's first bar.
+    ''' For each bar, the first bar of its session: of the bars that share its trade date in the
+    ''' symbol's daily trade calendar, or its date where there is none (bars read from a file).
     ''' </summary>
-    Function SessionOpenTime(ByVal oDP As CNSDPBase, ByVal oTP As INSTradePeriodPC, ByVal nRec As Integer) As Date
-        If oTP IsNot Nothing Then Return oTP.MakeTradeDate(oDP.Date(nRec))
-        Do While nRec > 0 AndAlso oDP.Date(nRec - 1).Date = oDP.Date(nRec).Date
-            nRec -= 1
-        Loop
-        Return oDP.Date(nRec)
+    Function SessionFirstBars(ByVal oDP As CNSDPBase) As Integer()
+        Dim anFirst(oDP.NumRec - 1) As Integer
+        Dim oTP As INSTradePeriodPC = oDP.TradePeriod(enuPeriodicity.Daily, 1)
+        Dim dTrade As Date, dPrevTrade As Date
+        For i As Integer = 0 To oDP.NumRec - 1
+            dTrade = If(oTP Is Nothing, oDP.Date(i).Date, oTP.MakeTradeDate(oDP.Date(i)))
+            anFirst(i) = If(i > 0 AndAlso dTrade = dPrevTrade, anFirst(i - 1), i)
+            dPrevTrade = dTrade
+        Next
+        Return anFirst
     End Function
 
     ''' <summary>
-    ''' -1 on the bars at or after their session's open plus nHourAfter:nMinutesAfter, up to the
-    ''' session's close; 0 elsewhere. With a 9:30 open, a 16:00 close and 0, 30, bars from 10:00
-    ''' through 16:00 are flagged.
+    ''' -1 on the bars at or after their session's open (its first bar) plus nHourAfter:nMinutesAfter,
+    ''' 0 before. With a first bar at 9:30 and 0, 30, the session's bars from 10:00 on are flagged.
     ''' </summary>
     Function AfterSessionOpen(ByVal oDP As CNSDPBase, ByVal nHourAfter As Integer, ByVal nMinutesAfter As Integer) As Single()
         Dim afData(oDP.NumRec - 1) As Single
-        Dim oTP As INSTradePeriodPC = oDP.TradePeriod(enuPeriodicity.Minute, 1)
+        Dim anFirst() As Integer = SessionFirstBars(oDP)
         Dim tsAmt As New TimeSpan(nHourAfter, nMinutesAfter, 0)
         For i As Integer = 0 To oDP.NumRec - 1
-            If oDP.Date(i) >= SessionOpenTime(oDP, oTP, i).Add(tsAmt) AndAlso (oTP Is Nothing OrElse oDP.Date(i) <= oTP.MakeCloseDate(oDP.Date(i))) Then afData(i) = -1
+            If oDP.Date(i) >= oDP.Date(anFirst(i)).Add(tsAmt) Then afData(i) = -1
         Next
         Return afData
     End Function
@@ -127,23 +130,16 @@ Module modGapTraderSessions
     ''' </summary>
     Function OpenRange(ByVal oDP As CNSDPBase, ByVal nStartRec As Integer, ByVal nNumRec As Integer, ByVal afPrice() As Single, ByVal bUpper As Boolean, ByVal fAfterHour As Single, ByVal fAfterMin As Single, ByRef afRange() As Single) As Boolean
         If afPrice Is Nothing OrElse nStartRec < 0 OrElse nNumRec <= 0 OrElse afPrice.Length < nStartRec + nNumRec Then Return False
-        Dim oTP As INSTradePeriodPC = oDP.TradePeriod(enuPeriodicity.Minute, 1)
+        Dim anFirst() As Integer = SessionFirstBars(oDP)
         Dim afAfter() As Single = AfterSessionOpen(oDP, CInt(fAfterHour), CInt(fAfterMin))
-        Dim dSession As Date, dPrevSession As Date
-        Dim fRange As Single, bClosed As Boolean
+        Dim fRange As Single
         ReDim afRange(nStartRec + nNumRec - 1)
         For i As Integer = nStartRec To nStartRec + nNumRec - 1
-            dSession = SessionOpenTime(oDP, oTP, i)
-            If i = nStartRec OrElse dSession <> dPrevSession Then
-                fRange = 0
-                bClosed = False
-            End If
-            dPrevSession = dSession
-            If afAfter(i) <> 0 Then bClosed = True
-            If Not bClosed Then
-                If fRange = 0 OrElse (bUpper AndAlso afPrice(i) > fRange) OrElse (Not bUpper AndAlso afPrice(i) < fRange) Then fRange = afPrice(i)
-            Else
+            If i = nStartRec OrElse anFirst(i) <> anFirst(i - 1) Then fRange = 0
+            If afAfter(i) <> 0 Then
                 afRange(i) = fRange
+            ElseIf fRange = 0 OrElse (bUpper AndAlso afPrice(i) > fRange) OrElse (Not bUpper AndAlso afPrice(i) < fRange) Then
+                fRange = afPrice(i)
             End If
         Next
         Return True
