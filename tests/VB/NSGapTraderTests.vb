@@ -1,0 +1,50 @@
+Imports Xunit
+
+' 030_NSGapTrader: the gap systems and indicators, each on bars whose gaps and opening ranges the
+' test sets.
+Public Class NSGapTraderTests
+
+    ' Opens 102 over a close of 100 and closes lower; opens 99 under 101 and closes higher; no gap; opens 98 under 100.8 and closes lower
+    Private Shared ReadOnly masGaps As IEnumerable(Of String) = Daily("100,101,99,100", "102,103,100,101", "99,101,98,100.5", "100.5,101,100,100.8", "98,99,96,97")
+
+    <Fact>
+    Public Sub GapOpenSellsADownBarAfterAGapUpAndBuysAnUpBarAfterAGapDown()
+        ' Bar 4 gapped down but closed lower: no signal
+        Assert.Equal({"1 2024-01-02 Short", "2 2024-01-03 Long"}, RunOnBars("NSGapTrader.CSystemOpenGap", masGaps))
+    End Sub
+
+    <Fact>
+    Public Sub GapDistanceIsTheCloseLessThePriorClose()
+        Assert.Equal({"PlotFullIndicator 1", "0 2024-01-01 0", "1 2024-01-02 1", "2 2024-01-03 -0.5", "3 2024-01-04 0.3000031", "4 2024-01-05 -3.800003"},
+                     RunOnBars("NSGapTrader.CIndicatorGapDistance", masGaps))
+    End Sub
+
+    <Fact>
+    Public Sub GapSizeIsTheOpeningGapOverThePriorClose()
+        Assert.Equal({"PlotFullIndicator 1", "0 2024-01-01 0", "1 2024-01-02 0.02", "2 2024-01-03 -0.01980198", "3 2024-01-04 0", "4 2024-01-05 -0.02777781"},
+                     RunOnBars("NSGapTrader.CIndicatorGapSize", masGaps))
+    End Sub
+
+    ' Two sessions of half-hour bars; with After_Hour 1 the range is each session's first two bars
+    Private Shared ReadOnly masSessions() As String = {
+        "2024-01-02 09:30,100,101,99,100.5", "2024-01-02 10:00,100.5,102,100,101.5", "2024-01-02 10:30,101.5,101.8,100.5,101",
+        "2024-01-02 11:00,101,103,101,102.5", "2024-01-02 11:30,102.5,102.6,101.5,102",
+        "2024-01-03 09:30,100,100.5,98,99", "2024-01-03 10:00,99,99.5,97.5,98", "2024-01-03 10:30,98,98.5,97,97.2", "2024-01-03 11:00,97.2,97.6,96,96.5"}
+
+    <Fact>
+    Public Sub OpenRangeUpperHoldsTheRangesHighAfterIt()
+        ' 102 over the first session's bars from 10:30, 100.5 over the second's
+        Assert.Equal({"PlotPriceIndicator 1", "2 2024-01-02 102", "3 2024-01-02 102", "4 2024-01-02 102", "PlotPriceIndicator 2", "7 2024-01-03 100.5", "8 2024-01-03 100.5"},
+                     RunOnBars("NSGapTrader.CIndicatorOpenRangeUpper", masSessions))
+        ' Half an hour after the open: a one-bar range, 101 and 100.5
+        Assert.Equal({"PlotPriceIndicator 1", "1 2024-01-02 101", "2 2024-01-02 101", "3 2024-01-02 101", "4 2024-01-02 101", "PlotPriceIndicator 2", "6 2024-01-03 100.5", "7 2024-01-03 100.5", "8 2024-01-03 100.5"},
+                     RunOnBars("NSGapTrader.CIndicatorOpenRangeUpper", masSessions, "0", "30"))
+    End Sub
+
+    <Fact>
+    Public Sub GapRangeBuysTheBarThatCrossesUpThroughTheRangeAndSellsTheOneThatCrossesDown()
+        ' 11:00 trades from 101 to 103 through 102 and closes above; bars 7 and 8 trade above 97.5 and close below
+        Assert.Equal({"3 2024-01-02 Long", "7 2024-01-03 Short", "8 2024-01-03 Short"}, RunOnBars("NSGapTrader.CSystemGapRange", masSessions))
+    End Sub
+
+End Class

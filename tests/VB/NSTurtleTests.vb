@@ -1,0 +1,20 @@
+Imports Xunit
+
+' 034_NSTurtle: the two turtle systems on closes that break out of a flat run and fall back.
+Public Class NSTurtleTests
+
+    <Fact>
+    Public Sub BollingerBreakoutGoesLongAboveTheUpperBandAndShortBelowTheLower()
+        ' Periods 3, bandwidth 1: 110 after 100s closes over the upper band (about 108), 90 after 110s under the lower (about 94)
+        Assert.Equal({"5 2024-01-06 Long", "8 2024-01-09 Short"},
+                     StartTests.RunOn("NSTurtle.CTurtleBollingerBreak", New Single() {100, 100, 100, 100, 100, 110, 110, 110, 90, 90}, "3", "1"))
+    End Sub
+
+    <Fact>
+    Public Sub DualSMAFollowsTheFastAverageAcrossTheSlowOne()
+        ' 2 and 4 bars: 102 over 101 on bar 5; 104 under 105 on bar 8
+        Assert.Equal({"5 2024-01-06 Long", "8 2024-01-09 Short"},
+                     StartTests.RunOn("NSTurtle.CTurtleDualSMA", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96, 92, 92}, "2", "4"))
+    End Sub
+
+End Class
