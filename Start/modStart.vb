@@ -156,6 +156,10 @@ Public Module modStart
                 oStop.CalculateParam(oDP.Close(nEntry), fLevel, oDP, oIndicators, nEntry, n, bLong)
                 oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", n, oDP.Date(n), fLevel)
             Next
+            ' The exit: the stop moves the exit bar back from the last bar to where it closes the position
+            Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = oDP.NumRec - 1}
+            oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+            If tExit.nSigExit <> 0 Then oOut.WriteLine("exit {0} {1:yyyy-MM-dd} {2}", tExit.nExitBar, oDP.Date(tExit.nExitBar), tExit.nSigExit)
         ElseIf TypeOf oPlottable Is CPatternBase Then
             Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
             If atPatterns IsNot Nothing Then
