@@ -47,4 +47,11 @@ Public Class NSGapTraderTests
         Assert.Equal({"3 2024-01-02 Long", "7 2024-01-03 Short", "8 2024-01-03 Short"}, RunOnBars("NSGapTrader.CSystemGapRange", masSessions))
     End Sub
 
+    <Fact>
+    Public Sub GapFillTargetIsThePriorClose()
+        ' A short on bar 1's gap up from 100 reaches 100 on that bar; a long on bar 4's gap down from 100.8 never gets back to it
+        Assert.Equal("exit 1 2024-01-02 enuStopFixedProfit", RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=1", "short").Last())
+        Assert.DoesNotContain(RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=4"), Function(s) s.StartsWith("exit"))
+    End Sub
+
 End Class

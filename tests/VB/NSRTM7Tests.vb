@@ -23,4 +23,11 @@ Public Class NSRTM7Tests
         Assert.Equal({"105 2024-04-15 Long"}, RunOnBars("NSRTM7.CSystemRTM7", Pullback()))
     End Sub
 
+    <Fact>
+    Public Sub RTM7StopExitsAShortAtTheFirstCloseUnderTheFiveBarAverage()
+        ' Bars 6 and 7 close over their averages (102.4, 104); bar 8 closes at 100 under 104
+        Dim asLines() As String = StartTests.RunOn("NSRTM7.CStopRTM7", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96}, "entry=6", "short")
+        Assert.Equal("exit 8 2024-01-09 enuStopUserDefined", asLines.Last())
+    End Sub
+
 End Class

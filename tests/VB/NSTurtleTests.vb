@@ -17,4 +17,11 @@ Public Class NSTurtleTests
                      StartTests.RunOn("NSTurtle.CTurtleDualSMA", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96, 92, 92}, "2", "4"))
     End Sub
 
+    <Fact>
+    Public Sub TurtleStopOfALongTrailsTheLowestLowOfTheLastBars()
+        ' 3 bars: 99 (lows before entry on bar 6), 103 once bars 5 to 7 lie over it; bar 8's low of 99 hits it
+        Dim asLines() As String = StartTests.RunOn("NSTurtle.CTurtleStop", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96, 92, 92}, "3", "entry=6")
+        Assert.Equal("exit 8 2024-01-09 enuStopLoss", asLines.Last())
+    End Sub
+
 End Class
