@@ -8,7 +8,7 @@ namespace ValidTrendLine
   //                over the time periods.  Uses 1st and 2nd order polys.
   //                to determine the best curve fit and the r-square value.
 
-  internal class CTrendLine
+  public class CTrendLine
   {
     /// <summary>
     /// The numeric values are used as the first array index, so row 0 of the coefficient arrays is

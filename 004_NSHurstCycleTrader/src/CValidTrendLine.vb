@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports CallaRo
 
-Friend Class CValidTrendLine
+Public Class CValidTrendLine
 
   Private Const mlBARSMIN As Integer = 5
   Private Const mlBARSMAX As Integer = 32
@@ -464,7 +464,7 @@ Friend Class CValidTrendLine
     '  calculate the quadratic trend line for the created segment
     moTrendFor.ForwardFit(lBars, 0, adTempVals)
     'adR2 is correlation for the entire segment
-    adR2 = moTrendFor.CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars)
+    adR2 = moTrendFor.get_CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars)
 
     '  make arrays to collect minor trend tails (green tails)
     ReDim adVals(lBars)
@@ -501,9 +501,9 @@ Friend Class CValidTrendLine
     moTrendFor.ForwardFit(lBars, 0, adTempVals)
 
     '  must be an improved fit
-    If moTrendFor.CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars) < adR2 Then Return False
+    If moTrendFor.get_CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars) < adR2 Then Return False
 
-    adR2 = moTrendFor.CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars)
+    adR2 = moTrendFor.get_CoefR2(CTrendLine.enuPolyOrder.enuQUAD, lBars)
 
     '  no rejection for peaks
     If System.Math.Abs(moTrendFor.Slope(CTrendLine.enuPolyOrder.enuQUAD, lBars, 1)) < 0.0001 Or _
