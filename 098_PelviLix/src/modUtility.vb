@@ -73,9 +73,10 @@ Public Module modUtility
     ''' Only this assembly can assign these fields. Other code reads them through the accessor
     ''' functions below, which return Nothing until the fields are set.
     ''' </summary>
-    Friend moDBEngine As DAO.DBEngine
+    Friend moDBEngine As New DAO.DBEngine
     Friend moDBResults As DAO.Database
     Friend moDBResultsDSS As DAO.Database
+    Friend moConditionsMgr, moConditionsMgrDSS As CConditionManager
 
     ''' <summary>
     ''' VB date literals are always month/day/year, so this is 1 January 1900 regardless of locale.
@@ -1018,8 +1019,8 @@ Public Module modUtility
         Return n
     End Function
 
-    ' Thread-safe
-    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time")
+    ' Thread-safe. Windows names the zone "Eastern Standard Time", the tz database "America/New_York".
+    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(If(Environment.OSVersion.Platform = PlatformID.Unix, "America/New_York", "Eastern Standard Time"))
 
     ''' <summary>
     ''' Keys match regardless of case under the current culture, so "abc" and "ABC" share one entry.
@@ -1029,7 +1030,7 @@ Public Module modUtility
     Friend gcolDownloadFailures As New Dictionary(Of String, Date)(StringComparer.CurrentCultureIgnoreCase)
 
     ''' <summary>
-    ''' Uses the Windows zone "Eastern Standard Time", which covers both standard and daylight time,
+    ''' Uses the US Eastern zone, which covers both standard and daylight time,
     ''' so the offset from UTC is five hours in winter and four in summer.
     ''' </summary>
     Public Function EasternTime(ByVal dDate As Date) As Date
