@@ -8,6 +8,41 @@ Imports CallaRo
 Public Class CSystemVWAPBounce
     Inherits CSystemBase
 
+    Public Sub New()
+        ' 14 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(13)) and 7 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"VWAP +1", "VWAP +2", "VWAP +3", "VWAP", "VWAP -1", "VWAP -2", "VWAP -3"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Red, System.Drawing.Color.Red, System.Drawing.Color.Red, System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Green}
+        Dim anLineStyle(6) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1, 1, 1, 1, 1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band", "Band Method", "Deviation Periods", "Anchor Size (ATR)", "Anchor Lookback", "ARM Level (ATR)", "Cushion Size (ATR)", "Trigger Distance (ATR)", "Trigger Time", "ATR Periods", "Deviation Factor", "Plot Bands"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}
+        Dim afParamDefault() As Single = {1, 1, 0, 1, 20, 1, 10, 0.5F, 1, 0.5F, 5, 14, 1, 1}
+        Dim afParamMin() As Single = {1, 1, 0, 1, 2, 0, 1, 0, 0, 0, 0, 1, 0.5F, 0}
+        Dim afParamMax() As Single = {4, 10, 4, 3, 100, 5, 50, 3, 5, 3, 20, 100, 3, 1}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 1, 0.25F, 1, 0.25F, 0.25F, 0.25F, 1, 1, 0.5F, 1}
+        Dim abIncludeInOptimization(13) As Boolean
+        Dim anNumEnumValues(13) As Integer
+        Dim anEnumValue(13)() As Integer
+        Dim asFieldEnumLabel(13)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 5
+        anEnumValue(2) = New Integer() {0, 1, 2, 3, 4}
+        asFieldEnumLabel(2) = New String() {"0 - VWAP", "1 - VWAP +/-1", "2 - VWAP +/-2", "3 - VWAP +/-3", "4 - All"}
+        anNumEnumValues(3) = 3
+        anEnumValue(3) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(3) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeDescription("VWAP Bounce", "VWAP-B", "Enters when price pulls back to a VWAP band (ARM), had reached the anchor within the lookback, and closes through the trigger before breaking the cushion")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     ''' <summary>
     ''' Neither the band history (parameter 4) nor the ATR period (parameter 11) is valid before
     ''' this many bars.

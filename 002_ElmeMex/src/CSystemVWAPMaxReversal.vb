@@ -5,6 +5,39 @@ Imports CallaRo
 ''' </summary>
 Public Class CSystemVWAPMaxReversal
     Inherits CSystemBase
+
+    Public Sub New()
+        ' 6 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(5)) and 7 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"VWAP", "VWAP -1", "VWAP -2", "VWAP -3", "VWAP +1", "VWAP +2", "VWAP +3"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Red, System.Drawing.Color.Red, System.Drawing.Color.Red}
+        Dim anLineStyle(6) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1, 1, 1, 1, 1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Deviation Periods", "Deviation Factor", "Plot Bands"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}
+        Dim afParamDefault() As Single = {1, 1, 1, 20, 1, 1}
+        Dim afParamMin() As Single = {1, 1, 1, 2, 0.5F, 0}
+        Dim afParamMax() As Single = {4, 10, 3, 100, 3, 1}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 0.5F, 1}
+        Dim abIncludeInOptimization(5) As Boolean
+        Dim anNumEnumValues(5) As Integer
+        Dim anEnumValue(5)() As Integer
+        Dim asFieldEnumLabel(5)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 3
+        anEnumValue(2) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeDescription("VWAP Max Reversal", "VWAP-MR", "Long when the close crosses above the outermost lower band, short when it crosses below the outermost upper band")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Return CInt(mafParamValue(3))
     End Function

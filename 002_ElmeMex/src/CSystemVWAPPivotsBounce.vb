@@ -5,6 +5,41 @@ Imports PelviLix
 Partial Public Class CSystemVWAPPivotsBounce
     Inherits CSystemBase
 
+    Public Sub New()
+        ' 14 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(13)) and 3 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"VWAP Pivot", "VWAP -1 Pivot", "VWAP +1 Pivot"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Red}
+        Dim anLineStyle(2) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Pivot Level", "Band Method", "Deviation Periods", "Anchor Size (ATR)", "Anchor Lookback", "ARM Level (ATR)", "Cushion Size (ATR)", "Trigger Distance (ATR)", "Trigger Time", "ATR Periods", "Deviation Factor", "Plot Bands"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}
+        Dim afParamDefault() As Single = {1, 1, 0, 1, 20, 1, 10, 0.5F, 1, 0.5F, 5, 14, 1, 1}
+        Dim afParamMin() As Single = {1, 1, 0, 1, 2, 0, 1, 0, 0, 0, 0, 1, 0.5F, 0}
+        Dim afParamMax() As Single = {4, 10, 1, 3, 100, 5, 50, 3, 5, 3, 20, 100, 3, 1}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 1, 0.25F, 1, 0.25F, 0.25F, 0.25F, 1, 1, 0.5F, 1}
+        Dim abIncludeInOptimization(13) As Boolean
+        Dim anNumEnumValues(13) As Integer
+        Dim anEnumValue(13)() As Integer
+        Dim asFieldEnumLabel(13)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 2
+        anEnumValue(2) = New Integer() {0, 1}
+        asFieldEnumLabel(2) = New String() {"0 - VWAP Pivot", "1 - VWAP +/-1 Pivots"}
+        anNumEnumValues(3) = 3
+        anEnumValue(3) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(3) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeDescription("VWAP Pivots Bounce", "VWAP-PB", "Bounce entries on the previous session VWAP pivot levels")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     ''' <summary>
     ''' The warm-up covers the longer of the indicator length and the ATR period.
     ''' </summary>

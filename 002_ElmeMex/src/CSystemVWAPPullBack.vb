@@ -3,6 +3,38 @@ Imports CallaRo
 Public Class CSystemVWAPPullBack
     Inherits CSystemBase
 
+    Public Sub New()
+        ' 7 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(6)) and 7 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"VWAP", "VWAP -1", "VWAP -2", "VWAP -3", "VWAP +1", "VWAP +2", "VWAP +3"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Red, System.Drawing.Color.Red, System.Drawing.Color.Red}
+        Dim anLineStyle(6) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1, 1, 1, 1, 1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Deviation Periods", "WAP Periods", "Deviation Factor", "Plot Bands"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}
+        Dim afParamDefault() As Single = {1, 1, 1, 20, 5, 1, 1}
+        Dim afParamMin() As Single = {1, 1, 1, 2, 1, 0.5F, 0}
+        Dim afParamMax() As Single = {4, 10, 3, 100, 50, 3, 1}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 1, 0.5F, 1}
+        Dim abIncludeInOptimization(6) As Boolean
+        Dim anNumEnumValues(6) As Integer
+        Dim anEnumValue(6)() As Integer
+        Dim asFieldEnumLabel(6)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 3
+        anEnumValue(2) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeDescription("VWAP Pull Back", "VWAP-PLB", "Enters on a pull-back through a VWAP band while the short volume weighted price stays inside the second band")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' Warm-up adds the band length and the summation length because the two are computed one
         ' after the other.

@@ -7,6 +7,41 @@ Imports CallaRo
 Public Class CSystemVWAPReversal
    Inherits CSystemBase
 
+   Public Sub New()
+      ' 7 parameters in the order the methods below read them (mafParamValue(0) to
+      ' mafParamValue(6)) and 7 plot lines in the order they read manLineColor.
+      Dim asPlotLabel() As String = {"VWAP", "VWAP -1", "VWAP -2", "VWAP -3", "VWAP +1", "VWAP +2", "VWAP +3"}
+      Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Green, System.Drawing.Color.Red, System.Drawing.Color.Red, System.Drawing.Color.Red}
+      Dim anLineStyle(6) As enuLineStyle
+      Dim anLineWidth() As Short = {1, 1, 1, 1, 1, 1, 1}
+      Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Band", "Deviation Periods", "Deviation Factor", "Plot Bands"}
+      Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}
+      Dim afParamDefault() As Single = {1, 1, 1, 1, 20, 1, 1}
+      Dim afParamMin() As Single = {1, 1, 1, 1, 2, 0.5F, 0}
+      Dim afParamMax() As Single = {4, 10, 3, 3, 100, 3, 1}
+      Dim afParamIncrement() As Single = {1, 1, 1, 1, 1, 0.5F, 1}
+      Dim abIncludeInOptimization(6) As Boolean
+      Dim anNumEnumValues(6) As Integer
+      Dim anEnumValue(6)() As Integer
+      Dim asFieldEnumLabel(6)() As String
+      anNumEnumValues(0) = 4
+      anEnumValue(0) = New Integer() {1, 2, 3, 4}
+      asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+      anNumEnumValues(2) = 3
+      anEnumValue(2) = New Integer() {1, 2, 3}
+      asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+      anNumEnumValues(3) = 3
+      anEnumValue(3) = New Integer() {1, 2, 3}
+      asFieldEnumLabel(3) = New String() {"1 - VWAP +/-1", "2 - VWAP +/-2", "3 - VWAP +/-3"}
+
+      InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+      InitializeDescription("VWAP Reversal", "VWAP-R", "Long when a bar trades below the chosen lower band and closes back above it, short on the mirror case at the upper band")
+      InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+      InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+      InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+      InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+   End Sub
+
 #Region "Methods"
    '''******************************************************************************
    ' Determines the warmup period for the system prior to trading 

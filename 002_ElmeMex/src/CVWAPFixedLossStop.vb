@@ -10,6 +10,38 @@ Imports System.Math
 Public Class CVWAPFixedLossStop
    Inherits CStopBase
 
+   Public Sub New()
+      ' 7 parameters in the order the methods below read them (mafParamValue(0) to
+      ' mafParamValue(6)) and 1 plot lines in the order they read manLineColor.
+      Dim asPlotLabel() As String = {"Loss Level"}
+      Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Red}
+      Dim anLineStyle(0) As enuLineStyle
+      Dim anLineWidth() As Short = {1}
+      Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Deviation Periods", "Cushion (ATR)", "ATR Periods", "Deviation Factor"}
+      Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}
+      Dim afParamDefault() As Single = {1, 1, 1, 20, 1, 14, 1}
+      Dim afParamMin() As Single = {1, 1, 1, 2, 0, 1, 0.5F}
+      Dim afParamMax() As Single = {4, 10, 3, 100, 5, 100, 3}
+      Dim afParamIncrement() As Single = {1, 1, 1, 1, 0.25F, 1, 0.5F}
+      Dim abIncludeInOptimization(6) As Boolean
+      Dim anNumEnumValues(6) As Integer
+      Dim anEnumValue(6)() As Integer
+      Dim asFieldEnumLabel(6)() As String
+      anNumEnumValues(0) = 4
+      anEnumValue(0) = New Integer() {1, 2, 3, 4}
+      asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+      anNumEnumValues(2) = 3
+      anEnumValue(2) = New Integer() {1, 2, 3}
+      asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+
+      InitializeStop(False, True, enuPriceUnit.ATR, False, True, False, INorriVo.enuEntryCalcOptions.enuEntry, False)
+      InitializeDescription("VWAP Fixed Loss Stop", "VWAP-FL", "Fixed loss beyond the VWAP band next to the entry band, with an ATR cushion")
+      InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+      InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+      InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+      InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+   End Sub
+
 #Region "Methods"
    ''' <summary>--- CalculateExit ---------------------------------------------------------
    ''' 	<para>Determine the maximum close permitted in a long, minimum close

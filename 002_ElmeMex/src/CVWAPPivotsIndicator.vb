@@ -9,6 +9,41 @@ Imports PelviLix
 Public Class CVWAPPivotsIndicator
     Inherits CIndicatorBase
 
+    Public Sub New()
+        ' 7 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(6)) and 3 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"VWAP Pivot", "VWAP -1 Pivot", "VWAP +1 Pivot"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Blue, System.Drawing.Color.Green, System.Drawing.Color.Red}
+        Dim anLineStyle(2) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Deviation Periods", "Deviation Factor", "Pivots", "Levels To Plot"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}
+        Dim afParamDefault() As Single = {1, 1, 1, 20, 1, 4, 10}
+        Dim afParamMin() As Single = {1, 1, 1, 2, 0.5F, 1, 1}
+        Dim afParamMax() As Single = {4, 10, 3, 100, 3, 4, 100}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 0.5F, 1, 1}
+        Dim abIncludeInOptimization(6) As Boolean
+        Dim anNumEnumValues(6) As Integer
+        Dim anEnumValue(6)() As Integer
+        Dim asFieldEnumLabel(6)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 3
+        anEnumValue(2) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+        anNumEnumValues(5) = 4
+        anEnumValue(5) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(5) = New String() {"1 - VWAP", "2 - VWAP -1", "3 - VWAP +1", "4 - All"}
+
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDescription("VWAP Pivots", "VWAPP", "Previous session VWAP and its -1 and +1 bands as pivot levels")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
         Return MyBase.WarmupPeriod(afMaxParam)
     End Function

@@ -11,6 +11,41 @@ Imports PelviLix
 Public Class CVWAPProfitStop
     Inherits CStopBase
 
+    Public Sub New()
+        ' 8 parameters in the order the methods below read them (mafParamValue(0) to
+        ' mafParamValue(7)) and 1 plot lines in the order they read manLineColor.
+        Dim asPlotLabel() As String = {"Profit Level"}
+        Dim anLineColor() As System.Drawing.Color = {System.Drawing.Color.Green}
+        Dim anLineStyle(0) As enuLineStyle
+        Dim anLineWidth() As Short = {1}
+        Dim asFieldDisplayLabel() As String = {"Boundary", "Boundary Periods", "Band Method", "Target Band", "Deviation Periods", "Deviation Factor", "Cushion (ATR)", "ATR Periods"}
+        Dim anFieldType() As enuParamType = {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}
+        Dim afParamDefault() As Single = {1, 1, 1, 1, 20, 1, 0.5F, 14}
+        Dim afParamMin() As Single = {1, 1, 1, 0, 2, 0.5F, 0, 1}
+        Dim afParamMax() As Single = {4, 10, 3, 3, 100, 3, 5, 100}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1, 1, 0.5F, 0.25F, 1}
+        Dim abIncludeInOptimization(7) As Boolean
+        Dim anNumEnumValues(7) As Integer
+        Dim anEnumValue(7)() As Integer
+        Dim asFieldEnumLabel(7)() As String
+        anNumEnumValues(0) = 4
+        anEnumValue(0) = New Integer() {1, 2, 3, 4}
+        asFieldEnumLabel(0) = New String() {"1 - Daily", "2 - Weekly", "3 - Monthly", "4 - Quarterly"}
+        anNumEnumValues(2) = 3
+        anEnumValue(2) = New Integer() {1, 2, 3}
+        asFieldEnumLabel(2) = New String() {"1 - Abs. Difference VWAP-Close", "2 - Difference VWAP-Close", "3 - Close"}
+        anNumEnumValues(3) = 4
+        anEnumValue(3) = New Integer() {0, 1, 2, 3}
+        asFieldEnumLabel(3) = New String() {"0 - VWAP", "1 - VWAP +/-1", "2 - VWAP +/-2", "3 - VWAP +/-3"}
+
+        InitializeStop(False, False, enuPriceUnit.ATR, False, True, False, INorriVo.enuEntryCalcOptions.enuEntry, False)
+        InitializeDescription("VWAP Profit Target", "VWAP-PT", "Profit target at a chosen VWAP band less an ATR cushion")
+        InitializeDisplaySettings(asPlotLabel.Length, asPlotLabel, anLineColor, anLineStyle, anLineWidth)
+        InitializeParameters(asFieldDisplayLabel.Length, asFieldDisplayLabel, anFieldType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax, Nothing, anNumEnumValues, anEnumValue, asFieldEnumLabel)
+        InitializeOptimization(afParamMin, afParamMax, afParamIncrement, abIncludeInOptimization)
+    End Sub
+
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean,
                                ByVal oDP As CNSDPBase,
                                ByVal oIndicators As CIndicatorLibBase,
