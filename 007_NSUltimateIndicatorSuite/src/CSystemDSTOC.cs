@@ -184,9 +184,9 @@ namespace NSUltimateIndicatorSuite
                 // Falling through the first level marks a sell at that level; else rising through
                 // the second marks a buy. One bar gets at most one signal.
                 if (afData[i] <= fLevel1 && afData[i - 1] > fLevel1)
-                    oSignals.AddSignalToPlot(enuSignals.Sell, i, fLevel1, enuPCDChartZone.IndicatorZone);
+                    oSignals.AddSignalToPlot(enuSignals.SELL, i, fLevel1, enuPCDChartZone.IndicatorZone);
                 else if (afData[i] >= flevel2 && afData[i - 1] < flevel2)
-                    oSignals.AddSignalToPlot(enuSignals.Buy, i, flevel2, enuPCDChartZone.IndicatorZone);
+                    oSignals.AddSignalToPlot(enuSignals.BUY, i, flevel2, enuPCDChartZone.IndicatorZone);
             }
         }
     }
