@@ -484,6 +484,10 @@ Public MustInherit Class CPlottableBase
         msAbbreviation = sAbbreviation
     End Sub
 
+    Public Overridable Sub InitializeDescription(ByVal sName As String, ByVal sShortName As String)
+        InitializeDescription(0, sName, sShortName, "")
+    End Sub
+
     Public Overridable Sub InitializeMenuCategory(ByVal sMenuCategory As String)
         msMenuCategory = sMenuCategory
     End Sub
