@@ -267,7 +267,7 @@ Public Enum enuParamType
     prmSystem = enuParamTypePlot
     ptExchangeIntl = enuParamTypeString
     ptInteger = enuParamTypeInteger
-    ptList = enuParamTypeEnum
+    ptList = enuParamTypeString
     ptLookbackPeriods = enuParamTypePeriod
     ptNumber = enuParamTypeFloat
     ptSequence = enuParamTypePeriod
