@@ -1102,8 +1102,8 @@ Public Enum enuSignals
     nShortEntry = enuSignalsShort
     OT_SIG_LONG = enuSignalsLong
     OT_SIG_SHORT = enuSignalsShort
-    OTL = enuSignalsShort
-    OTU = enuSignalsLong
+    OTL = enuSignalsLong
+    OTU = enuSignalsShort
     PendingExit = enuSignalsPendingExit
     PendingLong = enuSignalsPendingLong
     PendingShort = enuSignalsPendingShort
