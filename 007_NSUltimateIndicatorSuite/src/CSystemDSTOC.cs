@@ -151,7 +151,7 @@ namespace NSUltimateIndicatorSuite
             if (!oStochasticIndicator.GetEntryFilterData(oDP, oIndicators, ref afIndOut1, ref afIndOut2, ref bStorage))
                 return;
             // Signals use only the double-smoothed line; the trigger line is just plotted.
-            GenerateSignalsSTOC(fLevel1, flevel2, (int)Math.Round(mafParamValue[0]), ref afIndOut1, oSignals, lStartRec, lEndRec);
+            GenerateSignalsSTOC(flevel2, fLevel1, (int)Math.Round(mafParamValue[0]), ref afIndOut1, oSignals, lStartRec, lEndRec);
             if (bPlot)
             {
                 // afTicks stays all zero as the scale low while afLevels sets 100 as the high
