@@ -47,7 +47,7 @@ Public Class CBarFileDPMgr
             afClose.Add(afValue(4)) : afVolume.Add(afValue(5)) : afOpenInt.Add(afValue(6))
         Next
         Dim oDP As New CDP
-        oDP.Initialize(Path.GetFileNameWithoutExtension(sFile), "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1), Nothing, Me, Nothing, Nothing, False)
+        oDP.Initialize(Path.GetFileNameWithoutExtension(sFile), "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1), New CBarTradePeriod(enuPeriodicity.enuPeriodDaily, 1), Me, Nothing, Nothing, False)
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
         Return oDP
     End Function
@@ -66,7 +66,7 @@ Public Class CBarFileDPMgr
         oDP = LoadBarFile(sFile)
         If nPeriodicity <> enuPeriodicity.enuPeriodDaily OrElse nCompression > 1 Then
             oDP = CType(oDP.CreateChildDP(nPeriodicity, nCompression, nPeriodicity, nCompression, 0, False), CDP)
-            oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), Nothing, Me, Nothing, Nothing, False)
+            oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), New CBarTradePeriod(nPeriodicity, nCompression), Me, Nothing, Nothing, False)
         End If
         tDPSymbol.sSymbol = sSymbol
         moCache(sKey) = oDP
@@ -93,7 +93,7 @@ Public Class CBarFileDPMgr
     End Sub
 
     Public Function GetTradePeriod(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements IOTDPMgr.GetTradePeriod
-        Return Nothing
+        Return New CBarTradePeriod(nPeriodicity, nCompression)
     End Function
 
     Public Function GetSymbolObject(ByVal oDP As IOTDP) As LandeBex Implements IOTDPMgr.GetSymbolObject
