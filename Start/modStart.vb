@@ -115,6 +115,11 @@ Public Module modStart
         Return oPlottable.GetType().BaseType.Name
     End Function
 
+    ' Whether the stop's own class (not CStopBase) writes that method
+    Private Function OwnMethod(ByVal oStop As CStopBase, ByVal sMethod As String) As Boolean
+        Return oStop.GetType().GetMethods().Any(Function(m) m.Name = sMethod AndAlso m.DeclaringType IsNot GetType(CStopBase))
+    End Function
+
     ''' <summary>Runs a plottable on the bars of a file and prints its result per bar</summary>
     Public Sub Run(ByVal sProgID As String, ByVal sBarFile As String, ByVal asParams() As String, ByVal oOut As TextWriter)
         Dim oMgr As New CBarFileDPMgr(Path.GetDirectoryName(Path.GetFullPath(sBarFile)))
@@ -151,9 +156,22 @@ Public Module modStart
             PrintPlot(oPlot, oDP, oOut)
         ElseIf TypeOf oPlottable Is CStopBase Then
             Dim oStop As CStopBase = CType(oPlottable, CStopBase)
+            ' A stop that works only through the exit scan (CalculateExit) gives its level as the scan
+            ' up to each bar leaves it, and ends on the bar that the scan exits on
+            Dim bExitScan As Boolean = OwnMethod(oStop, "CalculateExit") AndAlso Not OwnMethod(oStop, "CalculateParam")
             For n As Integer = nEntry To oDP.NumRec - 1
                 Dim fLevel As Single = 0
-                oStop.CalculateParam(oDP.Close(nEntry), fLevel, oDP, oIndicators, nEntry, n, bLong)
+                If bExitScan Then
+                    Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = n}
+                    oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+                    fLevel = If(tExit.fCurrentLossLevel <> 0, tExit.fCurrentLossLevel, tExit.fCurrentProfitLevel)
+                    If tExit.nSigExit <> 0 Then
+                        oOut.WriteLine("{0} {1:yyyy-MM-dd} {2} exit", tExit.nExitBar, oDP.Date(tExit.nExitBar), fLevel)
+                        Exit For
+                    End If
+                Else
+                    oStop.CalculateParam(oDP.Close(nEntry), fLevel, oDP, oIndicators, nEntry, n, bLong)
+                End If
                 oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", n, oDP.Date(n), fLevel)
             Next
         ElseIf TypeOf oPlottable Is CPatternBase Then
