@@ -50,8 +50,8 @@ Public Class NSGapTraderTests
     <Fact>
     Public Sub GapFillTargetIsThePriorClose()
         ' A short on bar 1's gap up from 100 reaches 100 on that bar; a long on bar 4's gap down from 100.8 never gets back to it
-        Assert.Equal("exit 1 2024-01-02 enuStopFixedProfit", RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=1", "short").Last())
-        Assert.DoesNotContain(RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=4"), Function(s) s.StartsWith("exit"))
+        Assert.Equal({"1 2024-01-02 100 exit"}, RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=1", "short"))
+        Assert.Equal({"4 2024-01-05 100.8"}, RunOnBars("NSGapTrader.CStopGapFillTarget", masGaps, "entry=4"))
     End Sub
 
 End Class

@@ -26,8 +26,9 @@ Public Class NSRTM7Tests
     <Fact>
     Public Sub RTM7StopExitsAShortAtTheFirstCloseUnderTheFiveBarAverage()
         ' Bars 6 and 7 close over their averages (102.4, 104); bar 8 closes at 100 under 104
-        Dim asLines() As String = StartTests.RunOn("NSRTM7.CStopRTM7", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96}, "entry=6", "short")
-        Assert.Equal("exit 8 2024-01-09 enuStopUserDefined", asLines.Last())
+        ' (the stop has no level of its own)
+        Assert.Equal({"6 2024-01-07 0", "7 2024-01-08 0", "8 2024-01-09 0 exit"},
+                     StartTests.RunOn("NSRTM7.CStopRTM7", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96}, "entry=6", "short"))
     End Sub
 
 End Class

@@ -20,8 +20,8 @@ Public Class NSTurtleTests
     <Fact>
     Public Sub TurtleStopOfALongTrailsTheLowestLowOfTheLastBars()
         ' 3 bars: 99 (lows before entry on bar 6), 103 once bars 5 to 7 lie over it; bar 8's low of 99 hits it
-        Dim asLines() As String = StartTests.RunOn("NSTurtle.CTurtleStop", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96, 92, 92}, "3", "entry=6")
-        Assert.Equal("exit 8 2024-01-09 enuStopLoss", asLines.Last())
+        Assert.Equal({"6 2024-01-07 99", "7 2024-01-08 99", "8 2024-01-09 103 exit"},
+                     StartTests.RunOn("NSTurtle.CTurtleStop", New Single() {100, 100, 100, 100, 100, 104, 108, 108, 100, 96, 92, 92}, "3", "entry=6"))
     End Sub
 
 End Class
