@@ -46,7 +46,8 @@ Public NotInheritable Class CCalc_DPZigZags
             ' Setting the term always replaces the period count with that term's default,
             ' discarding any value set through ParameterValue. Set Term first, then the parameter.
             mnTerm = Value
-            mnPeriods = GetTermDefaultPeriods(mnTerm)
+            ' A term in bars (CPivotPoints) has no default: its periods come in the parameter.
+            If mnTerm <> enuTerm.Bars Then mnPeriods = GetTermDefaultPeriods(mnTerm)
         End Set
     End Property
 

@@ -7,6 +7,15 @@ Imports CallaRo
 Public NotInheritable Class CDynamicTrend
 	Inherits CIndicatorBase
 
+	Public Sub New()
+		MyBase.New()
+
+		' No parameters are read and nothing is drawn: a name and one line for the legend
+		InitializeIndicator(enuIndicatorType.Trend)
+		InitializeDescription("Dynamic Trend", "TSA", "")
+		InitializeDisplaySettings(1, New String() {"Indicator"}, New Color() {Color.Blue})
+	End Sub
+
 	Public Overrides Function GetEntryFilterData(ByVal oDP As CallaRo.CNSDPBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean) As Boolean
 		' False tells the caller no filter arrays were produced.
 		Return False

@@ -16,6 +16,28 @@ Public NotInheritable Class CGapCounter
 
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+
+        ' Parameter 2 is an enuPriceUnit (ATR, Percent, Points), parameter 4 an enuGapMethod.
+        ' Periods, gap size, unit and ATR periods default as the script language's GAP function
+        ' gives them (50, 2, 3, 14); gaps either way are counted.
+        Dim asParamName() As String = {"Periods", "Gap Size", "Price Unit", "ATR Periods", "Gap Method"}
+        Dim anParamType() As enuParamType = {enuParamType.Period, enuParamType.Def, enuParamType.List, enuParamType.Period, enuParamType.List}
+        Dim afDefault() As Single = {50, 2, enuPriceUnit.enuPriceUnitPoints, 14, enuGapMethod.enuGapEither}
+        Dim afMin() As Single = {1, 0, 1, 1, 0}
+        Dim afMax() As Single = {250, 100, 3, 100, 2}
+        Dim anListCount() As Integer = {0, 0, 3, 0, 3}
+        Dim anListValues()() As Integer = {Nothing, Nothing, New Integer() {1, 2, 3}, Nothing, New Integer() {0, 1, 2}}
+        Dim asListNames()() As String = {Nothing, Nothing, New String() {"ATR", "Percent", "Points"}, Nothing, New String() {"Up", "Down", "Either"}}
+
+        InitializeIndicator(enuIndicatorType.Oscillator)
+        InitializeDescription("Gap Counter", "GAP", "")
+        InitializeDisplaySettings(1, New String() {"Indicator"}, New Color() {Color.Blue})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, afDefault)
+        InitializeParameterDisplaySettings(afMin, afMax, Nothing, anListCount, anListValues, asListNames)
+    End Sub
+
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         If (ParameterValue(0) < 1 Or ParameterValue(3) < 1) Then

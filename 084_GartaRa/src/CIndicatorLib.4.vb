@@ -866,7 +866,13 @@ Partial Public Class CIndicatorLib
         ReDim afLinRegSlopeHist(0 To nStartRec + nNumRec - 1)
 
         For nIndex = nStartRec To nStartRec + nNumRec - 1
-            afLinRegSlopeHist(nIndex) = afFastMovAvg(nIndex) - afSlowMovAvg(nIndex)
+            ' No value before the slow average starts (record nMAPeriods2) or while either average
+            ' has none yet (FLT_FLOOR), rather than the difference with a marker or a blank.
+            If nIndex < nMAPeriods2 OrElse afFastMovAvg(nIndex) = FLT_FLOOR OrElse afSlowMovAvg(nIndex) = FLT_FLOOR Then
+                afLinRegSlopeHist(nIndex) = FLT_FLOOR
+            Else
+                afLinRegSlopeHist(nIndex) = afFastMovAvg(nIndex) - afSlowMovAvg(nIndex)
+            End If
         Next
 
         indLinearRegressionSlopeHistogram = bCalcStatus
@@ -935,8 +941,13 @@ Partial Public Class CIndicatorLib
         End If
 
         For lCtr = lStartRec To lStartRec + lNumRec - 1
-            ' Output is indexed by absolute record number, like the MACD and EMA arrays.
-            afMACDValues(lCtr) = afMACD(lCtr) - afEMA(lCtr)
+            ' Output is indexed by absolute record number, like the MACD and EMA arrays. No value
+            ' (FLT_FLOOR) while the MACD or its signal line has none yet.
+            If afMACD(lCtr) = FLT_FLOOR OrElse afEMA(lCtr) = FLT_FLOOR Then
+                afMACDValues(lCtr) = FLT_FLOOR
+            Else
+                afMACDValues(lCtr) = afMACD(lCtr) - afEMA(lCtr)
+            End If
         Next
 
         indMACDHistogram = True

@@ -61,7 +61,8 @@ Partial Public Class CIndicatorLib
 
         If (bCheck1 And bCheck2) Then
             For lIndex = lStartRec To lStartRec + lNumRec - 1
-                If (afTemp1(lIndex) = 0) Then
+                ' 0 also while either average has no value yet (FLT_FLOOR)
+                If afTemp1(lIndex) = 0 OrElse afTemp1(lIndex) = FLT_FLOOR OrElse afTemp2(lIndex) = FLT_FLOOR Then
                     afPercentageVolOsc(lIndex) = 0
                 Else
                     ' Divides by the period-1 average: 200 against 150 gives 25. A zero period-1

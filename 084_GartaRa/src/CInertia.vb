@@ -8,6 +8,21 @@ Public NotInheritable Class CInertia
     'ADD_INDICATOR: inertia inerti
     Inherits CallaRo.CIndicatorBase
 
+    ' RVI of 14 periods on 10-period standard deviations, averaged over 20 periods
+    Public Sub New()
+        MyBase.New()
+
+        Dim asParamName() As String = {"RVI Periods", "Standard Deviation Periods", "Moving Average Periods"}
+        Dim anParamType() As enuParamType = {enuParamType.Period, enuParamType.Period, enuParamType.Period}
+
+        InitializeIndicator(enuIndicatorType.Oscillator)
+        InitializeDescription("Inertia", "INERTIA", "")
+        InitializeDisplaySettings(1, New String() {"Indicator"}, New Color() {Color.Green})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {14, 10, 20})
+        InitializeParameterDisplaySettings(New Single() {2, 2, 1}, New Single() {100, 100, 100})
+        InitializeOptimization(New Single() {6, 6, 10}, New Single() {22, 14, 30}, New Single() {4, 2, 5}, New Boolean() {True, False, True})
+    End Sub
+
     ''' <summary>
     ''' Requires RVI of at least 2, SD of at least 2, MA of at least 1, and SD no greater than RVI.
     ''' Only the first failing rule's message is reported.

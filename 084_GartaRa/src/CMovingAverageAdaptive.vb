@@ -16,6 +16,22 @@ Public NotInheritable Class CMovingAverageAdaptive
     Private Const mnPARAM_F_PERIODS As Integer = 2
     Private Const mnPARAM_S_PERIODS As Integer = 3
 
+    ' Kaufman's standard: efficiency over 10 periods between a fast 2 and a slow 30, on the close
+    Public Sub New()
+        MyBase.New()
+
+        Dim asParamName() As String = {"Price Field", "Efficiency Periods", "Fast Periods", "Slow Periods"}
+        Dim anParamType() As enuParamType = {enuParamType.List, enuParamType.Period, enuParamType.Period, enuParamType.Period}
+        Dim anListValues()() As Integer = {New Integer() {0, 1, 2, 3}, Nothing, Nothing, Nothing}
+        Dim asListNames()() As String = {New String() {"Open", "High", "Low", "Close"}, Nothing, Nothing, Nothing}
+
+        InitializeIndicator(enuIndicatorType.Price)
+        InitializeDescription("Adaptive Moving Average", "AMA", "")
+        InitializeDisplaySettings(1, New String() {"Indicator"}, New Color() {Color.Blue})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {enuPriceField.Close, 10, 2, 30})
+        InitializeParameterDisplaySettings(New Single() {0, 2, 2, 2}, New Single() {3, 100, 100, 200}, Nothing, New Integer() {4, 0, 0, 0}, anListValues, asListNames)
+    End Sub
+
     Public Enum enuPriceField
         Open = 0
         High = 1

@@ -17,6 +17,24 @@ Public NotInheritable Class CMovingAverageEnvelope
     Private Const mnPARAM_PCT_BELOW As Integer = 4
     Private Const mnPARAM_OFFSET As Integer = 5
 
+    ' The standard envelope: 2.5 percent above the 20-period average of the highs and below that
+    ' of the lows
+    Public Sub New()
+        MyBase.New()
+
+        Dim asParamName() As String = {"High Field", "Low Field", "Periods", "Percent Above", "Percent Below", "Offset"}
+        Dim anParamType() As enuParamType = {enuParamType.List, enuParamType.List, enuParamType.Period, enuParamType.Percentage, enuParamType.Percentage, enuParamType.Integer}
+        Dim anListValues()() As Integer = {New Integer() {0, 1, 2, 3}, New Integer() {0, 1, 2, 3}, Nothing, Nothing, Nothing, Nothing}
+        Dim asListNames()() As String = {New String() {"Open", "High", "Low", "Close"}, New String() {"Open", "High", "Low", "Close"}, Nothing, Nothing, Nothing, Nothing}
+
+        SeparateArrays = True
+        InitializeIndicator(enuIndicatorType.Price)
+        InitializeDescription("Moving Average Envelope", "MAENV", "")
+        InitializeDisplaySettings(2, New String() {"Upper", "Lower"}, New Color() {Color.Orange, Color.Orange})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {enuPriceField.High, enuPriceField.Low, 20, 2.5F, 2.5F, 0})
+        InitializeParameterDisplaySettings(New Single() {0, 0, 2, 0, 0, -22}, New Single() {3, 3, 200, 25, 25, 22}, Nothing, New Integer() {4, 4, 0, 0, 0, 0}, anListValues, asListNames)
+    End Sub
+
     Public Enum enuPriceField
         Open = 0
         High = 1

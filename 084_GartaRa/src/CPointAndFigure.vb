@@ -15,6 +15,26 @@ Partial Public NotInheritable Class CPointAndFigure
   Private Const mnALIGNMENTLINE As Integer = 8
   Private Const mnNUMLINESTOTAL As Integer = 9
 
+  ''' <summary>
+  ''' Defaults as CCalc_PointAndFigure's: closes, box size multiplier 1, reversal of 3 boxes; no
+  ''' room left above the last bar's column.
+  ''' </summary>
+  Public Sub New()
+    MyBase.New()
+
+    Dim asLineName() As String = {"Tick Line 1", "Tick Line 2", "Tick Line 3", "Tick Line 4", "Regression Line 1", "Regression Line 2", "Regression Line 3", "Regression Line 4", "Alignment"}
+    Dim asParamName() As String = {"Price Type", "Box Size Multiplier", "Reversal (Boxes)", "Room Above Last Column"}
+    Dim anParamType() As enuParamType = {enuParamType.List, enuParamType.Def, enuParamType.Integer, enuParamType.YesNo}
+    Dim anListValues()() As Integer = {New Integer() {1, 2, 3}, Nothing, Nothing, Nothing}
+    Dim asListNames()() As String = {New String() {"High-Low", "Close", "Typical"}, Nothing, Nothing, Nothing}
+
+    InitializeIndicator(enuIndicatorType.Other)
+    InitializeDescription("Point & Figure", "PNF", "")
+    InitializeDisplaySettings(mnNUMLINESTOTAL, asLineName)
+    InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {CCalc_PointAndFigure.enuPriceType.enuClose, 1, 3, 0})
+    InitializeParameterDisplaySettings(New Single() {1, 0.1F, 1, 0}, New Single() {3, 10, 10, 1}, Nothing, New Integer() {3, 0, 0, 0}, anListValues, asListNames)
+  End Sub
+
 
 #Region "Indicator Parameter Validation"
   ''' <summary>

@@ -22,6 +22,26 @@ Public NotInheritable Class CRelativeStrength : Inherits CallaRo.CIndicatorBase
     ''' This value equals Single.MinValue. It marks entries that were not calculated.
     ''' </summary>
     Private Const FLT_FLOOR As Single = -3.4028235E+38
+
+    ''' <summary>
+    ''' Against the S&amp;P 500 ($SPX, the script language's default reference) over 21 periods, in
+    ''' percent (enuUnitType.unitPercent = 2; 1 compares the prices themselves).
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        Dim asParamName() As String = {"Period", "Reference Symbol", "Unit"}
+        Dim anParamType() As CallaRo.enuParamType = {CallaRo.enuParamType.Period, CallaRo.enuParamType.SYMBOL_REFERENCE, CallaRo.enuParamType.List}
+        Dim anListValues()() As Integer = {Nothing, Nothing, New Integer() {1, 2}}
+        Dim asListNames()() As String = {Nothing, Nothing, New String() {"Price", "Percent"}}
+
+        InitializeIndicator(CallaRo.enuIndicatorType.Oscillator)
+        InitializeDescription("Relative Strength", "RS", "")
+        InitializeDisplaySettings(1, New String() {"Indicator"}, New Color() {Color.Green})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {21, 0, CallaRo.enuUnitType.unitPercent})
+        InitializeParametersString(1, New Integer() {mnPARAM_SYMBOL}, New String() {"$SPX"})
+        InitializeParameterDisplaySettings(New Single() {2, 0, 1}, New Single() {100, 0, 2}, Nothing, New Integer() {0, 0, 2}, anListValues, asListNames)
+    End Sub
 ' ******************************************************************************
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean

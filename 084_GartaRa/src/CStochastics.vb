@@ -7,6 +7,21 @@ Imports CallaRo
 Public NotInheritable Class CStochastics
     Inherits CIndicatorBase
 
+    ' The standard slow stochastics: %K over 14 periods slowed over 3, %D over 3
+    Public Sub New()
+        MyBase.New()
+
+        Dim asParamName() As String = {"KPeriods", "KSPeriods", "DPeriods"}
+        Dim anParamType() As enuParamType = {enuParamType.Period, enuParamType.Period, enuParamType.Period}
+
+        InitializeIndicator(enuIndicatorType.Oscillator)
+        InitializeDescription("Stochastics", "STO", "")
+        InitializeDisplaySettings(2, New String() {"%K", "%D"}, New Color() {Color.Green, Color.Red}, New enuLineStyle() {enuLineStyle.Solid, enuLineStyle.Dot})
+        InitializeParameters(asParamName.Length, asParamName, anParamType, New Single() {14, 3, 3})
+        InitializeParameterDisplaySettings(New Single() {2, 2, 2}, New Single() {100, 50, 50})
+        InitializeOptimization(New Single() {6, 2, 2}, New Single() {22, 5, 5}, New Single() {4, 1, 1}, New Boolean() {True, False, True})
+    End Sub
+
     Public Overrides Sub Plot(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, oPlot As CSystemPlotExBase, oSignals As CVoteLineBase)
 
         Dim afMin() As Single

@@ -298,6 +298,21 @@ Public NotInheritable Class CLinearRegressionSlopeHist
 	Private Const mnPARAM_MA_PERIODS1 As Integer = 1
 	Private Const mnPARAM_MA_PERIODS2 As Integer = 2
 
+	' The regression curve over 14 periods (as its siblings' 14), then an exponential average over
+	' 12 periods less that average's own over 26, the periods of MACD whose input this is
+	Public Sub New()
+		MyBase.New()
+
+		Dim sParamName() As String = New String() {"Linear Regression Periods", "Moving Average Periods 1", "Moving Average Periods 2"}
+		Dim nParamType() As enuParamType = New enuParamType() {enuParamType.Def, enuParamType.Def, enuParamType.Def}
+
+		MyBase.InitializeIndicator(enuIndicatorType.Technical)
+		MyBase.InitializeDescription("Linear Regression Slope Histogram", "LNREG_HIST", "")
+		MyBase.InitializeDisplaySettings(1, New String() {"Histogram"}, New Color() {Color.Green})
+		MyBase.InitializeParameters(sParamName.Length, sParamName, nParamType, New Single() {14, 12, 26})
+		MyBase.InitializeParameterDisplaySettings(New Single() {2, 1, 2}, New Single() {100, 100, 100})
+	End Sub
+
 
 #Region "CIndicatorBase Implementation"
 
@@ -546,6 +561,21 @@ End Class
 ''' </summary>
 Public NotInheritable Class CMACDHistogram
 	Inherits CIndicatorBase
+
+	' The standard MACD periods: 12, 26 and a trigger line over 9
+	Public Sub New()
+		MyBase.New()
+
+		Dim sParamName() As String = New String() {"Short Periods", "Long Periods", "Trigger Line Periods"}
+		Dim nParamType() As enuParamType = New enuParamType() {enuParamType.Def, enuParamType.Def, enuParamType.Def}
+
+		MyBase.InitializeIndicator(enuIndicatorType.Technical)
+		MyBase.InitializeDescription("MACD Histogram", "MACD_HIST", "")
+		MyBase.InitializeDisplaySettings(1, New String() {"Histogram"}, New Color() {Color.Green})
+		MyBase.InitializeParameters(sParamName.Length, sParamName, nParamType, New Single() {12, 26, 9})
+		MyBase.InitializeParameterDisplaySettings(New Single() {2, 2, 2}, New Single() {300, 300, 100})
+		MyBase.InitializeOptimization(New Single() {4, 18, 5}, New Single() {20, 34, 13}, New Single() {4, 4, 2}, New Boolean() {True, True, True})
+	End Sub
 
 
 #Region "CIndicatorBase Implementation"

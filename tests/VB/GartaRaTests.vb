@@ -179,4 +179,101 @@ Public Class GartaRaTests
         Assert.Null(afTSI)
     End Sub
 
+    ' The values per bar of each line that a class plots when run from the start (FLT_FLOOR where
+    ' it plots none)
+    Private Shared Function Plotted(ByVal asOutput() As String, ByVal nNumRec As Integer) As List(Of Single())
+        Dim colLines As New List(Of Single())
+        Dim dDate As Date
+        For Each sLine As String In asOutput
+            Dim asField() As String = sLine.Split(" "c)
+            If asField.Length = 2 AndAlso Not Char.IsDigit(sLine(0)) Then
+                colLines.Add(Enumerable.Repeat(FLT_FLOOR, nNumRec).ToArray())
+            ElseIf asField.Length = 3 AndAlso Date.TryParse(asField(1), dDate) Then
+                Dim fValue As Single = Single.Parse(asField(2))
+                colLines.Last()(CInt(asField(0))) = If(fValue < -1.0E+38, FLT_FLOOR, fValue)
+            End If
+        Next
+        Return colLines
+    End Function
+
+    Private Shared Function Plotted(ByVal sClass As String, ByVal afClose() As Single, ByVal ParamArray asParams() As String) As List(Of Single())
+        Return Plotted(StartTests.RunOn("GartaRa." & sClass, afClose, asParams), afClose.Length)
+    End Function
+
+    <Fact>
+    Public Sub StochasticsPlotsTheSlowedKAndItsAverage()
+        ' Bars lie 1 above and below the close. Raw %K over 3 bars: (11-9)/(13-9) = 50,
+        ' (14-10)/(15-10) = 80, (13-10)/(15-10) = 60; slowed over 2: 65, 70; %D over 2: 67.5
+        Dim colLines As List(Of Single()) = Plotted("CStochastics", {10, 12, 11, 14, 13}, "3", "2", "2")
+        Assert.Equal(2, colLines.Count)
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 65, 70}, colLines(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 67.5}, colLines(1))
+    End Sub
+
+    <Fact>
+    Public Sub HistogramsAreAnAverageLessItsSlowerAverage()
+        ' MACD(2, 3) of 1, 2, 4, 8, 16 from bar 2: 17/36, 223/216, 2741/1296; its signal, the
+        ' average over 2, from bar 3 (k = 2/3): the histogram is a third of MACD less the signal
+        ' before: 121/648, 1645/3888
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 121 / 648.0F, 1645 / 3888.0F}, Plotted("CMACDHistogram", {1, 2, 4, 8, 16}, "2", "3", "2")(0))
+        ' The regression over 2 bars runs through the closes; its average over 1 bar is the close
+        ' from bar 1; that average's own over 2 starts at bar 2 (8 + 2/3 * 4 = 20/3 at bar 3,
+        ' 20/3 + 2/3 * (16 - 20/3) = 116/9 at bar 4): 8 - 20/3, 16 - 116/9
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 4 / 3.0F, 28 / 9.0F}, Plotted("CLinearRegressionSlopeHist", {1, 2, 4, 8, 16}, "2", "1", "2")(0))
+    End Sub
+
+    <Fact>
+    Public Sub AveragesOfTheChosenPriceFieldLieOverThePrice()
+        ' Adaptive average of the closes, efficiency over 2 bars, fast 2 (2/3), slow 3 (1/2),
+        ' seeded with the close of bar 1. Bar 2: efficiency (13-10)/(1+2) = 1, constant
+        ' (2/3)^2, 11 + 4/9 * 2 = 107/9; bars 3, 4: efficiency 1/3, constant (5/9)^2
+        AssertValues({FLT_FLOOR, 11, 107 / 9.0F, 8692 / 729.0F, 741902 / 59049.0F}, Plotted("CMovingAverageAdaptive", {10, 11, 13, 12, 14}, "3", "2", "2", "3")(0))
+        ' Envelope of the highs and the lows averaged over 2, 10 % out, moved on by 1 bar: the highs'
+        ' averages 11.5, 13, 13.5 and the lows' 9.5, 11, 11.5 from bar 2
+        Dim colLines As List(Of Single()) = Plotted("CMovingAverageEnvelope", {10, 11, 13, 12, 14}, "1", "2", "2", "10", "10", "1")
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 12.65, 14.3, 14.85}, colLines(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 8.55, 9.9, 10.35}, colLines(1))
+    End Sub
+
+    <Fact>
+    Public Sub InertiaAveragesTheRelativeVolatilityOfHighsAndLows()
+        ' Highs and lows move with the close, so both RVIs are the closes'. Over 2 bars the
+        ' deviations follow the changes +2, -1, +2, +1; smoothed by halves: up 2, down 0 -> 100;
+        ' up 1, down 1 -> 50; up 2.5, down 0.5 -> 250/3; up 2.25, down 0.25 -> 90. Averaged over
+        ' 2 from bar 3 (the RVI's 2 + 1 bars on; bars before a first average stay 0):
+        ' (50 + 250/3) / 2, (250/3 + 90) / 2
+        AssertValues({0, 0, 0, 0, 200 / 3.0F, 260 / 3.0F}, Plotted("CInertia", {10, 11, 13, 12, 14, 15}, "2", "2", "2")(0))
+    End Sub
+
+    <Fact>
+    Public Sub GapCounterCountsTheGapsOfTheLastPeriods()
+        ' Bar 2 opens 15, above the high 11 by more than 1 point; bar 4 opens 9, below the low 14
+        ' by more than 1. Counted over 2 bars from bar 3, either way, then up only.
+        Dim afClose() As Single = {10, 10, 15, 15, 9, 9, 9}
+        AssertValues({0, 0, 0, 1, 1, 1, 0}, Plotted("CGapCounter", afClose, "2", "1", "3", "1", "2")(0))
+        AssertValues({0, 0, 0, 1, 0, 0, 0}, Plotted("CGapCounter", afClose, "2", "1", "3", "1", "0")(0))
+    End Sub
+
+    <Fact>
+    Public Sub RelativeStrengthComparesWithTheReferenceSymbolsBars()
+        ' $SPX.csv beside the bar file. In percent: (12/10)/(11/10), (13/11)/(11/10), (14/12)/(10/11);
+        ' in price: the ratio of the closes averaged over 2 (k = 2/3) from 1
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "RS" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sFolder)
+        StartTests.WriteBars(Path.Combine(sFolder, "$SPX.csv"), {10, 10, 11, 11, 10})
+        Dim afClose() As Single = {10, 11, 12, 13, 14}
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 12 / 11.0F, 130 / 121.0F, 77 / 60.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "0", "2"), 5)(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 536 / 495.0F, 1706 / 1485.0F, 5864 / 4455.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "0", "1"), 5)(0))
+    End Sub
+
+    <Fact>
+    Public Sub PointAndFigureDrawsAColumnOfXsThenOneOfOs()
+        ' Box n is priced 0.007 n^2 (box size 210 on daily bars). The closes climb from 7 (box 32)
+        ' to 10 (box 37) and fall to 8 (box 34, a reversal of 3) and 7 (box 32). Two columns over
+        ' 6 bars lie 2 bars wide from bar 2, each drawn at its middle bar.
+        Dim asMarks() As String = StartTests.RunOn("GartaRa.CPointAndFigure", {7, 8, 9, 10, 8, 7}, "2", "210").Where(Function(s) s.Contains("PlotFullText")).ToArray()
+        Assert.Equal({"3 PlotFullText X at 32.5", "3 PlotFullText X at 33.5", "3 PlotFullText X at 34.5", "3 PlotFullText X at 35.5", "3 PlotFullText X at 36.5", "3 PlotFullText X at 37.5",
+                      "5 PlotFullText O at 36.5", "5 PlotFullText O at 35.5", "5 PlotFullText O at 34.5", "5 PlotFullText O at 33.5", "5 PlotFullText O at 32.5"}, asMarks)
+    End Sub
+
 End Class

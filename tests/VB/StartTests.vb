@@ -17,20 +17,29 @@ Public Class StartTests
 
     ' Writes the closes as daily bars (High = Close + 1, Low = Close - 1) and runs the class on them
     Friend Shared Function RunOn(ByVal sProgID As String, ByVal afClose() As Single, ByVal ParamArray asParams() As String) As String()
+        Return RunIn(Path.GetTempPath(), sProgID, afClose, asParams)
+    End Function
+
+    ' The same with the bar file in the given folder, where other symbols' bar files may lie
+    Friend Shared Function RunIn(ByVal sFolder As String, ByVal sProgID As String, ByVal afClose() As Single, ByVal ParamArray asParams() As String) As String()
         If Not mbFound Then
             Start.modStart.FindPlugins(AppFolder())
             mbFound = True
         End If
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
+        Dim sFile As String = Path.Combine(sFolder, "T" & Guid.NewGuid().ToString("N") & ".csv")
+        WriteBars(sFile, afClose)
+        Dim oOut As New StringWriter
+        Start.modStart.Run(sProgID, sFile, asParams, oOut)
+        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Friend Shared Sub WriteBars(ByVal sFile As String, ByVal afClose() As Single)
         Dim oLines As New List(Of String)
         For n As Integer = 0 To afClose.Length - 1
             oLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", #1/1/2024#.AddDays(n), afClose(n), afClose(n) + 1, afClose(n) - 1))
         Next
         File.WriteAllLines(sFile, oLines)
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, sFile, asParams, oOut)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
-    End Function
+    End Sub
 
     <Fact>
     Public Sub UnknownClassAndBadBarLineEndWithAnError()
