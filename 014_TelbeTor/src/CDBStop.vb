@@ -122,7 +122,7 @@ Public Class CDBStop
                 If afLowVals(lExit - 1) > tExitInfo.fCurrentLossLevel And afLowVals(lExit) <= tExitInfo.fCurrentLossLevel Then
                     'We've crossed the stop level at least for the first time, lets determine if the stop should have been hit
                     tExitInfo.nExitBar = lExit
-                    tExitInfo.nSigExit = INorriVo.enuStops.mcExitStop
+                    tExitInfo.nSigExit = enuStops.mcExitStop
                     Exit Sub
                 End If
 
@@ -142,7 +142,7 @@ Public Class CDBStop
                 If afHighVals(lExit - 1) < tExitInfo.fCurrentLossLevel And afHighVals(lExit) >= tExitInfo.fCurrentLossLevel Then
                     'We've crossed the stop level at least for the first time, lets determine if the stop should have been hit
                     tExitInfo.nExitBar = lExit
-                    tExitInfo.nSigExit = INorriVo.enuStops.mcExitStop
+                    tExitInfo.nSigExit = enuStops.mcExitStop
                     Exit For
                 End If
 

@@ -97,7 +97,7 @@ Public Class CDBTrailingStop
                 If afLowVals(lExit) <= tExitInfo.fCurrentLossLevel Then
                     'We've crossed the stop level at least for the first time, lets determine if the stop should have been hit
                     tExitInfo.nExitBar = lExit
-                    tExitInfo.nSigExit = INorriVo.enuStops.mcExitStop
+                    tExitInfo.nSigExit = enuStops.mcExitStop
                     Exit Sub
                 End If
 
@@ -116,7 +116,7 @@ Public Class CDBTrailingStop
                 If afHighVals(lExit) >= tExitInfo.fCurrentLossLevel Then
                     'We've crossed the stop level at least for the first time, lets determine if the stop should have been hit
                     tExitInfo.nExitBar = lExit
-                    tExitInfo.nSigExit = INorriVo.enuStops.mcExitStop
+                    tExitInfo.nSigExit = enuStops.mcExitStop
                     Exit For
                 End If
 
