@@ -202,7 +202,7 @@ Module modSystemSignals
                                     oSignals.AddSignalToPlot(enuSignals.Short, l, afIndicator(l), -2)
                                     If bPlot Then
                                         oPlot.PlotFullLine(lPrevPeak, afIndicator(lPrevPeak), lCurrPeak, afIndicator(lCurrPeak), anLineColor(1), anLineStyle(1), anLineWidth(1), afMin, afMax)
-                                        oPlot.PlotPriceLine(lPrevPeak, afPrice(lPrevPeak), lCurrPeak, afPrice(lCurrPeak), anLineColor(1), anLineStyle(1))
+                                        oPlot.PlotPriceLine(lPrevPeak, afPrice(lPrevPeak), lCurrPeak, afPrice(lCurrPeak), anLineColor(1), anLineStyle(1), anLineWidth(1))
                                     End If
                                 End If
                             End If
