@@ -6,6 +6,22 @@ Imports CallaRo
 ''' </summary>
 Public Class CPredictedTarget
   Inherits CStopBase
+
+  ''' <summary>
+  ''' Parameters as the methods read them: 0-3 the pivots (sensitivity in ATRs, ATR periods,
+  ''' cycles, all cycles), 4 the target scale (1 Fibonacci, 2 Tirone, 3 Fibonacci extension),
+  ''' 5 the step on that scale, 6 the contingency level in the stop's unit.
+  ''' </summary>
+  Public Sub New()
+    InitializeStop(False, False, enuPriceUnit.enuPriceUnitATR, False, True, False, INorriVo.enuEntryCalcOptions.ecoTradePoint, False)
+    InitializeDescription("Predicted Target", "Predicted Target", "Signals an exit when price reaches the target projected from the last pivot by the chosen ratio of the recent swings.", "PT")
+    InitializeDisplaySettings(1, Nothing, New System.Drawing.Color() {System.Drawing.Color.Green}, New enuLineStyle(0) {}, Nothing)
+    InitializeParameters(7, New String() {"Sensitivity", "ATR Periods", "Cycles", "All Cycles", "Target Scale", "Target Level", "Contingency Level"}, _
+      New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
+      New Single() {2, 14, 3, 0, 1, 2, 2})
+    InitializeOptimization(New Single() {1, 6, 1, -1, 1, 1, 1}, New Single() {4, 22, 6, 0, 3, 5, 4}, New Single() {0.5F, 4, 1, 1, 1, 1, 0.5F}, New Boolean() {True, True, True, False, False, True, True})
+  End Sub
+
   ''' <summary>
   ''' Sets a fixed profit level from the entry bar, then scans from lEntryRec to the incoming
   ''' nExitBar. The first bar whose high (low for shorts, close when mbUseClosePrice is set) reaches

@@ -6,6 +6,21 @@ Imports CallaRo
 ''' </summary>
 Public Class CStopRatioLoss
   Inherits CStopBase
+
+  ''' <summary>
+  ''' Parameters as the methods read them: 0-5 as in CPredictedTarget (scale 0 takes the target
+  ''' percent from parameter 8), 6 the ratio, 7 the contingency level in the stop's unit.
+  ''' </summary>
+  Public Sub New()
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INorriVo.enuEntryCalcOptions.ecoTradePoint, False)
+    InitializeDescription("Ratio Loss Stop", "Ratio Loss Stop", "Signals an exit when price falls the chosen ratio of the distance to the predicted target away from entry.", "RL")
+    InitializeDisplaySettings(1, Nothing, New System.Drawing.Color() {System.Drawing.Color.Red}, New enuLineStyle(0) {}, Nothing)
+    InitializeParameters(9, New String() {"Sensitivity", "ATR Periods", "Cycles", "All Cycles", "Target Scale", "Target Level", "Ratio", "Contingency Level", "Target Percent"}, _
+      New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+      New Single() {2, 14, 3, 0, 1, 2, 1, 2, 50})
+    InitializeOptimization(New Single() {1, 6, 1, -1, 0, 1, 0.5F, 1, 25}, New Single() {4, 22, 6, 0, 3, 5, 3, 4, 150}, New Single() {0.5F, 4, 1, 1, 1, 1, 0.5F, 0.5F, 25}, New Boolean() {True, True, True, False, False, True, True, True, False})
+  End Sub
+
   ''' <summary>
   ''' Same scan as the profit target but against the loss level. A long exits when its low (or
   ''' close) falls to the level, a short when its high (or close) rises to it.

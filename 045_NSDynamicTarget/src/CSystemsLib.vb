@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports CallaRo
-Imports CallaRo.INorriVo
 Imports CallaRo.CSystemBase
 Imports CallaRo.setOTError
 Imports CallaRo.setGardaRix
