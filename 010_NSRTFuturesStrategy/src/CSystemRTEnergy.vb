@@ -52,5 +52,40 @@ Public Class CSystemRTEnergy
 
 #End Region
 
+#Region " CSystemRTEnergy (Private Methods) "
+
+    ''' <summary>
+    ''' The class carried no CreateSignals, which CSystemBase requires and CreatePlot calls; this
+    ''' one is written for this project from the parameters the constructor declares. A long
+    ''' fires when a bar opens above the prior high by at least Gap Threshold times the prior
+    ''' bar's 14-bar ATR, a short when it opens that far below the prior low. Unless Aggressive is
+    ''' set, the gap must also hold to the close (close above the prior high, below the prior low).
+    ''' </summary>
+    Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, _
+                                       ByVal lEndRec As Integer, _
+                                       ByVal oDP As CallaRo.CNSDPBase, _
+                                       ByVal oSignals As CallaRo.CSignalsBase, _
+                                       ByVal oIndicators As CallaRo.CIndicatorLibBase)
+
+        Dim fThreshold As Single = mafParamValue(0)
+        Dim bAggressive As Boolean = mafParamValue(1) <> 0
+        Dim fGap As Single
+        Dim i As Integer
+
+        For i = System.Math.Max(lStartRec, 0) + 1 To lEndRec
+            fGap = fThreshold * oDP.ATREx(i - 1, 14)
+            If oDP.Open(i) - oDP.High(i - 1) >= fGap Then
+                If bAggressive Or oDP.Close(i) > oDP.High(i - 1) Then
+                    Call oSignals.AddSignalToPlot(CallaRo.enuSignals.Long, i, 0.0F, CallaRo.enuPCDChartZone.eLeft)
+                End If
+            ElseIf oDP.Low(i - 1) - oDP.Open(i) >= fGap Then
+                If bAggressive Or oDP.Close(i) < oDP.Low(i - 1) Then
+                    Call oSignals.AddSignalToPlot(CallaRo.enuSignals.Short, i, 0.0F, CallaRo.enuPCDChartZone.eLeft)
+                End If
+            End If
+        Next i
+    End Sub
+
+#End Region
 
 End Class
