@@ -7,6 +7,31 @@ Imports CallaRo
 Public Class CSystemVPTC
     Inherits CallaRo.CSystemBase
 
+    Public Sub New()
+        Dim sDesc As String = "The Volume Price Trend Crossover system generates signals when the shorter " & _
+                              "moving average of the Volume Price Trend indicator crosses its longer one."
+        ' Index 0 is the shorter average, index 1 the longer, as RunSignals plots them.
+        Dim aclrDefaultLineColor() As System.Drawing.Color = {Color.Green, Color.DarkGray}
+        Dim aenuDefaultLineStyle() As enuLineStyle = {enuLineStyle.Solid, enuLineStyle.Dot}
+        Dim asParamName() As String = {"Indicator Period", _
+                                       "Shorter Mov Avg Period", _
+                                       "Longer Mov Avg Period"}
+        Dim aenuParamType() As enuParamType = {enuParamType.PositiveInteger, _
+                                               enuParamType.PositiveInteger, _
+                                               enuParamType.PositiveInteger}
+        Dim afDefaultValue() As Single = {10, 9, 35}
+        Dim afOptStartValue() As Single = {5, 3, 20}
+        Dim afOptEndValue() As Single = {20, 15, 50}
+        Dim afOptStepValue() As Single = {5, 3, 5}
+        Dim abUseParam() As Boolean = {True, True, True}
+
+        InitializeSystem(enuSystemClass.VolumeSystem)
+        Call InitializeDescription("Volume Price Trend - Crossover", "VPT-C", sDesc)
+        Call InitializeDisplaySettings(2, Nothing, aclrDefaultLineColor, aenuDefaultLineStyle, Nothing)
+        Call InitializeParameters(3, asParamName, aenuParamType, afDefaultValue)
+        Call InitializeOptimization(afOptStartValue, afOptEndValue, afOptStepValue, abUseParam)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' For example, indicator period 10 and averages 9 and 35 give 35 + 10 = 45.
         Return Math.Max(CInt(afMaxParm(1)), CInt(afMaxParm(2))) + CInt(afMaxParm(0))
