@@ -129,7 +129,7 @@ Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByV
  ' Get the slope of the FVE oscillator 
 			  RegLine(0, lEnd, afFVE, CInt(mafParamValue(1)), afFVESlope)
 			  ' Get the slope of the price/close 
-			  RegLine(0, lEnd, oDP.ArrClose, CInt(mafParamValue(2)), afCloseSlope)
+			  RegLine(0, lEnd, oDP.ArrClose, CInt(mafParamValue(1)), afCloseSlope)
  
 			  ' Now loop through looking for divergences 
 			  For lIndex = lStart To lEnd
