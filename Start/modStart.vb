@@ -151,10 +151,13 @@ Public Module modStart
             PrintPlot(oPlot, oDP, oOut)
         ElseIf TypeOf oPlottable Is CStopBase Then
             Dim oStop As CStopBase = CType(oPlottable, CStopBase)
+            ' The platform's exit call for the position, through each bar: the level in force there
+            ' (loss or profit, as the stop is), and "exit" on the bar where the stop is hit
             For n As Integer = nEntry To oDP.NumRec - 1
-                Dim fLevel As Single = 0
-                oStop.CalculateParam(oDP.Close(nEntry), fLevel, oDP, oIndicators, nEntry, n, bLong)
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", n, oDP.Date(n), fLevel)
+                Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = n}
+                oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", n, oDP.Date(n), If(oStop.StopLossType, tExit.fCurrentLossLevel, tExit.fCurrentProfitLevel), If(tExit.nSigExit <> 0, " exit", ""))
+                If tExit.nSigExit <> 0 Then Exit For
             Next
         ElseIf TypeOf oPlottable Is CPatternBase Then
             Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
