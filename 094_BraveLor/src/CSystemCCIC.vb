@@ -48,8 +48,8 @@ Public Class CSystemCCIC
 		afScaleMaxValue(0) = 100.0F
 
 		Call InitializeSystem(enuSystemClass.Peakbreeder)
-		Call InitializeDescription("Commodity Channel Index Crossover", "CCI-C", CommentText:=cle)
-		Call InitializeDisplaySettings(PlotCount:=1, PlotColor:=plColor, PlotStyle:=plStyle)
+		Call InitializeDescription("Commodity Channel Index Crossover", "CCI-C", cle)
+		Call InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 		Call InitializeParameters(1, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeParameterDisplaySettings(afScaleMinValue, afScaleMaxValue)
 		Call InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)

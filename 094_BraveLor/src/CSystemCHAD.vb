@@ -54,8 +54,8 @@ Public Class CSystemCHAD
 		Dim abOptimize(1) As Boolean
 
 		Call InitializeSystem(enuSystemClass.Position)
-		Call InitializeDescription("Chaikin Level Divergence", "CHA-D", CommentText:=cle)
-		Call InitializeDisplaySettings(PlotCount:=3, PlotNames:=arrPlotNames, PlotColor:=plColor, PlotStyle:=plStyle)
+		Call InitializeDescription("Chaikin Level Divergence", "CHA-D", cle)
+		Call InitializeDisplaySettings(3, arrPlotNames, plColor, plStyle)
 		Call InitializeParameters(2, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)
 

@@ -30,8 +30,8 @@ Public Class CSystemCHAP
 		Dim afStepValues() As Single = {500.0F}
 		Dim abOptimize() As Boolean = {True}
 		MyBase.InitializeSystem(enuSystemClass.Peakbreeder)
-		Call MyBase.InitializeDescription("Chaikin Level Peaks", "CHA-P", CommentText:=cle)
-		Call MyBase.InitializeDisplaySettings(1, PlotColor:=plColor, PlotStyle:=plStyle)
+		Call MyBase.InitializeDescription("Chaikin Level Peaks", "CHA-P", cle)
+		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 		Call MyBase.InitializeParameters(1, asParamNames, aeParamTypes, afDefaultValues)
 		Call MyBase.InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)
 	End Sub

@@ -20,8 +20,8 @@ Public Class CSystemCNBH
 		plColor(0) = Drawing.Color.Green
 		Dim plStyle(0) As enuLineStyle
 		Call MyBase.InitializeSystem(enuSystemClass.Candle)
-		Call MyBase.InitializeDescription("Candle Pattern: Belt Hold", "CN-BH", CommentText:=cle)
-		Call MyBase.InitializeDisplaySettings(1, PlotColor:=plColor, PlotStyle:=plStyle)
+		Call MyBase.InitializeDescription("Candle Pattern: Belt Hold", "CN-BH", cle)
+		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 	End Sub
 
 	Public Overrides ReadOnly Property AdvisorText() As String

@@ -21,8 +21,8 @@ Public Class CSystemCNDS
 		plColor(0) = Drawing.Color.Green
 		Dim plStyle(0) As enuLineStyle
 		Call MyBase.InitializeSystem(enuSystemClass.Candle)
-		Call MyBase.InitializeDescription("Candle Pattern: Doji Star", "CN-DS", CommentText:=cle)
-		Call MyBase.InitializeDisplaySettings(1, PlotColor:=plColor, PlotStyle:=plStyle)
+		Call MyBase.InitializeDescription("Candle Pattern: Doji Star", "CN-DS", cle)
+		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 	End Sub
 
 	Public Overrides ReadOnly Property AdvisorText() As String

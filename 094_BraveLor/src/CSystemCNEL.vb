@@ -23,7 +23,7 @@ Public Class CSystemCNEL
         Dim aiLineStyle(0) As CallaRo.enuLineStyle
         InitializeSystem(CallaRo.enuSystemClass.CandlePattern)
         InitializeDescription("Candle Pattern: Engulfing Lines", "CN-EL", STR_DESCRIPTION)
-        InitializeDisplaySettings(UBound(alColor) + 1, , alColor, aiLineStyle, )
+        InitializeDisplaySettings(UBound(alColor) + 1, Nothing, alColor, aiLineStyle, Nothing)
 
     End Sub
     Public Overrides ReadOnly Property AdvisorText() As String

@@ -22,7 +22,7 @@ Public Class CSystemCNHAM
         Dim aiLineStyle(0) As CallaRo.enuLineStyle
         InitializeSystem(CallaRo.enuSystemClass.CandlePattern)
         InitializeDescription("Candle Pattern: Harami", "CN-HAM", STR_DESCRIPTION)
-        InitializeDisplaySettings(UBound(alColor) + 1, , alColor, aiLineStyle, )
+        InitializeDisplaySettings(UBound(alColor) + 1, Nothing, alColor, aiLineStyle, Nothing)
 
     End Sub
 

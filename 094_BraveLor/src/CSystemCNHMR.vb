@@ -24,7 +24,7 @@ Public Class CSystemCNHMR
         Dim aiLineStyle(0) As CallaRo.enuLineStyle
         InitializeSystem(CallaRo.enuSystemClass.CandlePattern)
         InitializeDescription("Candle Pattern: Hammer/Hanging Man", "CN-HMR", STR_DESCRIPTION)
-        InitializeDisplaySettings(UBound(alColor) + 1, , alColor, aiLineStyle, )
+        InitializeDisplaySettings(UBound(alColor) + 1, Nothing, alColor, aiLineStyle, Nothing)
 
     End Sub
 
