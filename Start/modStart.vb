@@ -151,14 +151,18 @@ Public Module modStart
             PrintPlot(oPlot, oDP, oOut)
         ElseIf TypeOf oPlottable Is CStopBase Then
             Dim oStop As CStopBase = CType(oPlottable, CStopBase)
-            ' The platform's exit call for the position, through each bar: the level in force there
-            ' (loss or profit, as the stop is), and "exit" on the bar where the stop is hit
+            ' The level in force at each bar: the platform's exit call through that bar (CalculateParam
+            ' works back from a level to the stop's parameter, and changes it), up to the exit
             For n As Integer = nEntry To oDP.NumRec - 1
-                Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = n}
-                oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", n, oDP.Date(n), If(oStop.StopLossType, tExit.fCurrentLossLevel, tExit.fCurrentProfitLevel), If(tExit.nSigExit <> 0, " exit", ""))
-                If tExit.nSigExit <> 0 Then Exit For
+                Dim tLevel As New INorriVo.TypeExitInfo With {.nExitBar = n}
+                oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tLevel)
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", n, oDP.Date(n), If(oStop.StopLossType, tLevel.fCurrentLossLevel, tLevel.fCurrentProfitLevel))
+                If tLevel.nSigExit <> 0 Then Exit For
             Next
+            ' The exit: the stop moves the exit bar back from the last bar to where it closes the position
+            Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = oDP.NumRec - 1}
+            oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+            If tExit.nSigExit <> 0 Then oOut.WriteLine("exit {0} {1:yyyy-MM-dd} {2}", tExit.nExitBar, oDP.Date(tExit.nExitBar), tExit.nSigExit)
         ElseIf TypeOf oPlottable Is CPatternBase Then
             Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
             If atPatterns IsNot Nothing Then

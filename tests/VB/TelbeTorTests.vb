@@ -42,14 +42,17 @@ Public Class TelbeTorTests
         Dim asLong() As String = RunRows("TelbeTor.CDBStop", moBars, "0.5", "entry=7")
         Assert.Equal({"7 2024-01-08 100.5", "14 2024-01-15 100.5", "15 2024-01-16 103.5"}, asLong.Where(Function(s, n) n = 0 Or n >= 7))
         ' Short from bar 7: over the top (105.5), crossed by bar 8's high
-        Assert.Equal({"7 2024-01-08 105.5", "8 2024-01-09 105.5 exit"}, RunRows("TelbeTor.CDBStop", moBars, "0.5", "entry=7", "short"))
+        Dim asShort() As String = RunRows("TelbeTor.CDBStop", moBars, "0.5", "entry=7", "short")
+        Assert.Equal({"7 2024-01-08 105.5", "8 2024-01-09 105.5"}, asShort.Take(2))
+        Assert.StartsWith("exit 8 2024-01-09", asShort(2))
     End Sub
 
     <Fact>
     Public Sub TrailingStopFromTheLatestCompletedBox()
         ' Long from bar 9: the box closed above on bar 8 (101-105), 50% up it: 103, hit on bar 14
-        Assert.Equal({"9 2024-01-10 103", "10 2024-01-11 103", "11 2024-01-12 103", "12 2024-01-13 103", "13 2024-01-14 103", "14 2024-01-15 103 exit"},
-                     RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=9"))
+        Dim asLines() As String = RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=9")
+        Assert.Equal({"9 2024-01-10 103", "10 2024-01-11 103", "11 2024-01-12 103", "12 2024-01-13 103", "13 2024-01-14 103", "14 2024-01-15 103"}, asLines.Take(6))
+        Assert.StartsWith("exit 14 2024-01-15", asLines(6))
         ' Before a completed box there is no level
         Assert.Equal("3 2024-01-04 0", RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=3")(0))
     End Sub
