@@ -16,9 +16,7 @@ Public Class NSDynamicTargetTests
     <Fact>
     Public Sub PredictedTargetHalfTheSwingAboveTheLowPivot()
         ' Long from bar 18 (close 106): 103.5 + 50% of 7 = 107, reached by bar 19's high
-        Dim asLines() As String = RunRows("NSDynamicTarget.CPredictedTarget", moBars, masPivots.Concat({"2", "entry=18"}).ToArray())
-        Assert.Equal({"18 2024-01-19 107", "19 2024-01-20 107"}, asLines.Take(2))
-        Assert.StartsWith("exit 19 2024-01-20", asLines(2))
+        Assert.Equal({"18 2024-01-19 107", "19 2024-01-20 107 exit"}, RunRows("NSDynamicTarget.CPredictedTarget", moBars, masPivots.Concat({"2", "entry=18"}).ToArray()))
         ' From bar 21 (close 109) the target is behind: the contingency, 2 ATRs (1.5) above, 112
         Assert.Equal("21 2024-01-22 112", RunRows("NSDynamicTarget.CPredictedTarget", moBars, masPivots.Concat({"2", "entry=21"}).ToArray())(0))
     End Sub
