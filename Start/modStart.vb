@@ -156,9 +156,10 @@ Public Module modStart
             PrintPlot(oPlot, oDP, oOut)
         ElseIf TypeOf oPlottable Is CStopBase Then
             Dim oStop As CStopBase = CType(oPlottable, CStopBase)
-            ' A stop that works only through the exit scan (CalculateExit) gives its level as the scan
-            ' up to each bar leaves it, and ends on the bar that the scan exits on
-            Dim bExitScan As Boolean = OwnMethod(oStop, "CalculateExit") AndAlso Not OwnMethod(oStop, "CalculateParam")
+            ' A stop that works through the exit scan (CalculateExit) gives its level as the scan up to
+            ' each bar leaves it, and ends on the bar that the scan exits on (its CalculateParam, where
+            ' it writes one, works back from a level to its parameter, and changes the stop)
+            Dim bExitScan As Boolean = OwnMethod(oStop, "CalculateExit")
             For n As Integer = nEntry To oDP.NumRec - 1
                 Dim fLevel As Single = 0
                 If bExitScan Then
