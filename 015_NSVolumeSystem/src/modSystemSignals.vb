@@ -3,7 +3,7 @@ Imports CallaRo
 Imports CallaRo.enuSignals
 Imports CallaRo.enuPCDChartZone
 
-Module modSystemSignals
+Public Module modSystemSignals
     ' It is a general module for the whole System Library.
     ' It is private to the libraver, should not be used by other libraries.
     '
