@@ -12,6 +12,33 @@ Imports CallaRo
 Public Class CVolumeHeatIndicator
     Inherits CIndicatorBase
 
+    ''' <summary>
+    ''' Four parameters as Plot and GetColor read them (GetStrength's Periods and Smoothing as its
+    ''' sibling VFO has them, the strength that takes full colour, and the grey at zero strength,
+    ''' 0 as the scripts pass it) and the one histogram it draws.
+    ''' </summary>
+    Public Sub New()
+        Const sFAMILY As String = "Volume Heat Indicator"
+        Dim sLineLabels() As String = {"Volume Heat"}
+        Dim anLineColors() As Color = {Color.Green}
+        Dim anLineStyles(0) As enuLineStyle
+        Dim anLineWidths() As Short = {1}
+        Dim sParamNames() As String = {"Periods", "Smoothing", "Bandwidth", "Grey Level"}
+        Dim aenuParamTypes() As enuParamType = {enuParamType.Int, enuParamType.Int, enuParamType.enuParamTypeFloat, enuParamType.Int}
+        Dim afDefaultParamValues() As Single = {20, 10, 2, 0}
+        Dim afDisplayMin() As Single = {2, 0, 0.1, 0}
+        Dim afDisplayMax() As Single = {100, 100, 10, 255}
+        Dim afOptStep() As Single = {2, 1, 0.5, 16}
+        Dim abOptimized(3) As Boolean
+
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeVolumeBased)
+        InitializeDescription(sFAMILY, "VHI", sFAMILY)
+        InitializeDisplaySettings(sLineLabels.Length, sLineLabels, anLineColors, anLineStyles, anLineWidths)
+        InitializeParameters(sParamNames.Length, sParamNames, aenuParamTypes, afDefaultParamValues)
+        InitializeParameterDisplaySettings(afDisplayMin, afDisplayMax)
+        InitializeOptimization(afDisplayMin, afDisplayMax, afOptStep, abOptimized)
+    End Sub
+
     '**********************************************************************
     ' Purpose: Enables other objects to get the warmup period
     '          for this indicator.
