@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports CallaRo
-Imports CallaRo.INorriVo
 
 ''' <summary>
 ''' Ends a trade at the first bar from entry where the close crosses the Fibonacci moving

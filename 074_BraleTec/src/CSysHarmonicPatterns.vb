@@ -128,7 +128,7 @@ Public Class CSysHarmonicPatterns
                   oPlot.PlotPriceLine(.anHighBar(0), .afHighPivot(0), .anLowBar(0), .afLowPivot(0), manLineColor(0), manLineStyle(0), manLineWidth(0))
                   oPlot.PlotPriceLine(.anHighBar(1), .afHighPivot(1), .anLowBar(0), .afLowPivot(0), manLineColor(0), manLineStyle(0), manLineWidth(0))
                   oPlot.PlotPriceLine(.anHighBar(1), .afHighPivot(1), .anLowBar(1), .afLowPivot(1), manLineColor(0), manLineStyle(0), manLineWidth(0))
-                  oPlot.PlotPriceText(.anLowBar(0), .afLowPivot(0) - afATR(i), message, 0, 0, manLineColor(2), Nothing)
+                  oPlot.PlotPriceText(.anLowBar(0), .afLowPivot(0) - afATR(i), message, 0, 0, manLineColor(2), Nothing, enuTextFormat.Normal)
                 End If
               End If
             End If
@@ -157,7 +157,7 @@ Public Class CSysHarmonicPatterns
                   oPlot.PlotPriceLine(.anHighBar(0), .afHighPivot(0), .anLowBar(1), .afLowPivot(1), manLineColor(1), manLineStyle(1), manLineWidth(1))
                   oPlot.PlotPriceLine(.anHighBar(1), .afHighPivot(1), .anLowBar(1), .afLowPivot(1), manLineColor(1), manLineStyle(1), manLineWidth(1))
                   ' The label goes one ATR under B.
-                  oPlot.PlotPriceText(.anHighBar(0), .afHighPivot(0) - afATR(i), message, 0, 0, manLineColor(2), Nothing)
+                  oPlot.PlotPriceText(.anHighBar(0), .afHighPivot(0) - afATR(i), message, 0, 0, manLineColor(2), Nothing, enuTextFormat.Normal)
                 End If
               End If
             End If
