@@ -28,20 +28,20 @@ namespace QUATEVEX
             bool[] mabOptimizeSelected = new bool[0];
 
             InitializeStop(
-                bUsesMarketData: false,
-                bValidEntry: true,
-                ePriceUnit: enuPriceUnit.PointValue,
-                bUsesDBColumn: false,
-                bUsesDBColumn2: false,
-                bUsesSignals: false,
-                eStopEntryCalc: INorriVo.enuEntryCalcOptions.AveragePrice,
-                bSupportsTradingMonkey: false);
+                bUseClosePrice: false,
+                bStopLossType: true,
+                nUnit: enuPriceUnit.PointValue,
+                bUseCalcOption: false,
+                bPriceBased: false,
+                bUseActiveOption: false,
+                nEntryCalcOption: INorriVo.enuEntryCalcOptions.AveragePrice,
+                bHasThreshold: false);
 
             InitializeDescription(
                 sShortName: "T3 S1-Stop",
-                sLongName: "T3 S1-Stop",
+                sName: "T3 S1-Stop",
                 sDescription: sDescription,
-                sGUID: "T3S1");
+                sAbbreviation: "T3S1");
 
             InitializeDisplaySettings(
                 aeSignalStyle.Length,
@@ -52,19 +52,19 @@ namespace QUATEVEX
 
             InitializeParameters(
                 asParameterDescText.Length,
-                asNames: asParameterDescText,
-                aeParamType: anParameterTypeCodes,
-                afDefaultValue: mafDefaultParameterValue);
+                asParamName: asParameterDescText,
+                anParamType: anParameterTypeCodes,
+                afParamFixValue: mafDefaultParameterValue);
 
             InitializeParameterDisplaySettings(
-                afParameterMinimum: mafParameterMinimum,
-                afParameterMaximum: mafParameterMaximum,
-                abSkipValues: mabParameterSkipValue);
+                afMinDisplayValue: mafParameterMinimum,
+                afMaxDisplayValue: mafParameterMaximum,
+                abParamUsesUnit: mabParameterSkipValue);
 
             InitializeOptimization(
-                afStepFrom: mafOptimizeStepFrom,
-                afStepTo: mafOptimizeStepTo,
-                afStepStd: mafOptimizeStepStd,
+                afParamMinValue: mafOptimizeStepFrom,
+                afParamMaxValue: mafOptimizeStepTo,
+                afParamIncValue: mafOptimizeStepStd,
                 abParamOptimized: mabOptimizeSelected);
         }
 

@@ -33,7 +33,7 @@ namespace QUATEVEX
             InitializeSystem(enuSystemClass.INDICATOR);
             InitializeDescription(
                 sShortName: "T3 S2",
-                sLongName: "T3S2",
+                sName: "T3S2",
                 sDescription: sDescription);
             InitializeDisplaySettings(
                 aeSignalStyle.Length,
@@ -44,18 +44,18 @@ namespace QUATEVEX
 
             InitializeParameters(
                 asParameterDescText.Length,
-                asNames: asParameterDescText,
-                aeParamType: anParameterTypeCodes,
-                afDefaultValue: mafDefaultParameterValue);
+                asParamName: asParameterDescText,
+                anParamType: anParameterTypeCodes,
+                afParamFixValue: mafDefaultParameterValue);
 
             InitializeParameterDisplaySettings(
-                afParameterMinimum: mafParameterMinimum,
-                afParameterMaximum: mafParameterMaximum);
+                afMinDisplayValue: mafParameterMinimum,
+                afMaxDisplayValue: mafParameterMaximum);
 
             InitializeOptimization(
-                afStepFrom: mafOptimizeStepFrom,
-                afStepTo: mafOptimizeStepTo,
-                afStepStd: mafOptimizeStepStd,
+                afParamMinValue: mafOptimizeStepFrom,
+                afParamMaxValue: mafOptimizeStepTo,
+                afParamIncValue: mafOptimizeStepStd,
                 abParamOptimized: mabOptimizeSelected);
         }
 

@@ -34,7 +34,7 @@ namespace QUATEVEX
             InitializeSystem(enuSystemClass.INDICATOR);
             InitializeDescription(
                 sShortName: "T3 S3",
-                sLongName: "T3S3",
+                sName: "T3S3",
                 sDescription: sDescription);
 
             InitializeDisplaySettings(
@@ -46,18 +46,18 @@ namespace QUATEVEX
 
             InitializeParameters(
                 asParameterDescText.Length,
-                asNames: asParameterDescText,
-                aeParamType: anParameterTypeCodes,
-                afDefaultValue: mafDefaultParameterValue);
+                asParamName: asParameterDescText,
+                anParamType: anParameterTypeCodes,
+                afParamFixValue: mafDefaultParameterValue);
 
             InitializeParameterDisplaySettings(
-                afParameterMinimum: mafParameterMinimum,
-                afParameterMaximum: mafParameterMaximum);
+                afMinDisplayValue: mafParameterMinimum,
+                afMaxDisplayValue: mafParameterMaximum);
 
             InitializeOptimization(
-                afStepFrom: mafOptimizeStepFrom,
-                afStepTo: mafOptimizeStepTo,
-                afStepStd: mafOptimizeStepStd,
+                afParamMinValue: mafOptimizeStepFrom,
+                afParamMaxValue: mafOptimizeStepTo,
+                afParamIncValue: mafOptimizeStepStd,
                 abParamOptimized: mabOptimizeSelected);
         }
 
