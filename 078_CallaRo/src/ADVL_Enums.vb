@@ -1043,8 +1043,8 @@ Public Enum enuSignals
     CrossesIndicatorValueUp = enuSignalsLong
     eBuy = enuSignalsLong
     eBuyAtClose = enuSignalsLong
-    ecsExitLong = enuSignalsExit
-    ecsExitShort = enuSignalsExit
+    ecsExitLong = enuSignalsLong
+    ecsExitShort = enuSignalsShort
     eEnterLong = enuSignalsLong
     eEnterShort = enuSignalsShort
     eExit = enuSignalsExit
