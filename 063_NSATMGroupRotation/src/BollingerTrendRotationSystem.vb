@@ -129,8 +129,8 @@ Public Class BollingerTrendRotationSystem
         Dim fPctB3 As Single
         Dim fOS As Single = 0.2!     'Oversold level for %b
         Dim fOB As Single = 0.8!     'Overbought level for %b
-        ' Starting at 2 or later keeps i - 2 at or above 0.
-        For i = System.Math.Max(2, lStartRec) To lEndRec
+        ' Starts at the first trend intensity value (lStartRec + 60 + 30; before it the index reads 0).
+        For i = System.Math.Max(2, lStartRec + 60 + 30) To lEndRec
             ' This %b is measured to the middle band, not the upper one. It is 0 at the lower band
             ' and 1 at the average, e.g. close 98, lower 96 and average 100 give 0.5.
             fPctB1 = (afClose(i) - afLowerBB(i)) / (afMA(i) - afLowerBB(i))

@@ -163,13 +163,13 @@ Public Class CSystemRSIX
         '******************************************************************************
         'Create signals
 
-        lStart = lStartRec + iPrimeInputs - 1
+        lStart = lStartRec + iPrimeInputs
         ' Sized lEndRec + 1 so indexes match record numbers. Entries before lStart stay 0 in both
         ' bounds.
         Dim afZl() As Single = New Single(lEndRec) {}
         Dim afZu() As Single = New Single(lEndRec) {}
 
-        ' The first bar tested is lStartRec + period - 1, e.g. 0 + 3 - 1 = 2.
+        ' The first bar tested is the first RSI value, lStartRec + period, e.g. 0 + 3 = 3.
         For i = lStart To lEndRec
 
             ' Both tests are inclusive, and ElseIf gives each bar at most one signal.
