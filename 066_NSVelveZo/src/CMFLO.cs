@@ -85,7 +85,7 @@ namespace NSVelveZo
             // Size NumRec - 1 + 1 is just NumRec, one slot per record.
             afLongIndicator = new float[oDP.NumRec - 1 + 1];
             for (int i = 0; i <= oDP.NumRec - 1; i++)
-                afLongIndicator[i] = afA[i] * afB[i];
+                afLongIndicator[i] = afA[i] == float.MinValue ? float.MinValue : afA[i] * afB[i];   // unset until the averages are
             // Long and short point to the same array, so writing to one changes the other.
             afShortIndicator = afLongIndicator;
             bSeperateArrays = false;
