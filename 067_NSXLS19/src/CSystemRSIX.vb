@@ -161,7 +161,7 @@ Public Class CSystemRSIX
         ReDim afLine2(lEndRec)
 
         ' Run calculation loop and create signals for each bar.
-        For i = lStartRec + lPeriod - 1 To lEndRec
+        For i = lStartRec + lPeriod To lEndRec   ' the first RSI value
             ' Save system output.
             If afRSI(i) <= fLowLevel Then
                 ' The low level is tested first, so a value meeting both levels gives a buy. The
