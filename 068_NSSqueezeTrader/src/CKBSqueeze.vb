@@ -13,6 +13,53 @@ Imports CallaRo.enuLineStyle
 Public Class CKBSqueeze
 	Inherits CallaRo.CIndicatorBase
 
+	Public Sub New()
+
+		Dim sDescription As String
+		Dim asLineName() As String
+		Dim alLineColor() As System.Drawing.Color
+		Dim aeLineType() As CallaRo.enuLineStyle
+		Dim alLineWidth() As Short
+
+		Dim asParamName() As String
+		Dim aeParamType() As CallaRo.enuParamType
+		Dim afDefault() As Single
+		Dim afMin() As Single
+		Dim afMax() As Single
+		Dim afStep() As Single
+
+		Dim bOptimized() As Boolean
+
+		sDescription = "KB Squeeze indicator"
+
+		' 0 and 1 colour the dots (squeeze on, off), 2 to 5 the momentum histogram (above zero
+		' rising, falling; below zero rising, falling)
+		asLineName = {"Squeeze On", "Squeeze Off", "Momentum Up Rising", "Momentum Up Falling", "Momentum Down Rising", "Momentum Down Falling"}
+		alLineColor = {System.Drawing.Color.Red, System.Drawing.Color.Green, System.Drawing.Color.Lime, System.Drawing.Color.DarkGreen, System.Drawing.Color.Maroon, System.Drawing.Color.Red}
+		aeLineType = {CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine}
+		alLineWidth = {1, 1, 1, 1, 1, 1}
+
+		' The values the formula language passes for the first five (20, 2, 20, 10, 2)
+		asParamName = {"BB Periods", "BB Width", "KC Periods", "KC ATR Periods", "KC Width", "Momentum Periods", "Momentum SMA"}
+		aeParamType = {CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods}
+		afDefault = {20, 2, 20, 10, 2, 12, 3}
+		afMin = {2, 0, 2, 1, 0, 1, 1}
+		afMax = {100, 10, 100, 100, 10, 100, 100}
+		afStep = {10, 1, 10, 5, 1, 5, 1}
+
+		ReDim bOptimized(6)
+
+		Me.SeparateArrays = False
+
+		Me.InitializeIndicator(CallaRo.enuIndicatorType.CycleIndicator)
+		Me.InitializeDescription("KB Squeeze", "KB Squeeze", sDescription)
+		Me.InitializeDisplaySettings(asLineName.Length, asLineName, alLineColor, aeLineType, alLineWidth)
+		Me.InitializeParameters(asParamName.Length, asParamName, aeParamType, afDefault)
+		Me.InitializeParameterDisplaySettings(afMin, afMax)
+		Me.InitializeOptimization(afMin, afMax, afStep, bOptimized)
+
+	End Sub
+
 	''' <summary>
 	''' Widths may be zero; every period must be at least 1.
 	''' </summary>

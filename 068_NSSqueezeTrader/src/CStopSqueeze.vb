@@ -7,6 +7,37 @@ Option Explicit On
 Public Class CStopSqueeze
 	Inherits CallaRo.CStopBase
 
+	Public Sub New()
+
+		Dim sDescription As String
+		Dim asParamName() As String
+		Dim aeParamType() As CallaRo.enuParamType
+		Dim afDefault() As Single
+		Dim afMin() As Single
+		Dim afMax() As Single
+		Dim afStep() As Single
+		Dim bOptimized() As Boolean
+
+		sDescription = "Signals an exit when the squeeze momentum turns against the trade"
+
+		' The momentum of the KB Squeeze indicator (12, 3); 2 is a flag; 3 the run of bars
+		asParamName = {"Momentum Periods", "Momentum SMA", "Momentum On Trade Side", "Bars"}
+		aeParamType = {CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods, CallaRo.enuParamType.enuParamTypeBoolean, CallaRo.enuParamType.Periods}
+		afDefault = {12, 3, 0, 2}
+		afMin = {1, 1, 0, 1}
+		afMax = {100, 100, 1, 20}
+		afStep = {5, 1, 1, 1}
+		ReDim bOptimized(3)
+
+		Me.InitializeStop(False, True, CallaRo.enuPriceUnit.ATR, False, False, False, CallaRo.INorriVo.enuEntryCalcOptions.enuEntry, False)
+		Me.InitializeDescription("KB Squeeze Stop", "KB Squeeze Stop", sDescription)
+		Me.InitializeDisplaySettings(0, New String() {}, New System.Drawing.Color() {}, New CallaRo.enuLineStyle() {}, New Short() {})
+		Me.InitializeParameters(asParamName.Length, asParamName, aeParamType, afDefault)
+		Me.InitializeParameterDisplaySettings(afMin, afMax)
+		Me.InitializeOptimization(afMin, afMax, afStep, bOptimized)
+
+	End Sub
+
 	Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CallaRo.CNSDPBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryPrice As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As CallaRo.INorriVo.TypeExitInfo)
 
 		Dim afMomentum() As Single

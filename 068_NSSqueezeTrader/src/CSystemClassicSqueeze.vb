@@ -7,6 +7,39 @@ Imports CallaRo.enuPCDChartZone
 Public Class CSystemClassicSqueeze
 	Inherits CallaRo.CSystemBase
 
+	Public Sub New()
+
+		Dim sDescription As String
+		Dim asParamName() As String
+		Dim aeParamType() As CallaRo.enuParamType
+		Dim afDefault() As Single
+		Dim afMin() As Single
+		Dim afMax() As Single
+		Dim afStep() As Single
+		Dim bOptimized() As Boolean
+
+		sDescription = "System generates Classic Squeeze signals"
+
+		' 0, 1 the Bollinger bandwidth; 2 to 4 the squeeze level (multiple 4 of the ATR of bar
+		' i - 1: the width of a Keltner channel of 2 ATRs); 5 the breakout channel
+		asParamName = {"BB Periods", "BB Width", "ATR Periods", "ATR Offset", "ATR Multiple", "Breakout Periods"}
+		aeParamType = {CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods}
+		afDefault = {20, 2, 10, 1, 4, 20}
+		afMin = {2, 0, 1, 0, 0, 1}
+		afMax = {100, 10, 100, 10, 20, 100}
+		afStep = {10, 1, 5, 1, 1, 5}
+		ReDim bOptimized(5)
+
+		Me.InitializeSystem(CallaRo.enuSystemClass.BreakOut)
+		Me.InitializeDescription("Classic Squeeze", "Classic Squeeze", sDescription)
+		' The bandwidth line, which RunSignals hands on to CBBBandwidth
+		Me.InitializeDisplaySettings(1, {"BB Bandwidth"}, {System.Drawing.Color.Violet}, {CallaRo.enuLineStyle.SolidLine}, New Short() {1})
+		Me.InitializeParameters(asParamName.Length, asParamName, aeParamType, afDefault)
+		Me.InitializeParameterDisplaySettings(afMin, afMax)
+		Me.InitializeOptimization(afMin, afMax, afStep, bOptimized)
+
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		' Warmup covers parameters 0, 2, 3 and 5, which keeps i minus parameter 3 non-negative in
 		' the loop.

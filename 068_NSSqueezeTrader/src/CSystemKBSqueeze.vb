@@ -7,6 +7,39 @@ Imports CallaRo.enuPCDChartZone
 Public Class CSystemKBSqueeze
 	Inherits CallaRo.CSystemBase
 
+	Public Sub New()
+
+		Dim sDescription As String
+		Dim asParamName() As String
+		Dim aeParamType() As CallaRo.enuParamType
+		Dim afDefault() As Single
+		Dim afMin() As Single
+		Dim afMax() As Single
+		Dim afStep() As Single
+		Dim bOptimized() As Boolean
+
+		sDescription = "System generates KB Squeeze signals"
+
+		' The squeeze indicator's parameters and lines, which RunSignals hands on to it
+		asParamName = {"BB Periods", "BB Width", "KC Periods", "KC ATR Periods", "KC Width", "Momentum Periods", "Momentum SMA"}
+		aeParamType = {CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods, CallaRo.enuParamType.General, CallaRo.enuParamType.Periods, CallaRo.enuParamType.Periods}
+		afDefault = {20, 2, 20, 10, 2, 12, 3}
+		afMin = {2, 0, 2, 1, 0, 1, 1}
+		afMax = {100, 10, 100, 100, 10, 100, 100}
+		afStep = {10, 1, 10, 5, 1, 5, 1}
+		ReDim bOptimized(6)
+
+		Me.InitializeSystem(CallaRo.enuSystemClass.BreakOut)
+		Me.InitializeDescription("KB Squeeze", "KB Squeeze", sDescription)
+		Me.InitializeDisplaySettings(6, {"Squeeze On", "Squeeze Off", "Momentum Up Rising", "Momentum Up Falling", "Momentum Down Rising", "Momentum Down Falling"},
+			{System.Drawing.Color.Red, System.Drawing.Color.Green, System.Drawing.Color.Lime, System.Drawing.Color.DarkGreen, System.Drawing.Color.Maroon, System.Drawing.Color.Red},
+			New CallaRo.enuLineStyle() {CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine, CallaRo.enuLineStyle.SolidLine}, New Short() {1, 1, 1, 1, 1, 1})
+		Me.InitializeParameters(asParamName.Length, asParamName, aeParamType, afDefault)
+		Me.InitializeParameterDisplaySettings(afMin, afMax)
+		Me.InitializeOptimization(afMin, afMax, afStep, bOptimized)
+
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		' Warmup is the largest of the period parameters 0, 2, 3, 5 and 6. The widths 1 and 4 are
 		' left out. For example, 20, 20, 14, 12 and 3 give 20.
