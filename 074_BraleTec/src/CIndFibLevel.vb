@@ -138,6 +138,30 @@ Public Class CIndHarmonicRetracement
     ''' </summary>
     Private Const FLT_FLOOR As Single = -3.402823466E+38
 
+    Public Sub New()
+        Dim sLongDescription As String = "Swings between pivots labelled with the nearest Fibonacci ratio"
+        ' 0 the swings, 1 and 2 the major and minor retracement lines, 3 the labels
+        Dim asLineNames() As String = {"Swing", "Major Fib", "Minor Fib", "Text"}
+        Dim amLineColor() As Color = {Color.Blue, Color.Blue, Color.Blue, Color.Black}
+        Dim amLineStyle() As enuLineStyle = {enuLineStyle.Solid, enuLineStyle.Solid, enuLineStyle.Dash, enuLineStyle.Solid}
+        Dim amLineWidth() As Short = {1, 2, 1, 1}
+        ' As the formula language passes them: sensitivity, ATR periods, minor levels, lines
+        Dim asParameterNames() As String = {"Sensitivity", "ATR Periods", "Minor Levels", "Retracement Lines"}
+        Dim amParameterType() As enuParamType = {enuParamType.None, enuParamType.Period_Max, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean}
+        Dim amParamValue() As Single = {2, 14, 0, 1}
+        Dim amParamNumSteps() As Single = {0, 2, 0, 0}
+        Dim amParamStepSize() As Single = {10.0F, 100.0F, 1, 1}
+        Dim amParamMinimumStepSize() As Single = {0.25, 1, 1, 1}
+        Dim abParamOrder() As Boolean = {True, False, False, False}
+
+        InitializeIndicator(enuIndicatorType.Price)
+        InitializeDescription("Harmonic Retracement", "HRI", sLongDescription)
+        InitializeDisplaySettings(4, asLineNames, amLineColor, amLineStyle, amLineWidth)
+        InitializeParameters(4, asParameterNames, amParameterType, amParamValue)
+        InitializeParameterDisplaySettings(amParamNumSteps, amParamStepSize)
+        InitializeOptimization(amParamNumSteps, amParamStepSize, amParamMinimumStepSize, abParamOrder)
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         If ParameterValue(0) <= 0 Then 'sensitivity
             sErrorDescription = "Sensitivity must be greater than zero"

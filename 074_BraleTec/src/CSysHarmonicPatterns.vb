@@ -40,6 +40,32 @@ Public Class CSysHarmonicPatterns
   Private bGartley As Boolean
   Private b50 As Boolean
 
+  Public Sub New()
+    Dim sDescription As String = "Signals when an enabled harmonic pattern completes and price moves away from D"
+    Dim sParamName() As String = {"Pivot Sense", "ATR Periods", "Confirm Size", "AB=CD", "Bat", "Butterfly", "Crab", "Gartley", "5-0"}
+    Dim aiParamType() As enuParamType = {enuParamType.metrLongintervalOscillator, enuParamType.metrLongIntervalATR, _
+                                         enuParamType.metrLongintervalOscillator, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, _
+                                         enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean}
+    ' 0 pivot sense, 1 ATR periods, 2 the ATR multiple that triggers, 3 to 8 the patterns (all on)
+    Dim afMaxParam() As Single = {2, 50, 0.5, 1, 1, 1, 1, 1, 1}
+    Dim afMinValue() As Single = {0, 2, 0, 0, 0, 0, 0, 0, 0}
+    Dim afMaxValue() As Single = {10, 100, 5, 1, 1, 1, 1, 1, 1}
+    Dim afIncOptimize() As Single = {1, 1, 0.25, 1, 1, 1, 1, 1, 1}
+    Dim abLogOptimization(8) As Boolean
+    ' 0 the buy swings, 1 the sell swings, 2 the pattern names
+    Dim sDisplayString() As String = {"Long Pattern", "Short Pattern", "Text"}
+    Dim anColor() As Color = {Color.Green, Color.Red, Color.Black}
+    Dim anStyle(2) As enuLineStyle
+    Dim anWidth() As Short = {1, 1, 1}
+
+    MyBase.InitializeSystem(enuSystemClass.Indicator)
+    MyBase.InitializeDescription("Harmonic Patterns", "HARM", sDescription)
+    MyBase.InitializeDisplaySettings(3, sDisplayString, anColor, anStyle, anWidth)
+    MyBase.InitializeParameters(9, sParamName, aiParamType, afMaxParam)
+    MyBase.InitializeParameterDisplaySettings(afMinValue, afMaxValue)
+    MyBase.InitializeOptimization(afMinValue, afMaxValue, afIncOptimize, abLogOptimization)
+  End Sub
+
   Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                            ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
     RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
@@ -76,7 +102,7 @@ Public Class CSysHarmonicPatterns
     Dim NumSignals As Integer = 0
     Dim bHighSignal As Boolean
     Dim bLowSignal As Boolean
-    Dim fHighPivot As Single
+    Dim fHighPivot As Single = Single.MaxValue   ' the buy side starts armed, as the sell side (fLowPivot 0) does
     Dim fLowPivot As Single
     Dim message As String = vbNullString
 
