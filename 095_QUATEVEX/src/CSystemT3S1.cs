@@ -120,9 +120,9 @@ namespace QUATEVEX
 
             int lRec;
 
-            // Starts at lStartRec plus period minus 1; for period 5 and lStartRec 0 the first bar
-            // tested is 4.
-            for (lRec = lStartRec + mnPeriods - 1; lRec <= lEndRec; lRec++)
+            // Starts at the RSI's first value, lStartRec plus period; for period 5 and lStartRec 0
+            // the first bar tested is 5.
+            for (lRec = lStartRec + mnPeriods; lRec <= lEndRec; lRec++)
             {
                 if (afRSI[(int)lRec] < 10.0f)
                 {
