@@ -29,7 +29,7 @@ namespace QUATEVEX
             InitializeSystem(enuSystemClass.INDICATOR);
             InitializeDescription(
                 sShortName: "T3 S1",
-                sLongName: "T3S1",
+                sName: "T3S1",
                 sDescription: sDescription);
             InitializeDisplaySettings(
                 aeSignalStyle.Length,
@@ -40,18 +40,18 @@ namespace QUATEVEX
 
             InitializeParameters(
                 asParameterDescText.Length,
-                asNames: asParameterDescText,
-                aeParamType: anParameterTypeCodes,
-                afDefaultValue: mafDefaultParameterValue);
+                asParamName: asParameterDescText,
+                anParamType: anParameterTypeCodes,
+                afParamFixValue: mafDefaultParameterValue);
 
             InitializeParameterDisplaySettings(
-                afParameterMinimum: mafParameterMinimum,
-                afParameterMaximum: mafParameterMaximum);
+                afMinDisplayValue: mafParameterMinimum,
+                afMaxDisplayValue: mafParameterMaximum);
 
             InitializeOptimization(
-                afStepFrom: mafOptimizeStepFrom,
-                afStepTo: mafOptimizeStepTo,
-                afStepStd: mafOptimizeStepStd,
+                afParamMinValue: mafOptimizeStepFrom,
+                afParamMaxValue: mafOptimizeStepTo,
+                afParamIncValue: mafOptimizeStepStd,
                 abParamOptimized: mabOptimizeSelected);
         }
 
@@ -120,9 +120,9 @@ namespace QUATEVEX
 
             int lRec;
 
-            // Starts at lStartRec plus period minus 1; for period 5 and lStartRec 0 the first bar
-            // tested is 4.
-            for (lRec = lStartRec + mnPeriods - 1; lRec <= lEndRec; lRec++)
+            // Starts at the RSI's first value, lStartRec plus period; for period 5 and lStartRec 0
+            // the first bar tested is 5.
+            for (lRec = lStartRec + mnPeriods; lRec <= lEndRec; lRec++)
             {
                 if (afRSI[(int)lRec] < 10.0f)
                 {
