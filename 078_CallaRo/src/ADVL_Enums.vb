@@ -1136,7 +1136,7 @@ Public Enum enuSignals
     sigBuy = enuSignalsLong
     SIGNAL_LONG_OPEN = enuSignalsLong
     SIGNAL_SHORT_OPEN = enuSignalsShort
-    SignalsOnly = enuSignalsLong Or enuSignalsShort Or enuSignalsExit
+    SignalsOnly = enuSignalsLong Or enuSignalsShort Or enuSignalsExit Or Fulcrum
     sigSell = enuSignalsShort
     Sold = enuSignalsShort
     STRongBUY = enuSignalsLong

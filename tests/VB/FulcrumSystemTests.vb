@@ -18,6 +18,7 @@ Public Class FulcrumSystemTests
         ' Pivot Sense 1, Cushion 1, Lookback 4, ATR over 2 bars: closes 29 and 30 lie within the
         ' ATR (about 3) of the top at 31
         Assert.Equal({"14", "15"}, SignalBars("1", "1", "4", "2"))
+        Assert.EndsWith(" Fulcrum", StartTests.RunOn("FulcrumSystem.CSystemFulcrumSR", mafSwing, "1", "1", "4", "2")(0))
         ' A Lookback of 14 holds back the signal on bar 14
         Assert.Equal({"15"}, SignalBars("1", "1", "14", "2"))
     End Sub
