@@ -1,9 +1,8 @@
 using System;
 using System.Collections.Generic;
-using System.Globalization;
-using System.IO;
 using System.Linq;
 using Xunit;
+using static StartRun;
 
 namespace CSharpTests
 {
@@ -11,28 +10,6 @@ namespace CSharpTests
     // by Sensitivity percent, else -1) and the system on the 6-bar RSI.
     public class NSMVX15Tests
     {
-        static bool mbFound;
-
-        // Writes the closes as daily bars (High = Close + 1, Low = Close - 1) and runs the class
-        // on them from the start, in the app folder that the build lays out (out/ beside the solution)
-        internal static string[] RunOn(string sProgID, float[] afClose, params string[] asParams)
-        {
-            if (!mbFound)
-            {
-                string sDir = AppDomain.CurrentDomain.BaseDirectory;
-                while (!File.Exists(Path.Combine(sDir, "TradingPlatform.sln")))
-                    sDir = Path.GetDirectoryName(sDir.TrimEnd(Path.DirectorySeparatorChar));
-                Start.modStart.FindPlugins(Path.Combine(sDir, "out"));
-                mbFound = true;
-            }
-            string sFile = Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N") + ".csv");
-            File.WriteAllLines(sFile, afClose.Select((f, n) => string.Format(CultureInfo.InvariantCulture,
-                "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", new DateTime(2024, 1, 1).AddDays(n), f, f + 1, f - 1)));
-            var oOut = new StringWriter();
-            Start.modStart.Run(sProgID, sFile, asParams, oOut);
-            return oOut.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
-        }
-
         [Fact]
         public void IndicatorIsPlusOneAboveTheAverageWithoutAJump()
         {

@@ -1,7 +1,4 @@
 using System;
-using System.Globalization;
-using System.IO;
-using System.Linq;
 using CallaRo;
 using Xunit;
 
@@ -16,23 +13,6 @@ namespace CSharpTests
 		// Closes from entry at bar 1: 100, then 104, 108, 109.5, 112 (highs and lows 1 either side)
 		static readonly float[] mafClose = { 100, 100, 104, 108, 109.5f, 112 };
 
-		static string AppFolder()
-		{
-			string sDir = AppDomain.CurrentDomain.BaseDirectory;
-			while (!File.Exists(Path.Combine(sDir, "TradingPlatform.sln")))
-				sDir = Path.GetDirectoryName(sDir.TrimEnd(Path.DirectorySeparatorChar));
-			return Path.Combine(sDir, "out");
-		}
-
-		static CDP Bars(float[] afClose)
-		{
-			string sFile = Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N") + ".csv");
-			File.WriteAllLines(sFile, afClose.Select((f, n) => string.Format(CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", new DateTime(2024, 1, 1).AddDays(n), f, f + 1, f - 1)));
-			CDP oDP = new Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile);
-			File.Delete(sFile);
-			return oDP;
-		}
-
 		static CPositionInfo Option(bool bCall, float fStrike, DateTime dExpiration)
 		{
 			return new CPositionInfo(null, false) { SymbolType = enuSymbolType.stOption, Contract = new COption { Call = bCall, StrikePrice = fStrike, ExpirationDate = dExpiration } };
@@ -41,9 +21,9 @@ namespace CSharpTests
 		// The exit of a position entered at bar 1 at 100, with the stop's level of 50 percent
 		static INorriVo.TypeExitInfo Exit(string sProgID, bool bLong, params CPositionInfo[] aoPositions)
 		{
-			Start.modStart.FindPlugins(AppFolder());
+			StartRun.FindPlugins();
 			CStopBase oStop = (CStopBase)Start.modStart.CreateObject(sProgID);
-			CDP oDP = Bars(mafClose);
+			CDP oDP = StartRun.LoadBars(mafClose);
 			INorriVo.TypeExitInfo tExit = new INorriVo.TypeExitInfo { nExitBar = oDP.NumRec - 1 };
 			oStop.CalculateExit(bLong, oDP, new GartaRa.CIndicatorLib(), 1, 100, false, null, null, aoPositions, ref tExit);
 			return tExit;

@@ -1,8 +1,7 @@
 using System;
-using System.Globalization;
-using System.IO;
 using System.Linq;
 using Xunit;
+using static StartRun;
 
 namespace CSharpTests
 {
@@ -10,8 +9,6 @@ namespace CSharpTests
     // and snap potential (negated 5-bar CCI), each rounded to whole numbers.
     public class NSSnapAnalyzerTests
     {
-        static string[] RunOn(string sProgID, float[] afClose) => ValidTrendLineTests.RunOn(sProgID, afClose);
-
         // The value drawn for bar n
         static string ValueAt(string[] asLines, int nBar) => asLines.First(s => s.StartsWith(nBar + " ")).Split(' ')[2];
 

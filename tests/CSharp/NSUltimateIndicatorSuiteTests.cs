@@ -1,5 +1,4 @@
 using System;
-using System.Globalization;
 using System.IO;
 using System.Linq;
 using Xunit;
@@ -10,28 +9,13 @@ namespace CSharpTests
     // strength against an index, and the double-stochastic crossover system.
     public class NSUltimateIndicatorSuiteTests
     {
-        static bool mbFound;
-
         // Daily bars from 1 Jan 2024 (High = Close + 1, Low = Close - 1) in a folder of their own,
         // with the index $SPX beside them when given, run from the start
         static string[] RunOn(string sProgID, float[] afClose, float[] afIndex, params string[] asParams)
         {
-            if (!mbFound)
-            {
-                string sApp = AppDomain.CurrentDomain.BaseDirectory;
-                while (!File.Exists(Path.Combine(sApp, "TradingPlatform.sln")))
-                    sApp = Path.GetDirectoryName(sApp.TrimEnd(Path.DirectorySeparatorChar));
-                Start.modStart.FindPlugins(Path.Combine(sApp, "out"));
-                mbFound = true;
-            }
             string sDir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N"))).FullName;
-            Func<float[], string[]> Bars = af => af.Select((f, n) => string.Format(CultureInfo.InvariantCulture,
-                "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", new DateTime(2024, 1, 1).AddDays(n), f, f + 1, f - 1)).ToArray();
-            File.WriteAllLines(Path.Combine(sDir, "bars.csv"), Bars(afClose));
-            if (afIndex != null) File.WriteAllLines(Path.Combine(sDir, "$SPX.csv"), Bars(afIndex));
-            var oOut = new StringWriter();
-            Start.modStart.Run(sProgID, Path.Combine(sDir, "bars.csv"), asParams, oOut);
-            return oOut.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            if (afIndex != null) StartRun.WriteBars(Path.Combine(sDir, "$SPX.csv"), StartRun.Bars(afIndex));
+            return StartRun.RunIn(sDir, sProgID, afClose, asParams);
         }
 
         static float[] Rising(int nBars) => Enumerable.Range(0, nBars).Select(n => 100f + n).ToArray();

@@ -1,36 +1,13 @@
 using System;
 using System.Collections.Generic;
-using System.Globalization;
-using System.IO;
 using System.Linq;
 using Xunit;
+using static StartRun;
 
 // 051_NSVATS: the True Strength Index and the three VATS systems, run through the start on closes
 // that the tests make (Open = Close, High = Close + 1, Low = Close - 1).
 public class NSVATSTests
 {
-    private static bool mbFound;
-
-    // Writes the closes as daily bars from 2024-01-01 and runs the class on them through the start
-    private static string[] RunOn(string sProgID, float[] afClose, params string[] asParams)
-    {
-        if (!mbFound)
-        {
-            string sDir = AppDomain.CurrentDomain.BaseDirectory;
-            while (!File.Exists(Path.Combine(sDir, "TradingPlatform.sln")))
-                sDir = Path.GetDirectoryName(sDir.TrimEnd(Path.DirectorySeparatorChar));
-            Start.modStart.FindPlugins(Path.Combine(sDir, "out"));
-            mbFound = true;
-        }
-        string sFile = Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N") + ".csv");
-        File.WriteAllLines(sFile, afClose.Select((f, n) => string.Format(CultureInfo.InvariantCulture,
-            "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", new DateTime(2024, 1, 1).AddDays(n), f, f + 1, f - 1)));
-        var oOut = new StringWriter();
-        Start.modStart.Run(sProgID, sFile, asParams, oOut);
-        File.Delete(sFile);
-        return oOut.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
-    }
-
     // Up by 1 to 14, down to 9, up to 13
     private static readonly float[] mafTurns = { 10, 11, 12, 13, 14, 13, 12, 11, 10, 9, 10, 11, 12, 13 };
 

@@ -1,72 +1,6 @@
 using System;
-using System.Globalization;
-using System.IO;
 using System.Linq;
-using CallaRo;
 using Xunit;
-
-// Runs plottables of the C# plug-ins through the start on bars that the tests make (daily from
-// 2024-01-01), and asks a stop for its exit the way the platform does.
-internal static class PluginRun
-{
-    private static bool mbFound;
-
-    private static string AppFolder()
-    {
-        string sDir = AppDomain.CurrentDomain.BaseDirectory;
-        while (!File.Exists(Path.Combine(sDir, "TradingPlatform.sln")))
-            sDir = Path.GetDirectoryName(sDir.TrimEnd(Path.DirectorySeparatorChar));
-        return Path.Combine(sDir, "out");
-    }
-
-    // Bars as Open, High, Low, Close rows, written to a bar file
-    private static string WriteBars(float[,] afBars)
-    {
-        if (!mbFound)
-        {
-            Start.modStart.FindPlugins(AppFolder());
-            mbFound = true;
-        }
-        string sFile = Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N") + ".csv");
-        File.WriteAllLines(sFile, Enumerable.Range(0, afBars.GetLength(0)).Select(n => string.Format(CultureInfo.InvariantCulture,
-            "{0:yyyy-MM-dd},{1},{2},{3},{4},1000", new DateTime(2024, 1, 1).AddDays(n), afBars[n, 0], afBars[n, 1], afBars[n, 2], afBars[n, 3])));
-        return sFile;
-    }
-
-    // Closes as bars with Open = Close, High = Close + 1, Low = Close - 1
-    internal static float[,] Bars(float[] afClose)
-    {
-        var afBars = new float[afClose.Length, 4];
-        for (int n = 0; n < afClose.Length; n++)
-        {
-            afBars[n, 0] = afClose[n]; afBars[n, 1] = afClose[n] + 1; afBars[n, 2] = afClose[n] - 1; afBars[n, 3] = afClose[n];
-        }
-        return afBars;
-    }
-
-    internal static string[] Run(string sProgID, float[,] afBars, params string[] asParams)
-    {
-        string sFile = WriteBars(afBars);
-        var oOut = new StringWriter();
-        Start.modStart.Run(sProgID, sFile, asParams, oOut);
-        File.Delete(sFile);
-        return oOut.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
-    }
-
-    // The exit of a position taken at bar nEntry, up to the last bar
-    internal static INorriVo.TypeExitInfo ExitOf(string sProgID, float[] afClose, bool bLong, int nEntry, params float[] afParams)
-    {
-        string sFile = WriteBars(Bars(afClose));
-        CDP oDP = new Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile);
-        File.Delete(sFile);
-        var oStop = (CStopBase)Start.modStart.CreateObject(sProgID);
-        for (int n = 0; n < afParams.Length; n++)
-            oStop.set_ParameterValue(n, afParams[n]);
-        var tExit = new INorriVo.TypeExitInfo { nExitBar = oDP.NumRec - 1 };
-        oStop.CalculateExit(bLong, oDP, new GartaRa.CIndicatorLib(), nEntry, oDP.get_Close(nEntry), false, null, null, ref tExit);
-        return tExit;
-    }
-}
 
 // 066_NSVelveZo: the MFLO money-flow indicator and the HIRLO ("Top Gun Higher Low") system.
 public class NSVelveZoTests
@@ -77,7 +11,7 @@ public class NSVelveZoTests
         // Periods 3, volume 1000: the 3-bar EMA of the close (from the first close, k = 1/2: 10,
         // 10.5, 11.25, 12.125) times 1000, unset before the averages' first values
         Assert.Equal(new[] { "PlotFullIndicator 1", "0 2024-01-01 -3.402823E+38", "1 2024-01-02 -3.402823E+38", "2 2024-01-03 11250", "3 2024-01-04 12125" },
-            PluginRun.Run("NSVelveZo.CMFLO", PluginRun.Bars(new float[] { 10, 11, 12, 13 }), "3").Take(5));
+            StartRun.Run("NSVelveZo.CMFLO", StartRun.Bars(new float[] { 10, 11, 12, 13 }), "3").Take(5));
     }
 
     [Fact]
@@ -97,6 +31,6 @@ public class NSVelveZoTests
         // Up bars close 102, 104, ... 108, then 108.5 (bar 11) over 108; down bars 107.5 (bar 9), 106
         // (bar 12), 104, 102, 100
         Assert.Equal(new[] { "6 2024-01-07 Long", "8 2024-01-09 Long", "11 2024-01-12 Long", "12 2024-01-13 Short", "14 2024-01-15 Short",
-            "16 2024-01-17 Short", "18 2024-01-19 Short" }, PluginRun.Run("NSVelveZo.CSystemHIRLO", afBars, "4"));
+            "16 2024-01-17 Short", "18 2024-01-19 Short" }, StartRun.Run("NSVelveZo.CSystemHIRLO", afBars, "4"));
     }
 }

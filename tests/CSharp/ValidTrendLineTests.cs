@@ -1,8 +1,7 @@
 using System;
-using System.Globalization;
-using System.IO;
 using System.Linq;
 using Xunit;
+using static StartRun;
 
 namespace CSharpTests
 {
@@ -10,28 +9,6 @@ namespace CSharpTests
     // a rise) and signals long on a close above a falling line, short on a close below a rising one.
     public class ValidTrendLineTests
     {
-        static bool mbFound;
-
-        // Writes the closes as daily bars from 1 Jan 2024 (High = Close + 1, Low = Close - 1) and
-        // runs the class on them from the start, in the app folder the build lays out (out/)
-        internal static string[] RunOn(string sProgID, float[] afClose, params string[] asParams)
-        {
-            if (!mbFound)
-            {
-                string sDir = AppDomain.CurrentDomain.BaseDirectory;
-                while (!File.Exists(Path.Combine(sDir, "TradingPlatform.sln")))
-                    sDir = Path.GetDirectoryName(sDir.TrimEnd(Path.DirectorySeparatorChar));
-                Start.modStart.FindPlugins(Path.Combine(sDir, "out"));
-                mbFound = true;
-            }
-            string sFile = Path.Combine(Path.GetTempPath(), "T" + Guid.NewGuid().ToString("N") + ".csv");
-            File.WriteAllLines(sFile, afClose.Select((f, n) => string.Format(CultureInfo.InvariantCulture,
-                "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", new DateTime(2024, 1, 1).AddDays(n), f, f + 1, f - 1)));
-            var oOut = new StringWriter();
-            Start.modStart.Run(sProgID, sFile, asParams, oOut);
-            return oOut.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
-        }
-
         // A slow rise to bar 32, a fall of 2 a bar (the first step 2.8) to bar 40, then 104, 106, 108
         static readonly float[] mafFall = { 100, 100.5f, 101, 101.5f, 102, 102.5f, 103, 103.5f, 104, 104.5f, 105, 105.5f, 106, 106.5f, 107, 107.5f,
             108, 108.5f, 109, 109.5f, 110, 110.5f, 111, 111.5f, 112, 112.5f, 113, 113.5f, 114, 114.5f, 115, 115.5f, 116,

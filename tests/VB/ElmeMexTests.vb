@@ -9,8 +9,6 @@ Public Class ElmeMexTests
     ' Week 1 (bars 0-4) has no earlier boundary, so its VWAP is 0; weeks 2 to 4 follow
     Private Shared ReadOnly mafWeeks() As Single = {100, 100, 100, 100, 100, 100, 102, 104, 106, 108, 104, 100, 96, 100, 104, 110, 114, 110, 104, 98}
 
-    Private Shared mbFound As Boolean
-
     Private Shared Function RunOn(ByVal sClass As String, ByVal afClose() As Single, ByVal afVolume() As Single, ByVal ParamArray asParams() As String) As String()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "V" & Guid.NewGuid().ToString("N") & ".csv")
         Dim oLines As New List(Of String)
@@ -18,10 +16,7 @@ Public Class ElmeMexTests
             oLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},{4}", #1/1/2024#.AddDays((n \ 5) * 7 + n Mod 5), afClose(n), afClose(n) + 1, afClose(n) - 1, If(afVolume Is Nothing, 1000, afVolume(n))))
         Next
         File.WriteAllLines(sFile, oLines)
-        If Not mbFound Then Start.modStart.FindPlugins(StartTests.AppFolder()) : mbFound = True
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sClass, sFile, asParams, oOut)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Return StartTests.RunFile(sClass, sFile, asParams)
     End Function
 
     <Fact>

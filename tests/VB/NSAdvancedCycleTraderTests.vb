@@ -89,8 +89,7 @@ Public Class NSAdvancedCycleTraderTests
         Assert.EndsWith(": 6", asMarks(0))
         Assert.EndsWith(": 11.94", asMarks(99))
         ' Its entry-filter series: the strongest period per bar, here the sine's 8 bars
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "Spectrum" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllLines(sFile, Closes(50, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 8))).Select(Function(f, n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", #1/1/2024#.AddDays(n), f, f + 1, f - 1)))
+        Dim sFile As String = StartTests.BarFile(Closes(50, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 8))))
         Dim oSpectrum As New NSAdvancedCycleTrader.CSpectrumIndicator
         oSpectrum.ParameterValue(0) = 20
         oSpectrum.ParameterValue(1) = 12

@@ -5,13 +5,9 @@ Imports Xunit
 ' higher-low / lower-high systems (any day, and both pivots on the same day).
 Public Class NSDalnoTiaTests
 
-    Private Shared mbFound As Boolean
-
     ' Writes bars (High = Close + 1, Low = Close - 1 unless given) at the given times and runs the
     ' class on them from the start, as StartTests.RunOn does with daily bars
     Friend Shared Function RunBars(ByVal sProgID As String, ByVal adDate() As Date, ByVal afClose() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal ParamArray asParams() As String) As String()
-        If Not mbFound Then Start.modStart.FindPlugins(StartTests.AppFolder())
-        mbFound = True
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
         Dim oLines As New List(Of String)
         For n As Integer = 0 To afClose.Length - 1
@@ -19,10 +15,7 @@ Public Class NSDalnoTiaTests
                                      If(afHigh Is Nothing, afClose(n) + 1, afHigh(n)), If(afLow Is Nothing, afClose(n) - 1, afLow(n))))
         Next
         File.WriteAllLines(sFile, oLines)
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, sFile, asParams, oOut)
-        File.Delete(sFile)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Return StartTests.RunFile(sProgID, sFile, asParams)
     End Function
 
     ' The values of each plotted line, by bar (marks are left out)

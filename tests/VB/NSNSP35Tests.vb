@@ -23,7 +23,7 @@ Public Class NSNSP35Tests
 
     <Fact>
     Public Sub FixedPercentUntilTheBarHoldsItsPositions()
-        Start.modStart.FindPlugins(StartTests.AppFolder())
+        StartTests.FindPlugins()
         Dim oMethod As CallaRo.CSimulationMethodBase = CType(Start.modStart.CreateObject("NSNSP35.CSimulationMaxPositionsPerBar"), CallaRo.CSimulationMethodBase)
         Dim aoOrders() As CallaRo.CEquityOrder = Enumerable.Range(0, 6).Select(Function(n) New CallaRo.CEquityOrder With {.dDate = #1/2/2024#.AddDays(If(n < 2, -1, 0))}).ToArray()
         Dim oRun As New CallaRo.CEquityRunDetails With {.dCurrentDate = #1/2/2024#, .dCurrentEquity = 50000}

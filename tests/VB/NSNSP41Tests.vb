@@ -1,4 +1,3 @@
-Imports System.IO
 Imports CallaRo
 Imports Xunit
 
@@ -29,13 +28,10 @@ Public Class NSNSP41Tests
         ' The start creates the stop; the strategy engine asks it for the exit of a position with
         ' CalculateExit. Closes fall 1 a bar to 100 on bar 10, jump to 105 on bar 11 (over its 5-bar
         ' average 102.2), fall again to 95 on bar 12 (under its average 101.4)
-        Start.modStart.FindPlugins(StartTests.AppFolder())
+        StartTests.FindPlugins()
         Dim oStop As CStopBase = CType(Start.modStart.CreateObject("NSNSP41.CStopNSP41"), CStopBase)
         Dim afClose() As Single = NSDalnoTiaTests.Closes(14, Function(n) If(n <= 10, 110 - n, If(n = 11, 105, 95)))
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllLines(sFile, afClose.Select(Function(f, n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", #1/1/2024#.AddDays(n), f, f + 1, f - 1)))
-        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
-        File.Delete(sFile)
+        Dim oDP As CDP = StartTests.LoadBars(afClose)
         Dim tLong As New INorriVo.TypeExitInfo With {.nExitBar = 13}
         oStop.CalculateExit(True, oDP, New GartaRa.CIndicatorLib, 6, oDP.Close(6), False, Nothing, Nothing, tLong)
         Assert.Equal(11, tLong.nExitBar)

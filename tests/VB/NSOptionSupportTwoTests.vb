@@ -88,17 +88,17 @@ Public Class NSOptionSupportTwoTests
 
     ' Runs the indicator the way the start does, on a data profile that has option data
     Private Shared Function Plot(ByVal sProgID As String, ByVal afClose() As Single, ByVal oOptions As IOptionable, ByVal ParamArray asParams() As String) As StringWriter
-        Start.modStart.FindPlugins(StartTests.AppFolder())
+        StartTests.FindPlugins()
         If oOptions Is Nothing Then
             Dim oOut As New StringWriter
-            Start.modStart.Run(sProgID, WriteBars(afClose), asParams, oOut)
+            Start.modStart.Run(sProgID, StartTests.BarFile(afClose), asParams, oOut)
             Return oOut
         End If
         Dim oIndicator As CIndicatorBase = CType(Start.modStart.CreateObject(sProgID), CIndicatorBase)
         For n As Integer = 0 To asParams.Length - 1
             oIndicator.ParameterValue(n) = CSng(asParams(n))
         Next
-        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(WriteBars(afClose))
+        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(StartTests.BarFile(afClose))
         oDP.OptionData = oOptions
         Dim oPlot As New ChartPlot.CChartPlot
         oIndicator.Plot(oDP, New GartaRa.CIndicatorLib, oPlot, Nothing)
@@ -107,12 +107,6 @@ Public Class NSOptionSupportTwoTests
             oText.WriteLine(String.Join(" ", oLine.Values.Select(Function(o) o.Value.ToString(Globalization.CultureInfo.InvariantCulture))))
         Next
         Return oText
-    End Function
-
-    Private Shared Function WriteBars(ByVal afClose() As Single) As String
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllLines(sFile, afClose.Select(Function(f, n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", #1/1/2024#.AddDays(n), f, f + 1, f - 1)))
-        Return sFile
     End Function
 
     <Fact>

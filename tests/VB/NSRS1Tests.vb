@@ -7,7 +7,7 @@ Imports Xunit
 Public Class NSRS1Tests
 
     Private Shared Function PluginType(ByVal sName As String) As Type
-        Start.modStart.FindPlugins(StartTests.AppFolder())
+        StartTests.FindPlugins()
         Return AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(sName)).First(Function(t) t IsNot Nothing)
     End Function
 

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports CallaRo
 Imports Xunit
 
@@ -9,11 +8,7 @@ Public Class NSSwing13Tests
     ' The start creates the stop; the platform asks it for the exit of a position taken at bar
     ' nEntry (closes as daily bars, High = Close + 1, Low = Close - 1), up to the last bar
     Friend Shared Function ExitOf(ByVal sProgID As String, ByVal afClose() As Single, ByVal bLong As Boolean, ByVal nEntry As Integer, ByVal ParamArray afParams() As Single) As INorriVo.TypeExitInfo
-        Start.modStart.FindPlugins(StartTests.AppFolder())
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllLines(sFile, afClose.Select(Function(f, n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", #1/1/2024#.AddDays(n), f, f + 1, f - 1)))
-        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
-        File.Delete(sFile)
+        Dim oDP As CDP = StartTests.LoadBars(afClose)
         Dim oStop As CStopBase = CType(Start.modStart.CreateObject(sProgID), CStopBase)
         For n As Integer = 0 To afParams.Length - 1
             oStop.ParameterValue(n) = afParams(n)

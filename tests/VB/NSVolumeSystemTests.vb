@@ -4,8 +4,6 @@ Imports Xunit
 ' Bars that the tests of 010-045's plug-ins make, run from the start
 Friend Module StepBars
 
-    Private mbFound As Boolean
-
     ' One bar a close change, from a first bar at 100 (99.5-100.5): each opens at the previous
     ' close and spans open to close, so an up bar closes at its high and a down bar at its low.
     Friend Function Bars(ByVal afSteps() As Single, Optional ByVal afVolume() As Single = Nothing) As List(Of Single())
@@ -25,17 +23,10 @@ Friend Module StepBars
     ' Writes Open, High, Low, Close, Volume rows as daily bars from 2024-01-01 and runs the class
     ' on them; the lines it prints, a line repeated on the next once
     Friend Function RunRows(ByVal sProgID As String, ByVal oRows As IEnumerable(Of Single()), ByVal ParamArray asParams() As String) As String()
-        If Not mbFound Then
-            Start.modStart.FindPlugins(StartTests.AppFolder())
-            mbFound = True
-        End If
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllLines(sFile, oRows.Select(Function(a, n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{4},{5}", #1/1/2024#.AddDays(n), a(0), a(1), a(2), a(3), a(4))))
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, sFile, asParams, oOut)
-        File.Delete(sFile)
         ' (a volume system adds each signal twice: for the price chart and on its indicator)
-        Dim asLines() As String = oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Dim asLines() As String = StartTests.RunFile(sProgID, sFile, asParams)
         Return asLines.Where(Function(s, n) n = 0 OrElse s <> asLines(n - 1)).ToArray()
     End Function
 

@@ -17,10 +17,7 @@ Public Class NSVolumeSystemsTwoTests
     ' Runs the class from the start on the bars (each signal once: 015's CrossoverSignals adds it
     ' for the legend and again on the indicator)
     Private Shared Function RunOn(ByVal sProgID As String, ByVal ParamArray asParams() As String) As String()
-        Start.modStart.FindPlugins(StartTests.AppFolder())
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, BarFile(), asParams, oOut)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Distinct().ToArray()
+        Return StartTests.RunFile(sProgID, BarFile(), asParams).Distinct().ToArray()
     End Function
 
     <Fact>

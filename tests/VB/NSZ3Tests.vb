@@ -6,8 +6,6 @@ Imports Xunit
 ' finds; parameters sensitivity 0.5, ATR 2, pivot tolerance 3, projection 12, excursion 3.
 Public Class NSZ3Tests
 
-    Private Shared mbFound As Boolean
-
     ' Falls to a low of 98 on bar 6 (open 100, close 99), rallies to 105, falls back to a close of
     ' 97.5 on bar 13 (low 97) and turns up. Open, High, Low, Close a bar.
     Friend Shared ReadOnly mafDemandBars(,) As Single = {
@@ -30,10 +28,7 @@ Public Class NSZ3Tests
 
     ' Finds the plug-ins once and writes the bars (daily from 2024-01-01) to a bar file
     Friend Shared Function WriteBars(ByVal afBars(,) As Single) As String
-        If Not mbFound Then
-            Start.modStart.FindPlugins(StartTests.AppFolder())
-            mbFound = True
-        End If
+        StartTests.FindPlugins()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
         Dim oLines As New List(Of String)
         For n As Integer = 0 To afBars.GetLength(0) - 1
@@ -45,11 +40,7 @@ Public Class NSZ3Tests
 
     ' Runs the class on the bars through the start
     Friend Shared Function RunBars(ByVal sProgID As String, ByVal afBars(,) As Single, ByVal ParamArray asParams() As String) As String()
-        Dim sFile As String = WriteBars(afBars)
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, sFile, asParams, oOut)
-        File.Delete(sFile)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Return StartTests.RunFile(sProgID, WriteBars(afBars), asParams)
     End Function
 
     ' Bar 7 confirms the low pivot of bar 6: demand level 98 (its low), rally high 100 (its open);

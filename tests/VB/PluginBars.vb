@@ -6,18 +6,15 @@ Imports Xunit
 Friend Module modPluginBars
 
     Friend Function RunOnBars(ByVal sProgID As String, ByVal asBars As IEnumerable(Of String), ByVal ParamArray asParams() As String) As String()
-        Start.modStart.FindPlugins(StartTests.AppFolder())
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "P" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllLines(sFile, asBars.Select(Function(s) s & ",1000"))
-        Dim oOut As New StringWriter
-        Start.modStart.Run(sProgID, sFile, asParams, oOut)
-        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Return StartTests.RunFile(sProgID, sFile, asParams)
     End Function
 
     ' An indicator's values per bar for the long and the short side, as the platform takes them for
     ' filters and systems (GetEntryFilterData), created and given the bars as the start does
     Friend Function FilterOnBars(ByVal sProgID As String, ByVal asBars As IEnumerable(Of String), ByVal ParamArray afParams() As Single) As Single()()
-        Start.modStart.FindPlugins(StartTests.AppFolder())
+        StartTests.FindPlugins()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "P" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllLines(sFile, asBars.Select(Function(s) s & ",1000"))
         Dim oMgr As New Start.CBarFileDPMgr(Path.GetTempPath())

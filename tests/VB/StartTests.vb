@@ -15,6 +15,14 @@ Public Class StartTests
         Return Path.Combine(sDir, "out")
     End Function
 
+    ' Finds the plug-ins in the app folder, once
+    Friend Shared Sub FindPlugins()
+        If Not mbFound Then
+            Start.modStart.FindPlugins(AppFolder())
+            mbFound = True
+        End If
+    End Sub
+
     ' Writes the closes as daily bars (High = Close + 1, Low = Close - 1) and runs the class on them
     Friend Shared Function RunOn(ByVal sProgID As String, ByVal afClose() As Single, ByVal ParamArray asParams() As String) As String()
         Return RunIn(Path.GetTempPath(), sProgID, afClose, asParams)
@@ -22,14 +30,17 @@ Public Class StartTests
 
     ' The same with the bar file in the given folder, where other symbols' bar files may lie
     Friend Shared Function RunIn(ByVal sFolder As String, ByVal sProgID As String, ByVal afClose() As Single, ByVal ParamArray asParams() As String) As String()
-        If Not mbFound Then
-            Start.modStart.FindPlugins(AppFolder())
-            mbFound = True
-        End If
         Dim sFile As String = Path.Combine(sFolder, "T" & Guid.NewGuid().ToString("N") & ".csv")
         WriteBars(sFile, afClose)
+        Return RunFile(sProgID, sFile, asParams)
+    End Function
+
+    ' Runs the class from the start on a bar file, then deletes the file: the lines it prints
+    Friend Shared Function RunFile(ByVal sProgID As String, ByVal sFile As String, ByVal ParamArray asParams() As String) As String()
+        FindPlugins()
         Dim oOut As New StringWriter
         Start.modStart.Run(sProgID, sFile, asParams, oOut)
+        File.Delete(sFile)
         Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
@@ -40,6 +51,22 @@ Public Class StartTests
         Next
         File.WriteAllLines(sFile, oLines)
     End Sub
+
+    ' The closes as daily bars in a new bar file in the temp folder
+    Friend Shared Function BarFile(ByVal afClose() As Single) As String
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "T" & Guid.NewGuid().ToString("N") & ".csv")
+        WriteBars(sFile, afClose)
+        Return sFile
+    End Function
+
+    ' The closes as daily bars, as the start loads them (the plug-ins found)
+    Friend Shared Function LoadBars(ByVal afClose() As Single) As CallaRo.CDP
+        FindPlugins()
+        Dim sFile As String = BarFile(afClose)
+        Dim oDP As CallaRo.CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
+        File.Delete(sFile)
+        Return oDP
+    End Function
 
     <Fact>
     Public Sub UnknownClassAndBadBarLineEndWithAnError()
