@@ -38,7 +38,7 @@ Public MustInherit Class CNSDPBase
     Private ReadOnly moChildDPs As New Dictionary(Of String, CNSDPBase)
 
     ' Number of bars used by ATR
-    Public Const ATR_PERIODS As Integer = 14
+    Private Const ATR_PERIODS As Integer = 14
 
 #Region "Members that the concrete profile supplies"
 

@@ -25,12 +25,6 @@ Public Module modOTError
         msLogFile = Path.Combine(sPath, sLogFile)
     End Sub
 
-    Public ReadOnly Property LogFile() As String
-        Get
-            Return msLogFile
-        End Get
-    End Property
-
     Public Sub Log(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
         WriteLine("", sFormat, aoArgs)
     End Sub
