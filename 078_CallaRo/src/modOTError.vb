@@ -29,6 +29,11 @@ Public Module modOTError
         WriteLine("", sFormat, aoArgs)
     End Sub
 
+    ' The error that VB's Err object holds: its number, source and description
+    Public Sub Log(ByVal oErr As ErrObject)
+        WriteLine("", "Error {0} in {1}: {2}", New Object() {oErr.Number, oErr.Source, oErr.Description})
+    End Sub
+
     Public Sub TraceInfo(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
         WriteLine("Info: ", sFormat, aoArgs)
     End Sub
