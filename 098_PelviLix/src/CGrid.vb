@@ -787,6 +787,8 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        Extended = enuMultiSelectExtended
+        NonContiguous = enuMultiSelectExtended
     End Enum
 
 End Class
