@@ -153,6 +153,79 @@ namespace C1.Win.C1TrueDBGrid
             return -1;
         }
 
+        /// <summary>Binds the grid to a data source (a DataView, DataTable ...) and one of its lists.</summary>
+        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
+        {
+            DataSource = dataSource;
+            DataMember = dataMember ?? "";
+        }
+
+        /// <summary>The value in the cell of that row and column.</summary>
+        public new object this[int row, int col] => Rows[row].Cells[col].Value;
+
+        // Settings of the designer that this grid keeps but does not act on: it prints nothing,
+        // shows no images, group-by area or filter bar, and fetches no row styles.
+        public string PropBag { get; set; }
+        public PrintInfo PrintInfo { get; } = new PrintInfo();
+        public PrintInfo PreviewInfo { get; } = new PrintInfo();
+        public List<Image> Images { get; } = new List<Image>();
+        public string GroupByCaption { get; set; }
+        public bool FetchRowStyles { get; set; }
+        public bool AllowColSelect { get; set; }
+        public bool AllowRowSelect { get; set; } = true;
+        public bool AllowFilter { get; set; }
+        public bool AllowUpdateOnBlur { get; set; }
+
+        public bool AllowUpdate
+        {
+            get => !ReadOnly;
+            set => ReadOnly = !value;
+        }
+
+        public bool AllowColMove
+        {
+            get => AllowUserToOrderColumns;
+            set => AllowUserToOrderColumns = value;
+        }
+
+        /// <summary>Value items of the columns that translate their values for display.</summary>
+        internal readonly Dictionary<DataGridViewColumn, ValueItems> valueItems = new Dictionary<DataGridViewColumn, ValueItems>();
+
+        protected override void OnCellFormatting(DataGridViewCellFormattingEventArgs e)
+        {
+            base.OnCellFormatting(e);
+            ValueItems items;
+            if (e.ColumnIndex >= 0 && valueItems.TryGetValue(base.Columns[e.ColumnIndex], out items) && items.Translate && e.Value != null)
+                foreach (ValueItem item in items.Values)
+                    if (string.Equals(Convert.ToString(e.Value), item.Value, StringComparison.OrdinalIgnoreCase))
+                    {
+                        e.Value = item.DisplayValue;
+                        e.FormattingApplied = true;
+                    }
+        }
+
+        /// <summary>The selected rows changed (raised after the change; Cancel is not read).</summary>
+        public event EventHandler<CancelEventArgs> SelChange;
+
+        /// <summary>The current cell moved to another row or column.</summary>
+        public event EventHandler<RowColChangeEventArgs> RowColChange;
+
+        private int lastRow = -1, lastCol = -1;
+
+        protected override void OnSelectionChanged(EventArgs e)
+        {
+            base.OnSelectionChanged(e);
+            SelChange?.Invoke(this, new CancelEventArgs());
+        }
+
+        protected override void OnCurrentCellChanged(EventArgs e)
+        {
+            base.OnCurrentCellChanged(e);
+            RowColChange?.Invoke(this, new RowColChangeEventArgs(lastRow, lastCol));
+            lastRow = CurrentCell != null ? CurrentCell.RowIndex : -1;
+            lastCol = CurrentCell != null ? CurrentCell.ColumnIndex : -1;
+        }
+
         // The grid does not group rows, so every row is a data row and there is nothing to expand.
         public void ExpandGroupRow(int row) { }
         public void CollapseGroupRow(int row) { }
@@ -311,6 +384,12 @@ namespace C1.Win.C1TrueDBGrid
             set => column.ReadOnly = value;
         }
 
+        public bool Visible
+        {
+            get => column.Visible;
+            set => column.Visible = value;
+        }
+
         public Style Style => new Style(column.DefaultCellStyle);
 
         public Style HeadingStyle => new Style(column.HeaderCell.Style);
@@ -331,6 +410,37 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public object CellValue(int row) => grid.Rows[row].Cells[column.Index].Value;
+
+        /// <summary>The column's value in the current row, as text.</summary>
+        public string Text => Convert.ToString(CellValue(grid.Row));
+
+        /// <summary>How values are shown: a .NET format, or VB's named ones ("Short Time" ...).</summary>
+        public string NumberFormat
+        {
+            get => column.DefaultCellStyle.Format;
+            set
+            {
+                switch (value)
+                {
+                    case "Short Time": column.DefaultCellStyle.Format = "t"; break;
+                    case "Long Time": column.DefaultCellStyle.Format = "T"; break;
+                    case "Short Date": column.DefaultCellStyle.Format = "d"; break;
+                    case "General Date": column.DefaultCellStyle.Format = "G"; break;
+                    default: column.DefaultCellStyle.Format = value; break;
+                }
+            }
+        }
+
+        /// <summary>The values that the column shows as other text (with Translate).</summary>
+        public ValueItems ValueItems
+        {
+            get
+            {
+                ValueItems items;
+                if (!grid.valueItems.TryGetValue(column, out items)) grid.valueItems[column] = items = new ValueItems();
+                return items;
+            }
+        }
 
         /// <summary>The sort mark shown in the column's heading (the data is sorted by its source).</summary>
         public SortDirEnum SortDirection
@@ -361,6 +471,8 @@ namespace C1.Win.C1TrueDBGrid
         internal C1DataColumnCollection(C1TrueDBGrid grid) { this.grid = grid; }
 
         public C1DataColumn this[string name] => new C1DataColumn(grid, grid.FindColumn(name));
+
+        public C1DataColumn this[int index] => new C1DataColumn(grid, grid.GridColumns.ElementAt(index));
     }
 
     /// <summary>Colours of a column's cells or heading.</summary>
@@ -432,6 +544,8 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public void RemoveAt(int index) => grid.Rows[Indexes()[index]].Selected = false;
+
+        public void Clear() => ((DataGridView)grid).ClearSelection();
     }
 
     public class BeforeColUpdateEventArgs : EventArgs
@@ -441,5 +555,45 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumn Column { get; }
 
         public bool Cancel { get; set; }
+    }
+
+    public class CancelEventArgs : EventArgs
+    {
+        public bool Cancel { get; set; }
+    }
+
+    public class RowColChangeEventArgs : EventArgs
+    {
+        public RowColChangeEventArgs(int lastRow, int lastCol) { LastRow = lastRow; LastCol = lastCol; }
+
+        public int LastRow { get; }
+
+        public int LastCol { get; }
+    }
+
+    /// <summary>The print and preview settings the designer sets (the grid prints nothing).</summary>
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; }
+    }
+
+    /// <summary>A value of a column and the text shown for it.</summary>
+    public class ValueItem
+    {
+        public ValueItem(string value, object displayValue) { Value = value; DisplayValue = displayValue; }
+
+        public string Value { get; set; }
+
+        public object DisplayValue { get; set; }
+    }
+
+    public class ValueItems
+    {
+        public bool Translate { get; set; }
+
+        public List<ValueItem> Values { get; } = new List<ValueItem>();
     }
 }
