@@ -14,6 +14,13 @@
  * On failure the error is left in errno, which Mono hands to Err.LastDllError:
  * access errors as 5 (ERROR_ACCESS_DENIED), a missing folder as 3.
  *
+ * kernel32: GetTimeZoneInformation, read from the C library's time zone (the TZ
+ * variable, else /etc/localtime): the biases and the yearly change-over rules
+ * of this year as Windows gives them (SYSTEMTIME with no year: month, day of
+ * the week, its occurrence in the month with 5 for the last, the wall-clock
+ * time before the change). FindFirstFileA/FindClose for one file named by its
+ * path (no wildcards), FileTimeToLocalFileTime and FileTimeToSystemTime.
+ *
  * user32: plain stand-ins for the window calls; each does nothing and returns 0.
  */
 #include <errno.h>
@@ -21,6 +28,9 @@
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+#include <stdint.h>
+#include <time.h>
+#include <sys/stat.h>
 
 #define EXPORT __attribute__((visibility("default")))
 
@@ -429,6 +439,169 @@ EXPORT int WritePrivateProfileString(const char *, const char *, const char *, c
     __attribute__((alias("WritePrivateProfileStringA")));
 EXPORT int WritePrivateProfileSection(const char *, const char *, const char *)
     __attribute__((alias("WritePrivateProfileSectionA")));
+
+/* ---------- kernel32: the time zone and a file's data ---------- */
+
+typedef struct {
+    uint16_t wYear, wMonth, wDayOfWeek, wDay, wHour, wMinute, wSecond, wMilliseconds;
+} SYSTEMTIME;
+
+typedef struct {
+    int32_t Bias;
+    uint16_t StandardName[32];
+    SYSTEMTIME StandardDate;
+    int32_t StandardBias;
+    uint16_t DaylightName[32];
+    SYSTEMTIME DaylightDate;
+    int32_t DaylightBias;
+} TIME_ZONE_INFORMATION;
+
+typedef struct {
+    uint32_t dwLowDateTime, dwHighDateTime;
+} FILETIME;
+
+typedef struct {
+    uint32_t dwFileAttributes;
+    FILETIME ftCreationTime, ftLastAccessTime, ftLastWriteTime;
+    uint32_t nFileSizeHigh, nFileSizeLow, dwReserved0, dwReserved1;
+    char cFileName[260];
+    char cAlternateFileName[14];
+} WIN32_FIND_DATAA;
+
+#define TICKS_TO_1970 116444736000000000LL /* 100 ns from 1601 to 1970 */
+
+static void wide_name(uint16_t *dst, const char *src)
+{
+    int i;
+    for (i = 0; i < 31 && src && src[i]; i++) dst[i] = (unsigned char)src[i];
+    dst[i] = 0;
+}
+
+/* The change of DST state at t (the first second of the new state), as a yearly rule */
+static void change_rule(time_t t, long old_off, SYSTEMTIME *st)
+{
+    static const int days[] = {31, 28, 31, 30, 31, 30, 31, 31, 30, 31, 30, 31};
+    struct tm w;
+    time_t wall = t + old_off;
+    int mdays;
+    gmtime_r(&wall, &w);
+    mdays = days[w.tm_mon] + (w.tm_mon == 1 && (w.tm_year % 4 == 0 && (w.tm_year % 100 != 0 || w.tm_year % 400 == 100)));
+    st->wYear = 0;
+    st->wMonth = w.tm_mon + 1;
+    st->wDayOfWeek = w.tm_wday;
+    st->wDay = w.tm_mday + 7 > mdays ? 5 : (w.tm_mday - 1) / 7 + 1;
+    st->wHour = w.tm_hour;
+    st->wMinute = w.tm_min;
+    st->wSecond = w.tm_sec;
+    st->wMilliseconds = 0;
+}
+
+/* 0: no daylight time, 1: standard time now, 2: daylight time now */
+EXPORT int GetTimeZoneInformation(TIME_ZONE_INFORMATION *tzi)
+{
+    time_t now = time(NULL), t, end, lo, hi;
+    struct tm tm, prev;
+    long std_off, dst_off = 0;
+    int has_dst = 0;
+
+    tzset();
+    memset(tzi, 0, sizeof *tzi);
+    localtime_r(&now, &tm);
+    tm.tm_mon = 0; tm.tm_mday = 1; tm.tm_hour = tm.tm_min = tm.tm_sec = 0; tm.tm_isdst = -1;
+    t = mktime(&tm);
+    tm.tm_year++; tm.tm_isdst = -1;
+    end = mktime(&tm);
+    localtime_r(&t, &prev);
+    std_off = prev.tm_gmtoff;
+    for (t += 3600; t <= end; t += 3600) {
+        localtime_r(&t, &tm);
+        if (tm.tm_isdst > 0) dst_off = tm.tm_gmtoff; else std_off = tm.tm_gmtoff;
+        if ((tm.tm_isdst > 0) != (prev.tm_isdst > 0)) {
+            struct tm mid;
+            for (lo = t - 3600, hi = t; hi - lo > 1;) {
+                time_t m = lo + (hi - lo) / 2;
+                localtime_r(&m, &mid);
+                if ((mid.tm_isdst > 0) == (prev.tm_isdst > 0)) lo = m; else hi = m;
+            }
+            change_rule(hi, prev.tm_gmtoff, tm.tm_isdst > 0 ? &tzi->DaylightDate : &tzi->StandardDate);
+            has_dst = 1;
+        }
+        prev = tm;
+    }
+    tzi->Bias = -std_off / 60;
+    wide_name(tzi->StandardName, tzname[0]);
+    wide_name(tzi->DaylightName, tzname[1]);
+    if (!has_dst) return 0;
+    tzi->DaylightBias = -(dst_off - std_off) / 60;
+    localtime_r(&now, &tm);
+    return tm.tm_isdst > 0 ? 2 : 1;
+}
+
+static void to_filetime(time_t t, FILETIME *ft)
+{
+    int64_t v = (int64_t)t * 10000000LL + TICKS_TO_1970;
+    ft->dwLowDateTime = (uint32_t)v;
+    ft->dwHighDateTime = (uint32_t)(v >> 32);
+}
+
+static time_t from_filetime(const FILETIME *ft)
+{
+    int64_t v = ((int64_t)ft->dwHighDateTime << 32) | ft->dwLowDateTime;
+    return (time_t)((v - TICKS_TO_1970) / 10000000LL);
+}
+
+/* The file at that path (a handle that FindClose takes), or -1 */
+EXPORT int FindFirstFileA(const char *name, WIN32_FIND_DATAA *fd)
+{
+    struct stat st;
+    char *p = fix_path(name), *base;
+    int found = stat(p, &st) == 0;
+    if (found) {
+        memset(fd, 0, sizeof *fd);
+        fd->dwFileAttributes = S_ISDIR(st.st_mode) ? 0x10 : 0x80;
+        to_filetime(st.st_ctime, &fd->ftCreationTime);
+        to_filetime(st.st_atime, &fd->ftLastAccessTime);
+        to_filetime(st.st_mtime, &fd->ftLastWriteTime);
+        fd->nFileSizeHigh = (uint32_t)((uint64_t)st.st_size >> 32);
+        fd->nFileSizeLow = (uint32_t)st.st_size;
+        base = strrchr(p, '/');
+        strncpy(fd->cFileName, base ? base + 1 : p, sizeof fd->cFileName - 1);
+    } else {
+        set_error(errno);
+    }
+    free(p);
+    return found ? 1 : -1;
+}
+
+EXPORT int FindClose(int handle) { return handle == 1; }
+
+EXPORT int FileTimeToLocalFileTime(const FILETIME *utc, FILETIME *local)
+{
+    int64_t v = ((int64_t)utc->dwHighDateTime << 32) | utc->dwLowDateTime;
+    time_t t = from_filetime(utc);
+    struct tm tm;
+    localtime_r(&t, &tm);
+    v += (int64_t)tm.tm_gmtoff * 10000000LL;
+    local->dwLowDateTime = (uint32_t)v;
+    local->dwHighDateTime = (uint32_t)(v >> 32);
+    return 1;
+}
+
+EXPORT int FileTimeToSystemTime(const FILETIME *ft, SYSTEMTIME *st)
+{
+    time_t t = from_filetime(ft);
+    struct tm tm;
+    gmtime_r(&t, &tm);
+    st->wYear = tm.tm_year + 1900;
+    st->wMonth = tm.tm_mon + 1;
+    st->wDayOfWeek = tm.tm_wday;
+    st->wDay = tm.tm_mday;
+    st->wHour = tm.tm_hour;
+    st->wMinute = tm.tm_min;
+    st->wSecond = tm.tm_sec;
+    st->wMilliseconds = 0;
+    return 1;
+}
 
 /* ---------- user32: no windows to work on here; each returns 0 ---------- */
 
