@@ -48,35 +48,35 @@ Friend Class CTimeZone
     End Property
 
     'DisplayName()
-    Public ReadOnly Property DisplayName() As String Implements CallaRo.INSTimeZone.DisplayName
+    Public ReadOnly Property DisplayName() As String
         Get
             DisplayName = msDisplayName
         End Get
     End Property
 
     'StandardName()
-    Public ReadOnly Property StandardName() As String Implements CallaRo.INSTimeZone.StandardName
+    Public ReadOnly Property StandardName() As String
         Get
             StandardName = msStandardName
         End Get
     End Property
 
     'DaylightName()
-    Public ReadOnly Property DaylightName() As String Implements CallaRo.INSTimeZone.DaylightName
+    Public ReadOnly Property DaylightName() As String
         Get
             DaylightName = msDaylightName
         End Get
     End Property
 
     'SupportDaylight
-    Public ReadOnly Property SupportDaylight() As Boolean Implements CallaRo.INSTimeZone.SupportDaylight
+    Public ReadOnly Property SupportDaylight() As Boolean
         Get
             SupportDaylight = mbSupportDaylight
         End Get
     End Property
 
     'StandardStartDate()
-    Default Public ReadOnly Property StandardStartDate(ByVal nYear As Integer) As Date Implements CallaRo.INSTimeZone.StandardStartDate
+    Default Public ReadOnly Property StandardStartDate(ByVal nYear As Integer) As Date
         Get
             ' The stored rule usually has no year, so it is expanded for nYear on every call. This
             ' is the default property, so tz(nYear) reads it.
@@ -85,7 +85,7 @@ Friend Class CTimeZone
     End Property
 
     'DaylightStartDate()
-    Public ReadOnly Property DaylightStartDate(ByVal nYear As Integer) As Date Implements CallaRo.INSTimeZone.DaylightStartDate
+    Public ReadOnly Property DaylightStartDate(ByVal nYear As Integer) As Date
         Get
             DaylightStartDate = DateFromSystemTime(mtDaylightDate, nYear)
         End Get
@@ -261,7 +261,7 @@ Friend Class CTimeZone
     'ConvertDateToUTC() -- convert to UTC
     Public Function ConvertDateToUTC( _
         ByVal dDate As Date, _
-        ByVal bUseDST As Boolean) As Date Implements CallaRo.INSTimeZone.ConvertDateToUTC
+        ByVal bUseDST As Boolean) As Date
 
         Dim dDst As Date
 
@@ -285,7 +285,7 @@ Friend Class CTimeZone
 
     'ConvertDateFromUTC() -- convert from UTC
     Public Function ConvertDateFromUTC(ByVal dDate As Date, _
-                                       ByVal bUseDST As Boolean) As Date Implements CallaRo.INSTimeZone.ConvertDateFromUTC
+                                       ByVal bUseDST As Boolean) As Date
         Dim dDst As Date
 
         'Curr = UTC + (current_bias) + (DST_bias)

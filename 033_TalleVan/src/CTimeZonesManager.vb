@@ -27,11 +27,11 @@ Friend Class CTimeZonesManager
     ''' When oTimeZoneDb is Nothing, InitializeInternal opens and closes its own connection to
     ''' sTimeZoneDb.
     ''' </summary>
-    Public Sub InitializeADO(ByVal oTimeZoneDb As PelviLix.CADOConnection, ByVal sTimeZoneDb As String) Implements CallaRo.INSTimeZoneMgr.InitializeADO
+    Public Sub InitializeADO(ByVal oTimeZoneDb As PelviLix.CADOConnection, ByVal sTimeZoneDb As String)
         InitializeInternal(oTimeZoneDb, sTimeZoneDb)
     End Sub
 
-    Public Sub Terminate() Implements CallaRo.INSTimeZoneMgr.Terminate
+    Public Sub Terminate()
 
     End Sub
 
@@ -145,7 +145,7 @@ Friend Class CTimeZonesManager
         ByVal dDate As Date, _
         ByVal nTZFrom As CallaRo.enuNSTimeZone, _
         ByVal nTZTo As CallaRo.enuNSTimeZone, _
-        ByVal bUseDST As Boolean) As Date
+        Optional ByVal bUseDST As Boolean = False) As Date
 
         'validate input
         If nTZFrom = nTZTo Then

@@ -4,8 +4,6 @@ Imports System.Data.OleDb
 Imports CallaRo
 Imports PelviLix
 
-<System.Runtime.InteropServices.Guid("F5A708AC-5F04-4F17-A23E-8EED1C7CA37B")> _
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 <Microsoft.VisualBasic.ComClass("F5A708AC-5F04-4F17-A23E-8EED1C7CA37B", "20D95A7B-8AC5-4056-81C1-C58DBABD041A")> _
 Partial Public Class CTradePeriodMgr
     Implements PelviLix.ITradePeriodMgr
@@ -857,7 +855,7 @@ PCError:
         ' A null PriceModifier counts as 1, a null TickSize as 0, a null TimeZoneId as Eastern
         ' time and a null session count as 0.
         dPriceModifier = DoubleScreenForNull(rsE, nPRICEMODIFIEROrd, 1)
-        nTimeZoneId = Int16ScreenForNull(rsE, nTimeZoneIdOrd, enuNSTimeZone.cnsTZEasternTime)
+        nTimeZoneId = Int16ScreenForNull(rsE, nTimeZoneIdOrd, CShort(enuNSTimeZone.cnsTZEasternTime))
         nDBIWeekend = CType(Int16ScreenForNull(rsE, nDailyBarsInWeekendOrd, 0), enuDailyBarsInWeekend)
         nSessions = Int16ScreenForNull(rsE, nNumberOfSessionsOrd, 0)
         oTP = New CTradePeriod
@@ -987,7 +985,7 @@ PCError:
 
                     nPRICEMODIFIEROrd = rsE.GetOrdinal("PriceModifier")
                     dPriceModifier = DoubleScreenForNull(rsE, nPRICEMODIFIEROrd, 1)
-                    nTimeZoneId = Int16ScreenForNull(rsE, nTimeZoneIdOrd, enuNSTimeZone.cnsTZEasternTime)
+                    nTimeZoneId = Int16ScreenForNull(rsE, nTimeZoneIdOrd, CShort(enuNSTimeZone.cnsTZEasternTime))
                     nDBIWeekend = CType(Int16ScreenForNull(rsE, nDailyBarsInWeekendOrd, 0), enuDailyBarsInWeekend)
                     nSessions = Int16ScreenForNull(rsE, nNumberOfSessionsOrd, 0)
                     oTP = New CTradePeriod

@@ -98,7 +98,7 @@ Partial Friend Class CTradePeriodPC
 		End Set
 	End Property
 
-	Public ReadOnly Property Description() As String Implements INSTradePeriodPC.Description
+	Public ReadOnly Property Description() As String
 		Get
 			If moTradePeriod Is Nothing Then
 				Return "N/A"
@@ -149,7 +149,7 @@ Partial Friend Class CTradePeriodPC
 		End Get
 	End Property
 
-	Private ReadOnly Property INSTradePeriodPC_SessionOpenDate(ByVal dWeekDate As Date, ByVal nSession As Short) As Date Implements INSTradePeriodPC.SessionOpenDate
+	Private ReadOnly Property INSTradePeriodPC_SessionOpenDate(ByVal dWeekDate As Date, ByVal nSession As Short) As Date Implements INSTradePeriodPC.SessionOpen
 		Get
 			If dWeekDate < mdMinDate Then
 				Err.Raise(vbObjectError + 1001, "INSTradePeriodPC_SessionOpen", moTradePeriod.Country & ";" & moTradePeriod.Exchange & " PC=" & CStr(mnPeriodicity) & "/" & CStr(mnCompression) & ": Invalid date: " & Format(dWeekDate))
@@ -164,7 +164,7 @@ Partial Friend Class CTradePeriodPC
 		End Get
 	End Property
 
-	Private ReadOnly Property INSTradePeriodPC_SessionCloseDate(ByVal dWeekDate As Date, ByVal nSession As Short) As Date Implements INSTradePeriodPC.SessionCloseDate
+	Private ReadOnly Property INSTradePeriodPC_SessionCloseDate(ByVal dWeekDate As Date, ByVal nSession As Short) As Date Implements INSTradePeriodPC.SessionClose
 		Get
 			Dim dDate As Date
 			If dWeekDate < mdMinDate Then
@@ -789,15 +789,15 @@ Partial Friend Class CTradePeriodPC
 
 	End Function
 
-	Public Function IsHoliday(ByVal dDate As Date) As Boolean
+	Public Function IsHoliday(ByVal dDate As Date) As Boolean Implements INSTradePeriodPC.IsHoliday
 		Return moTradePeriod.IsHoliday(dDate)
 	End Function
 
-	Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer
+	Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer Implements INSTradePeriodPC.GetHolidays
 		Return moTradePeriod.GetHolidays(adHolidayStart, adHolidayEnd)
 	End Function
 
-	Public Function AdjustDateDST(ByVal dDate As Date, ByVal bReverse As Boolean) As Date
+	Public Function AdjustDateDST(ByVal dDate As Date, ByVal bReverse As Boolean) As Date Implements INSTradePeriodPC.AdjustDateDST
 		If bReverse Then
 			Return moTradePeriod.UnfixDateDST(dDate)
 		Else

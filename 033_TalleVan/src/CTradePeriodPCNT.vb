@@ -164,13 +164,13 @@ Public Class CTradePeriodPCNT
             INSTradePeriodPC_Offset = mnOffset
         End Get
     End Property
-    ReadOnly Property TickSize() As Double
+    ReadOnly Property TickSize() As Double Implements CallaRo.INSTradePeriodPC.TickSize
         Get
             TickSize = moTradePeriod.TickSize
         End Get
     End Property
 
-    ReadOnly Property PriceModifier() As Double
+    ReadOnly Property PriceModifier() As Double Implements CallaRo.INSTradePeriodPC.PriceModifier
         Get
             PriceModifier = moTradePeriod.PriceModifier
         End Get
@@ -201,7 +201,7 @@ Public Class CTradePeriodPCNT
     Private Function DateTZLocalToExchange(dDate As Date, bUseDST As Boolean) As Date Implements CallaRo.INSTradePeriodPC.DateTZLocalToExchange
         DateTZLocalToExchange = moBasePC.DateTZLocalToExchange(dDate, bUseDST)
     End Function
-    ReadOnly Property HasOvernightSessions() As Boolean
+    ReadOnly Property HasOvernightSessions() As Boolean Implements CallaRo.INSTradePeriodPC.HasOvernightSessions
         Get
             HasOvernightSessions = moTradePeriod.HasOvernightSessions
         End Get
@@ -214,18 +214,18 @@ Public Class CTradePeriodPCNT
     Private Function IsDuringDST(dDate As Date) As Boolean Implements CallaRo.INSTradePeriodPC.IsDuringDST
         IsDuringDST = moBasePC.IsDuringDST(dDate)
     End Function
-    Function IsHoliday(dDate As Date) As Boolean
+    Function IsHoliday(dDate As Date) As Boolean Implements CallaRo.INSTradePeriodPC.IsHoliday
         ' Holidays come from the trade period itself. Session and time-zone questions go to the
         ' base calculator.
         IsHoliday = moTradePeriod.IsHoliday(dDate)
     End Function
-    Function InSession(dDate As Date) As Boolean
+    Function InSession(dDate As Date) As Boolean Implements CallaRo.INSTradePeriodPC.InSession
         InSession = moBasePC.InSession(dDate)
     End Function
-    Function AdjustDailyDate(dDate As Date, bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean
+    Function AdjustDailyDate(dDate As Date, bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean Implements CallaRo.INSTradePeriodPC.AdjustDailyDate
         AdjustDailyDate = moBasePC.AdjustDailyDate(dDate, bLocalTime, dAdjustDate)
     End Function
-    Function AdjustDateDST(dDate As Date, bReverse As Boolean) As Date
+    Function AdjustDateDST(dDate As Date, bReverse As Boolean) As Date Implements CallaRo.INSTradePeriodPC.AdjustDateDST
         AdjustDateDST = moBasePC.AdjustDateDST(dDate, bReverse)
     End Function
     Private ReadOnly Property SessionOpen(dWeekDate As Date, nSession As Short) As Date Implements CallaRo.INSTradePeriodPC.SessionOpen
@@ -243,7 +243,7 @@ Public Class CTradePeriodPCNT
             SessionNumber = moBasePC.SessionNumber(dDate)
         End Get
     End Property
-    ReadOnly Property NumBarsPerYear() As Integer
+    ReadOnly Property NumBarsPerYear() As Integer Implements CallaRo.INSTradePeriodPC.NumBarsPerYear
         Get
             NumBarsPerYear = moBasePC.NumBarsPerYear
         End Get
@@ -253,7 +253,7 @@ Public Class CTradePeriodPCNT
     ''' end, however far away it is. For example, with TBOs 100 to 149, any date before the first
     ''' record gives 99 and any date after the last gives 150.
     ''' </summary>
-    Function ConvertDateToTBO(dDate As Date) As Integer
+    Function ConvertDateToTBO(dDate As Date) As Integer Implements CallaRo.INSTradePeriodPC.ConvertDateToTBO
         Dim nRec As Integer
 
         If moDP Is Nothing Then
@@ -325,7 +325,7 @@ Public Class CTradePeriodPCNT
     ''' maps to the trade date just before or just after the data, so TBOs 10 and 99 both give
     ''' PrevTradeDate(Date(0)) when the data starts at 100.
     ''' </summary>
-    Function ConvertTBOToDate(lTBO As Integer) As Date
+    Function ConvertTBOToDate(lTBO As Integer) As Date Implements CallaRo.INSTradePeriodPC.ConvertTBOToDate
         Dim nRec As Integer
 
         If moDP Is Nothing Then
@@ -390,7 +390,7 @@ Public Class CTradePeriodPCNT
 
     End Function
 
-    Public Function DateBarsAfter(dDate As Date, lNumBars As Integer) As Date
+    Public Function DateBarsAfter(dDate As Date, lNumBars As Integer) As Date Implements CallaRo.INSTradePeriodPC.DateBarsAfter
 
         If moDP Is Nothing Then
             DateBarsAfter = moBasePC.DateBarsAfter(dDate, lNumBars)
@@ -449,13 +449,13 @@ Public Class CTradePeriodPCNT
         MakeBarCloseDate = moBasePC.MakeBarCloseDate(dDate)
 
     End Function
-    Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date)
+    Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date) Implements CallaRo.INSTradePeriodPC.GetDateBounds
 
         moBasePC.GetDateBounds(dMinDate, dMaxDate)
 
     End Sub
 
-    Function IsValidDate(dDate As Date) As Boolean
+    Function IsValidDate(dDate As Date) As Boolean Implements CallaRo.INSTradePeriodPC.IsValidDate
 
         If Not moDP Is Nothing AndAlso moDP.NumRec > 0 Then
             ' The last record's date is excluded here, so it is checked by the base calculator
@@ -473,7 +473,7 @@ Public Class CTradePeriodPCNT
     ''' <summary>
     ''' Every date is accepted unchanged. lTBO is advanced by one, so the caller must set it first.
     ''' </summary>
-    Function ValidateDate(dDate As Date, nRec As Integer, ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean
+    Function ValidateDate(dDate As Date, nRec As Integer, ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean Implements CallaRo.INSTradePeriodPC.ValidateDate
 
         dValidDate = dDate
         lTBO += 1
@@ -481,7 +481,7 @@ Public Class CTradePeriodPCNT
 
     End Function
 
-    Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer
+    Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer Implements CallaRo.INSTradePeriodPC.GetHolidays
 
         GetHolidays = moTradePeriod.GetHolidays(adHolidayStart, adHolidayEnd)
 

@@ -18,6 +18,7 @@ Friend Class frmExchangeEdit
     Private mdtExchanges As DataTable
     Private mdvExchanges As DataView
     Private mbDirty As Boolean
+    Private moTPMgr As CTradePeriodMgr
     '*******************************************************************
     ' Purpose: Initialize form
     '*******************************************************************

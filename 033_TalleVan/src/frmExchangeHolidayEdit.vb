@@ -10,6 +10,7 @@ Friend Class frmExchangeHolidayEdit
     ''' </summary>
     Private Const TRADE_DAY_MINUTES As Short = 1439
 
+    Private moTPMgr As CTradePeriodMgr
     Private msCountry As String
     Private msExchange As String
 	Private mbChanges As Boolean
@@ -370,7 +371,7 @@ Friend Class frmExchangeHolidayEdit
         Try
             If (oRS.Read()) Then
                 ' Eastern is used when there is no matching row or TimeZoneID is NULL.
-                Return CShort(PelviLix.modDBUtils.Int16ScreenForNull(oRS, "TimeZoneID", CallaRo.enuNSTimeZone.NSTimeZone_Eastern))
+                Return CShort(PelviLix.modDBUtils.Int16ScreenForNull(oRS, "TimeZoneID", CShort(CallaRo.enuNSTimeZone.NSTimeZone_Eastern)))
             End If
             Return CallaRo.enuNSTimeZone.NSTimeZone_Eastern
         Finally
