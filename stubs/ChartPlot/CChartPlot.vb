@@ -12,10 +12,11 @@ Imports CallaRo
 Public Class CChartPlot
     Inherits CSystemPlotExBase
 
-    ''' <summary>A plotted line: the value at each bar it covers</summary>
+    ''' <summary>A plotted line: the value at each bar it covers, and its colour there where it has one</summary>
     Public Class CLine
         Public Name As String
         Public ReadOnly Values As New SortedDictionary(Of Integer, Single)
+        Public ReadOnly Colors As New Dictionary(Of Integer, Integer)
     End Class
 
     ''' <summary>A mark: a line segment, text, level, arrow ... at a bar</summary>
@@ -41,10 +42,11 @@ Public Class CChartPlot
     Private moChild As Object
     Private ReadOnly moGraphs As New List(Of IOTGraph)
 
-    Private Sub AddLine(ByVal sName As String, ByVal lStart As Integer, ByVal lEnd As Integer, ByVal afValues() As Single)
+    Private Sub AddLine(ByVal sName As String, ByVal lStart As Integer, ByVal lEnd As Integer, ByVal afValues() As Single, Optional ByVal alColors() As Integer = Nothing)
         Dim oLine As New CLine With {.Name = sName & " " & (Lines.Count + 1)}
         For n As Integer = Math.Max(lStart, 0) To Math.Min(lEnd, afValues.Length - 1)
             oLine.Values(n) = afValues(n)
+            If alColors IsNot Nothing AndAlso n < alColors.Length Then oLine.Colors(n) = alColors(n)
         Next
         Lines.Add(oLine)
     End Sub
@@ -55,6 +57,18 @@ Public Class CChartPlot
             oLine.Values(anRecords(n)) = afValues(n)
         Next
         Lines.Add(oLine)
+    End Sub
+
+    ' Each line of a multi-polyline: its points (x the bar), in the colour of its style
+    Private Sub AddMultiPolyLine(ByVal sName As String, ByVal afX(,) As Single, ByVal afY(,) As Single, ByVal anNumPoints() As Integer, ByVal anStyleIndex() As Short, ByVal nNumLines As Integer, ByVal alLineColor() As Integer)
+        For n As Integer = 0 To nNumLines - 1
+            Dim oLine As New CLine With {.Name = sName & " " & (Lines.Count + 1)}
+            For nPoint As Integer = 0 To anNumPoints(n) - 1
+                oLine.Values(CInt(afX(n, nPoint))) = afY(n, nPoint)
+                oLine.Colors(CInt(afX(n, nPoint))) = alLineColor(If(anStyleIndex IsNot Nothing AndAlso anStyleIndex(n) < alLineColor.Length, anStyleIndex(n), n))
+            Next
+            Lines.Add(oLine)
+        Next
     End Sub
 
     Private Sub AddMark(ByVal sName As String, ByVal nRecord As Integer, ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
@@ -86,7 +100,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotFullMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As enuLineStyle, ByRef anLineWidth() As Short, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single)
-        AddMark("PlotFullMultiPolyLine", 0, "{0} lines", nNumLines)
+        AddMultiPolyLine("PlotFullMultiPolyLine", afX, afY, anNumPoints, anStyleIndex, nNumLines, alLineColor)
     End Sub
 
     Public Overrides Sub PlotFullPolyLine(ByRef anRecords() As Integer, ByRef afValues() As Single, ByVal nNumValues As Integer, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single)
@@ -118,7 +132,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotFullHeatmap(ByVal fValue As Single, ByVal fMinValue As Single, ByVal fMaxValue As Single, ByVal nNumLines As Integer, ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef alLineColor() As Integer)
-        AddMark("PlotFullHeatmap", lStartRecord, "{0} to {1}: {2}", lStartRecord, lEndRecord, fValue)
+        AddLine("PlotFullHeatmap", lStartRecord, lEndRecord, Enumerable.Repeat(fValue, lEndRecord + 1).ToArray(), alLineColor)
     End Sub
 
     Public Overrides Sub PlotPriceIndicator(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef afValues() As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
@@ -138,7 +152,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotPriceMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As enuLineStyle, ByRef anLineWidth() As Short)
-        AddMark("PlotPriceMultiPolyLine", 0, "{0} lines", nNumLines)
+        AddMultiPolyLine("PlotPriceMultiPolyLine", afX, afY, anNumPoints, anStyleIndex, nNumLines, alLineColor)
     End Sub
 
     Public Overrides Sub PlotPricePolyLine(ByRef anRecords() As Integer, ByRef afValues() As Single, ByVal nNumValues As Integer, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
@@ -194,7 +208,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotFullHistogramWithColors(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByVal fLevel As Single, ByVal afValues() As Single, ByVal alLineColor() As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByVal afScaleMinValue() As Single, ByVal afScaleMaxValue() As Single)
-        AddLine("PlotFullHistogramWithColors", lStartRecord, lEndRecord, afValues)
+        AddLine("PlotFullHistogramWithColors", lStartRecord, lEndRecord, afValues, alLineColor)
     End Sub
 
     Public Overrides Sub PlotFullIndicatorWithColors(ByVal nStartRecord As Integer, ByVal nEndRecord As Integer, ByVal afValues() As Single, ByVal alLineColor() As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByVal afScaleMinValue() As Single, ByVal afScaleMaxValue() As Single)
