@@ -47,9 +47,23 @@ Public Class CBarFileDPMgr
             afClose.Add(afValue(4)) : afVolume.Add(afValue(5)) : afOpenInt.Add(afValue(6))
         Next
         Dim oDP As New CDP
-        oDP.Initialize(Path.GetFileNameWithoutExtension(sFile), "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1), New CBarTradePeriod(enuPeriodicity.enuPeriodDaily, 1), Me, Nothing, Nothing, False)
+        Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate)
+        oDP.Initialize(Path.GetFileNameWithoutExtension(sFile), "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, New CBarTradePeriod(oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
         Return oDP
+    End Function
+
+    ' The periodicity and compression of the bars, from the least spacing of their dates: minutes
+    ' where bars are less than a day apart, else days, weeks or months
+    Private Function BarPeriod(ByVal adDate As List(Of Date)) As PelviLix.CPeriod
+        Dim fDays As Double = If(adDate.Count < 2, 1, Double.MaxValue)
+        For n As Integer = 1 To adDate.Count - 1
+            fDays = Math.Min(fDays, (adDate(n) - adDate(n - 1)).TotalDays)
+        Next
+        If fDays < 1 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMinutes, CShort(Math.Max(1, Math.Round(fDays * 1440))))
+        If fDays >= 28 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
+        If fDays >= 7 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
+        Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1)
     End Function
 
     Public Function GetDPEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean) As IOTDP Implements IOTDPMgr.GetDPEx
@@ -64,7 +78,7 @@ Public Class CBarFileDPMgr
         Dim sFile As String = Path.Combine(msFolder, sSymbol & ".csv")
         If Not File.Exists(sFile) Then Return Nothing
         oDP = LoadBarFile(sFile)
-        If nPeriodicity <> enuPeriodicity.enuPeriodDaily OrElse nCompression > 1 Then
+        If nPeriodicity <> oDP.Periodicity OrElse nCompression <> oDP.Compression Then
             oDP = CType(oDP.CreateChildDP(nPeriodicity, nCompression, nPeriodicity, nCompression, 0, False), CDP)
             oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), New CBarTradePeriod(nPeriodicity, nCompression), Me, Nothing, Nothing, False)
         End If

@@ -42,8 +42,9 @@ Public Class CBarTradePeriod
         Return DateBarsAfter(dDate, -1)
     End Function
 
+    ' The first trade date after dDate: a weekend's is the Monday that its number already stands for
     Public Function NextTradeDate(ByVal dDate As Date) As Date Implements INSTradePeriodPC.NextTradeDate
-        Return DateBarsAfter(dDate, 1)
+        Return DateBarsAfter(dDate, If(MakeTradeDate(dDate) > dDate, 0, 1))
     End Function
 
     Public Function NumTradeBarsBetween(ByVal dDate1 As Date, ByVal dDate2 As Date) As Integer Implements INSTradePeriodPC.NumTradeBarsBetween

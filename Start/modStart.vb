@@ -5,8 +5,9 @@ Imports System.IO
 Imports CallaRo
 
 ''' <summary>
-''' The program's start: initialises the error log, finds the plug-in libraries where the program
-''' looks for them (\Dlls\NSIndicators.dll, \Plugins\*.nsl*) and takes typed commands:
+''' The program's start: initialises the error log, opens the profile, finds the plug-in libraries
+''' where the program looks for them (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll,
+''' \Plugins\*.nsl*) and takes typed commands:
 '''   list                                   the libraries and their plottables with parameters
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
@@ -22,16 +23,22 @@ Public Module modStart
         Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
         modOTError.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
         modOTError.SilentReport = True
+        OpenProfile(sAppPath)
         FindPlugins(sAppPath)
+        If asArgs.Length > 0 Then Return RunLine(asArgs)
+        ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
+        Dim sLine As String = Console.ReadLine()
+        While Not String.IsNullOrEmpty(sLine)
+            RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+            sLine = Console.ReadLine()
+        End While
+        Return 0
+    End Function
+
+    ' Runs one command: 0, or 1 where it ends in an error, which it reports
+    Private Function RunLine(ByVal asArgs() As String) As Integer
         Try
-            If asArgs.Length > 0 Then Return RunCommand(asArgs, Console.Out)
-            ' No arguments: typed commands, one a line, until an empty line
-            Dim sLine As String = Console.ReadLine()
-            While Not String.IsNullOrEmpty(sLine)
-                RunCommand(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries), Console.Out)
-                sLine = Console.ReadLine()
-            End While
-            Return 0
+            Return RunCommand(asArgs, Console.Out)
         Catch ex As Exception
             Console.Error.WriteLine("Error: " & ex.Message)
             modOTError.LogException(ex)
@@ -39,11 +46,26 @@ Public Module modStart
         End Try
     End Function
 
+    ''' <summary>
+    ''' Creates the globals and opens the profile PROFILES\Start.otp (its settings database, which
+    ''' CIni makes where it is missing), as the platform did before it ran anything
+    ''' </summary>
+    Public Sub OpenProfile(ByVal sAppPath As String)
+        PelviLix.modAppUtils.UserAppPath = sAppPath.TrimEnd("/"c, "\"c)
+        Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
+        PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals
+        PelviLix.modUtilityMain.goProfileIni = New PelviLix.CIni(Path.Combine(sAppPath, "PROFILES", "Start.otp"), "Ini")
+        PelviLix.modUtilityMain.goProfile = New PelviLix.CProfile("Start")
+        PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
+    End Sub
+
     ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
         Dim colFiles As New List(Of String)
-        Dim sIndicators As String = Path.Combine(sAppPath, "Dlls", "NSIndicators.dll")
-        If File.Exists(sIndicators) Then colFiles.Add(sIndicators)
+        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll"}
+            If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
+        Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
         For Each sFile As String In colFiles
             For Each oBaseType As Type In moBaseTypes
@@ -136,10 +158,16 @@ Public Module modStart
             ElseIf String.Equals(sParam, "short", StringComparison.OrdinalIgnoreCase) Then
                 bLong = False
             Else
-                oPlottable.ParameterValue(nParam) = Single.Parse(sParam, Globalization.CultureInfo.InvariantCulture)
+                Dim fValue As Single
+                If Not Single.TryParse(sParam, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, fValue) Then Throw New ArgumentException("parameter '" & sParam & "' is not a number")
+                If nParam >= oPlottable.NumParameters Then Throw New ArgumentException(String.Format("{0} takes {1} parameters (see list)", sProgID, oPlottable.NumParameters))
+                oPlottable.ParameterValue(nParam) = fValue
                 nParam += 1
             End If
         Next
+        ' The platform's parameter editor asked the plottable whether its parameters are valid
+        Dim sError As String = ""
+        If Not oPlottable.ValidParameters(sError) Then Throw New ArgumentException(sError)
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
         oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
@@ -205,7 +233,8 @@ Public Module modStart
         For Each oLine As ChartPlot.CChartPlot.CLine In oPlot.Lines
             oOut.WriteLine(oLine.Name)
             For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", oValue.Key, oDP.Date(oValue.Key), oValue.Value)
+                Dim nColor As Integer
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
             Next
         Next
         For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks

@@ -19,11 +19,12 @@ internal static class StartRun
         return Path.Combine(sDir, "out");
     }
 
-    // Finds the plug-ins in the app folder, once
+    // Opens the start's profile and finds the plug-ins in the app folder, once
     internal static void FindPlugins()
     {
         if (!mbFound)
         {
+            Start.modStart.OpenProfile(AppFolder());
             Start.modStart.FindPlugins(AppFolder());
             mbFound = true;
         }

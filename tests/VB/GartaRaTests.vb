@@ -268,10 +268,11 @@ Public Class GartaRaTests
 
     <Fact>
     Public Sub PointAndFigureDrawsAColumnOfXsThenOneOfOs()
-        ' Box n is priced 0.007 n^2 (box size 210 on daily bars). The closes climb from 7 (box 32)
-        ' to 10 (box 37) and fall to 8 (box 34, a reversal of 3) and 7 (box 32). Two columns over
-        ' 6 bars lie 2 bars wide from bar 2, each drawn at its middle bar.
-        Dim asMarks() As String = StartTests.RunOn("GartaRa.CPointAndFigure", {7, 8, 9, 10, 8, 7}, "2", "210").Where(Function(s) s.Contains("PlotFullText")).ToArray()
+        ' Box n is priced 0.001 n^2 (box size 30, the most it takes, on daily bars: 30 / 210 of
+        ' 0.007 n^2). The closes climb from 7/7 (box 32) to 10/7 (box 37) and fall to 8/7 (box 34,
+        ' a reversal of 3) and 7/7 (box 32). Two columns over 6 bars lie 2 bars wide from bar 2,
+        ' each drawn at its middle bar.
+        Dim asMarks() As String = StartTests.RunOn("GartaRa.CPointAndFigure", New Single() {7, 8, 9, 10, 8, 7}.Select(Function(f) f / 7).ToArray(), "2", "30").Where(Function(s) s.Contains("PlotFullText")).ToArray()
         Assert.Equal({"3 PlotFullText X at 32.5", "3 PlotFullText X at 33.5", "3 PlotFullText X at 34.5", "3 PlotFullText X at 35.5", "3 PlotFullText X at 36.5", "3 PlotFullText X at 37.5",
                       "5 PlotFullText O at 36.5", "5 PlotFullText O at 35.5", "5 PlotFullText O at 34.5", "5 PlotFullText O at 33.5", "5 PlotFullText O at 32.5"}, asMarks)
     End Sub

@@ -83,11 +83,11 @@ Public Class NSAdvancedCycleTraderTests
 
     <Fact>
     Public Sub SpectrumFindsTheDominantCycle()
-        ' From the start: one heat-map line for each of the 100 trial periods from 6 up to Max Cycles
-        Dim asMarks() As String = StartTests.RunOn("NSAdvancedCycleTrader.CSpectrumIndicator", Closes(50, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 8))), "20", "12").Where(Function(s) s.Contains("PlotFullHeatmap")).ToArray()
-        Assert.Equal(100, asMarks.Length)
-        Assert.EndsWith(": 6", asMarks(0))
-        Assert.EndsWith(": 11.94", asMarks(99))
+        ' From the start: one heat-map row for each of the 100 trial periods from 6 up to Max Cycles
+        Dim asLines() As String = StartTests.RunOn("NSAdvancedCycleTrader.CSpectrumIndicator", Closes(50, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 8))), "20", "12")
+        Assert.Equal(100, asLines.Count(Function(s) s.StartsWith("PlotFullHeatmap")))
+        Assert.StartsWith("0 2024-01-01 6 colour", asLines(1))
+        Assert.StartsWith("0 2024-01-01 11.94 colour", asLines(Array.FindLastIndex(asLines, Function(s) s.StartsWith("PlotFullHeatmap")) + 1))
         ' Its entry-filter series: the strongest period per bar, here the sine's 8 bars
         Dim sFile As String = StartTests.BarFile(Closes(50, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 8))))
         Dim oSpectrum As New NSAdvancedCycleTrader.CSpectrumIndicator

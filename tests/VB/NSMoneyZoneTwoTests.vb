@@ -52,8 +52,8 @@ Public Class NSMoneyZoneTwoTests
     <Fact>
     Public Sub VolumeAtPriceDrawsThePeriodsVolumeProfile()
         ' Rows of 1 (size 1 in price units) from 99 to 105, each drawn from the period's first bar for its share of
-        ' the period's volume: January's rows 99 to 101 two bars long, the others under a bar
-        Assert.Equal({"0 PlotPriceMultiPolyLine 2 lines", "23 PlotPriceLine 23=99 to 25=99", "23 PlotPriceLine 23=100 to 25=100", "23 PlotPriceLine 23=101 to 25=101",
+        ' the period's volume: January's rows 99 to 101 two bars long, the others under a bar; the value line 0 over January, 99 after it
+        Assert.Equal({"PlotPriceMultiPolyLine 1", "0 2024-01-01 0 colour FF0000", "22 2024-01-31 0 colour FF0000", "PlotPriceMultiPolyLine 2", "22 2024-01-31 99 colour FF0000", "28 2024-02-08 99 colour FF0000", "23 PlotPriceLine 23=99 to 25=99", "23 PlotPriceLine 23=100 to 25=100", "23 PlotPriceLine 23=101 to 25=101",
                       "23 PlotPriceLine 23=102 to 23=102", "23 PlotPriceLine 23=103 to 23=103", "23 PlotPriceLine 23=104 to 23=104", "23 PlotPriceLine 23=105 to 23=105"},
                      RunOnBars("NSMoneyZoneTwo.CVolumeAtPrice", masBounce, "1", "2"))
     End Sub

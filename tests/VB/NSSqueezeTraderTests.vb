@@ -29,7 +29,7 @@ Public Class NSSqueezeTraderTests
         ' bar 12 (103 / 100), 4, -2.91 (100 / 103), -7.69 (96 / 104)
         Dim asLines() As String = StartTests.RunOn("NSSqueezeTrader.CKBSqueeze", mafFlatThenBreak, "5", "2", "5", "3", "1", "2", "1")
         Assert.Equal({"5 2024-01-06 0", "11 2024-01-12 0", "12 2024-01-13 3", "13 2024-01-14 4", "14 2024-01-15 -2.912621", "15 2024-01-16 -7.692307"},
-                     asLines.Where(Function(s) {"5", "11", "12", "13", "14", "15"}.Contains(s.Split(" "c)(0)) AndAlso Not s.Contains("Plot")))
+                     asLines.Where(Function(s) {"5", "11", "12", "13", "14", "15"}.Contains(s.Split(" "c)(0)) AndAlso Not s.Contains("Plot")).Select(Function(s) s.Split({" colour "}, StringSplitOptions.None)(0)))
     End Sub
 
     <Fact>

@@ -15,9 +15,10 @@ Public Class StartTests
         Return Path.Combine(sDir, "out")
     End Function
 
-    ' Finds the plug-ins in the app folder, once
+    ' Opens the start's profile and finds the plug-ins in the app folder, once
     Friend Shared Sub FindPlugins()
         If Not mbFound Then
+            Start.modStart.OpenProfile(AppFolder())
             Start.modStart.FindPlugins(AppFolder())
             mbFound = True
         End If
@@ -77,6 +78,49 @@ Public Class StartTests
         Assert.Contains("line 3", oError.Message)
         ' From the command line: a message and a non-zero exit code
         Assert.Equal(1, Start.modStart.Main({"run", "NSXSuite.CSystemPRCX", sFile}))
+    End Sub
+
+    <Fact>
+    Public Sub ProfileAndGlobalsAreSetForThePlugins()
+        ' 008's market strength reads the profile (not real-time) and the globals (no symbol database: no plot)
+        Assert.Empty(RunOn("NSSnapAnalyzer.CMarketStrength", New Single() {1, 2, 3, 4, 5}))
+        Assert.True(PelviLix.modUtilityMain.goProfile.IsEODProfile)
+    End Sub
+
+    <Fact>
+    Public Sub BuiltInSystemsRunFromBraveLor()
+        ' RSI(3) climbs above 70 on the rise to 11 and falls back under it at bar 12 (RSI 60.8)
+        Assert.Equal({"12 2024-01-13 Short"}, RunOn("BraveLor.CSystemRSIC", New Single() {10, 9, 8, 7, 6, 5, 6, 7, 8, 9, 10, 11, 10, 9, 8}, "3"))
+    End Sub
+
+    <Fact>
+    Public Sub ParametersAreCheckedBeforeTheRun()
+        Dim afClose() As Single = {1, 2, 3, 4, 5}
+        Assert.Equal("Invalid periods value: 0", Assert.Throws(Of ArgumentException)(Function() RunOn("GartaRa.CPivotPoints", afClose, "0")).Message)
+        Assert.Contains("not a number", Assert.Throws(Of ArgumentException)(Function() RunOn("GartaRa.CPivotPoints", afClose, "x")).Message)
+        Assert.Contains("takes 1 parameters", Assert.Throws(Of ArgumentException)(Function() RunOn("GartaRa.CPivotPoints", afClose, "7", "7")).Message)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySessionStartsOnTheFirstTradeDate()
+        ' Friday 2023-03-31, April's 20 weekdays (closes 70-74), then May 1-3: May opens at bar 21
+        ' (Monday, after a Sunday month end), its R1 from April's bars: P = (75 + 69 + 74) / 3, R1 = 2P - 69
+        Dim adDates() As Date = Enumerable.Range(0, 34).Select(Function(n) #3/31/2023#.AddDays(n)).Where(Function(d) d.DayOfWeek <> DayOfWeek.Saturday AndAlso d.DayOfWeek <> DayOfWeek.Sunday).ToArray()
+        Dim afClose() As Single = New Single() {70}.Concat(Enumerable.Range(0, 20).Select(Function(n) CSng(70 + n Mod 5))).Concat({90, 85, 80}).ToArray()
+        Dim asBars As IEnumerable(Of String) = adDates.Select(Function(d, n) String.Format("{0:yyyy-MM-dd},{1},{2},{3},{1}", d, afClose(n), afClose(n) + 1, afClose(n) - 1))
+        Assert.Equal({"21 PlotPriceLineEx 21=76.33333 to 23=76.33333"}, RunOnBars("GartaRa.CFloorPivotDaily", asBars, "2"))
+    End Sub
+
+    <Fact>
+    Public Sub IntradayBarsRunAsMinutes()
+        ' 60-minute bars, six a day: each day's volumes over the mean of the two days before are the
+        ' seasonal factors (the first day is skipped), so from the fourth day each bar adjusts to 200
+        Dim anVolume() As Integer = {300, 100, 200, 200, 100, 300}
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "M" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllLines(sFile, Enumerable.Range(0, 30).Select(Function(n) String.Format("{0:yyyy-MM-dd HH:mm},100,101,99,100,{1}", #1/2/2024 10:00:00 AM#.AddDays(n \ 6).AddHours(n Mod 6), anVolume(n Mod 6))))
+        Dim asLines() As String = RunFile("NSGapTrader.CRTAdjustedVolume", sFile, "2")
+        Assert.Contains("17 2024-01-04 0", asLines)
+        Assert.Equal(Enumerable.Range(18, 6).Select(Function(n) n & " 2024-01-05 200"), asLines.Skip(19).Take(6))
     End Sub
 
 End Class
