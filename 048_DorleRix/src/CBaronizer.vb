@@ -90,7 +90,7 @@ Friend Class CBaronizer
             ' Code lifted during the conversion collects in oNewFunc. It is inserted as the
             ' first item of the loop body, ahead of the carry-over assignments, so it runs at
             ' the start of every bar.
-            ConvertToBarExpression(oInfo, oVBA, oNewFunc, True, True, True, True)
+            ConvertToBarExpression(oInfo, (oVBA), oNewFunc, True, True, True, True)
 
             If oNewFunc.Count > 0 Then oVBA.Insert(0, oNewFunc)
             ' The label sits at the end of the per-bar loop body. A return rewritten into Goto
@@ -1086,7 +1086,7 @@ Friend Class CBaronizer
             oTempExpr = DetermineBarOffsetExpr(oInfo, oAssignment.RightExpression, True)
 
             ' Pull out bar functions
-            ConvertToBarExpression(oInfo, oAssignment, oInfo.oParsed, True, True, True, False)
+            ConvertToBarExpression(oInfo, (oAssignment), oInfo.oParsed, True, True, True, False)
             ' The guard was taken before ConvertToBarExpression, which rewrites x\n into x(Bar
             ' - n), a form DetermineBarOffsetExpr no longer recognises.
             If oTempExpr IsNot Nothing Then
