@@ -8,7 +8,9 @@ Imports CallaRo
 ''' <summary>
 ''' The data-profile manager of the start: a symbol's bars are the file &lt;Symbol&gt;.csv in the
 ''' folder of the bar file given to `run` (Date,Open,High,Low,Close,Volume[,OpenInt], one bar a
-''' line, oldest first, an optional header line). Another periodicity is made from those bars.
+''' line, oldest first, an optional header line). Another periodicity is made from those bars. The
+''' bars are days of the default exchange of the program's trade-period manager (033), which hands
+''' out their trade periods.
 ''' </summary>
 Public Class CBarFileDPMgr
     Implements IOTDPMgr
@@ -18,7 +20,23 @@ Public Class CBarFileDPMgr
 
     Public Sub New(ByVal sFolder As String)
         msFolder = sFolder
+        TradePeriodMgr()
     End Sub
+
+    ''' <summary>
+    ''' The program's trade-period manager (033's CTradePeriodMgr, PelviLix.goTradePeriodMgr), made
+    ''' once on the exchange database in the Database folder beside the start, with its settings in
+    ''' the profile's; its default exchange, US / BARS, is the exchange of the bar files.
+    ''' </summary>
+    Public Shared Function TradePeriodMgr() As PelviLix.ITradePeriodMgr
+        If PelviLix.modUtilityMain.goTradePeriodMgr Is Nothing Then
+            Dim sExchanges As String = Path.Combine(Path.GetDirectoryName(GetType(CBarFileDPMgr).Assembly.Location), "Database", "ExchangeInfo.otd")
+            Dim oMgr As New TalleVan.CTradePeriodMgr With {.DefaultCountry = "US", .DefaultExchange = "BARS"}
+            If PelviLix.modUtilityMain.goProfileIni Is Nothing Then oMgr.InitializeADO(sExchanges) Else oMgr.InitializeADO(PelviLix.modUtilityMain.goProfileIni.DatabasePath, sExchanges)
+            PelviLix.modUtilityMain.goTradePeriodMgr = oMgr
+        End If
+        Return PelviLix.modUtilityMain.goTradePeriodMgr
+    End Function
 
     ''' <summary>Reads a bar file into a new daily data profile named after the file</summary>
     Public Function LoadBarFile(ByVal sFile As String) As CDP
@@ -48,7 +66,10 @@ Public Class CBarFileDPMgr
         Next
         Dim oDP As New CDP
         Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate)
-        oDP.Initialize(Path.GetFileNameWithoutExtension(sFile), "US", "", enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, New CBarTradePeriod(oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
+        Dim sSymbol As String = Path.GetFileNameWithoutExtension(sFile)
+        With TradePeriodMgr()
+            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
+        End With
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
         Return oDP
     End Function
@@ -80,7 +101,7 @@ Public Class CBarFileDPMgr
         oDP = LoadBarFile(sFile)
         If nPeriodicity <> oDP.Periodicity OrElse nCompression <> oDP.Compression Then
             oDP = CType(oDP.CreateChildDP(nPeriodicity, nCompression, nPeriodicity, nCompression, 0, False), CDP)
-            oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), New CBarTradePeriod(nPeriodicity, nCompression), Me, Nothing, Nothing, False)
+            oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), GetTradePeriod(sSymbol, sCountry, sExchange, nPeriodicity, nCompression), Me, Nothing, Nothing, False)
         End If
         tDPSymbol.sSymbol = sSymbol
         moCache(sKey) = oDP
@@ -107,7 +128,8 @@ Public Class CBarFileDPMgr
     End Sub
 
     Public Function GetTradePeriod(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements IOTDPMgr.GetTradePeriod
-        Return New CBarTradePeriod(nPeriodicity, nCompression)
+        ' In the machine's time, as the program asks for a symbol's trade periods
+        Return TradePeriodMgr().GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, enuNSTimeZone.cnsTZSystemTime, Nothing)
     End Function
 
     Public Function GetSymbolObject(ByVal oDP As IOTDP) As LandeBex Implements IOTDPMgr.GetSymbolObject
