@@ -234,7 +234,7 @@ Public Class CVendorsUtils
         End If
 
         ' With no translation the input symbol is returned unchanged.
-        If Not moVendorDB.NirvSymbol(nVendorID, sVendorID, sOTsymbol, sCountry, sExchange, nType, sRet) Then
+        If Not moVendorDB.GalvevanSymbol(nVendorID, sVendorID, sOTsymbol, sCountry, sExchange, nType, sRet) Then
             sRet = sOTsymbol
         End If
 
@@ -287,7 +287,7 @@ Public Class CVendorsUtils
         End If
 
         ' No fallback here; the database result is returned as is.
-        sRet = moVendorDB.NirvSymbol_Forex(nVendorID, sVendorID, sSymbol, sDefaultContributor, sDefaultContract)
+        sRet = moVendorDB.GalvevanSymbol_Forex(nVendorID, sVendorID, sSymbol, sDefaultContributor, sDefaultContract)
 
         Return sRet
     End Function
