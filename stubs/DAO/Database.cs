@@ -418,6 +418,30 @@ namespace dao
                 return new List<string> { "ATTACH DATABASE " + Lit(file) + " AS [__dao_ext]", ins, "DETACH DATABASE [__dao_ext]" };
             }
 
+            // SELECT cols INTO t [IN 'other file'] FROM ...: a new table; SELECT * of one table keeps its column types
+            m = Regex.Match(s, @"^SELECT\s+(.+?)\s+INTO\s+" + NameRx + @"(?:\s+IN\s+'((?:[^']|'')*)')?\s+FROM\s+(.*)$", RxO);
+            if (m.Success)
+            {
+                string target = Jet.Q(m.Groups[2].Value), from = m.Groups[4].Value;
+                var res = new List<string>();
+                if (m.Groups[3].Success)
+                {
+                    res.Add("ATTACH DATABASE " + Lit(Path.GetFullPath(Jet.NormalizePath(m.Groups[3].Value.Replace("''", "'")))) + " AS [__dao_ext]");
+                    target = "[__dao_ext]." + target;
+                }
+                var src = Regex.Match(from, "^" + NameRx + @"\s*$", RxO);
+                object ddl = m.Groups[1].Value.Trim() == "*" && src.Success
+                    ? Scalar("SELECT sql FROM sqlite_master WHERE type='table' AND name=@p0 COLLATE NOCASE", Jet.Unbracket(src.Groups[1].Value)) : null;
+                if (ddl is string)
+                {
+                    res.Add(Regex.Replace((string)ddl, @"^CREATE\s+TABLE\s+(\[[^\]]+\]|""[^""]+""|\S+)", "CREATE TABLE " + target, RxO));
+                    res.Add("INSERT INTO " + target + " SELECT * FROM " + from);
+                }
+                else res.Add("CREATE TABLE " + target + " AS SELECT " + m.Groups[1].Value + " FROM " + from);
+                if (m.Groups[3].Success) res.Add("DETACH DATABASE [__dao_ext]");
+                return res;
+            }
+
             // UPDATE a INNER JOIN b ON cond SET a.x = b.y WHERE w
             m = Regex.Match(s, @"^UPDATE\s+" + NameRx + @"\s+INNER\s+JOIN\s+" + NameRx + @"\s+ON\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*))?$", RxO);
             if (m.Success)
