@@ -259,9 +259,12 @@ Public Class CDP
         Return (Not n) - 1
     End Function
 
-    ' Number of whole periods from 1/1/1900 to dDate (trading days for daily bars)
+    ' The bar of the symbol's trade period in that periodicity (its own, or the one the data-profile
+    ' manager hands out) that holds dDate; where there is none, the number of whole periods from
+    ' 1/1/1900 to dDate (trading days for daily bars)
     Public Overrides Function ConvertDateToTBO(ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
-        If moTradePeriod IsNot Nothing AndAlso nPeriodicity = Periodicity AndAlso nCompression = Compression Then Return moTradePeriod.ConvertDateToTBO(dDate)
+        Dim oTradePeriod As INSTradePeriodPC = OwnTradePeriod(nPeriodicity, nCompression)
+        If oTradePeriod IsNot Nothing Then Return oTradePeriod.ConvertDateToTBO(dDate)
         If nCompression < 1 Then nCompression = 1
         Dim nDays As Integer = CInt((dDate.Date - mdBaseDate).TotalDays)
         Select Case nPeriodicity
@@ -283,7 +286,8 @@ Public Class CDP
 
     ' The first date of the period that lTBO counts (the inverse of ConvertDateToTBO)
     Public Overrides Function ConvertTBOToDate(ByVal lTBO As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
-        If moTradePeriod IsNot Nothing AndAlso nPeriodicity = Periodicity AndAlso nCompression = Compression Then Return moTradePeriod.ConvertTBOToDate(lTBO)
+        Dim oTradePeriod As INSTradePeriodPC = OwnTradePeriod(nPeriodicity, nCompression)
+        If oTradePeriod IsNot Nothing Then Return oTradePeriod.ConvertTBOToDate(lTBO)
         If nCompression < 1 Then nCompression = 1
         Dim nCount As Integer = lTBO * nCompression
         Select Case nPeriodicity
@@ -300,6 +304,11 @@ Public Class CDP
             Case Else
                 Return mdBaseDate.AddMinutes(nCount)
         End Select
+    End Function
+
+    Private Function OwnTradePeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+        If moTradePeriod IsNot Nothing AndAlso nPeriodicity = Periodicity AndAlso nCompression = Compression Then Return moTradePeriod
+        Return TradePeriod(nPeriodicity, nCompression)
     End Function
 
 #End Region
@@ -395,7 +404,7 @@ Public Class CDP
             Else
                 Dim nRec As Integer = oChild.NumRec - 1
                 oChild.SetPrice(nRec, oChild.Open(nRec), Math.Max(oChild.High(nRec), mafHigh(n)), Math.Min(oChild.Low(nRec), mafLow(n)), mafClose(n), oChild.Volume(nRec) + mafVolume(n), mafOpenInt(n))
-                If Not bDatesToUpperInterval Then oChild.SetDate(nRec, dDate)
+                If Not bDatesToUpperInterval Then oChild.SetDate(nRec, dDate) : oChild.TBO(nRec) = nKey
             End If
         Next
         Return oChild
