@@ -1,7 +1,7 @@
 #!/usr/bin/env python3
-"""Makes ExchangeInfo.otd, the exchange database that 033_TalleVan's trade-period manager reads
-(written for this project): an SQLite file with Jet's column types, as the OleDb and DAO stand-ins
-in stubs/ open it.
+"""Writes ExchangeInfo.sql, the Jet SQL of the exchange database that 033_TalleVan's trade-period
+manager reads (ExchangeInfo.otd is made from it through the DAO stand-in: see the README). Written
+for this project.
 
 - ExchangeInfo, Exchanges: the one exchange of the start's bar files, US / BARS, in UTC: a trading
   day each week day, from 00:00 to 23:59, no holidays. Sessions are kept in UTC on the days of
@@ -12,10 +12,9 @@ in stubs/ open it.
   always), from the tz database's rules of 2024: the biases in minutes (UTC = local + bias), and
   for a zone with daylight time a day of each change-over, at the wall-clock time before it.
 
-Run:  python3 ExchangeInfo.py   (writes ExchangeInfo.otd beside this file)
+Run:  python3 ExchangeInfo.py   (writes ExchangeInfo.sql beside this file)
 """
 import os
-import sqlite3
 from datetime import datetime, timedelta, timezone
 from zoneinfo import ZoneInfo
 
@@ -93,39 +92,49 @@ def zone_row(n, name, tzname):
             -1 if n in DEFAULT_ZONES else 0, key, key, key, key)
 
 
+def sql(value):
+    if value is None:
+        return "NULL"
+    if isinstance(value, str):
+        return "#%s#" % value if value[:2] in ("19", "20") and value[4:5] == "-" else "'%s'" % value.replace("'", "''")
+    return repr(value)
+
+
+def insert(table, row):
+    return "INSERT INTO [%s] VALUES (%s);" % (table, ", ".join(sql(v) for v in row))
+
+
 def main():
-    path = os.path.join(os.path.dirname(os.path.abspath(__file__)), "ExchangeInfo.otd")
-    if os.path.exists(path):
-        os.remove(path)
-    db = sqlite3.connect(path)
-    db.executescript("""
-        CREATE TABLE [ExchangeInfo] ([Country] TEXT(50), [Name] TEXT(50), [Description] TEXT(255), [Type] TEXT(50),
-            [Items Traded] TEXT(255), [SymbolSuffix] TEXT(10), [NumberOfSessions] SHORT, [IndexOfTradeSession] SHORT,
-            [TickSize] DOUBLE, [PriceModifier] DOUBLE, [TimeZoneId] SHORT, [Time Zone] SHORT, [DailyBarsInWeekend] SHORT,
-            [NirvSys] BIT);
-        CREATE TABLE [Exchanges] ([Country] TEXT(50), [Name] TEXT(50), [IndexOfTradeSession] SHORT,
-            [Session Name] TEXT(50), [Start Time] DATETIME, [End Time] DATETIME);
-        CREATE TABLE [Holidays] ([Country] TEXT(50), [Exchange] TEXT(50), [Start Time] DATETIME, [End Time] DATETIME,
-            [Fenvelio] BIT, [NirvSys] BIT);
-        CREATE TABLE [CurrencySymbols] ([Symbol] TEXT(10), [Name] TEXT(50));
-        CREATE TABLE [Version] ([Number] TEXT(20), [Content] LONG);
-        CREATE TABLE [TimeZoneInfo] ([TimeZoneId] LONG, [DisplayName] TEXT(100), [Bias] DOUBLE, [StandardBias] DOUBLE,
-            [DaylightBias] DOUBLE, [SupportDaylight] BIT, [StandardDate] DATETIME, [DaylightDate] DATETIME,
-            [DefaultTimeZone] BIT, [RegIDWIN9X] TEXT(50), [RegIDWINNT] TEXT(50), [RegIDWIN2K] TEXT(50), [RegIDVISTA] TEXT(50));
-    """)
-    db.execute("INSERT INTO [ExchangeInfo] VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?)",
-               ("US", "BARS", "The start's bar files: a trading day each week day, no holidays", "Stocks", "Stocks",
-                "", 5, 1, 0.01, 1.0, UTC_ZONE, 0, 0, 0))
+    lines = [
+        "-- The exchange database of 033_TalleVan (ExchangeInfo.otd) in its plainest working form, as Jet SQL:",
+        "-- written by ExchangeInfo.py (see there). Dates in UTC.",
+        "CREATE TABLE [ExchangeInfo] ([Country] TEXT(50), [Name] TEXT(50), [Description] TEXT(255), [Type] TEXT(50),",
+        "  [Items Traded] TEXT(255), [SymbolSuffix] TEXT(10), [NumberOfSessions] SHORT, [IndexOfTradeSession] SHORT,",
+        "  [TickSize] DOUBLE, [PriceModifier] DOUBLE, [TimeZoneId] SHORT, [Time Zone] SHORT, [DailyBarsInWeekend] SHORT, [NirvSys] BIT);",
+        "CREATE TABLE [Exchanges] ([Country] TEXT(50), [Name] TEXT(50), [IndexOfTradeSession] SHORT, [Session Name] TEXT(50),",
+        "  [Start Time] DATETIME, [End Time] DATETIME);",
+        "CREATE TABLE [Holidays] ([Country] TEXT(50), [Exchange] TEXT(50), [Start Time] DATETIME, [End Time] DATETIME,",
+        "  [Fenvelio] BIT, [NirvSys] BIT);",
+        "CREATE TABLE [CurrencySymbols] ([Symbol] TEXT(10), [Name] TEXT(50));",
+        "CREATE TABLE [Version] ([Number] TEXT(20), [Content] LONG);",
+        "CREATE TABLE [TimeZoneInfo] ([TimeZoneId] LONG, [DisplayName] TEXT(100), [Bias] DOUBLE, [StandardBias] DOUBLE,",
+        "  [DaylightBias] DOUBLE, [SupportDaylight] BIT, [StandardDate] DATETIME, [DaylightDate] DATETIME, [DefaultTimeZone] BIT,",
+        "  [RegIDWIN9X] TEXT(50), [RegIDWINNT] TEXT(50), [RegIDWIN2K] TEXT(50), [RegIDVISTA] TEXT(50));",
+        "",
+        "-- The exchange of the bar files: five sessions, Monday to Friday, 00:00 to 23:59 UTC (zone 26, Greenwich).",
+        insert("ExchangeInfo", ("US", "BARS", "The start's bar files: a trading day each week day, no holidays", "Stocks",
+                                "Stocks", "", 5, 1, 0.01, 1.0, UTC_ZONE, 0, 0, 0)),
+    ]
     for day in range(5):
         open_ = ROOT_MONDAY + timedelta(days=day)
-        db.execute("INSERT INTO [Exchanges] VALUES (?,?,?,?,?,?)",
-                   ("US", "BARS", 1, "", fmt(open_), fmt(open_ + timedelta(hours=23, minutes=59))))
-    db.execute("INSERT INTO [CurrencySymbols] VALUES ('USD', 'US Dollar')")
-    db.execute("INSERT INTO [Version] VALUES ('OT2008 PR3E', 1)")
+        lines.append(insert("Exchanges", ("US", "BARS", 1, "", fmt(open_), fmt(open_ + timedelta(hours=23, minutes=59)))))
+    lines += ["", insert("CurrencySymbols", ("USD", "US Dollar")), insert("Version", ("OT2008 PR3E", 1)), "",
+              "-- The time zones, by enuNSTimeZone."]
     for n, (name, tzname) in enumerate(ZONES, 1):
-        db.execute("INSERT INTO [TimeZoneInfo] VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?)", zone_row(n, name, tzname))
-    db.commit()
-    db.close()
+        lines.append(insert("TimeZoneInfo", zone_row(n, name, tzname)))
+    path = os.path.join(os.path.dirname(os.path.abspath(__file__)), "ExchangeInfo.sql")
+    with open(path, "w") as f:
+        f.write("\n".join(lines) + "\n")
 
 
 if __name__ == "__main__":
