@@ -458,6 +458,22 @@ namespace dao
                     + " WHERE (" + m.Groups[3].Value + ")" + (m.Groups[5].Success ? " AND (" + m.Groups[5].Value + ")" : "");
             }
 
+            // UPDATE a, b SET a.x = b.y WHERE w (the tables joined by the WHERE)
+            m = Regex.Match(s, @"^UPDATE\s+" + NameRx + @"\s*,\s*" + NameRx + @"\s+SET\s+(.*?)(?:\s+WHERE\s+(.*))?$", RxO);
+            if (m.Success)
+            {
+                var sets = new List<string>();
+                foreach (var a in Jet.SplitTop(m.Groups[3].Value))
+                {
+                    int eq = a.IndexOf('=');
+                    string lhs = a.Substring(0, eq).Trim();
+                    int dot = lhs.LastIndexOf('.');
+                    sets.Add((dot >= 0 ? lhs.Substring(dot + 1) : lhs) + " = " + a.Substring(eq + 1).Trim());
+                }
+                s = "UPDATE " + m.Groups[1].Value + " SET " + string.Join(", ", sets) + " FROM " + m.Groups[2].Value
+                    + (m.Groups[4].Success ? " WHERE " + m.Groups[4].Value : "");
+            }
+
             if (!failOnError)
             {
                 s = Regex.Replace(s, @"^INSERT\s+INTO\b", "INSERT OR IGNORE INTO", RegexOptions.IgnoreCase);
