@@ -244,6 +244,17 @@ Public Module modStart
 
     ''' <summary>Opens a form, or a control on a plain form, until it is closed</summary>
     Public Sub Show(ByVal sClass As String)
+        ' The trade-period manager's forms open as the program opens them, through the manager on its
+        ' exchange database: the exchanges (and from there an exchange's sessions, the symbols
+        ' database's country) and the holidays
+        Select Case sClass
+            Case "TalleVan.frmExchangeEdit"
+                CBarFileDPMgr.TradePeriodMgr().DoExchangeSettings(True)
+                Return
+            Case "TalleVan.frmExchangeHolidayEdit"
+                CBarFileDPMgr.TradePeriodMgr().DoHolidaySettings()
+                Return
+        End Select
         Dim oType As Type = Nothing
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
             oType = oAssembly.GetType(sClass)

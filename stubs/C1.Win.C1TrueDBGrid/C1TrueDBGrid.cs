@@ -156,6 +156,21 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>Binds the grid to a data source (a DataView, DataTable ...) and one of its lists.</summary>
         public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
         {
+            // The grid's columns are made here, one a field of the source, and kept from then on
+            // (DataGridView's own would be made again on a new filter or binding context, losing
+            // the widths and settings given meanwhile)
+            AutoGenerateColumns = false;
+            base.Columns.Clear();
+            object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
+            System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
+                ? ((System.ComponentModel.ITypedList)list).GetItemProperties(null)
+                : System.ComponentModel.TypeDescriptor.GetProperties(list is IList && ((IList)list).Count > 0 ? ((IList)list)[0] : list);
+            foreach (System.ComponentModel.PropertyDescriptor p in fields)
+            {
+                DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                c.Name = c.DataPropertyName = c.HeaderText = p.Name;
+                base.Columns.Add(c);
+            }
             DataSource = dataSource;
             DataMember = dataMember ?? "";
         }
@@ -372,10 +387,15 @@ namespace C1.Win.C1TrueDBGrid
 
         public string Name => column.HeaderText;
 
+        /// <summary>The column's width; one narrower than DataGridView allows (0) gets its narrowest, 2.</summary>
         public int Width
         {
             get => column.Width;
-            set => column.Width = value;
+            set
+            {
+                if (value < column.MinimumWidth) column.MinimumWidth = Math.Max(2, value);
+                column.Width = Math.Max(2, value);
+            }
         }
 
         public bool Locked
