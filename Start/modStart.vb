@@ -220,6 +220,8 @@ Public Module modStart
             oType = oAssembly.GetType(sClass)
             If oType IsNot Nothing Then Exit For
         Next
+        ' A class of an assembly beside the start that is named as its namespace (Editor.dll)
+        If oType Is Nothing Then oType = Type.GetType(sClass & ", " & sClass.Split("."c)(0))
         Dim oObject As Object
         If oType Is Nothing Then oObject = CreateObject(sClass) Else oObject = Activator.CreateInstance(oType)
         Dim oForm As Form = TryCast(oObject, Form)
