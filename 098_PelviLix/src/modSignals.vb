@@ -112,6 +112,8 @@ Public Module modSignals
     enuNone = 0
     enuLong = 1
     enuShort = -1
+    eBuy = enuLong
+    eSell = enuShort
   End Enum
 
   Public Function ConvertSignalsToArray(ByVal anSig() As Integer, ByVal anRec() As Integer, _
