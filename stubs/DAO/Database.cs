@@ -434,6 +434,12 @@ namespace dao
                     + " WHERE (" + m.Groups[3].Value + ")" + (m.Groups[5].Success ? " AND (" + m.Groups[5].Value + ")" : "");
             }
 
+            // DELETE t.* FROM t LEFT JOIN u ON cond WHERE w: the rows of t that the join picks
+            m = Regex.Match(s, @"^DELETE\s+FROM\s+" + NameRx + @"\s+((?:(?:LEFT|RIGHT|INNER)\s+(?:OUTER\s+)?)?JOIN\s+.*?)(\s+WHERE\s+.*)?$", RxO);
+            if (m.Success)
+                s = "DELETE FROM " + m.Groups[1].Value + " WHERE rowid IN (SELECT " + m.Groups[1].Value + ".rowid FROM " + m.Groups[1].Value
+                    + " " + m.Groups[2].Value + m.Groups[3].Value + ")";
+
             if (!failOnError)
             {
                 s = Regex.Replace(s, @"^INSERT\s+INTO\b", "INSERT OR IGNORE INTO", RegexOptions.IgnoreCase);
