@@ -48,11 +48,19 @@ Public Class CResultsMgr
     End Sub
 
     Public Sub Initialize(ByVal sResultsPath As String, ByVal sStrategy As String, ByVal oDBResults As dao.Database)
+        Dim sTableName As String
         moCache = New CDataCache(4000)
 
         moDBResults = oDBResults
         msResultsPath = sResultsPath
         msStrategy = sStrategy
+
+        ' The strategy's results table with its indexes (made again where it lost them) and its queries
+        If moDBResults Is Nothing Then Exit Sub
+        sTableName = RESULTS_PREFIX & SafeTableName(msStrategy)
+        If DAOTableExists(moDBResults, sTableName) AndAlso Not IndexesExist(sTableName) Then DeleteAllResults()
+        If Not DAOTableExists(moDBResults, sTableName) Then CreateResultsTable(sTableName)
+        SetupQueryDefs(sTableName)
     End Sub
 
     Public ReadOnly Property ResultsPath() As String
