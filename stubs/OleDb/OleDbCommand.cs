@@ -5,7 +5,6 @@
 // connection's last INSERT gave.
 using System.Collections;
 using System.Collections.Generic;
-using System.ComponentModel;
 using System.Data.Common;
 using System.Runtime.InteropServices;
 using System.Text.RegularExpressions;

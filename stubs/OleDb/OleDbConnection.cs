@@ -3,7 +3,6 @@
 // DAO stand-in's Database (so that both see the same tables, types and Jet SQL). Only Jet
 // ("Data Source=<file>") is served; the schema rowsets the parts ask for are read from SQLite.
 using System.Collections.Generic;
-using System.ComponentModel;
 using System.Data.Common;
 using System.IO;
 

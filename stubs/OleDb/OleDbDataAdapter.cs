@@ -2,7 +2,6 @@
 // adapter and command builder. Filling, schema and updating are System.Data's own work (DbDataAdapter,
 // DbCommandBuilder) over the stand-in's commands and readers; the builder writes ? markers, which the
 // commands bind by position as Jet does.
-using System.ComponentModel;
 using System.Data.Common;
 
 namespace System.Data.OleDb
