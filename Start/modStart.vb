@@ -42,8 +42,8 @@ Public Module modStart
     ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
         Dim colFiles As New List(Of String)
-        Dim sIndicators As String = Path.Combine(sAppPath, "Dlls", "NSIndicators.dll")
-        If File.Exists(sIndicators) Then colFiles.Add(sIndicators)
+        ' The indicator engine and the pattern libraries that the pattern engine loads, in \Dlls
+        If Directory.Exists(Path.Combine(sAppPath, "Dlls")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Dlls"), "*.dll"))
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
         For Each sFile As String In colFiles
             For Each oBaseType As Type In moBaseTypes
@@ -184,8 +184,8 @@ Public Module modStart
         ElseIf TypeOf oPlottable Is CPatternBase Then
             Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
             If atPatterns IsNot Nothing Then
-                For Each tPattern As CPatternBase.TypePatternData In atPatterns
-                    oOut.WriteLine(tPattern.ToString())
+                For Each t As CPatternBase.TypePatternData In atPatterns
+                    oOut.WriteLine("{0} {1:yyyy-MM-dd} {2} {3:yyyy-MM-dd} {4}-{5}-{6} {7} {8} {9}", t.nStartRec, t.dStartDate, t.nEndRec, t.dEndDate, t.sPatternCode, t.sSlopeCode, t.sTimeCode, FirstName(t.nTerm), FirstName(t.nDirection), FirstName(t.nType))
                 Next
             End If
         Else
@@ -199,6 +199,12 @@ Public Module modStart
             If CType(oField.GetValue(Nothing), enuSignals) = nSignal Then Return oField.Name.Replace("enuSignals", "")
         Next
         Return nSignal.ToString()
+    End Function
+
+    ' An enum value by the first of its names, without "enu"
+    Private Function FirstName(ByVal oValue As [Enum]) As String
+        Dim oField As Reflection.FieldInfo = oValue.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).FirstOrDefault(Function(f) f.GetValue(Nothing).Equals(oValue))
+        Return If(oField Is Nothing, oValue.ToString(), oField.Name.Replace("enu", ""))
     End Function
 
     Private Sub PrintPlot(ByVal oPlot As ChartPlot.CChartPlot, ByVal oDP As CDP, ByVal oOut As TextWriter)
