@@ -22,6 +22,26 @@ Public Class CPatternFibonacci
     Public mabParmIsEditable() As Boolean
     Private mnNumUserEditable As Integer
 
+    ''' <summary>
+    ''' The parameters in the order the scans read them (in no folder: written for this project from
+    ''' their uses below). The box size is set by each of the 23 passes, so it is not editable.
+    ''' </summary>
+    Public Sub New()
+        Dim asParamNames() As String = {"38% min boxes", "50% min boxes", "62% min boxes", "Confirmation bars", "Min pullback bars", "Box size", "Reversal boxes", "Ratio", "Min Length", "Max Length"}
+        Dim atyParamType() As enuParamType = {enuParamType.Integer, enuParamType.Integer, enuParamType.Integer, enuParamType.Integer, enuParamType.Integer, enuParamType.Float, enuParamType.Integer, enuParamType.Choice, enuParamType.Integer, enuParamType.Integer}
+        Dim asChoiceText() As String = {"0 - All", "1 - 38%", "2 - 50%", "3 - 62%"}
+        Dim anChoiceValues() As Integer = {enuRatio.All, enuRatio.ThirtyEight, enuRatio.Fifty, enuRatio.SixtyTwo}
+        mabParmIsEditable = {True, True, True, True, True, False, True, True, True, True}
+        InitializeDescription(206, "Fibonacci", "FIB", "Fibonacci retracements are pullbacks of 38, 50 or 62 percent of the previous point and figure column that the price then breaks out of.")
+        InitializeParameters(asParamNames.Length, asParamNames, atyParamType, New Single() {3, 4, 5, 3, 1, 0.1F, 3, 0, 1, 50})
+        InitializeParameterDisplaySettings(New Single() {1, 1, 1, 1, 1, 0.1F, 1, 0, 1, 1}, New Single() {50, 50, 50, 20, 50, 2.3F, 10, 3, 250, 250}, New Boolean(9) {},
+                                           {0, 0, 0, 0, 0, 0, 0, asChoiceText.Length, 0, 0}, {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, anChoiceValues, Nothing, Nothing},
+                                           {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, asChoiceText, Nothing, Nothing})
+        InitializeDisplaySettings(2, {"Shorts", "Longs"}, {Color.Red, Color.LimeGreen}, New enuLineStyle(1) {}, New Short() {1, 1})
+        InitializeSystemMeasurements(4, {"Ratio", "Length", "Confirmation bars", "Box size"})
+        InitializeDefaultStrengthSettings(New Integer() {1, 5, 10, 13, 15}, New Single() {0, 1, 3, 5, 6})
+    End Sub
+
     Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
         Get
             Return GetDescription(sKey)
@@ -247,7 +267,7 @@ Public Class CPatternFibonacci
             With atPatternData(ii)
                 ' Colour index 1 is used for buys and 0 for sells.
                 nColor = CType(IIf(.nDirection = enuSignalSign.Buy, 1, 0), Integer)
-                GetExtremes(oDP, .nEndRec - 1, .nEndRec, fMax, fMin)
+                GetExtremes(oDP, .nEndRec - 1, .nEndRec, fMax, fMin, 0, 0)
                 oPlot.PlotPriceEngulfRect(.nEndRec - 1, .nEndRec, fMin, fMax, manLineColor(nColor), manLineStyle(0), manLineWidth(0))
             End With
         Next ii
@@ -314,8 +334,8 @@ Public Class CPatternFibonacci
         Dim nConfBars, nLength, nSlope As Integer
 
         ReDim Preserve atPatternData(0 To nNumPatterns), atResults(0 To nNumPatterns)
-        ' Measurements 0 to 3 are written below, so mnNumMeasurements must be at least 4.
-        ReDim Preserve atResults(nNumPatterns).afMeasurements(0 To mnNumMeasurements - 1)
+        ' Measurements 0 to 3 are written below, so NumMeasurements must be at least 4.
+        ReDim Preserve atResults(nNumPatterns).afMeasurements(0 To NumMeasurements - 1)
 
         With atPatternData(nNumPatterns)
             .nStartRec = nStartRec
@@ -385,11 +405,11 @@ Public Class CPatternFibonacci
             atResults(nNumPatterns).afMeasurements(2) = nConfBars
             atResults(nNumPatterns).afMeasurements(3) = nSlope
 
-            If bFound Then bFound = CheckForTypeDataDuplicates(atPatternData, .nStartRec, .nEndRec)
+            If bFound Then bFound = CheckForTypeDataDuplicates(atPatternData, .nStartRec, .nEndRec, enuTerm.enuTermNone, Nothing, Nothing, Nothing)
 
             If bFound Then
                 With atResults(nNumPatterns)
-                    .sDescription = GetDescription(AddResult(atPatternData, nNumPatterns, atResults))
+                    .sDescription = GetDescription(AddResult(atPatternData, nNumPatterns, atResults, False))
                     .sPatternName = msName
                 End With
             End If

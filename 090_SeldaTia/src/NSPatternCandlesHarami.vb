@@ -95,7 +95,7 @@ Public Class CPatternCandleHAM
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
@@ -191,7 +191,7 @@ Public Class CPatternCandleHAM
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
@@ -403,7 +403,7 @@ Public Class CPatternCandleHMR
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
@@ -486,7 +486,7 @@ Public Class CPatternCandleHMR
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
@@ -683,7 +683,7 @@ Public Class CPatternCandleIHM
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
@@ -771,7 +771,7 @@ Public Class CPatternCandleIHM
         Dim oBoxes() As CPNFBox
         Dim nStartBar As Integer
         Dim nNumRows As Integer
-        Dim anIndex() As Single
+        Dim anIndex()() As Single
         Dim anSignals() As Integer
         Dim oPatternData() As TypePatternData
         Dim oResultData() As TypePatternResult
