@@ -2276,8 +2276,9 @@ Public Module modPatternUtils
 
     ''' <summary>
     ''' This maps point-and-figure boxes onto price records. For each record it fills the direction,
-    ''' the box column index and the bars since the last direction change. It returns a box value
-    ''' that is at least 1.
+    ''' the box column index and the bars since the last direction change. It returns the index in
+    ''' atBoxes of the first box of the column two before the last (at least 1), where a scan of the
+    ''' boxes starts.
     ''' </summary>
     Public Function PnFToBar(ByRef anDir() As CallaRo.enuDirection, _
                              ByRef anNumBoxes() As Integer, _
@@ -2321,7 +2322,7 @@ Public Module modPatternUtils
             ' before the last, with both the column index and a negative nFirstBoxIndex clamped to
             ' 0. atColumns and atBoxes must be non-empty when the loop runs.
             If nBox = -1 Then
-                nBox = atBoxes(Math.Max(0, atColumns(Math.Max(0, nLastColumn - 2)).nFirstBoxIndex)).nBox
+                nBox = Math.Max(0, atColumns(Math.Max(0, nLastColumn - 2)).nFirstBoxIndex)
             End If
             ' Count the number of bars since the last turn
             anBarsSinceReversal(n) = anBarsSinceReversal(n - 1) + 1
