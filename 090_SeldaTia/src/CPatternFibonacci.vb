@@ -133,8 +133,9 @@ Public Class CPatternFibonacci
                     ' The ratio tests read atPnFBoxes(n - nCurBox). Skipping boxes whose column
                     ' index exceeds their array position keeps that index at zero or above.
                     If nFirstRec < nFirstLevelIndex Then Continue For
-                    nPatternDir = CType(IIf(.nDirection = enuDirection.Up, enuSignalSign.Buy,
-                                        enuSignalSign.Sell), enuSignalSign)
+                    ' A column rising back into a fall is a short (ConfirmShort), a falling one a long.
+                    nPatternDir = CType(IIf(.nDirection = enuDirection.Up, enuSignalSign.Sell,
+                                        enuSignalSign.Buy), enuSignalSign)
                     ' This is the box count of the column at .nColumn - 1. The ratio tests compare
                     ' it with the current box's index in its own column.
                     nBoxes = atPnFColumns(.nColumn - 1).nNumBoxes
@@ -209,7 +210,7 @@ Public Class CPatternFibonacci
                     nFirstLevelIndex = .nBoxColIndex
                     If nFirstRec < nFirstLevelIndex Then Continue For
 
-                    nPatternDir = CType(IIf(.nDirection = enuDirection.Up, enuSignalSign.Buy, enuSignalSign.Sell), enuSignalSign)
+                    nPatternDir = CType(IIf(.nDirection = enuDirection.Up, enuSignalSign.Sell, enuSignalSign.Buy), enuSignalSign)
                     nBoxes = atPnFColumns(.nColumn - 1).nNumBoxes
                     nRec = .nPriceIndex
                     nPatternStartRec = CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)
