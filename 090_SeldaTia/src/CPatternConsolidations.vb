@@ -41,6 +41,30 @@ Public Class CPatternConsolidations
     Private mnAPSPeriod As Integer
     Public mabParmIsEditable() As Boolean
     Private mnNumUserEditable As Integer
+    ''' <summary>
+    ''' The parameters in enuPARMS order and the measurements in enuMEAS order (in no folder: written
+    ''' for this project from their uses below). Pivot Term is a mask of the pivot terms searched (1
+    ''' short, 2 medium, 4 long); the limits default wide, so that the shape tests decide.
+    ''' </summary>
+    Public Sub New()
+        Dim asNames() As String = {"Pivot Term", "Break Type", "Display Target", "Min Points", "Min Leadin Height", "Max Leadin Height", "Min Leadin Width", "Max Leadin Width",
+            "Min Left Consolidation Height", "Max Left Consolidation Height", "Min Right Consolidation Height", "Max Right Consolidation Height", "Min Consolidation Width", "Max Consolidation Width",
+            "R2", "Max Break Distance Factor", "Max Centerline Variance", "Max Centerline Slope", "Max Upper Line Slope", "Max Lower Line Slope", "Min Aspect Ratio", "Max Aspect Ratio",
+            "Horizontal Target Factor", "Min Leadin Ratio", "Max Leadin Ratio", "Max Leadin Retracement", "Max Pattern Retrace Factor", "Max Opposite Extension", "Min Pattern Length",
+            "Max Pattern Length", "Centerline Allowance", "Anchor To EB Factor", "Patterns", "Min Width Ratio", "Max Width Ratio"}
+        Dim afDefaults() As Single = {7, CTrendline.enuExtendStop.StopAtBreakOrBounce, 1, 2, 0, 100, 1, 250, 0, 100, 0, 100, 1, 250, 0.9, 1, 10, 100, 100, 100, 0, 100, 1, 0, 100, 100, 1, 10, 1, 500, 2, 1,
+            enuPatterns.enuPatternsReturnAll, 0, 100}
+        Dim anTypes(asNames.Length - 1) As enuParamType
+        For nParm As Integer = 0 To anTypes.Length - 1
+            anTypes(nParm) = enuParamType.Float
+        Next
+        mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
+        InitializeDescription(206, "Consolidations", "CON", "Consolidations are pauses of a trend between two lines, converging or parallel (triangles, flags, pennants, wedges, rectangles), that the price breaks out of.")
+        InitializeParameters(asNames.Length, asNames, anTypes, afDefaults)
+        InitializeDisplaySettings(3, {"Shorts", "Longs", "Lines"}, {Color.Red, Color.LimeGreen, Color.Gray}, New enuLineStyle(2) {}, New Short() {1, 1, 1})
+        InitializeSystemMeasurements(enuMEAS.enuNumMeasurements, [Enum].GetNames(GetType(enuMEAS)).Take(enuMEAS.enuNumMeasurements).ToArray())
+        InitializeDefaultStrengthSettings(New Integer() {1, 5, 10, 13, 15}, New Single() {0, 1, 3, 5, 6})
+    End Sub
     Public Overrides ReadOnly Property UsesPriorResults As Boolean
         Get
             Return True
