@@ -59,6 +59,8 @@ Public Class CPatternConsolidations
             anTypes(nParm) = enuParamType.Float
         Next
         mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
+        ' The slopes and the aspect ratio are measured in average pivot swings, over the last 10
+        mnAPSPeriod = 10
         InitializeDescription(206, "Consolidations", "CON", "Consolidations are pauses of a trend between two lines, converging or parallel (triangles, flags, pennants, wedges, rectangles), that the price breaks out of.")
         InitializeParameters(asNames.Length, asNames, anTypes, afDefaults)
         InitializeDisplaySettings(3, {"Shorts", "Longs", "Lines"}, {Color.Red, Color.LimeGreen, Color.Gray}, New enuLineStyle(2) {}, New Short() {1, 1, 1})
