@@ -34,6 +34,26 @@ Public Class CPatternTrendlines3
     Public mabParmIsEditable() As Boolean
     Private mnNumUserEditable As Integer
 
+    ''' <summary>
+    ''' The parameters in enuPARMS order (in no folder: written for this project from their uses
+    ''' and the defaults of 050's CPatternTrendlines, with the pivot period and confirmation bars
+    ''' that the "3" patterns add; breaks and reversals both found). A CPRM3 pattern.
+    ''' </summary>
+    Public Sub New()
+        Dim asNames() As String = {"Pivot Term", "Pivot Period", "Find Reversals", "Min Points", "Min Length", "Max Length", "Min Distance Between Points",
+            "Max Distance Between Points", "Min Angle", "Max Angle", "Method", "Draw ATR Band", "ATR Multiplier", "Distance Limit", "R2", "Confirmation Bars", "Patterns"}
+        Dim afDefaults() As Single = {7, 3, CTrendline.enuExtendStop.StopAtBreakOrBounce, 3, 70, 300, 1, 85, 0, 89, enuMethod.enuMethodSearchForLines, 0, 3, 4, 0.95F, 1,
+            modCommonPattern.enuPatterns.enuPatternsReturnAll}
+        mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
+        CPRM3 = True
+        InitializeDescription(206, "Trendlines", "TL3", "Trendlines join three or more pivots; a close across the line is a break, a turn back from it a reversal.")
+        InitializeParameters(asNames.Length, asNames, Enumerable.Repeat(enuParamType.Float, asNames.Length).ToArray(), afDefaults)
+        InitializeDisplaySettings(6, {"Shorts", "Longs", "Short Extensions", "Long Extensions", "Forming", "ATR Band"},
+                                  {Color.Red, Color.LimeGreen, Color.DarkRed, Color.DarkGreen, Color.Gray, Color.Silver}, New enuLineStyle(5) {}, New Short() {1, 1, 1, 1, 1, 1})
+        InitializeSystemMeasurements(enuMEAS.enuNumMeasurements, [Enum].GetNames(GetType(enuMEAS)).Take(enuMEAS.enuNumMeasurements).ToArray())
+        InitializeDefaultStrengthSettings(New Integer() {1, 5, 10, 13, 15}, New Single() {0, 1, 3, 5, 6})
+    End Sub
+
     Public Enum enuPARMS
         enuParmPivotTerm
         enuParmPivotPeriod
