@@ -142,21 +142,21 @@ Public Class CPatternCandle
 
             ' All eight finders receive the same atPattern, atResult and nResultCount, so results
             ' for every bar and every pattern length end up in one pair of arrays.
-            OneBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            OneBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
 
-            OneBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            OneBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
 
-            TwoBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            TwoBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            TwoBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            TwoBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            FiveBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            FiveBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
         Next
 
         ' Only atResult is returned here; FindAllPatterns runs the same scan and returns atPattern
@@ -213,21 +213,21 @@ Public Class CPatternCandle
 
             CandleMeasurements(oDP.ArrOpen(), oDP.ArrClose(), oDP.ArrHigh(), oDP.ArrLow(), sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, sngBodyMidPt, sngMidPt, sngRUSB, sngBdyClsePct, sngBdyOpnPct, sng1stPrvBody, lPeriodCounter)
 
-            OneBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            OneBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
 
-            OneBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            OneBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
 
-            TwoBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            TwoBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            TwoBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            TwoBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngMidPt, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, False)
+            FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            FiveBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, atPattern, atResult, nResultCount, False)
+            FiveBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, atPattern, atResult, nResultCount, CPRM3)
         Next
 
         Return atPattern

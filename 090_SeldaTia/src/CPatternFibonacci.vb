@@ -410,7 +410,7 @@ Public Class CPatternFibonacci
 
             If bFound Then
                 With atResults(nNumPatterns)
-                    .sDescription = GetDescription(AddResult(atPatternData, nNumPatterns, atResults, False))
+                    .sDescription = GetDescription(AddResult(atPatternData, nNumPatterns, atResults, CPRM3))
                     .sPatternName = msName
                 End With
             End If

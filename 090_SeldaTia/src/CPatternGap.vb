@@ -463,7 +463,7 @@ NextBar:
 
             If AddPattern Then
                 Dim sKey As String
-                sKey = modPatternUtils.AddResult(atPatternData, nNumPatterns, atResults, False)
+                sKey = modPatternUtils.AddResult(atPatternData, nNumPatterns, atResults, CPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sKey)
                 atResults(nNumPatterns).sPatternName = msName
             End If

@@ -445,7 +445,7 @@ Public Class CPatternSaucer
             .sTimeCode = Math.Min(16, CInt(fTime))
             .nType = CPatternBase.enuPatternType.ptPOSITIVE
 
-            AddResult(atPatternData, nNumPatterns, atResults, False)
+            AddResult(atPatternData, nNumPatterns, atResults, CPRM3)
             atResults(nNumPatterns).sDescription = "Saucer"
             atResults(nNumPatterns).sPatternName = msName
             ReDim Preserve atResults(nNumPatterns).afMeasurements(Me.NumMeasurements)

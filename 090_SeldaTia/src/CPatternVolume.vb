@@ -342,7 +342,7 @@ Public Class CPatternVolume
 
       .nType = enuPatternType.EndType
       ' GetDescription reads the fifth character of this key, which must be C or T.
-      sKey = AddResult(atPatternData, nNumPatterns, atResults, False)
+      sKey = AddResult(atPatternData, nNumPatterns, atResults, CPRM3)
       atResults(nNumPatterns).sDescription = GetDescription(sKey)
       atResults(nNumPatterns).sPatternName = msName
     End With

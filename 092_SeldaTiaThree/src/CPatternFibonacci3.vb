@@ -1,0 +1,14 @@
+Imports CallaRo
+
+''' <summary>
+''' 090's Fibonacci retracements as a CPRM3 pattern, whose results are flagged bCPRM3: in no folder, written for this
+''' project from the pattern engine (089) and the systems (057, 060) that create it.
+''' </summary>
+Public Class CPatternFibonacci3
+    Inherits CPatternFibonacci
+
+    Public Sub New()
+        CPRM3 = True
+    End Sub
+
+End Class
