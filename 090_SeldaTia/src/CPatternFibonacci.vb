@@ -24,7 +24,8 @@ Public Class CPatternFibonacci
 
     ''' <summary>
     ''' The parameters in the order the scans read them (in no folder: written for this project from
-    ''' their uses below). The box size is set by each of the 23 passes, so it is not editable.
+    ''' their uses below). The box size is set by each of the 23 passes, so it is not editable; the
+    ''' ratio is 50% (ValidParameters takes no 0, All, for any parameter).
     ''' </summary>
     Public Sub New()
         Dim asParamNames() As String = {"38% min boxes", "50% min boxes", "62% min boxes", "Confirmation bars", "Min pullback bars", "Box size", "Reversal boxes", "Ratio", "Min Length", "Max Length"}
@@ -33,7 +34,7 @@ Public Class CPatternFibonacci
         Dim anChoiceValues() As Integer = {enuRatio.All, enuRatio.ThirtyEight, enuRatio.Fifty, enuRatio.SixtyTwo}
         mabParmIsEditable = {True, True, True, True, True, False, True, True, True, True}
         InitializeDescription(206, "Fibonacci", "FIB", "Fibonacci retracements are pullbacks of 38, 50 or 62 percent of the previous point and figure column that the price then breaks out of.")
-        InitializeParameters(asParamNames.Length, asParamNames, atyParamType, New Single() {3, 4, 5, 3, 1, 0.1F, 3, 0, 1, 50})
+        InitializeParameters(asParamNames.Length, asParamNames, atyParamType, New Single() {3, 4, 5, 3, 1, 0.1F, 3, enuRatio.Fifty, 1, 50})
         InitializeParameterDisplaySettings(New Single() {1, 1, 1, 1, 1, 0.1F, 1, 0, 1, 1}, New Single() {50, 50, 50, 20, 50, 2.3F, 10, 3, 250, 250}, New Boolean(9) {},
                                            {0, 0, 0, 0, 0, 0, 0, asChoiceText.Length, 0, 0}, {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, anChoiceValues, Nothing, Nothing},
                                            {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, asChoiceText, Nothing, Nothing})
