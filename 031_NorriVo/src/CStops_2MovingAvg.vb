@@ -1,6 +1,5 @@
 Imports CallaRo
 Imports CallaRo.modLocalize
-Imports CallaRo.INorriVo
 ''' <summary>
 ''' Exit stop that trails a short moving average minus a cushion, and fires only after the long
 ''' moving average has turned against the trade.

@@ -5,7 +5,6 @@ Imports CallaRo
 Imports CallaRo.modLocalize
 Imports System.Math
 
-Imports CallaRo.INorriVo
 Imports CallaRo.enuDPCalculationType
 Imports CallaRo.enuLineStyle
 Imports CallaRo.enuParamType

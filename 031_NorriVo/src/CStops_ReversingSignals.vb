@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports CallaRo
 Imports CallaRo.modLocalize
-Imports CallaRo.INorriVo
 
 ''' <summary>
 ''' Imposes no exit of its own. CalculateExit leaves tExitInfo untouched, including bActive, and

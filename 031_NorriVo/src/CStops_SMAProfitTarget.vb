@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports CallaRo
-Imports CallaRo.INorriVo
 Imports CallaRo.enuParamType
 ''' <summary>
 ''' Exits on the first close that crosses a simple moving average: above it for a long, below it

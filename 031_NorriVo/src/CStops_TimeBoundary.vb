@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports CallaRo
 Imports CallaRo.modLocalize
-Imports CallaRo.INorriVo
 Imports CallaRo.INSTradePeriods
 Imports CallaRo.enuParamType
 Imports CallaRo.enuDPCalculationType

@@ -1,7 +1,6 @@
 Imports System.Drawing
 Imports CallaRo
 Imports CallaRo.modLocalize
-Imports CallaRo.INorriVo
 Imports CallaRo.enuLineStyle
 Imports CallaRo.enuParamType
 Imports CallaRo.enuStops
