@@ -93,7 +93,7 @@ Public Class CStops_Eights
         '	Adjust entry value for optimal entry
         Select Case Me.mnEntryCalcOption
             Case INorriVo.enuEntryCalcOptions.EntryValue
-            Case INorriVo.enuEntryCalcOptions.CurrentClose
+            Case INorriVo.enuEntryCalcOptions.CurrentOpen
                 fEntryValue = oDP.Open(lEntryRec)
             Case INorriVo.enuEntryCalcOptions.LastClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
@@ -234,7 +234,7 @@ Public Class CStops_Eights
         '	Adjust entry value for optimal entry
         Select Case Me.mnEntryCalcOption
             Case INorriVo.enuEntryCalcOptions.EntryValue
-            Case INorriVo.enuEntryCalcOptions.CurrentClose
+            Case INorriVo.enuEntryCalcOptions.CurrentOpen
                 fEntryValue = oDP.Open(lEntryRec)
             Case INorriVo.enuEntryCalcOptions.LastClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
@@ -370,7 +370,7 @@ Public Class CStops_Eights
             '	Adjust entry value for optimal entry
             Select Case Me.mnEntryCalcOption
                 Case INorriVo.enuEntryCalcOptions.EntryValue
-                Case INorriVo.enuEntryCalcOptions.CurrentClose
+                Case INorriVo.enuEntryCalcOptions.CurrentOpen
                     lEntryVal = oDP.Open(lEntryRec)
                 Case INorriVo.enuEntryCalcOptions.LastClose
                     lEntryVal = oDP.Close(lEntryRec - 1)

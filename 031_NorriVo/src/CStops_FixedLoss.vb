@@ -137,7 +137,7 @@ Public Class CStops_FixedLoss
         '	Adjust entry value for optimal entry
         Select Case Me.mnEntryCalcOption
             Case INorriVo.enuEntryCalcOptions.EntryValue
-            Case INorriVo.enuEntryCalcOptions.CurrentClose
+            Case INorriVo.enuEntryCalcOptions.CurrentOpen
                 fEntryValue = oDP.Open(lEntryRec)
             Case INorriVo.enuEntryCalcOptions.LastClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
@@ -212,7 +212,7 @@ Public Class CStops_FixedLoss
         '	Adjust entry value for optimal entry
         Select Case Me.mnEntryCalcOption
             Case INorriVo.enuEntryCalcOptions.EntryValue
-            Case INorriVo.enuEntryCalcOptions.CurrentClose
+            Case INorriVo.enuEntryCalcOptions.CurrentOpen
                 fEntryValue = oDP.Open(lEntryRec)
             Case INorriVo.enuEntryCalcOptions.LastClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
@@ -278,7 +278,7 @@ Public Class CStops_FixedLoss
             '	Adjust entry value for optimal entry
             Select Case Me.mnEntryCalcOption
                 Case INorriVo.enuEntryCalcOptions.EntryValue
-                Case INorriVo.enuEntryCalcOptions.CurrentClose
+                Case INorriVo.enuEntryCalcOptions.CurrentOpen
                     fEntryValue = oDP.Open(lEntryRec)
                 Case INorriVo.enuEntryCalcOptions.LastClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
