@@ -194,7 +194,10 @@ Public Class DorteZoTests
             Assert.Equal("ESZ5", oVendors.VendorSymbol(1, "", "ESZ5", "US", "CME", enuSymbolType.enuFuture))
             Assert.True(oVendors.IsVendorDBEmpty())
             ' A missing file, with no default database in the user's folder either
+            Dim sUserAppPath As String = modAppUtils.UserAppPath
+            modAppUtils.UserAppPath = Path.GetTempPath().TrimEnd("/"c)
             Assert.Throws(Of ApplicationException)(Sub() oVendors.InitDatabase(Path.Combine(Path.GetTempPath(), "NoVendors.otd")))
+            modAppUtils.UserAppPath = sUserAppPath
         Finally
             oVendors.Dispose()
         End Try
