@@ -44,6 +44,22 @@ Public Class CPatternSupportResistance
     Private mnNumUserEditable As Integer
 
     ''' <summary>
+    ''' The parameters in enuPARMS order (in no folder: written for this project from their uses
+    ''' and the values that RT Breakaway gives them).
+    ''' </summary>
+    Public Sub New()
+        Dim asNames() As String = {"Pivot Term", "Find Reversals", "Correlation Coefficient", "Min Length", "Max Length", "HL Over N Periods",
+            "Allow One Pivot Break", "Draw ATR Band", "ATR Multiplier", "Patterns"}
+        Dim afDefaults() As Single = {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreakOrBounce, 0.9, 10, 250, 10, 0, 0, 0.5, modCommonPattern.enuPatterns.enuPatternsReturnAll}
+        mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
+        InitializeDescription(206, "Support and Resistance", "SR", "Support and resistance lines are levels where pivots turned; a close through the level is a break, a turn back from it a reversal.")
+        InitializeParameters(asNames.Length, asNames, Enumerable.Repeat(enuParamType.Float, asNames.Length).ToArray(), afDefaults)
+        InitializeDisplaySettings(4, {"Shorts", "Longs", "Forming", "ATR Band"}, {Color.Red, Color.LimeGreen, Color.Gray, Color.Silver}, New enuLineStyle(3) {}, New Short() {1, 1, 1, 1})
+        InitializeSystemMeasurements(enuMEAS.enuNumMeasurements, [Enum].GetNames(GetType(enuMEAS)).Take(enuMEAS.enuNumMeasurements).ToArray())
+        InitializeDefaultStrengthSettings(New Integer() {1, 5, 10, 13, 15}, New Single() {0, 1, 3, 5, 6})
+    End Sub
+
+    ''' <summary>
     ''' Per-pattern state carried with a result and stored as its blob bytes.
     ''' </summary>
     Public Class CBlob

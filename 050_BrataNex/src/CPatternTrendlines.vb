@@ -55,6 +55,16 @@ Public Class CPatternTrendlines
       enuParmR2
       enuParmPatterns
       enuNumParameters
+      ' Parameters of other trendline patterns, which 102's trendline-break systems lock. This
+      ' class has none of them: their flags stay not editable and count in no parameter.
+      enuBreakConfirmation
+      enuConfirmationDays
+      enuAllowCupsInHnS
+      enuEqualPivotPercent
+      enuResearchMode
+      enuMaxOverlap
+      enuMaxSlopeRatio
+      enuMaxLineGap
    End Enum
 
    Private mnPivotTerm As CTrendline.enuPivotTerms
@@ -75,6 +85,10 @@ Public Class CPatternTrendlines
 
    Public mabParmIsEditable As Boolean()
    Private mnNumUserEditable As Int32
+   Private msParamDescription() As String
+   Private manMeasureDataType() As Int32
+   Private msMeasureName() As String
+   Private msMeasureDescription() As String
 
    Sub New()
       MyBase.New()
@@ -84,19 +98,19 @@ Public Class CPatternTrendlines
       ' enuPARMS slot. A new parameter needs an enum entry before enuNumParameters and a setter
       ' call here.
       ReDim Me.mafParamValue(enuPARMS.enuNumParameters - 1)
-      ReDim Me.msParamName(enuPARMS.enuNumParameters - 1)
+      ReDim Me.masParamName(enuPARMS.enuNumParameters - 1)
       ReDim Me.manParamType(enuPARMS.enuNumParameters - 1)
-      ReDim Me.mafParamDefaultValue(enuPARMS.enuNumParameters - 1)
+      ReDim Me.mafParamFixValue(enuPARMS.enuNumParameters - 1)
       ReDim Me.mafParamMaxValue(enuPARMS.enuNumParameters - 1)
       ReDim Me.mafParamMinValue(enuPARMS.enuNumParameters - 1)
       ReDim Me.msParamDescription(enuPARMS.enuNumParameters - 1)
-      ReDim Me.mabParmIsEditable(enuPARMS.enuNumParameters - 1)
+      ReDim Me.mabParmIsEditable(enuPARMS.enuMaxLineGap)
 
       ReDim Me.manMeasureDataType(enuMEAS.enuNumMeasurements - 1)
       ReDim Me.msMeasureName(enuMEAS.enuNumMeasurements - 1)
       ReDim Me.msMeasureDescription(enuMEAS.enuNumMeasurements - 1)
 
-      Call Me.SetPivotTerm(enuPivotTerm.enuTerm211, enuPARMS.enuParmPivotTerm)
+      Call Me.SetPivotTerm(CTrendline.enuPivotTerms.nAll, enuPARMS.enuParmPivotTerm)
       Call Me.SetFindReversals(CTrendline.enuExtendStop.StopAtBounce, enuPARMS.enuParmFindReversals)
       Call Me.SetMinPoints(3, enuPARMS.enuParmMinPoints)
       Call Me.SetMinLength(70, enuPARMS.enuParmMinLength, 30)
@@ -112,10 +126,17 @@ Public Class CPatternTrendlines
       Call Me.SetR2(0.95, enuPARMS.enuParmR2, 0.8)
       Call Me.SetPatternsToReturn(enuPatterns.enuPatternsReturnAll, enuPARMS.enuParmPatterns)
 
+      Call Me.InitializeDescription(206, "Trendlines", "TL", "Trendlines join pivots along a line; a close across the line is a break, a turn back from it a reversal.")
+      Call Me.InitializeDisplaySettings(6, {"Shorts", "Longs", "Short Extensions", "Long Extensions", "Forming", "ATR Band"},
+                                        {Color.Red, Color.LimeGreen, Color.DarkRed, Color.DarkGreen, Color.Gray, Color.Silver}, New enuLineStyle(5) {}, New Short() {1, 1, 1, 1, 1, 1})
+      Array.Copy([Enum].GetNames(GetType(enuMEAS)), Me.msMeasureName, Me.msMeasureName.Length)
+      Call Me.InitializeSystemMeasurements(enuMEAS.enuNumMeasurements, Me.msMeasureName)
+      Call Me.InitializeDefaultStrengthSettings(New Int32() {1, 5, 10, 13, 15}, New Single() {0, 1, 3, 5, 6})
+
       Dim nIndex As Int32
 
       ' Every parameter starts editable, and NumUserParms counts these flags.
-      For nIndex = 0 To Me.mabParmIsEditable.Length - 1
+      For nIndex = 0 To enuPARMS.enuNumParameters - 1
 
 
          Me.mabParmIsEditable(nIndex) = True
@@ -124,6 +145,62 @@ Public Class CPatternTrendlines
 
    End Sub
 
+
+   ''' <summary>
+   ''' The setters the constructor calls (in no folder: written for this project from the calls).
+   ''' Each declares its parameter at nIndex with its name, type and default value and, where the
+   ''' call gives one, the lowest value that the parameter dialog offers.
+   ''' </summary>
+   Private Sub SetParameter(ByVal nIndex As enuPARMS, ByVal sName As String, ByVal nType As enuParamType,
+                            ByVal fValue As Single, Optional ByVal fMin As Single = Single.NaN)
+      Call Me.InitializeParameters(nIndex, sName, nType, fValue)
+      If Not Single.IsNaN(fMin) Then Call Me.InitializeParameterDisplaySettings(nIndex, fMin, Me.mafMaxDisplayValue(nIndex))
+   End Sub
+   Private Sub SetPivotTerm(ByVal nValue As CTrendline.enuPivotTerms, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Pivot Term", enuParamType.Integer, nValue)
+   End Sub
+   Private Sub SetFindReversals(ByVal nValue As CTrendline.enuExtendStop, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Find Reversals", enuParamType.Integer, nValue)
+   End Sub
+   Private Sub SetMinPoints(ByVal nValue As Int32, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Min Points", enuParamType.Integer, nValue)
+   End Sub
+   Private Sub SetMinLength(ByVal nValue As Int32, ByVal nIndex As enuPARMS, ByVal nMin As Int32)
+      Call SetParameter(nIndex, "Min Length", enuParamType.Integer, nValue, nMin)
+   End Sub
+   Private Sub SetMaxLength(ByVal nValue As Int32, ByVal nIndex As enuPARMS, ByVal nMin As Int32)
+      Call SetParameter(nIndex, "Max Length", enuParamType.Integer, nValue, nMin)
+   End Sub
+   Private Sub SetMinDistPoints(ByVal nValue As Int32, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Min Distance Between Points", enuParamType.Integer, nValue)
+   End Sub
+   Private Sub SetMaxDistPoints(ByVal nValue As Int32, ByVal nIndex As enuPARMS, ByVal nMin As Int32)
+      Call SetParameter(nIndex, "Max Distance Between Points", enuParamType.Integer, nValue, nMin)
+   End Sub
+   Private Sub SetMinAngle(ByVal fValue As Single, ByVal nIndex As enuPARMS, ByVal fMin As Single)
+      Call SetParameter(nIndex, "Min Angle", enuParamType.Float, fValue, fMin)
+   End Sub
+   Private Sub SetMaxAngle(ByVal fValue As Single, ByVal nIndex As enuPARMS, ByVal fMin As Single)
+      Call SetParameter(nIndex, "Max Angle", enuParamType.Float, fValue, fMin)
+   End Sub
+   Private Sub SetFirstTouchingMethod(ByVal nValue As enuMethod, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Method", enuParamType.Integer, nValue)
+   End Sub
+   Private Sub SetDrawATRBand(ByVal nValue As Int32, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Draw ATR Band", enuParamType.Boolean, nValue)
+   End Sub
+   Private Sub SetATRMultiplier(ByVal fValue As Single, ByVal nIndex As enuPARMS, ByVal fMin As Single)
+      Call SetParameter(nIndex, "ATR Multiplier", enuParamType.Float, fValue, fMin)
+   End Sub
+   Private Sub SetDistanceLimit(ByVal fValue As Single, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Distance Limit", enuParamType.Float, fValue)
+   End Sub
+   Private Sub SetR2(ByVal fValue As Single, ByVal nIndex As enuPARMS, ByVal fMin As Single)
+      Call SetParameter(nIndex, "R2", enuParamType.Float, fValue, fMin)
+   End Sub
+   Private Sub SetPatternsToReturn(ByVal nValue As enuPatterns, ByVal nIndex As enuPARMS)
+      Call SetParameter(nIndex, "Patterns", enuParamType.Integer, nValue)
+   End Sub
 
    ''' <summary>
    ''' True because RunPatterns rebuilds from the results passed to it.

@@ -84,9 +84,9 @@ Public Class CSystemRTBreakaway
                             If afFilter2(lRec - 1) < Me.ParameterValue(0) And afFilter1(lRec) = 0 Then
                                 ' Patterns with any other direction add nothing.
                                 If oPatterns(lPattern).nDirection = CallaRo.CPatternBase.enuSignalSign.Bullish Then
-                                    Call oSignals.AddSignalToPlot(CallaRo.enuSignals.sigBuy, lRec)
+                                    Call oSignals.AddSignal(CallaRo.enuSignals.sigBuy, lRec)
                                 ElseIf oPatterns(lPattern).nDirection = CallaRo.CPatternBase.enuSignalSign.Bearish Then
-                                    Call oSignals.AddSignalToPlot(CallaRo.enuSignals.sigSell, lRec)
+                                    Call oSignals.AddSignal(CallaRo.enuSignals.sigSell, lRec)
                                 End If
                             End If
                         End If
@@ -166,9 +166,9 @@ Public Class CSystemRTSnapback
                     If afFilter2(lRecordNumber - 1) > Me.ParameterValue(0) And afFilter1(lRecordNumber) = 0 Then
                         ' Signal types other than buy and sell are dropped.
                         If oRSI_Signals.ArrSignals(nSignal) = CallaRo.enuSignals.sigBuy Then
-                            Call oSignals.AddSignalToPlot(CallaRo.enuSignals.sigBuy, lRecordNumber)
+                            Call oSignals.AddSignal(CallaRo.enuSignals.sigBuy, lRecordNumber)
                         ElseIf oRSI_Signals.ArrSignals(nSignal) = CallaRo.enuSignals.sigSell Then
-                            Call oSignals.AddSignalToPlot(CallaRo.enuSignals.sigSell, lRecordNumber)
+                            Call oSignals.AddSignal(CallaRo.enuSignals.sigSell, lRecordNumber)
                         End If
                     End If
                 End If
