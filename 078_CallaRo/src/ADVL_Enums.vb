@@ -1072,7 +1072,7 @@ Public Enum enuSignals
     eShort = enuSignalsShort
     eShortEntry = enuSignalsShort
     [Exit] = enuSignalsExit
-    ExitShortSignal = enuSignalsExit
+    ExitShortSignal = enuSignalsShort
     eztSigArrowDot = enuSignalsExit
     eztSigArrowDown = enuSignalsShort
     eztSigArrowUp = enuSignalsLong
