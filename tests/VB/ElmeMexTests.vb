@@ -63,8 +63,8 @@ Public Class ElmeMexTests
     <Fact>
     Public Sub PullBackWithTheShortWeightedPriceBeyondTheSecondBand()
         ' 2-bar weighted price under VWAP - 2 sd and a bar through VWAP - 1 sd: long (bar 15); the
-        ' mirror at the upper bands gives the exit (bar 10)
-        Assert.Equal({"10 2024-01-15 Exit", "13 2024-01-18 Long", "15 2024-01-22 Long"},
+        ' mirror at the upper bands gives the short (bar 10)
+        Assert.Equal({"10 2024-01-15 Short", "13 2024-01-18 Long", "15 2024-01-22 Long"},
                      RunOn("ElmeMex.CSystemVWAPPullBack", mafWeeks, Nothing, "2", "1", "3", "5", "2", "0.2", "1"))
     End Sub
 
@@ -82,6 +82,8 @@ Public Class ElmeMexTests
         ' Week 3's pivot is 100: from 107 down to a low of 99.5, then a close of 103 over the trigger
         Dim afClose() As Single = {100, 100, 100, 100, 100, 100, 100, 100, 100, 100, 106, 104, 100.5, 103, 106, 100, 100, 100, 95, 93.5}
         Assert.Equal({"13 2024-01-18 Long"}, RunOn("ElmeMex.CSystemVWAPPivotsBounce", afClose, Nothing, "2", "1", "0", "3", "5", "1", "10", "0.5", "1", "0.5", "5", "14", "1", "1"))
+        ' The mirror: from 93 up to a high of 100.5, then a close of 97 under the trigger: short
+        Assert.Equal({"13 2024-01-18 Short"}, RunOn("ElmeMex.CSystemVWAPPivotsBounce", afClose.Select(Function(f) 200 - f).ToArray(), Nothing, "2", "1", "0", "3", "5", "1", "10", "0.5", "1", "0.5", "5", "14", "1", "1"))
     End Sub
 
     <Fact>
