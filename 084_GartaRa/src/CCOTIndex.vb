@@ -183,8 +183,9 @@ Public NotInheritable Class CCOTIndex
                         ' Reset HighestOI, LowestOI
                         fHighestOpenInterest = FLT_CEILING
                         fLowestOpenInterest = FLT_FLOOR
-                        ' Search for HighestOI, LowestOI throughout Trailing Subrange
-                        For nBegin = nEndTrailNdx To nBeginTrailNdx - 1
+                        ' Search for HighestOI, LowestOI throughout Trailing Subrange, from the
+                        ' first report after the one that leaves it
+                        For nBegin = anDate(nTotal - nPeriods + 1) To nBeginTrailNdx - 1
                             Dim fBegin As Single
                             fBegin = afTotalLong(nBegin) - afSpread(nBegin) - afShortUnreportable(nBegin)
                             fHighestOpenInterest = Math.Min(fHighestOpenInterest, fBegin)

@@ -130,8 +130,9 @@ Imports CallaRo
                     ' nIndex is never reset between bars, so the walk only moves forward. Bar
                     ' dates and report dates must both be in ascending order. The bound stops one
                     ' short of the end because the test reads report nIndex + 1. Once nIndex
-                    ' reaches the last report, no later bar can match.
-                    While nIndex < oDPData.NumRecs - 1 And bFound = False
+                    ' reaches the last report, no later bar can match. A bar dated before report
+                    ' nIndex stops the walk, so bars before the first report take none.
+                    While nIndex < oDPData.NumRecs - 1 And bFound = False And dDates(x).Date >= oDPData.Date(nIndex).Date
                         ' A bar takes the report whose date is on or before the bar and before the
                         ' next report, with time of day ignored. For example, with reports on the
                         ' 5th and the 12th, bars dated the 5th to the 11th all use the 5th's

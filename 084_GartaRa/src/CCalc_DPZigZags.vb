@@ -69,9 +69,10 @@ Public NotInheritable Class CCalc_DPZigZags
             Return mnPeriods
         End Get
         Set(ByVal fValue As Single)
-            ' Values of 1 or less fall back to the current term's default. CInt rounds half to
-            ' even, so 6.5 becomes 6 and 7.5 becomes 8.
-            If fValue <= 1 Then
+            ' Values of 1 or less fall back to the current term's default, but for the Bars term,
+            ' which has none and takes the count as given (as the Term setter does). CInt rounds
+            ' half to even, so 6.5 becomes 6 and 7.5 becomes 8.
+            If fValue <= 1 And mnTerm <> enuTerm.Bars Then
                 mnPeriods = GetTermDefaultPeriods(mnTerm)
             Else
                 mnPeriods = CInt(fValue)

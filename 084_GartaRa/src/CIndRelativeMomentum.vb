@@ -138,13 +138,17 @@ Public Class CIndRelativeMomentum
         Dim P20 As Single
 
         If Not oDP.Period.Intraday Then
-            ' Needs 20 bars of history, so the first 20 values stay 0. On Daily data the full
-            ' scale is 0.5, so a sum of 0.01 plots as 100*0.01/0.5 = 2.
+            ' Needs 20 bars of history, so the first 20 values stay 0, as do bars whose base close
+            ' 20 bars back is zero or below (no reference data yet), like the single-period
+            ' branch. On Daily data the full scale is 0.5, so a sum of 0.01 plots as
+            ' 100*0.01/0.5 = 2.
             For k = 20 To oDP.NumRec - 1
-                P5 = (af0(k) / af0(k - 5) - af1(k) / af1(k - 5)) / 2.24
-                P10 = (af0(k) / af0(k - 10) - af1(k) / af1(k - 10)) / 3.16
-                P20 = (af0(k) / af0(k - 20) - af1(k) / af1(k - 20)) / 4.47
-                afValues(k) = 100.0F * (P5 + P10 + P20) / fullScale
+                If af1(k - 20) > 0 And af0(k - 20) > 0 Then
+                    P5 = (af0(k) / af0(k - 5) - af1(k) / af1(k - 5)) / 2.24
+                    P10 = (af0(k) / af0(k - 10) - af1(k) / af1(k - 10)) / 3.16
+                    P20 = (af0(k) / af0(k - 20) - af1(k) / af1(k - 20)) / 4.47
+                    afValues(k) = 100.0F * (P5 + P10 + P20) / fullScale
+                End If
             Next
         Else
             ' With no data the result is True, and the values are all zeros.

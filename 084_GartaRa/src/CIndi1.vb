@@ -495,9 +495,7 @@ Public NotInheritable Class CWeightedClose
 
         'Calculate the Weighted Close
         With oIndicators
-            ' Arguments go close, low, high, the reverse of the high, low, close order that
-            ' indWildersVolatility and indWillR take.
-            bSuccessfull = .indWeightedClose(0, oDP.NumRec, oDP.ArrClose, oDP.ArrLow, oDP.ArrHigh, afIndicator)
+            bSuccessfull = .indWeightedClose(0, oDP.NumRec, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, afIndicator)
         End With
 
         'Plot

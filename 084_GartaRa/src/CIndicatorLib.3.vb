@@ -1646,11 +1646,11 @@ Partial Public Class CIndicatorLib
                 afChaikinVolatility(lIndex) = 0
 
                 ' This is the percent change of the smoothed range over lPeriods records. Records
-                ' without lPeriods history, or with an earlier average of 0, stay 0. Example: 2.2
-                ' now and 2.0 lPeriods back give 10.
+                ' without lPeriods history, or with an earlier average of 0 or none yet (FLT_FLOOR),
+                ' stay 0. Example: 2.2 now and 2.0 lPeriods back give 10.
                 If lIndex >= lPeriods Then
 
-                    If afHoldExpMovAvg(lIndex - lPeriods) <> 0 Then
+                    If afHoldExpMovAvg(lIndex - lPeriods) <> 0 AndAlso afHoldExpMovAvg(lIndex - lPeriods) <> FLT_FLOOR Then
 
                         afChaikinVolatility(lIndex) = ((afHoldExpMovAvg(lIndex) - _
                                                         afHoldExpMovAvg(lIndex - lPeriods)) / _

@@ -618,10 +618,10 @@ Partial Public Class CIndicatorLib
         End If
 
         For lCtr = lStartRec To lEndRec
-            ' Records up to lPeriods get FLT_FLOOR. Later records are the average close plus or
-            ' minus fWidth times the average true range; an average of 100, ATR 2 and width 1.5
-            ' give 103 and 97.
-            If lCtr > lPeriods Then
+            ' Records up to lPeriods, or while the average true range has no value yet
+            ' (FLT_FLOOR), get FLT_FLOOR. Later records are the average close plus or minus fWidth
+            ' times the average true range; an average of 100, ATR 2 and width 1.5 give 103 and 97.
+            If lCtr > lPeriods AndAlso afATR(lCtr) <> FLT_FLOOR Then
                 afKeltnerChUp(lCtr) = afMA(lCtr) + fWidth * afATR(lCtr)
                 afKeltnerChDown(lCtr) = afMA(lCtr) - fWidth * afATR(lCtr)
             Else
@@ -755,8 +755,9 @@ Partial Public Class CIndicatorLib
 
         For nIndex = nStartRec To nStartRec + nNumRec - 1
             ' The x value is the absolute record index, so each record's own fit is evaluated at
-            ' that record.
-            afIndicator(nIndex) = afTmpSlope(nIndex) * nIndex + afTmpInt(nIndex)
+            ' that record. Records before the first full window of nPeriods have no fit
+            ' (FLT_FLOOR).
+            afIndicator(nIndex) = If(nIndex < nStartRec + nPeriods - 1, FLT_FLOOR, afTmpSlope(nIndex) * nIndex + afTmpInt(nIndex))
         Next
 
         indLinearRegressionCurve = True
@@ -987,10 +988,12 @@ Partial Public Class CIndicatorLib
         ' Start at record 1 or later, because each test reads the previous record.
         For nIndex = Max(nStartRec, 1) To nStartRec + nNumRec - 1
 
-            If nIndex < nPeriod Then anMACOCSum(nIndex) = 0
+            ' No crossing is counted until the average has a value on the previous record too.
             ' A crossover needs the close to lie strictly on opposite sides of the average on
             ' consecutive records; touching the average counts as no crossing.
-            If ((afClose(nIndex) > afMovAvg(nIndex)) And (afClose(nIndex - 1) < afMovAvg(nIndex - 1))) Then
+            If nIndex < nPeriod Then
+                anMACOCSum(nIndex) = 0
+            ElseIf ((afClose(nIndex) > afMovAvg(nIndex)) And (afClose(nIndex - 1) < afMovAvg(nIndex - 1))) Then
                 anMACOCSum(nIndex) = anMACOCSum(nIndex - 1) + 1
                 abMACOCSignal(nIndex) = True
             ElseIf ((afClose(nIndex) < afMovAvg(nIndex)) And (afClose(nIndex - 1) > afMovAvg(nIndex - 1))) Then
@@ -1102,9 +1105,9 @@ Partial Public Class CIndicatorLib
 
         For nIndex = nStartRec To nStartRec + nNumRec - 1
 
-            ' When the double EMA is zero, the ratio carries the previous value forward. At record
-            ' 0 it stays zero.
-            If afTmp3(nIndex) <> 0 Then
+            ' When the double EMA is zero or has no value yet (FLT_FLOOR), the ratio carries the
+            ' previous value forward. At record 0 it stays zero.
+            If afTmp3(nIndex) <> 0 AndAlso afTmp3(nIndex) <> FLT_FLOOR Then
                 afTmp1(nIndex) = afTmp2(nIndex) / afTmp3(nIndex)
             ElseIf nIndex > 0 Then
                 afTmp1(nIndex) = afTmp1(nIndex - 1)

@@ -1163,9 +1163,9 @@ Partial Public Class CIndicatorLib
             For lIndex = lFirst To lStartRec + lNumRec - 1
 
                 afZEMA(lIndex) = FLT_FLOOR
-                ' The test uses the absolute index, not lStartRec. Records before lPeriods - 1
-                ' keep FLT_FLOOR.
-                If (lIndex >= lPeriods - 1) Then
+                ' The test uses the absolute index, not lStartRec. Records up to lPeriods - 1
+                ' keep FLT_FLOOR, as the EMA read at the previous record has no value before it.
+                If (lIndex >= lPeriods) Then
                     ' Adds 2 * price minus the price lLag records back, and blends it with the EMA
                     ' at the previous record. With 9 periods the weight is 0.2 and lLag is 4. lLag
                     ' never exceeds lPeriods - 1 and lIndex is at least lPeriods - 1, so lIndex -

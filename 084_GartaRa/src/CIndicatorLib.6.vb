@@ -85,14 +85,14 @@ Partial Public Class CIndicatorLib
         Dim i As Integer
 
         For i = nStartRec To nStartRec + nNumRec - 1
-            ' A zero-range bar gets FLT_FLOOR and adds nothing to either running sum.
-            If (afHigh(i) - afLow(i)) = 0 Then
-                afChaikinMoney(i) = FLT_FLOOR
-            Else
+            ' A zero-range bar has no close location: its money flow volume is 0 and its volume
+            ' counts, and the window moves on as on any other bar.
+            If (afHigh(i) - afLow(i)) <> 0 Then
                 ' money flow volume
                 adMoneyVolume(i) = afVol(i) * _
                    ((afClose(i) - afLow(i) - _
                      (afHigh(i) - afClose(i))) / (afHigh(i) - afLow(i)))
+            End If
                 '
                 '*****************************************************
                 ' summation !!
@@ -122,7 +122,6 @@ Partial Public Class CIndicatorLib
                 Else
                     afChaikinMoney(i) = FLT_FLOOR
                 End If
-            End If
         Next
 
         indChaikinMoneyFlow = True
@@ -327,7 +326,8 @@ Partial Public Class CIndicatorLib
          adVF, 55, adEMA55) Then
 
             For i = nStartBar + 1 To nEndBar
-                afKlingerOscillator(i) = adEMA34(i) - adEMA55(i)
+                ' No value (FLT_FLOOR) until the 55-bar average has one, so the trigger starts there.
+                afKlingerOscillator(i) = If(adEMA55(i) = FLT_FLOOR, FLT_FLOOR, adEMA34(i) - adEMA55(i))
             Next
 
             'Signal (Trigger) line = tf period "moving average"

@@ -531,7 +531,7 @@ Partial Public Class CIndicatorLib
 				afChoppiness(I) = afChoppiness(I - 1)
 			Else
 				' Multiplying the average by nPeriod turns it back into the sum of true ranges.
-				afChoppiness(I) = 100 * System.Math.Log(afSumTR(I) * nPeriod / (afHH(I) - afLL(I))) / System.Math.Log(14)
+				afChoppiness(I) = 100 * System.Math.Log(afSumTR(I) * nPeriod / (afHH(I) - afLL(I))) / System.Math.Log(nPeriod)
 			End If
 			
 		Next I
@@ -589,9 +589,10 @@ Partial Public Class CIndicatorLib
 		
 		ReDim afCommSelIndex(nStartRec + nNumRec - 1)
 		
-		' Indices from 0 are written, so every bar before nStartRec is marked FLT_FLOOR.
+		' Indices from 0 are written, so every bar before nStartRec, or before the ADXR has a
+		' value, is marked FLT_FLOOR.
 		For nLoop = 0 To nStartRec + nNumRec - 1
-			If nLoop < nStartRec Then
+			If nLoop < nStartRec OrElse afADXR(nLoop) = FLT_FLOOR Then
 				afCommSelIndex(nLoop) = FLT_FLOOR
 			Else
 				' Example: ADXR 30, smoothed range 2, price factor 50, margin 2500 (square root

@@ -244,11 +244,12 @@ Public MustInherit Class CMarketBreadthBase
                                                          nBeginMarketBreadth, _
                                                          nNumberOfRecordsMarketBreadth)
 
-        ' Smoothing covers only the range the breadth call reported, starting at
-        ' nBeginMarketBreadth.
+        ' Smoothing runs from record 0 to the end of the range the breadth call reported. The
+        ' records before nBeginMarketBreadth hold no value (FLT_FLOOR), so the average has none
+        ' until its first full window of breadth data.
         If mbSmoothIt Then
-            bReturnCode = oIndicators.indSimpleMovAvg(nBeginMarketBreadth, _
-                                                      nNumberOfRecordsMarketBreadth, _
+            bReturnCode = oIndicators.indSimpleMovAvg(0, _
+                                                      nBeginMarketBreadth + nNumberOfRecordsMarketBreadth, _
                                                       afMarketBreadth, _
                                                       nPeriods, _
                                                       afIndicator)

@@ -277,4 +277,178 @@ Public Class GartaRaTests
                       "5 PlotFullText O at 36.5", "5 PlotFullText O at 35.5", "5 PlotFullText O at 34.5", "5 PlotFullText O at 33.5", "5 PlotFullText O at 32.5"}, asMarks)
     End Sub
 
+    ' The lines a class plots from the start on bars given as "Open,High,Low,Close"
+    Private Shared Function PlottedBars(ByVal sClass As String, ByVal asOHLC() As String, ByVal ParamArray asParams() As String) As List(Of Single())
+        Return Plotted(modPluginBars.RunOnBars("GartaRa." & sClass, modPluginBars.Daily(asOHLC), asParams), asOHLC.Length)
+    End Function
+
+    <Fact>
+    Public Sub AveragesWithoutAValueYetGiveNoneDownstream()
+        ' Ranges 2, 2, 2, 4 averaged over 2 (k = 2/3): 2 from bar 1, then 10/3; the volatility is
+        ' 0 until the average 2 bars back has a value (bar 3: (10/3 - 2) / 2)
+        AssertValues({0, 0, 0, 200 / 3.0F}, PlottedBars("CChaikinVolatility", {"10,11,9,10", "10,11,9,10", "10,11,9,10", "10,12,8,10"}, "2")(0))
+        ' Keltner over 1 bar with true ranges averaged over 4 (2, 2, 3, 2, 3): no band before the
+        ' average has a value (bar 3: 12 +/- 2 * 9/4)
+        Dim colKeltner As List(Of Single()) = Plotted("CKeltnerChannelClassic", {10, 11, 13, 12, 14}, "1", "4", "2")
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 16.5, 19}, colKeltner(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 7.5, 9}, colKeltner(1))
+        ' Zero lag over 3 (weight 1/2, lag 2) reads the average of the bar before: none before bar 3,
+        ' then (2 * 12 - 11) / 2 + 11.75 / 2
+        Assert.Equal({"2 2024-01-03 -3.402823E+38", "3 2024-01-04 12.375", "4 2024-01-05 13.4375"}, StartTests.RunOn("GartaRa.CZeroLagExpMovAvg", {10, 11, 13, 12, 14}, "3").Skip(3))
+        ' Mass index 2, 3 on even ranges: the ratio of the averages is 0 until the double average
+        ' has a value (bar 2), then 1; summed over 3 bars
+        AssertValues({0, 0, 1, 2, 3, 3}, Plotted("CMassIndex", {10, 10, 10, 10, 10, 10}, "2", "3")(0))
+    End Sub
+
+    <Fact>
+    Public Sub CrossingsAreCountedOnlyWhereTheAverageHasAValue()
+        ' A falling close under its 3-bar average (k = 1/2, from bar 2) crosses it only at bar 6
+        ' (18 over 16.98) and bar 7 (13 under 14.99); over a lookback of 4: 50 * 3 / 4 a crossing
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 0, 0, 0, 37.5, 75, 75, 75}, Plotted("CMACrossoverCount", {20, 19, 18, 17, 16, 15, 18, 13, 12, 11}, "3", "4")(0))
+    End Sub
+
+    <Fact>
+    Public Sub KlingerTriggerAveragesTheOscillatorFromItsFirstValue()
+        ' The oscillator (34- less 55-bar average of the volume force) has its first value at bar 55;
+        ' the trigger over 2 bars (k = 2/3) starts from it and is drawn from bar 57
+        Dim afClose(59) As Single
+        For n As Integer = 0 To 59
+            afClose(n) = 100 + (n Mod 7) - 2 * (n Mod 3)
+        Next
+        Dim colLines As List(Of Single()) = Plotted("CKlingerOscillator", afClose, "2")
+        Dim fTrigger As Single = colLines(0)(55)
+        For n As Integer = 56 To 59
+            fTrigger += 2 / 3.0F * (colLines(0)(n) - fTrigger)
+            If n >= 57 Then Assert.Equal(1.0, colLines(1)(n) / fTrigger, 4)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CommoditySelectionIndexHasNoValueBeforeTheADXR()
+        ' ADXR over 2 bars has its first value at bar 4; the index is its product with the average
+        ' true range, the price factor over the root of the margin and 100 / (150 + commission)
+        Dim afHigh() As Single = {10, 12, 13, 12, 15, 16}, afLow() As Single = {8, 9, 11, 10, 12, 14}, afClose() As Single = {9, 11, 12, 11, 14, 15}
+        Dim afCSI() As Single = Nothing, afADX() As Single = Nothing, afADXR() As Single = Nothing, afP() As Single = Nothing, afM() As Single = Nothing, afTR() As Single = Nothing, afATR() As Single = Nothing
+        Assert.True(moLib.indCommoditySelectionIndex(0, 6, afHigh, afLow, afClose, 2500, 50, 2, 0, afCSI))
+        Assert.True(moLib.indADX(0, 6, afHigh, afLow, afClose, 2, afADX, afADXR, afP, afM))
+        Assert.True(moLib.indTrueRange(0, 6, afHigh, afLow, afClose, afTR) AndAlso moLib.indSimpleMovAvg(0, 6, afTR, 2, afATR))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, afADXR(4) * afATR(4) * 2 / 3.0F, afADXR(5) * afATR(5) * 2 / 3.0F}, afCSI)
+    End Sub
+
+    <Fact>
+    Public Sub BreadthAveragedFromWhereItsDataStart()
+        ' The put-call ratio file starts at bar 2: averaged over 2 bars, no value before bar 3
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "MB" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sFolder)
+        File.WriteAllLines(Path.Combine(sFolder, "$PCRE.N.csv"), {"2024-01-03,1,1,1,1,1000", "2024-01-04,3,3,3,3,1000", "2024-01-05,2,2,2,2,1000"})
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 2, 2.5}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CMarketBreadthPCRE", {10, 11, 12, 13, 14}, "2"), 5)(0))
+    End Sub
+
+    <Fact>
+    Public Sub PriceFieldsAndRangesByTheirRules()
+        ' Weighted close (2 C + H + L) / 4
+        AssertValues({39 / 4.0F}, PlottedBars("CWeightedClose", {"10,13,8,9"})(0))
+        ' Choppiness over 3 bars on flat closes: the true ranges sum to the range, 100 * log(3) / log(3)
+        AssertValues({0, 0, 0, 0, 100, 100}, Plotted("CChoppiness", {10, 10, 10, 10, 10, 10}, "3")(0))
+        ' Money flow over 2 bars (multipliers 0.5, 0 for the flat bar, -0.5, 1; equal volumes)
+        AssertValues({FLT_FLOOR, FLT_FLOOR, -0.25, 0.25}, PlottedBars("CChaikinMoneyFlow", {"10,11,9,10.5", "10,10,10,10", "10,11,9,9.5", "10,11,9,11"}, "2")(0))
+    End Sub
+
+    <Fact>
+    Public Sub RegressionCurveStartsAtItsFirstFullWindow()
+        ' Over 3 bars: (0,10) (1,11) (2,13) fit 9.833 + 1.5 x, 12.833 at bar 2; then 12.5, 13.5
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 77 / 6.0F, 12.5, 13.5}, Plotted("CLinearRegressionCurve", {10, 11, 13, 12, 14}, "3")(0))
+        ' Its average over 2 bars from bar 3
+        AssertValues({FLT_FLOOR, FLT_FLOOR, FLT_FLOOR, 38 / 3.0F, 13}, Plotted("CLinearRegressionMA", {10, 11, 13, 12, 14}, "3", "2")(0))
+    End Sub
+
+    <Fact>
+    Public Sub RelativeMomentumIsZeroWithoutReferenceBars()
+        ' SPY.csv (flat 50) starts at bar 3, so bars 20 to 22 have no base 20 bars back; bar 23
+        ' compares the close's 5-, 10- and 20-bar change with the index's none (daily full scale 0.5)
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "RM" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sFolder)
+        Dim afClose() As Single = Enumerable.Range(0, 24).Select(Function(n) 10.0F + n).ToArray()
+        AssertValues(New Single(23) {}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CIndRelativeMomentum", afClose), 24)(0))
+        File.WriteAllLines(Path.Combine(sFolder, "SPY.csv"), Enumerable.Range(3, 21).Select(Function(n) String.Format("{0:yyyy-MM-dd},50,51,49,50,1000", #1/1/2024#.AddDays(n))))
+        Dim afRM() As Single = Plotted(StartTests.RunIn(sFolder, "GartaRa.CIndRelativeMomentum", afClose), 24)(0)
+        AssertValues({0, 0, 0, 200 * ((33 / 28.0F - 1) / 2.24F + (33 / 23.0F - 1) / 3.16F + (33 / 13.0F - 1) / 4.47F)}, afRM.Skip(20).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PivotPointsOfOneBarFindEveryTurn()
+        ' Periods 1 (which the check lets through) is a count of bars, the calculation's Bars term:
+        ' each turn of the highs and lows, confirmed by the next bar (the last, bar 4's low)
+        Assert.Equal({"PlotPricePolyLine 1", "1 2024-01-02 13", "2 2024-01-03 10", "3 2024-01-04 15", "4 2024-01-05 12"},
+                     StartTests.RunOn("GartaRa.CPivotPoints", {10, 12, 11, 14, 13, 15, 12}, "1"))
+    End Sub
+
+    ' Reports of net commercial longs on the given dates (the other groups flat)
+    Private Class CCOTReports
+        Inherits CCOTCommodityDataBase
+        Private ReadOnly madDate() As Date, mafNet() As Single
+        Public Sub New(ByVal adDate() As Date, ByVal afNet() As Single)
+            madDate = adDate : mafNet = afNet
+        End Sub
+        Public Overrides ReadOnly Property Commodity As String = "C"
+        Public Overrides ReadOnly Property Exchange As String = "X"
+        Public Overrides ReadOnly Property Description As String = "C"
+        Public Overrides ReadOnly Property NumRecs As Integer
+            Get
+                Return madDate.Length
+            End Get
+        End Property
+        Public Overrides ReadOnly Property [Date](ByVal nRec As Integer) As Date
+            Get
+                Return madDate(nRec)
+            End Get
+        End Property
+        Public Overrides ReadOnly Property CommercialLong(ByVal nRec As Integer) As Single
+            Get
+                Return mafNet(nRec)
+            End Get
+        End Property
+        Public Overrides ReadOnly Property CommercialShort(ByVal nRec As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property NonCommercialLong(ByVal nRec As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property NonCommercialShort(ByVal nRec As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property UnreportableLong(ByVal nRec As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property UnreportableShort(ByVal nRec As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub COTIndexPlacesEachReportInTheRangeOfTheLastPeriods()
+        ' Daily bars from 29 Dec 2023; weekly reports from 1 Jan (bar 3), nets 10, 50, 30, 40 (the
+        ' last date only ends the week before). Over 2 reports: 0 (no range), 100, then 30 in
+        ' 30..50 and 40 in 30..40, each held through its week; none before the first report
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "COT" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllLines(sFile, Enumerable.Range(0, 32).Select(Function(n) String.Format("{0:yyyy-MM-dd},10,11,9,10,1000", #12/29/2023#.AddDays(n))))
+        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
+        oDP.UpdateCOTData(New CCOTReports({#1/1/2024#, #1/8/2024#, #1/15/2024#, #1/22/2024#, #1/29/2024#}, {10, 50, 30, 40, 0}))
+        Dim oCOT As New CCOTIndex, afLong() As Single = Nothing, afShort() As Single = Nothing
+        oCOT.ParameterValue(0) = 2
+        Assert.True(oCOT.GetEntryFilterData(oDP, moLib, afLong, afShort, False))
+        Dim afWeeks() As Single = {0, 100, 0, 100}
+        AssertValues(Enumerable.Range(0, 31).Select(Function(n) If(n < 3 OrElse n > 24, 0, afWeeks((n - 3) \ 7))).ToArray(), afLong)
+    End Sub
+
 End Class
