@@ -122,7 +122,9 @@ Public Class CIndicatorDerivative
         End If
 
         ' Calculate the Difference in the EMA2 and SMA
-        For lCurrent = Math.Max(Math.Max(Me.ParameterValue(0), Me.ParameterValue(1)), Math.Max(Me.ParameterValue(2), Me.ParameterValue(3))) To lRecent
+        ' The SMA, started at the RSI period, holds 0 rather than a value before its first full
+        ' window there, so the loop starts at that window's end.
+        For lCurrent = Math.Max(Math.Max(Me.ParameterValue(0), Me.ParameterValue(1)), Math.Max(Me.ParameterValue(2), Me.ParameterValue(0) + Me.ParameterValue(3) - 1)) To lRecent
             ' A bar where either average has no value yet (Single.MinValue) stays 0.
             If afEMA2(lCurrent) <> Single.MinValue AndAlso afSMA(lCurrent) <> Single.MinValue Then afDerivative(lCurrent) = afEMA2(lCurrent) - afSMA(lCurrent)
         Next

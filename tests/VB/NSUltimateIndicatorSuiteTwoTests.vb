@@ -30,6 +30,10 @@ Public Class NSUltimateIndicatorSuiteTwoTests
         ' their difference 0, on the warm-up bars too (no no-value marker left in)
         Dim oDER As Dictionary(Of Integer, Single) = Lines("NSUltimateIndicatorSuiteTwo.CIndicatorDerivative", mafLine, "4", "3", "2", "3")(0)
         Assert.All(oDER.Values, Sub(f) Assert.Equal(0.0F, f))
+        ' RSI 4 from bar 4, EMAs 2 and 2 from bars 5 and 6, its SMA 5 from bar 10: 0 until then
+        oDER = Lines("NSUltimateIndicatorSuiteTwo.CIndicatorDerivative", mafWave, "4", "2", "2", "5")(0)
+        Assert.All(Enumerable.Range(0, 10), Sub(n) Assert.Equal(0.0F, oDER(n)))
+        Assert.NotEqual(0.0F, oDER(10))
     End Sub
 
     <Fact>
