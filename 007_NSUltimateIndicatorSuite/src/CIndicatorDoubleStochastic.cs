@@ -169,9 +169,9 @@ namespace NSUltimateIndicatorSuite
                 return false;
             if (!oIndicators.indHighestHigh(0, oDP.NumRec, ref afOBuffer, lK, ref afHigh))
                 return false;
-            // The second pass starts only after both windows are full; for 8 and 13 that is bar
-            // 12.
-            for (i = Math.Max(lK, lEMA) - 1; i <= lEndRec; i++)
+            // The second pass starts only once its lK window holds EMA values, which begin at
+            // bar lEMA - 1; for 8 and 13 that is bar 19.
+            for (i = lEMA + lK - 2; i <= lEndRec; i++)
             {
                 // Overwrites afIndK in place; bars before the start keep first-pass values.
                 if (afHigh[i] != afLow[i])

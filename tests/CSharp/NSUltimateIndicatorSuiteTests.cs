@@ -27,6 +27,11 @@ namespace CSharpTests
             // EMA (weight 1/2, from 0) gives 50, 75, 87.5 ...
             string[] asLines = RunOn("NSUltimateIndicatorSuite.CIndicatorDoubleStochastic", Rising(12), null, "5", "3");
             Assert.Equal(new[] { "3 2024-01-04 0", "4 2024-01-05 50", "5 2024-01-06 75", "6 2024-01-07 87.5" }, asLines.Skip(4).Take(4));
+            // Range 2, EMA 2 (weight 2/3): %K 0, 0, 100, 100, 0, its EMA 0, 0, 66.7, 88.9, 29.6 from
+            // bar 1; the second %K over that EMA from bar 2 (its first full window): 100, 100, 0,
+            // bar 1 keeping the first 0; their EMA is the same line
+            Assert.Equal(new[] { "1 2024-01-02 0", "2 2024-01-03 66.66666", "3 2024-01-04 88.88889", "4 2024-01-05 29.62963" },
+                RunOn("NSUltimateIndicatorSuite.CIndicatorDoubleStochastic", new float[] { 12, 10, 11, 13, 12 }, null, "2", "2").Skip(2).Take(4));
         }
 
         [Fact]
