@@ -146,9 +146,9 @@ Public Class CVortex : Inherits CIndicatorBase
     If Not oIndicators.indSimpleMovAvg(0, oDP.NumRec, afTR, iPeriod, afSumMovAvg) Then Return False
 
     For i = 1 To oDP.NumRec - 1
-      ' A zero average range means no movement, so both lines are set to 0 instead of dividing by
-      ' zero.
-      If afSumMovAvg(i) <> 0 Then
+      ' A zero average range means no movement, and the average has no value (FLT_FLOOR) before
+      ' its first full window, so both lines are set to 0 there instead of dividing.
+      If afSumMovAvg(i) > 0 Then
         'Normalize the Vortex Plus by giving Plus indicator / TR average
         afLongIndicator(i) = afLongIndicator(i) / afSumMovAvg(i)
         'Normalize the Vortex Minus by giving Minus indicator / TR average

@@ -33,6 +33,9 @@ Public Class NSVortexTests
         Assert.Equal(5 / 6, LineValues(asLines, 2)(3), 4)
         Assert.Equal(5 / 6, LineValues(asLines, 1)(4), 4)
         Assert.Equal(7 / 6, LineValues(asLines, 2)(4), 4)
+        ' Before the first 3-bar window (bar 2) the lines are 0
+        Assert.Equal(0, LineValues(asLines, 1)(1))
+        Assert.Equal(0, LineValues(asLines, 2)(1))
     End Sub
 
     <Fact>
