@@ -112,8 +112,9 @@ Public Class CDBTrailingStop
 
                 tExitInfo.fCurrentLossLevel = tExitInfo.fNextLossLevel
 
-                ' Mirror of the long test. Any high at or above the level exits.
-                If afHighVals(lExit) >= tExitInfo.fCurrentLossLevel Then
+                ' Mirror of the long test. Any high at or above the level exits; level 0 (no box
+                ' yet) is no stop, as it is for a long.
+                If tExitInfo.fCurrentLossLevel > 0 And afHighVals(lExit) >= tExitInfo.fCurrentLossLevel Then
                     'We've crossed the stop level at least for the first time, lets determine if the stop should have been hit
                     tExitInfo.nExitBar = lExit
                     tExitInfo.nSigExit = enuStops.mcExitStop

@@ -50,8 +50,9 @@ Public Class TelbeTorTests
         ' Long from bar 9: the box closed above on bar 8 (101-105), 50% up it: 103, hit on bar 14
         Assert.Equal({"9 2024-01-10 103", "10 2024-01-11 103", "11 2024-01-12 103", "12 2024-01-13 103", "13 2024-01-14 103", "14 2024-01-15 103 exit"},
                      RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=9"))
-        ' Before a completed box there is no level
+        ' Before a completed box there is no level, long or short
         Assert.Equal("3 2024-01-04 0", RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=3")(0))
+        Assert.Equal({"3 2024-01-04 0", "4 2024-01-05 0"}, RunRows("TelbeTor.CDBTrailingStop", moBars, "entry=3", "short").Take(2))
     End Sub
 
 End Class
