@@ -128,9 +128,9 @@ Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByV
 			lLongPeriod=CInt(mafParamValue(1))
 			lMaxPeriod = Math.Max(lLongPeriod, lShortPeriod)
 
-			' Stops with no signals when either period passes the last record index.
-			' indFVEOscillator applies the same check and would leave both arrays unassigned.
-			If lLongPeriod > lStartRec + lNumRec - 1 Or lShortPeriod > lStartRec + lNumRec - 1 Then
+			' Stops with no signals when either period passes the last record index or is not
+			' positive. indFVEOscillator applies the same check and would leave both arrays unassigned.
+			If lLongPeriod > lStartRec + lNumRec - 1 Or lShortPeriod > lStartRec + lNumRec - 1 Or lLongPeriod <= 0 Or lShortPeriod <= 0 Then
 				Return
 			End If
  

@@ -124,7 +124,8 @@ Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByV
 			lStart = lStartRec + CInt(mafParamValue(0))
 			lEnd = lStartRec + lNumRec - 1
  
-			  CFVEOscillator.indFVEOscillator(lStartRec, lNumRec, oDP, CInt(mafParamValue(0)), afFVE)
+			  ' Without an oscillator (a period of 0 or past the data) there are no signals.
+			  If Not CFVEOscillator.indFVEOscillator(lStartRec, lNumRec, oDP, CInt(mafParamValue(0)), afFVE) Then Return
  
  ' Get the slope of the FVE oscillator 
 			  RegLine(0, lEnd, afFVE, CInt(mafParamValue(1)), afFVESlope)

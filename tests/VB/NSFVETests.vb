@@ -22,6 +22,10 @@ Public Class NSFVETests
     Public Sub CrossoverOfShortAndLongFVE()
         ' FVE over 2 bars crosses FVE over 4 bars on the first bar of each turn
         Assert.Equal({"7 2024-01-08 Long", "13 2024-01-14 Short"}, RunRows("NSFVE.CFVECSystem", moTurns, "2", "4"))
+        ' Without an oscillator (a period of 0, or one past the data) neither system signals
+        Assert.Empty(RunRows("NSFVE.CFVECSystem", moTurns, "0", "4"))
+        Assert.Empty(RunRows("NSFVE.CFVEDSystem", moTurns, "0", "3"))
+        Assert.Empty(RunRows("NSFVE.CFVEDSystem", moTurns, "30", "3"))
     End Sub
 
     <Fact>
