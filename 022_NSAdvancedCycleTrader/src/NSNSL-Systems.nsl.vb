@@ -534,10 +534,11 @@ Public Class CSpectrumIndicator
 
             dMatrix = Matrix.SpecialMultiply(Matrix.Transpose(adClose), adClose.Clone)
             dDeterminant = Matrix.Det(dMatrix)
-            ' When XᵀX is near singular, each diagonal entry is raised by 0.001% before
+            ' When XᵀX is near singular, or singular because the window has fewer rows than the
+            ' model has parameters, each diagonal entry is raised by 0.001% before
             ' decomposition, so the Cholesky diagonal is less likely to reach zero. The right-hand
             ' side is not scaled.
-            If dDeterminant < 0.00000001 Then
+            If dDeterminant < 0.00000001 Or oParam.mnWindow < oParam.mnParamCount Then
                 For nParam = 0 To oParam.mnParamCount - 1
                     dMatrix(nParam, nParam) = dMatrix(nParam, nParam) * 1.00001
                 Next nParam
@@ -646,9 +647,9 @@ Public Class CSpectrumIndicator
             aoThread(nRec).nRec = nRec
             aoThread(nRec).oParam = oParam
             ReDim aoThread(nRec).afPower(oParam.mnLines - 1)
-            ' Only bars with enough history for the lagged window are queued. Earlier bars keep
-            ' all-zero power and a peak period of zero.
-            If nRec >= (oParam.mnParamCount + oParam.mnWindow + 1) Then
+            ' Only bars whose lagged window reads weighted closes alone (from index 3 on) are
+            ' queued. Earlier bars keep all-zero power and a peak period of zero.
+            If nRec >= (oParam.mnParamCount + oParam.mnWindow + 2) Then
                 Threading.ThreadPool.QueueUserWorkItem(AddressOf CSpectrumIndicator.CalculateBar, aoThread(nRec))
             End If
         Next nRec
@@ -656,7 +657,7 @@ Public Class CSpectrumIndicator
         ' Waits for bars in order, sleeping 5 ms while the current one is unfinished. The start
         ' index must match the queueing condition above, or the loop waits on a bar that was never
         ' queued.
-        nRec = oParam.mnParamCount + oParam.mnWindow + 1
+        nRec = oParam.mnParamCount + oParam.mnWindow + 2
         Do While nRec <= oDP.NumRec - 1
             If aoThread(nRec).bRecordDone = True Then
                 nRec += 1

@@ -98,4 +98,17 @@ Public Class NSAdvancedCycleTraderTests
         Assert.InRange(afPeriod(49), 7.5, 8.5)
     End Sub
 
+    <Fact>
+    Public Sub SpectrumFitsOnlyWeightedClosesAndAShortWindow()
+        ' A window of 19 bars for 20 parameters leaves the fit singular: it is lifted as a near
+        ' singular one is, so every bar still gets a colour
+        Dim afClose() As Single = Closes(80, Function(n) 100 + ((n * 37 + 11) Mod 23) / 2.0F)
+        Assert.Equal(100, StartTests.RunOn("NSAdvancedCycleTrader.CSpectrumIndicator", afClose.Take(50).ToArray(), "19", "20").Count(Function(s) s.Contains("PlotFullHeatmap")))
+        ' The first bar whose 50 rows of 20 lagged values read weighted closes alone (from bar 3) is
+        ' bar 72; bar 71 has no period
+        Dim afPeriod()() As Single = modPluginBars.FilterOnBars("NSAdvancedCycleTrader.CSpectrumIndicator", modPluginBars.Daily(afClose.Select(Function(f) String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1},{2},{0}", f, f + 1, f - 1)).ToArray()), 50, 20)
+        Assert.Equal(0, afPeriod(0)(71))
+        Assert.InRange(afPeriod(0)(72), 6, 20)
+    End Sub
+
 End Class
