@@ -26,9 +26,9 @@ Public Class CMZFixedProfitStop : Inherits CStopBase
 		' A non-positive entry record leaves tExitInfo untouched, so no exit is reported.
 		If lEntryRec <= 0 Then Exit Sub
 
-		' With ATR units, a non-positive value at parameter index 1 turns the exit off before
+		' With ATR units, a non-positive ATR period (parameter 5) turns the exit off before
 		' anything is marked active.
-		If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+		If mafParamValue(5) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
 
 		If GetMZLevels(oDP, oIndicators, False, Nothing, lEntryRec, mafParamValue, afMoneyZoneHigh, afMoneyZoneLow) = False Then Exit Sub
 
@@ -91,7 +91,7 @@ Public Class CMZFixedProfitStop : Inherits CStopBase
 
 		If oDP.NumRec <= 0 Then Exit Sub
 
-		If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+		If mafParamValue(5) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
 
 		bSuccess = oSignals.GetNextTrade(0, lEntryDate, lExitDate, nTradeNo, nExitBar, fEntryPrice, bGiveBack)
 

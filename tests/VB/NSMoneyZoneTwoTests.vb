@@ -47,6 +47,8 @@ Public Class NSMoneyZoneTwoTests
     Public Sub ProfitStopOfAShortIsTheZoneLowPlusHalfAnATR()
         ' Zone low 99.4 at entry, ATR 2.14 on the bar before: 100.47, reached by bar 25's low
         Assert.Equal({"24 2024-02-02 100.47", "25 2024-02-05 100.47 exit"}, RunOnBars("NSMoneyZoneTwo.CMZFixedProfitStop", masReversal, "entry=24", "short"))
+        ' Unit 0 (none) is a unit too: its zone low 99 gives 100.07
+        Assert.Equal({"24 2024-02-02 100.07", "25 2024-02-05 100.07 exit"}, RunOnBars("NSMoneyZoneTwo.CMZFixedProfitStop", masReversal, "10", "0", "entry=24", "short"))
     End Sub
 
     <Fact>
