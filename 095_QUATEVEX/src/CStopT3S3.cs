@@ -134,8 +134,9 @@ namespace QUATEVEX
                 int lRec;
                 for (lRec = lEntryRec; lRec <= tExitInfo.nExitBar; lRec++)
                 {
-                    // Short positions use the same test as longs: RSI above 65.
-                    if (afRSI[lRec] > 65.0f)
+                    // Short positions close on the first bar whose RSI is below 35, the mirror of
+                    // the long level.
+                    if (afRSI[lRec] < 35.0f)
                     {
                         tExitInfo.nExitBar = (int)lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;

@@ -60,9 +60,10 @@ public class QUATEVEXTests
     [Fact]
     public void S3StopExitsWhenTheTwoBarRSIIsOver65()
     {
-        // RSI(2): 50 on bar 4, 75 on bar 5; the short side takes the same test, as written
+        // RSI(2): 50 on bar 4, 75 on bar 5
         float[] afClose = { 100, 99, 98, 97, 98, 99, 100 };
         Assert.Equal(5, StartRun.ExitOf("QUATEVEX.CStopT3S3", afClose, true, 2).nExitBar);
-        Assert.Equal(5, StartRun.ExitOf("QUATEVEX.CStopT3S3", afClose, false, 2).nExitBar);
+        // A short, the mirror, exits under 35: RSI(2) 100, 100, then 50 on bar 4 and 25 on bar 5
+        Assert.Equal(5, StartRun.ExitOf("QUATEVEX.CStopT3S3", new float[] { 100, 101, 102, 103, 102, 101, 100 }, false, 2).nExitBar);
     }
 }
