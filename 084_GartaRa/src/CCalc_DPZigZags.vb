@@ -256,15 +256,15 @@ Public NotInheritable Class CCalc_DPZigZags
     End Property
 
     Private Shared Function GetTermDefaultPeriods(ByVal nTerm As enuTerm) As Integer
-        ' Long maps to 3 periods, Intermediate to 7 and Short to 16. Any other term raises an
-        ' error that names the term.
+        ' Long maps to 16 periods, Intermediate to 7 and Short to 3 (as CCalc_DPTrendlines asks for
+        ' them). Any other term raises an error that names the term.
         Select Case nTerm
             Case enuTerm.Long
-                Return 3
+                Return 16
             Case enuTerm.Intermediate
                 Return 7
             Case enuTerm.Short
-                Return 16
+                Return 3
             Case Else
                 Err.Raise(-2147467263, "CCalc_DPZigZags.GetTermDefaultPeriods", "Invalid Term: " & nTerm)
         End Select

@@ -198,10 +198,19 @@ Public Class SeldaTiaTests
 
     <Fact>
     Public Sub AFlagIsAConsolidationBrokenUpward()
-        ' From the lead-in's start to the break: parallel lines (P), on the long-term pivots
-        Assert.Equal({"85 2024-04-29 147 2024-07-24 MMPM-C-47 TermLong Long PatternFormed"}, RunOnBars("SeldaTia.CPatternConsolidations", Wave(FLAG)))
-        ' Pivot terms 1 and 2 only: none
-        Assert.Empty(RunOnBars("SeldaTia.CPatternConsolidations", Wave(FLAG), "3"))
+        ' From the lead-in's start to the break: parallel lines (P), on the short-term pivots
+        Assert.Equal({"85 2024-04-29 147 2024-07-24 MMPM-C-47 TermShort Long PatternFormed"}, RunOnBars("SeldaTia.CPatternConsolidations", Wave(FLAG)))
+        ' Pivot terms 2 and 3 (medium and long) only: none
+        Assert.Empty(RunOnBars("SeldaTia.CPatternConsolidations", Wave(FLAG), "6"))
+    End Sub
+
+    <Fact>
+    Public Sub ASaucerAfterALongTermTopIsBrokenUpward()
+        ' A long-term valley at 120 and peak at 140, a fall to 100, then four short-term valleys (97,
+        ' 96, 98, 101) with peaks of 101, 100 and 102 between them: the saucer ends on the bar that
+        ' confirms the last valley, closing above those peaks
+        Assert.Equal({"68 2024-04-04 95 2024-05-13 S-13-9 TermMedium Long PatternFormed"},
+                     RunOnBars("SeldaTia.CPatternSaucer", Wave("0:140,20:120,40:140,60:100,64:104,68:97,72:101,76:96,80:100,84:98,88:102,92:101,96:105,104:112")))
     End Sub
 
 End Class

@@ -7,9 +7,9 @@ Public Class SeldaTiaThreeTests
 
     ' Support near 100: touched at bars 20 and 40 and turned up from, then touched at 60 and broken
     Private Const SUPPORT As String = "0:108,20:100,30:104,40:100,50:104,60:100.2,66:97,68:96.5"
-    Private Const SUPPORT_REVERSAL As String = "20 2024-01-29 42 2024-02-28 SR-2-1 TermLong Long PatternFormed"
-    Private Const SUPPORT_BREAK As String = "20 2024-01-29 62 2024-03-27 SB-4-2 TermLong Short PatternFormed"
-    Private Const RESISTANCE_REVERSAL As String = "30 2024-02-12 52 2024-03-13 RR-2-1 TermLong Short PatternFormed"
+    Private Const SUPPORT_REVERSAL As String = "20 2024-01-29 42 2024-02-28 SR-2-1 TermMedium Long PatternFormed"
+    Private Const SUPPORT_BREAK As String = "20 2024-01-29 62 2024-03-27 SB-4-2 TermMedium Short PatternFormed"
+    Private Const RESISTANCE_REVERSAL As String = "30 2024-02-12 52 2024-03-13 RR-2-1 TermMedium Short PatternFormed"
 
     <Fact>
     Public Sub SupportIsTurnedFromThenBrokenAndTheHighBetweenIsResistance()
