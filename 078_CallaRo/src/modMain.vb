@@ -15,5 +15,7 @@ Public Module modMain
     Public gnInternetTimeOut As Integer
     Public goIDataServer As IDataServer
     Public goExistingErrorMsg As frmMsgBox
+    ''' <summary>The strategy engine (100's CVotingEngineLib sets it); the language (085) builds a script's plottable through it</summary>
+    Public goIVotingEngineLib As IVotingEngineLib
 
 End Module
