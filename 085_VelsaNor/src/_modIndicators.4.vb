@@ -119,7 +119,7 @@ Partial Public Module _modIndicators
       ' One library call computes both bands. This function keeps afLower and drops afUpper, so
       ' asking for both bands runs the calculation twice.
       Dim afUpper() As Single, afLower() As Single
-      If (moIndicators.indVolatilityBreakoutRange(0, afHigh.Length, afHigh, afLow, afClose, nPeriods, fRange, afUpper, afLower)) Then
+      If (moIndicators.indVolatilityBreakoutRange(0, afHigh.Length, afHigh, afLow, afClose, nPeriods, fRange, afUpper, afLower, Nothing)) Then
          If Not CIndicatorLib.CleanData(afLower) Then
             Call _SetVBAFailure(True)
          End If
@@ -149,7 +149,7 @@ Partial Public Module _modIndicators
 
       ' One library call computes both bands. This function keeps afUpper and drops afLower.
       Dim afUpper() As Single, afLower() As Single
-      If (moIndicators.indVolatilityBreakoutRange(0, afHigh.Length, afHigh, afLow, afClose, nPeriods, fRange, afUpper, afLower)) Then
+      If (moIndicators.indVolatilityBreakoutRange(0, afHigh.Length, afHigh, afLow, afClose, nPeriods, fRange, afUpper, afLower, Nothing)) Then
          If Not CIndicatorLib.CleanData(afUpper) Then
             Call _SetVBAFailure(True)
          End If

@@ -20,7 +20,7 @@ Partial Module _modIndicators
     ''' flag and returns NumRec zeros.
     ''' </summary>
     Private Function PluginData(ByVal sIndicatorName As String, ByVal bLong As Boolean, _
-            ByVal afParam As Single()) As Single()
+            Optional ByVal afParam As Single() = Nothing) As Single()
         If CLanguageLib.mcolIndicators.Contains(sIndicatorName) Then
             Dim sProgID As String = CLanguageLib.mcolIndicators(sIndicatorName)
             Return IndicatorData(sProgID, bLong, afParam)
@@ -35,7 +35,7 @@ Partial Module _modIndicators
     ''' </summary>
     Private Function IndicatorData(ByVal sProgID As String, ByVal bLong As Boolean, _
         ByVal afParam As Single()) As Single()
-        Dim del As DGCreatePlottable
+        Dim del As DelegateCreatePlottable
         Dim indiPlottable As CIndicatorBase
         Dim afLong As Single(), afShort As Single()
         Dim i As Integer
@@ -90,7 +90,7 @@ Partial Module _modIndicators
     ''' </summary>
     Public Function SDKData(ByVal sIndicatorName As String, ByVal bLong As Boolean, _
                       ByVal atParam As ParameterInfo()) As Single()
-        Dim del As DGCreatePlottable
+        Dim del As DelegateCreatePlottable
         Dim indiPlottable As CIndicatorBase, sProgID As String, afLong As Single()
         Dim afShort As Single(), i As Integer, bError As Boolean
         If CLanguageLib.mcolIndicators.Contains(sIndicatorName) Then
