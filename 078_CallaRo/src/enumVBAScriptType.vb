@@ -94,7 +94,7 @@ Public Enum enumVBAScriptType
     eParsingEngine = enuNamedFormulas
     ePlotable = enuIndicator
     ePreFilter = enuFilter
-    ePriceStudy = enuIndicator
+    ePriceStudy = enuStop
     ePrimitivePlotable = enuIndicator
     eQuickIndicator = enuQuickIndicator
     eReversalDot = enuSystem
