@@ -82,7 +82,39 @@ Public Module modStart
                 End Try
             Next
         Next
+        InitSDK()
     End Sub
+
+    ''' <summary>
+    ''' Hands the libraries and the language (085) what the strategy engine (100's InitVotingEngine)
+    ''' handed them once it had found the plottables: the delegate that creates a plottable by its
+    ''' ProgID, the indicators by name and by short name, and the systems by short name
+    ''' </summary>
+    Private Sub InitSDK()
+        Dim colIndicators As New SortedList(New CaseInsensitiveComparer), colIndicatorsByShortName As New SortedList(New CaseInsensitiveComparer), colSystems As New SortedList(New CaseInsensitiveComparer)
+        For Each sProgID As String In moClasses.Keys
+            Dim oPlottable As CPlottableBase = CreatePlottable(sProgID)
+            ' A plottable that declares no name (094's 13 systems) cannot be looked up by it
+            If oPlottable Is Nothing OrElse oPlottable.Name Is Nothing OrElse oPlottable.ShortName Is Nothing Then Continue For
+            If TypeOf oPlottable Is CIndicatorBase AndAlso Not colIndicators.Contains(oPlottable.Name) Then
+                colIndicators.Add(oPlottable.Name, sProgID)
+                If Not colIndicatorsByShortName.Contains(oPlottable.ShortName) Then colIndicatorsByShortName.Add(oPlottable.ShortName, sProgID)
+            ElseIf TypeOf oPlottable Is CSystemBase AndAlso Not colSystems.Contains(oPlottable.ShortName) Then
+                colSystems.Add(oPlottable.ShortName, sProgID)
+            End If
+        Next
+        Call New CBaseLib().InitSDK(AddressOf CreatePlottable, Nothing)
+        Call New VelsaNor.CLanguageLib().InitSDK(colIndicators, colIndicatorsByShortName, colSystems)
+    End Sub
+
+    ''' <summary>A plottable by its ProgID, or Nothing where the start found no such class (100's CreatePlottableObject)</summary>
+    Public Function CreatePlottable(ByVal sProgID As String) As CPlottableBase
+        Try
+            Return TryCast(CreateObject(sProgID), CPlottableBase)
+        Catch ex As ArgumentException
+            Return Nothing
+        End Try
+    End Function
 
     Public Function RunCommand(ByVal asArgs() As String, ByVal oOut As TextWriter) As Integer
         Select Case asArgs(0).ToLowerInvariant()
@@ -103,6 +135,9 @@ Public Module modStart
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
         Dim sFile As String = Nothing
+        ' The language (085) names the indicator engine's classes in the platform's namespace for it,
+        ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
+        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
