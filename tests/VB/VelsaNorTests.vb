@@ -210,4 +210,22 @@ Public Class VelsaNorTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnotherSymbolsClosesLineUpWithTheScriptsBars()
+        ' The other symbol's bar file beside the script's (the start's data-profile manager reads
+        ' <Symbol>.csv there); it lacks the script's bars 10 to 12
+        Dim sSymbol As String = "R" & Guid.NewGuid().ToString("N")
+        Dim afOther() As Single = mafClose.Select(Function(f) f * 2).ToArray()
+        File.WriteAllLines(Path.Combine(Path.GetTempPath(), sSymbol & ".csv"), Enumerable.Range(0, 60).Where(Function(n) n < 10 OrElse n > 12).Select(Function(n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{1},{1},{1},1000", #1/1/2024#.AddDays(n), afOther(n))))
+        PushBars(mafClose)
+        Try
+            Dim afClose() As Single = _modMain.GetClose(sSymbol)
+            ' Where the other symbol has no bar, its last close before it carries on
+            Assert.Equal(afOther.Select(Function(f, n) If(n >= 10 AndAlso n <= 12, afOther(9), f)), afClose)
+        Finally
+            _modMain._PopObjects()
+            File.Delete(Path.Combine(Path.GetTempPath(), sSymbol & ".csv"))
+        End Try
+    End Sub
+
 End Class
