@@ -62,8 +62,9 @@ Public Module modStart
     ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
         Dim colFiles As New List(Of String)
-        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll"}
+        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
+        ' and the pattern libraries, where 089's pattern engine loads them
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -247,8 +248,8 @@ Public Module modStart
         ElseIf TypeOf oPlottable Is CPatternBase Then
             Dim atPatterns() As CPatternBase.TypePatternData = CType(oPlottable, CPatternBase).FindAllPatterns(oDP, oIndicators)
             If atPatterns IsNot Nothing Then
-                For Each tPattern As CPatternBase.TypePatternData In atPatterns
-                    oOut.WriteLine(tPattern.ToString())
+                For Each t As CPatternBase.TypePatternData In atPatterns
+                    oOut.WriteLine("{0} {1:yyyy-MM-dd} {2} {3:yyyy-MM-dd} {4}-{5}-{6} {7} {8} {9}", t.nStartRec, t.dStartDate, t.nEndRec, t.dEndDate, t.sPatternCode, t.sSlopeCode, t.sTimeCode, FirstName(t.nTerm), FirstName(t.nDirection), FirstName(t.nType))
                 Next
             End If
         Else
@@ -262,6 +263,12 @@ Public Module modStart
             If CType(oField.GetValue(Nothing), enuSignals) = nSignal Then Return oField.Name.Replace("enuSignals", "")
         Next
         Return nSignal.ToString()
+    End Function
+
+    ' An enum value by the first of its names, without "enu"
+    Private Function FirstName(ByVal oValue As [Enum]) As String
+        Dim oField As Reflection.FieldInfo = oValue.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).FirstOrDefault(Function(f) f.GetValue(Nothing).Equals(oValue))
+        Return If(oField Is Nothing, oValue.ToString(), oField.Name.Replace("enu", ""))
     End Function
 
     Private Sub PrintPlot(ByVal oPlot As ChartPlot.CChartPlot, ByVal oDP As CDP, ByVal oOut As TextWriter)
