@@ -68,6 +68,13 @@ Public Class CBarFileDPMgr
         Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate)
         Dim sSymbol As String = Path.GetFileNameWithoutExtension(sFile)
         With TradePeriodMgr()
+            ' The bars are history: the manager's market date is fixed at the last bar of the first
+            ' bar file (the platform's fixed market date), so that its trade periods reach back over
+            ' them (a minute's reaches back 500000 bars from the market date)
+            If Not .FixedMarketDate AndAlso adDate.Count > 0 Then
+                .MarketDate = adDate(adDate.Count - 1)
+                .FixedMarketDate = True
+            End If
             oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
         End With
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
