@@ -70,7 +70,7 @@ Public Class CBarFileDPMgr
         With TradePeriodMgr()
             ' The bars are history: the manager's market date is fixed at the last bar of the first
             ' bar file (the platform's fixed market date), so that its trade periods reach back over
-            ' them (a minute's reaches back 500000 bars from the market date)
+            ' them (a 1-minute one about 16 months back from the market date)
             If Not .FixedMarketDate AndAlso adDate.Count > 0 Then
                 .MarketDate = adDate(adDate.Count - 1)
                 .FixedMarketDate = True
