@@ -29,6 +29,10 @@ Partial Friend Class frmEditExchange
             lblNumSessions.Text = .SessionCount.ToString()
         End With
         LoadData()
+        ' Mono's drop-down lists raise no TextChanged when their choice changes (WinForms' do), so
+        ' the choice's own event reaches the same handlers
+        AddHandler cmbCountry.SelectedIndexChanged, AddressOf cmbCountry_TextChanged
+        AddHandler cmbDailyBarsInWeekend.SelectedIndexChanged, AddressOf cmbDailyBarsInWeekend_TextChanged
     End Sub
 
     Private Sub cmbTimeZone_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
