@@ -29,6 +29,11 @@ Public Module modOTError
         WriteLine("", sFormat, aoArgs)
     End Sub
 
+    ' A line as it stands (a line of a script's source, braces and all)
+    Public Sub WLog(ByVal sText As String)
+        WriteLine("", sText, Nothing)
+    End Sub
+
     Public Sub TraceInfo(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
         WriteLine("Info: ", sFormat, aoArgs)
     End Sub
