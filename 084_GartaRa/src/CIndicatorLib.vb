@@ -14,6 +14,11 @@ Partial Public Class CIndicatorLib
 	''' The code treats this value as "no value", both in inputs and in the outputs it writes.
 	''' </summary>
 	Private Const FLT_FLOOR As Single = -3.402823466E+38
+	''' <summary>
+	''' The version that the script language's name for this library ends with (099's CIDE checks
+	''' VelsaNor's gsIndicatorLib, "NSIndi", against it): the names carry none.
+	''' </summary>
+	Public Const gsVERSION As String = ""
 	
 	
 	Private Shared mbCustNumSet As Boolean = False
