@@ -200,4 +200,31 @@ Public Class CUtility
     End Sub
 #End Region
 
+#Region "Replaced files"
+    ''' <summary>
+    ''' Brings in the improved files that an update leaves in the folder sFolder under sPath: each of
+    ''' them with sExtension replaces the file of the same name in sPath, once for each set (the time
+    ''' of its newest file, kept in the settings database sDBFile, table sTable, section sFolder, item
+    ''' sKey). The names replaced are shown under sMessage in a box titled sTitle, or only logged
+    ''' where bSilent. Used by 099's scripts and 100's signal ranks and market filters.
+    ''' </summary>
+    Public Sub ReplaceFiles(ByVal sPath As String, ByVal sFolder As String, ByVal sExtension As String, ByVal sDBFile As String, ByVal sTable As String, ByVal sKey As String, ByVal sMessage As String, ByVal sTitle As String, ByVal bSilent As Boolean)
+        Dim sSource As String = IO.Path.Combine(sPath, sFolder)
+        If Not IO.Directory.Exists(sSource) Then Exit Sub
+        Dim asFiles() As String = IO.Directory.GetFiles(sSource, "*" & sExtension)
+        If asFiles.Length = 0 Then Exit Sub
+        Dim sSet As String = asFiles.Max(Function(sFile) IO.File.GetLastWriteTime(sFile)).Ticks.ToString()
+        Dim oIni As New CIni(sDBFile, sTable)
+        If oIni.LoadData(sFolder, sKey, "") = sSet Then Exit Sub
+        Dim sNames As String = ""
+        For Each sFile As String In asFiles
+            IO.File.Copy(sFile, IO.Path.Combine(sPath, IO.Path.GetFileName(sFile)), True)
+            sNames &= vbCrLf & IO.Path.GetFileNameWithoutExtension(sFile)
+        Next
+        oIni.SaveData(sFolder, sKey, sSet)
+        modOTError.Log("{0}{1}", sMessage, sNames)
+        If Not bSilent Then MsgBox(sMessage & vbCrLf & sNames, MsgBoxStyle.Information, sTitle)
+    End Sub
+#End Region
+
 End Class
