@@ -16,6 +16,9 @@ Public Class CFormulaBuildingBlocksMgr
     ''' <summary>
     ''' Picks which enumeration GetInputData reads the data type from.
     ''' </summary>
+    ' The parameter of 084's CGapCounter that holds its gap method (enuGapMethod)
+    Private Const mnGAPCOUNTER_METHOD As Integer = 4
+
     Private Enum enumClassType As Integer
         CMovingAverageEnvelope
         CMovingAverateAdaptive
@@ -335,7 +338,7 @@ Public Class CFormulaBuildingBlocksMgr
         For Each scriptType As CallaRo.enumVBAScriptType In {CallaRo.enumVBAScriptType.vbaMiscScript, enumVBAScriptType.vbaTradingStrategy, enumVBAScriptType.vbaGraphsInitializeScript, enumVBAScriptType.vbaGraphsTerminateScript}
             ' Each type is initialized before its list is read through Item.
             moNamedFormulaMgr.Initialize(scriptType)
-            nfSortedList = moNamedFormulaMgr.Item(scriptType)
+            nfSortedList = moNamedFormulaMgr.TechnicalFormulaCollection(scriptType)
             For i As Integer = 0 To nfSortedList.Count - 1
                 myNamedFormula = nfSortedList.GetByIndex(i)
                 With myNamedFormula
@@ -767,7 +770,7 @@ Public Class CFormulaBuildingBlocksMgr
     End Function
 
     ''' <summary>
-    ''' Only CGapCounter is handled, and afValues must reach index CGapCounter.ParameterId. True
+    ''' Only CGapCounter is handled, and afValues must reach index mnGAPCOUNTER_METHOD. True
     ''' is returned and that index reported as removed even when the value matches none of the
     ''' three types; sShortName is then left unchanged.
     ''' </summary>
@@ -779,15 +782,15 @@ Public Class CFormulaBuildingBlocksMgr
 
         If StrComp(sClassName, "CGapCounter", CompareMethod.Text) = 0 Then
             ReDim anRemomvedIndex(0)
-            anRemomvedIndex(0) = CGapCounter.ParameterId
-            Select Case afValues(CGapCounter.ParameterId)
-                Case CGapCounter.enuGapCounterType.GapCounterDown
+            anRemomvedIndex(0) = mnGAPCOUNTER_METHOD
+            Select Case afValues(mnGAPCOUNTER_METHOD)
+                Case CGapCounter.enuGapMethod.enuGapDown
                     sShortName = "GapCounterDown"
 
-                Case CGapCounter.enuGapCounterType.GapCounterUp
+                Case CGapCounter.enuGapMethod.enuGapUp
                     sShortName = "GapCounterUp"
 
-                Case CGapCounter.enuGapCounterType.GapCounter 'must be 2
+                Case CGapCounter.enuGapMethod.enuGapEither 'must be 2
                     sShortName = "GapCounter"
 
             End Select
@@ -859,35 +862,35 @@ Public Class CFormulaBuildingBlocksMgr
             'note it's data type (nDataType)  not data value
             Case enumClassType.CMovingAverateAdaptive
                 Select Case nDataType
-                    Case CMovingAverageAdaptive.enuCMovingAverageAdaptiveDataTypeEnum.Close
+                    Case CMovingAverageAdaptive.enuPriceField.Close
                         sInputData = "C"
-                    Case CMovingAverageAdaptive.enuCMovingAverageAdaptiveDataTypeEnum.High
+                    Case CMovingAverageAdaptive.enuPriceField.High
                         sInputData = "H"
-                    Case CMovingAverageAdaptive.enuCMovingAverageAdaptiveDataTypeEnum.Low
+                    Case CMovingAverageAdaptive.enuPriceField.Low
                         sInputData = "L"
-                    Case CMovingAverageAdaptive.enuCMovingAverageAdaptiveDataTypeEnum.Open
+                    Case CMovingAverageAdaptive.enuPriceField.Open
                         sInputData = "O"
                 End Select
             Case enumClassType.CMovingAverageEnvelope
                 Select Case nDataType
-                    Case CMovingAverageEnvelope.enuCMovingAverageEnvelopeDataTypeEnum.Close
+                    Case CMovingAverageEnvelope.enuPriceField.Close
                         sInputData = "C"
-                    Case CMovingAverageEnvelope.enuCMovingAverageEnvelopeDataTypeEnum.High
+                    Case CMovingAverageEnvelope.enuPriceField.High
                         sInputData = "H"
-                    Case CMovingAverageEnvelope.enuCMovingAverageEnvelopeDataTypeEnum.Low
+                    Case CMovingAverageEnvelope.enuPriceField.Low
                         sInputData = "L"
-                    Case CMovingAverageEnvelope.enuCMovingAverageEnvelopeDataTypeEnum.Open
+                    Case CMovingAverageEnvelope.enuPriceField.Open
                         sInputData = "O"
                 End Select
             Case enumClassType.CStandardErrorbands
                 Select Case nDataType
-                    Case CStandardErrorbands.enuCStandardErrorDataTypeEnum.Close
+                    Case CStandardErrorbands.enuPriceField.Close
                         sInputData = "C"
-                    Case CStandardErrorbands.enuCStandardErrorDataTypeEnum.High
+                    Case CStandardErrorbands.enuPriceField.High
                         sInputData = "H"
-                    Case CStandardErrorbands.enuCStandardErrorDataTypeEnum.Low
+                    Case CStandardErrorbands.enuPriceField.Low
                         sInputData = "L"
-                    Case CStandardErrorbands.enuCStandardErrorDataTypeEnum.Open
+                    Case CStandardErrorbands.enuPriceField.Open
                         sInputData = "O"
                 End Select
 

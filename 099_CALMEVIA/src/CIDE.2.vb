@@ -75,7 +75,7 @@ Partial Public Class CIDE
   Sub New()
     ' This check throws before any global is assigned, so a failed construction leaves goIDE and
     ' PelviLix.goCIDE as they were.
-    If Not Language.modConstants.gsIndicatorLib.EndsWith(GartaRa.CIndicatorLib.gsVERSION) Then
+    If Not VelsaNor._modConstants.gsIndicatorLib.EndsWith(GartaRa.CIndicatorLib.gsVERSION) Then
       Log("*********************** Language.modConstants.gsIndicatorLib has not been updated with the correct version numbers!")
       Throw New TypeLoadException("Language.modConstants.gsIndicatorLib has not been updated with the correct version numbers!")
     End If
@@ -371,7 +371,7 @@ Partial Public Class CIDE
                           ByVal bAllowPartialCompile As Boolean, _
                           ByVal bForce As Boolean, _
                           ByVal dKnownModified As Date, _
-                          ByRef sErrorLog As String) As Boolean
+                          ByRef sErrorLog As String) As Boolean Implements ICIDE.Compile
 
     Dim oAllBuildTimer As Stopwatch = Stopwatch.StartNew()
     Dim oSetupTimer As Stopwatch = Stopwatch.StartNew

@@ -1037,7 +1037,7 @@ Partial Public Class CIDE
     Catch e As Exception
       Log("CParser.Parse (" & sName & "): " & e.Message)
       Log("=== Script parsed:" & vbNewLine & sScript & vbNewLine & "=== end script")
-      LogError(New ApplicationException("Parsing errors: " & sName, e), Err.Number, Err.Description, True, True)
+      LogError(New ApplicationException("Parsing errors: " & sName, e), Err.Number, Err.Description, True)
       sError += modLocalize.TL("Internal compiler error: " & e.Message) & vbNewLine
       Return False
     End Try
@@ -1572,7 +1572,7 @@ Partial Public Class CIDE
   ''' <param name="bCompile">indicates whether to compile the Internal Indicator</param>
   ''' <param name="sErrors">contain the error list for failed compile</param>
   ''' <returns>return true if the internal indicator is successfully built and compiled</returns>
-  Public Overloads Function BuildInternalIndicator(ByVal sIndicatorName As String, ByVal sIndicatorFormula As String, ByVal bCompile As Boolean, ByRef sErrors As String) As Boolean
+  Public Overloads Function BuildInternalIndicator(ByVal sIndicatorName As String, ByVal sIndicatorFormula As String, ByVal bCompile As Boolean, ByRef sErrors As String) As Boolean Implements ICIDE.BuildInternalIndicator
     ' Uses the same template as quick indicators. The generated text is the key of
     ' mcolInternalIndicators.
     Dim sIndicatorScript As String

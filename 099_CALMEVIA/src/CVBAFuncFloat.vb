@@ -43,22 +43,22 @@ Public NotInheritable Class CVBAFuncFloat
     Private moStackTrace As Diagnostics.StackTrace
 
 #Region " IVBAPlottable - Expert Philosophy 2.0 Syntax - Backward Compatibility"
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements VelsaNor.IVBAPlottable.SetNumParameters
         NumParameters = nNumParameters
     End Sub
     ''' <summary>
     ''' Kept so scripts that call InitLineNames still run; a float function has no lines to name.
     ''' </summary>
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements VelsaNor.IVBAPlottable.InitLineNames
         'nop
     End Sub
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements VelsaNor.IVBAPlottable.Description
         InitializeDescription(LibraryID, Name, MyBase.ShortName, sDescription)
     End Sub
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements VelsaNor.IVBAPlottable.ShortName
         InitializeDescription(LibraryID, Name, sShortName, MyBase.Description)
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements VelsaNor.IVBAPlottable.Param
         ' CType from Double to Single does not throw; values outside the Single range become
         ' infinity.
         Me.IVBAPlottable_Param(nParamID, sName, CType(dblFixed, Single))
@@ -72,7 +72,7 @@ Public NotInheritable Class CVBAFuncFloat
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal nFixed As Integer) Implements VelsaNor.IVBAPlottable.Param
         Me.InitializeParameters(nParamID, sName, CallaRo.enuParamType.eINTEGER, nFixed)
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements VelsaNor.IVBAPlottable.Param
         Me.IVBAPlottable_Param(nParamID, sName, CType(dblFixed, Single), CType(dblDisplayMin, Single), CType(dblDisplayMax, Single))
     End Sub
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal fFixed As Single, ByVal fDisplayMin As Single, ByVal fDisplayMax As Single) Implements VelsaNor.IVBAPlottable.Param
@@ -83,7 +83,7 @@ Public NotInheritable Class CVBAFuncFloat
         Me.InitializeParameters(nParamID, sName, CallaRo.enuParamType.eINTEGER, nFixed)
         Me.InitializeParameterDisplaySettings(nParamID, CType(nDisplayMin, Single), CType(nDisplayMax, Single))
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements VelsaNor.IVBAPlottable.Param
         Me.IVBAPlottable_Param(nParamID, sName, CType(dblFixed, Single), CType(dblDisplayMin, Single), CType(dblDisplayMax, Single), bOptimize, CType(dblMin, Single), CType(dblMax, Single), CType(dblIncrement, Single))
     End Sub
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal fFixed As Single, ByVal fDisplayMin As Single, ByVal fDisplayMax As Single, ByVal bOptimize As Boolean, ByVal fMin As Single, ByVal fMax As Single, ByVal fIncrement As Single) Implements VelsaNor.IVBAPlottable.Param

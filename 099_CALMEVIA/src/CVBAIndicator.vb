@@ -39,16 +39,16 @@ Public NotInheritable Class CVBAIndicator
     Private moStackTrace As Diagnostics.StackTrace
 
 #Region " IVBAPlottable - Expert Philosophy 2.0 Syntax - Backward Compatibility"
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements VelsaNor.IVBAPlottable.SetNumParameters
         NumParameters = nNumParameters
     End Sub
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements VelsaNor.IVBAPlottable.Description
         InitializeDescription(LibraryID, Name, MyBase.ShortName, sDescription)
     End Sub
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements VelsaNor.IVBAPlottable.ShortName
         InitializeDescription(LibraryID, Name, sShortName, MyBase.Description)
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements VelsaNor.IVBAPlottable.Param
         Me.IVBAPlottable_Param(nParamID, sName, CSng(dblFixed))
     End Sub
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal fFixed As Single) Implements VelsaNor.IVBAPlottable.Param
@@ -61,7 +61,7 @@ Public NotInheritable Class CVBAIndicator
         If (modVBA.IsParameterInitialized(nParamID, sName, Me)) Then Return
         Me.InitializeParameters(nParamID, sName, CallaRo.enuParamType.eINTEGER, nFixed)
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements VelsaNor.IVBAPlottable.Param
         Me.IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax))
     End Sub
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal fFixed As Single, ByVal fDisplayMin As Single, ByVal fDisplayMax As Single) Implements VelsaNor.IVBAPlottable.Param
@@ -76,7 +76,7 @@ Public NotInheritable Class CVBAIndicator
         If (bInitializeParameters) Then InitializeParameters(nParamID, sName, CallaRo.enuParamType.eINTEGER, nFixed)
         Me.InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
     End Sub
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements VelsaNor.IVBAPlottable.Param
         Me.IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax), bOptimize, CSng(dblMin), CSng(dblMax), CSng(dblIncrement))
     End Sub
     Public Sub IVBAPlottable_Param(ByVal nParamID As Integer, ByVal sName As String, ByVal fFixed As Single, ByVal fDisplayMin As Single, ByVal fDisplayMax As Single, ByVal bOptimize As Boolean, ByVal fMin As Single, ByVal fMax As Single, ByVal fIncrement As Single) Implements VelsaNor.IVBAPlottable.Param
@@ -97,7 +97,7 @@ Public NotInheritable Class CVBAIndicator
     ''' existing colors, styles and widths are carried over; otherwise only the count and names are
     ''' set.
     ''' </summary>
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements VelsaNor.IVBAPlottable.InitLineNames
         'Note: In Expert Philosophy - this could redim the arrays.
         'In EP3, it is more efficient to fill your own arrays.
         If (asLineNames Is Nothing) Then Return

@@ -135,7 +135,7 @@ Public NotInheritable Class CVBAStop
         mdelInit(Me)
     End Sub
 
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements VelsaNor.IVBAPlottable.SetNumParameters
         NumParameters = nNumParameters
     End Sub
 
@@ -143,7 +143,7 @@ Public NotInheritable Class CVBAStop
     ''' When the line count equals the current color array, the existing colors, styles and widths
     ''' are kept, for example from a description file. Any other count falls back to defaults.
     ''' </summary>
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements VelsaNor.IVBAPlottable.InitLineNames
         If asLineNames Is Nothing Then
             'if input names are nothing, do nothing
         ElseIf nNumLines = ArrLineColor.Length Then
@@ -169,11 +169,11 @@ Public NotInheritable Class CVBAStop
     ''' <summary>
     ''' Replaces only the description and keeps the library ID, name and short name.
     ''' </summary>
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements VelsaNor.IVBAPlottable.Description
         InitializeDescription(LibraryID, Name, MyBase.ShortName, sDescription)
     End Sub
 
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements VelsaNor.IVBAPlottable.ShortName
         InitializeDescription(LibraryID, Name, sShortName, MyBase.Description)
     End Sub
 
@@ -181,7 +181,7 @@ Public NotInheritable Class CVBAStop
     ''' Double overloads narrow to Single and register a price parameter. Integer overloads register
     ''' a bar parameter.
     ''' </summary>
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements VelsaNor.IVBAPlottable.Param
         IVBAPlottable_Param(nParamID, sName, CSng(dblFixed))
     End Sub
 
@@ -193,7 +193,7 @@ Public NotInheritable Class CVBAStop
         InitializeParameters(nParamID, sName, enuParamType.eBar, nFixed)
     End Sub
 
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements VelsaNor.IVBAPlottable.Param
         IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax))
     End Sub
 
@@ -207,7 +207,7 @@ Public NotInheritable Class CVBAStop
         InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
     End Sub
 
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements VelsaNor.IVBAPlottable.Param
         IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax), bOptimize, CSng(dblMin), CSng(dblMax), CSng(dblIncrement))
     End Sub
 

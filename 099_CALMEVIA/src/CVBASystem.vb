@@ -204,11 +204,11 @@ Public NotInheritable Class CVBASystem
 
 #Region " Testing "
 
-  Public Sub SetNumParameters(ByVal nNumParameters As Int32)
+  Public Sub SetNumParameters(ByVal nNumParameters As Int32) Implements VelsaNor.IVBAPlottable.SetNumParameters
     NumParameters = nNumParameters
   End Sub 'SetNumParameters
 
-  Public Sub InitLineNames(ByVal nNumLines As Int32, ParamArray asLineNames() As String)
+  Public Sub InitLineNames(ByVal nNumLines As Int32, ParamArray asLineNames() As String) Implements VelsaNor.IVBAPlottable.InitLineNames
     If asLineNames Is Nothing Then Return
     ' When the line count equals the existing color array, the current colors, styles and widths
     ' are kept. Colors are stored as Win32 values and converted here. Any other count falls back
@@ -228,15 +228,15 @@ Public NotInheritable Class CVBASystem
   ''' Shadows the base member so a script can set the description while keeping Name and the short
   ''' name.
   ''' </summary>
-  Public Shadows Sub Description(ByVal sDescription As String)
+  Public Shadows Sub Description(ByVal sDescription As String) Implements VelsaNor.IVBAPlottable.Description
     InitializeDescription(LibraryID, [Name], MyBase.ShortName, sDescription)
   End Sub 'Description
 
-  Public Shadows Sub ShortName(ByVal sShortName As String)
+  Public Shadows Sub ShortName(ByVal sShortName As String) Implements VelsaNor.IVBAPlottable.ShortName
     InitializeDescription(LibraryID, [Name], sShortName, MyBase.Description)
   End Sub 'ShortName
 
-  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double)
+  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double) Implements VelsaNor.IVBAPlottable.Param
     ' Double input is narrowed to Single, so 0.1 is stored as the nearest Single value.
     IVBAPlottable_Param(nParamID, sName, CSng(dblFixed))
   End Sub
@@ -256,7 +256,7 @@ Public NotInheritable Class CVBASystem
 
     InitializeParameters(nParamID, sName, enuParamType.Int, nFixed)
   End Sub 'IVBAPlottable_Param
-  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements VelsaNor.IVBAPlottable.Param
     IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax))
   End Sub
 
@@ -279,7 +279,7 @@ Public NotInheritable Class CVBASystem
     InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
   End Sub 'IVBAPlottable_Param
 
-  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+  Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements VelsaNor.IVBAPlottable.Param
     IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax), bOptimize, CSng(dblMin), CSng(dblMax), CSng(dblIncrement))
   End Sub
 

@@ -247,9 +247,9 @@ Public Class CVBCompiler
   Public Shared Function CompileIntoAssembly(ByVal bFiles As Boolean, ByVal asCode() As String, ByVal bDebug As Boolean, ByVal bStrict As Boolean, _
       ByVal sNameSpace As String, ByVal sReferences As String, ByVal sImports As String, ByVal asLibPaths() As String, ByVal sOutputDLLPath As String) _
       As CodeDom.Compiler.CompilerResults
-    'Instantiate a Visual Basic code provider
+    'Instantiate a Visual Basic code provider (Roslyn's compiler, in process: see CVBRoslynCodeProvider)
     '
-    Dim oProvider As New VBCodeProvider
+    Dim oProvider As New CVBRoslynCodeProvider
     Dim oParams As New CodeDom.Compiler.CompilerParameters
 
     Dim oCompiler As ICodeCompiler

@@ -812,4 +812,10 @@ Public Class frmFormulaBuilder
         chkCurrentSessionOnly.Enabled = False
     End Sub
 
+    ' The timeframe chosen in the list is the formula's (Timeframe); written for this project, the
+    ' handler the constructor joins was in no file
+    Private Sub cmbTimeframe_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        If cmbTimeframe.SelectedItem IsNot Nothing Then moTimeframe = CType(CType(cmbTimeframe.SelectedItem, ListItem).oData, CPeriod)
+    End Sub
+
 End Class
