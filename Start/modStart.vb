@@ -17,6 +17,8 @@ Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
+    Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
@@ -54,6 +56,9 @@ Public Module modStart
         PelviLix.modAppUtils.UserAppPath = sAppPath.TrimEnd("/"c, "\"c)
         Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
         PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals
+        ' The busy pointer and progress line, as the shell handed them to CBaseLib.InitError
+        Dim oBusy As New PelviLix.CBusy
+        modMain.goMouse = oBusy : modMain.goProcess = oBusy
         PelviLix.modUtilityMain.goProfileIni = New PelviLix.CIni(Path.Combine(sAppPath, "PROFILES", "Start.otp"), "Ini")
         PelviLix.modUtilityMain.goProfile = New PelviLix.CProfile("Start")
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
@@ -83,7 +88,27 @@ Public Module modStart
                 End Try
             Next
         Next
+        FindScripts(sAppPath)
         InitSDK()
+    End Sub
+
+    ''' <summary>
+    ''' The user's scripts (UserAppPath\VBA), compiled as the platform did at its start (076's
+    ''' VBAIDEManager) and found as 100's modSDK finds them: VBAIndicator.file, VBASystem.file, VBAStop.file
+    ''' </summary>
+    Private Sub FindScripts(ByVal sAppPath As String)
+        If Not Directory.Exists(Path.Combine(sAppPath, "VBA")) Then Exit Sub
+        Try
+            If CALMEVIA.CIDE.GetInstance() Is Nothing Then CALMEVIA.modGlobals.goIDE = New CALMEVIA.CIDE
+            CALMEVIA.CIDE.GetInstance().Compile(enuVBACompileProject.enuGlobalAndCustom, "", False, False, False, False, Nothing, msScriptErrors)
+            For Each nType As enumVBAScriptType In {enumVBAScriptType.enuIndicators, enumVBAScriptType.enuSystems, enumVBAScriptType.enuStops}
+                For Each sFile As String In CALMEVIA.CIDE.GetScriptFiles(nType)
+                    moClasses(CALMEVIA.CIDE.GetVBAProgID(sFile, nType)) = sFile
+                Next
+            Next
+        Catch ex As Exception
+            modOTError.LogException(ex)
+        End Try
     End Sub
 
     ''' <summary>
@@ -140,6 +165,9 @@ Public Module modStart
         ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
         If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBAINDICATORID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAIndicator(sFile, False, False)
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBASYSTEMID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBASystem(sFile)
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBASTOPID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAStop(sFile)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 
@@ -183,6 +211,9 @@ Public Module modStart
         Dim oMgr As New CBarFileDPMgr(Path.GetDirectoryName(Path.GetFullPath(sBarFile)))
         modMain.goIOTDPMgr = oMgr
         Dim oDP As CDP = oMgr.LoadBarFile(sBarFile)
+        If File.Exists(sProgID) Then sProgID = CALMEVIA.CIDE.GetVBAProgID(Path.GetFullPath(sProgID))
+        Dim aoErrors() As CALMEVIA.CIDE.VBAErrorMsg = CALMEVIA.CIDE.GetFailedFileVBAErrorMsg(msScriptErrors).Where(Function(t) moClasses.ContainsKey(sProgID) AndAlso String.Equals(t.sName, Path.GetFileName(moClasses(sProgID)), StringComparison.OrdinalIgnoreCase)).ToArray()
+        If aoErrors.Length > 0 Then Throw New ArgumentException(CALMEVIA.CIDE.ConvertErrorMsgIntoString(aoErrors, True, True, "Script").Trim())
         Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
         If oPlottable Is Nothing Then Throw New ArgumentException("'" & sProgID & "' is not a plottable")
         Dim nEntry As Integer = 0

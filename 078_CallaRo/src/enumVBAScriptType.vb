@@ -42,6 +42,11 @@ Public Enum enumVBAScriptType
     ''' </summary>
     enuEndEnum = enuNamedFormulaTradeRanking
     enuAny
+    ' Script types of their own in 099's CIDE: a strategy's Boolean signals and Float trade scripts
+    ' (VBA\Strategies\<strategy>\Boolean and \Float) and the lists (VBA\Lists\<list>)
+    enuSignals
+    enuTrades
+    enuLists
     ALL = enuAny
     BuyToCloseTargetFormula = enuTradePlans
     ConditionScripts = enuTradePlans
@@ -68,7 +73,6 @@ Public Enum enumVBAScriptType
     enuIndicators = enuIndicator
     enuITS = enuITSFilter
     enuITSSubRankCondition = enuITSRank
-    enuLists = enuFilter
     enuMasterPrimitiveCriteria = enuFilter
     enumBrokerScript = enuTradePlans
     enumStrategyFunction = enuSystem
@@ -77,7 +81,6 @@ Public Enum enumVBAScriptType
     enuOmniTools = enuNamedFormulas
     enuOptionTargets = enuOptionTarget
     enuSetups = enuSetupFunc
-    enuSignals = enuSystem
     enuStops = enuStop
     enuStrategyWizard = enuSystem
     enuSystems = enuSystem
@@ -85,7 +88,6 @@ Public Enum enumVBAScriptType
     enuTechnicalScripts = enuTechFormula
     enuTemp = enuFloatFunc
     enuTempShort = enuFloatFunc
-    enuTrades = enuTradePlans
     enuTradeScopesBoolen = enuTradeScopeBool
     enuTradeScopesFloat = enuTradeScopeFloat
     enuUnknown = enuAny
