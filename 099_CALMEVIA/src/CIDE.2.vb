@@ -1165,6 +1165,12 @@ Partial Public Class CIDE
       Return True
     End If
 
+    ' A project's DLL that another program built in this user folder (tmpVBA<its name>_...) holds its
+    ' modules under that program's namespace, where this one finds none of them
+    If sProjectName <> modSDKWrapper.SDK_NAMESPACE AndAlso Not Path.GetFileName(sSavedDll).StartsWith(PREFIX & AppName() & "_", StringComparison.OrdinalIgnoreCase) Then
+      Return True
+    End If
+
     lSavedModified = File.GetLastWriteTime(sSavedDll).Ticks
 
     If lSavedModified < lNewModified Then

@@ -248,14 +248,14 @@ Partial Public Class CIDE
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
       If nType <> enumVBAScriptType.enuLists AndAlso _
          ((StrComp("\" & sDir, GetScriptDirectory(nType, ""), CompareMethod.Text) = 0) OrElse _
-          (StrComp(Path.GetDirectoryName(sPath), sVBAPath & GetScriptDirectory(nType, sDir), CompareMethod.Text) = 0) OrElse _
-          (StrComp(Path.GetDirectoryName(sPath), sVBAPath & GetScriptDirectory(nType, sParentDir), CompareMethod.Text) = 0)) Then
+          (StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, sDir)), CompareMethod.Text) = 0) OrElse _
+          (StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, sParentDir)), CompareMethod.Text) = 0)) Then
         Return nType
       End If
     Next
 
     ' Parsed copies in Temp are never typed, so they are not picked up as scripts.
-    If StrComp(Path.GetDirectoryName(sPath), sVBAPath & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & VBA_TEMPDIRECTORY), CompareMethod.Text) = 0 Then
       Return enumVBAScriptType.enuUnknown
     End If
 
@@ -424,7 +424,7 @@ Partial Public Class CIDE
 
       For nIdx = 0 To asaDir.Length - 1
         ' Don't include the cached directory
-        If StrComp(asaDir(nIdx), UserAppPath() & "\VBA\Temp", CompareMethod.Text) = 0 Then
+        If StrComp(Path.GetFullPath(asaDir(nIdx)), Path.GetFullPath(UserAppPath() & "\VBA\Temp"), CompareMethod.Text) = 0 Then
           Continue For
         End If
 
@@ -769,7 +769,7 @@ Partial Public Class CIDE
     sVBAPath = UserAppPath() & VBA_DIRECTORY
 
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
-      If StrComp(sDirectory, sVBAPath & GetScriptDirectory(nType, ""), CompareMethod.Text) = 0 Then
+      If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, "")), CompareMethod.Text) = 0 Then
         Return True
       End If
     Next
@@ -790,19 +790,19 @@ Partial Public Class CIDE
     Dim nType As enumVBAScriptType
 
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
-      If StrComp(sDirectory, sVBAPath & GetScriptDirectory(nType, ""), CompareMethod.Text) = 0 Then
+      If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, "")), CompareMethod.Text) = 0 Then
         Return True
       End If
     Next
 
     ' These are also used
-    If StrComp(sDirectory, sVBAPath & VBA_STRATEGIES, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_STRATEGIES), CompareMethod.Text) = 0 Then
       Return True
     End If
-    If StrComp(sDirectory, sVBAPath & VBA_LISTS, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_LISTS), CompareMethod.Text) = 0 Then
       Return True
     End If
-    If StrComp(sDirectory, sVBAPath & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_TEMPDIRECTORY), CompareMethod.Text) = 0 Then
       Return True
     End If
 

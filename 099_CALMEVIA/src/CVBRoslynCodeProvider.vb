@@ -64,7 +64,8 @@ Public Class CVBRoslynCodeProvider
             For Each tSource As KeyValuePair(Of String, String) In colSources
                 colTrees.Add(VisualBasicSyntaxTree.ParseText(Microsoft.CodeAnalysis.Text.SourceText.From(tSource.Value, System.Text.Encoding.UTF8), oArgs.ParseOptions, tSource.Key))
             Next
-            Dim oCompilation As VisualBasicCompilation = VisualBasicCompilation.Create(sName, colTrees, oArgs.ResolveMetadataReferences(oResolver), oArgs.CompilationOptions.WithAssemblyIdentityComparer(DesktopAssemblyIdentityComparer.Default))
+            Dim colReferences As List(Of MetadataReference) = oArgs.ResolveMetadataReferences(oResolver).ToList()
+            Dim oCompilation As VisualBasicCompilation = VisualBasicCompilation.Create(sName, colTrees, colReferences.Where(Function(r) TypeOf r IsNot UnresolvedMetadataReference), oArgs.CompilationOptions.WithAssemblyIdentityComparer(DesktopAssemblyIdentityComparer.Default))
 
             ' Mono reads portable symbol files only, so that is what /debug writes here
             Dim oDll As New MemoryStream, oPdb As New MemoryStream
@@ -76,12 +77,17 @@ Public Class CVBRoslynCodeProvider
             For Each oDiagnostic As Diagnostic In oEmit.Diagnostics.Where(Function(d) d.Severity >= DiagnosticSeverity.Warning)
                 oResults.Output.Add(oDiagnostic.ToString())
                 Dim tSpan As FileLinePositionSpan = oDiagnostic.Location.GetMappedLineSpan()
-                Dim oError As New CompilerError(tSpan.Path, tSpan.StartLinePosition.Line + 1, tSpan.StartLinePosition.Character + 1, oDiagnostic.Id, oDiagnostic.GetMessage())
+                Dim oError As New CompilerError(If(tSpan.Path, ""), tSpan.StartLinePosition.Line + 1, tSpan.StartLinePosition.Character + 1, oDiagnostic.Id, oDiagnostic.GetMessage())
                 oError.IsWarning = oDiagnostic.Severity = DiagnosticSeverity.Warning
                 oResults.Errors.Add(oError)
             Next
-            oResults.NativeCompilerReturnValue = If(oEmit.Success, 0, 1)
-            If Not oEmit.Success Then Return oResults
+            ' A reference found in none of the folders fails the compile, as vbc's BC2017 does
+            For Each oMissing As UnresolvedMetadataReference In colReferences.OfType(Of UnresolvedMetadataReference)()
+                oResults.Output.Add("vbc : error BC2017: could not find library '" & oMissing.Reference & "'")
+                oResults.Errors.Add(New CompilerError("", 0, 0, "BC2017", "could not find library '" & oMissing.Reference & "'"))
+            Next
+            oResults.NativeCompilerReturnValue = If(oEmit.Success AndAlso oResults.Errors.HasErrors = False, 0, 1)
+            If oResults.NativeCompilerReturnValue <> 0 Then Return oResults
 
             If oParams.GenerateInMemory OrElse String.IsNullOrEmpty(oParams.OutputAssembly) Then
                 oResults.CompiledAssembly = Reflection.Assembly.Load(oDll.ToArray(), oPdb.ToArray())
@@ -107,7 +113,9 @@ Public Class CVBRoslynCodeProvider
         Public Overrides Function ResolveReference(ByVal sReference As String, ByVal sBaseFilePath As String, ByVal oProperties As MetadataReferenceProperties) As ImmutableArray(Of PortableExecutableReference)
             For Each sFolder As String In masFolders
                 Dim sFile As String = Path.Combine(sFolder, sReference)
-                If File.Exists(sFile) Then Return ImmutableArray.Create(MetadataReference.CreateFromFile(sFile, oProperties))
+                ' The file name without regard to letter case, as Windows finds it (System.XML.dll is System.Xml.dll)
+                If Not File.Exists(sFile) AndAlso Directory.Exists(Path.GetDirectoryName(sFile)) Then sFile = Directory.GetFiles(Path.GetDirectoryName(sFile)).FirstOrDefault(Function(s) String.Equals(Path.GetFileName(s), Path.GetFileName(sReference), StringComparison.OrdinalIgnoreCase))
+                If sFile IsNot Nothing AndAlso File.Exists(sFile) Then Return ImmutableArray.Create(MetadataReference.CreateFromFile(sFile, oProperties))
             Next
             Return ImmutableArray(Of PortableExecutableReference).Empty
         End Function
