@@ -265,7 +265,7 @@ Public Enum enuParamType
     PriceUnits = enuParamTypeFloat
     prmBoolean = enuParamTypeBoolean
     prmSystem = enuParamTypePlot
-    ptExchangeIntl = enuParamTypeString
+    ptExchangeIntl = enuParamTypeEnum
     ptInteger = enuParamTypeInteger
     ptList = enuParamTypeString
     ptLookbackPeriods = enuParamTypePeriod
