@@ -325,7 +325,19 @@ Public Module modStart
         ' A class of an assembly beside the start that is named as its namespace (Editor.dll)
         If oType Is Nothing Then oType = Type.GetType(sClass & ", " & sClass.Split("."c)(0))
         Dim oObject As Object
-        If oType Is Nothing Then oObject = CreateObject(sClass) Else oObject = Activator.CreateInstance(oType)
+        If oType Is GetType(CALMEVIA.frmIDE) Then
+            ' The script IDE is opened by its compiler, set up with the scripts (CIDE.ShowIDE; the Pro
+            ' folders as the licence service answers: no), and is hidden, not closed, when closed
+            CALMEVIA.CIDE.GetInstance().ShowIDE(False)
+            oObject = Application.OpenForms.OfType(Of CALMEVIA.frmIDE)().First()
+            AddHandler CType(oObject, Form).VisibleChanged, Sub(oSender, e) If Not CType(oSender, Form).Visible Then Application.ExitThread()
+        ElseIf oType Is Nothing Then
+            oObject = CreateObject(sClass)
+        Else
+            ' A form that takes what it starts from (frmSymbolsInput's symbol) is given none
+            Dim oConstructor As Reflection.ConstructorInfo = oType.GetConstructors().OrderBy(Function(o) o.GetParameters().Length).First()
+            oObject = oConstructor.Invoke(oConstructor.GetParameters().Select(Function(o) If(o.ParameterType.IsValueType, Activator.CreateInstance(o.ParameterType), Nothing)).ToArray())
+        End If
         Dim oForm As Form = TryCast(oObject, Form)
         If oForm Is Nothing Then
             Dim oControl As Control = CType(oObject, Control)

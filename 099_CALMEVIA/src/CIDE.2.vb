@@ -39,6 +39,7 @@ Partial Public Class CIDE
   ''' </summary>
   Private mnNotifyUniqueID As Integer
   Private moListener As CListener
+  Private WithEvents moIDE As frmIDE
   Private mbEnableCancelation As Boolean
   Private mcolNotify As New SortedList(Of Integer, IOTVBAScriptNotify)
   ''' <summary>
@@ -246,10 +247,37 @@ Partial Public Class CIDE
     End If
   End Sub
 
+  ''' <summary>
+  ''' Written for this project (the bodies were in no file): opens the script IDE, made once and
+  ''' hidden when closed, with the scripts' folders (the default ones only with bAuthorizedPro) and
+  ''' its trace output on its Debug tab.
+  ''' </summary>
   Public Sub ShowIDE(ByVal bAuthorizedPro As Boolean) Implements ICIDE.ShowIDE
+    If moIDE Is Nothing Then
+      moIDE = New frmIDE
+      moIDE.InitializeEditorControl()
+      moListener = New CListener(moIDE)
+      Trace.Listeners.Add(moListener)
+    End If
+    moIDE.Initialize(bAuthorizedPro)
+    moIDE.SetFiles(GetScriptFiles(enumVBAScriptType.enuAll), bAuthorizedPro)
+    moIDE.Show()
   End Sub
 
   Public Sub HideIDE() Implements ICIDE.HideIDE
+    If moIDE IsNot Nothing Then moIDE.Hide()
+  End Sub
+
+  ' The IDE's build: the scripts compiled and the errors on its Build tab, one line each, which opens
+  ' the script at its line
+  Private Sub moIDE_Compile(ByVal sender As Object, ByVal nCompileType As enuVBACompileProject, ByVal sProject As String, ByVal bForce As Boolean, ByRef sErrors As String) Handles moIDE.Compile
+    Compile(nCompileType, sProject, False, False, False, bForce, Nothing, sErrors)
+    moIDE.ShowBuildMessage(sErrors, False)
+  End Sub
+
+  ' A script deleted in the IDE, with its parsed copy
+  Private Sub moIDE_Delete(ByVal sFileName As String) Handles moIDE.Delete
+    DeleteScriptWithFullPath(sFileName)
   End Sub
 
   Public Sub InitializeEditorControl()
@@ -346,6 +374,7 @@ Partial Public Class CIDE
   End Sub
 
   Private Sub DisplayRuntimeError(ByVal sStackTrace As String)
+    If moIDE IsNot Nothing Then moIDE.ShowRuntimeMessage(sStackTrace, True)
   End Sub
 #End Region
 

@@ -858,9 +858,9 @@ Public Class frmIDE
                 ' A folder is skipped when it equals a script-type folder, equals the Temp folder,
                 ' or is a parent of a script-type folder. Once bIgnore is True it stays True for
                 ' the rest of the inner loop, so one match is enough. All comparisons ignore case.
-                bIgnore = Not (Not bIgnore AndAlso StrComp(asFolder(i), sBase & CIDE.GetScriptDirectory(nSubType, ""), CompareMethod.Text) <> 0 AndAlso _
-                    StrComp(asFolder(i), sBase & "\Temp", CompareMethod.Text) <> 0) OrElse _
-                    (sBase & CIDE.GetScriptDirectory(nSubType, "")).StartsWith(asFolder(i) & "\")
+                bIgnore = Not (Not bIgnore AndAlso StrComp(Path.GetFullPath(asFolder(i)), Path.GetFullPath(sBase & CIDE.GetScriptDirectory(nSubType, "")), CompareMethod.Text) <> 0 AndAlso _
+                    StrComp(Path.GetFullPath(asFolder(i)), Path.GetFullPath(sBase & "\Temp"), CompareMethod.Text) <> 0) OrElse _
+                    Path.GetFullPath(sBase & CIDE.GetScriptDirectory(nSubType, "")).StartsWith(Path.GetFullPath(asFolder(i)) & Path.DirectorySeparatorChar)
             Next
             If Not bIgnore Then TreeView1.Nodes.Add(Path.GetFileName(asFolder(i)))
         Next
