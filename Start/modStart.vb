@@ -53,6 +53,7 @@ Public Module modStart
     ''' CIni makes where it is missing), as the platform did before it ran anything
     ''' </summary>
     Public Sub OpenProfile(ByVal sAppPath As String)
+        PelviLix.modAppUtils.AppPath = sAppPath.TrimEnd("/"c, "\"c)
         PelviLix.modAppUtils.UserAppPath = sAppPath.TrimEnd("/"c, "\"c)
         Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
         PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals

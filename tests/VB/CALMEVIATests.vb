@@ -1,0 +1,102 @@
+Imports System.IO
+Imports Xunit
+
+' 099_CALMEVIA: the user's scripts, compiled by CIDE (048's parser, Roslyn's compiler) and run as
+' plottables from the start: the scripts that ship in out\VBA, and scripts a test writes into a
+' script project of its own there.
+Public Class CALMEVIATests
+
+    Private Const PROJECT As String = "CALMEVIATests"
+
+    <Fact>
+    Public Sub AScriptIndicatorGivesItsValues()
+        ' MidAverage: the 3-bar average of (High + Low) / 2, here of the closes (High and Low 1 either side)
+        Assert.Equal({"PlotPriceIndicator 1", "2 2024-01-03 11", "3 2024-01-04 13", "4 2024-01-05 16"},
+                     StartTests.RunOn("VBAIndicator.MidAverage", New Single() {10, 11, 12, 16, 20}))
+    End Sub
+
+    <Fact>
+    Public Sub AScriptSystemGivesItsSignals()
+        ' TwoBarTrend: long on a second rising close, short on a second falling close
+        Assert.Equal({"2 2024-01-03 Long", "4 2024-01-05 Short", "5 2024-01-06 Short"},
+                     StartTests.RunOn("VBASystem.TwoBarTrend", New Single() {10, 11, 12, 11, 10, 9, 10}))
+    End Sub
+
+    <Fact>
+    Public Sub AScriptStopGivesItsLevelsAndExits()
+        ' PointStop: 2 points under the close before, out on a low under it (Low is Close - 1)
+        Assert.Equal({"1 2024-01-02 8", "2 2024-01-03 9", "3 2024-01-04 10", "4 2024-01-05 11 exit"},
+                     StartTests.RunOn("VBAStop.PointStop", New Single() {10, 11, 12, 13, 11, 10}, "entry=1"))
+        ' A short one: 2 points over the close before, out on a high over it
+        Assert.Equal({"1 2024-01-02 12", "2 2024-01-03 11", "3 2024-01-04 12 exit"},
+                     StartTests.RunOn("VBAStop.PointStop", New Single() {10, 9, 10, 12}, "entry=1", "short"))
+    End Sub
+
+    <Fact>
+    Public Sub AScriptThatDoesNotCompileEndsTheRunWithItsLineAndError()
+        ' Examples\BadIndicator multiplies by a Factor that it never declares, on its line 4
+        Dim oError As Exception = Assert.Throws(Of ArgumentException)(Function() StartTests.RunOn("VBAIndicator.BadIndicator", New Single() {1, 2, 3}))
+        Assert.Equal("Script: BadIndicator.txt;  Line Num : 4;  Description: 'Factor' is not declared. It may be inaccessible due to its protection level.", oError.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ARecompileRebindsTheScriptAndAFailedOneKeepsTheLastGoodDll()
+        StartTests.FindPlugins()
+        Dim sScript As String = WriteScript("Doubled", "#Indicator" & vbCrLf & "Return Close * 2")
+        Try
+            Assert.Empty(Errors("Doubled.txt"))
+            Dim oIndicator As New CALMEVIA.CVBAIndicator(sScript, False, False)
+            Assert.Equal({2.0F, 4.0F, 6.0F}, Values(oIndicator))
+            ' Changed and compiled again: the same plottable gives the new values
+            WriteScript("Doubled", "#Indicator" & vbCrLf & "Return Close * 3")
+            Assert.Empty(Errors("Doubled.txt"))
+            Assert.Equal({3.0F, 6.0F, 9.0F}, Values(oIndicator))
+            ' A change that does not compile is reported with its line, and the last good DLL stays
+            WriteScript("Doubled", "#Indicator" & vbCrLf & "Return Close * Four")
+            Assert.Equal({"Doubled.txt 2 'Four' is not declared. It may be inaccessible due to its protection level. "}, Errors("Doubled.txt"))
+            Assert.Equal({3.0F, 6.0F, 9.0F}, Values(oIndicator))
+        Finally
+            DeleteProject()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AParseErrorIsReportedWithItsLine()
+        StartTests.FindPlugins()
+        WriteScript("Unclosed", "#Indicator" & vbCrLf & "Dim x As Single" & vbCrLf & "If Close > 1 Then" & vbCrLf & "x = 1" & vbCrLf & "Return x")
+        Try
+            ' 048's parser finds the If without its End If; the script is left out of the compile
+            Assert.Equal({"Unclosed.txt 3 'If' must end with a matching 'End If'. "}, Errors("Unclosed.txt"))
+        Finally
+            DeleteProject()
+        End Try
+    End Sub
+
+    ' Writes a script into this test's script project under the start's VBA folder: its path
+    Private Shared Function WriteScript(ByVal sName As String, ByVal sScript As String) As String
+        Dim sFile As String = Path.Combine(StartTests.AppFolder(), "VBA", PROJECT, sName & ".txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        File.WriteAllText(sFile, sScript)
+        Return sFile
+    End Function
+
+    ' Compiles the global and the script projects as the start does: the errors of one script, as
+    ' CIDE reads them from the compile's log (VBAErrorMsg: file, line, text)
+    Private Shared Function Errors(ByVal sScript As String) As IEnumerable(Of String)
+        Dim sErrors As String = Nothing
+        CALMEVIA.CIDE.GetInstance().Compile(CallaRo.enuVBACompileProject.enuGlobalAndCustom, "", False, False, False, False, Nothing, sErrors)
+        Return CALMEVIA.CIDE.GetFailedFileVBAErrorMsg(sErrors).Where(Function(t) t.sName = sScript).Select(Function(t) t.sName & " " & t.nLine & " " & t.sDescription).ToArray()
+    End Function
+
+    ' The indicator's values on the closes 1, 2, 3
+    Private Shared Function Values(ByVal oIndicator As CallaRo.CIndicatorBase) As Single()
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing
+        Assert.True(oIndicator.GetEntryFilterData(StartTests.LoadBars(New Single() {1, 2, 3}), New GartaRa.CIndicatorLib, afLong, afShort, False))
+        Return afLong
+    End Function
+
+    Private Shared Sub DeleteProject()
+        Directory.Delete(Path.Combine(StartTests.AppFolder(), "VBA", PROJECT), True)
+    End Sub
+
+End Class
