@@ -717,14 +717,14 @@ Imports CallaRo
 					' anInputTypes must be non-null on this path. GetNetworkInfo passes
 					' Nothing and relies on the grid table existing.
 					For nInput = 0 To anInputTypes.Length - 1
-						mabPerf(nInput) = (Not anInputTypes(nInput) = enuInputType.Close) And (Not anInputTypes(nInput) = enuInputType.Open)
+						mabPerf(nInput) = (Not anInputTypes(nInput) = enuAIMeasurementType.enuBinary) And (Not anInputTypes(nInput) = enuAIMeasurementType.enuTrinary)
 					Next nInput
 				End If
 
 			Else
 
 				For nInput = 0 To anInputTypes.Length - 1
-					mabPerf(nInput) = (Not anInputTypes(nInput) = enuInputType.Close) And (Not anInputTypes(nInput) = enuInputType.Open)
+					mabPerf(nInput) = (Not anInputTypes(nInput) = enuAIMeasurementType.enuBinary) And (Not anInputTypes(nInput) = enuAIMeasurementType.enuTrinary)
 				Next nInput
 
 			End If
@@ -1873,10 +1873,10 @@ Imports CallaRo
 		ReDim manBins(mnNumInputs - 1)
 		For nInput = 0 To mnNumInputs - 1
 			Select Case anInputTypes(nInput)
-				Case enuInputType.Close
+				Case enuAIMeasurementType.enuBinary
 					manBins(nInput) = 2
 					mnGridPoints = CType(Math.Max(mnGridPoints, 2), Short)
-				Case enuInputType.Open
+				Case enuAIMeasurementType.enuTrinary
 					manBins(nInput) = 3
 					mnGridPoints = CType(Math.Max(mnGridPoints, 3), Short)
 				Case Else
@@ -2967,7 +2967,7 @@ Imports CallaRo
 			ReDim matVariableStats(nInput).afQuartileDown(nBins - 1)
 
 			With matVariableStats(nInput)
-				mabPerf(nInput) = (Not anInputTypes(nInput) = enuInputType.Close) And (Not anInputTypes(nInput) = enuInputType.Open)
+				mabPerf(nInput) = (Not anInputTypes(nInput) = enuAIMeasurementType.enuBinary) And (Not anInputTypes(nInput) = enuAIMeasurementType.enuTrinary)
 
 				If mabPerf(nInput) Then
 					Dim nCurrentBin As Integer
@@ -3289,7 +3289,7 @@ Imports CallaRo
 					mafGrid(nInput, nRec1) = afDataSort(CType(Math.Min(nRec1 / 100.0# * lSize, lSize - 1), Integer), nInput)
 				Next nRec1
 
-				mabPerf(nInput) = (Not anInputTypes(nInput) = enuInputType.Close) And (Not anInputTypes(nInput) = enuInputType.Open)
+				mabPerf(nInput) = (Not anInputTypes(nInput) = enuAIMeasurementType.enuBinary) And (Not anInputTypes(nInput) = enuAIMeasurementType.enuTrinary)
 			Next nInput
 
 			RaiseEvent Message("Rescaling Data Samples for " & CType(IIf(True, "Long", "Short"), String) & " Network (Target).", " ")
@@ -3619,7 +3619,7 @@ Imports CallaRo
 		Dim n As Integer
 
 		For n = 0 To lEndRec
-			If anSignals(n) = CType(IIf(bLong, enuBuySignal.enuLong, enuBuySignal.enuShort), Short) Then
+			If anSignals(n) = CType(IIf(bLong, enuSignals.enuLong, enuSignals.enuShort), Short) Then
 				For nInput = 0 To mnNumInputs - 1
 					afInputs(nInput) = CType(IIf(bLong, afDataSetLong(nSampleNum, nInput), afDataSetShort(nSampleNum, nInput)), Single)
 				Next nInput
@@ -3748,6 +3748,13 @@ Imports CallaRo
 		enuQuarterly
 		enuYearly
 		enuBiyearly
+		' Other names of the members, as 100's score block writes them
+		Day = enuDaily
+		Week = enuWeekly
+		Month = enuMonthly
+		Quarter = enuQuarterly
+		Year = enuYearly
+		SemiYear = enuBiyearly
 	End Enum
 
 
@@ -3847,6 +3854,10 @@ Imports CallaRo
 		enuBoth
 		enuLong
 		enuShort
+		' Other names of the members, as 100's score block and its forms write them
+		[Long] = enuLong
+		[Short] = enuShort
+		enuTrainLong = enuLong
 	End Enum
 
 	Public Property TrainFor() As enuTrainFor
@@ -4004,6 +4015,13 @@ Imports CallaRo
 		enuSymbol
 		enuDate
 		enuIndividual
+		' Other names of the members, as 100's score block and its forms write them
+		Symbols = enuSymbol
+		SymbolSpecific = enuSymbol
+		Dates = enuDate
+		Dynamic = enuDate
+		Individuals = enuIndividual
+		Cluster = enuIndividual
 	End Enum
 
 	''' <summary>
@@ -4030,6 +4048,21 @@ Imports CallaRo
 		enuHurstExponent
 		enuTickProfit
 		enuPositiveTickProfit
+		' Other names of the members, as 100's score block writes them (CalculateTargetPerRecord)
+		CumNetPl = enuProfit
+		APR = enuAPR
+		CumNetPlPositive = enuDirection
+		SignalToNoiseRatio = enuSignalToNoise
+		Excursion = enuExcursion
+		WildersRisk = enuWildersRisk
+		VBA = enuOmniLanguageFormula
+		Range = enuRange
+		NetRange = enuNetRange
+		RangeSignChanges = enuRangeSignChanges
+		DirectionChanges = enuDirectionChanges
+		HurstExponent = enuHurstExponent
+		Profit = enuTickProfit
+		ProfitPositive = enuPositiveTickProfit
 	End Enum
 
 	Public Property RescaleMethod() As enuRescaleMethod
