@@ -15,7 +15,7 @@ Partial Public Class ctlCurvePlot
 
     Private Const mnXLeft As Integer = 50
     Private Const mnXRight As Integer = 50
-    Private Const mnYTop As Integer = 10
+    Private Const mnYTop As Integer = 20
     Private Const mnYBottom As Integer = 30
     Private Const mnGridY As Integer = 5
     Private Const mnStep As Integer = 4
@@ -98,8 +98,7 @@ Partial Public Class ctlCurvePlot
         If bSecondAxis Then DetermineScale(fMin2, fMax2, mafLong2, mafShort2, Nothing, Nothing)
         XRange(fXMin, fXMax)
 
-        Using oPen As New Pen(Color.Black), oBrush As New SolidBrush(Color.Black), oFont As New Font("Arial", 8), _
-              oFormat As New StringFormat(StringFormatFlags.DirectionVertical)
+        Using oPen As New Pen(Color.Black), oBrush As New SolidBrush(Color.Black), oFont As New Font("Arial", 8)
 
             ' Grid: mnGridY lines from the top to the bottom, and the left and right borders
             For i As Integer = 0 To mnGridY - 1
@@ -119,12 +118,14 @@ Partial Public Class ctlCurvePlot
             Dim oSizeF As SizeF = oGraphics.MeasureString(msXAxisCaption, oFont)
             oGraphics.DrawString(msXAxisCaption, oFont, oBrush, (mnXLeft + nXRight - oSizeF.Width) / 2, Me.Height - oSizeF.Height * 1.2)
 
-            ' Vertical captions: the first at the left, the second at the right
-            oSizeF = oGraphics.MeasureString(msCaption1, oFont)
-            oGraphics.DrawString(msCaption1, oFont, oBrush, 28, (mnYTop + nYBottom - oSizeF.Width) / 2, oFormat)
-            If bSecondAxis Then
+            ' The captions above the plot, each after a sample of its line: the first at the left, the
+            ' second (dashed) at the right
+            oGraphics.DrawLine(New Pen(Color.Black, 2), mnXLeft, 8, mnXLeft + 20, 8)
+            oGraphics.DrawString(msCaption1, oFont, oBrush, mnXLeft + 24, 1)
+            If Not String.IsNullOrEmpty(msCaption2) AndAlso Not mbRange Then
                 oSizeF = oGraphics.MeasureString(msCaption2, oFont)
-                oGraphics.DrawString(msCaption2, oFont, oBrush, Me.Width - 16, (mnYTop + nYBottom - oSizeF.Width) / 2, oFormat)
+                oGraphics.DrawString(msCaption2, oFont, oBrush, nXRight - oSizeF.Width, 1)
+                oGraphics.DrawLine(New Pen(Color.Black) With {.DashStyle = Drawing2D.DashStyle.Dash}, nXRight - oSizeF.Width - 24, 8, nXRight - oSizeF.Width - 4, 8)
             End If
         End Using
 
