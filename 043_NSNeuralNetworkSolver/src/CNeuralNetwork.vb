@@ -3076,7 +3076,7 @@ Imports CallaRo
 						fCurrentMax = Single.NegativeInfinity
 
 						For nRow = 0 To lSize - 1
-							If afDataSet(nInput, nRow) = nBin Then
+							If afDataSet(nRow, nInput) = nBin Then
 								fTarget = afTarget(nRow)
 								fCurrentMin = Math.Min(fCurrentMin, fTarget)
 								fCurrentMax = Math.Max(fCurrentMax, fTarget)
