@@ -129,9 +129,12 @@ Partial Public Class ctlCurvePlot
             End If
         End Using
 
-        ' The second curves are thin and dashed, the first ones drawn over them
-        DrawCurve(oGraphics, Color.Green, 1, True, mafLong2, mnNumLong, If(bSecondAxis, fMin2, fMin), If(bSecondAxis, fMax2, fMax), fXMin, fXMax)
-        DrawCurve(oGraphics, Color.Red, 1, True, mafShort2, mnNumShort, If(bSecondAxis, fMin2, fMin), If(bSecondAxis, fMax2, fMax), fXMin, fXMax)
+        ' The second curves (where they have a caption, or in range mode) are thin and dashed, the first ones
+        ' drawn over them
+        If bSecondAxis OrElse mbRange Then
+            DrawCurve(oGraphics, Color.Green, 1, True, mafLong2, mnNumLong, If(bSecondAxis, fMin2, fMin), If(bSecondAxis, fMax2, fMax), fXMin, fXMax)
+            DrawCurve(oGraphics, Color.Red, 1, True, mafShort2, mnNumShort, If(bSecondAxis, fMin2, fMin), If(bSecondAxis, fMax2, fMax), fXMin, fXMax)
+        End If
         DrawCurve(oGraphics, Color.Green, 2, False, mafLong1, mnNumLong, fMin, fMax, fXMin, fXMax)
         DrawCurve(oGraphics, Color.Red, 2, False, mafShort1, mnNumShort, fMin, fMax, fXMin, fXMax)
 
