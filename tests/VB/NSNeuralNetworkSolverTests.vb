@@ -185,6 +185,15 @@ Public Class NSNeuralNetworkSolverTests
             Next
         Next
         Assert.False(Network(False).LoadNetwork(True, ID, "AAPL", Today, 0, manTypes, False, False))
+
+        ' Deleted as 100's block resets them: resuming drops only the samples, else the networks go too
+        WriteSamples("MSFT", Samples(Function(a, b) a > b))
+        CNeuralNetwork.DeleteNetwork(msPath, ID, True, True)
+        Dim bData As Boolean = True
+        Assert.True(Network(False).LoadNetwork(True, ID, "MSFT", Today, 0, manTypes, bData, False))
+        Assert.False(bData)
+        CNeuralNetwork.DeleteResults(msPath, ID, False)
+        Assert.False(Network(False).LoadNetwork(True, ID, "MSFT", Today, 0, manTypes, False, False))
     End Sub
 
     Private Function UseCounts() As Integer()
