@@ -64,7 +64,7 @@ Public Module modStart
         Dim colFiles As New List(Of String)
         ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
         ' and the pattern libraries, where 089's pattern engine loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll"}
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
