@@ -8,6 +8,13 @@ Public Class CALMEVIATests
 
     Private Const PROJECT As String = "CALMEVIATests"
 
+    ' The start's plug-ins and scripts, and its profile in the app folder (which another test may
+    ' have moved: StartTests runs the start's Main from the test's own folder)
+    Public Sub New()
+        StartTests.FindPlugins()
+        Start.modStart.OpenProfile(StartTests.AppFolder())
+    End Sub
+
     <Fact>
     Public Sub AScriptIndicatorGivesItsValues()
         ' MidAverage: the 3-bar average of (High + Low) / 2, here of the closes (High and Low 1 either side)
@@ -41,7 +48,6 @@ Public Class CALMEVIATests
 
     <Fact>
     Public Sub ARecompileRebindsTheScriptAndAFailedOneKeepsTheLastGoodDll()
-        StartTests.FindPlugins()
         Dim sScript As String = WriteScript("Doubled", "#Indicator" & vbCrLf & "Return Close * 2")
         Try
             Assert.Empty(Errors("Doubled.txt"))
@@ -62,7 +68,6 @@ Public Class CALMEVIATests
 
     <Fact>
     Public Sub AParseErrorIsReportedWithItsLine()
-        StartTests.FindPlugins()
         WriteScript("Unclosed", "#Indicator" & vbCrLf & "Dim x As Single" & vbCrLf & "If Close > 1 Then" & vbCrLf & "x = 1" & vbCrLf & "Return x")
         Try
             ' 048's parser finds the If without its End If; the script is left out of the compile
