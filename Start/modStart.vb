@@ -17,6 +17,8 @@ Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
+    Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
@@ -51,9 +53,13 @@ Public Module modStart
     ''' CIni makes where it is missing), as the platform did before it ran anything
     ''' </summary>
     Public Sub OpenProfile(ByVal sAppPath As String)
+        PelviLix.modAppUtils.AppPath = sAppPath.TrimEnd("/"c, "\"c)
         PelviLix.modAppUtils.UserAppPath = sAppPath.TrimEnd("/"c, "\"c)
         Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
         PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals
+        ' The busy pointer and progress line, as the shell handed them to CBaseLib.InitError
+        Dim oBusy As New PelviLix.CBusy
+        modMain.goMouse = oBusy : modMain.goProcess = oBusy
         PelviLix.modUtilityMain.goProfileIni = New PelviLix.CIni(Path.Combine(sAppPath, "PROFILES", "Start.otp"), "Ini")
         PelviLix.modUtilityMain.goProfile = New PelviLix.CProfile("Start")
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
@@ -64,7 +70,7 @@ Public Module modStart
         Dim colFiles As New List(Of String)
         ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
         ' and the pattern libraries, where 089's pattern engine loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll"}
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -83,7 +89,27 @@ Public Module modStart
                 End Try
             Next
         Next
+        FindScripts(sAppPath)
         InitSDK()
+    End Sub
+
+    ''' <summary>
+    ''' The user's scripts (UserAppPath\VBA), compiled as the platform did at its start (076's
+    ''' VBAIDEManager) and found as 100's modSDK finds them: VBAIndicator.file, VBASystem.file, VBAStop.file
+    ''' </summary>
+    Private Sub FindScripts(ByVal sAppPath As String)
+        If Not Directory.Exists(Path.Combine(sAppPath, "VBA")) Then Exit Sub
+        Try
+            If CALMEVIA.CIDE.GetInstance() Is Nothing Then CALMEVIA.modGlobals.goIDE = New CALMEVIA.CIDE
+            CALMEVIA.CIDE.GetInstance().Compile(enuVBACompileProject.enuGlobalAndCustom, "", False, False, False, False, Nothing, msScriptErrors)
+            For Each nType As enumVBAScriptType In {enumVBAScriptType.enuIndicators, enumVBAScriptType.enuSystems, enumVBAScriptType.enuStops}
+                For Each sFile As String In CALMEVIA.CIDE.GetScriptFiles(nType)
+                    moClasses(CALMEVIA.CIDE.GetVBAProgID(sFile, nType)) = sFile
+                Next
+            Next
+        Catch ex As Exception
+            modOTError.LogException(ex)
+        End Try
     End Sub
 
     ''' <summary>
@@ -140,6 +166,9 @@ Public Module modStart
         ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
         If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBAINDICATORID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAIndicator(sFile, False, False)
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBASYSTEMID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBASystem(sFile)
+        If sProgID.StartsWith(CALMEVIA.CIDE.VBASTOPID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAStop(sFile)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 
@@ -183,6 +212,9 @@ Public Module modStart
         Dim oMgr As New CBarFileDPMgr(Path.GetDirectoryName(Path.GetFullPath(sBarFile)))
         modMain.goIOTDPMgr = oMgr
         Dim oDP As CDP = oMgr.LoadBarFile(sBarFile)
+        If File.Exists(sProgID) Then sProgID = CALMEVIA.CIDE.GetVBAProgID(Path.GetFullPath(sProgID))
+        Dim aoErrors() As CALMEVIA.CIDE.VBAErrorMsg = CALMEVIA.CIDE.GetFailedFileVBAErrorMsg(msScriptErrors).Where(Function(t) moClasses.ContainsKey(sProgID) AndAlso String.Equals(t.sName, Path.GetFileName(moClasses(sProgID)), StringComparison.OrdinalIgnoreCase)).ToArray()
+        If aoErrors.Length > 0 Then Throw New ArgumentException(CALMEVIA.CIDE.ConvertErrorMsgIntoString(aoErrors, True, True, "Script").Trim())
         Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
         If oPlottable Is Nothing Then Throw New ArgumentException("'" & sProgID & "' is not a plottable")
         Dim nEntry As Integer = 0
@@ -305,7 +337,19 @@ Public Module modStart
         ' A class of an assembly beside the start that is named as its namespace (Editor.dll)
         If oType Is Nothing Then oType = Type.GetType(sClass & ", " & sClass.Split("."c)(0))
         Dim oObject As Object
-        If oType Is Nothing Then oObject = CreateObject(sClass) Else oObject = Activator.CreateInstance(oType)
+        If oType Is GetType(CALMEVIA.frmIDE) Then
+            ' The script IDE is opened by its compiler, set up with the scripts (CIDE.ShowIDE; the Pro
+            ' folders as the licence service answers: no), and is hidden, not closed, when closed
+            CALMEVIA.CIDE.GetInstance().ShowIDE(False)
+            oObject = Application.OpenForms.OfType(Of CALMEVIA.frmIDE)().First()
+            AddHandler CType(oObject, Form).VisibleChanged, Sub(oSender, e) If Not CType(oSender, Form).Visible Then Application.ExitThread()
+        ElseIf oType Is Nothing Then
+            oObject = CreateObject(sClass)
+        Else
+            ' A form that takes what it starts from (frmSymbolsInput's symbol) is given none
+            Dim oConstructor As Reflection.ConstructorInfo = oType.GetConstructors().OrderBy(Function(o) o.GetParameters().Length).First()
+            oObject = oConstructor.Invoke(oConstructor.GetParameters().Select(Function(o) If(o.ParameterType.IsValueType, Activator.CreateInstance(o.ParameterType), Nothing)).ToArray())
+        End If
         Dim oForm As Form = TryCast(oObject, Form)
         If oForm Is Nothing Then
             Dim oControl As Control = CType(oObject, Control)

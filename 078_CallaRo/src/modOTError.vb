@@ -34,6 +34,11 @@ Public Module modOTError
         WriteLine("", "Error {0} in {1}: {2}", New Object() {oErr.Number, oErr.Source, oErr.Description})
     End Sub
 
+    ' A line as it stands (a line of a script's source, braces and all)
+    Public Sub WLog(ByVal sText As String)
+        WriteLine("", sText, Nothing)
+    End Sub
+
     Public Sub TraceInfo(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
         WriteLine("Info: ", sFormat, aoArgs)
     End Sub

@@ -248,14 +248,14 @@ Partial Public Class CIDE
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
       If nType <> enumVBAScriptType.enuLists AndAlso _
          ((StrComp("\" & sDir, GetScriptDirectory(nType, ""), CompareMethod.Text) = 0) OrElse _
-          (StrComp(Path.GetDirectoryName(sPath), sVBAPath & GetScriptDirectory(nType, sDir), CompareMethod.Text) = 0) OrElse _
-          (StrComp(Path.GetDirectoryName(sPath), sVBAPath & GetScriptDirectory(nType, sParentDir), CompareMethod.Text) = 0)) Then
+          (StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, sDir)), CompareMethod.Text) = 0) OrElse _
+          (StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, sParentDir)), CompareMethod.Text) = 0)) Then
         Return nType
       End If
     Next
 
     ' Parsed copies in Temp are never typed, so they are not picked up as scripts.
-    If StrComp(Path.GetDirectoryName(sPath), sVBAPath & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(Path.GetDirectoryName(sPath)), Path.GetFullPath(sVBAPath & VBA_TEMPDIRECTORY), CompareMethod.Text) = 0 Then
       Return enumVBAScriptType.enuUnknown
     End If
 
@@ -424,7 +424,7 @@ Partial Public Class CIDE
 
       For nIdx = 0 To asaDir.Length - 1
         ' Don't include the cached directory
-        If StrComp(asaDir(nIdx), UserAppPath() & "\VBA\Temp", CompareMethod.Text) = 0 Then
+        If StrComp(Path.GetFullPath(asaDir(nIdx)), Path.GetFullPath(UserAppPath() & "\VBA\Temp"), CompareMethod.Text) = 0 Then
           Continue For
         End If
 
@@ -769,7 +769,7 @@ Partial Public Class CIDE
     sVBAPath = UserAppPath() & VBA_DIRECTORY
 
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
-      If StrComp(sDirectory, sVBAPath & GetScriptDirectory(nType, ""), CompareMethod.Text) = 0 Then
+      If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, "")), CompareMethod.Text) = 0 Then
         Return True
       End If
     Next
@@ -790,19 +790,19 @@ Partial Public Class CIDE
     Dim nType As enumVBAScriptType
 
     For nType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuNamedFormulaSignalRanking
-      If StrComp(sDirectory, sVBAPath & GetScriptDirectory(nType, ""), CompareMethod.Text) = 0 Then
+      If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & GetScriptDirectory(nType, "")), CompareMethod.Text) = 0 Then
         Return True
       End If
     Next
 
     ' These are also used
-    If StrComp(sDirectory, sVBAPath & VBA_STRATEGIES, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_STRATEGIES), CompareMethod.Text) = 0 Then
       Return True
     End If
-    If StrComp(sDirectory, sVBAPath & VBA_LISTS, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_LISTS), CompareMethod.Text) = 0 Then
       Return True
     End If
-    If StrComp(sDirectory, sVBAPath & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+    If StrComp(Path.GetFullPath(sDirectory), Path.GetFullPath(sVBAPath & VBA_TEMPDIRECTORY), CompareMethod.Text) = 0 Then
       Return True
     End If
 
@@ -1037,7 +1037,7 @@ Partial Public Class CIDE
     Catch e As Exception
       Log("CParser.Parse (" & sName & "): " & e.Message)
       Log("=== Script parsed:" & vbNewLine & sScript & vbNewLine & "=== end script")
-      LogError(New ApplicationException("Parsing errors: " & sName, e), Err.Number, Err.Description, True, True)
+      LogError(New ApplicationException("Parsing errors: " & sName, e), Err.Number, Err.Description, True)
       sError += modLocalize.TL("Internal compiler error: " & e.Message) & vbNewLine
       Return False
     End Try
@@ -1572,7 +1572,7 @@ Partial Public Class CIDE
   ''' <param name="bCompile">indicates whether to compile the Internal Indicator</param>
   ''' <param name="sErrors">contain the error list for failed compile</param>
   ''' <returns>return true if the internal indicator is successfully built and compiled</returns>
-  Public Overloads Function BuildInternalIndicator(ByVal sIndicatorName As String, ByVal sIndicatorFormula As String, ByVal bCompile As Boolean, ByRef sErrors As String) As Boolean
+  Public Overloads Function BuildInternalIndicator(ByVal sIndicatorName As String, ByVal sIndicatorFormula As String, ByVal bCompile As Boolean, ByRef sErrors As String) As Boolean Implements ICIDE.BuildInternalIndicator
     ' Uses the same template as quick indicators. The generated text is the key of
     ' mcolInternalIndicators.
     Dim sIndicatorScript As String
