@@ -1,6 +1,8 @@
 // Stand-in for the Jet OLE DB provider behind System.Data.OleDb, written for this project: a reader
 // over the rows SQLite returns, each value made into the .NET type of its Jet column type (as the DAO
-// stand-in reads it: Yes/No as Boolean, dates as Date, Long as Int32 ...).
+// stand-in reads it: Yes/No as Boolean, dates as Date, Long as Int32 ...). The rows are read when
+// the reader opens and SQLite's statement is closed then, so that, as under Jet, a connection may
+// write to the file while another one still reads it.
 using System.Collections;
 using System.Data.Common;
 using Mono.Data.Sqlite;
@@ -9,16 +11,19 @@ namespace System.Data.OleDb
 {
     public sealed class OleDbDataReader : DbDataReader
     {
-        readonly SqliteDataReader r;
+        readonly Collections.Generic.List<object[]> rows = new Collections.Generic.List<object[]>();
+        readonly string[] names;
+        readonly DataTable schema;
+        readonly int recordsAffected;
+        int row = -1;
         readonly OleDbConnection connection;
         readonly CommandBehavior behavior;
         readonly dao.DataTypeEnum?[] types;
         readonly bool[] counters;
         bool closed;
 
-        internal OleDbDataReader(SqliteDataReader reader, OleDbConnection connection, CommandBehavior behavior)
+        internal OleDbDataReader(SqliteDataReader r, OleDbConnection connection, CommandBehavior behavior)
         {
-            r = reader;
             this.connection = connection;
             this.behavior = behavior;
             types = new dao.DataTypeEnum?[r.FieldCount];
@@ -30,22 +35,32 @@ namespace System.Data.OleDb
                 types[i] = dao.Jet.TypeFromDecl(decl, out size);
                 counters[i] = Text.RegularExpressions.Regex.IsMatch(decl, @"^\s*(COUNTER|AUTOINCREMENT|IDENTITY)\b", Text.RegularExpressions.RegexOptions.IgnoreCase);
             }
+            names = new string[types.Length];
+            for (int i = 0; i < names.Length; i++) names[i] = r.GetName(i);
+            schema = r.GetSchemaTable();
+            while ((behavior & CommandBehavior.SchemaOnly) == 0 && r.Read())
+            {
+                var values = new object[types.Length];
+                for (int i = 0; i < values.Length; i++) values[i] = dao.Jet.ReadRaw(r, i);
+                rows.Add(values);
+            }
+            recordsAffected = r.RecordsAffected;
+            r.Close();
         }
 
         public override int FieldCount { get { return types.Length; } }
         public override int Depth { get { return 0; } }
-        public override bool HasRows { get { return (behavior & CommandBehavior.SchemaOnly) == 0 && r.HasRows; } }
+        public override bool HasRows { get { return rows.Count > 0; } }
         public override bool IsClosed { get { return closed; } }
-        public override int RecordsAffected { get { return r.RecordsAffected; } }
+        public override int RecordsAffected { get { return recordsAffected; } }
 
-        public override bool Read() { return (behavior & CommandBehavior.SchemaOnly) == 0 && r.Read(); }
-        public override bool NextResult() { return r.NextResult(); }
+        public override bool Read() { return !closed && ++row < rows.Count; }
+        public override bool NextResult() { return false; }
 
         public override void Close()
         {
             if (closed) return;
             closed = true;
-            r.Close();
             if ((behavior & CommandBehavior.CloseConnection) != 0) connection.Close();
         }
 
@@ -55,12 +70,12 @@ namespace System.Data.OleDb
             base.Dispose(disposing);
         }
 
-        public override string GetName(int i) { return r.GetName(i); }
+        public override string GetName(int i) { return names[i]; }
 
         public override int GetOrdinal(string name)
         {
-            for (int i = 0; i < types.Length; i++) if (r.GetName(i) == name) return i;
-            for (int i = 0; i < types.Length; i++) if (string.Equals(r.GetName(i), name, StringComparison.OrdinalIgnoreCase)) return i;
+            for (int i = 0; i < types.Length; i++) if (names[i] == name) return i;
+            for (int i = 0; i < types.Length; i++) if (string.Equals(names[i], name, StringComparison.OrdinalIgnoreCase)) return i;
             throw new IndexOutOfRangeException(name);
         }
 
@@ -71,7 +86,8 @@ namespace System.Data.OleDb
 
         public override object GetValue(int i)
         {
-            object v = dao.Jet.ReadRaw(r, i);
+            if (row < 0 || row >= rows.Count) throw new InvalidOperationException("No current row");
+            object v = rows[row][i];
             try { return types[i].HasValue ? dao.Jet.Coerce(types[i].Value, v) : dao.Jet.Infer(v); }
             catch (Runtime.InteropServices.COMException e) { throw new InvalidCastException(e.Message, e); }
         }
@@ -123,7 +139,7 @@ namespace System.Data.OleDb
         // SQLite's description of the columns, with the types, sizes and counters of Jet.
         public override DataTable GetSchemaTable()
         {
-            var s = r.GetSchemaTable();
+            var s = schema;
             for (int i = 0; i < s.Rows.Count && i < types.Length; i++)
             {
                 var row = s.Rows[i];
