@@ -233,6 +233,8 @@ Partial Public Class CPeriod
         enuShortTL
         enuXShort
         enuXShortTL
+        ' Another name of a member, as 065's matrix writes it (the timeframe in its training description)
+        enuLong = enuRegular
     End Enum
 
     ''' <summary>
