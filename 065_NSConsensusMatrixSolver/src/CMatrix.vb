@@ -20,6 +20,9 @@ Imports EvmeRen
 		enuBoth = 0
 		enuLong = 1
 		enuShort = 2
+		' Other names of the members, as 100's consensus block writes them
+		enuTrainForLongOnly = enuLong
+		enuTrainForShortOnly = enuShort
 	End Enum
 
 	Public Enum enuTargetType
@@ -30,6 +33,19 @@ Imports EvmeRen
 		enuExcursion = 4
 		enuWildersRisk = 5
 		enuOmniLanguageFormula = 6
+		' Other names of the members, as 100's consensus block (CalculateTargetPerRecord) and its probe form write them
+		enuProfitPct = enuProfit
+		enuProfitGreaterThanZero = enuDirection
+		enuSignalToNoiseRatio = enuSignalToNoise
+		enuWildersRiskToRewardect = enuWildersRisk
+		enuTargetVBA = enuOmniLanguageFormula
+		ProfitPerTrade = enuProfit
+		APR = enuAPR
+		Direction = enuDirection
+		SignalToNoise = enuSignalToNoise
+		Excursion = enuExcursion
+		Wilders = enuWildersRisk
+		OmniLanguage = enuOmniLanguageFormula
 	End Enum
 
 	''' <summary>
@@ -1184,7 +1200,7 @@ Imports EvmeRen
 		Return bLongNet Or bShortNet
 	End Function
 
-	Public Function CheckDataExistance(ByVal oConn As CADOConnection, ByVal sUniqueID As String, ByRef bLongNet As Boolean, ByRef bShortNet As Boolean) As Boolean
+	Public Function CheckDataExistance(ByVal oConn As CADOConnection, ByVal sUniqueID As String, Optional ByRef bLongNet As Boolean = False, Optional ByRef bShortNet As Boolean = False) As Boolean
 		bLongNet = oConn.TableExists(sUniqueID & LONG_DATA_TABLE)
 		bShortNet = oConn.TableExists(sUniqueID & SHORT_DATA_TABLE)
 
