@@ -155,6 +155,8 @@ Public Module modDBUtils
 				Log("DBCompact (I): The file " & sPath & " should not exist after renaming it to .OLD")
 				System.IO.File.Delete(sPath)
 			End If
+			' Mono's MoveTo goes by what the FileInfo read when it was made, before the compacted file was there
+			oFoNew.Refresh()
 			oFoNew.MoveTo((sPath))
 			nLabel = 5
 
