@@ -201,7 +201,7 @@ Public Class frmMatrixRun
                         bMining = Not moMatrix.LoadMatrixStatistics(True, sUniqueID, sSymbol)
                         If bMining Then
                             moMatrix_Message("Data Mining for Long Matrix.", " ")
-                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, abLongDataSet, nLongCases, anLongInputTypes, sUniqueID, True, sSymbol)
+                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, argabDataSet3, nLongCases, anLongInputTypes, sUniqueID, True, sSymbol)
                         End If
                         moMatrix_Message("Training for Long Matrix.", " ")
                         RunMatrix(sUniqueID, argafDataSet3, argabDataSet3, argafTarget3, mafCertaintyLong, True, sSymbol, bCheckConvergence, anLongInputTypes, bMining)
@@ -239,7 +239,7 @@ Public Class frmMatrixRun
                         bMining = Not moMatrix.LoadMatrixStatistics(False, sUniqueID, sSymbol)
                         If bMining Then
                             moMatrix_Message("Data Mining for Short Matrix.", " ")
-                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, abShortDataSet, nShortCases, anShortInputTypes, sUniqueID, False, sSymbol)
+                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, argabDataSet3, nShortCases, anShortInputTypes, sUniqueID, False, sSymbol)
                         End If
                         moMatrix_Message("Training Short Matrix.", " ")
                         RunMatrix(sUniqueID, argafDataSet3, argabDataSet3, argafTarget3, mafCertaintyShort, False, sSymbol, bCheckConvergence, anShortInputTypes, bMining)
