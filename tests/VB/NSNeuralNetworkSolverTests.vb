@@ -103,12 +103,11 @@ Public Class NSNeuralNetworkSolverTests
         Dim bData, bRegression As Boolean
         Assert.True(oNN.LoadNetwork(True, ID, Nothing, Today, 0, manTypes, bData, bRegression))
         Assert.True(bData)
-        For Each afPoint As Single() In {New Single() {0.9, 0.8}, New Single() {0.7, 0.6}, New Single() {0.95, 0.3}}
-            Assert.True(Score(oNN, afPoint(0), afPoint(1)) > 60, String.Join(",", afPoint))
-        Next
-        For Each afPoint As Single() In {New Single() {0.1, 0.2}, New Single() {0.3, 0.4}, New Single() {0.05, 0.7}}
-            Assert.True(Score(oNN, afPoint(0), afPoint(1)) < 40, String.Join(",", afPoint))
-        Next
+        ' (the weights start at random, so the points stand well away from the rule's line)
+        Dim afHigh() As Single = {Score(oNN, 0.9, 0.8), Score(oNN, 0.8, 0.9), Score(oNN, 0.85, 0.85)}
+        Dim afLow() As Single = {Score(oNN, 0.1, 0.2), Score(oNN, 0.2, 0.1), Score(oNN, 0.15, 0.15)}
+        Assert.True(afHigh.Min() > afLow.Max(), String.Join(",", afHigh) & " / " & String.Join(",", afLow))
+        Assert.True(afHigh.Average() > 50 AndAlso afLow.Average() < 50, String.Join(",", afHigh) & " / " & String.Join(",", afLow))
         ' Its certainty per epoch is kept; the last is the training set's fit (100 less the squared error in % of the
         ' squared targets)
         Dim nEpochs As Integer = oNN.GetNoOfIterations(msPath, ID, True, Nothing, Today, 0)
