@@ -233,6 +233,8 @@ Partial Public Class CPeriod
         enuShortTL
         enuXShort
         enuXShortTL
+        ' The long (full) description under the name 026 gives it
+        CPD_LONG = enuRegular
     End Enum
 
     ''' <summary>

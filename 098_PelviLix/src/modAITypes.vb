@@ -215,6 +215,14 @@ Public Class modAITypes
         enuBoth = 0
         enuLong = 1
         enuShort = 2
+        ' Other names 026 gives the same sides
+        eLongShort = enuBoth
+        eLong = enuLong
+        eShort = enuShort
+        TypeSignalLongOnly = enuLong
+        TypeSignalShortOnly = enuShort
+        AI_LONG_SIGNAL = enuLong
+        AI_SHORT_SIGNAL = enuShort
     End Enum
 
     ''' <summary>
@@ -229,6 +237,15 @@ Public Class modAITypes
         enuSymbol = 5
         enuGroup = 6
         enuFilter = 7
+        ' Other names 026 gives the types above: a measurement is a continuous value, a trade
+        ' filter the filter type
+        eMeasurement = enuContinuous
+        eTradeFilter = enuFilter
+        ' Input types of their own that 026 names (its server uploads and input tracking)
+        eSignalNoCurrent = 8
+        ePTR = 9
+        enuCandlestickPattern = 10
+        enuTALibPattern = 11
     End Enum
 
 
