@@ -13,6 +13,9 @@ Public Class CChromosome
 
     Public StartDate As Date
     Public EndDate As Date
+    '- the period a rule is scored over after training (SaveInputStatsToServer)
+    Public PostAnalysisSP As Date
+    Public PostAnalysisEP As Date
 
     Public Fitness As Double '- Fitness value 
     Public Hits As Integer '- # of patterns identified

@@ -13,6 +13,8 @@ Public Class CGAServer
         enuDirty = 1
         enuClean = 2
         enuHans = 3
+        ' The table LoadInternalSettings names as the default for saving and downloading
+        enuAGATS = 4
     End Enum
 
     Friend Delegate Sub DelegateDisplayStatus(ByVal sStatus As String)

@@ -290,6 +290,8 @@ Partial Public Class CGeneticAlgorithm
         enuContinuous
         enuSymbol
         enuGroup
+        ' The continuous (floating-point) type under the name LoadGrid gives it
+        GT_FLOAT = enuContinuous
     End Enum
 
     Public Enum enuDynamicStepType
@@ -311,27 +313,18 @@ Partial Public Class CGeneticAlgorithm
         enuRegular
         enuHitsHR
         enuHitsHRRatchet
+        ' The default that LoadInternalSettings names for ARM6.ini's TuningMethod; DoTuning has no
+        ' case for it, so it tunes nothing
+        enuWeighted
     End Enum
 #End Region
 
-#Region " Private Variablaes "
-    Private mnNumGenes As Short
-#If Not TS_RUNTIME Then
-    Private msPath As String
-    Private msName As String
-#End If
-#End Region '" Private Variablaes "
-
 #Region " Public Constants "
     ''' <summary>
-    ''' These are suffixes appended to msName. Backup copies add "_Copy" after the suffix, and
-    ''' rules tables after the first also insert their number before "_Copy".
+    ''' The table suffixes (GENES_TABLE, LONG/SHORT_RULES_TABLE, LONG/SHORT_GRID_TABLE) are appended
+    ''' to msName. Backup copies add "_Copy" after the suffix, and rules tables after the first
+    ''' also insert their number before "_Copy".
     ''' </summary>
-    Public Const GENES_TABLE As String = "_GAGenes"
-    Public Const LONG_RULES_TABLE As String = "_Rules-L"
-    Public Const SHORT_RULES_TABLE As String = "_Rules-S"
-    Public Const LONG_GRID_TABLE As String = "_Grid-L"
-    Public Const SHORT_GRID_TABLE As String = "_Grid-S"
 #End Region
 
 #Region " Backup Tables "

@@ -20,7 +20,7 @@ Partial Public Class CGeneticAlgorithm
     ''' Reports whether long and short rule tables exist, plus rule counts and summed hits. The
     ''' count outputs stay unchanged when LoadRules returns False.
     ''' </summary>
-    Public Sub CheckKBs(ByVal colGenes As Collection, _
+    Public Overloads Sub CheckKBs(ByVal colGenes As Collection, _
                         ByVal tFilter As TypeGALookup, _
                         ByVal dDate As Date, _
                         ByVal sDisabledLong As String, _

@@ -1,0 +1,493 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Data.OleDb
+Imports CallaRo
+Imports PelviLix
+Imports PelviLix.modAITypes
+Imports PelviLix.modDBUtils
+
+' Written for this project: the members of CGeneticAlgorithm that its other files, frmGARun and
+' 100's GA Signals block call and that are in no file. The knowledge-base tables have the columns
+' that ValidateGATables, 100's ValidateTables and the readers of each table expect; a rule is
+' judged by the constraints CalculateMinRequirementsScore scores; a continuous gene is binned by
+' the grid bounds that LoadGrid, GetRuleDataSamples and the server upload read.
+Partial Public Class CGeneticAlgorithm
+    Implements System.Runtime.Serialization.ISerializable
+
+    'Tuning averages of the population (AvgPopulation*) and the iteration tuning last lowered at
+    Private mfAvgPopulationAPR As Single
+    Private mfAvgPopulationEC As Single
+    Private mfAvgPopulationHR As Single
+    Private mfAvgPopulationHits As Single
+    Private mfAvgPopulationPPT As Single
+    Private mfAvgPopulationUniqueness As Single
+    Private mnLastTuningIteration As Integer
+
+#Region "Knowledge-base tables"
+
+    Private Function OpenKB() As CADOConnection
+        Dim oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
+        oConn.Open()
+        Return oConn
+    End Function
+
+    ''' <summary>
+    ''' Drops the table when it exists and creates it with the given columns (the Date column only
+    ''' for a dynamic GA, and the primary key only for a static one, as ValidateGATables checks).
+    ''' </summary>
+    Private Sub CreateTable(ByVal sTable As String, ByVal sKey As String, ByVal sDynamicColumns As String, ByVal sColumns As String)
+        DeleteTable(sTable)
+        Using oConn As CADOConnection = OpenKB()
+            oConn.ExecuteNonQuery("CREATE TABLE [" & SQLFixup(sTable) & "] ([" & sKey & "] INT NOT NULL, " &
+                                  If(mbDynamic, sDynamicColumns, "") & sColumns &
+                                  If(mbDynamic, ")", ", PRIMARY KEY ([" & sKey & "]))"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The genes table (bStatistics True: the inputs with their per-side statistics, 38 columns)
+    ''' or the data-filters table (False: the 9 columns of a filter input).
+    ''' </summary>
+    Public Shared Sub CreateGAGenesTable(ByVal oConn As CADOConnection, ByVal sName As String, ByVal sTable As String, ByVal bStatistics As Boolean)
+        Dim sSQL As String = "CREATE TABLE [" & SQLFixup(sName & sTable) & "] ([Number] INT NOT NULL, [Measurement] TEXT(255) NOT NULL, [Symbol] TEXT(255) NOT NULL, " &
+            "[Timeframe] INT NOT NULL, [Dynamic] BIT NOT NULL, [Tolerance] INT NOT NULL, [Signal] INT NOT NULL, [Req] BIT NOT NULL, "
+        If bStatistics Then
+            sSQL &= "[PreserveGeneLong] BIT NOT NULL, [PreserveGeneShort] BIT NOT NULL, [FrequencyDomain] BIT NOT NULL, [FDFormula] TEXT(255) NOT NULL, " &
+                "[FDParent] INT NOT NULL, [Type] INT NOT NULL, [DisabledLong] BIT NOT NULL, [DisabledShort] BIT NOT NULL, " &
+                "[IterationsLong] INT NOT NULL, [IterationsShort] INT NOT NULL, [UsedLong] INT NOT NULL, [UsedShort] INT NOT NULL, " &
+                "[RemovedLong] INT NOT NULL, [RemovedShort] INT NOT NULL"
+            For Each sStat As String In New String() {"DeltaFitness", "StDev", "DeltaPPT", "StdevPPT", "DeltaHR", "StdevHR", "DeltaEC", "StdevEC"}
+                sSQL &= ", [" & sStat & "Long] DOUBLE NOT NULL, [" & sStat & "Short] DOUBLE NOT NULL"
+            Next
+        Else
+            sSQL &= "[Type] INT NOT NULL"
+        End If
+        oConn.ExecuteNonQuery(sSQL & ", PRIMARY KEY ([Number]))")
+    End Sub
+
+    ''' <summary>
+    ''' Rules tables: the statistics and up to MAX_GENES_PER_TABLE gene bins of a rule; the genes
+    ''' after those go to tables numbered 2, 3 ... (ID and, in a dynamic GA, Date join them). An
+    ''' existing table is left as it is unless bDeleteExisting.
+    ''' </summary>
+    Public Sub CreateRulesTable(ByVal bLong As Boolean, ByVal nGenes As Integer, ByVal bDeleteExisting As Boolean)
+        Dim sTable As String = msName & If(bLong, LONG_RULES_TABLE, SHORT_RULES_TABLE)
+        Dim sGenes As String = ""
+        Dim nTable As Integer
+
+        If CheckTable(sTable) AndAlso Not bDeleteExisting Then Exit Sub
+        DeleteRulesTable(bLong, False, True)
+        For nTable = 1 To Math.Max(1, (nGenes + MAX_GENES_PER_TABLE - 1) \ MAX_GENES_PER_TABLE)
+            sGenes = ""
+            For nGene As Integer = (nTable - 1) * MAX_GENES_PER_TABLE + 1 To Math.Min(nGenes, nTable * MAX_GENES_PER_TABLE)
+                sGenes &= ", [Gene" & nGene & "] INT NOT NULL"
+            Next
+            If nTable = 1 Then
+                CreateTable(sTable, "ID", "[Date] DATETIME NOT NULL, [StartDate] DATETIME NOT NULL, ",
+                            "[Fitness] DOUBLE NOT NULL, [Hits] INT NOT NULL, [StDeviation] DOUBLE NOT NULL, [Profit] DOUBLE NOT NULL, [APR] DOUBLE NOT NULL, " &
+                            "[SNR] DOUBLE NOT NULL, [WildersRisk] DOUBLE NOT NULL, [HitRate] DOUBLE NOT NULL, [AvgBarsInTrade] DOUBLE NOT NULL, " &
+                            "[Excursion] DOUBLE NOT NULL, [NumActiveGenes] INT NOT NULL, [Uniqueness] DOUBLE NOT NULL" & sGenes)
+            Else
+                CreateTable(sTable & nTable, "ID", "[Date] DATETIME NOT NULL, ", sGenes.Substring(2))
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Drops a side's rules table (its backup copy when bCopy), with the numbered tables after it
+    ''' when bExtraTables.
+    ''' </summary>
+    Public Sub DeleteRulesTable(ByVal bLong As Boolean, ByVal bCopy As Boolean, ByVal bExtraTables As Boolean)
+        Dim nTable As Integer = 1
+        Dim sTable As String = msName & If(bLong, LONG_RULES_TABLE, SHORT_RULES_TABLE)
+
+        Do While DeleteTable(sTable & If(nTable > 1, nTable.ToString, "") & If(bCopy, "_Copy", "")) AndAlso bExtraTables
+            nTable += 1
+        Loop
+        If nTable = 1 AndAlso bExtraTables Then
+            ' With no base table, numbered tables left over are dropped as well.
+            nTable = 2
+            Do While DeleteTable(sTable & nTable & If(bCopy, "_Copy", ""))
+                nTable += 1
+            Loop
+        End If
+    End Sub
+
+    Public Sub CreateInfoTable(ByVal bLong As Boolean)
+        CreateTable(msName & If(bLong, LONG_INFO_TABLE, SHORT_INFO_TABLE), "Iteration", "[Date] DATETIME NOT NULL, ",
+                    "[AvgFitness] DOUBLE NOT NULL, [RulesFound] INT NOT NULL")
+    End Sub
+
+    Public Sub DeleteInfoTable(ByVal bLong As Boolean)
+        DeleteTable(msName & If(bLong, LONG_INFO_TABLE, SHORT_INFO_TABLE))
+    End Sub
+
+    Public Sub CreateGridTable(ByVal bLong As Boolean)
+        Dim sBounds As String = ""
+        For nBound As Integer = 0 To mnDiscretization - 2
+            sBounds &= ", [Bound" & nBound & "] DOUBLE NOT NULL"
+        Next
+        CreateTable(msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE), "ID", "[Date] DATETIME NOT NULL, ", "[Type] INT NOT NULL" & sBounds)
+    End Sub
+
+    Public Sub DeleteGridTable(ByVal bLong As Boolean)
+        DeleteTable(msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE))
+    End Sub
+
+    Public Function CheckGridTable(ByVal bLong As Boolean) As Boolean
+        Return CheckTable(msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE))
+    End Function
+
+    Private Function CheckTable(ByVal sTable As String) As Boolean
+        Using oConn As CADOConnection = OpenKB()
+            Return oConn.TableExists(sTable)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The columns in the order SaveStats inserts its values.
+    ''' </summary>
+    Public Sub CreateStatsTable(ByVal bLong As Boolean)
+        CreateTable(msName & If(bLong, LONG_STATS_TABLE, SHORT_STATS_TABLE), "Gene", "[Date] DATETIME NOT NULL, ",
+                    "[NumRules] INT NOT NULL, [Hits] DOUBLE NOT NULL, [Fitness] DOUBLE NOT NULL, [StDeviation] DOUBLE NOT NULL, [PPT] DOUBLE NOT NULL, " &
+                    "[HitRate] DOUBLE NOT NULL, [APR] DOUBLE NOT NULL, [SNR] DOUBLE NOT NULL, [WildersRisk] DOUBLE NOT NULL, [Excursion] DOUBLE NOT NULL, " &
+                    "[BarsInTrade] DOUBLE NOT NULL, [Uniqueness] DOUBLE NOT NULL, [Usage] DOUBLE NOT NULL")
+    End Sub
+
+    Public Sub DeleteStatsTable(ByVal bLong As Boolean)
+        DeleteTable(msName & If(bLong, LONG_STATS_TABLE, SHORT_STATS_TABLE))
+    End Sub
+
+    ''' <summary>
+    ''' One row a gene, in a dynamic GA one a gene and date (so no key there).
+    ''' </summary>
+    Public Sub CreateDisabledGenesTable(ByVal bLong As Boolean)
+        CreateTable(msName & If(bLong, LONG_DISABLEDGENES_TABLE, SHORT_DISABLEDGENES_TABLE), "Gene", "[Date] DATETIME NOT NULL, ", "[Disabled] BIT NOT NULL")
+    End Sub
+
+    Public Sub CreateSymbolsTable()
+        DeleteTable(msName & SYMBOLS_TABLE)
+        Using oConn As CADOConnection = OpenKB()
+            oConn.ExecuteNonQuery("CREATE TABLE [" & SQLFixup(msName & SYMBOLS_TABLE) & "] ([ID] INT NOT NULL, [Symbol] TEXT(255) NOT NULL, PRIMARY KEY ([ID]))")
+        End Using
+    End Sub
+
+    Public Sub CreateGroupsTable()
+        DeleteTable(msName & GROUPS_TABLE)
+        Using oConn As CADOConnection = OpenKB()
+            oConn.ExecuteNonQuery("CREATE TABLE [" & SQLFixup(msName & GROUPS_TABLE) & "] ([ID] INT NOT NULL, [Group] TEXT(255) NOT NULL, PRIMARY KEY ([ID]))")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The genes of one side (Signal 0 and 1 for longs, 0 and 2 for shorts; all with both flags).
+    ''' </summary>
+    Public Function GetNumGenes(ByVal oConn As CADOConnection, ByVal bLong As Boolean, ByVal bShort As Boolean) As Integer
+        Dim sSQL As String = "SELECT COUNT(*) FROM [" & SQLFixup(msName & GENES_TABLE) & "]"
+
+        If Not oConn.TableExists(msName & GENES_TABLE) Then Return 0
+        If Not (bLong AndAlso bShort) Then sSQL &= " WHERE [Signal] = 0 OR [Signal] = " & If(bLong, "1", "2")
+        Return CInt(oConn.ExecuteScalar(sSQL))
+    End Function
+
+    Public Function GetNumGenes(ByVal bLong As Boolean, ByVal bShort As Boolean) As Integer
+        Using oConn As CADOConnection = OpenKB()
+            Return GetNumGenes(oConn, bLong, bShort)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Maps each gene's Number to its 1-based place among the genes of the side (its rules column
+    ''' GeneN), in the order of the genes table.
+    ''' </summary>
+    Public Function GetGeneMapping(ByVal oConn As CADOConnection, ByVal bLong As Boolean) As SortedList(Of Integer, Integer)
+        Dim colMapping As New SortedList(Of Integer, Integer)
+        Dim sTable As String = msName & GENES_TABLE
+
+        If oConn.TableExists(sTable) Then
+            Using dt As DataTable = oConn.GetDataTable("SELECT [Number] FROM [" & SQLFixup(sTable) & "] WHERE [Signal] = 0 OR [Signal] = " & If(bLong, "1", "2") & " ORDER BY [Number]", sTable)
+                For Each dr As DataRow In dt.Rows
+                    colMapping.Add(CInt(dr("Number")), colMapping.Count + 1)
+                Next
+            End Using
+        End If
+        Return colMapping
+    End Function
+
+#End Region
+
+#Region "Rules"
+
+    ''' <summary>
+    ''' Writes rules to a side's rules tables with IDs after nRulesFound (and after the highest ID
+    ''' of the date). bReplace first removes the rules of dEndDate (in a static GA, all rules).
+    ''' </summary>
+    Public Sub SaveRules(ByVal bLong As Boolean, ByVal atRules() As CChromosome, ByVal nRulesFound As Integer, ByVal nGenes As Integer,
+                         ByVal dEndDate As Date, ByVal dStartDate As Date, ByVal bReplace As Boolean)
+        Dim sTable As String = msName & If(bLong, LONG_RULES_TABLE, SHORT_RULES_TABLE)
+        Dim sWhere As String = AddWhereStatement(Nothing, dEndDate, False, bLong)
+        Dim nTables As Integer = Math.Max(1, (nGenes + MAX_GENES_PER_TABLE - 1) \ MAX_GENES_PER_TABLE)
+        Dim nID As Integer
+        Dim oValue As Object
+
+        If Not CheckTable(sTable) Then CreateRulesTable(bLong, nGenes, False)
+        Using oConn As CADOConnection = OpenKB()
+            If bReplace Then
+                For nTable As Integer = 1 To nTables
+                    oConn.ExecuteNonQuery("DELETE FROM [" & SQLFixup(sTable & If(nTable > 1, nTable.ToString, "")) & "]" & sWhere)
+                Next
+            End If
+            oValue = oConn.ExecuteScalar("SELECT MAX([ID]) FROM [" & SQLFixup(sTable) & "]" & sWhere)
+            nID = Math.Max(nRulesFound, If(IsDBNull(oValue) OrElse oValue Is Nothing, 0, CInt(oValue)))
+
+            Using oTrans As OleDbTransaction = oConn.Connection.BeginTransaction()
+                For Each oRule As CChromosome In atRules
+                    nID += 1
+                    oRule.RuleNumber = nID
+                    For nTable As Integer = 1 To nTables
+                        Dim aoValues As New List(Of Object) From {nID}
+                        Dim sColumns As String = "[ID]"
+                        If nTable = 1 Then
+                            sColumns &= ", [Fitness], [Hits], [StDeviation], [Profit], [APR], [SNR], [WildersRisk], [HitRate], [AvgBarsInTrade], [Excursion], [NumActiveGenes], [Uniqueness]"
+                            aoValues.AddRange(New Object() {oRule.Fitness, oRule.Hits, oRule.StandardDeviation, oRule.Profit, oRule.APR, oRule.SignalToNoiseRatio,
+                                                            oRule.WildersRisk, oRule.HitRate, oRule.AvgBarsInTrade, oRule.Excursion, oRule.NumActiveGenes, oRule.Uniqueness})
+                        End If
+                        If mbDynamic Then
+                            sColumns &= ", [Date]" & If(nTable = 1, ", [StartDate]", "")
+                            aoValues.Add(dEndDate)
+                            If nTable = 1 Then aoValues.Add(dStartDate)
+                        End If
+                        For nGene As Integer = (nTable - 1) * MAX_GENES_PER_TABLE To Math.Min(nGenes, nTable * MAX_GENES_PER_TABLE) - 1
+                            sColumns &= ", [Gene" & (nGene + 1) & "]"
+                            aoValues.Add(oRule.Genes(nGene))
+                        Next
+                        Using oCmd As New OleDbCommand("INSERT INTO [" & SQLFixup(sTable & If(nTable > 1, nTable.ToString, "")) & "] (" & sColumns & ") VALUES (" &
+                                                       String.Join(", ", Enumerable.Repeat("?", aoValues.Count)) & ")", oConn.Connection, oTrans)
+                            For Each o As Object In aoValues
+                                oCmd.Parameters.AddWithValue("?", o)
+                            Next
+                            oCmd.ExecuteNonQuery()
+                        End Using
+                    Next
+                Next
+                oTrans.Commit()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Saves the good rules found since the last save (those after mnRulesFound) and counts them
+    ''' found.
+    ''' </summary>
+    Public Sub SaveNewRules(ByVal bLong As Boolean, ByVal nGenes As Integer, ByVal dEndDate As Date, ByVal dStartDate As Date,
+                            ByVal bFirstIteration As Boolean, ByVal colGenes As Collection)
+        If matGoodRules.Length <= mnRulesFound Then Exit Sub
+        SaveRules(bLong, matGoodRules.Skip(mnRulesFound).ToArray(), mnRulesFound, nGenes, dEndDate, dStartDate, False)
+        mnRulesFound = matGoodRules.Length
+    End Sub
+
+    ''' <summary>
+    ''' A side's rules were changed by an edit of the inputs when the backup copy that the edit
+    ''' makes of its rules table is there (either side with no argument).
+    ''' </summary>
+    Public Function ModifiedRulesExist(Optional ByVal bLong As Boolean? = Nothing) As Boolean
+        If bLong Is Nothing Then Return ModifiedRulesExist(True) OrElse ModifiedRulesExist(False)
+        Return CheckTable(msName & If(bLong.Value, LONG_RULES_TABLE, SHORT_RULES_TABLE) & "_Copy")
+    End Function
+
+    ''' <summary>
+    ''' Scores a side's stored rules again on oDataSet and keeps those that pass the current
+    ''' constraints; the side's backup copies are dropped then.
+    ''' </summary>
+    Public Sub RecheckConstraints(ByVal bLong As Boolean, ByVal dStartDate As Date, ByVal dEndDate As Date, ByVal oDataSet As CGADataSet,
+                                  ByVal nGenes As Integer, ByVal colGenes As Collection)
+        Dim adtExtra() As DataTable = Nothing
+        Dim aoKept As New List(Of CChromosome)
+
+        Using dtRules As DataTable = LoadRulesFromDB(bLong, dEndDate, mbDynamic, adtExtra)
+            If dtRules IsNot Nothing Then
+                For nRow As Integer = 0 To dtRules.Rows.Count - 1
+                    Dim oRule As New CChromosome(bLong)
+                    oRule.Genes = New Integer(nGenes - 1) {}
+                    For nGene As Integer = 0 To nGenes - 1
+                        oRule.Genes(nGene) = CInt(If(nGene < MAX_GENES_PER_TABLE, dtRules, adtExtra(nGene \ MAX_GENES_PER_TABLE - 1)).Rows(nRow)("Gene" & (nGene + 1)))
+                    Next
+                    oRule.Reset()
+                    CalculateFitnessByIndividual(oRule, Nothing, False, True, False,
+                                                 FindHits(oRule, Nothing, mbFilterInTrade, True, oDataSet, nGenes, mbDontCare, mnConstraintMinNumActiveGenes, mnDiscretization),
+                                                 oDataSet, nGenes, mnECMaxPositions, False, dStartDate, dEndDate)
+                    If oRule.ConstraintsOK Then aoKept.Add(oRule)
+                Next
+            End If
+        End Using
+        If aoKept.Count > 0 Then
+            SaveRules(bLong, aoKept.ToArray(), 0, nGenes, dEndDate, dStartDate, True)
+        Else
+            CreateRulesTable(bLong, nGenes, True)
+        End If
+        DeleteRulesTable(bLong, True, True)
+    End Sub
+
+    ''' <summary>
+    ''' Marks this side's inputs as tested in the input-tracking table.
+    ''' </summary>
+    Public Sub MarkAllInputsAsBeenUsed(ByVal bLong As Boolean, ByVal colGenes As Collection)
+        For Each tGene As TypeInput In colGenes
+            If tGene.nSignal <> If(bLong, enuAISignalType.enuShort, enuAISignalType.enuLong) Then
+                CInputTracking.SetTracking_InputBeenUsed(msPath, msName, tGene.nNumber, bLong)
+            End If
+        Next
+    End Sub
+
+#End Region
+
+#Region "Fitness"
+
+    ''' <summary>
+    ''' A rule meets the constraints when it has hits and every enabled constraint holds; the hit
+    ''' limits are scaled to the share of the samples the data set holds (fDataSampleRatio).
+    ''' </summary>
+    Private Function CheckContraints(ByVal tRule As CChromosome, ByVal fDataSampleRatio As Single) As Boolean
+        With tRule
+            If .Hits <= 0 Then Return False
+            If mbConstraintMinHitsEnabled AndAlso .Hits < CInt(mnConstraintMinHits * fDataSampleRatio) Then Return False
+            If mbConstraintMaxHitsEnabled AndAlso .Hits > CInt(mnConstraintMaxHits * fDataSampleRatio) Then Return False
+            If mbConstraintMinProfitEnabled AndAlso .Profit < mfConstraintMinProfit Then Return False
+            If mbConstraintMinAPREnabled AndAlso .APR < mfConstraintMinAPR Then Return False
+            If mbConstraintMinHitRateEnabled AndAlso .HitRate < mfConstraintMinHitRate Then Return False
+            If mbConstraintMinECEnabled AndAlso .EC < mfConstraintMinEC Then Return False
+            If mbConstraintMaxExcursionEnabled AndAlso .Excursion < mfConstraintMaxExcursion Then Return False
+            If mbConstraintMinUniquenessEnabled AndAlso .Uniqueness < mfConstraintMinUniqueness Then Return False
+            If mbDontCare AndAlso .NumActiveGenes < mnConstraintMinNumActiveGenes Then Return False
+            If mbDontCare AndAlso mbConstraintMaxGenesEnabled AndAlso .NumActiveGenes > mnConstraintMaxNumActiveGenes Then Return False
+        End With
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Tries each active gene of the candidate that is not required as a don't care: the change
+    ''' in fitness, PPT, hit rate and EC is its delete effect, and with bRemove a gene whose removal
+    ''' keeps the constraints and loses no more than mfGeneReduction_MinDeltaFitnessPerc of the
+    ''' fitness is removed. Returns whether the candidate still meets the constraints.
+    ''' </summary>
+    Private Function GeneReduction(ByVal tCandidate As CChromosome, ByVal oCachedStats As SortedList(Of String, CChromosome), ByVal bAllowCacheUpdate As Boolean,
+                                   ByVal nNumGenes As Integer, ByVal dEndDate As Date, ByVal dStartDate As Date, ByVal oDataSet As CGADataSet,
+                                   ByVal abRequired() As Boolean, ByVal bRemove As Boolean, ByVal abGeneCanBeRemoved() As Boolean,
+                                   ByVal abGeneWasRemoved() As Boolean, ByVal aoDeleteEffect() As CDeleteEffect) As Boolean
+        Dim oTrial As CChromosome
+        Dim oBase As New CChromosome(tCandidate)
+
+        oBase.Reset()
+        CalculateFitnessByIndividual(oBase, Nothing, False, False, True, FindHits(oBase, Nothing, mbFilterInTrade, True, oDataSet, nNumGenes, mbDontCare, mnConstraintMinNumActiveGenes, mnDiscretization),
+                                     oDataSet, nNumGenes, mnECMaxPositions, False, dStartDate, dEndDate)
+        For nGene As Integer = 0 To nNumGenes - 1
+            If tCandidate.Genes(nGene) = -1 Then Continue For
+            manGeneUsedCount(nGene) += 1
+            If abRequired(nGene) OrElse oBase.NumActiveGenes <= 1 Then Continue For
+            abGeneCanBeRemoved(nGene) = True
+            oTrial = New CChromosome(oBase)
+            oTrial.Genes(nGene) = -1
+            oTrial.Reset()
+            CalculateFitnessByIndividual(oTrial, Nothing, False, False, True, FindHits(oTrial, Nothing, mbFilterInTrade, True, oDataSet, nNumGenes, mbDontCare, mnConstraintMinNumActiveGenes, mnDiscretization),
+                                         oDataSet, nNumGenes, mnECMaxPositions, False, dStartDate, dEndDate)
+            aoDeleteEffect(nGene) = New CDeleteEffect With {.dFitness = oTrial.Fitness - oBase.Fitness, .dPPT = oTrial.Profit - oBase.Profit,
+                                                            .dHR = oTrial.HitRate - oBase.HitRate, .dEC = oTrial.EC - oBase.EC}
+            If malistGeneDeleteEffect(nGene) Is Nothing Then malistGeneDeleteEffect(nGene) = New List(Of CDeleteEffect)
+            malistGeneDeleteEffect(nGene).Add(aoDeleteEffect(nGene))
+            If bRemove AndAlso oTrial.ConstraintsOK AndAlso oTrial.Fitness - oBase.Fitness >= -mfGeneReduction_MinDeltaFitnessPerc * Math.Abs(oBase.Fitness) Then
+                abGeneWasRemoved(nGene) = True
+                oBase = oTrial
+            End If
+        Next
+        If bRemove Then
+            tCandidate.Initialize(oBase)
+            If bAllowCacheUpdate AndAlso oCachedStats IsNot Nothing AndAlso Not oCachedStats.ContainsKey(tCandidate.GenesID) Then oCachedStats.Add(tCandidate.GenesID, oBase)
+        End If
+        Return oBase.ConstraintsOK
+    End Function
+
+#End Region
+
+#Region "Grid"
+
+    ''' <summary>
+    ''' Turns each gene's values into its bins, in place, and builds the lookup of the samples in
+    ''' each bin. A continuous gene gets mnDiscretization bins of equal sample counts (its grid
+    ''' bounds: bin n holds Bound(n-1) &lt;= value &lt; Bound(n)); the other types hold their bin as
+    ''' the value. False when the gene types of the side are not set.
+    ''' </summary>
+    Public Function RescaleDataSet(ByVal nGenes As Integer, ByVal nNumDataSamples As Integer, ByVal bHasSymbols As Boolean, ByVal bHasFilters As Boolean,
+                                   ByVal afData()() As Single, ByVal bLong As Boolean, ByRef anLookup(,) As List(Of Integer)) As Boolean
+        Dim anType() As enuGeneType = If(bLong, manTypeLong, manTypeShort)
+        Dim afGrid(,) As Single
+        Dim nBins As Integer = Math.Max(mnDiscretization, 3)
+        Dim afSorted() As Single
+        Dim nBin As Integer
+
+        If anType Is Nothing OrElse anType.Length < nGenes OrElse nGenes = 0 Then Return False
+        If bHasSymbols Then nBins = Math.Max(nBins, Math.Max(NumSymbols(), NumGroups()))
+        ReDim afGrid(nGenes - 1, Math.Max(0, mnDiscretization - 2))
+        ReDim anLookup(nGenes - 1, nBins - 1)
+        For nGene As Integer = 0 To nGenes - 1
+            For nBin = 0 To nBins - 1
+                anLookup(nGene, nBin) = New List(Of Integer)
+            Next
+            If anType(nGene) = enuGeneType.enuContinuous Then
+                afSorted = afData(nGene).Take(nNumDataSamples).OrderBy(Function(f) f).ToArray()
+                For nBound As Integer = 0 To mnDiscretization - 2
+                    afGrid(nGene, nBound) = afSorted(Math.Min(nNumDataSamples - 1, (nBound + 1) * nNumDataSamples \ mnDiscretization))
+                Next
+            End If
+            For nSample As Integer = 0 To nNumDataSamples - 1
+                If anType(nGene) = enuGeneType.enuContinuous Then
+                    nBin = 0
+                    Do While nBin < mnDiscretization - 1 AndAlso afData(nGene)(nSample) >= afGrid(nGene, nBin)
+                        nBin += 1
+                    Loop
+                Else
+                    nBin = Math.Max(0, Math.Min(nBins - 1, CInt(afData(nGene)(nSample))))
+                End If
+                afData(nGene)(nSample) = nBin
+                anLookup(nGene, nBin).Add(nSample)
+            Next
+        Next
+        If bLong Then mafGridLong = afGrid Else mafGridShort = afGrid
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Writes a side's gene types and bounds to its grid table: the rows of dEndDate in a dynamic
+    ''' GA, else all. bKeepExisting leaves a grid already saved for the date as it is.
+    ''' </summary>
+    Public Sub SaveGrid(ByVal nGenes As Integer, ByVal bLong As Boolean, ByVal dEndDate As Date, ByVal bKeepExisting As Boolean)
+        Dim sTable As String = msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE)
+        Dim sWhere As String = AddWhereStatement(Nothing, dEndDate, False, bLong)
+        Dim anType() As enuGeneType = If(bLong, manTypeLong, manTypeShort)
+        Dim afGrid(,) As Single = If(bLong, mafGridLong, mafGridShort)
+
+        If Not CheckTable(sTable) Then CreateGridTable(bLong)
+        Using oConn As CADOConnection = OpenKB()
+            If bKeepExisting AndAlso CInt(oConn.ExecuteScalar("SELECT COUNT(*) FROM [" & SQLFixup(sTable) & "]" & sWhere)) > 0 Then Exit Sub
+            oConn.ExecuteNonQuery("DELETE FROM [" & SQLFixup(sTable) & "]" & sWhere)
+            For nGene As Integer = 0 To nGenes - 1
+                Dim sColumns As String = "[ID], [Type]" & If(mbDynamic, ", [Date]", "")
+                Dim aoValues As New List(Of Object) From {nGene + 1, CInt(anType(nGene))}
+                If mbDynamic Then aoValues.Add(dEndDate)
+                For nBound As Integer = 0 To mnDiscretization - 2
+                    sColumns &= ", [Bound" & nBound & "]"
+                    aoValues.Add(CDbl(afGrid(nGene, nBound)))
+                Next
+                Using oCmd As New OleDbCommand("INSERT INTO [" & SQLFixup(sTable) & "] (" & sColumns & ") VALUES (" & String.Join(", ", Enumerable.Repeat("?", aoValues.Count)) & ")", oConn.Connection)
+                    For Each o As Object In aoValues
+                        oCmd.Parameters.AddWithValue("?", o)
+                    Next
+                    oCmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
+#End Region
+
+End Class
