@@ -294,7 +294,15 @@ Public Module modStart
         ' A class of an assembly beside the start that is named as its namespace (Editor.dll)
         If oType Is Nothing Then oType = Type.GetType(sClass & ", " & sClass.Split("."c)(0))
         Dim oObject As Object
-        If oType Is Nothing Then oObject = CreateObject(sClass) Else oObject = Activator.CreateInstance(oType)
+        If oType Is Nothing Then
+            oObject = CreateObject(sClass)
+        ElseIf oType.GetConstructor(Type.EmptyTypes) Is Nothing Then
+            ' A form whose constructor takes arguments (026's frmGARun its GA) gets Nothing for each
+            Dim oConstructor As Reflection.ConstructorInfo = oType.GetConstructors()(0)
+            oObject = oConstructor.Invoke(New Object(oConstructor.GetParameters().Length - 1) {})
+        Else
+            oObject = Activator.CreateInstance(oType)
+        End If
         Dim oForm As Form = TryCast(oObject, Form)
         If oForm Is Nothing Then
             Dim oControl As Control = CType(oObject, Control)

@@ -215,6 +215,126 @@ Partial Public Class CGeneticAlgorithm
         Return colMapping
     End Function
 
+    ''' <summary>
+    ''' The samples table (the columns SaveDataToTable writes, with the first MAX_GENES_PER_TABLE
+    ''' genes; the others in _Data2, _Data3 ... by Rec), and the symbols and groups tables that the
+    ''' samples' symbol and group genes number where they are missing.
+    ''' </summary>
+    Public Sub CreateDataTable(ByVal nGenes As Integer)
+        Dim sGenes As String
+        Dim sColumns As String = "[Symbol] TEXT(255) NOT NULL, [Date] DATETIME NOT NULL, [TargetDateLong] DATETIME NOT NULL, [TargetDateShort] DATETIME NOT NULL"
+
+        For Each sSide As String In New String() {"Long", "Short"}
+            sColumns &= ", [BarsInTrade" & sSide & "] INT NOT NULL"
+            For Each sTarget As String In New String() {"Profit", "APR", "SNR", "Excursion", "WildersRisk", "VBATarget"}
+                sColumns &= ", [" & sTarget & sSide & "] SINGLE NOT NULL"
+            Next
+        Next
+        sColumns &= ", [SignalType] INT NOT NULL, [FilterLong] BIT NOT NULL, [FilterShort] BIT NOT NULL, [FilterIndexLong] INT NOT NULL, [FilterIndexShort] INT NOT NULL"
+        For nTable As Integer = 1 To Math.Max(1, (nGenes + MAX_GENES_PER_TABLE - 1) \ MAX_GENES_PER_TABLE)
+            sGenes = ""
+            For nGene As Integer = (nTable - 1) * MAX_GENES_PER_TABLE + 1 To Math.Min(nGenes, nTable * MAX_GENES_PER_TABLE)
+                sGenes &= ", [Gene" & nGene & "] SINGLE NOT NULL"
+            Next
+            DeleteTable(msName & DATA_TABLE & If(nTable > 1, nTable.ToString, ""))
+            Using oConn As CADOConnection = OpenKB()
+                oConn.ExecuteNonQuery("CREATE TABLE [" & SQLFixup(msName & DATA_TABLE & If(nTable > 1, nTable.ToString, "")) & "] ([Rec] INT NOT NULL, " &
+                                      If(nTable = 1, sColumns & sGenes, sGenes.Substring(2)) & ", PRIMARY KEY ([Rec]))")
+            End Using
+        Next
+        If Not CheckTable(msName & SYMBOLS_TABLE) Then CreateSymbolsTable()
+        If Not CheckTable(msName & GROUPS_TABLE) Then CreateGroupsTable()
+    End Sub
+
+    ''' <summary>
+    ''' Drops the samples tables.
+    ''' </summary>
+    Public Sub DeleteSamples()
+        Dim nTable As Integer = 2
+
+        DeleteTable(msName & DATA_TABLE)
+        Do While DeleteTable(msName & DATA_TABLE & nTable)
+            nTable += 1
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Drops both sides' knowledge bases (rules, grid, statistics and disabled genes, with the
+    ''' backup copies); bResetGeneStats also sets the genes' training statistics back to 0.
+    ''' </summary>
+    Public Sub DeleteKBs(ByVal colGenes As Collection, ByVal bResetGeneStats As Boolean)
+        For Each bLong As Boolean In New Boolean() {True, False}
+            DeleteRulesTable(bLong, False, True)
+            DeleteRulesTable(bLong, True, True)
+            DeleteGridTable(bLong)
+            DeleteStatsTable(bLong)
+            DeleteTable(msName & If(bLong, LONG_DISABLEDGENES_TABLE, SHORT_DISABLEDGENES_TABLE))
+        Next
+        DeleteBackupTables(True, True, False)
+        If bResetGeneStats AndAlso CheckTable(msName & GENES_TABLE) Then
+            Using oConn As CADOConnection = OpenKB()
+                oConn.ExecuteNonQuery("UPDATE [" & SQLFixup(msName & GENES_TABLE) & "] SET " & String.Join(", ",
+                    From sStat In New String() {"Iterations", "Used", "Removed", "DeltaFitness", "StDev", "DeltaPPT", "StdevPPT", "DeltaHR", "StdevHR", "DeltaEC", "StdevEC"}
+                    From sSide In New String() {"Long", "Short"} Select "[" & sStat & sSide & "] = 0"))
+            End Using
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Deletes a side's rules that use any of the genes anGenes holds (their rules columns GeneN),
+    ''' from every rules table of the side.
+    ''' </summary>
+    Public Sub DeleteRules(ByVal bLong As Boolean, ByVal anGenes As SortedList(Of Integer, Integer))
+        Dim sTable As String = msName & If(bLong, LONG_RULES_TABLE, SHORT_RULES_TABLE)
+        Dim nTable As Integer
+
+        Using oConn As CADOConnection = OpenKB()
+            For Each nGene As Integer In anGenes.Values
+                nTable = (nGene - 1) \ MAX_GENES_PER_TABLE + 1
+                If Not oConn.TableExists(sTable & If(nTable > 1, nTable.ToString, "")) Then Continue For
+                Using dtRules As DataTable = oConn.GetDataTable("SELECT * FROM [" & SQLFixup(sTable & If(nTable > 1, nTable.ToString, "")) & "] WHERE [Gene" & nGene & "] <> -1", sTable)
+                    For Each dr As DataRow In dtRules.Rows
+                        nTable = 1
+                        Do While oConn.TableExists(sTable & If(nTable > 1, nTable.ToString, ""))
+                            Using oCmd As New OleDbCommand("DELETE FROM [" & SQLFixup(sTable & If(nTable > 1, nTable.ToString, "")) & "] WHERE [ID] = ?" & If(mbDynamic, " AND [Date] = ?", ""), oConn.Connection)
+                                oCmd.Parameters.AddWithValue("?", dr("ID"))
+                                If mbDynamic Then oCmd.Parameters.AddWithValue("?", dr("Date"))
+                                oCmd.ExecuteNonQuery()
+                            End Using
+                            nTable += 1
+                        Loop
+                    Next
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The end dates a dynamic GA of sName was trained for (the dates of its info tables' rows), in
+    ''' order; False when there is none.
+    ''' </summary>
+    Public Function GetTrainedDates(ByVal sName As String, ByRef adTrainedDates() As Date) As Boolean
+        Dim oDates As New SortedSet(Of Date)
+
+        Using oConn As CADOConnection = OpenKB()
+            For Each sTable As String In New String() {sName & LONG_INFO_TABLE, sName & SHORT_INFO_TABLE}
+                If Not oConn.TableExists(sTable) OrElse Not oConn.FieldExists(sTable, "Date") Then Continue For
+                Using dt As DataTable = oConn.GetDataTable("SELECT DISTINCT [Date] FROM [" & SQLFixup(sTable) & "]", sTable)
+                    For Each dr As DataRow In dt.Rows
+                        oDates.Add(CDate(dr("Date")))
+                    Next
+                End Using
+            Next
+        End Using
+        adTrainedDates = oDates.ToArray()
+        Return adTrainedDates.Length > 0
+    End Function
+
+    Public Overloads Sub CheckKBs(ByRef bLong As Boolean, ByRef bShort As Boolean)
+        Dim bSamples As Boolean
+        CheckKBs(bLong, bShort, bSamples)
+    End Sub
+
 #End Region
 
 #Region "Rules"
