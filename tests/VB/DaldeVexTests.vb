@@ -37,8 +37,6 @@ Public Class DaldeVexTests
     ' nSamples samples a weekday apart from 1/2/2024 (no samples: none)
     Private Function MakeGA(ByVal nSamples As Integer, ByRef colGenes As Collection) As CGeneticAlgorithm
         Dim oGA As New CGeneticAlgorithm("GA", 3, msPath)
-        Dim oRandom As New Random(7)
-        Dim dDate As Date = #1/1/2024#
 
         oGA.InitializeSettings(True, 3)
         oGA.Discretization = 5
@@ -60,16 +58,27 @@ Public Class DaldeVexTests
         If nSamples = 0 Then Return oGA
         oGA.CreateDataTable(3)
         Using oConn As CADOConnection = Connect()
-            For nSample As Integer = 1 To nSamples
-                dDate = dDate.AddDays(If(dDate.DayOfWeek = DayOfWeek.Friday, 3, 1))
-                Dim afGene() As Single = {CSng(oRandom.NextDouble() * 100), CSng(oRandom.NextDouble() * 100), CSng(oRandom.NextDouble() * 100)}
-                Dim fProfit As Single = CSng(If(afGene(0) >= 80 AndAlso afGene(1) < 20, 3, -1) + oRandom.NextDouble())
+            For Each tSample In Samples(nSamples)
                 oConn.ExecuteNonQuery(String.Format(Globalization.CultureInfo.InvariantCulture,
                     "INSERT INTO [GA_Data] VALUES ({0}, 'AAA', #{1:MM/dd/yyyy}#, #{2:MM/dd/yyyy}#, #{2:MM/dd/yyyy}#, 1, {3}, {3}, 1, 1, 1, {3}, 1, {4}, {4}, 1, 1, 1, {4}, 0, True, True, 0, 0, {5}, {6}, {7})",
-                    nSample, dDate, dDate.AddDays(1), fProfit, -fProfit, afGene(0), afGene(1), afGene(2)))
+                    tSample.Item1, tSample.Item2, tSample.Item2.AddDays(1), tSample.Item4, -tSample.Item4, tSample.Item3(0), tSample.Item3(1), tSample.Item3(2)))
             Next
         End Using
         Return oGA
+    End Function
+
+    ' The samples: number, date (a weekday apart from 1/2/2024), G1..G3 and the long's profit
+    Private Function Samples(ByVal nSamples As Integer) As List(Of Tuple(Of Integer, Date, Single(), Single))
+        Dim oRandom As New Random(7)
+        Dim dDate As Date = #1/1/2024#
+        Dim colSamples As New List(Of Tuple(Of Integer, Date, Single(), Single))
+
+        For nSample As Integer = 1 To nSamples
+            dDate = dDate.AddDays(If(dDate.DayOfWeek = DayOfWeek.Friday, 3, 1))
+            Dim afGene() As Single = {CSng(oRandom.NextDouble() * 100), CSng(oRandom.NextDouble() * 100), CSng(oRandom.NextDouble() * 100)}
+            colSamples.Add(Tuple.Create(nSample, dDate, afGene, CSng(If(afGene(0) >= 80 AndAlso afGene(1) < 20, 3, -1) + oRandom.NextDouble())))
+        Next
+        Return colSamples
     End Function
 
     Private Function LoadRules(ByVal oGA As CGeneticAlgorithm, ByVal colGenes As Collection, ByVal bLong As Boolean) As CChromosome()
@@ -194,6 +203,31 @@ Public Class DaldeVexTests
         Dim afGrid(,) As Single = CType(GetType(CGeneticAlgorithm).GetField("mafGridLong", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCopy), Single(,))
         Assert.Equal({2.0F, 3.0F, 4.0F, 5.0F}, {afGrid(0, 0), afGrid(0, 1), afGrid(0, 2), afGrid(0, 3)})
         Assert.Equal({0.0F, 0.0F, 2.0F}, {afGrid(1, 0), afGrid(1, 3), afGrid(2, 0)})
+    End Sub
+
+    ' A dynamic GA re-tests the rules of an earlier period on the new period's samples: the rule the
+    ' samples were made with survives into the new period's rules, one the samples never pay fails
+    <Fact>
+    Public Sub SurvivingRulesAreThoseThatStillPass()
+        Dim colGenes As Collection = Nothing
+        Dim oGA As CGeneticAlgorithm = MakeGA(0, colGenes)
+        Dim colSamples As List(Of Tuple(Of Integer, Date, Single(), Single)) = Samples(600)
+        Dim afData()() As Single = Enumerable.Range(0, 3).Select(Function(g) colSamples.Select(Function(t) t.Item3(g)).ToArray()).ToArray()
+        Dim anLookup(,) As List(Of Integer) = Nothing
+        Dim afOnes() As Single = Enumerable.Repeat(1.0F, 600).ToArray()
+        Dim atRules() As CChromosome = Nothing
+
+        oGA.Dynamic = True
+        oGA.SaveRules(True, {New CChromosome(True) With {.Genes = {0, 4, -1}}, New CChromosome(True) With {.Genes = {4, 0, -1}}}, 0, 3, #6/30/2025#, #1/1/2024#, True)
+        Assert.True(oGA.RescaleDataSet(3, 600, False, False, afData, True, anLookup))
+        Dim oDataSet As New CGADataSet(anLookup, afData, Enumerable.Range(1, 600).ToArray(), Enumerable.Repeat("AAA", 600).ToArray(), colSamples.Select(Function(t) t.Item2).ToArray(),
+                                       colSamples.Select(Function(t) t.Item2.AddDays(1)).ToArray(), Enumerable.Repeat(1, 600).ToArray(), colSamples.Select(Function(t) t.Item4).ToArray(),
+                                       afOnes, afOnes, afOnes, afOnes, afOnes, 600)
+        oGA.FindSurvivingRules(True, oDataSet, {False, False, False}, 3, #1/1/2024#, #12/31/2026#, colGenes)
+
+        Assert.True(oGA.LoadRules(colGenes, True, "GA", 3, #12/31/2026#, False, New CGeneticAlgorithm.TypeGALookup, False, CGeneticAlgorithm.enuGALookupType.enuPPT, Nothing, atRules))
+        Assert.Equal(New Integer() {4, 0, -1}, atRules.Single().Genes)
+        Assert.Equal(1, oGA.NumRulesFound)
     End Sub
 
 End Class
