@@ -330,6 +330,24 @@ Partial Public Class CGeneticAlgorithm
         Return adTrainedDates.Length > 0
     End Function
 
+    ''' <summary>
+    ''' Sets a gene's grid bounds of one side back to 0 (after an edit of its input), in a dynamic GA
+    ''' in the grids of dCutoffDate and after.
+    ''' </summary>
+    Public Sub ResetGridValues(ByVal bLong As Boolean, ByVal nGene As Integer, ByVal dCutoffDate As Date)
+        Dim sTable As String = msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE)
+
+        If Not CheckTable(sTable) Then Exit Sub
+        Using oConn As CADOConnection = OpenKB()
+            Using oCmd As New OleDbCommand("UPDATE [" & SQLFixup(sTable) & "] SET " & String.Join(", ", Enumerable.Range(0, mnDiscretization - 1).Select(Function(n) "[Bound" & n & "] = 0")) &
+                                           " WHERE [ID] = ?" & If(mbDynamic, " AND [Date] >= ?", ""), oConn.Connection)
+                oCmd.Parameters.AddWithValue("?", nGene)
+                If mbDynamic Then oCmd.Parameters.AddWithValue("?", dCutoffDate)
+                oCmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
     Public Overloads Sub CheckKBs(ByRef bLong As Boolean, ByRef bShort As Boolean)
         Dim bSamples As Boolean
         CheckKBs(bLong, bShort, bSamples)
