@@ -435,15 +435,15 @@ Partial Public Class CGeneticAlgorithm
     End Function
 
     ''' <summary>
-    ''' Scores a side's stored rules again on oDataSet and keeps those that pass the current
-    ''' constraints; the side's backup copies are dropped then.
+    ''' Scores a side's stored rules (in a dynamic GA, those of dEndDate) again on oDataSet and keeps
+    ''' those that pass the current constraints; the side's backup copies are dropped then.
     ''' </summary>
     Public Sub RecheckConstraints(ByVal bLong As Boolean, ByVal dStartDate As Date, ByVal dEndDate As Date, ByVal oDataSet As CGADataSet,
                                   ByVal nGenes As Integer, ByVal colGenes As Collection)
         Dim adtExtra() As DataTable = Nothing
         Dim aoKept As New List(Of CChromosome)
 
-        Using dtRules As DataTable = LoadRulesFromDB(bLong, dEndDate, mbDynamic, adtExtra)
+        Using dtRules As DataTable = LoadRulesFromDB(bLong, dEndDate, False, adtExtra)
             If dtRules IsNot Nothing Then
                 For nRow As Integer = 0 To dtRules.Rows.Count - 1
                     Dim oRule As New CChromosome(bLong)

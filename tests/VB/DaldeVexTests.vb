@@ -230,4 +230,24 @@ Public Class DaldeVexTests
         Assert.Equal(1, oGA.NumRulesFound)
     End Sub
 
+    ' After an edit of the inputs (which backs the tables up first) a resumed run re-checks the stored
+    ' rules against the samples: one the samples never pay is dropped, the rule they were made with kept
+    <Fact>
+    Public Sub ResumedRunRechecksModifiedRules()
+        Dim colGenes As Collection = Nothing
+        Dim oGA As CGeneticAlgorithm = MakeGA(600, colGenes)
+
+        oGA.SaveRules(True, {New CChromosome(True) With {.Genes = {0, 4, -1}}, New CChromosome(True) With {.Genes = {4, 0, -1}}}, 0, 3, Date.MinValue, Date.MinValue, True)
+        oGA.CreateInfoTable(True)
+        oGA.CreateInfoTable(False)
+        oGA.BackupTables(True, True, True)
+        Assert.True(oGA.ModifiedRulesExist())
+        Using frm As New frmGARun(oGA)
+            frm.Show()
+            frm.Run(oGA, Nothing, colGenes, True, 0, "Test")
+        End Using
+        Assert.All(LoadRules(oGA, colGenes, True), Sub(oRule) Assert.Equal(New Integer() {4, 0, -1}, oRule.Genes))
+        Assert.False(oGA.ModifiedRulesExist())
+    End Sub
+
 End Class
