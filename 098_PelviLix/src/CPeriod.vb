@@ -235,6 +235,8 @@ Partial Public Class CPeriod
         enuXShortTL
         ' Another name of a member, as 065's matrix writes it (the timeframe in its training description)
         enuLong = enuRegular
+        ' The long (full) description under the name 026 gives it
+        CPD_LONG = enuRegular
     End Enum
 
     ''' <summary>
