@@ -8,6 +8,33 @@ Public Class CIchiCloud
     Inherits CIndicatorBase
 
     ''' <summary>
+    ''' The cloud's two leading spans, named and with the four parameters that ValidParameters and
+    ''' the language's LeadingSpanA/LeadingSpanB ("Ichi Cloud") give it.
+    ''' </summary>
+    Public Sub New()
+        Dim asLineName() As String = {"Span A", "Span B"}
+        Dim acolLine() As Color = {Color.Green, Color.Red}
+        Dim aenuLineStyle(0 To 1) As enuLineStyle
+        Dim anLineWidth() As Short = {1, 1}
+        Dim asParamName() As String = {"Conversion Periods", "Base Periods", "Span B Periods", "Lead Shift"}
+        Dim aenuParamType() As enuParamType = {enuParamType.ntInt, enuParamType.ntInt, enuParamType.ntInt, enuParamType.ntInt}
+        Dim afParamDefault() As Single = {9, 26, 52, 26}
+        Dim afParamMin() As Single = {1, 2, 2, 0}
+        Dim afParamMax() As Single = {100, 100, 200, 100}
+        Dim afParamIncrement() As Single = {1, 1, 1, 1}
+        Dim afOptimizationMax() As Single = {100, 100, 200, 100}
+        Dim afOptimizationIncrement() As Single = {1, 1, 1, 1}
+        Dim abOptimize(0 To 3) As Boolean
+
+        InitializeIndicator(enuIndicatorType.ntTrendOverlay)
+        InitializeDescription("Ichi Cloud", "IC", "Ichi Cloud")
+        InitializeDisplaySettings(2, asLineName, acolLine, aenuLineStyle, anLineWidth)
+        InitializeParameters(4, asParamName, aenuParamType, afParamDefault)
+        InitializeParameterDisplaySettings(afParamMin, afParamMax)
+        InitializeOptimization(afParamIncrement, afOptimizationMax, afOptimizationIncrement, abOptimize)
+    End Sub
+
+    ''' <summary>
     ''' Parameters are read by index: 0 conversion periods, 1 base periods, 2 span B periods, 3 lead
     ''' shift.
     ''' </summary>

@@ -9,6 +9,31 @@ Imports CallaRo
 Public Class CSystemRedCouldBounce
     Inherits CSystemBase
 
+    ''' <summary>
+    ''' The parameters and lines that RunSignals reads: 0 to 3 for CIchiCloud, 4 the ATR multiple of
+    ''' the band, 5 the look-back; the two spans and the band's two edges.
+    ''' </summary>
+    Public Sub New()
+        Dim sDescription As String = "The Ichimoku Red Cloud Bounce system fires when price bounces off Span B, with Span A below Span B for a buy and above it for a sell."
+        Dim asDataSeriesNames() As String = {"Span A", "Span B", "Upper Band", "Lower Band"}
+        Dim anColors() As System.Drawing.Color = {Drawing.Color.Green, Drawing.Color.Red, Drawing.Color.Gray, Drawing.Color.Gray}
+        Dim anLineStyle(3) As CallaRo.enuLineStyle
+        Dim anLineWidth() As Short = {1, 1, 1, 1}
+        Dim asLabels() As String = {"Conversion Periods", "Base Periods", "Span B Periods", "Lead Shift", "ATR Multiple", "Look Back"}
+        Dim alParamType() As enuParamType = {enuParamType.Integer, enuParamType.Integer, enuParamType.Integer, enuParamType.Integer, enuParamType.Numeric, enuParamType.Integer}
+        Dim afDefault() As Single = {9, 26, 52, 26, 0.5, 5}
+        Dim afMin() As Single = {1, 2, 2, 0, 0, 1}
+        Dim afMax() As Single = {100, 100, 200, 100, 5, 50}
+        Dim afStep() As Single = {1, 1, 1, 1, 0.25, 1}
+        Dim abOptimize(5) As Boolean
+
+        InitializeSystem(enuSystemClass.LongShortClass)
+        InitializeDescription("ICM - Red Cloud Bounce", "IC-RB", sDescription)
+        InitializeDisplaySettings(asDataSeriesNames.Length, asDataSeriesNames, anColors, anLineStyle, anLineWidth)
+        InitializeParameters(asLabels.Length, asLabels, alParamType, afDefault)
+        InitializeOptimization(afMin, afMax, afStep, abOptimize)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' Parameter 4 is a multiplier rather than a period, so it is left out of the warmup.
         Return Math.Max(CInt(ParameterValue(5)), Math.Max(CInt(ParameterValue(0)), Math.Max(CInt(ParameterValue(1)), Math.Max(CInt(ParameterValue(2)), CInt(ParameterValue(3))))))
