@@ -308,7 +308,8 @@ Public Module modStart
             oOut.WriteLine(oLine.Name)
             For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
                 Dim nColor As Integer
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
+                ' A line drawn ahead of the bars (a cloud led forward) names its records past the last bar +1, +2 ...
+                oOut.WriteLine("{0} {1} {2}{3}", oValue.Key, If(oValue.Key < oDP.NumRec, oDP.Date(oValue.Key).ToString("yyyy-MM-dd"), "+" & (oValue.Key - oDP.NumRec + 1)), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
             Next
         Next
         For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
