@@ -1,5 +1,5 @@
 // Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
-// members that the project's code calls (098 PelviLix CGrid.vb), under the names the callers spell,
+// members that the project's code calls (098 PelviLix CGrid.vb, 089's grids), under the names the callers spell,
 // and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
 // split, and keeps its selected rows in the DataGridView's row selection.
 using System;
@@ -19,10 +19,10 @@ namespace C1.Win.C1TrueDBGrid.BaseGrid
 
 namespace C1.Win.C1TrueDBGrid
 {
-    public enum MultiSelectEnum { None }
+    public enum MultiSelectEnum { None, Custom }
     public enum MarqueeEnum { NoMarquee }
     public enum RowSizingEnum { None }
-    public enum FlatModeEnum { Standard }
+    public enum FlatModeEnum { Standard, Flat }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
 
@@ -58,6 +58,43 @@ namespace C1.Win.C1TrueDBGrid
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.NoMarquee;
         public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
         public bool FilterBar { get; set; }
+
+        public bool AllowColMove
+        {
+            get => AllowUserToOrderColumns;
+            set => AllowUserToOrderColumns = value;
+        }
+
+        // The DataGridView always selects whole rows by clicking; these settings are kept only
+        public bool AllowColSelect { get; set; }
+        public bool AllowRowSelect { get; set; } = true;
+
+        // The grid does not group rows, print or preview: its designer settings for them are kept only
+        public string GroupByCaption { get; set; }
+        public List<Image> Images { get; } = new List<Image>();
+        public PreviewInfo PreviewInfo { get; } = new PreviewInfo();
+        public PrintInfo PrintInfo { get; } = new PrintInfo();
+
+        /// <summary>The designer's saved layout, not to be had: the columns come from the data.</summary>
+        public string PropBag { get; set; }
+
+        /// <summary>The current column.</summary>
+        public int Col
+        {
+            get => CurrentCell != null ? CurrentCell.ColumnIndex : 0;
+            set
+            {
+                if (value < 0 || value >= ColumnCount || Rows.Count == 0) return;
+                CurrentCell = Rows[CurrentCell != null ? CurrentCell.RowIndex : 0].Cells[value];
+            }
+        }
+
+        /// <summary>Shows the rows of the data source (a DataTable, DataView ...).</summary>
+        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
+        {
+            DataSource = dataSource;
+            DataMember = dataMember;
+        }
 
         public bool AllowSort
         {
@@ -270,6 +307,20 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumnCollection DisplayColumns { get; }
 
         public ViewRowCollection Rows { get; }
+
+        public bool AllowRowSelect { get; set; } = true;
+    }
+
+    public class PreviewInfo
+    {
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; }
+    }
+
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -303,6 +354,12 @@ namespace C1.Win.C1TrueDBGrid
         {
             get => column.Width;
             set => column.Width = value;
+        }
+
+        public bool Visible
+        {
+            get => column.Visible;
+            set => column.Visible = value;
         }
 
         public bool Locked
