@@ -787,6 +787,7 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        Custom = enuMultiSelectExtended
     End Enum
 
 End Class
