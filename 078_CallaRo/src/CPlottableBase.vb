@@ -971,7 +971,7 @@ Public MustInherit Class CPlottableBase
 		End Get
 	End Property
 
-	Public Overridable ReadOnly Property Name() As String
+	Public Overridable ReadOnly Property Name() As String Implements INSPlottable.Name
 		Get
 			Return msName
 		End Get

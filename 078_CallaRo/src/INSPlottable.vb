@@ -23,6 +23,8 @@ Public Interface INSPlottable
 
     Property Enabled() As Boolean
 
+    ReadOnly Property Name() As String
+
     ReadOnly Property ShortName() As String
 
     ReadOnly Property Abbreviation() As String
