@@ -114,6 +114,8 @@ Public Module modSignals
     enuShort = -1
     eBuy = enuLong
     eSell = enuShort
+    CNoDirection = enuNone
+    CBuySignal = enuLong
   End Enum
 
   Public Function ConvertSignalsToArray(ByVal anSig() As Integer, ByVal anRec() As Integer, _
