@@ -337,6 +337,9 @@ Public Class CPatternManager
                             Call DiscardOldPatterns(oDP.Date(nFirstRecToReturn), atResults2)
                         End If
 
+                        ' Each result's exit, profit, APR and drawdown, which the statistics add up
+                        Call CalculateProfitStats(oDP, oIndicatorLib, atResults2)
+
                         ' Strengths are written into the results in place, before they are copied
                         ' into atFinalResults.
                         SetStrengths(nPattern, atResults2)

@@ -28,6 +28,7 @@ Public Class CPatternPlotManager
 		enuPatternTermMedium = 2
 		enuPatternTermLong = 4
 		enuPatternTermSML = 7
+		enuPatternTermALL = enuPatternTermSML
 	End Enum
 #End Region
 

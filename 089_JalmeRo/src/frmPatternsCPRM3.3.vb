@@ -130,11 +130,11 @@ Partial Friend Class frmPatternsCPRM3
 
         lRow = tdbCustomPatterns.SelectedRows(0)
         lRecord = tdbCustomPatterns.Columns("Index").CellValue(lRow)
-        ' The entry is found by matching the grid's Pattern text to the plottable's name, ignoring
-        ' case, rather than by the Index column; the first custom match wins.
+        ' The entry is found by matching the grid's Pattern text to the pattern's custom name,
+        ' ignoring case, rather than by the Index column; the first custom match wins.
         For i = 0 To matPatterns.Length - 1
             If matPatterns(i).bCustom Then
-                If String.Compare(CStr(tdbCustomPatterns.Columns("Pattern").CellValue(lRow)), matPatterns(i).oPlotInfo.Plottable.Name, True) = 0 Then
+                If String.Compare(CStr(tdbCustomPatterns.Columns("Pattern").CellValue(lRow)), matPatterns(i).Pattern.CustomName, True) = 0 Then
                     oDlg = New PelviLix.frmPlottable
                     oDlg.Initialize(matPatterns(i).oPlotInfo.Plottable, PelviLix.modUtilityMain.goGlobals.MainPeriodicity, PelviLix.modUtilityMain.goGlobals.MainCompression, True, False, True, Nothing)
                     oDlg.ShowDialog()
