@@ -12,6 +12,7 @@ Imports CallaRo
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
 '''   show Namespace.Class                   opens that form, or that control on a plain form
+'''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
 ''' </summary>
 Public Module modStart
 
@@ -127,8 +128,11 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "patterns"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
+                Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run or show")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show or patterns")
         End Select
         Return 0
     End Function
