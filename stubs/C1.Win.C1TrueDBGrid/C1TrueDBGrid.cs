@@ -5,6 +5,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Data;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
@@ -89,9 +90,26 @@ namespace C1.Win.C1TrueDBGrid
             }
         }
 
-        /// <summary>Shows the rows of the data source (a DataTable, DataView ...).</summary>
+        /// <summary>
+        /// Shows the rows of the data source, also on a grid that is on no form. The columns of a DataTable or
+        /// DataView are made here (a check box for a Boolean), so that they and the settings the caller gives
+        /// them stay when the grid binds again (as it does when shown); other sources make their own.
+        /// </summary>
         public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
         {
+            DataTable table = dataSource as DataTable ?? (dataSource as DataView)?.Table;
+            if (BindingContext == null) BindingContext = new BindingContext();
+            AutoGenerateColumns = table == null;
+            if (table != null)
+            {
+                base.Columns.Clear();
+                foreach (DataColumn c in table.Columns)
+                {
+                    DataGridViewColumn col = c.DataType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                    col.Name = col.HeaderText = col.DataPropertyName = c.ColumnName;
+                    base.Columns.Add(col);
+                }
+            }
             DataSource = dataSource;
             DataMember = dataMember;
         }
