@@ -10,8 +10,9 @@ Imports SeldaTiaThree
 ''' frmResults (the same statistics, grids and check boxes over the selected rows). The patterns
 ''' grid lists the built-in patterns that the user's edition runs (CPRM3 ones with the CPRM3
 ''' licence, the others without it), the sub-patterns grid the codes of the selected pattern with
-''' their flags, which the check boxes set on the selected sub-patterns; every change is made in the
-''' settings (matPatterns) that GetDisplaySettings hands back.
+''' their flags, which the check boxes set on the selected sub-patterns (and on a pattern that is not
+''' CPRM3, whose sub-patterns the engine does not filter, as the pattern's own); every change is made
+''' in the settings (matPatterns) that GetDisplaySettings hands back.
 ''' </summary>
 Partial Friend Class frmPatternsCPRM3
     Inherits CallaRo.frmBase
@@ -89,6 +90,7 @@ Partial Friend Class frmPatternsCPRM3
             mdtSubPatterns.Rows.Add(oSub.Name, oSub.Enabled, (oSub.PatternTerm And manTermFlags(0)) <> 0, (oSub.PatternTerm And manTermFlags(1)) <> 0, (oSub.PatternTerm And manTermFlags(2)) <> 0, oSub.DisplayInFL, oSub.PatternCode)
         Next
         moGridSubPatterns.SelectRow(0)
+        moGridSubPatterns_SelectionChanged()
     End Sub
 
     Private Sub DisplayPatternStatsDataInGrid(ByVal sPattern As String)
@@ -136,6 +138,16 @@ Partial Friend Class frmPatternsCPRM3
                 oSub.PatternTerm = oSub.PatternTerm Or manTermFlags(nTerm)
             Else
                 oSub.PatternTerm = oSub.PatternTerm And Not manTermFlags(nTerm)
+            End If
+            ' A pattern whose sub-patterns the engine does not filter (not CPRM3) takes them as its own
+            If Not matPatterns(nPattern).bCPRM3 Then
+                If sColumn = "Enabled" Then
+                    matPatterns(nPattern).bEnabled = bValue
+                ElseIf sColumn = "FL" Then
+                    matPatterns(nPattern).bDisplayInFL = bValue
+                Else
+                    matPatterns(nPattern).nPatternTerm = oSub.PatternTerm
+                End If
             End If
             oRow(sColumn) = bValue
         Next
