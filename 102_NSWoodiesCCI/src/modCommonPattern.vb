@@ -195,10 +195,11 @@ Public Module modCommonPattern
     If slPatternData Is Nothing OrElse slPatternData.Count = 0 Then Return Nothing
 
     ReDim GetResults(slPatternData.Count - 1)
+    Dim atResults() As CPatternBase.TypePatternResult = GetResults
 
     For i = 0 To slPatternData.Count - 1
       tPattern = DirectCast(slPatternData.GetByIndex(i), structPatterns)
-      GetResults(i) = tPattern.CopyToPatternResult
+      atResults(i) = tPattern.CopyToPatternResult
 
     Next i
 
@@ -213,10 +214,11 @@ Public Module modCommonPattern
     If slPatternData Is Nothing OrElse slPatternData.Count = 0 Then Return Nothing
 
     ReDim GetData(slPatternData.Count - 1)
+    Dim atData() As CPatternBase.TypePatternData = GetData
 
     For i = 0 To slPatternData.Count - 1
       tPattern = DirectCast(slPatternData.GetByIndex(i), structPatterns)
-      GetData(i) = tPattern.CopyToPatternData
+      atData(i) = tPattern.CopyToPatternData
 
     Next i
 

@@ -412,6 +412,66 @@ Module modTLBSystemUtils
     End Sub
 
     ''' <summary>
+    ''' Fills the system's parameter arrays in the order LoadLines fills its lines: the indicator's
+    ''' parameters, then the trendlines' editable ones, then the system's own (tSysParms), which
+    ''' start at nNumParms - tSysParms.NumParameters. (Written for this project from its callers:
+    ''' the arrays are those they hand on to InitializeParameters, InitializeParameterDisplaySettings
+    ''' and InitializeOptimization.)
+    ''' </summary>
+    Friend Sub LoadParameters(ByVal oInd As CIndicatorBase, ByVal oTrendlines As CPatternTrendlines, ByVal nNumParms As Integer,
+                              ByRef asParamName() As String, ByRef anParamType() As enuParamType, ByRef afParamValue() As Single,
+                              ByRef afMinValue() As Single, ByRef afMaxValue() As Single, ByRef abUsesUnit() As Boolean,
+                              ByRef abOptimized() As Boolean, ByRef afIncrement() As Single, ByRef aasEnumNames()() As String,
+                              ByRef aanEnumValues()() As Integer, ByRef anEnumCount() As Integer, ByRef tSysParms As structParms)
+        Dim nIndex As Integer
+        Dim nParm As Integer = 0
+        For Each oPlottable As CPlottableBase In New CPlottableBase() {oInd, oTrendlines}
+            For nIndex = 0 To oPlottable.NumParameters - 1
+                If oPlottable Is oTrendlines AndAlso Not oTrendlines.ParameterEditable(nIndex) Then Continue For
+                asParamName(nParm) = oPlottable.ParameterName(nIndex)
+                anParamType(nParm) = oPlottable.ParameterType(nIndex)
+                afParamValue(nParm) = oPlottable.ParameterValue(nIndex)
+                afMinValue(nParm) = oPlottable.ParameterDisplayMin(nIndex)
+                afMaxValue(nParm) = oPlottable.ParameterDisplayMax(nIndex)
+                abUsesUnit(nParm) = oPlottable.ParameterUsesUnit(nIndex)
+                abOptimized(nParm) = oPlottable.ParameterOptimized(nIndex)
+                afIncrement(nParm) = oPlottable.ParameterIncrementValue(nIndex)
+                anEnumCount(nParm) = oPlottable.ParameterDisplayEnum(nIndex, aanEnumValues(nParm), aasEnumNames(nParm))
+                nParm += 1
+            Next
+        Next
+        For nIndex = 0 To tSysParms.NumParameters - 1
+            asParamName(nParm) = tSysParms.ParameterName(nIndex)
+            anParamType(nParm) = tSysParms.ParameterType(nIndex)
+            afParamValue(nParm) = tSysParms.ParameterFixedValue(nIndex)
+            afMinValue(nParm) = tSysParms.ParameterDisplayMin(nIndex)
+            afMaxValue(nParm) = tSysParms.ParameterDisplayMax(nIndex)
+            abUsesUnit(nParm) = tSysParms.ParameterUsesUnit(nIndex)
+            abOptimized(nParm) = tSysParms.ParameterOptimized(nIndex)
+            afIncrement(nParm) = tSysParms.ParameterIncrementValue(nIndex)
+            anEnumCount(nParm) = tSysParms.EnumCount(nIndex)
+            aasEnumNames(nParm) = tSysParms.EnumNames(nIndex)
+            aanEnumValues(nParm) = tSysParms.EnumValues(nIndex)
+            nParm += 1
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Hands the system's current parameter values on to the indicator and the trendlines, in the
+    ''' order LoadParameters laid them out. (Written for this project from its callers.)
+    ''' </summary>
+    Friend Sub WriteParametersBack(ByVal oMe As CSystemBase, ByVal oInd As CIndicatorBase, ByVal oTrendlines As CPatternTrendlines)
+        Dim nParm As Integer = 0
+        For Each oPlottable As CPlottableBase In New CPlottableBase() {oInd, oTrendlines}
+            For nIndex As Integer = 0 To oPlottable.NumParameters - 1
+                If oPlottable Is oTrendlines AndAlso Not oTrendlines.ParameterEditable(nIndex) Then Continue For
+                oPlottable.ParameterValue(nIndex) = oMe.ParameterValue(nParm)
+                nParm += 1
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Walks the same order as LoadLines, so oMe's line settings must be laid out that way. The
     ''' system's own lines are not written back.
     ''' </summary>
