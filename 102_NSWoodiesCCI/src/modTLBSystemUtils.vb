@@ -377,6 +377,14 @@ Module modTLBSystemUtils
         oTrendlines.mabParmIsEditable(CPatternTrendlines.enuParms.enuMaxOverlap) = False
         oTrendlines.mabParmIsEditable(CPatternTrendlines.enuParms.enuMaxSlopeRatio) = False
         oTrendlines.mabParmIsEditable(CPatternTrendlines.enuParms.enuMaxLineGap) = False
+        ' The systems lay out two trendline parameters after the indicator's, Pivot Term and Min
+        ' Points (the slots their constructors set): 050's trendlines' later ones keep their values.
+        For nParm As Integer = CPatternTrendlines.enuParms.enuParmMinLength To CPatternTrendlines.enuParms.enuNumParameters - 1
+            oTrendlines.mabParmIsEditable(nParm) = False
+        Next
+        ' They trade the lines' breaks, and the lock above leaves Find Reversals at the trendlines'
+        ' default, StopAtBounce, which keeps reversals only.
+        oTrendlines.ParameterValue(CPatternTrendlines.enuParms.enuParmFindReversals) = CTrendline.enuExtendStop.StopAtBreak
 
 
     End Sub
