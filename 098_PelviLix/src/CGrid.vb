@@ -788,6 +788,8 @@ Public Class CGrid
         enuMultiSelectSimple
         enuMultiSelectExtended
         Custom = enuMultiSelectExtended
+        Extended = enuMultiSelectExtended
+        NonContiguous = enuMultiSelectExtended
     End Enum
 
 End Class

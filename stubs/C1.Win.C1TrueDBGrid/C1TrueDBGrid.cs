@@ -1,11 +1,10 @@
 // Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
-// members that the project's code calls (098 PelviLix CGrid.vb, 089's grids), under the names the callers spell,
+// members that the project's code calls (098 PelviLix CGrid.vb, 089's grids ...), under the names the callers spell,
 // and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
 // split, and keeps its selected rows in the DataGridView's row selection.
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Data;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
@@ -59,60 +58,6 @@ namespace C1.Win.C1TrueDBGrid
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.NoMarquee;
         public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
         public bool FilterBar { get; set; }
-
-        public bool AllowColMove
-        {
-            get => AllowUserToOrderColumns;
-            set => AllowUserToOrderColumns = value;
-        }
-
-        // The DataGridView always selects whole rows by clicking; these settings are kept only
-        public bool AllowColSelect { get; set; }
-        public bool AllowRowSelect { get; set; } = true;
-
-        // The grid does not group rows, print or preview: its designer settings for them are kept only
-        public string GroupByCaption { get; set; }
-        public List<Image> Images { get; } = new List<Image>();
-        public PreviewInfo PreviewInfo { get; } = new PreviewInfo();
-        public PrintInfo PrintInfo { get; } = new PrintInfo();
-
-        /// <summary>The designer's saved layout, not to be had: the columns come from the data.</summary>
-        public string PropBag { get; set; }
-
-        /// <summary>The current column.</summary>
-        public int Col
-        {
-            get => CurrentCell != null ? CurrentCell.ColumnIndex : 0;
-            set
-            {
-                if (value < 0 || value >= ColumnCount || Rows.Count == 0) return;
-                CurrentCell = Rows[CurrentCell != null ? CurrentCell.RowIndex : 0].Cells[value];
-            }
-        }
-
-        /// <summary>
-        /// Shows the rows of the data source, also on a grid that is on no form. The columns of a DataTable or
-        /// DataView are made here (a check box for a Boolean), so that they and the settings the caller gives
-        /// them stay when the grid binds again (as it does when shown); other sources make their own.
-        /// </summary>
-        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
-        {
-            DataTable table = dataSource as DataTable ?? (dataSource as DataView)?.Table;
-            if (BindingContext == null) BindingContext = new BindingContext();
-            AutoGenerateColumns = table == null;
-            if (table != null)
-            {
-                base.Columns.Clear();
-                foreach (DataColumn c in table.Columns)
-                {
-                    DataGridViewColumn col = c.DataType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
-                    col.Name = col.HeaderText = col.DataPropertyName = c.ColumnName;
-                    base.Columns.Add(col);
-                }
-            }
-            DataSource = dataSource;
-            DataMember = dataMember;
-        }
 
         public bool AllowSort
         {
@@ -206,6 +151,106 @@ namespace C1.Win.C1TrueDBGrid
                 if (y >= r.Top && y < r.Bottom) return i;
             }
             return -1;
+        }
+
+        /// <summary>Binds the grid to a data source (a DataView, DataTable ...) and one of its lists.</summary>
+        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
+        {
+            // The grid's columns are made here, one a field of the source, and kept from then on
+            // (DataGridView's own would be made again on a new filter or binding context, losing
+            // the widths and settings given meanwhile)
+            AutoGenerateColumns = false;
+            if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
+            base.Columns.Clear();
+            object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
+            System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
+                ? ((System.ComponentModel.ITypedList)list).GetItemProperties(null)
+                : System.ComponentModel.TypeDescriptor.GetProperties(list is IList && ((IList)list).Count > 0 ? ((IList)list)[0] : list);
+            foreach (System.ComponentModel.PropertyDescriptor p in fields)
+            {
+                DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                c.Name = c.DataPropertyName = c.HeaderText = p.Name;
+                base.Columns.Add(c);
+            }
+            DataSource = dataSource;
+            DataMember = dataMember ?? "";
+        }
+
+        /// <summary>The current column.</summary>
+        public int Col
+        {
+            get => CurrentCell != null ? CurrentCell.ColumnIndex : 0;
+            set
+            {
+                if (value < 0 || value >= ColumnCount || Rows.Count == 0) return;
+                CurrentCell = Rows[CurrentCell != null ? CurrentCell.RowIndex : 0].Cells[value];
+            }
+        }
+
+        /// <summary>The value in the cell of that row and column.</summary>
+        public new object this[int row, int col] => Rows[row].Cells[col].Value;
+
+        // Settings of the designer that this grid keeps but does not act on: it prints nothing,
+        // shows no images, group-by area or filter bar, and fetches no row styles.
+        public string PropBag { get; set; }
+        public PrintInfo PrintInfo { get; } = new PrintInfo();
+        public PrintInfo PreviewInfo { get; } = new PrintInfo();
+        public List<Image> Images { get; } = new List<Image>();
+        public string GroupByCaption { get; set; }
+        public bool FetchRowStyles { get; set; }
+        public bool AllowColSelect { get; set; }
+        public bool AllowRowSelect { get; set; } = true;
+        public bool AllowFilter { get; set; }
+        public bool AllowUpdateOnBlur { get; set; }
+
+        public bool AllowUpdate
+        {
+            get => !ReadOnly;
+            set => ReadOnly = !value;
+        }
+
+        public bool AllowColMove
+        {
+            get => AllowUserToOrderColumns;
+            set => AllowUserToOrderColumns = value;
+        }
+
+        /// <summary>Value items of the columns that translate their values for display.</summary>
+        internal readonly Dictionary<DataGridViewColumn, ValueItems> valueItems = new Dictionary<DataGridViewColumn, ValueItems>();
+
+        protected override void OnCellFormatting(DataGridViewCellFormattingEventArgs e)
+        {
+            base.OnCellFormatting(e);
+            ValueItems items;
+            if (e.ColumnIndex >= 0 && valueItems.TryGetValue(base.Columns[e.ColumnIndex], out items) && items.Translate && e.Value != null)
+                foreach (ValueItem item in items.Values)
+                    if (string.Equals(Convert.ToString(e.Value), item.Value, StringComparison.OrdinalIgnoreCase))
+                    {
+                        e.Value = item.DisplayValue;
+                        e.FormattingApplied = true;
+                    }
+        }
+
+        /// <summary>The selected rows changed (raised after the change; Cancel is not read).</summary>
+        public event EventHandler<CancelEventArgs> SelChange;
+
+        /// <summary>The current cell moved to another row or column.</summary>
+        public event EventHandler<RowColChangeEventArgs> RowColChange;
+
+        private int lastRow = -1, lastCol = -1;
+
+        protected override void OnSelectionChanged(EventArgs e)
+        {
+            base.OnSelectionChanged(e);
+            SelChange?.Invoke(this, new CancelEventArgs());
+        }
+
+        protected override void OnCurrentCellChanged(EventArgs e)
+        {
+            base.OnCurrentCellChanged(e);
+            RowColChange?.Invoke(this, new RowColChangeEventArgs(lastRow, lastCol));
+            lastRow = CurrentCell != null ? CurrentCell.RowIndex : -1;
+            lastCol = CurrentCell != null ? CurrentCell.ColumnIndex : -1;
         }
 
         // The grid does not group rows, so every row is a data row and there is nothing to expand.
@@ -329,18 +374,6 @@ namespace C1.Win.C1TrueDBGrid
         public bool AllowRowSelect { get; set; } = true;
     }
 
-    public class PreviewInfo
-    {
-        public Point Location { get; set; }
-        public Size Size { get; set; }
-        public double ZoomFactor { get; set; }
-    }
-
-    public class PrintInfo
-    {
-        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
-    }
-
     public class C1DisplayColumnCollection : IEnumerable
     {
         private readonly C1TrueDBGrid grid;
@@ -368,22 +401,27 @@ namespace C1.Win.C1TrueDBGrid
 
         public string Name => column.HeaderText;
 
+        /// <summary>The column's width; one narrower than DataGridView allows (0) gets its narrowest, 2.</summary>
         public int Width
         {
             get => column.Width;
-            set => column.Width = value;
-        }
-
-        public bool Visible
-        {
-            get => column.Visible;
-            set => column.Visible = value;
+            set
+            {
+                if (value < column.MinimumWidth) column.MinimumWidth = Math.Max(2, value);
+                column.Width = Math.Max(2, value);
+            }
         }
 
         public bool Locked
         {
             get => column.ReadOnly;
             set => column.ReadOnly = value;
+        }
+
+        public bool Visible
+        {
+            get => column.Visible;
+            set => column.Visible = value;
         }
 
         public Style Style => new Style(column.DefaultCellStyle);
@@ -406,6 +444,37 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public object CellValue(int row) => grid.Rows[row].Cells[column.Index].Value;
+
+        /// <summary>The column's value in the current row, as text.</summary>
+        public string Text => Convert.ToString(CellValue(grid.Row));
+
+        /// <summary>How values are shown: a .NET format, or VB's named ones ("Short Time" ...).</summary>
+        public string NumberFormat
+        {
+            get => column.DefaultCellStyle.Format;
+            set
+            {
+                switch (value)
+                {
+                    case "Short Time": column.DefaultCellStyle.Format = "t"; break;
+                    case "Long Time": column.DefaultCellStyle.Format = "T"; break;
+                    case "Short Date": column.DefaultCellStyle.Format = "d"; break;
+                    case "General Date": column.DefaultCellStyle.Format = "G"; break;
+                    default: column.DefaultCellStyle.Format = value; break;
+                }
+            }
+        }
+
+        /// <summary>The values that the column shows as other text (with Translate).</summary>
+        public ValueItems ValueItems
+        {
+            get
+            {
+                ValueItems items;
+                if (!grid.valueItems.TryGetValue(column, out items)) grid.valueItems[column] = items = new ValueItems();
+                return items;
+            }
+        }
 
         /// <summary>The sort mark shown in the column's heading (the data is sorted by its source).</summary>
         public SortDirEnum SortDirection
@@ -436,6 +505,8 @@ namespace C1.Win.C1TrueDBGrid
         internal C1DataColumnCollection(C1TrueDBGrid grid) { this.grid = grid; }
 
         public C1DataColumn this[string name] => new C1DataColumn(grid, grid.FindColumn(name));
+
+        public C1DataColumn this[int index] => new C1DataColumn(grid, grid.GridColumns.ElementAt(index));
     }
 
     /// <summary>Colours of a column's cells or heading.</summary>
@@ -507,6 +578,8 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public void RemoveAt(int index) => grid.Rows[Indexes()[index]].Selected = false;
+
+        public void Clear() => ((DataGridView)grid).ClearSelection();
     }
 
     public class BeforeColUpdateEventArgs : EventArgs
@@ -516,5 +589,45 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumn Column { get; }
 
         public bool Cancel { get; set; }
+    }
+
+    public class CancelEventArgs : EventArgs
+    {
+        public bool Cancel { get; set; }
+    }
+
+    public class RowColChangeEventArgs : EventArgs
+    {
+        public RowColChangeEventArgs(int lastRow, int lastCol) { LastRow = lastRow; LastCol = lastCol; }
+
+        public int LastRow { get; }
+
+        public int LastCol { get; }
+    }
+
+    /// <summary>The print and preview settings the designer sets (the grid prints nothing).</summary>
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; }
+    }
+
+    /// <summary>A value of a column and the text shown for it.</summary>
+    public class ValueItem
+    {
+        public ValueItem(string value, object displayValue) { Value = value; DisplayValue = displayValue; }
+
+        public string Value { get; set; }
+
+        public object DisplayValue { get; set; }
+    }
+
+    public class ValueItems
+    {
+        public bool Translate { get; set; }
+
+        public List<ValueItem> Values { get; } = new List<ValueItem>();
     }
 }
