@@ -787,6 +787,7 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        Custom = enuMultiSelectExtended
         Extended = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
     End Enum
