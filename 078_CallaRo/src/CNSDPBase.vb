@@ -457,6 +457,26 @@ Public MustInherit Class CNSDPBase
         End Get
     End Property
 
+    ''' <summary>Makes this profile the pair of two legs (the data manager's, as it loads the pair)</summary>
+    Public Sub SetPairDP(ByVal oPairDP1 As CNSDPBase, ByVal oPairDP2 As CNSDPBase)
+        moPairDP1 = oPairDP1
+        moPairDP2 = oPairDP2
+    End Sub
+
+    ''' <summary>
+    ''' The pair's price ratio at each of its bars: leg 1's close over leg 2's close at the bar's
+    ''' date (0 where leg 2 has none); Nothing for a profile that is no pair
+    ''' </summary>
+    Public Function ArrPairRatio() As Single()
+        If Not IsPairTrader Then Return Nothing
+        Dim afRatio(mlNumRec - 1) As Single
+        For n As Integer = 0 To mlNumRec - 1
+            Dim fPrice2 As Single = PairPrice2(enuPrice.enuClose, madDate(n))
+            If fPrice2 <> 0 Then afRatio(n) = PairPrice1(enuPrice.enuClose, madDate(n)) / fPrice2
+        Next
+        Return afRatio
+    End Function
+
     Private Shared Function LegPrice(ByVal oLeg As CNSDPBase, ByVal nPrice As enuPrice, ByVal dDate As Date) As Single
         If oLeg Is Nothing Then Return 0
         Dim nRec As Integer = oLeg.FindRecordByDate(dDate)
