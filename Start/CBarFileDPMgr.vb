@@ -78,6 +78,18 @@ Public Class CBarFileDPMgr
             oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
         End With
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
+        Return PairLegs(oDP)
+    End Function
+
+    ''' <summary>
+    ''' A pair (027's pair trader) is named by its two legs, &lt;Symbol1&gt;-&lt;Symbol2&gt;: its bars are its
+    ''' own file's, and its legs (PairDP1, PairDP2), in its periodicity, are the two symbols' files
+    ''' </summary>
+    Private Function PairLegs(ByVal oDP As CDP) As CDP
+        Dim asLeg() As String = oDP.Symbol.Split("-"c)
+        If asLeg.Length <> 2 OrElse Not asLeg.All(Function(s) File.Exists(Path.Combine(msFolder, s & ".csv"))) Then Return oDP
+        oDP.SetPairDP(GetDPEx(asLeg(0), oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, oDP.Periodicity, oDP.Compression, False), GetDPEx(asLeg(1), oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, oDP.Periodicity, oDP.Compression, False))
+        oDP.SetSymbol(oDP.Symbol, oDP.Country, oDP.Exchange, enuSymbolType.PairTrader)
         Return oDP
     End Function
 

@@ -242,7 +242,10 @@ Public Module modStart
         If Not oPlottable.ValidParameters(sError) Then Throw New ArgumentException(sError)
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
-        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
+        ' The chart's graph manager, 098's CGDIPlus on a picture of the chart (027's pairs chart measures its labels on it)
+        Dim oGraph As New PelviLix.CGDIPlus
+        oGraph.Initialize(New Windows.Forms.PictureBox With {.Width = 800, .Height = 600})
+        oPlot.Initialize(oGraph, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
             Dim oSignals As New PelviLix.CSignals
