@@ -152,11 +152,11 @@ namespace NSPairTrader
 			// form.
 			if (get_ParameterValue(1) != 0)
 			{
-				PlotIndicator = oIndicators.indCorrelationNormalized(nStartRec, lNRec, oDP.PairDP1.ArrClose, oDP.PairDP2.ArrClose, lPeriod, ref afIndicator);
+				PlotIndicator = oIndicators.indCorrelationNormalized(nStartRec, lNRec, oDP.PairDP1.ArrClose(), oDP.PairDP2.ArrClose(), lPeriod, ref afIndicator);
 			}
 			else
 			{
-				PlotIndicator = oIndicators.indCorrelation(nStartRec, lNRec, oDP.PairDP1.ArrClose, oDP.PairDP2.ArrClose, lPeriod, ref afIndicator);
+				PlotIndicator = oIndicators.indCorrelation(nStartRec, lNRec, oDP.PairDP1.ArrClose(), oDP.PairDP2.ArrClose(), lPeriod, ref afIndicator);
 			}
 
 			if (PlotIndicator)
