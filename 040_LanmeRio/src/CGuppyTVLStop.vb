@@ -13,6 +13,20 @@ Public Class CGuppyTVLStop
     Inherits CStopBase
 
     ''' <summary>
+    ''' The constructor (in no file), in its siblings' shape: the two EMA periods that CalculateExit
+    ''' and Plot read (defaults as their arrays are named, 25 and 50) and the two lines Plot draws,
+    ''' style 0 the trailing level and style 1 the level from entry until it trails.
+    ''' </summary>
+    Public Sub New()
+        InitializeStop(False, True, enuPriceUnit.CurrencyPrice, -1, True, True, False, INorriVo.enuEntryCalcOptions.UseEntryPrice, False)
+        InitializeDescription("Guppy TVL Stop", "G-TVL", "Starts at the entry price and trails the fast EMA while it is beyond the slow EMA.")
+        InitializeDisplaySettings(2, {"Trailing Stop Level", "Entry Level"}, {Drawing.Color.Red, Drawing.Color.DarkGray}, New enuLineStyle(1) {}, New Short() {1, 1})
+        InitializeParameters(2, {"Fast EMA", "Slow EMA"}, {enuParamType.Integer, enuParamType.Integer}, {25, 50})
+        InitializeParameterDisplaySettings(New Single() {1, 1}, New Single() {100, 200}, New Boolean(1) {})
+        InitializeOptimization(New Single() {10, 30}, New Single() {40, 80}, New Single() {5, 10}, New Boolean() {True, True})
+    End Sub
+
+    ''' <summary>
     ''' Calculate Exit Levels for each bar.
     ''' </summary>
     ''' <param name="bLong">the direction of the open position</param>

@@ -90,8 +90,7 @@ Public Class CGuppyTrailingCBLStop
         Dim lfHigh() As Single      '(Optional bCloseThruStop) & (Optional bUseClosePrice)
         Dim lfLow() As Single       '(Optional bCloseThruStop) & (Optional bUseClosePrice)
         Dim lnRec As Integer
-        ' Indexed by record number. CalculateCountback fills it starting at lEntryRec for nExitBar
-        ' - lEntryRec bars.
+        ' Indexed by record number. CalculateCountback fills it from lEntryRec through nExitBar.
         Dim laCBL(oDP.NumRec - 1) As Single
 
         Dim lfExtreme As Single                         ' Highest high (long) or lowest low (short) since entry
@@ -117,7 +116,7 @@ Public Class CGuppyTrailingCBLStop
         End If
 
         If bLong Then
-            CDevPivots.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec, lfLow, ParameterValue(0), False, laCBL)
+            CDevPivots.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec + 1, lfLow, ParameterValue(0), False, laCBL)
 
             ' The starting level is taken unrounded. Levels set later in the loop are rounded to
             ' the tick size.
@@ -125,8 +124,10 @@ Public Class CGuppyTrailingCBLStop
             lfNextLevel = laCBL(lEntryRec)
             lfExtreme = lfHigh(lEntryRec)
 
-            ' Only nExitBar, nSigExit and bActive are written, and only when the stop is hit.
-            ' Otherwise tExitInfo stays as passed in.
+            ' The levels go into tExitInfo bar by bar (as in the fixed CBL stop); nExitBar, nSigExit
+            ' and bActive are written only when the stop is hit.
+            tExitInfo.fCurrentLossLevel = lfCurrentLevel
+            tExitInfo.fNextLossLevel = lfNextLevel
             For lnRec = lEntryRec + 1 To tExitInfo.nExitBar
                 ' A new high moves the stop up to the countback level of that bar
                 If lfHigh(lnRec) > lfExtreme Then
@@ -140,6 +141,8 @@ Public Class CGuppyTrailingCBLStop
                 ' The raised level applies to this same bar, so its low is tested against the stop
                 ' its own high just set.
                 lfCurrentLevel = lfNextLevel
+                tExitInfo.fCurrentLossLevel = lfCurrentLevel
+                tExitInfo.fNextLossLevel = lfNextLevel
 
                 ' Check to see if the loss level has been triggered
                 If lafLow(lnRec) <= lfCurrentLevel Then
@@ -154,11 +157,13 @@ Public Class CGuppyTrailingCBLStop
         Else
             ' The short side mirrors the long side: countback over highs, trailing on new lows,
             ' and an exit when the high reaches the level.
-            CDevPivots.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec, lfHigh, ParameterValue(0), True, laCBL)
+            CDevPivots.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec + 1, lfHigh, ParameterValue(0), True, laCBL)
 
             lfCurrentLevel = laCBL(lEntryRec)
             lfNextLevel = laCBL(lEntryRec)
             lfExtreme = lfLow(lEntryRec)
+            tExitInfo.fCurrentLossLevel = lfCurrentLevel
+            tExitInfo.fNextLossLevel = lfNextLevel
 
             For lnRec = lEntryRec + 1 To tExitInfo.nExitBar
                 ' A new low moves the stop down to the countback level of that bar
@@ -170,6 +175,8 @@ Public Class CGuppyTrailingCBLStop
                 End If
 
                 lfCurrentLevel = lfNextLevel
+                tExitInfo.fCurrentLossLevel = lfCurrentLevel
+                tExitInfo.fNextLossLevel = lfNextLevel
 
                 ' Check to see if the loss level has been triggered
                 If lafHigh(lnRec) >= lfCurrentLevel Then
