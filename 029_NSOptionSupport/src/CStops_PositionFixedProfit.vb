@@ -12,7 +12,6 @@ Imports CallaRo.CSignalsBase
 Imports CallaRo.CPositionInfo
 Imports CallaRo.clsConvert
 Imports NSOptionSupport.modPlotting
-Imports CallaRo.INorriVo
 
 ''' <summary>
 ''' Exits a position-based trade when the position value rises to its entry value plus a fixed

@@ -2,7 +2,6 @@ Option Strict On
 Imports System.Drawing
 Imports CallaRo
 Imports CallaRo.CStopBase
-Imports CallaRo.INorriVo
 Imports PelviLix
 
 ''' <summary>
