@@ -1386,6 +1386,7 @@ Public Enum enuSymbolType
     DirectInvestment = 18
     enuEconomicReport = 19
     enuSwap = 20
+    OptionStrip = 21
     apForex = enuSymbolTypeForex
     Basket = enuSymbolTypeComposite
     CalculatedIndex = enuSymbolTypeIndex
@@ -1578,7 +1579,7 @@ Public Enum enuSymbolType
     knSymtypeSpreadStock = enuSymbolTypeStockSpread
     knSymTypeStock = enuSymbolTypeStock
     kOption = enuSymbolTypeOption
-    kOptionStrip = enuSymbolTypeOption
+    kOptionStrip = OptionStrip
     kSpotFX = enuSymbolTypeForex
     kStock = enuSymbolTypeStock
     mcForexQuantities = enuSymbolTypeForex
