@@ -1,5 +1,5 @@
 // Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
-// members that the project's code calls (098 PelviLix CGrid.vb), under the names the callers spell,
+// members that the project's code calls (098 PelviLix CGrid.vb, 089's grids ...), under the names the callers spell,
 // and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
 // split, and keeps its selected rows in the DataGridView's row selection.
 using System;
@@ -19,10 +19,10 @@ namespace C1.Win.C1TrueDBGrid.BaseGrid
 
 namespace C1.Win.C1TrueDBGrid
 {
-    public enum MultiSelectEnum { None }
+    public enum MultiSelectEnum { None, Custom }
     public enum MarqueeEnum { NoMarquee }
     public enum RowSizingEnum { None }
-    public enum FlatModeEnum { Standard }
+    public enum FlatModeEnum { Standard, Flat }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
 
@@ -160,6 +160,7 @@ namespace C1.Win.C1TrueDBGrid
             // (DataGridView's own would be made again on a new filter or binding context, losing
             // the widths and settings given meanwhile)
             AutoGenerateColumns = false;
+            if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
             base.Columns.Clear();
             object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
@@ -173,6 +174,17 @@ namespace C1.Win.C1TrueDBGrid
             }
             DataSource = dataSource;
             DataMember = dataMember ?? "";
+        }
+
+        /// <summary>The current column.</summary>
+        public int Col
+        {
+            get => CurrentCell != null ? CurrentCell.ColumnIndex : 0;
+            set
+            {
+                if (value < 0 || value >= ColumnCount || Rows.Count == 0) return;
+                CurrentCell = Rows[CurrentCell != null ? CurrentCell.RowIndex : 0].Cells[value];
+            }
         }
 
         /// <summary>The value in the cell of that row and column.</summary>
@@ -358,6 +370,8 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumnCollection DisplayColumns { get; }
 
         public ViewRowCollection Rows { get; }
+
+        public bool AllowRowSelect { get; set; } = true;
     }
 
     public class C1DisplayColumnCollection : IEnumerable
