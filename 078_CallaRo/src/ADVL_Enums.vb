@@ -759,6 +759,7 @@ Public Enum enuProfileMode
     gnENDOFDAY_PROFILE = enuEOD
     gnREALTIME_PROFILE = enuRT
     gnTEST_PROFILE = enuTest
+    PM_DEBUG_MODE = enuTest
     PROFILE_MODE_OLD = enuEOD
     RealTime = enuRT
     RealTimeAuto = enuRT
@@ -780,6 +781,9 @@ Public Enum enuProfileType
     PROFILE_TYPE_FUND = enuFunds
     PROFILE_TYPE_FUTURES = enuFutures
     PROFILE_TYPE_STOCK = enuStocks
+    UNDEFINED = enuInvalid
+    USFunds = enuFunds
+    USStocks = enuStocks
 End Enum
 
 
@@ -1625,6 +1629,7 @@ Public Enum enuSymbolType
     Spread = enuSymbolTypeStockSpread
     SpreadStock = enuSymbolTypeStockSpread
     ssContract = enuSymbolTypeOption
+    ST_EQUITY = enuSymbolTypeStock
     Statgroup = enuSymbolTypeGroup
     stBasketOrSpread = enuSymbolTypeStockSpread
     stContinuous = enuSymbolTypeFuture
