@@ -37,7 +37,8 @@ Partial Public Class CLSDalriza
                 sPath = PelviLix.modAppUtils.AppPath.Substring(0, 2) & "/TestData/OverFlowTest/"
             End If
         Else
-            sPath = gsPath
+            ' Where the program set no data folder, the user's folder, as the other readers do
+            sPath = If(String.IsNullOrEmpty(gsPath), UserAppPath, gsPath)
         End If
 
         Try
@@ -141,13 +142,13 @@ Partial Public Class CLSDalriza
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_SymbolExists(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.SymbolExists
+    Private ReadOnly Property ICyleZa_SymbolExists(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
         Get
             Return True
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_MasterFile(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.MasterFile
+    Private ReadOnly Property ICyleZa_MasterFile(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
         Get
             Return msSymDataDBPath
         End Get

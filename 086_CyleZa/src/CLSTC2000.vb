@@ -125,7 +125,7 @@ Partial Public Class CLSTC2000
 		End Get
 	End Property
 
-	Private ReadOnly Property ICyleZa_IsValidSymbol(ByVal nSymbolType As CallaRo.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements CallaRo.ICyleZa.IsValidSymbol
+	Private ReadOnly Property ICyleZa_IsValidSymbol(ByVal nSymbolType As CallaRo.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements CallaRo.ICyleZa.IsInstalled
 		Get
 
 			' The fuzzy answer only checks that the vendor classes are registered and creates
@@ -158,7 +158,7 @@ Partial Public Class CLSTC2000
 		End Get
 	End Property
 
-	Private ReadOnly Property ICyleZa_FileExists(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short) As String Implements CallaRo.ICyleZa.FileExists
+	Private ReadOnly Property ICyleZa_FileExists(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short) As String Implements CallaRo.ICyleZa.FullPath
 		Get
 			' No file is checked; the vendor name is returned for any input.
 			ICyleZa_FileExists = ICyleZa_VendorName

@@ -11,8 +11,8 @@ Partial Public Class CLSCSV
 
     Private moFrm As frmFileImportData
     Private moTradePeriodMgr As PelviLix.ITradePeriodMgr
-    Private moSettings As TypeImportSettings
-    Private moAdvancedSettings As TypeImportAdvancedSettings
+    Private moSettings As FileImportSettings
+    Private moAdvancedSettings As FileImportAdvancedSettings
     Private mbUserInterface As Boolean
     Private moIni As CIni
     Private mbInitialized As Boolean

@@ -687,6 +687,7 @@ Public Class CLSMetaStock
     Private mbDataHeader As Boolean
 
     Private moTranslation As DorteZo.CVendorsUtils
+    Private oCLSCSI As CLSCSI
 
 #End Region
 
@@ -744,7 +745,7 @@ Public Class CLSMetaStock
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_HasSymbols(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.HasSymbols
+    Private ReadOnly Property ICyleZa_HasSymbols(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
         Get
             ICyleZa_HasSymbols = True
         End Get
@@ -754,7 +755,7 @@ Public Class CLSMetaStock
     ''' Returns the symbol's data file (.dat for master, .mwd for xmaster). When the symbol is not
     ''' found, the folder path itself is returned.
     ''' </summary>
-    Private ReadOnly Property ICyleZa_Path(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.Path
+    Private ReadOnly Property ICyleZa_Path(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
         Get
             Dim bXMaster As Boolean
             Dim nIndex As Int16
@@ -828,7 +829,7 @@ Public Class CLSMetaStock
     ''' xmaster symbols, rows 0 to 2 come from master and rows 3 to 4 from xmaster. With no symbols
     ''' the output arrays are left as passed.
     ''' </summary>
-    Public Sub GetSymbols(ByVal sList As String, ByRef lNumSymbols As Int32, ByRef nNumFields As Int16, ByRef asCaption() As String, ByRef anType() As CallaRo.enuFieldType, ByRef avInfo(,) As Object)
+    Public Sub GetSymbols(ByVal sList As String, ByRef lNumSymbols As Int32, ByRef nNumFields As Int16, ByRef asCaption() As String, ByRef anType() As CallaRo.enuFieldType, ByRef avInfo(,) As Object) Implements ICyleZa.GetSymbols
 
         SwitchToPath(sList)
 

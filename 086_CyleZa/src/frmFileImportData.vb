@@ -152,6 +152,46 @@ Public Class frmFileImportData
         oIni.SaveData(INI_SECTION_ADVANCED, "AutoDetectDate", oSettings.bAutoDetectDate)
     End Sub
 
+    ''' <summary>
+    ''' Keeps the choices of an accepted form under the keys LoadSettings reads, and the advanced
+    ''' settings where their form asked for it.
+    ''' </summary>
+    Friend Sub SaveSettings()
+        If Not mbSaveSettings Then Exit Sub
+        moIni.SaveData(INI_SECTION, "Country", cmbCountry.Text)
+        moIni.SaveData(INI_SECTION, "Exchange", cmbExchange.Text)
+        moIni.SaveData(INI_SECTION, "Type", cmbSymbolType.SelectedIndex)
+        moIni.SaveData(INI_SECTION, "Periodicity", cmbPeriodicity.SelectedIndex)
+        moIni.SaveData(INI_SECTION, "TimeZone", CType(cmbTimeZone.SelectedItem, PelviLix.modAppUtils.ListItem).oData)
+        moIni.SaveData(INI_SECTION, "Compression", CInt(txtCompression.Text))
+        moIni.SaveData(INI_SECTION, "SingleFile", optSingleFile.Checked)
+        moIni.SaveData(INI_SECTION, "CombineFiles", chkCombineFiles.Checked)
+        moIni.SaveData(INI_SECTION, "PartialFile", optPartialFile.Checked)
+        moIni.SaveData(INI_SECTION, "FromDate", dtFrom.Value)
+        moIni.SaveData(INI_SECTION, "ToDate", dtTo.Value)
+        If mbSaveAdvancedSettings Then SaveAdvancedSettings(moIni, moAdvancedSettings)
+    End Sub
+
+    ''' <summary>
+    ''' The import the form describes: the symbol and where its bars come from.
+    ''' </summary>
+    Friend Sub GetValue(ByRef tSettings As modGeneral.FileImportSettings)
+        tSettings.sSymbol = txtSymbol.Text
+        tSettings.sCountry = cmbCountry.Text
+        tSettings.sExchange = cmbExchange.Text
+        tSettings.nSymType = GetSymbolType()
+        tSettings.nPeriod = GetPriodicity()
+        tSettings.nCompression = CShort(Val(txtCompression.Text))
+        tSettings.nTimeZoneID = CType(CType(cmbTimeZone.SelectedItem, PelviLix.modAppUtils.ListItem).oData, enuNSTimeZone)
+        tSettings.bSingleFile = optSingleFile.Checked
+        tSettings.sFileFullName = txtFileName.Text
+        tSettings.sDirectoryName = txtDirectoryName.Text
+        tSettings.bCombineFiles = chkCombineFiles.Checked
+        tSettings.bPartialFile = optPartialFile.Checked
+        tSettings.dFromDate = dtFrom.Value
+        tSettings.dToDate = dtTo.Value
+    End Sub
+
     Private Sub FillResolvedSymbolInfo()
         ' The country is always forced to US here, whatever moSymbolResolved.sCountry holds,
         ' matching the "Resolve the US Symbols" tooltip.
@@ -457,11 +497,11 @@ Public Class frmFileImportData
         End If
     End Sub
 
-    Private Sub optSingleFile_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optSingleFile_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optSingleFile.CheckedChanged
         EnableControls()
     End Sub
 
-    Private Sub optMultipleFiles_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optMultipleFiles_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optMultipleFiles.CheckedChanged
         EnableControls()
     End Sub
 

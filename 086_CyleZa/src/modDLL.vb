@@ -13,12 +13,7 @@ Module modDLL
     ''' </summary>
     Public Declare Sub ConvertFloat2MSBin Lib "Dlls\OTMain2020.dll" Alias "MKSByteArray" (ByVal fX As Single, ByRef abData As Byte)
 
-    ''' <summary>
-    ''' A missing library file raises DllNotFoundException at the first call.
-    ''' </summary>
-    Public Declare Function ConvertBlobToArray Lib "Dlls\OTUtil2020.dll" (ByRef vatBlob As Object, ByRef adDate As Object, ByRef afOpen As Object, ByRef afHigh As Object, ByRef afLow As Object, ByRef afClose As Object, ByRef afVolume As Object, ByRef afOpenInt As Object) As Integer
-    ''' <summary>
-    ''' Each Object passed ByRef marshals as a VARIANT.
-    ''' </summary>
-    Public Declare Function ConvertArrayToBlob Lib "Dlls\OTUtil2020.dll" (ByRef vatBlob As Object, ByVal lNumRec As Integer, ByRef adDate As Object, ByRef afOpen As Object, ByRef afHigh As Object, ByRef afLow As Object, ByRef afClose As Object, ByRef afVolume As Object, ByRef afOpenInt As Object) As Integer
+    ' ConvertBlobToArray and ConvertArrayToBlob of Dlls\OTUtil2020.dll take VARIANTs (ByRef Object),
+    ' which Mono does not marshal to native code: they are the stand-in stubs/OTUtil2020, imported
+    ' by the project.
 End Module

@@ -14,7 +14,12 @@ Module modGeneral
     Public gsPath As String
     Public goMouse As CallaRo.INSMouse
 
-    Public goTZMgr As CallaRo.INSTimeZoneMgr
+    ' The program's time-zone manager, which its trade-period manager holds
+    Public ReadOnly Property goTZMgr As CallaRo.INSTimeZoneMgr
+        Get
+            Return PelviLix.modUtilityMain.goTradePeriodMgr?.TimeZoneMgr
+        End Get
+    End Property
 
     Public gbTestCLSDalriza As Boolean
 
