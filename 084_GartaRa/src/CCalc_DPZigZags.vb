@@ -69,9 +69,10 @@ Public NotInheritable Class CCalc_DPZigZags
             Return mnPeriods
         End Get
         Set(ByVal fValue As Single)
-            ' Values of 1 or less fall back to the current term's default. CInt rounds half to
-            ' even, so 6.5 becomes 6 and 7.5 becomes 8.
-            If fValue <= 1 Then
+            ' Values of 1 or less fall back to the current term's default, but for the Bars term,
+            ' which has none and takes the count as given (as the Term setter does). CInt rounds
+            ' half to even, so 6.5 becomes 6 and 7.5 becomes 8.
+            If fValue <= 1 And mnTerm <> enuTerm.Bars Then
                 mnPeriods = GetTermDefaultPeriods(mnTerm)
             Else
                 mnPeriods = CInt(fValue)
@@ -255,15 +256,15 @@ Public NotInheritable Class CCalc_DPZigZags
     End Property
 
     Private Shared Function GetTermDefaultPeriods(ByVal nTerm As enuTerm) As Integer
-        ' Long maps to 3 periods, Intermediate to 7 and Short to 16. Any other term raises an
-        ' error that names the term.
+        ' Long maps to 16 periods, Intermediate to 7 and Short to 3 (as CCalc_DPTrendlines asks for
+        ' them). Any other term raises an error that names the term.
         Select Case nTerm
             Case enuTerm.Long
-                Return 3
+                Return 16
             Case enuTerm.Intermediate
                 Return 7
             Case enuTerm.Short
-                Return 16
+                Return 3
             Case Else
                 Err.Raise(-2147467263, "CCalc_DPZigZags.GetTermDefaultPeriods", "Invalid Term: " & nTerm)
         End Select
