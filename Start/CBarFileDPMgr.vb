@@ -131,4 +131,55 @@ Public Class CBarFileDPMgr
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' The `data` command: a reader of the program (086's ICyleZa classes) on a folder, a list or a file
+    '''   data Reader                                its lists
+    '''   data Reader path                           the symbols of a folder (or list)
+    '''   data Reader path Symbol                    the symbol's bars
+    '''   data Reader path Symbol save bars.csv      saves the bars of a bar file as the symbol's
+    '''   data Reader path Symbol delete             deletes the symbol
+    ''' A symbol is an end-of-day stock of the bar files' exchange (US / BARS).
+    ''' </summary>
+    Public Shared Sub Data(ByVal asArgs() As String, ByVal oOut As TextWriter)
+        Dim oType As Type = GetType(CyleZa.CLSCSV).Assembly.GetType(asArgs(0), False, True)
+        If oType Is Nothing OrElse Not GetType(ICyleZa).IsAssignableFrom(oType) Then Throw New ArgumentException("unknown reader '" & asArgs(0) & "'")
+        Dim oReader As ICyleZa = CType(Activator.CreateInstance(oType), ICyleZa)
+        Dim oMgr As New CBarFileDPMgr(Directory.GetCurrentDirectory())
+        Dim n As Integer, nFields As Short, asText() As String = Nothing, anType() As enuFieldType = Nothing, avInfo(,) As Object = Nothing
+        Dim ad() As Date = Nothing, af(5)() As Single, dLast As Date, dRequested As Date
+        Select Case asArgs.Length
+            Case 1
+                oReader.GetLists(enuSymbolType.cALLTYPES, n, asText)
+                For i As Integer = 0 To n - 1
+                    oOut.WriteLine(asText(i))
+                Next
+            Case 2
+                oReader.GetSymbols(asArgs(1), n, nFields, asText, anType, avInfo)
+                For i As Integer = 0 To n - 1
+                    oOut.WriteLine(String.Join(" ", Enumerable.Range(0, nFields).Select(Function(j) If(TypeOf avInfo(i, j) Is Date, CDate(avInfo(i, j)).ToString("yyyy-MM-dd"), CStr(avInfo(i, j))))))
+                Next
+            Case 3
+                n = oReader.LoadData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, ad, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dRequested)
+                For i As Integer = 0 To n - 1
+                    oOut.WriteLine("{0:yyyy-MM-dd HH:mm} {1} {2} {3} {4} {5} {6}", ad(i), af(0)(i), af(1)(i), af(2)(i), af(3)(i), af(4)(i), af(5)(i))
+                Next
+            Case Else
+                If String.Equals(asArgs(3), "delete", StringComparison.OrdinalIgnoreCase) Then
+                    oReader.DeleteSymbol(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, True)
+                    oOut.WriteLine("deleted")
+                ElseIf String.Equals(asArgs(3), "save", StringComparison.OrdinalIgnoreCase) AndAlso asArgs.Length > 4 Then
+                    Dim oDP As CDP = oMgr.LoadBarFile(asArgs(4))
+                    ReDim ad(oDP.NumRec - 1)
+                    af = Enumerable.Range(0, 6).Select(Function(j) New Single(oDP.NumRec - 1) {}).ToArray()
+                    For i As Integer = 0 To oDP.NumRec - 1
+                        ad(i) = oDP.Date(i) : af(0)(i) = oDP.Open(i) : af(1)(i) = oDP.High(i) : af(2)(i) = oDP.Low(i) : af(3)(i) = oDP.Close(i) : af(4)(i) = oDP.Volume(i) : af(5)(i) = oDP.OpenInt(i)
+                    Next
+                    n = oReader.SaveData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(2), asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, ad, af(0), af(1), af(2), af(3), af(4), af(5), oDP.NumRec, Now)
+                    oOut.WriteLine("{0} bars saved", n)
+                Else
+                    Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
+                End If
+        End Select
+    End Sub
+
 End Class

@@ -127,8 +127,11 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "data"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
+                CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run or show")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show or data")
         End Select
         Return 0
     End Function
