@@ -602,7 +602,7 @@ Public Class CLSCSI
         oStream.Close()
 
         'resize the arrays in case bars were skipped or the file ended early
-        If i < lTotalNumRec - 1 Then
+        If i < lTotalNumRec Then
             ReDim Preserve adDate(i - 1)
             ReDim Preserve afOpen(i - 1)
             ReDim Preserve afHigh(i - 1)
