@@ -1,17 +1,12 @@
 Imports System.IO
 
 ''' <summary>
-''' Written for this project: Visual Basic's Dir and Kill as this part calls them, on one file named
-''' by a Windows path (folder\file). Mono's own split the folder from the file name at '/' only, so
-''' they find no such file even where the IOMap stand-in opens it; these look for the file itself
-''' and hand anything else (wildcards) on to Mono's.
+''' Written for this project: Visual Basic's Kill as this part calls it, on one file named by a
+''' Windows path (folder\file). Mono's own splits the folder from the file name at '/' only, so it
+''' finds no such file even where the IOMap stand-in opens it; this one deletes the file itself and
+''' hands anything else (wildcards) on to Mono's. (Dir is the stand-in stubs/VBRuntime.)
 ''' </summary>
 Friend Module modFileSystem
-
-    Friend Function Dir(ByVal sPathName As String, Optional ByVal nAttributes As FileAttribute = FileAttribute.Normal) As String
-        If File.Exists(sPathName) OrElse ((nAttributes And FileAttribute.Directory) <> 0 AndAlso Directory.Exists(sPathName)) Then Return Path.GetFileName(sPathName.Replace("\"c, "/"c))
-        Return FileSystem.Dir(sPathName, nAttributes)
-    End Function
 
     Friend Sub Kill(ByVal sPathName As String)
         If File.Exists(sPathName) Then File.Delete(sPathName) Else FileSystem.Kill(sPathName)
