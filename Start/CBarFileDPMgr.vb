@@ -38,12 +38,50 @@ Public Class CBarFileDPMgr
         Return PelviLix.modUtilityMain.goTradePeriodMgr
     End Function
 
-    ''' <summary>Reads a bar file into a new daily data profile named after the file</summary>
+    ''' <summary>
+    ''' Reads a symbol's bars into a new data profile named after it, through the program's readers
+    ''' (086): a bar file through the CSV import, or a symbol of a MetaStock folder (folder\Symbol)
+    ''' through the MetaStock reader
+    ''' </summary>
     Public Function LoadBarFile(ByVal sFile As String) As CDP
-        If Not File.Exists(sFile) Then Throw New FileNotFoundException("Bar file not found: " & sFile)
-        Dim afOpen As New List(Of Single), afHigh As New List(Of Single), afLow As New List(Of Single)
-        Dim afClose As New List(Of Single), afVolume As New List(Of Single), afOpenInt As New List(Of Single)
-        Dim adDate As New List(Of Date)
+        Dim sSymbol As String = Path.GetFileName(sFile)
+        Dim oReader As ICyleZa = New CyleZa.CLSMetaStock
+        Dim sPath As String = Path.GetDirectoryName(sFile)
+        If File.Exists(sFile) Then
+            sSymbol = Path.GetFileNameWithoutExtension(sFile)
+            oReader = CSVImport(sFile)
+            sPath = sFile
+        ElseIf Not oReader.ValidPath(sPath) Then
+            Throw New FileNotFoundException("Bar file not found: " & sFile)
+        End If
+        Dim adDate() As Date = {}, af()() As Single = Enumerable.Repeat(New Single() {}, 6).ToArray(), dLast As Date
+        Dim nNumRec As Integer
+        With TradePeriodMgr()
+            nNumRec = oReader.LoadData(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, sPath, enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            If nNumRec = 0 AndAlso Not File.Exists(sFile) Then Throw New FileNotFoundException("No bars of " & sSymbol & " in " & sPath)
+            Dim oDP As New CDP
+            Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate.Take(nNumRec).ToList())
+            ' The bars are history: the manager's market date is fixed at the last bar of the first
+            ' bar file (the platform's fixed market date), so that its trade periods reach back over
+            ' them (a 1-minute one about 16 months back from the market date)
+            If Not .FixedMarketDate AndAlso nNumRec > 0 Then
+                .MarketDate = adDate(nNumRec - 1)
+                .FixedMarketDate = True
+            End If
+            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
+            oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
+            Return oDP
+        End With
+    End Function
+
+    ''' <summary>
+    ''' The program's CSV import (CLSCSV) for a bar file, with the settings of its form (stored in the
+    ''' user's OT.otd): a file without a header line gets the form's default header for as many fields
+    ''' as it has. Its lines are checked first, for the import tells of a bad line in a message box
+    ''' (a user's), where the start ends with an error.
+    ''' </summary>
+    Private Function CSVImport(ByVal sFile As String) As ICyleZa
+        Dim nFields As Integer = 6
         Dim nLine As Integer = 0
         For Each sLine As String In File.ReadAllLines(sFile)
             nLine += 1
@@ -55,30 +93,20 @@ Public Class CBarFileDPMgr
                 Throw New FormatException(String.Format("{0} line {1}: bad date '{2}'", sFile, nLine, asField(0)))
             End If
             If asField.Length < 6 Then Throw New FormatException(String.Format("{0} line {1}: expected Date,Open,High,Low,Close,Volume[,OpenInt]", sFile, nLine))
-            Dim afValue(6) As Single
+            Dim fValue As Single
             For n As Integer = 1 To asField.Length - 1
-                If n > 6 OrElse Not Single.TryParse(asField(n), NumberStyles.Float, CultureInfo.InvariantCulture, afValue(n)) Then
+                If n > 6 OrElse Not Single.TryParse(asField(n), NumberStyles.Float, CultureInfo.InvariantCulture, fValue) Then
                     Throw New FormatException(String.Format("{0} line {1}: bad number '{2}'", sFile, nLine, asField(n)))
                 End If
             Next
-            adDate.Add(dDate) : afOpen.Add(afValue(1)) : afHigh.Add(afValue(2)) : afLow.Add(afValue(3))
-            afClose.Add(afValue(4)) : afVolume.Add(afValue(5)) : afOpenInt.Add(afValue(6))
+            nFields = asField.Length
         Next
-        Dim oDP As New CDP
-        Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate)
-        Dim sSymbol As String = Path.GetFileNameWithoutExtension(sFile)
-        With TradePeriodMgr()
-            ' The bars are history: the manager's market date is fixed at the last bar of the first
-            ' bar file (the platform's fixed market date), so that its trade periods reach back over
-            ' them (a 1-minute one about 16 months back from the market date)
-            If Not .FixedMarketDate AndAlso adDate.Count > 0 Then
-                .MarketDate = adDate(adDate.Count - 1)
-                .FixedMarketDate = True
-            End If
-            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
-        End With
-        oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
-        Return oDP
+        Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+            oIni.SaveData("FileImportAdvanced", "FileHeader", String.Join(",", {"Date", "Open", "High", "Low", "Close", "Volume", "OpenInt"}.Take(nFields)))
+        End Using
+        Dim oImport As New CyleZa.CLSCSV
+        oImport.Initialize(TradePeriodMgr(), Me, False)
+        Return oImport
     End Function
 
     ' The periodicity and compression of the bars, from the least spacing of their dates: minutes
@@ -104,8 +132,12 @@ Public Class CBarFileDPMgr
         Dim oDP As CDP = Nothing
         If moCache.TryGetValue(sKey, oDP) Then Return oDP
         Dim sFile As String = Path.Combine(msFolder, sSymbol & ".csv")
-        If Not File.Exists(sFile) Then Return Nothing
-        oDP = LoadBarFile(sFile)
+        If Not File.Exists(sFile) Then sFile = Path.Combine(msFolder, sSymbol)
+        Try
+            oDP = LoadBarFile(sFile)
+        Catch ex As FileNotFoundException
+            Return Nothing
+        End Try
         If nPeriodicity <> oDP.Periodicity OrElse nCompression <> oDP.Compression Then
             oDP = CType(oDP.CreateChildDP(nPeriodicity, nCompression, nPeriodicity, nCompression, 0, False), CDP)
             oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), GetTradePeriod(sSymbol, sCountry, sExchange, nPeriodicity, nCompression), Me, Nothing, Nothing, False)

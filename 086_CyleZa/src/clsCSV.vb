@@ -170,8 +170,10 @@ Partial Public Class CLSCSV
                             Return False
                         End If
                         bFirstLine = False
-                        ' A recognised header line is never loaded as a bar.
-                        bAddToArray = Not mbHasHeader
+                        ' A header line is never loaded as a bar; a first line of bars read under the
+                        ' default header is.
+                        bAddToArray = Not IsFieldsHeader(sLine, moAdvancedSettings.sSeparator)
+                        If bAddToArray Then ReadFields(1, moAdvancedSettings.sSeparator, sLine, asFields)
                     Else
                         ' Data rows always go into slot 1, so LoadDates and LoadDataIntoQuoteInfo
                         ' read slot 1 when a header is present.
