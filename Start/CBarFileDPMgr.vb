@@ -221,9 +221,7 @@ Public Class CBarFileDPMgr
                 Next
             Case 3
                 n = oReader.LoadData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, ad, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dRequested)
-                For i As Integer = 0 To n - 1
-                    oOut.WriteLine("{0:yyyy-MM-dd HH:mm} {1} {2} {3} {4} {5} {6}", ad(i), af(0)(i), af(1)(i), af(2)(i), af(3)(i), af(4)(i), af(5)(i))
-                Next
+                PrintBars(n, ad, af, oOut)
             Case Else
                 If String.Equals(asArgs(3), "delete", StringComparison.OrdinalIgnoreCase) Then
                     oReader.DeleteSymbol(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, True)
@@ -235,12 +233,33 @@ Public Class CBarFileDPMgr
                     For i As Integer = 0 To oDP.NumRec - 1
                         ad(i) = oDP.Date(i) : af(0)(i) = oDP.Open(i) : af(1)(i) = oDP.High(i) : af(2)(i) = oDP.Low(i) : af(3)(i) = oDP.Close(i) : af(4)(i) = oDP.Volume(i) : af(5)(i) = oDP.OpenInt(i)
                     Next
-                    n = oReader.SaveData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(2), asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, ad, af(0), af(1), af(2), af(3), af(4), af(5), oDP.NumRec, Now)
+                    ' Every bar kept (the start has no chart whose size would limit them)
+                    n = oReader.SaveData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(2), asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, ad, af(0), af(1), af(2), af(3), af(4), af(5), Integer.MaxValue, Now)
                     oOut.WriteLine("{0} bars saved", n)
                 Else
                     Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 End If
         End Select
+    End Sub
+
+    Private Shared Sub PrintBars(ByVal nNumRec As Integer, ByVal adDate() As Date, ByVal af()() As Single, ByVal oOut As TextWriter)
+        For i As Integer = 0 To nNumRec - 1
+            oOut.WriteLine("{0:yyyy-MM-dd HH:mm} {1} {2} {3} {4} {5} {6}", adDate(i), af(0)(i), af(1)(i), af(2)(i), af(3)(i), af(4)(i), af(5)(i))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The CSV import as the program runs it: its form (and from there its advanced settings) names the
+    ''' symbol, the file or folder and how to read them; the bars it imports are printed as the data
+    ''' command prints them
+    ''' </summary>
+    Public Shared Sub Import(ByVal oOut As TextWriter)
+        Using oImport As New CyleZa.CLSCSV
+            If Not oImport.Initialize(TradePeriodMgr(), New CBarFileDPMgr(Directory.GetCurrentDirectory()), True) Then Return
+            Dim ad() As Date = Nothing, af(5)() As Single, dLast As Date
+            Dim n As Integer = CType(oImport, ICyleZa).LoadData("", "", "", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, ad, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            PrintBars(n, ad, af, oOut)
+        End Using
     End Sub
 
 End Class

@@ -12,6 +12,8 @@ Imports CallaRo
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
 '''   show Namespace.Class                   opens that form, or that control on a plain form
+'''   data Reader [path [Symbol [save bars.csv | delete]]]
+'''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
 ''' </summary>
 Public Module modStart
 
@@ -330,6 +332,16 @@ Public Module modStart
                 Return
             Case "TalleVan.frmExchangeHolidayEdit"
                 CBarFileDPMgr.TradePeriodMgr().DoHolidaySettings()
+                Return
+            Case "CyleZa.frmFileImportData"
+                ' The CSV import (086) opens its form, then imports the file it names
+                CBarFileDPMgr.Import(Console.Out)
+                Return
+            Case "CyleZa.frmFileImportDataAdvanced"
+                CBarFileDPMgr.TradePeriodMgr()
+                Using oImport As New CyleZa.CLSCSV
+                    oImport.ShowSettings()
+                End Using
                 Return
         End Select
         Dim oType As Type = Nothing

@@ -84,7 +84,6 @@ Partial Public Class CLSCSV
         End If
 
         moFrm.Dispose()
-        moIni.Dispose()
 
         Return eResult = DialogResult.OK
     End Function

@@ -35,6 +35,205 @@ Public Class CyleZaTests
         Return System.Text.Encoding.ASCII.GetBytes(sText.PadRight(nLength).Substring(0, nLength))
     End Function
 
+    ' A time of the bar files (US Eastern, the import's zone without its form) in the machine's time,
+    ' as the program reads them
+    Private Shared Function Machine(ByVal dDate As Date) As String
+        With Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr
+            Return .ConvertDate(dDate, CallaRo.enuNSTimeZone.enuUSEastern, .SystemTimeZone, True).ToString("yyyy-MM-dd HH:mm")
+        End With
+    End Function
+
+    ' Runs a call that opens forms: a form of the handler's is filled in by it, as it opens; any other
+    ' form (a message box) is closed, its caption kept in the messages
+    Private Shared Sub WithForms(ByVal oCall As Action, ByVal oHandler As Func(Of Form, Boolean), ByVal oMessages As List(Of String))
+        Dim oDone As New HashSet(Of Form)
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick,
+            Sub()
+                For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not oDone.Contains(f)).ToList()
+                    oDone.Add(oForm)
+                    If Not oHandler(oForm) Then
+                        oMessages.Add(oForm.Text)
+                        oForm.Close()
+                    End If
+                Next
+            End Sub
+        oTimer.Start()
+        Try
+            oCall()
+        Finally
+            oTimer.Dispose()
+        End Try
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal oForm As Form, ByVal sName As String) As T
+        Return CType(oForm.Controls.Find(sName, True)(0), T)
+    End Function
+
+    ' The CSV import's advanced settings (the user's OT.otd) set for a call, and put back after it
+    Private Shared Sub WithImportSettings(ByVal sSeparator As String, ByVal sDateFormat As String, ByVal oCall As Action)
+        StartTests.FindPlugins()
+        Dim sIni As String = PelviLix.modAppUtils.UserAppPath & "\OT.otd"
+        Using oIni As New PelviLix.CIni(sIni, "Ini")
+            oIni.SaveData("FileImportAdvanced", "Separator", sSeparator)
+            oIni.SaveData("FileImportAdvanced", "DateFormat", sDateFormat)
+            oIni.SaveData("FileImportAdvanced", "AutoDetectDate", sDateFormat = "Windows Format")
+        End Using
+        Try
+            oCall()
+        Finally
+            Using oIni As New PelviLix.CIni(sIni, "Ini")
+                oIni.SaveData("FileImportAdvanced", "Separator", ",")
+                oIni.SaveData("FileImportAdvanced", "DateFormat", "Windows Format")
+                oIni.SaveData("FileImportAdvanced", "AutoDetectDate", True)
+            End Using
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RunTakesAMetaStockFolderAsWellAsABarFile()
+        ' The bars of a bar file saved in a MetaStock folder give a plottable the same result there
+        Dim sFolder As String = NewFolder()
+        Dim sBars As String = StartTests.BarFile(New Single() {10, 12, 14, 13})
+        Data("CyleZa.CLSMetaStock", sFolder, "TST", "save", sBars)
+        Dim asFromFile() As String = StartTests.RunFile("GartaRa.CSimpleMovAvg", sBars, "2")
+        Assert.Equal({"PlotPriceIndicator 1", "0 2024-01-01 -3.402823E+38", "1 2024-01-02 11", "2 2024-01-03 13", "3 2024-01-04 13.5"}, asFromFile)
+        Dim oOut As New StringWriter
+        Start.modStart.Run("GartaRa.CSimpleMovAvg", Path.Combine(sFolder, "TST"), {"2"}, oOut)
+        Assert.Equal(String.Join(Environment.NewLine, asFromFile) & Environment.NewLine, oOut.ToString())
+        Assert.Throws(Of FileNotFoundException)(Sub() Start.modStart.Run("GartaRa.CSimpleMovAvg", Path.Combine(sFolder, "NONE"), {"2"}, New StringWriter))
+        Directory.Delete(sFolder, True)
+    End Sub
+
+    ' The import form (show) names the symbol and file and how to read them; its bars are imported
+    ' in the form's time zone, and exported to the import folder in the standard format
+    <Fact>
+    Public Sub ImportFormImportsTheFileItNames()
+        Dim sFile As String = Path.Combine(NewFolder(), "IN.csv")
+        File.WriteAllLines(sFile, {"Date,Open,High,Low,Close,Volume", "2024-01-03,11,12,10,11.5,200", "2024-01-02,10,11,9,10.5,100"})
+        Dim asMessages As New List(Of String), oOut As New StringWriter, oConsole As TextWriter = Console.Out
+        StartTests.FindPlugins()
+        Console.SetOut(oOut)
+        Try
+            WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportData"),
+                      Function(oForm)
+                          If Not TypeOf oForm Is CyleZa.frmFileImportData Then Return False
+                          Find(Of TextBox)(oForm, "txtSymbol").Text = "IMP"
+                          Find(Of ComboBox)(oForm, "cmbPeriodicity").SelectedItem = "Daily"
+                          Find(Of TextBox)(oForm, "txtFileName").Text = sFile
+                          Dim oZones As ComboBox = Find(Of ComboBox)(oForm, "cmbTimeZone")
+                          oZones.SelectedItem = oZones.Items.Cast(Of PelviLix.modAppUtils.ListItem)().First(Function(o) CInt(o.oData) = Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr.SystemTimeZone)
+                          oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOk").PerformClick))
+                          Return True
+                      End Function, asMessages)
+        Finally
+            Console.SetOut(oConsole)
+        End Try
+        Assert.Empty(asMessages)
+        ' Sorted by date; the machine's own zone chosen, so the times stay
+        Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine, oOut.ToString())
+        Dim sExport As String = Directory.GetFiles(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ImportData"), "IMP (*).CSV").Single()
+        Assert.Equal("DATETIME,OPEN,HIGH,LOW,CLOSE,VOLUME", File.ReadLines(sExport).First())
+        File.Delete(sExport)
+        Directory.Delete(Path.GetDirectoryName(sFile), True)
+    End Sub
+
+    ' The advanced settings (show) are kept for the imports that follow: here a file of | fields,
+    ' yyyymmdd dates and no header, read under the default header the settings give
+    <Fact>
+    Public Sub AdvancedSettingsAreKeptForTheImport()
+        Dim sFile As String = Path.Combine(NewFolder(), "ADV.txt")
+        File.WriteAllLines(sFile, {"20240102|10|11|9|10.5|100", "20240103|11|12|10|11.5|200"})
+        Dim asMessages As New List(Of String)
+        StartTests.FindPlugins()
+        WithImportSettings(",", "Windows Format",
+            Sub()
+                WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportDataAdvanced"),
+                          Function(oForm)
+                              If Not TypeOf oForm Is CyleZa.frmFileImportDataAdvanced Then Return False
+                              Find(Of ComboBox)(oForm, "cmbSeparator").SelectedItem = "|"
+                              Find(Of CheckBox)(oForm, "chkAutoDetectDate").Checked = False
+                              Find(Of ComboBox)(oForm, "cmbDateFormat").SelectedItem = "YYYYMMDD"
+                              Find(Of TextBox)(oForm, "txtFileHeader").Text = "Date|Open|High|Low|Close|Volume"
+                              oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOK").PerformClick))
+                              Return True
+                          End Function, asMessages)
+                Dim asBars() As String = Nothing
+                WithForms(Sub() asBars = Data("CyleZa.CLSCSV", sFile, "ADV"), Function(oForm) False, asMessages)
+                Assert.Empty(asMessages)
+                Assert.Equal({Machine(#1/2/2024#) & " 10 11 9 10.5 100 0", Machine(#1/3/2024#) & " 11 12 10 11.5 200 0"}, asBars)
+            End Sub)
+        Directory.Delete(Path.GetDirectoryName(sFile), True)
+    End Sub
+
+    ' The date formats of the import's settings: six digits are yymmdd (years under 70 in the 2000s)
+    ' or ddmmyy; a date that does not fit the format is told of and nothing is imported
+    <Theory>
+    <InlineData("YYMMDD", "240102", "2024-01-02")>
+    <InlineData("YYMMDD", "690102", "2069-01-02")>
+    <InlineData("YYMMDD", "700102", "1970-01-02")>
+    <InlineData("DDMMYY", "020124", "2024-01-02")>
+    <InlineData("YYYYMMDD", "240102", "")>
+    Public Sub ImportReadsTheDateFormatOfItsSettings(ByVal sFormat As String, ByVal sDate As String, ByVal sExpected As String)
+        Dim sFile As String = Path.Combine(NewFolder(), "D.csv")
+        File.WriteAllLines(sFile, {"Date,Open,High,Low,Close,Volume", sDate & ",10,11,9,10.5,100"})
+        Dim asMessages As New List(Of String), asBars() As String = Nothing
+        WithImportSettings(",", sFormat, Sub() WithForms(Sub() asBars = Data("CyleZa.CLSCSV", sFile, "D"), Function(oForm) False, asMessages))
+        If sExpected = "" Then
+            Assert.Empty(asBars)
+            Assert.Equal("Format Not Supported", Assert.Single(asMessages))
+        Else
+            Assert.Equal({Machine(Date.Parse(sExpected)) & " 10 11 9 10.5 100 0"}, asBars)
+        End If
+        Directory.Delete(Path.GetDirectoryName(sFile), True)
+    End Sub
+
+    ' The program's own symbol database: made from its empty database of the current version where
+    ' it is missing, a symbol's bars saved, loaded back and deleted; bars saved from a stored date on
+    ' replace the stored ones from there and add the later ones
+    <Fact>
+    Public Sub DalrizaCreatesItsDatabaseAndSavesLoadsAndDeletes()
+        StartTests.FindPlugins()
+        Dim sDB As String = Path.Combine(PelviLix.modAppUtils.UserAppPath, "Database", "SymDataEOD.otd")
+        File.Delete(sDB)
+        Dim sFolder As String = NewFolder()
+        File.WriteAllLines(Path.Combine(sFolder, "A.csv"), {"2024-01-03,11,12,10,11.5,200", "2024-01-04,12,13,11,12.5,300"})
+        File.WriteAllLines(Path.Combine(sFolder, "B.csv"), {"2024-01-04,12,13.5,11,13,350", "2024-01-05,13,14,12,13.5,400"})
+        Try
+            Assert.Equal({"2 bars saved"}, Data("CyleZa.CLSDalriza", "", "TST", "save", Path.Combine(sFolder, "A.csv")))
+            Assert.True(File.Exists(sDB))
+            Assert.Equal({Machine(#1/3/2024#) & " 11 12 10 11.5 200 0", Machine(#1/4/2024#) & " 12 13 11 12.5 300 0"}, Data("CyleZa.CLSDalriza", "", "TST"))
+            Assert.Equal({"3 bars saved"}, Data("CyleZa.CLSDalriza", "", "TST", "save", Path.Combine(sFolder, "B.csv")))
+            Assert.Equal({Machine(#1/3/2024#) & " 11 12 10 11.5 200 0", Machine(#1/4/2024#) & " 12 13.5 11 13 350 0", Machine(#1/5/2024#) & " 13 14 12 13.5 400 0"}, Data("CyleZa.CLSDalriza", "", "TST"))
+            Data("CyleZa.CLSDalriza", "", "TST", "delete")
+            Assert.Empty(Data("CyleZa.CLSDalriza", "", "TST"))
+        Finally
+            Directory.Delete(sFolder, True)
+        End Try
+    End Sub
+
+    ' A symbol database of an older schema is brought up to the current one: from version 5 its bars
+    ' are dropped and the date the data was asked from is added
+    <Fact>
+    Public Sub DalrizaUpgradesAnOlderDatabase()
+        StartTests.FindPlugins()
+        Dim sDB As String = Path.Combine(PelviLix.modAppUtils.UserAppPath, "Database", "SymDataEOD.otd")
+        File.Delete(sDB)
+        Dim oDB As dao.Database = New dao.DBEngine().CreateDatabase(sDB, "")
+        oDB.Execute("CREATE TABLE SymbolData (Symbol TEXT(50), Country TEXT(10), Exchange TEXT(50), SymbolType LONG, Periodicity LONG, Compression INTEGER, StartDate DATETIME, EndDate DATETIME, DataBlock LONGBINARY, TimeZone LONG, LastUpdated DATETIME, PRIMARY KEY (Symbol, Country, Exchange, SymbolType, Periodicity, Compression))")
+        oDB.Execute("CREATE TABLE Version (Number TEXT(20))")
+        oDB.Execute("INSERT INTO Version VALUES ('5')")
+        oDB.Execute("INSERT INTO SymbolData (Symbol, Country, Exchange, SymbolType, Periodicity, Compression) VALUES ('OLD', 'US', 'BARS', 1, 2, 1)")
+        oDB.Close()
+        Assert.Empty(Data("CyleZa.CLSDalriza", "", "OLD"))
+        oDB = New dao.DBEngine().OpenDatabase(sDB)
+        Assert.Equal("2014.9.12", oDB.OpenRecordset("SELECT Number FROM Version").Fields("Number").Value)
+        Assert.Equal(0, oDB.TableDefs("SymbolData").RecordCount)
+        Assert.Equal("StartDateRequested", oDB.TableDefs("SymbolData").Fields(11).Name)
+        oDB.Close()
+        File.Delete(sDB)
+    End Sub
+
     <Fact>
     Public Sub MetaStockSavesListsLoadsAndDeletesASymbol()
         Dim sFolder As String = NewFolder()
