@@ -20,6 +20,8 @@ Public Class CBarFileDPMgr
 
     Public Sub New(ByVal sFolder As String)
         msFolder = sFolder
+        ' The user's folder (the import's settings), where nothing set it: the start's, as OpenProfile sets it
+        If String.IsNullOrEmpty(PelviLix.modAppUtils.UserAppPath) Then PelviLix.modAppUtils.UserAppPath = Path.GetDirectoryName(GetType(CBarFileDPMgr).Assembly.Location)
         TradePeriodMgr()
     End Sub
 
@@ -77,8 +79,8 @@ Public Class CBarFileDPMgr
     ''' <summary>
     ''' The program's CSV import (CLSCSV) for a bar file, with the settings of its form (stored in the
     ''' user's OT.otd): a file without a header line gets the form's default header for as many fields
-    ''' as it has. Its lines are checked first, for the import tells of a bad line in a message box
-    ''' (a user's), where the start ends with an error.
+    ''' as it has, and no copy of it is exported. Its lines are checked first, for the import tells of
+    ''' a bad line in a message box (a user's), where the start ends with an error.
     ''' </summary>
     Private Function CSVImport(ByVal sFile As String) As ICyleZa
         Dim nFields As Integer = 6
@@ -103,6 +105,7 @@ Public Class CBarFileDPMgr
         Next
         Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
             oIni.SaveData("FileImportAdvanced", "FileHeader", String.Join(",", {"Date", "Open", "High", "Low", "Close", "Volume", "OpenInt"}.Take(nFields)))
+            oIni.SaveData("FileImport", "CombineFiles", False)
         End Using
         Dim oImport As New CyleZa.CLSCSV
         oImport.Initialize(TradePeriodMgr(), Me, False)

@@ -5,6 +5,12 @@ Imports Xunit
 ' tests write in each reader's format.
 Public Class CyleZaTests
 
+    ' The start's plug-ins, and its profile in the app folder (which another test may have moved)
+    Public Sub New()
+        StartTests.FindPlugins()
+        Start.modStart.OpenProfile(StartTests.AppFolder())
+    End Sub
+
     ' The start's data command: the lines it prints
     Private Shared Function Data(ByVal ParamArray asArgs() As String) As String()
         StartTests.FindPlugins()
@@ -121,6 +127,7 @@ Public Class CyleZaTests
                           Find(Of TextBox)(oForm, "txtSymbol").Text = "IMP"
                           Find(Of ComboBox)(oForm, "cmbPeriodicity").SelectedItem = "Daily"
                           Find(Of TextBox)(oForm, "txtFileName").Text = sFile
+                          Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = True
                           Dim oZones As ComboBox = Find(Of ComboBox)(oForm, "cmbTimeZone")
                           oZones.SelectedItem = oZones.Items.Cast(Of PelviLix.modAppUtils.ListItem)().First(Function(o) CInt(o.oData) = Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr.SystemTimeZone)
                           oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOk").PerformClick))
