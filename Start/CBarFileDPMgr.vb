@@ -60,6 +60,7 @@ Public Class CBarFileDPMgr
         Dim nNumRec As Integer
         With TradePeriodMgr()
             nNumRec = oReader.LoadData(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, sPath, enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            TryCast(oReader, IDisposable)?.Dispose()
             If nNumRec = 0 AndAlso Not File.Exists(sFile) Then Throw New FileNotFoundException("No bars of " & sSymbol & " in " & sPath)
             Dim oDP As New CDP
             Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate.Take(nNumRec).ToList())
@@ -119,9 +120,12 @@ Public Class CBarFileDPMgr
         For n As Integer = 1 To adDate.Count - 1
             fDays = Math.Min(fDays, (adDate(n) - adDate(n - 1)).TotalDays)
         Next
-        If fDays < 1 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMinutes, CShort(Math.Max(1, Math.Round(fDays * 1440))))
-        If fDays >= 28 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
-        If fDays >= 7 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
+        ' An hour is allowed for: the import brings the bars to the machine's time, where they draw an
+        ' hour nearer as daylight saving begins
+        Dim fHours As Double = Math.Round(fDays * 24) + 1
+        If fHours < 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMinutes, CShort(Math.Max(1, Math.Round(fDays * 1440))))
+        If fHours >= 28 * 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
+        If fHours >= 7 * 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
         Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1)
     End Function
 
