@@ -11,8 +11,8 @@ Partial Public Class CLSCSV
 
     Private moFrm As frmFileImportData
     Private moTradePeriodMgr As PelviLix.ITradePeriodMgr
-    Private moSettings As TypeImportSettings
-    Private moAdvancedSettings As TypeImportAdvancedSettings
+    Private moSettings As FileImportSettings
+    Private moAdvancedSettings As FileImportAdvancedSettings
     Private mbUserInterface As Boolean
     Private moIni As CIni
     Private mbInitialized As Boolean
@@ -84,7 +84,6 @@ Partial Public Class CLSCSV
         End If
 
         moFrm.Dispose()
-        moIni.Dispose()
 
         Return eResult = DialogResult.OK
     End Function
@@ -170,8 +169,10 @@ Partial Public Class CLSCSV
                             Return False
                         End If
                         bFirstLine = False
-                        ' A recognised header line is never loaded as a bar.
-                        bAddToArray = Not mbHasHeader
+                        ' A header line is never loaded as a bar; a first line of bars read under the
+                        ' default header is.
+                        bAddToArray = Not IsFieldsHeader(sLine, moAdvancedSettings.sSeparator)
+                        If bAddToArray Then ReadFields(1, moAdvancedSettings.sSeparator, sLine, asFields)
                     Else
                         ' Data rows always go into slot 1, so LoadDates and LoadDataIntoQuoteInfo
                         ' read slot 1 when a header is present.
