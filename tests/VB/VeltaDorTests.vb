@@ -13,6 +13,7 @@ Public Class VeltaDorTests
 
     Private ReadOnly moService As HttpListener
     Private ReadOnly msUserAppPath As String = Path.Combine(Path.GetTempPath(), "VeltaDorTests" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly msOldUserAppPath As String = PelviLix.modAppUtils.UserAppPath
 
     Public Sub New()
         Dim oPort As New TcpListener(IPAddress.Loopback, 0)
@@ -28,7 +29,7 @@ Public Class VeltaDorTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         moService.Close()
-        PelviLix.modAppUtils.UserAppPath = Nothing
+        PelviLix.modAppUtils.UserAppPath = msOldUserAppPath
         Directory.Delete(msUserAppPath, True)
     End Sub
 
