@@ -1,5 +1,4 @@
 Imports CallaRo.modLocalize
-Imports CallaRo.INorriVo
 Imports System.Drawing
 
 Imports CallaRo
