@@ -17,6 +17,8 @@ Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Each file's library classes, as 100's GetLibraryByPath takes them (three files hold an ElbeLor.CSystemsLib)</summary>
+    Private ReadOnly moLibraries As New HashSet(Of Tuple(Of String, String))
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
@@ -82,6 +84,7 @@ Public Module modStart
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
                             moClasses(asNames(n)) = sFile
+                            If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
                     End If
                 Catch ex As Exception
@@ -175,11 +178,9 @@ Public Module modStart
     Private Sub List(ByVal oOut As TextWriter)
         For Each sFile As String In moClasses.Values.Distinct()
             oOut.WriteLine(Path.GetFileName(sFile))
-            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oObject As Object = CreateObject(sProgID)
-                If TypeOf oObject Is CLibraryBase Then
-                    oOut.WriteLine("  Library {0} ""{1}"" ({2})", oObject.LibraryID, oObject.Name, sProgID)
-                End If
+            For Each tLibrary As Tuple(Of String, String) In moLibraries.Where(Function(t) t.Item1 = sFile)
+                Dim oLibrary As CLibraryBase = Activator.CreateInstanceFrom(sFile, tLibrary.Item2).Unwrap()
+                oOut.WriteLine("  Library {0} ""{1}"" ({2})", oLibrary.LibraryID, oLibrary.Name, tLibrary.Item2)
             Next
             For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
                 Dim oObject As Object = CreateObject(sProgID)
