@@ -6,6 +6,31 @@ Imports CallaRo
 Public Class CSystemCCID
 	Inherits CallaRo.CSystemBase
 
+	Public Sub New()
+		Const cle As String = "The CCI-D system generates buy and sell signals when the Commodity Channel Index " &
+		 "diverges from price.  Buy signals are generated when the price makes lower valleys while CCI makes " &
+		 "higher valleys.  Sell signals are generated when the price makes higher peaks while CCI makes lower peaks."
+
+		Dim plColor() As Color = {Color.DarkGray, Color.DarkGray, Color.Cyan}
+		Dim plStyle(2) As enuLineStyle
+		Dim arrPlotNames() As String = {"CCI", "Pivot Points", "Divergence"}
+
+		Dim asParamNames() As String = {"Periods", "Indicator Slope", "Price Slope"}
+		Dim aeParamTypes() As enuParamType = {enuParamType.Periods, enuParamType.Slope, enuParamType.Slope}
+		Dim afDefaultValues() As Single = {13, 0, 0}
+		Dim afMinValues() As Single = {5, 0, 0}
+		Dim afStepValues() As Single = {4, 1, 1}
+		Dim afMaxValues() As Single = {21, 1, 1}
+		Dim abOptimize() As Boolean = {True, False, False}
+
+		Call InitializeSystem(enuSystemClass.Divergence)
+		Call InitializeDescription("Commodity Channel Index Divergence", "CCI-D", cle)
+		Call InitializeDisplaySettings(3, arrPlotNames, plColor, plStyle)
+		Call InitializeParameters(3, asParamNames, aeParamTypes, afDefaultValues)
+		Call InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)
+
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		' Twice the largest CCI period; a maximum of 20 gives 40 bars.
 		WarmupPeriod = CInt(afMaxParm(0)) * 2

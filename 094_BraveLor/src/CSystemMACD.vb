@@ -6,6 +6,28 @@ Imports CallaRo
 Public Class CSystemMACD
     Inherits CallaRo.CSystemBase
 
+    Public Sub New()
+        Dim sDescr As String = "The MAC-D system generates buy and sell signals when the MACD diverges from price.  " & _
+                               "Buy signals are generated when the price makes lower valleys while the MACD makes higher valleys.  " & _
+                               "Sell signals are generated when the price makes higher peaks while the MACD makes lower peaks."
+        Dim aoPltColors As Color() = {Color.DarkGray, Color.DarkGray, Color.Cyan}
+        Dim aePltStyles(2) As enuLineStyle
+        Dim asPltNames As String() = {"MACD", "Pivot Points", "Divergence"}
+        Dim asParmLbls As String() = {"Fast Periods", "Slow Periods", "Indicator Slope", "Price Slope"}
+        Dim aeParmTypes As enuParamType() = {enuParamType.lInteger, enuParamType.lInteger, enuParamType.Slope, enuParamType.Slope}
+        Dim afDefVals As Single() = {12, 26, 0, 0}
+        Dim afLVals As Single() = {4, 18, 0, 0}
+        Dim afHVals As Single() = {20, 34, 1, 1}
+        Dim afSVals As Single() = {4, 4, 1, 1}
+        Dim abOptFlags As Boolean() = {True, True, False, False}
+
+        InitializeSystem(enuSystemClass.Divergence)
+        InitializeDescription("MACD Divergence", "MAC-D", sDescr)
+        InitializeDisplaySettings(3, asPltNames, aoPltColors, aePltStyles)
+        InitializeParameters(4, asParmLbls, aeParmTypes, afDefVals)
+        InitializeOptimization(afLVals, afHVals, afSVals, abOptFlags)
+    End Sub
+
     ''' <summary>
     ''' Warmup is the larger of the fast and slow periods.
     ''' </summary>

@@ -7,6 +7,27 @@ Imports CallaRo
 Public Class CSystemMACM
     Inherits CallaRo.CSystemBase
 
+    Public Sub New()
+        Dim sDescr As String = "The MAC-M system generates a buy signal when the MACD crosses above its signal line, " & _
+                               "an exponential moving average of the MACD, and a sell signal when it crosses below it."
+        Dim aoPltColors As Color() = {Color.Green, Color.Red}
+        Dim aePltStyles(1) As enuLineStyle
+        Dim asPltNames As String() = {"MACD", "Signal"}
+        Dim asParmLbls As String() = {"Signal Periods", "Fast Periods", "Slow Periods"}
+        Dim aeParmTypes As enuParamType() = {enuParamType.lInteger, enuParamType.lInteger, enuParamType.lInteger}
+        Dim afDefVals As Single() = {9, 12, 26}
+        Dim afLVals As Single() = {5, 4, 18}
+        Dim afHVals As Single() = {13, 20, 34}
+        Dim afSVals As Single() = {4, 4, 4}
+        Dim abOptFlags As Boolean() = {True, True, True}
+
+        InitializeSystem(enuSystemClass.Crossover)
+        InitializeDescription("MACD Moving Average Crossover", "MAC-M", sDescr)
+        InitializeDisplaySettings(2, asPltNames, aoPltColors, aePltStyles)
+        InitializeParameters(3, asParmLbls, aeParmTypes, afDefVals)
+        InitializeOptimization(afLVals, afHVals, afSVals, abOptFlags)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' Warmup is the largest of the signal, fast and slow periods.
         Return Math.Max(Math.Max(afMaxParm(0), afMaxParm(1)), afMaxParm(2))

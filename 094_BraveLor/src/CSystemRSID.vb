@@ -11,6 +11,31 @@ Imports CallaRo
 Public Class CSystemRSID
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+
+        Dim szDesc2 As String = "This system trades when the Relative Strength Index diverges from price: " & _
+        "long when the price makes lower valleys while the RSI makes higher valleys, short when the price " & _
+        "makes higher peaks while the RSI makes lower peaks."
+        Dim pColor() As System.Drawing.Color = {System.Drawing.Color.DarkGray, System.Drawing.Color.DarkGray, System.Drawing.Color.Cyan}
+        Dim pStyle(2) As enuLineStyle
+        Dim szLineName() As String = {"RSI", "Pivot Points", "Divergence"}
+        Dim szParamCap() As String = {"Periods", "Indicator Slope", "Price Slope"}
+        Dim pParamType() As enuParamType = {enuParamType.PercentPd, enuParamType.Slope, enuParamType.Slope}
+        Dim afParamDefault() As Single = {13, 0, 0}
+        Dim afOptMin() As Single = {5, 0, 0}
+        Dim afOptMax() As Single = {21, 1, 1}
+        Dim afOptStep() As Single = {4, 1, 1}
+        Dim afOptimize() As Boolean = {True, False, False}
+
+        Call InitializeSystem(enuSystemClass.Divergence)
+        Call InitializeDescription("Relative Strength Index Divergence", "RSI-D", szDesc2)
+        Call InitializeDisplaySettings(3, szLineName, pColor, pStyle, Nothing)
+        Call InitializeParameters(3, szParamCap, pParamType, afParamDefault)
+        Call InitializeOptimization(afOptMin, afOptMax, afOptStep, afOptimize)
+
+    End Sub
+
 ' public override string AdvisorText
 ' Returned string in sentence format to be inserted into the string generated
 ' by CSystemBase.CreateAdvisor().

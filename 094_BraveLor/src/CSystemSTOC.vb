@@ -7,6 +7,28 @@ Imports CallaRo
 Public Class CSystemSTOC
     Inherits CSystemBase
 
+    Public Sub New()
+        Dim sDescr As String = "The STO-C system generates a buy signal when %K crosses back up through the lower level " & _
+                               "after it has fallen below it, and a sell signal when %K crosses back down through the upper level " & _
+                               "after it has risen above it."
+        Dim aoPltColors As Color() = {Color.Green, Color.Red}
+        Dim aePltStyles(1) As enuLineStyle
+        Dim asPltNames As String() = {"%K", "%D"}
+        Dim asParmLbls As String() = {"%K Periods", "%D Periods", "Slowing", "Lower Level", "Upper Level"}
+        Dim aeParmTypes As enuParamType() = {enuParamType.lInteger, enuParamType.lInteger, enuParamType.lInteger, enuParamType.fAny, enuParamType.fAny}
+        Dim afDefVals As Single() = {14, 3, 3, 20, 80}
+        Dim afLVals As Single() = {5, 3, 3, 10, 60}
+        Dim afHVals As Single() = {21, 3, 3, 40, 90}
+        Dim afSVals As Single() = {4, 1, 1, 10, 10}
+        Dim abOptFlags As Boolean() = {True, False, False, False, False}
+
+        InitializeSystem(enuSystemClass.Oscillator)
+        InitializeDescription("Stochastic Crossover", "STO-C", sDescr)
+        InitializeDisplaySettings(2, asPltNames, aoPltColors, aePltStyles)
+        InitializeParameters(5, asParmLbls, aeParmTypes, afDefVals)
+        InitializeOptimization(afLVals, afHVals, afSVals, abOptFlags)
+    End Sub
+
 #Region " Public Methods and functions "
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
@@ -59,7 +81,7 @@ Public Class CSystemSTOC
         If lDataLength <= 0 Or lKPeriods <= 0 Or lDPeriods <= 0 Or lSlowing <= 0 Then Exit Sub
         If lDataLength < lKPeriods + lSlowing + lDPeriods Or lKPeriods < lDPeriods Then Exit Sub
 
-        If Not oIndicators.indStochastic(lStartRec, lDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, lKPeriods, lDPeriods, lSlowing, pafDataK, pafDataD) Then Exit Sub
+        If Not oIndicators.indStochastic(lStartRec, lDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, lKPeriods, lSlowing, lDPeriods, pafDataK, pafDataD) Then Exit Sub
 
         lNonMissingDataIndex = GenerateSignalsSTOC(fLevel1, fLevel2, lKPeriods, pafDataK, oSignals, lStartRec, lEndRec)
 

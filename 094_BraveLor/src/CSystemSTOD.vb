@@ -8,6 +8,28 @@ Imports CallaRo
 Public Class CSystemSTOD
     Inherits CSystemBase
 
+    Public Sub New()
+        Dim sDescr As String = "The STO-D system generates buy and sell signals when %K diverges from price.  " & _
+                               "Buy signals are generated when the price makes lower valleys while %K makes higher valleys.  " & _
+                               "Sell signals are generated when the price makes higher peaks while %K makes lower peaks."
+        Dim aoPltColors As Color() = {Color.Green, Color.Red, Color.DarkGray, Color.Cyan}
+        Dim aePltStyles(3) As enuLineStyle
+        Dim asPltNames As String() = {"%K", "%D", "Pivot Points", "Divergence"}
+        Dim asParmLbls As String() = {"%K Periods", "%D Periods", "Slowing", "Indicator Slope", "Price Slope"}
+        Dim aeParmTypes As enuParamType() = {enuParamType.lInteger, enuParamType.lInteger, enuParamType.lInteger, enuParamType.Slope, enuParamType.Slope}
+        Dim afDefVals As Single() = {14, 3, 3, 0, 0}
+        Dim afLVals As Single() = {5, 3, 3, 0, 0}
+        Dim afHVals As Single() = {21, 3, 3, 1, 1}
+        Dim afSVals As Single() = {4, 1, 1, 1, 1}
+        Dim abOptFlags As Boolean() = {True, False, False, False, False}
+
+        InitializeSystem(enuSystemClass.Divergence)
+        InitializeDescription("Stochastic Divergence", "STO-D", sDescr)
+        InitializeDisplaySettings(4, asPltNames, aoPltColors, aePltStyles)
+        InitializeParameters(5, asParmLbls, aeParmTypes, afDefVals)
+        InitializeOptimization(afLVals, afHVals, afSVals, abOptFlags)
+    End Sub
+
     ''' <summary>
     ''' Warmup is the sum of the largest K, D and smoothing periods, e.g. 14 + 3 + 3 = 20. This
     ''' matches the minimum length RunSignals demands.
@@ -65,7 +87,7 @@ Public Class CSystemSTOD
         ' %K periods below %D periods is silently rejected.
         If nSlowKPeriods < nDPeriods Then Exit Sub
 
-        If Not oIndicators.indStochastic(lStartRec, nDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, nSlowKPeriods, nDPeriods, nSmoothPeriods, pafDataK, pafDataD) Then Exit Sub
+        If Not oIndicators.indStochastic(lStartRec, nDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, nSlowKPeriods, nSmoothPeriods, nDPeriods, pafDataK, pafDataD) Then Exit Sub
 
         ' Swings are found on %K itself, passed as both the high and the low series. The search
         ' covers records 0 to lEndRec regardless of lStartRec, and needs a 25 percent change to

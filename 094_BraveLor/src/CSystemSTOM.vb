@@ -8,6 +8,27 @@ Imports CallaRo
 Public Class CSystemSTOM
     Inherits CSystemBase
 
+    Public Sub New()
+        Dim sDescr As String = "The STO-M system generates a buy signal when %K crosses up through %D below the lower level, " & _
+                               "and a sell signal when %K crosses down through %D above the upper level."
+        Dim aoPltColors As Color() = {Color.Green, Color.Red}
+        Dim aePltStyles(1) As enuLineStyle
+        Dim asPltNames As String() = {"%K", "%D"}
+        Dim asParmLbls As String() = {"%K Periods", "%D Periods", "Slowing", "Lower Level", "Upper Level"}
+        Dim aeParmTypes As enuParamType() = {enuParamType.lInteger, enuParamType.lInteger, enuParamType.lInteger, enuParamType.fAny, enuParamType.fAny}
+        Dim afDefVals As Single() = {14, 3, 3, 20, 80}
+        Dim afLVals As Single() = {5, 3, 3, 10, 60}
+        Dim afHVals As Single() = {21, 3, 3, 40, 90}
+        Dim afSVals As Single() = {4, 1, 1, 10, 10}
+        Dim abOptFlags As Boolean() = {True, False, False, False, False}
+
+        InitializeSystem(enuSystemClass.Crossover)
+        InitializeDescription("Stochastic %D Moving Average Crossover", "STO-M", sDescr)
+        InitializeDisplaySettings(2, asPltNames, aoPltColors, aePltStyles)
+        InitializeParameters(5, asParmLbls, aeParmTypes, afDefVals)
+        InitializeOptimization(afLVals, afHVals, afSVals, abOptFlags)
+    End Sub
+
 #Region " Public Properties "
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -78,7 +99,7 @@ Public Class CSystemSTOM
         If lDataLength < lKPeriods + lSlowing + lDPeriods Then Exit Sub
         If lKPeriods < lDPeriods Then Exit Sub
 
-        If Not oIndicators.indStochastic(lStartRec, lDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, lKPeriods, lDPeriods, lSlowing, pafDataK, pafDataD) Then Exit Sub
+        If Not oIndicators.indStochastic(lStartRec, lDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, lKPeriods, lSlowing, lDPeriods, pafDataK, pafDataD) Then Exit Sub
 
         lNonMissingDataIndex = GenerateSignalsSTOM(fLevel1, fLevel2, lKPeriods, pafDataK, pafDataD, oSignals, lStartRec, lEndRec)
 

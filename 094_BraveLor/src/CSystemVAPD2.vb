@@ -7,6 +7,43 @@ Imports CallaRo
 Public Class CSystemVAPD2
 	Inherits CSystemBase
 
+	Public Sub New()
+
+		Const cDESCRIPTION As String = _
+			"The VAP-D system generates buy and sell signals when the Volume " & _
+				"Accumulation indicator diverges from price.  A buy signal is " & _
+				"generated when the price makes lower valleys while the indicator " & _
+				"makes higher valleys, and a sell signal when the price makes " & _
+				"higher peaks while the indicator makes lower peaks."
+
+		Const cNUM_LINES As Short = 3
+		Dim acLineColor() As Color = {Color.DarkGray, Color.DarkGray, Color.Cyan}
+		Dim acLineNames() As String = {"VAP", "Pivot Points", "Divergence"}
+		Dim aenLineStyle(cNUM_LINES - 1) As enuLineStyle
+
+		Const cNUM_PARAMS As Short = 3
+		Dim acParamNames() As String = {"Periods", "Indicator Slope", "Price Slope"}
+		Dim aenParamTypes() As enuParamType = _
+				{enuParamType.Integer, enuParamType.Slope, enuParamType.Slope}
+
+		' Parameter default values, min values, and max values.
+		Dim afParamDefaults() As Single = {13, 0, 0}
+		Dim afMinDefaults() As Single = {5, 0, 0}
+		Dim afMaxDefaults() As Single = {21, 1, 1}
+		Dim afStepDefaults() As Single = {4, 1, 1}
+		Dim abBonanza() As Boolean = {True, False, False}
+
+		' Initialize this system
+		InitializeSystem(enuSystemClass.Divergence)
+		InitializeDescription("Volume Accumulation Percent Divergence", "VAP-D", _
+				cDESCRIPTION)
+		InitializeDisplaySettings(cNUM_LINES, acLineNames, acLineColor, aenLineStyle)
+		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
+				afParamDefaults)
+		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
+				abBonanza)
+	End Sub
+
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
 		Return CInt(afMaxParm(0))

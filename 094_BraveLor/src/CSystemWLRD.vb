@@ -8,6 +8,29 @@
 Public Class CSystemWLRD
     Inherits CallaRo.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+
+        Dim sDescription As String = "This system trades when the Williams %R oscillator diverges from price: long when the price makes lower valleys while %R makes higher valleys, short when the price makes higher peaks while %R makes lower peaks."
+        Dim alLColor() As System.Drawing.Color = {System.Drawing.Color.DarkGray, System.Drawing.Color.DarkGray, System.Drawing.Color.Cyan}
+        Dim alLStyle(2) As CallaRo.enuLineStyle
+        Dim astrLineName() As String = {"%R", "Pivot Points", "Divergence"}
+        Dim astrLName() As String = {"Periods", "Indicator Slope", "Price Slope"}
+        Dim aenmLParam() As CallaRo.enuParamType = {CallaRo.enuParamType.LENGTH, CallaRo.enuParamType.Slope, CallaRo.enuParamType.Slope}
+        Dim alLParamInitial() As Single = {13, 0, 0}
+        Dim alLParamStart() As Single = {5, 0, 0}
+        Dim alLParamLimit() As Single = {21, 1, 1}
+        Dim alLParamIncrem() As Single = {4, 1, 1}
+        Dim abLParamEnabled() As Boolean = {True, False, False}
+
+        InitializeSystem(CallaRo.enuSystemClass.Divergence)
+        InitializeDescription("Williams %R Divergence", "WLR-D", sDescription)
+        InitializeDisplaySettings(3, astrLineName, alLColor, alLStyle, Nothing)
+        InitializeParameters(3, astrLName, aenmLParam, alLParamInitial)
+        InitializeOptimization(alLParamStart, alLParamLimit, alLParamIncrem, abLParamEnabled)
+
+    End Sub
+
     ''' <summary>
     ''' Skips as many records as the largest %R length.
     ''' </summary>

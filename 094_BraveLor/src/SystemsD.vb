@@ -15,6 +15,35 @@ Imports CallaRo
 Public Class CSystemMFRD
 	Inherits CSystemBase
 
+#Region " Constructor "
+
+	Public Sub New()
+		MyBase.New()
+
+		Dim sDescription As String = "The MFR-D system generates buy and sell signals when the Money Flow RSI diverges from price.  Buy signals are generated when the price makes lower valleys while the indicator makes higher valleys.  Sell signals are generated when the price makes higher peaks while the indicator makes lower peaks."
+		Dim lColors() As Color = {Color.Green, Color.DarkGray, Color.Cyan}
+		Dim enuLineStyle(2) As CallaRo.enuLineStyle
+		Dim sLineName() As String = {"MFR", "Pivot Points", "Divergence"}
+		Dim sParameterName() As String = {"Periods", "Divergence Periods", "Min. Periods Apart"}
+		Dim enuParameterTypes() As enuParamType = {enuParamType.IntegerType, enuParamType.IntegerType, enuParamType.IntegerType}
+
+		'Optimization
+		Dim afParamDefaultValues() As Single = {14, 5, 6}
+		Dim afParamStartValues() As Single = {5, 5, 6}
+		Dim afParamEndValues() As Single = {21, 5, 6}
+		Dim afParamIncrements() As Single = {4, 1, 1}
+		Dim abParamNoOptimizes() As Boolean = {True, False, False}
+
+		InitializeSystem(enuSystemClass.Divergence)
+		InitializeDescription("Money Flow RSI Divergence", "MFR-D", sDescription)
+		InitializeDisplaySettings(3, sLineName, lColors, enuLineStyle, Nothing)
+		InitializeParameters(3, sParameterName, enuParameterTypes, afParamDefaultValues)
+		InitializeOptimization(afParamStartValues, afParamEndValues, afParamIncrements, abParamNoOptimizes)
+
+	End Sub
+
+#End Region
+
 #Region " Indicator "
 
 	'    Name:  Money-Flow Ratio Divergence       MFR-D
@@ -836,6 +865,35 @@ End Class
 ''' </summary>
 Public Class CSystemROCD
 	Inherits CSystemBase
+
+#Region " Constructor "
+
+	Public Sub New()
+		MyBase.New()
+
+		Dim sDescription As String = "Price Rate of Change measures the rate the price is moving up or down, expressed as a percentage over n periods.  The ROC-D system generates buy and sell signals when the ROC oscillator diverges from price: long when the price makes lower valleys while ROC makes higher valleys, short when the price makes higher peaks while ROC makes lower peaks."
+		Dim lColors() As Color = {Color.DarkGray, Color.DarkGray, Color.Cyan}
+		Dim enuLineStyle(2) As CallaRo.enuLineStyle
+		Dim sLineName() As String = {"ROC", "Pivot Points", "Divergence"}
+		Dim sParameterName() As String = {"Periods", "Divergence Periods", "Min. Bars Apart"}
+		Dim enuParameterTypes() As enuParamType = {enuParamType.IntegerType, enuParamType.IntegerType, enuParamType.IntegerType}
+
+		'Optimization
+		Dim afParamDefaultValues() As Single = {13, 5, 6}
+		Dim afParamStartValues() As Single = {5, 5, 6}
+		Dim afParamEndValues() As Single = {21, 5, 6}
+		Dim afParamIncrements() As Single = {4, 1, 1}
+		Dim abParamNoOptimizes() As Boolean = {True, False, False}
+
+		InitializeSystem(enuSystemClass.Divergence)
+		InitializeDescription("Price Rate of Change Divergence", "ROC-D", sDescription)
+		InitializeDisplaySettings(3, sLineName, lColors, enuLineStyle, Nothing)
+		InitializeParameters(3, sParameterName, enuParameterTypes, afParamDefaultValues)
+		InitializeOptimization(afParamStartValues, afParamEndValues, afParamIncrements, abParamNoOptimizes)
+
+	End Sub
+
+#End Region
 
 	'    Name:  Price Rate of Change Divergence   ROC-D
 	' Version:  2.5

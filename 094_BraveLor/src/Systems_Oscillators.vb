@@ -147,6 +147,33 @@ End Class
 Public Class CSystemTRXD
 	Inherits CSystemBase
 
+	Public Sub New()
+
+		Const sDescription As String = "The TRX-D system generates buy and sell signals when the Trix " & _
+		 "indicator diverges from price: buys when the price makes lower valleys while Trix makes higher " & _
+		 "valleys, sells when the price makes higher peaks while Trix makes lower peaks."
+
+		Dim sLineDesc() As String = {"TRIX", "Pivot Points", "Divergence"}
+		Dim lLineColor() As Color = {Color.Green, Color.DarkGray, Color.Cyan}
+		Dim lLineStyles(2) As enuLineStyle
+
+		Dim sParamDescriptions() As String = {"Periods", "Indicator Slope", "Price Slope"}
+		Dim eParamTypes() As enuParamType = {enuParamType.kPeriod, enuParamType.Slope, enuParamType.Slope}
+		Dim fParamDef() As Single = {13, 0, 0}
+		Dim fMin() As Single = {5, 0, 0}
+		Dim fMax() As Single = {21, 1, 1}
+		Dim fStep() As Single = {4, 1, 1}
+		Dim bCheckVal() As Boolean = {True, False, False}
+
+		InitializeSystem(enuSystemClass.Divergence)
+		InitializeDescription("Trix Divergence", "TRX-D", sDescription)
+		InitializeDisplaySettings(3, sLineDesc, lLineColor, lLineStyles, Nothing)
+		InitializeParameters(sParamDescriptions.Length, sParamDescriptions, eParamTypes, fParamDef)
+		InitializeOptimization(fMin, fMax, fStep, bCheckVal)
+
+	End Sub
+
+
 	''' <summary>
 	''' Only the first parameter, read as nDays in RunSignals, sets the warmup.
 	''' </summary>
