@@ -188,7 +188,7 @@ Public Enum enuParamType
     Float = enuParamTypeFloat
     Fractional = enuParamTypeFloat
     General = enuParamTypeFloat
-    gn_DOUBLE = enuParamTypeFloat
+    gn_DOUBLE = enuParamTypeString
     gn_LONG = enuParamTypeInteger
     gnPARAM_STRING = enuParamTypeString
     GreaterThanOne = enuParamTypeFloat
