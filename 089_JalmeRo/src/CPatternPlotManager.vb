@@ -29,6 +29,8 @@ Public Class CPatternPlotManager
 		enuPatternTermLong = 4
 		enuPatternTermSML = 7
 		enuPatternTermALL = enuPatternTermSML
+		AnyDuration = enuPatternTermSML
+		am_AllTerms = enuPatternTermSML
 	End Enum
 #End Region
 
