@@ -3,6 +3,13 @@ Option Explicit On
 Public Class CSystemPATCup
     Inherits CallaRo.CSystemBase
 
+    ''' <summary>No parameters; line 0 draws the cup, line 1 the breakout (CalcCupandHandle)</summary>
+    Public Sub New()
+        InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
+        InitializeDescription("CPS2: Cup and Handle Pattern", "PAT2-CUP", "The PAT2-CUP system fires a long signal when the close breaks out above the rim of a cup and handle.")
+        InitializeDisplaySettings(2, New String() {"Cup", "Breakout"}, New Drawing.Color() {Drawing.Color.RoyalBlue, Drawing.Color.LimeGreen}, New CallaRo.enuLineStyle(1) {}, Nothing)
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, _
         ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
 
@@ -235,6 +242,13 @@ Public Class CSystemPATDM
 
     Private moPattern As TorveRo.CPatternTopBottom
 
+    Public Sub New()
+        moPattern = New TorveRo.CPatternTopBottom
+        InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Double and Multiple Tops and Bottoms Pattern", "PAT2-DM", "double and multiple top and bottom")
+        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _
             ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
 
@@ -304,6 +318,13 @@ Public Class CSystemPATHNS
 
     Private moPattern As TorveRo.CPatternHeadShoulders
 
+    Public Sub New()
+        moPattern = New TorveRo.CPatternHeadShoulders
+        InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Head and Shoulders Pattern", "PAT2-HNS", "head and shoulders")
+        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _
             ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
 
@@ -367,6 +388,13 @@ Public Class CSystemPATTBM
     Inherits CallaRo.CSystemBase
 
     Private moPattern As TorveRo.CPatternTopBottom
+
+    Public Sub New()
+        moPattern = New TorveRo.CPatternTopBottom
+        InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Tops and Bottoms Pattern", "PAT2-TBM", "top and bottom")
+        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
+    End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _
             ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
