@@ -245,6 +245,8 @@ Public Module modStart
         oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
+            ' A system whose library runs its pattern through the pattern engine (089) finds it going, as in the platform
+            If oPlottable.GetType().Assembly.GetReferencedAssemblies().Any(Function(a) a.Name = "JalmeRo") Then StartPatternEngine()
             Dim oSignals As New PelviLix.CSignals
             CType(oPlottable, IOTSystem).CreateSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators)
             For n As Integer = 0 To oSignals.NumberOfSignals - 1
