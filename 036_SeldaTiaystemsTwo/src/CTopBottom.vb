@@ -246,7 +246,6 @@ Public Class CSystemPATDM
         moPattern = New TorveRo.CPatternTopBottom
         InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
         modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Double and Multiple Tops and Bottoms Pattern", "PAT2-DM", "double and multiple top and bottom")
-        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
     End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _
@@ -322,7 +321,6 @@ Public Class CSystemPATHNS
         moPattern = New TorveRo.CPatternHeadShoulders
         InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
         modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Head and Shoulders Pattern", "PAT2-HNS", "head and shoulders")
-        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
     End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _
@@ -393,7 +391,6 @@ Public Class CSystemPATTBM
         moPattern = New TorveRo.CPatternTopBottom
         InitializeSystem(CallaRo.enuSystemClass.gcPatternSystem)
         modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS2: Tops and Bottoms Pattern", "PAT2-TBM", "top and bottom")
-        InitializeSystemMeasurements(moPattern.NumMeasurements, modPatternSystemInit.MeasurementNames(moPattern))
     End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, _

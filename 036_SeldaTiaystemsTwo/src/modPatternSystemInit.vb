@@ -5,7 +5,7 @@ Option Explicit On
 ''' (in no folder: written for this project from the systems' own calls and the constructors of the
 ''' sibling pattern systems). The system's parameters are the pattern's editable parameters, in the
 ''' order CreateSignals hands them on, and a trailing Strength (1 to 5: the least strength a pattern
-''' needs to give a signal); its lines are the pattern's.
+''' needs to give a signal); its lines are the pattern's. (The systems compute no measurements.)
 ''' </summary>
 Friend Module modPatternSystemInit
 
@@ -42,10 +42,5 @@ Friend Module modPatternSystemInit
         oSystem.InitializeOptimization(afMin, afMax, afStep, abOptimized)
 
     End Sub
-
-    ''' <summary>The pattern's measurements, which the system hands on</summary>
-    Friend Function MeasurementNames(ByVal oPattern As CallaRo.CPatternBase) As String()
-        Return Enumerable.Range(0, oPattern.NumMeasurements).Select(Function(n) oPattern.MeasurementName(n)).ToArray()
-    End Function
 
 End Module
