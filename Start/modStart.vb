@@ -20,6 +20,8 @@ Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Each file's library classes, as 100's GetLibraryByPath takes them (three files hold an ElbeLor.CSystemsLib)</summary>
+    Private ReadOnly moLibraries As New HashSet(Of Tuple(Of String, String))
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
@@ -85,6 +87,7 @@ Public Module modStart
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
                             moClasses(asNames(n)) = sFile
+                            If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
                     End If
                 Catch ex As Exception
@@ -184,11 +187,9 @@ Public Module modStart
     Private Sub List(ByVal oOut As TextWriter)
         For Each sFile As String In moClasses.Values.Distinct()
             oOut.WriteLine(Path.GetFileName(sFile))
-            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oObject As Object = CreateObject(sProgID)
-                If TypeOf oObject Is CLibraryBase Then
-                    oOut.WriteLine("  Library {0} ""{1}"" ({2})", oObject.LibraryID, oObject.Name, sProgID)
-                End If
+            For Each tLibrary As Tuple(Of String, String) In moLibraries.Where(Function(t) t.Item1 = sFile)
+                Dim oLibrary As CLibraryBase = Activator.CreateInstanceFrom(sFile, tLibrary.Item2).Unwrap()
+                oOut.WriteLine("  Library {0} ""{1}"" ({2})", oLibrary.LibraryID, oLibrary.Name, tLibrary.Item2)
             Next
             For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
                 Dim oObject As Object = CreateObject(sProgID)
@@ -247,7 +248,10 @@ Public Module modStart
         If Not oPlottable.ValidParameters(sError) Then Throw New ArgumentException(sError)
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
-        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
+        ' The chart's graph manager, 098's CGDIPlus on a picture of the chart (027's pairs chart measures its labels on it)
+        Dim oGraph As New PelviLix.CGDIPlus
+        oGraph.Initialize(New Windows.Forms.PictureBox With {.Width = 800, .Height = 600})
+        oPlot.Initialize(oGraph, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
             ' A system whose library runs its pattern through the pattern engine (089) finds it going, as in the platform
@@ -319,7 +323,8 @@ Public Module modStart
             oOut.WriteLine(oLine.Name)
             For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
                 Dim nColor As Integer
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
+                ' A line drawn ahead of the bars (a cloud led forward) names its records past the last bar +1, +2 ...
+                oOut.WriteLine("{0} {1} {2}{3}", oValue.Key, If(oValue.Key < oDP.NumRec, oDP.Date(oValue.Key).ToString("yyyy-MM-dd"), "+" & (oValue.Key - oDP.NumRec + 1)), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
             Next
         Next
         For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
