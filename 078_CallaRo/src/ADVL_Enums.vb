@@ -148,7 +148,7 @@ Public Enum enuParamType
     [Default] = enuParamTypeFloat
     [Double] = enuParamTypeFloat
     eBar = enuParamTypeInteger
-    eDisplayEnum = enuParamTypeEnum
+    eDisplayEnum = enuParamTypeString
     eFixed = enuParamTypeFloat
     eInteger = enuParamTypeInteger
     eLong = enuParamTypeInteger
