@@ -52,7 +52,7 @@ Public Class CPatternSupportResistance3
         Dim afDefaults() As Single = {7, 3, CTrendline.enuExtendStop.StopAtBreakOrBounce, 0.9, 10, 250, 10, 0, 0, 0.5, 1, modCommonPattern.enuPatterns.enuPatternsReturnAll}
         mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
         CPRM3 = True
-        InitializeDescription(206, "Support and Resistance", "SR3", "Support and resistance lines are levels where two or more pivots turned; a close through the level is a break, a turn back from it a reversal.")
+        InitializeDescription(206, "Support and Resistance", "SR", "Support and resistance lines are levels where two or more pivots turned; a close through the level is a break, a turn back from it a reversal.")
         InitializeParameters(asNames.Length, asNames, Enumerable.Repeat(enuParamType.Float, asNames.Length).ToArray(), afDefaults)
         InitializeDisplaySettings(4, {"Shorts", "Longs", "Forming", "ATR Band"}, {Color.Red, Color.LimeGreen, Color.Gray, Color.Silver}, New enuLineStyle(3) {}, New Short() {1, 1, 1, 1})
         InitializeSystemMeasurements(enuMEAS.enuNumMeasurements, [Enum].GetNames(GetType(enuMEAS)).Take(enuMEAS.enuNumMeasurements).ToArray())

@@ -46,7 +46,7 @@ Public Class CPatternTrendlines3
             modCommonPattern.enuPatterns.enuPatternsReturnAll}
         mabParmIsEditable = Enumerable.Repeat(True, asNames.Length).ToArray()
         CPRM3 = True
-        InitializeDescription(206, "Trendlines", "TL3", "Trendlines join three or more pivots; a close across the line is a break, a turn back from it a reversal.")
+        InitializeDescription(206, "Trendlines", "TLN", "Trendlines join three or more pivots; a close across the line is a break, a turn back from it a reversal.")
         InitializeParameters(asNames.Length, asNames, Enumerable.Repeat(enuParamType.Float, asNames.Length).ToArray(), afDefaults)
         InitializeDisplaySettings(6, {"Shorts", "Longs", "Short Extensions", "Long Extensions", "Forming", "ATR Band"},
                                   {Color.Red, Color.LimeGreen, Color.DarkRed, Color.DarkGreen, Color.Gray, Color.Silver}, New enuLineStyle(5) {}, New Short() {1, 1, 1, 1, 1, 1})
