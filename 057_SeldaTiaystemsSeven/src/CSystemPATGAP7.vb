@@ -84,7 +84,7 @@ Public Class CSystemPATGAP7
 
         '+++ Initialize the UI components
         InitializeDescription(293, "CPS7: Gap Pattern", "PAT7-GAP", sDescription)
-        InitializeParameters(sPN.Length, sPN, oPT, sPFV)
+        InitializeParameters(lNIX + 1, sPN, oPT, sPFV)
         ' Shorts and longs are the two display lines, each with the default line style.
         InitializeDisplaySettings(moPattern.NumLines, sOLNames, oOLColors, oOLStyles, Nothing)
         InitializeParameterDisplaySettings(sPDMIN, sPDMAX, bPUU, lPENUMC, lPENUM, sPEV)

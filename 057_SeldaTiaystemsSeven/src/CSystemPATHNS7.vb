@@ -9,6 +9,12 @@ Public Class CSystemPATHNS7
 
     Private moPattern As New TorveRo.CPatternHeadShoulders
 
+    Public Sub New()
+        InitializeSystem(enuSystemClass.scPattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS7: Head and Shoulders Pattern", "PAT7-HNS", "head and shoulders")
+        InitializeDescription(293, Name, ShortName, Description)
+    End Sub
+
     ''' <summary>
     ''' Line settings are copied into the pattern before the run so the plot uses them. The run
     ''' spans all records, and 100000 is the last argument here as in CreateSignals.

@@ -9,6 +9,12 @@ Public Class CSystemPATRNG7
 
     Private moPattern As New TorveRo.CPatternRanges
 
+    Public Sub New()
+        InitializeSystem(enuSystemClass.scPattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS7: Range Pattern", "PAT7-RNG", "range")
+        InitializeDescription(293, Name, ShortName, Description)
+    End Sub
+
     ''' <summary>
     ''' The pattern receives line settings before the run so the plot reflects them. All records are
     ''' processed, with 100000 as the last argument, matching CreateSignals.

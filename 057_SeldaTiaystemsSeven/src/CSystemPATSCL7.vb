@@ -11,6 +11,13 @@ Public Class CSystemPATSCL7
 
     Private moPattern As CPatternScallops
 
+    Public Sub New()
+        moPattern = New CPatternScallops
+        InitializeSystem(enuSystemClass.scPattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS7: Scallop Pattern", "PAT7-SCL", "scallop")
+        InitializeDescription(293, Name, ShortName, Description)
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 
         Dim i As Integer
@@ -438,7 +445,7 @@ Public Class CSystemPATVOL7
 
         Dim strDescription As String = moPattern.Description & "  The " & "PAT7-VOL" & " system fires signals when Volume patterns are recognized."
         InitializeDescription(293, "CPS7: Volume Pattern", "PAT7-VOL", strDescription)
-        InitializeParameters(strParamName.Length, strParamName, aeParamType, afDefaultParam)
+        InitializeParameters(j + 1, strParamName, aeParamType, afDefaultParam)
         InitializeDisplaySettings(moPattern.NumLines, strLineDescription, cColor, eStyle)
         InitializeParameterDisplaySettings(afMin, afMax, abUsesUnit, alEnumListSize, alEnumValue, astrEnumList)
         InitializeOptimization(afMin, afMax, afIncrement, abOptimized)

@@ -9,6 +9,13 @@ Public Class CSystemPATTBM7
 
     Private moPattern As CPatternTopBottom
 
+    Public Sub New()
+        moPattern = New CPatternTopBottom
+        InitializeSystem(enuSystemClass.scPattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS7: Tops and Bottoms Pattern", "PAT7-TBM", "top and bottom")
+        InitializeDescription(293, Name, ShortName, Description)
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 
         Dim i As Integer
