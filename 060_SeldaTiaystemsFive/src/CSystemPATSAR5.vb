@@ -12,6 +12,11 @@ Public Class CSystemPATSAR5
 
     Dim moPattern As New CPatternSupportResistance3
 
+    Public Sub New()
+        InitializeSystem(enuSystemClass.Pattern)
+        InitializeTermSystem(Me, moPattern, "CPS5: Support and Resistance Pattern", "PAT5-" & moPattern.ShortName, "support and resistance")
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Return "a Support and Resistance Pattern"

@@ -12,6 +12,11 @@ Public Class CSystemPATSAU5
 
     Dim moPattern As New CPatternSaucer3
 
+    Public Sub New()
+        InitializeSystem(enuSystemClass.Pattern)
+        InitializeTermSystem(Me, moPattern, "CPS5: Saucer Pattern", "PAT5-" & moPattern.ShortName, "saucer")
+    End Sub
+
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get

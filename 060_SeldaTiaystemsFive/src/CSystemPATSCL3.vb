@@ -9,6 +9,11 @@ Imports JalmeRo
 Public Class CSystemPATSCL3
     Inherits CSystemBase
     Dim moPattern As New CPatternScallops()
+
+    Public Sub New()
+        InitializeSystem(enuSystemClass.Pattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS3: Scallop Pattern", "PAT3-SCL", "scallop")
+    End Sub
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
         Dim naSignals() As CPatternBase.TypePatternResult, i As Integer, j As Integer, nParamCount As Integer
         For i = 0 To NumLines - 1

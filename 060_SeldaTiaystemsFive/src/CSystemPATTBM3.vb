@@ -9,6 +9,11 @@ Imports JalmeRo
 Public Class CSystemPATTBM3
     Inherits CSystemBase
     Dim moPattern As New CPatternTopBottom()
+
+    Public Sub New()
+        InitializeSystem(enuSystemClass.Pattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS3: Tops and Bottoms Pattern", "PAT3-TBM", "top and bottom")
+    End Sub
     Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
         Dim naSignals() As CPatternBase.TypePatternResult, i As Integer, j As Integer, nParamCount As Integer
         For i = 0 To NumLines - 1

@@ -12,6 +12,11 @@ Public Class CSystemPATTDL5
 
     Dim moPattern As New CPatternTrendlines3
 
+    Public Sub New()
+        InitializeSystem(enuSystemClass.Pattern)
+        InitializeTermSystem(Me, moPattern, "CPS5: Trendline Pattern", "PAT5-" & moPattern.ShortName, "trendline")
+    End Sub
+
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get

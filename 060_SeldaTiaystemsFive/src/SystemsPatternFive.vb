@@ -14,6 +14,12 @@ Public Class CSystemPATDM3
 
     Dim moPattern As CPatternTopBottom
 
+    Public Sub New()
+        moPattern = New CPatternTopBottom
+        InitializeSystem(enuSystemClass.Pattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS3: Double and Multiple Tops and Bottoms Pattern", "PAT3-DM", "double and multiple top and bottom")
+    End Sub
+
     '********************************************************************************************
     'CreatePlot
     '
@@ -145,6 +151,12 @@ Public Class CSystemPATFIB5
     ''' on every plot.
     ''' </summary>
     Dim moPattern As CPatternFibonacci3
+
+    Public Sub New()
+        moPattern = New CPatternFibonacci3
+        InitializeSystem(enuSystemClass.Pattern)
+        InitializeTermSystem(Me, moPattern, "CPS5: Fibonacci Retracement Pattern", "PAT5-" & moPattern.ShortName, "Fibonacci retracement")
+    End Sub
 
     '********************************************************************************************
     'AdvisorText
@@ -634,6 +646,12 @@ Public Class CSystemPATHNS3
 
     Dim moPattern As CPatternHeadShoulders
 
+    Public Sub New()
+        moPattern = New CPatternHeadShoulders
+        InitializeSystem(enuSystemClass.Pattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS3: Head and Shoulders Pattern", "PAT3-HNS", "head and shoulders")
+    End Sub
+
     '********************************************************************************************
     'CreatePlot
     '
@@ -983,6 +1001,12 @@ Public Class CSystemPATRNG3
     Inherits CSystemBase
 
     Dim moPattern As CPatternRanges
+
+    Public Sub New()
+        moPattern = New CPatternRanges
+        InitializeSystem(enuSystemClass.Pattern)
+        modPatternSystemInit.InitializePatternSystem(Me, moPattern, "CPS3: Range Pattern", "PAT3-RNG", "range")
+    End Sub
 
     '********************************************************************************************
     'CreatePlot
