@@ -15,7 +15,7 @@ Public Class JalmeRoTests
     Private Shared ReadOnly masBars() As String = SeldaTiaTests.AfterTrend(True, 20, 0.5, SeldaTiaTests.Candles("morningstar").Item2.Concat(
         {"101,102.1,100.9,102", "102,103.1,101.9,103", "103,104.1,102.9,104", "104,104.1,102.9,103", "103,103.1,101.9,102", "102,102.1,100.9,101", "101,101.1,99.9,100", "100,100.1,98.9,99", "99,99.1,97.9,98"}).ToArray()).ToArray()
 
-    Private ReadOnly msAppPath As String = PelviLix.modAppUtils.AppPath
+    Private ReadOnly msAppPath As String = StartTests.AppFolder()
     Private ReadOnly msFolder As String = Path.Combine(Path.GetTempPath(), "J" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()

@@ -33,9 +33,9 @@ Public Class NSCandlePatternSystemsTests
         ' The engine's classifications (its Assistants database, in a user folder of the test's own):
         ' the morning star's key with 7 hits and an average profit of 3, strength 3 by the pattern's
         ' defaults (hits 1, 3, 6, 8, 10 and profits 0, 1, 2, 4, 5); the evening star has none, strength 1
+        StartTests.FindPlugins()
         Dim sAppPath As String = PelviLix.modAppUtils.AppPath
         Dim sFolder As String = Path.Combine(Path.GetTempPath(), "C" & Guid.NewGuid().ToString("N"))
-        StartTests.FindPlugins()
         Directory.CreateDirectory(Path.Combine(sFolder, "Database"))
         For Each sFile As String In {"PatternSettings.otd", "Assistants.otd"}
             File.Copy(Path.Combine(StartTests.AppFolder(), "Database", sFile), Path.Combine(sFolder, "Database", sFile))
