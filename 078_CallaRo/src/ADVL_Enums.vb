@@ -375,6 +375,7 @@ Public Enum enuPeriodicity
     Block5min = enuPeriodMinutes
     cnsNPClosingData = enuPeriodDaily
     Daily = enuPeriodDaily
+    timeDaily = enuPeriodDaily
     DailykEODIntraday = enuPeriodDaily
     day = enuPeriodDaily
     Day1 = enuPeriodDaily
@@ -1308,6 +1309,7 @@ Public Enum enuSymbolClass
     enuSymbolClassGroup = enuGroup
     enuSymbolClassNone = enuInvalid
     ETF = enuETF
+    Fund = enuETF
     Group = enuGroup
     Parent = enuETF
     SectorFund = enuDefault
@@ -2000,6 +2002,8 @@ Public Enum enuTradingSession
     enuTradingSession_RTH = enuRTH
     enuTradingSessionPostMarket = enuPostMarket
     enuTradingSessionPreMarket = enuPreMarket
+    enuTradingSession_Premarket = enuPreMarket
+    enuTradingSession_PostMarket = enuPostMarket
     PostMarket = enuPostMarket
     PreMarket = enuPreMarket
     RegularTradingSession = enuRTH
