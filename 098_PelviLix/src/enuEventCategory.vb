@@ -3,4 +3,5 @@ Public Enum enuEventCategory As Short
    enuCommunication
    enuSecurity
    enuOther
+   enuData
 End Enum

@@ -10,6 +10,7 @@ Imports System.IO
 Public Module modFileUtils
     Public Enum enuOverwriteMode
         enuDontOverwrite = 1
+        eReplace = 2
         enuAlwaysOverwrite = 2
         enuOverwriteWhenReadOnly = 3
         enuOverwriteIfOlder = 4
