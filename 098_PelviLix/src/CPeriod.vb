@@ -42,7 +42,7 @@ Partial Public Class CPeriod
         mbAnalyzeStrategies = oPeriod.AnalyzeStrategies
 
     End Sub
-    Public Sub New(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Public Sub New(ByVal nPeriodicity As enuPeriodicity, Optional ByVal nCompression As Short = 1)
 
         mnPeriodicity = nPeriodicity
         mnCompression = nCompression
