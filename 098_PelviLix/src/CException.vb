@@ -18,6 +18,11 @@ Public Class CException
         MyBase.New(sMessage, oInnerException)
     End Sub
 
+    ''' <summary>The message made from a format and its arguments (082's custom groups)</summary>
+    Public Sub New(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
+        MyBase.New(String.Format(sFormat, aoArgs))
+    End Sub
+
     Public Sub New(nErrorCode As Integer, sMessage As String)
         MyBase.New(nErrorCode, sMessage)
     End Sub
