@@ -17,7 +17,6 @@ Imports PelviLix
 
 #Region "COM Interface - CBatchDownload"
 
-<ComClass("B5BA7743-1F0D-40D0-827C-60EE3E49EECF", "6DD04F68-7D3C-496D-B342-23540AF27758", "F40BA1D6-9D37-40B0-8D11-F0216EAAA268")> _
 Partial Public Class CBatchDownload
     Implements IOmniDataBatchDownload
 

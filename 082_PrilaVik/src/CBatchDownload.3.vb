@@ -7,7 +7,6 @@ Imports System.IO
 Imports VeltaDor
 Imports System.Threading
 
-<ComClass("B5BA7743-1F0D-40D0-827C-60EE3E49EECF", "6DD04F68-7D3C-496D-B342-23540AF27758", "F40BA1D6-9D37-40B0-8D11-F0216EAAA268")>
 Partial Public Class CBatchDownload
     Implements IOmniDataBatchDownload
 
@@ -67,7 +66,7 @@ Partial Public Class CBatchDownload
 #End Region
 
 #Region "Export Utility"
-    Public Sub ExportDataToMetastock(ByVal hWndParent As IntPtr, ByVal sMetaStockPath As String, ByVal nProfileMode As enuProfileMode, ByVal anSymbolType() As enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bAll As Boolean, ByVal atSymbols() As tSymbol, ByVal nNumSymbols As Integer) Implements IOmniDataBatchDownload.ExportDataToMetastock
+    Public Sub ExportDataToMetastock(ByVal hWndParent As IntPtr, ByVal sMetaStockPath As String, ByVal nProfileMode As enuProfileMode, ByVal anSymbolType() As enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bAll As Boolean, ByVal atSymbols() As tSymbol, ByVal nNumSymbols As Integer)
 
         ' Returns silently before any form is created.
         If Not mbInitialized Then Return
@@ -162,7 +161,7 @@ Partial Public Class CBatchDownload
 #End Region
 
 #Region " --- OmniScan Cache --- "
-    Public Function FixOmniScanCache(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Integer Implements IOmniDataBatchDownload.FixOmniScanCache
+    Public Function FixOmniScanCache(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Integer
         Dim nEntry As Integer
         Dim nNumSymbols As Integer
         Dim adMinDate() As Date
@@ -436,7 +435,7 @@ CancelExit:
         End Try
     End Sub
 
-    Public Sub UpdateHistory(ByVal anSymbolType() As enuSymbolType, ByVal abData() As Boolean, ByVal abOmniScan() As Boolean, ByVal bSelectedScansOnly As Boolean, ByVal nNumSymbolTypes As Integer, ByVal bSilent As Boolean, ByVal bForceUpdate As Boolean, ByVal bMaintenanceMode As Boolean) Implements IOmniDataBatchDownload.UpdateHistory
+    Public Sub UpdateHistory(ByVal anSymbolType() As enuSymbolType, ByVal abData() As Boolean, ByVal abOmniScan() As Boolean, ByVal bSelectedScansOnly As Boolean, ByVal nNumSymbolTypes As Integer, ByVal bSilent As Boolean, ByVal bForceUpdate As Boolean, ByVal bMaintenanceMode As Boolean)
         Dim nTypeIndex As Integer
 
         ' Cleared so a stale error number from an earlier run is not reported for this one.

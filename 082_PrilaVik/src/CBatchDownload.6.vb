@@ -6,7 +6,6 @@ Imports PelviLix.modAppUtils
 Imports CallaRo.modLocalize
 
 
-<ComClass("B5BA7743-1F0D-40D0-827C-60EE3E49EECF", "6DD04F68-7D3C-496D-B342-23540AF27758", "F40BA1D6-9D37-40B0-8D11-F0216EAAA268")>
 Partial Public Class CBatchDownload
    Implements CallaRo.IOmniDataBatchDownload
 
@@ -256,7 +255,7 @@ Partial Public Class CBatchDownload
          atCorrections = Nothing
          ' Only the date part is kept, so a correction dated on the complete day itself falls into
          ' the on-or-before group below.
-         dCompleteDate = goDBCD("US", nSymbolType).Date
+         dCompleteDate = goDBCD.LastHistDate("US", nSymbolType).Date
          goDBUpdates.LoadCorrections("US", nSymbolType, False, atFileInfo(nFileIndex).dFileDate, False, atCorrections)
 
          'Loop through each of the correction data records.
@@ -883,12 +882,12 @@ Partial Public Class CBatchDownload
       'Returns    : Nothing
       '=========================================================================================
       'Stores the x days worth of quote data for on symbol.
-      Private mtSymbol As CallaRo.TypeSymbol
+      Private mtSymbol As TypeSymbol
       Private matBars() As TypeBar
       Private mnNumBars As Integer
       Private mnBarCount As Integer
       '===============================================================================
-      Public Sub New(ByVal tSymbol As CallaRo.TypeSymbol, ByVal nNumBarsToAdd As Integer)
+      Public Sub New(ByVal tSymbol As TypeSymbol, ByVal nNumBarsToAdd As Integer)
          '===============================================================================
          'Parameters : tSymbol, nNumBarsToAdd
          'Returns    : Nothing
@@ -900,7 +899,7 @@ Partial Public Class CBatchDownload
          ReDim matBars(0 To mnNumBars)
       End Sub
       '===============================================================================
-      Public ReadOnly Property Symbol() As CallaRo.TypeSymbol
+      Public ReadOnly Property Symbol() As TypeSymbol
          '===============================================================================
          Get
             Return mtSymbol
@@ -949,7 +948,7 @@ Partial Public Class CBatchDownload
             matBars(mnBarCount - 1).tQuote.fHigh = Math.Max(matBars(mnBarCount - 1).tQuote.fHigh, tBar.tQuote.fHigh)
             matBars(mnBarCount - 1).tQuote.fLow = Math.Min(matBars(mnBarCount - 1).tQuote.fLow, tBar.tQuote.fLow)
             matBars(mnBarCount - 1).tQuote.fClose = tBar.tQuote.fClose
-            matBars(mnBarCount - 1).tQuote.lVolume = tBar.tQuote.lVolume
+            matBars(mnBarCount - 1).tQuote.fVolume = tBar.tQuote.fVolume
             Return True
          End If
          Return False

@@ -17,11 +17,10 @@ Imports VeltaDor
 Imports System.ComponentModel
 Imports System.Security.AccessControl
 Imports CallaRo.modUtilityMain
-<ComClass("B5BA7743-1F0D-40D0-827C-60EE3E49EECF", "6DD04F68-7D3C-496D-B342-23540AF27758", "F40BA1D6-9D37-40B0-8D11-F0216EAAA268")> _
 Partial Public Class CBatchDownload
     Implements IOmniDataBatchDownload
 
-    Public Sub SetForPartialBatchDownload(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bSet As Boolean) Implements IOmniDataBatchDownload.SetForPartialBatchDownload
+    Public Sub SetForPartialBatchDownload(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bSet As Boolean)
         Dim oFileDB As CFileDatabase
         Dim oSymbolsDB As CClientDatabase
         Dim sOriginalSymbolFileName As String
@@ -143,6 +142,7 @@ Partial Public Class CBatchDownload
     End Sub
     Partial Private Class CDownloadStatus
     End Class
+#If False Then ' A repeat of CBatchDownload.6.vb's CMultiBars, which is built (see README)
     Partial Private Class CMultiBars
         Public Sub New(ByVal tSymbol As TypeSymbol, ByVal nCapacity As Integer)
             mtSymbol = tSymbol
@@ -186,6 +186,7 @@ Partial Public Class CBatchDownload
         End Sub
 
     End Class
+#End If
 
     Partial Private Class CASyncStateDownloadDalriza
         Inherits CNSAsyncResult

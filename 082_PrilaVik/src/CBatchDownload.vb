@@ -26,6 +26,11 @@ Imports PrilaVik.CProxySettings
         enuInternetProblem
         enuLoginFailed
         enuPercent
+        enuMessage = enuStatus
+        enuLoginSuccess
+        enuDownloadComplete
+        enuDownloadCancelled
+        enuFileDoesNotExist
     End Enum
     Public Event DownloadStatus As DownloadStatusEventHandler
 #End Region
@@ -34,7 +39,7 @@ Imports PrilaVik.CProxySettings
     Private Shared ReadOnly MAX_NUM_QUOTE_FILES As Integer = 35
     Private Shared ReadOnly NUM_QUOTE_FILES_MARGIN As Integer = 15
     Private Shared ReadOnly FORCE_COMPACT_HISTORY As Boolean = False
-    Private moFrm As FrmEasyTransfer
+    Private moFrm As frmBatchDownload
 
     Private msDataPath As String
     Private msUser As String
@@ -212,7 +217,7 @@ Imports PrilaVik.CProxySettings
         'Refresh the cache!
         RefreshCache(nSymbolType, True)
     End Sub
-    Public Function IsOptionableSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef bOptionable As Boolean) As Boolean
+    Public Function IsOptionableSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef bOptionable As Boolean) As Boolean Implements IOmniDataBatchDownload.IsOptionableSymbol
         ' This always returns False and leaves bOptionable unchanged.
         Return False 'No longer available because the source is not available
     End Function

@@ -61,7 +61,7 @@ Public Class CEODNSData
 		moDistrConn = New CDistributionConn
 	End Sub
 	
-	Public ReadOnly Property Busy() As Boolean Implements CallaRo.IOTDownload.Busy, CallaRo.IOmniDataDownload.Busy
+	Public ReadOnly Property Busy() As Boolean Implements CallaRo.IOmniDataDownload.Busy
 		Get
 			Busy = mbProcessPending
 		End Get
@@ -95,7 +95,7 @@ Public Class CEODNSData
 		nCookie = manDistrCookies(nIndex)
 	End Sub
 	
-	Public ReadOnly Property QuotesSeperate() As Boolean Implements CallaRo.IOTDownload.QuotesSeperate
+	Public ReadOnly Property QuotesSeperate() As Boolean Implements CallaRo.IOTDownload.QuotesSeperate, CallaRo.IOmniDataDownload.QuotesSeperate
 		Get
 			Return True
 		End Get
@@ -155,11 +155,11 @@ Public Class CEODNSData
 		End If
 	End Sub
 	
-	Public Function GetHistory(ByVal sSymbol As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements CallaRo.IOTDownload.GetHistory, CallaRo.IOmniDataDownload.GetHistory
+	Public Function GetHistory(ByVal sSymbol As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements CallaRo.IOTDownload.GetHistory
 		Return GetHistoryEx(sSymbol, "US", sExchange, nType, dStartDate, dEndDate, nNumRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
 	End Function
 	
-	Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sExchange As String, ByVal sCountry As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean
+	Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements CallaRo.IOmniDataDownload.DownloaHistory
 		Dim nTimeout As TimeSpan = mnTimeout
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized)
 		mbProcessPending = True
@@ -198,7 +198,7 @@ Public Class CEODNSData
 		End Try
 	End Function
 	
-	Public Function GetQuotesV1(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asExchange() As String, ByRef anSymbolType() As CallaRo.enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean
+	Public Function GetQuotesV1(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asExchange() As String, ByRef anSymbolType() As CallaRo.enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements CallaRo.IOTDownload.GetQuote
 		Dim sCountry() As String
 		' With nNumSymbols = 0, the bound -1 gives empty arrays. Every symbol gets country "US"
 		' and the same quote date.
@@ -214,7 +214,7 @@ Public Class CEODNSData
 		Return GetQuotesEx(nNumSymbols, asSymbols, sCountry, asExchange, anSymbolType, adQuoteDate, abSuccess, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, Nothing, Nothing)
 	End Function
 	
-	Public Function GetQuotesEx(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As CallaRo.enuSymbolType, ByVal adQuoteDate() As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef afBid() As Single, ByRef afAsk() As Single) As Boolean Implements CallaRo.IOTDownload.GetQuotesEx, CallaRo.IOmniDataDownload.GetQuotesEx
+	Public Function GetQuotesEx(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As CallaRo.enuSymbolType, ByVal adQuoteDate() As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef afBid() As Single, ByRef afAsk() As Single) As Boolean Implements CallaRo.IOmniDataDownload.DownloadQuotes
 		' Multi-symbol quotes use a fixed three-minute wait instead of the configured timeout.
 		Dim nTimeout As TimeSpan = TimeSpan.FromMinutes(3)
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized)
@@ -261,7 +261,7 @@ Public Class CEODNSData
 		End Try
 	End Function
 	
-	Public Function GetQuote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal dQuoteDate As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fClose As Single, ByRef fVolume As Single, ByRef fOpenInt As Single, ByRef fBid As Single, ByRef fAsk As Single) As Boolean
+	Public Function GetQuote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal dQuoteDate As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fClose As Single, ByRef fVolume As Single, ByRef fOpenInt As Single, ByRef fBid As Single, ByRef fAsk As Single) As Boolean Implements CallaRo.IOmniDataDownload.DownloadQuote
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized)
 		'Check for the connection
 		CheckConnection(10)
@@ -305,7 +305,7 @@ Public Class CEODNSData
 		Return modGeneral.VendorSymbol(sSymbol, "US", sExchange, nSymbolType)
 	End Function
 	
-	Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByVal nNumTrials As Integer, ByRef nNumRecs As Integer, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef bReload As Boolean) As Boolean Implements CallaRo.IOTDownload.GetHistoryEx, CallaRo.IOmniDataDownload.GetHistoryEx
+	Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByVal nNumTrials As Integer, ByRef nNumRecs As Integer, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef bReload As Boolean) As Boolean
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized, "OmniData Download Component Not Initialized")
 		'Check for the connection
 		CheckConnection(10)
@@ -372,7 +372,7 @@ Public Class CEODNSData
 		Next
 	End Function
 	
-	Public Function DownloadOptionableHistory(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Integer, ByRef atHistory() As CallaRo.TypeOptionableHistoryRecord) As Boolean Implements CallaRo.IOTDownload.DownloadOptionableHistory, CallaRo.IOmniDataDownload.DownloadOptionableHistory
+	Public Function DownloadOptionableHistory(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As CallaRo.enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Integer, ByRef atHistory() As CallaRo.TypeOptionableHistoryRecord) As Boolean Implements CallaRo.IOmniDataDownload.DownloadOptionableHistory
 		Dim nTimeout As TimeSpan = mnTimeout
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized)
 		mbProcessPending = True
@@ -471,13 +471,13 @@ Public Class CEODNSData
 		End Get
 	End Property
 	
-	Public ReadOnly Property GatewayAddress() As String Implements IOmniDataDownload.GatewayAddress
+	Public ReadOnly Property GatewayAddress() As String
 		Get
 			Return moGateConn.Host
 		End Get
 	End Property
 	
-	Public ReadOnly Property DistributionAddress() As String Implements IOmniDataDownload.DistributionAddress
+	Public ReadOnly Property DistributionAddress() As String
 		Get
 			Return moDistrConn.Host
 		End Get
@@ -488,7 +488,7 @@ Public Class CEODNSData
 			LoginResult = moLoginResult
 		End Get
 	End Property
-	Public Property GenerateRunTimeErrors() As Boolean Implements CallaRo.IOTDownload.GenerateRunTimeErrors, CallaRo.IOmniDataDownload.GenerateRunTimeErrors
+	Public Property GenerateRunTimeErrors() As Boolean
 		Get
 			Return mbGenerateRunTimeErrors
 		End Get
@@ -753,7 +753,7 @@ Public Class CEODNSData
 		End Try
 	End Function
 
-	Public Function DownloadOptionChain(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef dMarketDate As Date, ByRef dLastUpdated As Date, ByRef tCallParams As TypeIVParamsDouble, ByRef tPutParams As TypeIVParamsDouble, ByRef fUnderlyingPrice As Single, ByRef fInterestRate As Single) As System.Collections.Generic.IList(Of CallaRo.IOptionContract)
+	Public Function DownloadOptionChain(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef dMarketDate As Date, ByRef dLastUpdated As Date, ByRef tCallParams As TypeIVParamsDouble, ByRef tPutParams As TypeIVParamsDouble, ByRef fUnderlyingPrice As Single, ByRef fInterestRate As Single) As System.Collections.Generic.IList(Of CallaRo.IOptionContract) Implements CallaRo.IOmniDataDownload.DownloadOptionChain
 		Dim nTimeout As System.TimeSpan = mnTimeout
 		If Not mbInitialized Then Throw New CPriviNix(enuGardaRix.enuNotInitialized)
 		mbProcessPending = True

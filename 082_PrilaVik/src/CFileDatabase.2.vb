@@ -359,7 +359,7 @@ Partial Public Class CFileDatabase
         End Try
     End Sub
 
-    Public Function LoadQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listQuotes As SortedList) As Boolean
+    Public Overloads Function LoadQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listQuotes As SortedList) As Boolean
         Dim aData() As Byte
 
         ' A missing file returns False with an empty list rather than Nothing, so callers can use
@@ -399,7 +399,7 @@ Partial Public Class CFileDatabase
     ''' Builds the file in memory first, then swaps it in through a temp file named with a TMP
     ''' suffix.
     ''' </summary>
-    Public Sub SaveQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+    Public Overloads Sub SaveQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, _
                 ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
         Dim sPath As String = GetQuotesPath(sCountry, nType)
         If Not DirectoryExists(sPath) Then MkDir(sPath)
@@ -452,7 +452,7 @@ Partial Public Class CFileDatabase
     ''' Writes the whole file in one go with FileMode.Create, truncating any existing file, without
     ''' a lock or temp file.
     ''' </summary>
-    Public Sub SaveQuotes(ByVal sFile As String, ByVal nPriceType As modPrilaVikStorage.enuPriceType, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
+    Public Overloads Sub SaveQuotes(ByVal sFile As String, ByVal nPriceType As modPrilaVikStorage.enuPriceType, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
 
         Dim nBufferLen As Integer = listQuotes.Count * (TypeQuote.Size(nPriceType) + 4)
         'Timestamps
@@ -481,7 +481,7 @@ Partial Public Class CFileDatabase
     ''' Merges newQuotes into the day's file under an exclusive lock. The timestamp setting of an
     ''' existing file wins over bTimeStamps.
     ''' </summary>
-    Public Sub UpdateQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+    Public Overloads Sub UpdateQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, _
                 ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newQuotes As SortedList)
         Dim listQuotes As SortedList
 
@@ -633,7 +633,7 @@ Partial Public Class CFileDatabase
         End Try
     End Sub
 
-    Public Function LoadCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
+    Public Overloads Function LoadCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
         ' A missing file returns False with an empty list rather than Nothing.
         If Not CorrectionsExists(sCountry, nType, bCacheCorr, dDate) Then
             listCorrections = New SortedList
@@ -667,7 +667,7 @@ Partial Public Class CFileDatabase
     ''' Builds the file in memory first, then swaps it in through a temp file named with a TMP
     ''' suffix.
     ''' </summary>
-    Public Sub SaveCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+    Public Overloads Sub SaveCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, _
                 ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
         Dim sPath As String = GetCorrectionsPath(sCountry, nType)
         If Not DirectoryExists(sPath) Then MkDir(sPath)
@@ -706,7 +706,7 @@ Partial Public Class CFileDatabase
     ''' Writes the whole file in one go with FileMode.Create, truncating any existing file, without
     ''' a lock or temp file.
     ''' </summary>
-    Public Sub SaveCorrections(ByVal sFile As String, ByVal nPriceType As modPrilaVikStorage.enuPriceType, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
+    Public Overloads Sub SaveCorrections(ByVal sFile As String, ByVal nPriceType As modPrilaVikStorage.enuPriceType, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
         ' Unlike the overload taking a country, this one adds another 8 bytes per correction for
         ' timestamps on top of TypeCorrection.Size. It is only a starting capacity.
         Dim nBufferLen As Integer = TypeCorrectionsHeader.Size + listCorrections.Count * (TypeCorrection.Size(nPriceType, bTimeStamps) + 8)
@@ -737,7 +737,7 @@ Partial Public Class CFileDatabase
     ''' Merges newCorrections into the day's file under an exclusive lock. An existing file's
     ''' timestamp setting replaces bTimeStamps.
     ''' </summary>
-    Public Sub UpdateCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newCorrections As SortedList)
+    Public Overloads Sub UpdateCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newCorrections As SortedList)
         Dim listCorrections As SortedList
         ' Starts False so that, when no existing file loads, the caller's bTimeStamps stays
         ' unchanged.

@@ -45,7 +45,7 @@ Partial Public Class CFileDatabase
   ''' <summary>
   ''' Save new Corrections updating/adding them to the existing ones in the file
   ''' </summary>
-  Public Sub UpdateCorrections(ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean,
+  Public Overloads Sub UpdateCorrections(ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean,
                                ByVal oCorrections As SortedList(Of String, CSymbolCorrection))
     If oCorrections Is Nothing OrElse oCorrections.Count = 0 Then
       Return
@@ -242,7 +242,7 @@ Partial Public Class CFileDatabase
     End Try
   End Sub
 
-  Public Function LoadSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
+  Public Overloads Function LoadSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
                              ByRef bTimeStamps As Boolean, ByRef listSplits As SortedList) As Boolean
     If Not SplitsExists(sCountry, nType, dDate, bArchive, bDividends) Then
       ' A missing file yields an empty list rather than Nothing, together with False.
@@ -272,7 +272,7 @@ Partial Public Class CFileDatabase
     End Try
   End Function
 
-  Public Sub SaveSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
+  Public Overloads Sub SaveSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
                         ByVal bTimeStamps As Boolean, ByVal listSplits As SortedList)
     Dim sSplitsDir As String = GetSplitsPath(sCountry, nType)
 
@@ -313,7 +313,7 @@ Partial Public Class CFileDatabase
     End Try
   End Sub
 
-  Public Sub UpdateSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
+  Public Overloads Sub UpdateSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean,
                           ByVal bTimeStamps As Boolean, ByVal newSplits As SortedList)
     Dim sFileName As String = GetSplitsFileName(sCountry, nType, dDate, bArchive, bDividends)
     Dim oSplitFile As FileStream = OpenFile(sFileName, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None, mbFileLocking, LOCK_TIMEOUT)

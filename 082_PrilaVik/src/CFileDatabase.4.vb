@@ -720,7 +720,7 @@ Partial Public Class CFileDatabase
       Return (Not sFunCriteriaData Is Nothing AndAlso sFunCriteriaData.Length > 0)
    End Function
 
-   Public Function LoadHistory(ByVal tSymbol As TypeSymbol, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
+   Public Overloads Function LoadHistory(ByVal tSymbol As TypeSymbol, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
       Dim sFileName As String
 
       sFileName = GetHistoryFileName(tSymbol)
@@ -728,7 +728,7 @@ Partial Public Class CFileDatabase
       Return LoadHistory(tSymbol, sFileName, atBars, nNumBars)
    End Function
 
-   Public Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal sFileName As String, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
+   Public Overloads Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal sFileName As String, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
       Dim oStream As FileStream
 
       nNumBars = 0
@@ -765,7 +765,7 @@ Partial Public Class CFileDatabase
       End Try
    End Function
 
-   Public Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal dStartDate As Date, ByVal dEndDate As Date, _
+   Public Overloads Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal dStartDate As Date, ByVal dEndDate As Date, _
                         ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
       Dim atLBars() As TypeBar
       Dim nLNumBars As Integer

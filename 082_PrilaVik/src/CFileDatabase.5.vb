@@ -16,7 +16,7 @@ Partial Public Class CFileDatabase
   ''' returns False with an empty array when the count is not positive, the file is missing, the
   ''' date cannot be placed or nothing decodes.
   ''' </summary>
-  Public Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal dEndDate As Date, ByVal nNumBarsToLoad As Integer, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
+  Public Overloads Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal dEndDate As Date, ByVal nNumBarsToLoad As Integer, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
     Dim tHeader As TypeHistHeader, lFilePos As Long
     Dim oFileReader As BinaryReader = Nothing, oMemReader As BinaryReader = Nothing
     Dim oInFile As FileStream, oInMemory As MemoryStream
@@ -112,7 +112,7 @@ Partial Public Class CFileDatabase
     Return True
   End Function
 
-  Public Sub SaveHistory(ByVal tSymbol As TypeSymbol, ByVal atBars() As TypeBar, ByVal nNumBars As Integer, ByVal bAppend As Boolean)
+  Public Overloads Sub SaveHistory(ByVal tSymbol As TypeSymbol, ByVal atBars() As TypeBar, ByVal nNumBars As Integer, ByVal bAppend As Boolean)
     If nNumBars = 0 Then
       Exit Sub
     End If
@@ -125,7 +125,7 @@ Partial Public Class CFileDatabase
   ''' With bAppend the file is opened ReadWrite without truncation; otherwise FileMode.Create
   ''' empties it.
   ''' </summary>
-  Public Sub SaveHistory(ByVal tSymbol As TypeSymbol, ByVal sHistFile As String, ByVal atBars() As TypeBar, ByVal nNumBars As Integer, ByVal bAppend As Boolean)
+  Public Overloads Sub SaveHistory(ByVal tSymbol As TypeSymbol, ByVal sHistFile As String, ByVal atBars() As TypeBar, ByVal nNumBars As Integer, ByVal bAppend As Boolean)
     Dim oFile As FileStream
     Dim sPath As String
 

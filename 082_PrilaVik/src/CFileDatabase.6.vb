@@ -351,7 +351,7 @@ Partial Public Class CFileDatabase
 		End Select
 	End Function
 
-	Public Sub SaveCorporateActionsRecord(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal oRow As DataRow, ByVal sExceptColumns As String)
+	Public Overloads Sub SaveCorporateActionsRecord(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal oRow As DataRow, ByVal sExceptColumns As String)
 		Dim sDir As String = GetQuotesPath(sCountry, nType)
 		If Not DirectoryExists(sDir) Then
 			MkDir(sDir)

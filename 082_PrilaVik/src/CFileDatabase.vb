@@ -322,7 +322,7 @@ Partial Public Class CFileDatabase : Inherits COmniDatabase
     ''' Default indexed property. It and the other unguarded members need the symbols database
     ''' for this country and type to be open. Only a few members below check for Nothing.
     ''' </summary>
-    Default Property LastHistDate(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As DateTime
+    Property LastHistDate(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As DateTime
         Get
             Return GetSymbolsDatabase(sCountry, nSymbolType).LastHistDate
         End Get
@@ -575,11 +575,10 @@ Partial Public Class CFileDatabase : Inherits COmniDatabase
 
     Property SubscriptionsLastUpdatedDate(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bData As Boolean) As DateTime
         Get
-            ' Maps to the client database's LastUpdatedDate overload that takes bData.
-            Return GetSymbolsDatabase(sCountry, nSymbolType).LastUpdatedDate(bData)
+            Return GetSymbolsDatabase(sCountry, nSymbolType).SubscriptionsLastUpdated(bData)
         End Get
         Set(ByVal dLastUpdatedDate As DateTime)
-            GetSymbolsDatabase(sCountry, nSymbolType).LastUpdatedDate(bData) = dLastUpdatedDate
+            GetSymbolsDatabase(sCountry, nSymbolType).SubscriptionsLastUpdated(bData) = dLastUpdatedDate
         End Set
     End Property
 

@@ -15,7 +15,7 @@ Partial Public Class CLSNSData
 
     Const CLASS_NAME As String = "CLSNSData"
 
-    Public ReadOnly Property VendorName() As String
+    Public ReadOnly Property VendorName() As String Implements ICyleZa.VendorName
         Get
             VendorName = "OmniData"
         End Get
@@ -75,7 +75,7 @@ Partial Public Class CLSNSData
     ' Interface supported by asset management class that makes it use common user interface
     ' when a user wants to download data.
     '*************************************************************************************
-    Private ReadOnly Property SupportGUI(ByVal nSymbolType As enuSymbolType, ByVal bFuzzeAnswer As Boolean) As Boolean Implements ICyleZa.SupportsGUI
+    Private ReadOnly Property SupportGUI(ByVal nSymbolType As enuSymbolType, ByVal bFuzzeAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
         Get
             ' The GUI is supported only when the full US history for the symbol type is installed.
             ' bFuzzeAnswer is not used.
@@ -251,7 +251,7 @@ Partial Public Class CLSNSData
         VendorSymbol = modGeneral.VendorSymbol(sOTSymbol, sCountry, sOTExchange, nSymbolType)
     End Function
 
-    Private ReadOnly Property SymbolVendorName(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.VendorName
+    Private ReadOnly Property SymbolVendorName(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
         Get
             ' The vendor name is the same fixed value for every symbol, path and periodicity.
             Return VendorName

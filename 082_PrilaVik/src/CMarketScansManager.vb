@@ -35,6 +35,7 @@ Public Class CMarketScansManager
 
     Public Class CMarketScansList
         Inherits CSymbolList
+        Public Property LastUpdated As Date
 
         Public Sub New(sFolderId As String, sListName As String, sListId As String)
             MyBase.New(sListName, sFolderId)
@@ -159,7 +160,7 @@ Public Class CMarketScansManager
     ''' <param name="bAnalyzedOnly">If True, only return analyzed symbols.</param>
     ''' <returns>Symbol list</returns>
     ''' <remarks></remarks>
-    Public Function GetList(sListId As String, bAnalyzedOnly As Boolean) As CSymbolList Implements IMarketScans.GetList
+    Public Function GetList(sListId As String, bAnalyzedOnly As Boolean) As CSymbolList
         Dim oList As CSymbolList
         Dim oListCopy As CSymbolList
 
@@ -181,7 +182,7 @@ Public Class CMarketScansManager
     ''' <param name="bAnalyzedOnly">Only return analyzed symbols</param>
     ''' <returns>OmniScans symbol lists structure</returns>
     ''' <remarks></remarks>
-    Public Function GetLists(bAnalyzedOnly As Boolean) As CSymbolListFolderCollection Implements IMarketScans.GetLists
+    Public Function GetLists(bAnalyzedOnly As Boolean) As CSymbolListFolderCollection
         Dim oFolder As CMarketScansFolder
         Dim oList As CSymbolList
         Dim oFolderCopy As CSymbolListFolder
@@ -444,7 +445,7 @@ Public Class CMarketScansManager
     ''' <param name="sListId">List Id.</param>
     ''' <returns>Symbol list object</returns>
     ''' <remarks></remarks>
-    Public Function FindListByID(sListID As String) As CSymbolList Implements IMarketScans.FindListByID
+    Public Function FindListByID(sListID As String) As CSymbolList
         Dim oFolder As CMarketScansFolder
         Dim oList As CSymbolList
         Dim oSubList As CSymbolList
@@ -488,7 +489,7 @@ Public Class CMarketScansManager
         colFolders.Add(oNewMySymbolsFolder.FolderID, oNewMySymbolsFolder)
     End Sub
 
-    Public Function GetListsEx(ByRef asListsNames() As String, ByRef asListsIds() As String) As Integer
+    Public Function GetListsEx(ByRef asListsNames() As String, ByRef asListsIds() As String) As Integer Implements IMarketScans.GetLists
         Dim colLists As CSymbolListFolderCollection
         Dim oSymbolListFolder As CSymbolListFolder
         Dim nCount As Integer
@@ -519,7 +520,7 @@ Public Class CMarketScansManager
         Return nCount
     End Function
 
-    Public Function GetListSymbols(sListId As String, ByRef atSymbols() As tSymbol) As Integer
+    Public Function GetListSymbols(sListId As String, ByRef atSymbols() As tSymbol) As Integer Implements IMarketScans.GetListSymbols
         Dim oSymbolList As CSymbolList
         Dim sSymbol As String
 

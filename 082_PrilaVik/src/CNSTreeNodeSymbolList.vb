@@ -8,6 +8,8 @@ Public Class CNSTreeNodeSymbolList
         SymbolList = oSymbolList
     End Sub
 
+    Public Property SymbolList As CSymbolList
+
     Public WriteOnly Property SetText As String
         Set(value As String)
             ' Text always ends in 2000 spaces; ListName holds the unpadded name.

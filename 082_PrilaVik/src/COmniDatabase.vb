@@ -190,7 +190,7 @@ Public MustInherit Class COmniDatabase
 
 	End Sub
 
-	Public Function UpdateCorrections(ByVal srcCorrections As SortedList, ByVal dstCorrections As SortedList, ByVal bUpdateDatePosted As Boolean, ByVal dDatePosted As Date) As Boolean
+	Public Function UpdateCorrections(ByVal srcCorrections As SortedList, ByVal dstCorrections As SortedList, Optional ByVal bUpdateDatePosted As Boolean = True, Optional ByVal dDatePosted As Date = Nothing) As Boolean
 		Dim oSrcCorrection As CSymbolCorrection
 		Dim oDstCorrection As CSymbolCorrection
 
@@ -290,7 +290,7 @@ Public MustInherit Class COmniDatabase
 
 	End Sub
 
-	Public Function UpdateSplits(ByVal srcSplits As SortedList, ByVal dstSplits As SortedList, ByVal bUpdateDatePosted As Boolean, ByVal dDatePosted As Date) As Boolean
+	Public Function UpdateSplits(ByVal srcSplits As SortedList, ByVal dstSplits As SortedList, Optional ByVal bUpdateDatePosted As Boolean = True, Optional ByVal dDatePosted As Date = Nothing) As Boolean
 		Dim oSrcSplit As CSymbolSplit
 		Dim oDstSplit As CSymbolSplit
 
@@ -857,7 +857,7 @@ Public MustInherit Class COmniDatabase
 
 		Dim sDate As String
 
-		sDate = Format(Month(dDate), "00") & "/" & Format(Day(dDate), "00") & "/" & Format(Year(dDate), "0000")
+		sDate = Format(Month(dDate), "00") & "/" & Format(DateAndTime.Day(dDate), "00") & "/" & Format(Year(dDate), "0000")
 
 		' The time is appended only when it is not exactly midnight.
 		If dDate.TimeOfDay.CompareTo(TimeSpan.Zero) <> 0 Then

@@ -178,7 +178,7 @@ Public Class COmniScans
         End Try
     End Sub
 
-    Public Sub Terminate() Implements CallaRo.IOmniScans.Terminate
+    Public Sub Terminate()
         If mbInitialized Then
             TerminateOmniScans()
         End If
@@ -191,7 +191,7 @@ Public Class COmniScans
     End Sub
 
     Public Function UpdateLists(ByVal nSymbolType As CallaRo.enuSymbolType, ByVal bTechnical As Boolean, ByVal bFundamental As Boolean, _
-                        ByVal bSelectedOnly As Boolean) As Boolean Implements CallaRo.IOmniScans.UpdateLists
+                        ByVal bSelectedOnly As Boolean) As Boolean
         If Not gbOmniScanEntitled Then
             Return False
         End If
@@ -236,12 +236,12 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function FieldsLastUpdated() As Date Implements CallaRo.IOmniScans.FieldsLastUpdated
+    Public Function FieldsLastUpdated() As Date
         ' Always reports the current time, not a stored date.
         Return Now
     End Function
 
-    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer Implements CallaRo.IOmniScans.GetFields
+    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer
         Return goFundamentalScans.GetFields(atFields)
     End Function
 
@@ -356,7 +356,7 @@ Public Class COmniScans
         Return goSymbolListManager.FindListByName(sListId)
     End Function
 
-    Public Function ConvertOmniScanListToEditableList(ByVal sListId As String, ByRef sNewListId As String) As Boolean Implements IOmniScans.ConvertOmniScanListToEditableList
+    Public Function ConvertOmniScanListToEditableList(ByVal sListId As String, ByRef sNewListId As String) As Boolean
         Dim oList As CSymbolList = GetList(sListId, False)
         If oList Is Nothing Then
             System.Windows.Forms.MessageBox.Show(TL("OmniScan list not found."), TL("List Not Found"), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
@@ -430,7 +430,7 @@ Public Class COmniScans
     ''' Retrieves the lists of ETF family ids and names for the current OmniScan.
     ''' </summary>
     ''' <returns>Number of families returned or 0 in case of error.</returns>
-    Public Function GetETFFamilies(ByRef anIDs() As Integer, ByRef asNames() As String) As Integer
+    Public Function GetETFFamilies(ByRef anIDs() As Integer, ByRef asNames() As String) As Integer Implements CallaRo.IOmniScans.GetETFFamilies
         If goFundamentalScans Is Nothing Then Return 0
         Return goFundamentalScans.GetETFFamilies(anIDs, asNames)
     End Function
@@ -439,7 +439,7 @@ Public Class COmniScans
     ''' Retrieves the lists of ETF category ids and names for the current OmniScan.
     ''' </summary>
     ''' <returns>Number of categories returned or 0 in case of error.</returns>
-    Public Function GetETFCategories(ByRef anIDs() As Integer, ByRef asNames() As String) As Integer
+    Public Function GetETFCategories(ByRef anIDs() As Integer, ByRef asNames() As String) As Integer Implements CallaRo.IOmniScans.GetETFCategories
         If goFundamentalScans Is Nothing Then Return 0
         Return goFundamentalScans.GetETFCategories(anIDs, asNames)
     End Function
@@ -465,7 +465,7 @@ Public Class COmniScans
     ''' <summary>
     ''' Returns the flag indicating if OmniScans is initialized.
     ''' </summary>
-    Public ReadOnly Property IsInitialized() As Boolean
+    Public ReadOnly Property IsInitialized() As Boolean Implements CallaRo.IOmniScans.IsInitialized
         Get
             Return mbInitialized
         End Get
@@ -475,7 +475,7 @@ Public Class COmniScans
     ''' Returns the flag to test that OmniScan Software is installed and that
     ''' data download subscriptions were purchased.
     ''' </summary>
-    Public ReadOnly Property IsEntitledForOmniScans() As Boolean Implements CallaRo.IOmniScans.IsEntitledForOmniScans
+    Public ReadOnly Property IsEntitledForOmniScans() As Boolean
         Get
             Return gbOmniScanEntitled
         End Get
@@ -484,7 +484,7 @@ Public Class COmniScans
     ''' <summary>
     ''' Returns the date when entitlement check was last made.
     ''' </summary>
-    Public ReadOnly Property LastEntitledDate() As Date Implements IOmniScans.LastEntitledDate
+    Public ReadOnly Property LastEntitledDate() As Date
         Get
             If goDBCD Is Nothing Then
                 ' 1/1/1900 is the sentinel for "no date", used throughout this class.
@@ -498,7 +498,7 @@ Public Class COmniScans
     ''' Returns GMT time the stocks quotes were last updated.
     ''' </summary>
     Public Function QuotesLastUpdated(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Date _
-        Implements CallaRo.IOmniScans.QuotesLastUpdated
+       
         If goDBCD Is Nothing Then
             Return #1/1/1900#
         End If
@@ -508,7 +508,7 @@ Public Class COmniScans
     ''' <summary>
     ''' Returns flag showing if OMNIScan is installed.
     ''' </summary>
-    Public ReadOnly Property IsInstalled() As Boolean Implements CallaRo.IOmniScans.IsInstalled
+    Public ReadOnly Property IsInstalled() As Boolean
         Get
             If goDBCD Is Nothing Then
                 Return False
@@ -587,17 +587,17 @@ Public Class COmniScans
     ''' <summary>
     ''' Flag indicating that DB is corrupted.
     ''' </summary>
-    Public ReadOnly Property IsCorrupted() As Boolean Implements CallaRo.IOmniScans.IsCorrupted
+    Public ReadOnly Property IsCorrupted() As Boolean
         Get
             Return mbIsCorrupted
         End Get
     End Property
 
-    Public Function DatabasePath(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As String Implements CallaRo.IOmniScans.DatabasePath
+    Public Function DatabasePath(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As String
         Return goDBCD.GetSymbolsDatabaseName(sCountry, nSymbolType)
     End Function
 
-    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer Implements CallaRo.IOmniScans.GetComponentSymbols
+    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer
         InitializeDataGlobals(False, False)
         Dim osdSyD As CClientDatabase = goDBCD.GetSymbolsDatabase(oComponentSymbol.Country, oComponentSymbol.SymbolType)
         If osdSyD Is Nothing Then
@@ -645,7 +645,7 @@ Public Class COmniScans
     End Function
 
     Public Function GetComponentFilter(ByVal sSymbol As String, ByVal sCountry As String, _
-        ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String Implements CallaRo.IOmniScans.GetComponentFilter
+        ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String
         InitializeDataGlobals(False, False)
         Dim osdSyD As CClientDatabase = goDBCD.GetSymbolsDatabase(sCountry, nSymbolType)
         If osdSyD Is Nothing Then
@@ -658,11 +658,11 @@ Public Class COmniScans
         Return GetComponentFilter(tInfo.tSymbol)
     End Function
 
-    Public Function SymbolClass(ByVal sClass As String) As enuSymbolClass Implements CallaRo.IOmniScans.SymbolClass
+    Public Function SymbolClass(ByVal sClass As String) As enuSymbolClass
         Return TypeSymbol.SymbolClassEnum(sClass)
     End Function
 
-    Public Function IsGroupSymbolClass(ByVal sClass As String) As Boolean Implements CallaRo.IOmniScans.IsGroupSymbolClass
+    Public Function IsGroupSymbolClass(ByVal sClass As String) As Boolean
         If goSecurity.AuthorizedGroupTrader3 Then
             Return (TypeSymbol.SymbolClassEnum(sClass) And (enuSymbolClass.Group Or enuSymbolClass.Parent)) <> 0
         Else
@@ -672,7 +672,7 @@ Public Class COmniScans
 
     Public Function IsGroupSymbol(ByVal sSymbol As String, ByVal sCountry As String, _
         ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, _
-        ByRef nSymbolClass As enuSymbolClass) As Boolean Implements CallaRo.IOmniScans.IsGroupSymbol
+        ByRef nSymbolClass As enuSymbolClass) As Boolean
         InitializeDataGlobals(False, False)
         ' Stays Stock when the symbol is not found.
         nSymbolClass = enuSymbolClass.Stock
@@ -747,12 +747,12 @@ Public Class COmniScans
     ''' <summary>
     ''' File end date.
     ''' </summary>
-    Public Function CacheFileEndDate() As Date Implements CallaRo.IOmniScans.CacheFileEndDate
+    Public Function CacheFileEndDate() As Date
         If goOneHistoryFile Is Nothing Then Return #1/1/1900#
         Return goOneHistoryFile.EndDate()
     End Function
 
-    Public Sub SetCacheFileNumBars(ByVal nNumBars As Integer) Implements CallaRo.IOmniScans.SetCacheFileNumBars
+    Public Sub SetCacheFileNumBars(ByVal nNumBars As Integer)
         ' Saved to the INI first, so the setting is kept even when no history file object exists.
         CIni.SaveStringToIni(gsDalrizaINI, "OmniScan", "NumBarsCached", Format(nNumBars))
         If goOneHistoryFile IsNot Nothing Then
@@ -760,19 +760,19 @@ Public Class COmniScans
         End If
     End Sub
 
-    Public Sub BackupCacheFile() Implements CallaRo.IOmniScans.BackupCacheFile
+    Public Sub BackupCacheFile()
         If goOneHistoryFile IsNot Nothing Then
             goOneHistoryFile.BackupCacheFile()
         End If
     End Sub
 
-    Public Sub RestoreCacheFile() Implements CallaRo.IOmniScans.RestoreCacheFile
+    Public Sub RestoreCacheFile()
         If goOneHistoryFile IsNot Nothing Then
             goOneHistoryFile.RestoreCacheFile()
         End If
     End Sub
 
-    Public Sub ReleaseCacheFileMemory(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) Implements CallaRo.IOmniScans.ReleaseCacheFileMemory
+    Public Sub ReleaseCacheFileMemory(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType)
         If goOneHistoryFile IsNot Nothing Then
             goOneHistoryFile.Unload()
             ' The garbage collection is forced after unloading, so the cache memory is reclaimed
@@ -1060,7 +1060,7 @@ Public Class COmniScans
         Return afValues(nActiveZacks - 1)
     End Function
 
-    Public Function GetInputSymbol(ByVal sInitialSymbol As String, ByRef sInputSymbol As String) As Boolean Implements CallaRo.IOmniScans.GetInputSymbol
+    Public Function GetInputSymbol(ByVal sInitialSymbol As String, ByRef sInputSymbol As String) As Boolean
         Dim oFrm As New frmSymbolsInput(sInitialSymbol)
         Try
             If oFrm.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -1077,7 +1077,7 @@ Public Class COmniScans
     End Function
 
     Public Function Correlation(ByVal oChildDP As INSDP, ByVal oParentDP As INSDP, ByVal nCorrPeriods As Integer, _
-                                ByVal nEMAPeriods As Integer, ByVal nSecantPeriods As Integer) As Single Implements CallaRo.IOmniScans.Correlation
+                                ByVal nEMAPeriods As Integer, ByVal nSecantPeriods As Integer) As Single
         Dim afChildClose() As Single
         Dim afParentClose() As Single
         If Not GetAlignedArrays(oChildDP, oParentDP, afChildClose, afParentClose) Then
@@ -1087,7 +1087,7 @@ Public Class COmniScans
     End Function
 
     Public Function Beta(ByVal oChildDP As INSDP, ByVal oParentDP As INSDP, _
-        ByVal nCorrelationPeriods As Integer) As Single Implements CallaRo.IOmniScans.Beta
+        ByVal nCorrelationPeriods As Integer) As Single
 
         Dim afChildClose() As Single
         Dim afParentClose() As Single
@@ -1098,7 +1098,7 @@ Public Class COmniScans
     End Function
 
     Public Function RelativeStrength(ByVal oChildDP As INSDP, ByVal oParentDP As INSDP, _
-        ByVal nPeriods As Integer) As Single Implements CallaRo.IOmniScans.RelativeStrength
+        ByVal nPeriods As Integer) As Single
 
         Dim afChildClose() As Single
         Dim afParentClose() As Single
@@ -1109,7 +1109,7 @@ Public Class COmniScans
     End Function
 
     Public Function CalculateCompositeDP(ByVal oGroupDP As INSDP, ByVal nNumMembers As Integer, _
-        ByRef aoMembersDP() As INSDP, ByRef adSharesOut() As Double) As Boolean Implements CallaRo.IOmniScans.CalculateCompositeDP
+        ByRef aoMembersDP() As INSDP, ByRef adSharesOut() As Double) As Boolean
 
         Dim aoSymbols(nNumMembers - 1) As TypeSymbol
         Dim anNumRecords(nNumMembers - 1) As Integer
@@ -1155,7 +1155,7 @@ Public Class COmniScans
         Return nNumGroupBars > 0
     End Function
 
-    Public Function GetFieldDouble(ByRef tSymbol As CallaRo.tSymbol, ByVal sField As String, ByRef dValue As Double) As Boolean Implements CallaRo.IOmniScans.GetFieldDouble
+    Public Function GetFieldDouble(ByRef tSymbol As CallaRo.tSymbol, ByVal sField As String, ByRef dValue As Double) As Boolean
         InitializeDataGlobals(False, False)
         Dim tOTSymbol As New TypeSymbol
         tOTSymbol.FromOTSymbol(tSymbol)
@@ -1269,7 +1269,7 @@ Public Class COmniScans
         mbUserAbort = True
     End Sub
 
-    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean Implements CallaRo.IOmniScans.AnalyzeList
+    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean
         If goSymbolListManager Is Nothing Then
             Return False
         End If
@@ -1289,7 +1289,7 @@ Public Class COmniScans
         ByRef dActualStartDate As Date) Implements CallaRo.IOmniScans.RunScanDynamically
     End Sub
 
-    Public Sub UpdateDataAndSubscriptions(ByVal nParentWindow As Integer) Implements IOmniScans.UpdateDataAndSubscriptions
+    Public Sub UpdateDataAndSubscriptions(ByVal nParentWindow As Integer)
         Dim tSymbolTypes() As enuSymbolType = New enuSymbolType() {enuSymbolType.Stock}
         ' A separate instance runs the list update, so its status form and abort flag do not touch
         ' this object's own state.
@@ -1325,7 +1325,7 @@ Public Class COmniScans
     End Sub
 
     Public Property SubscriptionsLastUpdatedLocalTime(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Date _
-        Implements IOmniScans.SubscriptionsLastUpdatedLocalTime
+       
         Get
             Return goDBCD.SubscriptionsLastUpdatedLocalTime(sCountry, nSymbolType)
         End Get
@@ -1360,7 +1360,7 @@ Public Class COmniScans
         End If
     End Sub
 
-    Public Function DoGroupTraderSettings(ByVal bModal As Boolean, ByRef asField() As String, ByRef asCaption() As String, ByVal nNumFields As Integer, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) As Boolean Implements CallaRo.IOmniScans.DoGroupTraderSettings
+    Public Function DoGroupTraderSettings(ByVal bModal As Boolean, ByRef asField() As String, ByRef asCaption() As String, ByVal nNumFields As Integer, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) As Boolean
         Dim frmGTSettings As New frmGroupTraderSettings
         frmGTSettings.Initialize(asField, asCaption, nNumFields, tGroupSettings, tETFSettings)
         ' Modal: settings are copied back only on OK, and the form is always disposed. Modeless:
@@ -1384,7 +1384,7 @@ Public Class COmniScans
         End If
     End Function
 
-    Public Sub CloseGroupTraderSettings(ByVal bSaveSettings As Boolean, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) Implements CallaRo.IOmniScans.CloseGroupTraderSettings
+    Public Sub CloseGroupTraderSettings(ByVal bSaveSettings As Boolean, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings)
         ' Does nothing when no modeless settings form is open.
         If mfrmGTSettings IsNot Nothing Then
             If bSaveSettings Then

@@ -54,7 +54,7 @@ Public Class COptionable
             mbSupportOptions = Value
         End Set
     End Property
-    Public ReadOnly Property HasWeeklyOptions() As Boolean
+    Public ReadOnly Property HasWeeklyOptions() As Boolean Implements CallaRo.IOptionable.HasWeeklyOptions
         Get
             HasWeeklyOptions = mbHasWeeklyOptions
         End Get
@@ -158,7 +158,7 @@ Public Class COptionable
 
         OpenInterestSum = afOpenInt
     End Function
-    Public ReadOnly Property HistoryStartDate() As Date
+    Public ReadOnly Property HistoryStartDate() As Date Implements CallaRo.IOptionable.HistoryStartDate
         Get
             SyncLock matHistory
                 If mnNumRecords <= 0 Then
@@ -169,7 +169,7 @@ Public Class COptionable
             End SyncLock
         End Get
     End Property
-    Public Property SortField() As IOptionable.enuSortingField
+    Public Property SortField() As IOptionable.enuSortingField Implements CallaRo.IOptionable.SortField
         Get
             SortField = mnSortField
         End Get
@@ -198,7 +198,7 @@ Public Class COptionable
         End SyncLock
     End Function
 
-    Public Function GetIndexOf(ByVal fStrike As Single, ByVal dExpDate As Date, ByVal bCall As Boolean) As Integer
+    Public Function GetIndexOf(ByVal fStrike As Single, ByVal dExpDate As Date, ByVal bCall As Boolean) As Integer Implements CallaRo.IOptionable.GetIndexOf
 
         SyncLock moCallChain
             If bCall Then
@@ -231,7 +231,7 @@ Public Class COptionable
 
     End Function
 
-    Public Function BuildHistContractFromOptionSymbol(ByVal sOptionSymbol As String) As CallaRo.IOptionContract
+    Public Function BuildHistContractFromOptionSymbol(ByVal sOptionSymbol As String) As CallaRo.IOptionContract Implements CallaRo.IOptionable.BuildHistContractFromOptionSymbol
         Dim oHistContract As New COptionContract
         'to parse the symbol
         Dim bCall As Boolean
@@ -451,7 +451,7 @@ Public Class COptionable
         End If
 
     End Function
-    Public Function GetSortedChainGroupedByDate(ByVal bCall As Boolean, ByVal dCurrentDate As Date) As SortedList(Of Date, CallaRo.IOptionContract())
+    Public Function GetSortedChainGroupedByDate(ByVal bCall As Boolean, ByVal dCurrentDate As Date) As SortedList(Of Date, CallaRo.IOptionContract()) Implements CallaRo.IOptionable.GetSortedChainGroupedByDate
         SyncLock moCallChain
             ' The sort here passes stock price 0, so a strike-then comparer is built around a
             ' price of 0.
@@ -476,7 +476,7 @@ Public Class COptionable
     End Function
 
     '=====historical=====
-    Public Function GetSortedHistChainGroupedByDate(ByVal bCall As Boolean, ByVal dNow As Date) As SortedList(Of Date, CallaRo.IOptionContract())
+    Public Function GetSortedHistChainGroupedByDate(ByVal bCall As Boolean, ByVal dNow As Date) As SortedList(Of Date, CallaRo.IOptionContract()) Implements CallaRo.IOptionable.GetSortedHistChainGroupedByDate
         SyncLock moHistCallChain
             If moHistSortedCall Is Nothing OrElse moHistSortedCall.Length = 0 Then
                 SortHistorical()
@@ -506,7 +506,7 @@ Public Class COptionable
     End Function
     '=====historical=====
     'if not, construct it and add to hist chain. Then return it.
-    Public Function GetHistOptionContract(ByVal sOptionContractSymbol As String) As CallaRo.IOptionContract
+    Public Function GetHistOptionContract(ByVal sOptionContractSymbol As String) As CallaRo.IOptionContract Implements CallaRo.IOptionable.GetHistOptionContract
         'look for it in hist chain (for both calls and puts)
         Dim oContract As CallaRo.IOptionContract
         SyncLock moHistCallChain
@@ -530,7 +530,7 @@ Public Class COptionable
         Return BuildHistContractFromOptionSymbol(sOptionContractSymbol)
     End Function
 
-    Public Function GetFairValue(ByVal oContract As CallaRo.IOptionContract, ByVal bLong As Boolean) As Double
+    Public Function GetFairValue(ByVal oContract As CallaRo.IOptionContract, ByVal bLong As Boolean) As Double Implements CallaRo.IOptionable.GetFairValue
         Dim oOption As IOption, oChain() As IOptionContract
         Dim nStart As Integer, nEnd As Integer
         Dim i As Integer, k As Integer
@@ -645,7 +645,7 @@ Public Class COptionable
         End SyncLock
     End Sub
     '=====historical=====
-    Public Sub SortHistorical()
+    Public Sub SortHistorical() Implements CallaRo.IOptionable.SortHistorical
         Dim i As Integer
         Dim oContract As CallaRo.IOptionContract
         Dim bResort As Boolean
@@ -728,7 +728,7 @@ Public Class COptionable
 
 
     Public Function ImpliedVolatility(ByVal dOnDate As Date, ByVal bCall As Boolean, ByVal fStrikePrice As Single, ByVal dExpirationDate As Date,
-                                      ByVal fStockPrice As Single) As Single
+                                      ByVal fStockPrice As Single) As Single Implements CallaRo.IOptionable.ImpliedVolatility
         Dim nIndex As Integer, nDaysToExpiration As Integer
 
         If mnNumRecords = 0 Then Return 0
@@ -959,7 +959,7 @@ Public Class COptionable
             Exchange = msExchange
         End Get
     End Property
-    Public Property MostRecentQuoteTime() As Date
+    Public Property MostRecentQuoteTime() As Date Implements CallaRo.IOptionable.MostRecentQuoteTime
         Get
             MostRecentQuoteTime = mdMostRecentQuoteTime
         End Get
@@ -967,7 +967,7 @@ Public Class COptionable
             mdMostRecentQuoteTime = Value
         End Set
     End Property
-    Public Property LastUpdated() As Date
+    Public Property LastUpdated() As Date Implements CallaRo.IOptionable.LastUpdated
         Get
             LastUpdated = mdUpdated
         End Get
@@ -1041,7 +1041,7 @@ Public Class COptionable
         End SyncLock
     End Sub
     '=====historical=====
-    Public Sub ClearHistChain()
+    Public Sub ClearHistChain() Implements CallaRo.IOptionable.ClearHistChain
         SyncLock moHistCallChain
             moHistCallChain.Clear()
             ' Empty arrays rather than Nothing also make the next grouped request re-sort.
@@ -1052,7 +1052,7 @@ Public Class COptionable
         End SyncLock
     End Sub
 
-    Public Sub ClearTempCache(ByVal bForce As Boolean)
+    Public Sub ClearTempCache(ByVal bForce As Boolean) Implements CallaRo.IOptionable.ClearTempCache
         ' The real chain is kept. Only the historical chains and the lookup cache are cleared.
         If bForce OrElse RefCount <= 0 Then
 
@@ -1210,7 +1210,7 @@ Public Class COptionable
 
     End Sub
 
-    Public ReadOnly Property HasChain() As Boolean
+    Public ReadOnly Property HasChain() As Boolean Implements CallaRo.IOptionable.HasChain
         Get
             SyncLock moCallChain
                 ' A chain counts only when both calls and puts are present.

@@ -55,7 +55,7 @@ Public Class COptionsDataManager
     ''' </summary>
     ''' <param name="sDatabasePath">Path to the database</param>
     ''' <remarks></remarks>
-    Public Sub Initialize(ByVal sDatabasePath As String) Implements CallaRo.IOptionsDataManager.Initialize
+    Public Sub Initialize(ByVal sDatabasePath As String)
         Dim oOptDB As CClientDatabase
         Dim tSymbol As TypeSymbol
 
@@ -88,7 +88,7 @@ Public Class COptionsDataManager
         End If
     End Sub
 
-    Public Sub Terminate() Implements CallaRo.IOptionsDataManager.Terminate
+    Public Sub Terminate()
         ' After this the marshalling control is gone, so call it only when no update can still
         ' reach the Invoke path.
         If moThreadSynch IsNot Nothing Then

@@ -87,7 +87,7 @@ Imports CALMEVIA
         msProfile = String.Empty
     End Sub
 
-    Public Property VTGroupName() As String Implements IOmniScansList.VTGroupName
+    Public Property VTGroupName() As String
         Get
             Return msVTGroupName
         End Get
@@ -101,7 +101,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property Lists() As CSymbolListCollection Implements IOmniScansList.Lists
+    Public ReadOnly Property Lists() As CSymbolListCollection
         Get
             ' Created on first read, so Lists is never Nothing. HasChildren and the searches rely
             ' on this.
@@ -112,7 +112,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property StartLists() As CSymbolListCollection Implements IOmniScansList.StartLists
+    Public ReadOnly Property StartLists() As CSymbolListCollection
         Get
             If moStartLists Is Nothing Then
                 moStartLists = New CSymbolListCollection
@@ -139,7 +139,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property SortCriteria() As CCriteriaRule Implements IOmniScansList.SortCriteria
+    Public Property SortCriteria() As CCriteriaRule
         Get
             SortCriteria = moSortCriteria
         End Get
@@ -148,14 +148,14 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property HasSortCriteria() As Boolean Implements IOmniScansList.HasSortCriteria
+    Public ReadOnly Property HasSortCriteria() As Boolean
         Get
             ' A sort rule with empty text counts as none.
             HasSortCriteria = Not moSortCriteria Is Nothing AndAlso moSortCriteria.RuleText <> String.Empty
         End Get
     End Property
 
-    Public Property SortOrder() As String Implements IOmniScansList.SortOrder
+    Public Property SortOrder() As String
         Get
             SortOrder = msSortOrder
         End Get
@@ -164,7 +164,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property TopSymbolsCount() As Integer Implements IOmniScansList.TopSymbolsCount
+    Public Property TopSymbolsCount() As Integer
         Get
             TopSymbolsCount = mnTopSymbolsCount
         End Get
@@ -173,7 +173,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property DynamicScanList() As Boolean Implements IOmniScansList.DynamicScanList
+    Public Property DynamicScanList() As Boolean
         Get
             DynamicScanList = mbDynamicScanList
         End Get
@@ -182,7 +182,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property LastCriteriaRule() As CCriteriaRule Implements IOmniScansList.LastCriteriaRule
+    Public ReadOnly Property LastCriteriaRule() As CCriteriaRule
         Get
             If CriteriaRules.Count > 0 Then
                 LastCriteriaRule = CriteriaRules.Item(CriteriaRules.Count - 1)
@@ -192,7 +192,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property NumTechnicalCriteria() As Integer Implements IOmniScansList.NumTechnicalCriteria
+    Public ReadOnly Property NumTechnicalCriteria() As Integer
         Get
             Dim oRule As CCriteriaRule
             Dim nCount As Integer
@@ -227,7 +227,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property Symbols() As DataTable Implements IOmniScansList.Symbols
+    Public Property Symbols() As DataTable
         Get
             Symbols = moSymbols
         End Get
@@ -236,7 +236,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property ListName() As String Implements IOmniScansList.ListName
+    Public Property ListName() As String Implements IOmniScansList.Name
         Get
             Return msListName
         End Get
@@ -249,7 +249,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property ListShortName() As String Implements IOmniScansList.ListShortName
+    Public ReadOnly Property ListShortName() As String
         Get
             ' A negative ID becomes "U" plus its digits: "-12" gives "LIST_U12" and "7" gives
             ' "LIST_7", matching BuildListShortName. ListID must not be empty, since Substring(0,
@@ -267,7 +267,7 @@ Imports CALMEVIA
     ''' Returns the list folder (and subfolder(s)) based on the namespace.
     ''' </summary>
     ''' <returns>The list hierarchy based on the namespace.</returns>
-    Public ReadOnly Property ListFileName() As String Implements IOmniScansList.ListFileName
+    Public ReadOnly Property ListFileName() As String
         Get
             Return ListFileName(msListName)
         End Get
@@ -284,14 +284,14 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property ListNameWithProfile() As String Implements IOmniScansList.ListNameWithProfile
+    Public ReadOnly Property ListNameWithProfile() As String
         Get
             ' "Gainers" with profile "Daily" gives "Gainers (Daily)".
             ListNameWithProfile = If(msProfile = String.Empty, msListName, msListName & " (" & msProfile & ")")
         End Get
     End Property
 
-    Public Property ListID() As String Implements IOmniScansList.ListID
+    Public Property ListID() As String Implements IOmniScansList.Id
         Get
             Return msListID
         End Get
@@ -301,7 +301,7 @@ Imports CALMEVIA
     End Property
 
     'Add a unique ID for every list to map to and from IDS
-    Public ReadOnly Property DescriptiveID() As String Implements IOmniScansList.DescriptiveID
+    Public ReadOnly Property DescriptiveID() As String
         Get
             ' Type prefix plus ID, so a custom list "-5" gives "CustList-5". Pair-trader and
             ' OmniVest lists get the bare ID.
@@ -326,7 +326,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property ParentListID() As String Implements IOmniScansList.ParentListID
+    Public Property ParentListID() As String
         Get
             ParentListID = msParentListID
         End Get
@@ -335,7 +335,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property FolderID() As String Implements IOmniScansList.FolderID
+    Public Property FolderID() As String
         Get
             FolderID = msFolderID
         End Get
@@ -344,7 +344,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property FolderLookupID() As String Implements IOmniScansList.FolderLookupID
+    Public Property FolderLookupID() As String
         Get
             Return msFolderLookupID
         End Get
@@ -353,7 +353,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property Description() As String Implements IOmniScansList.Description
+    Public Property Description() As String
         Get
             Description = msDescription
         End Get
@@ -362,7 +362,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property Profile() As String Implements IOmniScansList.Profile
+    Public Property Profile() As String
         Get
             Return msProfile
         End Get
@@ -371,7 +371,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property Script() As String
+    Public Property Script() As String Implements IOmniScansList.Script
         Get
             Script = msScript
         End Get
@@ -380,7 +380,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property SortCriteriaText() As String Implements IOmniScansList.SortCriteriaText
+    Public Property SortCriteriaText() As String
         Get
             SortCriteriaText = msSortCriteria
         End Get
@@ -420,7 +420,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property UpdatePeriodically() As Boolean Implements IOmniScansList.UpdatePeriodically
+    Public Property UpdatePeriodically() As Boolean
         Get
             UpdatePeriodically = mbUpdatePeriodically
         End Get
@@ -429,7 +429,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property UpdateInterval() As Integer Implements IOmniScansList.UpdateInterval
+    Public Property UpdateInterval() As Integer
         Get
             UpdateInterval = mnUpdateInterval
         End Get
@@ -455,7 +455,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property IsEditable() As Boolean Implements IOmniScansList.IsEditable
+    Public Property IsEditable() As Boolean
         Get
             IsEditable = mbIsEditable
         End Get
@@ -464,7 +464,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property IsViewable() As Boolean Implements IOmniScansList.IsViewable
+    Public Property IsViewable() As Boolean
         Get
             Return mbIsViewable
         End Get
@@ -473,7 +473,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property IsDeletable() As Boolean Implements IOmniScansList.IsDeletable
+    Public Property IsDeletable() As Boolean
         Get
             IsDeletable = mbIsDeletable
         End Get
@@ -486,14 +486,14 @@ Imports CALMEVIA
     'Property "ListClonable" was changed into read only "IsClonable", since
     'this property has nothing to do with the database-related properties
     '"IsEditable" and "IsDeleted" and get/set valued should not depend on them.    
-    Public ReadOnly Property IsClonable() As Boolean Implements IOmniScansList.IsClonable
+    Public ReadOnly Property IsClonable() As Boolean
         Get
             ' Query-based lists are never clonable.
             Return Not IsQueryBased
         End Get
     End Property
 
-    Public Property IsAnalyzed() As Boolean Implements IOmniScansList.IsAnalyzed
+    Public Property IsAnalyzed() As Boolean
         Get
             IsAnalyzed = mbIsAnalyzed
         End Get
@@ -510,7 +510,7 @@ Imports CALMEVIA
     ''' <summary>
     ''' Any of this list's child lists are analyzed
     ''' </summary>
-    Public ReadOnly Property IsAnyChildAnalyzed() As Boolean Implements IOmniScansList.IsAnyChildAnalyzed
+    Public ReadOnly Property IsAnyChildAnalyzed() As Boolean
         Get
             Dim oSymList As PrilaVik.CSymbolList
 
@@ -534,7 +534,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property IsQueryBased() As Boolean Implements IOmniScansList.IsQueryBased
+    Public Property IsQueryBased() As Boolean
         Get
             Return mbIsQueryBased
         End Get
@@ -543,7 +543,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property BasedOn() As String Implements IOmniScansList.BasedOn
+    Public Property BasedOn() As String
         Get
             Return mcBasedOn
         End Get
@@ -553,7 +553,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property IsUserList() As Boolean Implements IOmniScansList.IsUserList
+    Public ReadOnly Property IsUserList() As Boolean
         Get
             ' User lists have negative IDs. Custom groups are excluded before the conversion, so
             ' only other lists need a numeric ListID; a non-numeric one throws.
@@ -561,13 +561,13 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property IsOmniScan() As Boolean Implements IOmniScansList.IsOmniScan
+    Public ReadOnly Property IsOmniScan() As Boolean
         Get
             Return Not Me.IsStatic AndAlso Not Me.IsCustomGroup AndAlso Not Me.IsPairTrader AndAlso Not IsOmniVest
         End Get
     End Property
 
-    Public ReadOnly Property IsStatic() As Boolean Implements IOmniScansList.IsStatic
+    Public ReadOnly Property IsStatic() As Boolean
         Get
             Return ListType = IOmniScansList.enuListType.nsStatList
         End Get
@@ -579,19 +579,19 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property IsPairTrader() As Boolean Implements IOmniScansList.IsPairTrader
+    Public ReadOnly Property IsPairTrader() As Boolean
         Get
             Return ListType = IOmniScansList.enuListType.nsPairTrader
         End Get
     End Property
 
-    Public ReadOnly Property IsOmniVest() As Boolean Implements IOmniScansList.IsOmniVest
+    Public ReadOnly Property IsOmniVest() As Boolean
         Get
             Return ListType = IOmniScansList.enuListType.nsOmniVest
         End Get
     End Property
 
-    Public ReadOnly Property IsIndustryGroup() As Boolean Implements IOmniScansList.IsIndustryGroup
+    Public ReadOnly Property IsIndustryGroup() As Boolean
         Get
             Dim nFolderLookupID As Integer = 0
 
@@ -605,7 +605,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public ReadOnly Property IsPureTechnical() As Boolean Implements IOmniScansList.IsPureTechnical
+    Public ReadOnly Property IsPureTechnical() As Boolean
         Get
             Dim oRule As CCriteriaRule
 
@@ -624,7 +624,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property Template() As String Implements IOmniScansList.Template
+    Public Property Template() As String
         Get
             Template = msTemplate
         End Get
@@ -642,13 +642,13 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public ReadOnly Property HasChildren() As Boolean Implements IOmniScansList.HasChildren
+    Public ReadOnly Property HasChildren() As Boolean
         Get
             Return Me.Lists.Count > 0
         End Get
     End Property
 
-    Public ReadOnly Property HasMySymbolsStartLists As Boolean Implements IOmniScansList.HasMySymbolsStartLists
+    Public ReadOnly Property HasMySymbolsStartLists As Boolean
         Get
             Dim bHasMySymbolsStartLists As Boolean
             For Each NSList As CSymbolList In StartLists
@@ -659,7 +659,7 @@ Imports CALMEVIA
         End Get
     End Property
 
-    Public Property Count() As Integer Implements IOmniScansList.Count
+    Public Property Count() As Integer
         Get
             Return mnPassedCount
         End Get
@@ -697,7 +697,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property LastEdited() As Date Implements IOmniScansList.LastEdited
+    Public Property LastEdited() As Date
         Get
             ' Reading can change the value: a date matching this check is replaced by Now and
             ' kept.
@@ -711,7 +711,7 @@ Imports CALMEVIA
         End Set
     End Property
 
-    Public Property LastCalculated() As Date Implements IOmniScansList.LastCalculated
+    Public Property LastCalculated() As Date
         Get
             ' An unset date (Date.MinValue) is replaced by Now on first read and kept.
             If mdLastCalculated = Nothing Then
@@ -744,20 +744,20 @@ Imports CALMEVIA
         End If
     End Function
 
-    Public Function IsValidListName(ByVal sNewValue As String) As Boolean Implements IOmniScansList.IsValidListName
+    Public Function IsValidListName(ByVal sNewValue As String) As Boolean
         Return sNewValue.Length > 0
     End Function
 
-    Public Function AddList(ByVal oSymbolList As CSymbolList) As CSymbolList Implements IOmniScansList.AddList
+    Public Function AddList(ByVal oSymbolList As CSymbolList) As CSymbolList
         Lists.AddList(oSymbolList)
         Return oSymbolList
     End Function
 
-    Public Sub AddStartList(ByVal sListID As String, ByVal sListName As String, ByVal sProfile As String) Implements IOmniScansList.AddStartList
+    Public Sub AddStartList(ByVal sListID As String, ByVal sListName As String, ByVal sProfile As String)
         maoStartListsInfo.Add(New CStartListInfo(sListID, sListName, sProfile))
     End Sub
 
-    Public Function AddStartList(ByVal oSymbolList As CSymbolList) As Boolean Implements IOmniScansList.AddStartList
+    Public Function AddStartList(ByVal oSymbolList As CSymbolList) As Boolean
         ' Reading StartLists creates the collection, so the field used on the next line is never
         ' Nothing.
         If StartLists.Contains(oSymbolList) Then
@@ -767,7 +767,7 @@ Imports CALMEVIA
         Return True
     End Function
 
-    Public Function DeleteStartList(ByVal oSymbolList As CSymbolList) As Boolean Implements IOmniScansList.DeleteStartList
+    Public Function DeleteStartList(ByVal oSymbolList As CSymbolList) As Boolean
         ' Returns True even when the list was not present.
         StartLists.Remove(oSymbolList)
         Return True
@@ -797,7 +797,7 @@ Imports CALMEVIA
         Return bDeleted
     End Function
 
-    Public Function GetNumOfSymbols(ByRef nNumSymbols As Integer) As Boolean Implements IOmniScansList.GetNumOfSymbols
+    Public Function GetNumOfSymbols(ByRef nNumSymbols As Integer) As Boolean
         ' Uses SQLText, so with sort criteria only symbols with stored sort values are counted.
         goDBCD.GetNumSymbolSQL(enuSymbolType.nsSymStock, SQLText, True, nNumSymbols)
 
@@ -818,7 +818,7 @@ Imports CALMEVIA
         End If
     End Function
 
-    Public Function GetSymbolsUsedInVb60(ByRef atTSymbols() As CallaRo.tSymbol, ByRef nNumSymbols As Integer) As Boolean Implements IOmniScansList.GetSymbolsUsedInVb60
+    Public Function GetSymbolsUsedInVb60(ByRef atTSymbols() As CallaRo.tSymbol, ByRef nNumSymbols As Integer) As Boolean
         Dim atSymbols() As TypeSymbol
         Dim nSymbol As Integer
         Dim colAddedSymbols As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -914,7 +914,7 @@ Imports CALMEVIA
     ''' keeps 2 symbols and a sub-group of 2 is removed. Zero or a negative value disables either
     ''' limit.
     ''' </summary>
-    Public Function GetSymbolsMinMaxGroup(ByRef atSymbols() As CallaRo.tSymbol, ByRef nNumSymbols As Integer, ByVal nMinGroup As Integer, ByVal nMaxGroup As Integer) As Boolean Implements IOmniScansList.GetSymbolsMinMaxGroup
+    Public Function GetSymbolsMinMaxGroup(ByRef atSymbols() As CallaRo.tSymbol, ByRef nNumSymbols As Integer, ByVal nMinGroup As Integer, ByVal nMaxGroup As Integer) As Boolean
         Dim atSymbolsSector As CallaRo.tSymbol()
         Dim dictGroupCounts As Dictionary(Of String, Integer)
         Dim nSymbol As Integer, nGroupCount As Integer, nNewSymbol As Integer
@@ -1003,7 +1003,7 @@ Imports CALMEVIA
         GetDBFieldsUsed = nFieldsUsed
     End Function
 
-    Public Function Compile(ByRef sErrors As String) As Boolean Implements IOmniScansList.Compile
+    Public Function Compile(ByRef sErrors As String) As Boolean
         ' -1 compiles all rules. Errors are then reported through the sort-rule path of
         ' ReformatErrors.
         Return Compile(sErrors, -1, False, False)
@@ -1126,7 +1126,7 @@ Imports CALMEVIA
     ''' Only static lists are handled. Their symbols are rewritten into the list's custom group
     ''' file, one group per sub-group.
     ''' </summary>
-    Public Sub UpdateSymbols(ByRef atSymbols() As CallaRo.tSymbol, ByVal nNumSymbols As Integer) Implements IOmniScansList.UpdateSymbols
+    Public Sub UpdateSymbols(ByRef atSymbols() As CallaRo.tSymbol, ByVal nNumSymbols As Integer)
         Dim nSymbol As Integer
         Dim oSymbolGroupMgr As CCustomGroupManager
         Dim oSymbol As CNSSymbol
@@ -1284,7 +1284,7 @@ Imports CALMEVIA
 
     End Function
 
-    Public ReadOnly Property IsAnalyzable() As Boolean Implements IOmniScansList.IsAnalyzable
+    Public ReadOnly Property IsAnalyzable() As Boolean
         Get
             ' Only F, D and M lists are evaluated. Evaluate returns True at once for other lists,
             ' such as U and G.
@@ -1297,7 +1297,7 @@ Imports CALMEVIA
     ''' ScanSymbols, applies the sort trim and writes TotalCount. Returns False only when the
     ''' progress form is cancelled.
     ''' </summary>
-    Public Function Evaluate(ByVal bShowProgress As Boolean) As Boolean Implements IOmniScansList.Evaluate
+    Public Function Evaluate(ByVal bShowProgress As Boolean) As Boolean
         Dim sSQL As String = String.Empty
         Dim oScan As CALMEVIA.CVBATechnicalFormula
         Dim nRuleIndex As Integer, nSymbolIndex As Integer
@@ -1760,7 +1760,7 @@ Imports CALMEVIA
     ''' are appended to whatever the target already holds. Sub-lists are copied recursively into new
     ''' objects.
     ''' </summary>
-    Public Sub CopyTo(ByVal oList As CSymbolList, ByVal bAnalyzedOnly As Boolean) Implements IOmniScansList.CopyTo
+    Public Sub CopyTo(ByVal oList As CSymbolList, ByVal bAnalyzedOnly As Boolean)
         Dim oSubList As CSymbolList, oSubListCopy As CSymbolList
         Dim oRule As CCriteriaRule, oListItem As CSymbolList
 
@@ -1828,7 +1828,7 @@ Imports CALMEVIA
     ''' filtered out, so a matching grandchild of an excluded child is still collected. sBasedOn is
     ''' compared without regard to case, and an empty value means any.
     ''' </summary>
-    Public Sub GetLists(ByVal colLists As CSymbolListCollection, ByVal bAnalyzedOnly As Boolean, ByVal sBasedOn As String) Implements IOmniScansList.GetLists
+    Public Sub GetLists(ByVal colLists As CSymbolListCollection, ByVal bAnalyzedOnly As Boolean, ByVal sBasedOn As String)
         Dim oSymbolList As CSymbolList
 
         For Each oSymbolList In Lists
@@ -1849,7 +1849,7 @@ Imports CALMEVIA
     ''' Depth-first over descendants, not including Me. Returns the first match, or Nothing when
     ''' none is found.
     ''' </summary>
-    Public Function FindListByID(ByVal sListID As String) As CSymbolList Implements IOmniScansList.FindListByID
+    Public Function FindListByID(ByVal sListID As String) As CSymbolList
         Dim oChildSymbolList As CSymbolList
 
         For Each oChildSymbolList In Lists
@@ -1884,7 +1884,7 @@ Imports CALMEVIA
         Return Nothing
     End Function
 
-    Public Function FindListByName(ByVal sListName As String) As CSymbolList Implements IOmniScansList.FindListByName
+    Public Function FindListByName(ByVal sListName As String) As CSymbolList
         Dim oChildSymbolList As CSymbolList
 
         For Each oChildSymbolList In Lists
@@ -1904,7 +1904,7 @@ Imports CALMEVIA
     ''' <summary>
     ''' List types not listed here keep their current settings.
     ''' </summary>
-    Public Sub SetDefaultProperties(ByVal nListType As IOmniScansList.enuListType) Implements IOmniScansList.SetDefaultProperties
+    Public Sub SetDefaultProperties(ByVal nListType As IOmniScansList.enuListType)
         Select Case nListType
             Case IOmniScansList.enuListType.nsPairTrader
                 ' ListType must be set after the custom defaults, which set nsCustList.

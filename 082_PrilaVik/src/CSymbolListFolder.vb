@@ -16,7 +16,6 @@ Imports PrilaVik.modPrilaVikMain
 ''' Symbol Lists tree.  Each SymbolListFolder contains a collection
 ''' of SymbolLists and provides properties and methods to access
 ''' and manage the underlying symbols. </remarks>
-<Guid("160D7864-125B-442F-BE7F-7D4B65F49554")>
 <ComClass("160D7864-125B-442F-BE7F-7D4B65F49554", "A3EDB995-43FC-4886-B951-E139AE7D197C", "A22759C1-F1C2-40F2-ACE1-352DB3CD5EDB")>
 Public Class CSymbolListFolder
     Implements IComparable

@@ -10,7 +10,6 @@ Imports PrilaVik.modPrilaVikMain
 ''' <summary>
 ''' Collection class for the list of SymbolListFolder objects
 ''' </summary>
-<Guid("9DB819FE-D06D-4102-B021-1B98822F24CE")>
 <ComClass("9DB819FE-D06D-4102-B021-1B98822F24CE", "D41181A2-79EE-4F80-B1C5-C88A5465A04E", "E0922301-8CA0-4957-AFCB-421B5FF728A1")>
 Public Class CSymbolListFolderCollection
     Inherits CollectionBase

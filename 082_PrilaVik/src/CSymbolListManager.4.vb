@@ -4,7 +4,7 @@ Option Explicit On
 Imports PelviLix.modMain
 Imports System.IO
 Imports CallaRo
-Imports CallaRo.IOmniScansList
+Imports enuListType = CallaRo.IOmniScansList.enuListType
 Imports CallaRo.modOTError
 Imports CallaRo.modSystem
 Imports NSResources.styleConstants

@@ -11,7 +11,7 @@ Imports PelviLix.modUtilityMain
 Imports PelviLix.modDBUtils
 Imports CallaRo.modLocalize
 Imports CallaRo.modConstants
-Imports CallaRo.IOmniScansList
+Imports enuListType = CallaRo.IOmniScansList.enuListType
 
 #End Region
 

@@ -58,18 +58,18 @@ Public Class CTesting
 
     Public Sub RunOmniScanSmokeTests(ByVal bErrorOnFailure As Boolean, ByRef nNumTests As Integer, ByRef nNumFailed As Integer)
 
-        Log("Start OmniScan Smoke tests.")
+        modOTError.Log("Start OmniScan Smoke tests.")
         TestOmniScanSetup(bErrorOnFailure, nNumTests, nNumFailed)
         TestOmniScanAddStartListForm(bErrorOnFailure, nNumTests, nNumFailed, False)
-        Log("OmniScan Smoke tests completed.")
+        modOTError.Log("OmniScan Smoke tests completed.")
 
     End Sub
 
 
     Public Sub RunGroupTraderSmokeTests(ByVal bErrorOnFailure As Boolean, ByRef nNumTests As Integer, ByRef nNumFailed As Integer)
 
-        Log("Start Group Trader Smoke tests.")
-        Log("Group Trader Smoke tests completed.")
+        modOTError.Log("Start Group Trader Smoke tests.")
+        modOTError.Log("Group Trader Smoke tests completed.")
 
     End Sub
 
@@ -84,7 +84,7 @@ Public Class CTesting
         nNumTests += 1
         Try
 
-            Log("Start TestOmniScanSetup test.")
+            modOTError.Log("Start TestOmniScanSetup test.")
 
             If (Not gbOmniScanEntitled) Then
                 Throw New Exception("OmniScan is not entitled for the current user.")
@@ -120,7 +120,7 @@ Public Class CTesting
 
         Finally
 
-            Log("Completed TestOmniScanSetup test.")
+            modOTError.Log("Completed TestOmniScanSetup test.")
 
         End Try
 
@@ -135,7 +135,7 @@ Public Class CTesting
 
             nNumTests += 1
             Try
-                Log("Start TestOmniScanAddStartListForm test.")
+                modOTError.Log("Start TestOmniScanAddStartListForm test.")
 
                 Dim nFolders As Integer
                 Dim nResultLists As Integer
@@ -165,14 +165,14 @@ Public Class CTesting
 
 
             Catch ex As Exception
-                Log("Start TestOmniScanAddStartListForm test.")
+                modOTError.Log("Start TestOmniScanAddStartListForm test.")
                 If bErrorOnFailure Then
                     Throw New Exception("TestOmniScanAddStartListForm Failed: " + ex.Message)
                 End If
 
             Finally
 
-                Log("Completed TestOmniScanAddStartListForm test.")
+                modOTError.Log("Completed TestOmniScanAddStartListForm test.")
 
             End Try
 

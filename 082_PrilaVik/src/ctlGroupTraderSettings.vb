@@ -1,4 +1,4 @@
-Public Class ctlGroupTraderSettings
+Partial Public Class ctlGroupTraderSettings
     Inherits System.Windows.Forms.UserControl
     Private mbETF As Boolean
 

@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports CallaRo.IOmniScansList
+Imports enuListType = CallaRo.IOmniScansList.enuListType
 Imports CallaRo.IOmniScansUserProfile
 Imports PelviLix.modUtility
 Imports CallaRo.modMain
@@ -55,7 +55,7 @@ Partial Public Class ctlOmniScans
         Dim ochildMenuItems As MenuItem() = New MenuItem() {}
         Dim omenuitem As MenuItem = Nothing
         Dim iCount As Integer
-        Dim oFieldList As CallaRo.TypeOmniField() = Nothing
+        Dim oFieldList As TypeOmniField() = Nothing
 
 
         For iCount = 0 To goFundamentalScans.GetFields(oFieldList) - 1
@@ -85,7 +85,7 @@ Partial Public Class ctlOmniScans
         Dim omenuitem As MenuItem
         Dim omenuItem2 As MenuItem
         Dim iCount As Integer
-        Dim oFieldList As CallaRo.TypeOmniField() = Nothing
+        Dim oFieldList As TypeOmniField() = Nothing
 
 
         ' Cleared first so that rebuilding the menu does not duplicate the range entries.

@@ -36,6 +36,7 @@ Friend Class frmBatchDownload
     Private mbUserCancel As Boolean
     Private mnFormInitialHeight As Integer
     Private mnStatusMinorInitialHeight As Integer
+    Private mnStatus As CBatchDownload.enuTransferStatus
     Private mbCancelable As Boolean = True
 
     'Control visibility:

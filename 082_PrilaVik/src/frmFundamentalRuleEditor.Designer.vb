@@ -103,7 +103,7 @@ Partial Class frmFundamentalRuleEditor
         Me.ctlFundamentalRange.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ctlFundamentalRange.CriteriaRuleType = PelviLix.enuCriteriaRuleType.enuFundamentalRangeBoth
+        Me.ctlFundamentalRange.CriteriaRuleType = PrilaVik.enuCriteriaRuleType.enuFundamentalRangeBoth
         Me.ctlFundamentalRange.Location = New System.Drawing.Point(8, 12)
         Me.ctlFundamentalRange.LowerValue = New Decimal(New Integer() {0, 0, 0, 0})
         Me.ctlFundamentalRange.Name = "ctlFundamentalRange"

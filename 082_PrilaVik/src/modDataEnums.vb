@@ -36,6 +36,7 @@ Public Enum enuCriteriaRuleType
    enuFundamentalRangeLowerOnly
    enuFundamentalRangeBoth
    enuFundamentalField
+   enuNone = enuBlank
 End Enum
 
 Public Enum enuEventClass
@@ -57,6 +58,7 @@ End Enum
 ''' </summary>
 Public Enum enuGardaRix As Integer
    enuNoError
+   enuOK = enuNoError
    enuNotInitialized
    enuUserAbort
    enuServerNotAvailable
@@ -100,4 +102,5 @@ Public Enum enuTimeframeFilter
    enuAllIntraday
    enuAllEndOfDay
    enuSpecific
+   NONE = enuAll
 End Enum

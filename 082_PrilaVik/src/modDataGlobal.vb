@@ -641,7 +641,7 @@ Public Module modDataGlobal
 
         nBarIndex = -1
         If goDBCD.IsDatabaseInstalled(tSymbol.sCountry, tSymbol.nType, False) Then
-            nLastDBDate = goDBCD(tSymbol.sCountry, tSymbol.nType).Date
+            nLastDBDate = goDBCD.LastHistDate(tSymbol.sCountry, tSymbol.nType).Date
             nBarIndex = FindBar(atBars, nNumBars, nLastDBDate, False)
         End If
         If nBarIndex >= 0 Then

@@ -100,6 +100,8 @@ Public Module modPrilaVikStorage
         enuSymbolInfoV2 = 12
         enuSQLCommands = 13
         enuFileCommands = 14
+        enuFileTypeQuote = enuQuote
+        enuCHist = enuHistory
         enuCacheCorrections = 15
         enuGroupTrader = 16
         enuSubscriptions = 17
