@@ -574,6 +574,8 @@ EXPORT int FindFirstFileA(const char *name, WIN32_FIND_DATAA *fd)
 }
 
 EXPORT int FindClose(int handle) { return handle == 1; }
+/* kernel32's RtlMoveMemory (082's CBinaryData copies a value's bytes with it) */
+EXPORT void *RtlMoveMemory(void *dst, const void *src, size_t len) { return memmove(dst, src, len); }
 
 EXPORT int FileTimeToLocalFileTime(const FILETIME *utc, FILETIME *local)
 {
@@ -615,3 +617,5 @@ EXPORT int GetWindowLongA(int hwnd, int index) { return 0; }
 EXPORT int EnableWindow(int hwnd, int enable) { return 0; }
 EXPORT int IsWindowVisible(int hwnd) { return 0; }
 EXPORT int GetDesktopWindow(void) { return 0; }
+EXPORT int SendMessageA(int hwnd, int msg, int wparam, void *lparam) { return 0; }
+EXPORT int PostMessageA(int hwnd, int msg, int wparam, int lparam) { return 0; }
