@@ -28,14 +28,22 @@ Public Module modStart
         modOTError.SilentReport = True
         OpenProfile(sAppPath)
         FindPlugins(sAppPath)
-        If asArgs.Length > 0 Then Return RunLine(asArgs)
-        ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
-        Dim sLine As String = Console.ReadLine()
-        While Not String.IsNullOrEmpty(sLine)
-            RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
-            sLine = Console.ReadLine()
-        End While
-        Return 0
+        ' The data library (082) set going as the platform did: its data under OmniData, the start's data manager and indicator library
+        Dim oDataLib As New PrilaVik.CNSDataLib
+        oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+        Try
+            If asArgs.Length > 0 Then Return RunLine(asArgs)
+            ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
+            Dim sLine As String = Console.ReadLine()
+            While Not String.IsNullOrEmpty(sLine)
+                RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+                sLine = Console.ReadLine()
+            End While
+            Return 0
+        Finally
+            ' As the platform ended it on closing (its threads stop)
+            oDataLib.Terminate()
+        End Try
     End Function
 
     ' Runs one command: 0, or 1 where it ends in an error, which it reports
