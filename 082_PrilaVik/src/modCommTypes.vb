@@ -1,6 +1,7 @@
-' Written for this project from their callers in CConnection (file transfer) and CGatewayConn:
-' the types of the packets (CBinaryData.Type) that the client and the servers exchange. A type
-' that modCommGlobal's enuCommData names is that type; the others have values of their own.
+' Written for this project from their callers in CConnection (file transfer, time updates) and
+' CGatewayConn: other names of the packet types (CBinaryData.Type) of modCommGlobal's enuCommData
+' and modCommDataFeed's enuDataCommand. The keep-alive is the distribution server's (CDistributionConn
+' sends enuGetServerTime and takes enuTimeUpdate back), and so is the time update.
 
 ''' <summary>The packets of a file transfer (CConnection.SendFile / ReceiveFile)</summary>
 Public Enum enmCommType As Byte
@@ -8,15 +9,15 @@ Public Enum enmCommType As Byte
     enuFileHeader = modCommGlobal.enuCommData.enuFileBegin
     enuFilePacket = modCommGlobal.enuCommData.enuFilePacket
     enuEndFile = modCommGlobal.enuCommData.enuFileEnd
-    ' A progress note of the receiver while a file comes in
-    enuSystem = 32
+    ' The time update (the time in UTC) that a side sends now and then
+    enuSystem = modCommGlobal.enuCommData.enuTimeUpdate
 End Enum
 
 ''' <summary>The packets of the gateway server's session (CGatewayConn)</summary>
 Public Enum enuObjectType As Byte
     enuLogin = modCommGlobal.enuCommData.enuLogin
     enuLogout = modCommGlobal.enuCommData.enuLogout
-    ' The keep-alive the client sends, and the server's answer to it
-    enuCheckDALRIZAConnection = 33
-    enuNotification = 34
+    ' The keep-alive the client sends, and the server's time update that answers it
+    enuCheckDALRIZAConnection = modCommDataFeed.enuDataCommand.enuGetServerTime
+    enuNotification = modCommGlobal.enuCommData.enuTimeUpdate
 End Enum
