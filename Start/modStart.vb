@@ -162,6 +162,9 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "download"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: download symbols.txt")
+                Download(asArgs(1), oOut)
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
@@ -170,6 +173,23 @@ Public Module modStart
         End Select
         Return 0
     End Function
+
+    ''' <summary>
+    ''' The platform's data update of a list of symbols (one a line, an index with a leading $): each
+    ''' downloaded from the data server into the local database (082's CBatchDownload.DownloadSymbol)
+    ''' </summary>
+    Private Sub Download(ByVal sListFile As String, ByVal oOut As TextWriter)
+        Dim oBatch As New PrilaVik.CBatchDownload
+        oBatch.Initialize(Path.Combine(PelviLix.modAppUtils.AppPath, "OmniData"), "OMNIDATA_USER", "OMNIDATA_PASSWORD", False)
+        ' Symbols come one by one, without the history packages installed (the platform's partial batch download)
+        If Not oBatch.IsSetForPartialBatchDownload("US", enuSymbolType.STOCK) Then oBatch.SetForPartialBatchDownload("US", enuSymbolType.STOCK, True)
+        PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
+        PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
+        For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
+            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK))
+            oOut.WriteLine("{0} {1}", sSymbol, If(bDone, "downloaded", "not downloaded"))
+        Next
+    End Sub
 
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object

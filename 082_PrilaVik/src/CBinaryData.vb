@@ -98,7 +98,7 @@ Public Class CBinaryData
     Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Long, ByRef src As Double, ByVal nLength As Integer) As Boolean
     Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Single, ByRef src As Integer, ByVal nLength As Integer) As Boolean
     Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Double, ByRef src As Long, ByVal nLength As Integer) As Boolean
-    Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByVal dst As Integer, ByVal src As Integer, ByVal nLength As Integer) As Boolean
+    Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByVal dst As IntPtr, ByVal src As IntPtr, ByVal nLength As Integer) As Boolean
 
     ''' <summary>
     ''' Stores the eight bytes of dValue at pData + nOffset through a Long holding the same
@@ -480,7 +480,7 @@ Public Class CBinaryData
             CheckReadRange(nOffset, CLng(nLen) * LEN_SHORT)
             ReDim ash(nLen - 1)
             pTempSource = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_SHORT)
-            MoveMemory(pTempSource.ToInt32(), pData.ToInt32() + nOffset, nLen * LEN_SHORT)
+            MoveMemory(pTempSource, IntPtr.Add(pData, nOffset), nLen * LEN_SHORT)
             ' Marshal.Copy fills the array in native byte order, matching WriteDataShortArray.
             System.Runtime.InteropServices.Marshal.Copy(pTempSource, ash, 0, nLen)
             nOffset += nLen * LEN_SHORT
@@ -520,7 +520,7 @@ Public Class CBinaryData
             CheckReadRange(nOffset, CLng(nLen) * LEN_INT)
             ReDim anData(nLen - 1)
             pTempSource = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_INT)
-            MoveMemory(pTempSource.ToInt32(), pData.ToInt32() + nOffset, nLen * LEN_INT)
+            MoveMemory(pTempSource, IntPtr.Add(pData, nOffset), nLen * LEN_INT)
             System.Runtime.InteropServices.Marshal.Copy(pTempSource, anData, 0, nLen)
             nOffset += nLen * LEN_INT
             sl.Add(nIndex, anData)
@@ -559,7 +559,7 @@ Public Class CBinaryData
             CheckReadRange(nOffset, CLng(nLen) * LEN_SINGLE)
             ReDim afData(nLen - 1)
             pTempSource = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_SINGLE)
-            MoveMemory(pTempSource.ToInt32(), pData.ToInt32() + nOffset, nLen * LEN_SINGLE)
+            MoveMemory(pTempSource, IntPtr.Add(pData, nOffset), nLen * LEN_SINGLE)
             System.Runtime.InteropServices.Marshal.Copy(pTempSource, afData, 0, nLen)
             nOffset += nLen * LEN_SINGLE
             sl.Add(nIndex, afData)
@@ -598,7 +598,7 @@ Public Class CBinaryData
             CheckReadRange(nOffset, CLng(nLen) * LEN_DOUBLE)
             ReDim adData(nLen - 1)
             pTempSource = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_DOUBLE)
-            MoveMemory(pTempSource.ToInt32(), pData.ToInt32() + nOffset, nLen * LEN_DOUBLE)
+            MoveMemory(pTempSource, IntPtr.Add(pData, nOffset), nLen * LEN_DOUBLE)
             System.Runtime.InteropServices.Marshal.Copy(pTempSource, adData, 0, nLen)
             nOffset += nLen * LEN_DOUBLE
             sl.Add(nIndex, adData)

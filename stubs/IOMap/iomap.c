@@ -4,7 +4,8 @@
  * Preloaded into the program (LD_PRELOAD=.../libiomap.so), it takes each path handed to the C
  * library's file calls and, where it holds a backslash, turns the backslashes into '/' and matches
  * each part of the path that doesn't exist as written against the folder's entries without regard
- * to letter case, as Windows does. Paths without a backslash pass unchanged.
+ * to letter case, as Windows does. Paths without a backslash pass unchanged, but where MONO_IOMAP is
+ * set (Mono has then made the backslashes '/' itself), whose parts are matched the same way.
  */
 #define _GNU_SOURCE
 #include <dirent.h>
@@ -29,7 +30,9 @@ static const char *map(const char *path, char *buf)
 {
     static int (*real_lstat)(const char *, struct stat *);
     static DIR *(*real_opendir)(const char *);
-    if (!path || !strchr(path, '\\') || strlen(path) >= PATH_MAX) return path;
+    /* With MONO_IOMAP set, Mono has already turned a path's backslashes into '/': its letter case is
+       still matched */
+    if (!path || (!strchr(path, '\\') && !getenv("MONO_IOMAP")) || strlen(path) >= PATH_MAX) return path;
     if (!real_lstat) real_lstat = dlsym(RTLD_NEXT, "lstat");
     if (!real_opendir) real_opendir = dlsym(RTLD_NEXT, "opendir");
     strcpy(buf, path);
