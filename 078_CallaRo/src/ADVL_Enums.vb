@@ -1547,7 +1547,7 @@ Public Enum enuSymbolType
     gr_Funds = enuSymbolTypeFund
     gr_Indices = enuSymbolTypeIndex
     gr_NASDAQ = enuSymbolTypeGroup
-    gr_NYSE = enuSymbolTypeGroup
+    gr_NYSE = enuSymbolTypeStock
     Group1 = enuSymbolTypeGroup
     Index = enuSymbolTypeIndex
     IndexOption = enuSymbolTypeOption
