@@ -1458,8 +1458,8 @@ Public Enum enuSymbolType
     enuInvalid = enuSymbolTypeInvalid
     enuJapanFutures = enuSymbolTypeFuture
     enuJapanTraded = enuSymbolTypeStock
-    enuKondor = enuSymbolTypeStock
-    enuLKondor = enuSymbolTypeStock
+    enuKondor = 21
+    enuLKondor = 22
     eNull = enuSymbolTypeNotSet
     enuMGStockNumber = enuSymbolTypeStock
     enuMutualFunds = enuSymbolTypeFund
