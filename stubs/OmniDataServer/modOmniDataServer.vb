@@ -12,8 +12,8 @@ Imports System.Threading
 ''' (082's CGatewayConn, CDistributionConn): one TCP port that answers as the gateway and as the
 ''' distribution server it names, in the client's own packets (082's CConnection, CBinaryData; the
 ''' types of modCommGlobal/modCommDataFeed). A login is taken (the user's name and password are
-''' not checked: there is no account here) and its entitlement list is empty: the stand-in grants
-''' no subscription, so whatever the entitlements gate stays closed. History, quotes and
+''' not checked: there is no account here) and its entitlement list names no subscription: the
+''' stand-in grants none, so whatever the entitlements gate stays closed. History, quotes and
 ''' multi-quotes come from the bar files of the folder it is given (&lt;SYMBOL&gt;.csv:
 ''' Date,Open,High,Low,Close,Volume[,OpenInt], oldest first, an optional header line); a symbol
 ''' with no file, and an option chain, optionable history or batch update (which the entitlements
@@ -83,7 +83,9 @@ Public Module modOmniDataServer
                     oOut.SetString(17, "")
                     oOut.SetByte(18, 0)
                     oOut.SetByte(19, CByte(modCommGlobal.enuMessageFrequency.enuOnce))
-                    oOut.SetString(24, "")
+                    ' The entitlement list (Subscription:items, comma separated) holds one entry that names
+                    ' no subscription of the client's, so it grants none
+                    oOut.SetString(24, "None:")
                 End If
             Case modCommDataFeed.enuDataCommand.enuGetServerTime
                 oOut.Type = modCommGlobal.enuCommData.enuTimeUpdate
