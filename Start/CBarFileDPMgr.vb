@@ -40,12 +40,14 @@ Public Class CBarFileDPMgr
 
     ''' <summary>Reads a bar file into a new daily data profile named after the file</summary>
     Public Function LoadBarFile(ByVal sFile As String) As CDP
-        If Not File.Exists(sFile) Then Throw New FileNotFoundException("Bar file not found: " & sFile)
+        ' A symbol of the data library's local database (OmniData\Symbol, which its downloads fill)
+        Dim bDataLibrary As Boolean = Not File.Exists(sFile) AndAlso String.Equals(Path.GetFileName(Path.GetDirectoryName(Path.GetFullPath(sFile))), "OmniData", StringComparison.OrdinalIgnoreCase)
+        If Not File.Exists(sFile) AndAlso Not bDataLibrary Then Throw New FileNotFoundException("Bar file not found: " & sFile)
         Dim afOpen As New List(Of Single), afHigh As New List(Of Single), afLow As New List(Of Single)
         Dim afClose As New List(Of Single), afVolume As New List(Of Single), afOpenInt As New List(Of Single)
         Dim adDate As New List(Of Date)
         Dim nLine As Integer = 0
-        For Each sLine As String In File.ReadAllLines(sFile)
+        For Each sLine As String In If(bDataLibrary, DataLibraryBars(Path.GetFileName(sFile)), File.ReadAllLines(sFile))
             nLine += 1
             If sLine.Trim() = "" Then Continue For
             Dim asField() As String = sLine.Split(","c)
@@ -79,6 +81,15 @@ Public Class CBarFileDPMgr
         End With
         oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
         Return oDP
+    End Function
+
+    ' The daily bars of a symbol as the data library (082) loads them back from its local database
+    ' (CLSNSData, the platform's reader of it), one bar a line as a bar file holds them
+    Private Function DataLibraryBars(ByVal sSymbol As String) As String()
+        Dim adDate() As Date = Nothing, af()() As Single = New Single(5)() {}, dLast As Date
+        Dim nNumRec As Integer = CType(New PrilaVik.CLSNSData, ICyleZa).LoadData(sSymbol, "US", "", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, Integer.MaxValue, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+        If nNumRec <= 0 Then Throw New FileNotFoundException("No bars of " & sSymbol & " in the data library's database")
+        Return Enumerable.Range(0, nNumRec).Select(Function(n) String.Format(CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{4},{5},{6}", adDate(n), af(0)(n), af(1)(n), af(2)(n), af(3)(n), af(4)(n), af(5)(n))).ToArray()
     End Function
 
     ' The periodicity and compression of the bars, from the least spacing of their dates: minutes
