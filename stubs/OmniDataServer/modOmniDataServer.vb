@@ -31,17 +31,35 @@ Public Module modOmniDataServer
             Console.Error.WriteLine("usage: OmniDataServer <bar folder> [port]")
             Return 1
         End If
-        msFolder = Path.GetFullPath(asArgs(0))
-        If asArgs.Length > 1 Then mnPort = CInt(asArgs(1))
+        Start(asArgs(0), If(asArgs.Length > 1, CInt(asArgs(1)), mnPort))
+        Console.WriteLine("OmniData stand-in on 127.0.0.1:{0}, bars from {1}", mnPort, msFolder)
+        Thread.Sleep(Timeout.Infinite)
+        Return 0
+    End Function
+
+    ''' <summary>Serves the folder's bars on the port of this machine until the listener is stopped</summary>
+    Public Function Start(ByVal sFolder As String, ByVal nPort As Integer) As TcpListener
+        msFolder = Path.GetFullPath(sFolder)
+        mnPort = nPort
         Dim oListener As New TcpListener(IPAddress.Loopback, mnPort)
         oListener.Start()
-        Console.WriteLine("OmniData stand-in on 127.0.0.1:{0}, bars from {1}", mnPort, msFolder)
-        Do
-            Dim oSocket As Socket = oListener.AcceptSocket()
-            Dim oThread As New Thread(Sub() Serve(oSocket)) With {.IsBackground = True}
-            oThread.Start()
-        Loop
+        Dim oAccept As New Thread(Sub() Accept(oListener)) With {.IsBackground = True}
+        oAccept.Start()
+        Return oListener
     End Function
+
+    Private Sub Accept(ByVal oListener As TcpListener)
+        Try
+            Do
+                Dim oSocket As Socket = oListener.AcceptSocket()
+                Dim oThread As New Thread(Sub() Serve(oSocket)) With {.IsBackground = True}
+                oThread.Start()
+            Loop
+        Catch ex As SocketException
+            ' The listener was stopped
+        Catch ex As ObjectDisposedException
+        End Try
+    End Sub
 
     ' One client's session: each packet answered in turn until the client logs out or goes
     Private Sub Serve(ByVal oSocket As Socket)
