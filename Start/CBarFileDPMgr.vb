@@ -164,11 +164,12 @@ Public Class CBarFileDPMgr
     End Function
 
     Public Function GetFundamentalsSingle(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Single() Implements IOTDPMgr.GetFundamentalsSingle
-        Return Nothing
+        ' The data library's fundamentals (082's OmniScans, from its local database), as the platform's data manager gave them
+        Return PelviLix.modUtilityMain.goOmniScans?.GetFundamentalsSingle(sSymbol, sCountry, sExchange, nSymbolType, nFundamental, adDates, nNumRec)
     End Function
 
     Public Function GetFundamentalsDate(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Date() Implements IOTDPMgr.GetFundamentalsDate
-        Return Nothing
+        Return PelviLix.modUtilityMain.goOmniScans?.GetFundamentalsDate(sSymbol, sCountry, sExchange, nSymbolType, nFundamental, adDates, nNumRec)
     End Function
 
 End Class

@@ -28,9 +28,7 @@ Public Module modStart
         modOTError.SilentReport = True
         OpenProfile(sAppPath)
         FindPlugins(sAppPath)
-        ' The data library (082) set going as the platform did: its data under OmniData, the start's data manager and indicator library
-        Dim oDataLib As New PrilaVik.CNSDataLib
-        oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+        Dim oDataLib As PrilaVik.CNSDataLib = InitDataLibrary(sAppPath)
         Try
             If asArgs.Length > 0 Then Return RunLine(asArgs)
             ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
@@ -73,6 +71,18 @@ Public Module modStart
         PelviLix.modUtilityMain.goProfile = New PelviLix.CProfile("Start")
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
     End Sub
+
+    ''' <summary>
+    ''' The data library (082) set going as the platform did: its data under OmniData, the start's
+    ''' data manager and indicator library, and its OmniScans (the fundamentals)
+    ''' </summary>
+    Public Function InitDataLibrary(ByVal sAppPath As String) As PrilaVik.CNSDataLib
+        Dim oDataLib As New PrilaVik.CNSDataLib
+        oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+        PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
+        PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+        Return oDataLib
+    End Function
 
     ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
     Public Sub FindPlugins(ByVal sAppPath As String)

@@ -276,11 +276,12 @@ Partial Public Class CClientDatabase
 
     ''' <summary>
     ''' The field's values of the symbol at each date: the value of the latest row on or before the
-    ''' date (the rankings in [ZacksRanking], every other field in [FundamentalsHistory]); NaN before the first row
+    ''' date (the rankings in [ZacksRanking], every other field in [FundamentalsHistory]); Single.MinValue
+    ''' (no value, as the earnings dates have it) before the first row
     ''' </summary>
     Public Function GetFundamentalsTypeSingle(ByVal sSymbol As String, ByVal nField As enuFundamentalHistoricalField, ByVal sFieldName As String, ByVal adDates() As Date) As Single()
         Dim aoValues() As Object = GetFundamentalsValues(sSymbol, If(nField = enuFundamentalHistoricalField.ZacksRank OrElse nField = enuFundamentalHistoricalField.IndustryRank, "ZacksRanking", "FundamentalsHistory"), sFieldName, adDates)
-        Return aoValues.Select(Function(o) If(o Is Nothing OrElse IsDBNull(o), Single.NaN, CSng(o))).ToArray()
+        Return aoValues.Select(Function(o) If(o Is Nothing OrElse IsDBNull(o), Single.MinValue, CSng(o))).ToArray()
     End Function
 
     Public Function GetFundamentalsTypeDate(ByVal sSymbol As String, ByVal sFieldName As String, ByVal adDates() As Date) As Date()

@@ -13,7 +13,7 @@ Public Class PrilaVikTests
     Private ReadOnly moServer As TcpListener
     Private ReadOnly msFolder As String = Path.Combine(Path.GetTempPath(), "PrilaVikTests" & Guid.NewGuid().ToString("N"))
     Private ReadOnly msSymbol As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpperInvariant()
-    Private ReadOnly moDataLib As New PrilaVik.CNSDataLib
+    Private ReadOnly moDataLib As PrilaVik.CNSDataLib
 
     Public Sub New()
         StartTests.FindPlugins()
@@ -27,7 +27,7 @@ Public Class PrilaVikTests
         moServer = OmniDataServer.modOmniDataServer.Start(msFolder, nPort)
         File.WriteAllText(Path.Combine(msFolder, "Database", "OTWeb.INI"), "[OmniData]" & vbCrLf & "EODSymbol1=127.0.0.1:" & nPort & vbCrLf)
         PelviLix.modAppUtils.UserAppPath = msFolder
-        moDataLib.Initialize(StartTests.AppFolder(), Path.Combine(StartTests.AppFolder(), "OmniData"), New Start.CBarFileDPMgr(StartTests.AppFolder()), New GartaRa.CIndicatorLib, Nothing)
+        moDataLib = Start.modStart.InitDataLibrary(StartTests.AppFolder())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -66,6 +66,18 @@ Public Class PrilaVikTests
         Assert.Equal(14.0F, fClose)
         Assert.False(oDownload.DownloadQuote("NOSUCH", "US", "", enuSymbolType.STOCK, #1/4/2024#, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt, fBid, fAsk))
         oDownload.Disconnect()
+    End Sub
+
+    ' The data manager gives the profile the fundamentals of the data library's database: a field's
+    ' value at each date is the latest one recorded on or before it, none before the first
+    <Fact>
+    Public Sub FundamentalsComeFromTheLocalDatabase()
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
+        oClientDB.ExecuteNonQuery("INSERT INTO [ZacksRanking] (Symbol, [Date], ZacksRank) VALUES ('" & msSymbol & "', #1/2/2024#, 3)")
+        oClientDB.ExecuteNonQuery("INSERT INTO [ZacksRanking] (Symbol, [Date], ZacksRank) VALUES ('" & msSymbol & "', #1/4/2024#, 1)")
+        Dim oMgr As New Start.CBarFileDPMgr(msFolder)
+        Dim afRank() As Single = oMgr.GetFundamentalsSingle(msSymbol, "US", "", enuSymbolType.STOCK, enuFundamentalHistoricalField.ZacksRank, {#1/1/2024#, #1/3/2024#, #1/4/2024#, #1/9/2024#}, 4)
+        Assert.Equal({Single.MinValue, 3.0F, 1.0F, 1.0F}, afRank)
     End Sub
 
 End Class
