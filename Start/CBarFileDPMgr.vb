@@ -20,6 +20,8 @@ Public Class CBarFileDPMgr
 
     Public Sub New(ByVal sFolder As String)
         msFolder = sFolder
+        ' The user's folder (the import's settings), where nothing set it: the start's, as OpenProfile sets it
+        If String.IsNullOrEmpty(PelviLix.modAppUtils.UserAppPath) Then PelviLix.modAppUtils.UserAppPath = Path.GetDirectoryName(GetType(CBarFileDPMgr).Assembly.Location)
         TradePeriodMgr()
     End Sub
 
@@ -38,16 +40,68 @@ Public Class CBarFileDPMgr
         Return PelviLix.modUtilityMain.goTradePeriodMgr
     End Function
 
-    ''' <summary>Reads a bar file into a new daily data profile named after the file</summary>
+    ''' <summary>
+    ''' Reads a symbol's bars into a new data profile named after it, through the program's readers
+    ''' (086): a bar file through the CSV import, or a symbol of a MetaStock folder (folder\Symbol)
+    ''' through the MetaStock reader, or of the data library's database (OmniData\Symbol) through 082's
+    ''' </summary>
     Public Function LoadBarFile(ByVal sFile As String) As CDP
-        ' A symbol of the data library's local database (OmniData\Symbol, which its downloads fill)
-        Dim bDataLibrary As Boolean = Not File.Exists(sFile) AndAlso String.Equals(Path.GetFileName(Path.GetDirectoryName(Path.GetFullPath(sFile))), "OmniData", StringComparison.OrdinalIgnoreCase)
-        If Not File.Exists(sFile) AndAlso Not bDataLibrary Then Throw New FileNotFoundException("Bar file not found: " & sFile)
-        Dim afOpen As New List(Of Single), afHigh As New List(Of Single), afLow As New List(Of Single)
-        Dim afClose As New List(Of Single), afVolume As New List(Of Single), afOpenInt As New List(Of Single)
-        Dim adDate As New List(Of Date)
+        Dim sSymbol As String = Path.GetFileName(sFile)
+        Dim oReader As ICyleZa = New CyleZa.CLSMetaStock
+        Dim sPath As String = Path.GetDirectoryName(sFile)
+        If File.Exists(sFile) Then
+            sSymbol = Path.GetFileNameWithoutExtension(sFile)
+            oReader = CSVImport(sFile)
+            sPath = sFile
+        ElseIf String.Equals(Path.GetFileName(sPath), "OmniData", StringComparison.OrdinalIgnoreCase) Then
+            ' A symbol of the data library's local database (OmniData\Symbol, which its downloads fill): 082's reader of it
+            oReader = New PrilaVik.CLSNSData
+        ElseIf Not oReader.ValidPath(sPath) Then
+            Throw New FileNotFoundException("Bar file not found: " & sFile)
+        End If
+        Dim adDate() As Date = {}, af()() As Single = Enumerable.Repeat(New Single() {}, 6).ToArray(), dLast As Date
+        Dim nNumRec As Integer
+        With TradePeriodMgr()
+            nNumRec = oReader.LoadData(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, sPath, enuProfileMode.enuEOD, Integer.MaxValue, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            TryCast(oReader, IDisposable)?.Dispose()
+            If nNumRec = 0 AndAlso Not File.Exists(sFile) Then Throw New FileNotFoundException("No bars of " & sSymbol & " in " & sPath)
+            Dim oDP As New CDP
+            Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate.Take(nNumRec).ToList())
+            ' The bars are history: the manager's market date is fixed at the last bar of the first
+            ' bar file (the platform's fixed market date), so that its trade periods reach back over
+            ' them (a 1-minute one about 16 months back from the market date)
+            If Not .FixedMarketDate AndAlso nNumRec > 0 Then
+                .MarketDate = adDate(nNumRec - 1)
+                .FixedMarketDate = True
+            End If
+            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
+            oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
+            Return PairLegs(oDP)
+        End With
+    End Function
+
+    ''' <summary>
+    ''' A pair (027's pair trader) is named by its two legs, &lt;Symbol1&gt;-&lt;Symbol2&gt;: its bars are its
+    ''' own file's, and its legs (PairDP1, PairDP2), in its periodicity, are the two symbols' files
+    ''' </summary>
+    Private Function PairLegs(ByVal oDP As CDP) As CDP
+        Dim asLeg() As String = oDP.Symbol.Split("-"c)
+        If asLeg.Length <> 2 OrElse Not asLeg.All(Function(s) File.Exists(Path.Combine(msFolder, s & ".csv"))) Then Return oDP
+        oDP.SetPairDP(GetDPEx(asLeg(0), oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, oDP.Periodicity, oDP.Compression, False), GetDPEx(asLeg(1), oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, oDP.Periodicity, oDP.Compression, False))
+        oDP.SetSymbol(oDP.Symbol, oDP.Country, oDP.Exchange, enuSymbolType.PairTrader)
+        Return oDP
+    End Function
+
+    ''' <summary>
+    ''' The program's CSV import (CLSCSV) for a bar file, with the settings of its form (stored in the
+    ''' user's OT.otd): a file without a header line gets the form's default header for as many fields
+    ''' as it has, and no copy of it is exported. Its lines are checked first, for the import tells of
+    ''' a bad line in a message box (a user's), where the start ends with an error.
+    ''' </summary>
+    Private Function CSVImport(ByVal sFile As String) As ICyleZa
+        Dim nFields As Integer = 6
         Dim nLine As Integer = 0
-        For Each sLine As String In If(bDataLibrary, DataLibraryBars(Path.GetFileName(sFile)), File.ReadAllLines(sFile))
+        For Each sLine As String In File.ReadAllLines(sFile)
             nLine += 1
             If sLine.Trim() = "" Then Continue For
             Dim asField() As String = sLine.Split(","c)
@@ -57,39 +111,21 @@ Public Class CBarFileDPMgr
                 Throw New FormatException(String.Format("{0} line {1}: bad date '{2}'", sFile, nLine, asField(0)))
             End If
             If asField.Length < 6 Then Throw New FormatException(String.Format("{0} line {1}: expected Date,Open,High,Low,Close,Volume[,OpenInt]", sFile, nLine))
-            Dim afValue(6) As Single
+            Dim fValue As Single
             For n As Integer = 1 To asField.Length - 1
-                If n > 6 OrElse Not Single.TryParse(asField(n), NumberStyles.Float, CultureInfo.InvariantCulture, afValue(n)) Then
+                If n > 6 OrElse Not Single.TryParse(asField(n), NumberStyles.Float, CultureInfo.InvariantCulture, fValue) Then
                     Throw New FormatException(String.Format("{0} line {1}: bad number '{2}'", sFile, nLine, asField(n)))
                 End If
             Next
-            adDate.Add(dDate) : afOpen.Add(afValue(1)) : afHigh.Add(afValue(2)) : afLow.Add(afValue(3))
-            afClose.Add(afValue(4)) : afVolume.Add(afValue(5)) : afOpenInt.Add(afValue(6))
+            nFields = asField.Length
         Next
-        Dim oDP As New CDP
-        Dim oPeriod As PelviLix.CPeriod = BarPeriod(adDate)
-        Dim sSymbol As String = Path.GetFileNameWithoutExtension(sFile)
-        With TradePeriodMgr()
-            ' The bars are history: the manager's market date is fixed at the last bar of the first
-            ' bar file (the platform's fixed market date), so that its trade periods reach back over
-            ' them (a 1-minute one about 16 months back from the market date)
-            If Not .FixedMarketDate AndAlso adDate.Count > 0 Then
-                .MarketDate = adDate(adDate.Count - 1)
-                .FixedMarketDate = True
-            End If
-            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
-        End With
-        oDP.SetPriceArr(adDate.Count, afOpen.ToArray(), afHigh.ToArray(), afLow.ToArray(), afClose.ToArray(), afVolume.ToArray(), adDate.ToArray(), afOpenInt.ToArray())
-        Return oDP
-    End Function
-
-    ' The daily bars of a symbol as the data library (082) loads them back from its local database
-    ' (CLSNSData, the platform's reader of it), one bar a line as a bar file holds them
-    Private Function DataLibraryBars(ByVal sSymbol As String) As String()
-        Dim adDate() As Date = Nothing, af()() As Single = New Single(5)() {}, dLast As Date
-        Dim nNumRec As Integer = CType(New PrilaVik.CLSNSData, ICyleZa).LoadData(sSymbol, "US", "", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, Integer.MaxValue, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
-        If nNumRec <= 0 Then Throw New FileNotFoundException("No bars of " & sSymbol & " in the data library's database")
-        Return Enumerable.Range(0, nNumRec).Select(Function(n) String.Format(CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{4},{5},{6}", adDate(n), af(0)(n), af(1)(n), af(2)(n), af(3)(n), af(4)(n), af(5)(n))).ToArray()
+        Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+            oIni.SaveData("FileImportAdvanced", "FileHeader", String.Join(",", {"Date", "Open", "High", "Low", "Close", "Volume", "OpenInt"}.Take(nFields)))
+            oIni.SaveData("FileImport", "CombineFiles", False)
+        End Using
+        Dim oImport As New CyleZa.CLSCSV
+        oImport.Initialize(TradePeriodMgr(), Me, False)
+        Return oImport
     End Function
 
     ' The periodicity and compression of the bars, from the least spacing of their dates: minutes
@@ -99,9 +135,12 @@ Public Class CBarFileDPMgr
         For n As Integer = 1 To adDate.Count - 1
             fDays = Math.Min(fDays, (adDate(n) - adDate(n - 1)).TotalDays)
         Next
-        If fDays < 1 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMinutes, CShort(Math.Max(1, Math.Round(fDays * 1440))))
-        If fDays >= 28 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
-        If fDays >= 7 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
+        ' An hour is allowed for: the import brings the bars to the machine's time, where they draw an
+        ' hour nearer as daylight saving begins
+        Dim fHours As Double = Math.Round(fDays * 24) + 1
+        If fHours < 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMinutes, CShort(Math.Max(1, Math.Round(fDays * 1440))))
+        If fHours >= 28 * 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
+        If fHours >= 7 * 24 Then Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
         Return New PelviLix.CPeriod(enuPeriodicity.enuPeriodDaily, 1)
     End Function
 
@@ -115,8 +154,12 @@ Public Class CBarFileDPMgr
         Dim oDP As CDP = Nothing
         If moCache.TryGetValue(sKey, oDP) Then Return oDP
         Dim sFile As String = Path.Combine(msFolder, sSymbol & ".csv")
-        If Not File.Exists(sFile) Then Return Nothing
-        oDP = LoadBarFile(sFile)
+        If Not File.Exists(sFile) Then sFile = Path.Combine(msFolder, sSymbol)
+        Try
+            oDP = LoadBarFile(sFile)
+        Catch ex As FileNotFoundException
+            Return Nothing
+        End Try
         If nPeriodicity <> oDP.Periodicity OrElse nCompression <> oDP.Compression Then
             oDP = CType(oDP.CreateChildDP(nPeriodicity, nCompression, nPeriodicity, nCompression, 0, False), CDP)
             oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(nPeriodicity, nCompression), GetTradePeriod(sSymbol, sCountry, sExchange, nPeriodicity, nCompression), Me, Nothing, Nothing, False)
@@ -171,5 +214,75 @@ Public Class CBarFileDPMgr
     Public Function GetFundamentalsDate(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Date() Implements IOTDPMgr.GetFundamentalsDate
         Return PelviLix.modUtilityMain.goOmniScans?.GetFundamentalsDate(sSymbol, sCountry, sExchange, nSymbolType, nFundamental, adDates, nNumRec)
     End Function
+
+    ''' <summary>
+    ''' The `data` command: a reader of the program (086's ICyleZa classes) on a folder, a list or a file
+    '''   data Reader                                its lists
+    '''   data Reader path                           the symbols of a folder (or list)
+    '''   data Reader path Symbol                    the symbol's bars
+    '''   data Reader path Symbol save bars.csv      saves the bars of a bar file as the symbol's
+    '''   data Reader path Symbol delete             deletes the symbol
+    ''' A symbol is an end-of-day stock of the bar files' exchange (US / BARS).
+    ''' </summary>
+    Public Shared Sub Data(ByVal asArgs() As String, ByVal oOut As TextWriter)
+        Dim oType As Type = GetType(CyleZa.CLSCSV).Assembly.GetType(asArgs(0), False, True)
+        If oType Is Nothing OrElse Not GetType(ICyleZa).IsAssignableFrom(oType) Then Throw New ArgumentException("unknown reader '" & asArgs(0) & "'")
+        Dim oReader As ICyleZa = CType(Activator.CreateInstance(oType), ICyleZa)
+        Dim oMgr As New CBarFileDPMgr(Directory.GetCurrentDirectory())
+        Dim n As Integer, nFields As Short, asText() As String = Nothing, anType() As enuFieldType = Nothing, avInfo(,) As Object = Nothing
+        Dim ad() As Date = Nothing, af(5)() As Single, dLast As Date, dRequested As Date
+        Select Case asArgs.Length
+            Case 1
+                oReader.GetLists(enuSymbolType.cALLTYPES, n, asText)
+                For i As Integer = 0 To n - 1
+                    oOut.WriteLine(asText(i))
+                Next
+            Case 2
+                oReader.GetSymbols(asArgs(1), n, nFields, asText, anType, avInfo)
+                For i As Integer = 0 To n - 1
+                    oOut.WriteLine(String.Join(" ", Enumerable.Range(0, nFields).Select(Function(j) If(TypeOf avInfo(i, j) Is Date, CDate(avInfo(i, j)).ToString("yyyy-MM-dd"), CStr(avInfo(i, j))))))
+                Next
+            Case 3
+                n = oReader.LoadData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, ad, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dRequested)
+                PrintBars(n, ad, af, oOut)
+            Case Else
+                If String.Equals(asArgs(3), "delete", StringComparison.OrdinalIgnoreCase) Then
+                    oReader.DeleteSymbol(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, True)
+                    oOut.WriteLine("deleted")
+                ElseIf String.Equals(asArgs(3), "save", StringComparison.OrdinalIgnoreCase) AndAlso asArgs.Length > 4 Then
+                    Dim oDP As CDP = oMgr.LoadBarFile(asArgs(4))
+                    ReDim ad(oDP.NumRec - 1)
+                    af = Enumerable.Range(0, 6).Select(Function(j) New Single(oDP.NumRec - 1) {}).ToArray()
+                    For i As Integer = 0 To oDP.NumRec - 1
+                        ad(i) = oDP.Date(i) : af(0)(i) = oDP.Open(i) : af(1)(i) = oDP.High(i) : af(2)(i) = oDP.Low(i) : af(3)(i) = oDP.Close(i) : af(4)(i) = oDP.Volume(i) : af(5)(i) = oDP.OpenInt(i)
+                    Next
+                    ' Every bar kept (the start has no chart whose size would limit them)
+                    n = oReader.SaveData(asArgs(2), "US", "BARS", enuSymbolType.enuSymbolTypeStock, asArgs(2), asArgs(1), enuProfileMode.enuEOD, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, ad, af(0), af(1), af(2), af(3), af(4), af(5), Integer.MaxValue, Now)
+                    oOut.WriteLine("{0} bars saved", n)
+                Else
+                    Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
+                End If
+        End Select
+    End Sub
+
+    Private Shared Sub PrintBars(ByVal nNumRec As Integer, ByVal adDate() As Date, ByVal af()() As Single, ByVal oOut As TextWriter)
+        For i As Integer = 0 To nNumRec - 1
+            oOut.WriteLine("{0:yyyy-MM-dd HH:mm} {1} {2} {3} {4} {5} {6}", adDate(i), af(0)(i), af(1)(i), af(2)(i), af(3)(i), af(4)(i), af(5)(i))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The CSV import as the program runs it: its form (and from there its advanced settings) names the
+    ''' symbol, the file or folder and how to read them; the bars it imports are printed as the data
+    ''' command prints them
+    ''' </summary>
+    Public Shared Sub Import(ByVal oOut As TextWriter)
+        Using oImport As New CyleZa.CLSCSV
+            If Not oImport.Initialize(TradePeriodMgr(), New CBarFileDPMgr(Directory.GetCurrentDirectory()), True) Then Return
+            Dim ad() As Date = Nothing, af(5)() As Single, dLast As Date
+            Dim n As Integer = CType(oImport, ICyleZa).LoadData("", "", "", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, ad, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            PrintBars(n, ad, af, oOut)
+        End Using
+    End Sub
 
 End Class

@@ -13,11 +13,15 @@ Imports CallaRo
 '''                                          runs a system, indicator, stop or pattern on the bars
 '''   show Namespace.Class                   opens that form, or that control on a plain form
 '''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
+'''   data Reader [path [Symbol [save bars.csv | delete]]]
+'''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
 ''' </summary>
 Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Each file's library classes, as 100's GetLibraryByPath takes them (three files hold an ElbeLor.CSystemsLib)</summary>
+    Private ReadOnly moLibraries As New HashSet(Of Tuple(Of String, String))
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
@@ -101,6 +105,7 @@ Public Module modStart
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
                             moClasses(asNames(n)) = sFile
+                            If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
                     End If
                 Catch ex As Exception
@@ -178,8 +183,11 @@ Public Module modStart
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
+            Case "data"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
+                CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show or patterns")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns or data")
         End Select
         Return 0
     End Function
@@ -217,11 +225,9 @@ Public Module modStart
     Private Sub List(ByVal oOut As TextWriter)
         For Each sFile As String In moClasses.Values.Distinct()
             oOut.WriteLine(Path.GetFileName(sFile))
-            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oObject As Object = CreateObject(sProgID)
-                If TypeOf oObject Is CLibraryBase Then
-                    oOut.WriteLine("  Library {0} ""{1}"" ({2})", oObject.LibraryID, oObject.Name, sProgID)
-                End If
+            For Each tLibrary As Tuple(Of String, String) In moLibraries.Where(Function(t) t.Item1 = sFile)
+                Dim oLibrary As CLibraryBase = Activator.CreateInstanceFrom(sFile, tLibrary.Item2).Unwrap()
+                oOut.WriteLine("  Library {0} ""{1}"" ({2})", oLibrary.LibraryID, oLibrary.Name, tLibrary.Item2)
             Next
             For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
                 Dim oObject As Object = CreateObject(sProgID)
@@ -280,7 +286,10 @@ Public Module modStart
         If Not oPlottable.ValidParameters(sError) Then Throw New ArgumentException(sError)
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
-        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
+        ' The chart's graph manager, 098's CGDIPlus on a picture of the chart (027's pairs chart measures its labels on it)
+        Dim oGraph As New PelviLix.CGDIPlus
+        oGraph.Initialize(New Windows.Forms.PictureBox With {.Width = 800, .Height = 600})
+        oPlot.Initialize(oGraph, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
             Dim oSignals As New PelviLix.CSignals
@@ -350,7 +359,8 @@ Public Module modStart
             oOut.WriteLine(oLine.Name)
             For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
                 Dim nColor As Integer
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
+                ' A line drawn ahead of the bars (a cloud led forward) names its records past the last bar +1, +2 ...
+                oOut.WriteLine("{0} {1} {2}{3}", oValue.Key, If(oValue.Key < oDP.NumRec, oDP.Date(oValue.Key).ToString("yyyy-MM-dd"), "+" & (oValue.Key - oDP.NumRec + 1)), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
             Next
         Next
         For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
@@ -369,6 +379,16 @@ Public Module modStart
                 Return
             Case "TalleVan.frmExchangeHolidayEdit"
                 CBarFileDPMgr.TradePeriodMgr().DoHolidaySettings()
+                Return
+            Case "CyleZa.frmFileImportData"
+                ' The CSV import (086) opens its form, then imports the file it names
+                CBarFileDPMgr.Import(Console.Out)
+                Return
+            Case "CyleZa.frmFileImportDataAdvanced"
+                CBarFileDPMgr.TradePeriodMgr()
+                Using oImport As New CyleZa.CLSCSV
+                    oImport.ShowSettings()
+                End Using
                 Return
         End Select
         Dim oType As Type = Nothing
