@@ -142,12 +142,14 @@ Partial Public Class ctlOmniScans
 
     ' The rules' list and the sort panel share the definition panel's width
     Private Sub pnlListDefinition_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles pnlListDefinition.Resize
+        ' (the designer sizes the panel before it makes the columns)
+        If lvCriteriaRules Is Nothing OrElse lvCriteriaRules.Columns.Count < 4 Then Exit Sub
         lvCriteriaRules.Columns(0).Width = Math.Max(50, lvCriteriaRules.ClientSize.Width - colSymbol.Width - colTimeframe.Width - colCount.Width)
     End Sub
 
     ' The tree fills the panel under its header
     Private Sub pnlTreeViewControls_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles pnlTreeViewControls.Resize
-        ctlNSTreeview.Width = pnlTreeViewControls.ClientSize.Width - ctlNSTreeview.Left
+        If ctlNSTreeview IsNot Nothing Then ctlNSTreeview.Width = pnlTreeViewControls.ClientSize.Width - ctlNSTreeview.Left
     End Sub
 
 #End Region
