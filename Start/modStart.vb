@@ -44,7 +44,7 @@ Public Module modStart
             Return 0
         Finally
             ' As the platform ended it on closing (its threads stop)
-            oDataLib.Terminate()
+            If oDataLib IsNot Nothing Then oDataLib.Terminate()
         End Try
     End Function
 
@@ -82,9 +82,16 @@ Public Module modStart
     ''' </summary>
     Public Function InitDataLibrary(ByVal sAppPath As String) As PrilaVik.CNSDataLib
         Dim oDataLib As New PrilaVik.CNSDataLib
-        oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
-        PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
-        PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+        Try
+            oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+            PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
+            PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+        Catch ex As Exception
+            ' Without its databases beside the start (Database\Vendors.otd ...) it stays out; the other commands run
+            modOTError.LogException(ex)
+            oDataLib.Terminate()
+            Return Nothing
+        End Try
         Return oDataLib
     End Function
 
