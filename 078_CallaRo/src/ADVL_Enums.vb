@@ -148,7 +148,7 @@ Public Enum enuParamType
     [Default] = enuParamTypeFloat
     [Double] = enuParamTypeFloat
     eBar = enuParamTypeInteger
-    eDisplayEnum = enuParamTypeEnum
+    eDisplayEnum = enuParamTypeString
     eFixed = enuParamTypeFloat
     eInteger = enuParamTypeInteger
     eLong = enuParamTypeInteger
@@ -375,6 +375,7 @@ Public Enum enuPeriodicity
     Block5min = enuPeriodMinutes
     cnsNPClosingData = enuPeriodDaily
     Daily = enuPeriodDaily
+    timeDaily = enuPeriodDaily
     DailykEODIntraday = enuPeriodDaily
     day = enuPeriodDaily
     Day1 = enuPeriodDaily
@@ -1312,6 +1313,7 @@ Public Enum enuSymbolClass
     enuSymbolClassGroup = enuGroup
     enuSymbolClassNone = enuInvalid
     ETF = enuETF
+    Fund = enuETF
     Group = enuGroup
     Parent = enuETF
     SectorFund = enuDefault
@@ -1461,8 +1463,8 @@ Public Enum enuSymbolType
     enuInvalid = enuSymbolTypeInvalid
     enuJapanFutures = enuSymbolTypeFuture
     enuJapanTraded = enuSymbolTypeStock
-    enuKondor = enuSymbolTypeStock
-    enuLKondor = enuSymbolTypeStock
+    enuKondor = 21
+    enuLKondor = 22
     eNull = enuSymbolTypeNotSet
     enuMGStockNumber = enuSymbolTypeStock
     enuMutualFunds = enuSymbolTypeFund
@@ -1550,7 +1552,7 @@ Public Enum enuSymbolType
     gr_Funds = enuSymbolTypeFund
     gr_Indices = enuSymbolTypeIndex
     gr_NASDAQ = enuSymbolTypeGroup
-    gr_NYSE = enuSymbolTypeGroup
+    gr_NYSE = enuSymbolTypeStock
     Group1 = enuSymbolTypeGroup
     Index = enuSymbolTypeIndex
     IndexOption = enuSymbolTypeOption
@@ -2006,6 +2008,8 @@ Public Enum enuTradingSession
     enuTradingSession_RTH = enuRTH
     enuTradingSessionPostMarket = enuPostMarket
     enuTradingSessionPreMarket = enuPreMarket
+    enuTradingSession_Premarket = enuPreMarket
+    enuTradingSession_PostMarket = enuPostMarket
     PostMarket = enuPostMarket
     PreMarket = enuPreMarket
     RegularTradingSession = enuRTH
