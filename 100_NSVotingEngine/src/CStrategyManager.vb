@@ -16,13 +16,13 @@ Partial Public Class CStrategyManager
     Implements PelviLix.IStrategyManager
 
 #Region " Public Events "
-    Public Event BestStrategyChanged(ByVal sStrategyPath As String)
+    Public Event BestStrategyChanged As BestStrategyChangedEventHandler
     ''' <summary>
     ''' Raised with a strategy UniqueID or a server strategy name rather than a file path, whatever
     ''' the parameter name says.
     ''' </summary>
-    Public Event StrategyAdded(ByVal sStrategyPath As String)
-    Public Event StrategyRemoved(ByVal sStrategyPath As String)
+    Public Event StrategyAdded As StrategyAddedEventHandler
+    Public Event StrategyRemoved As StrategyRemovedEventHandler
 #End Region
 
 #Region "Private Variables"

@@ -5,7 +5,7 @@ Imports MicroPred
 Imports PelviLix.modTypeLibUtils
 Imports MelleNex.CARM2KB
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
     Class CARM2R3
         Implements System.IDisposable
 

@@ -18,7 +18,7 @@ Imports CallaRo.modOTError
 Imports PelviLix.modSettings
 Imports MelleNex.modVotingEngineUtils
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
   <Serializable()> Public Class CBlockAdvisorFiltering
     Inherits CStrategyBlockBase
     Implements ISerializable

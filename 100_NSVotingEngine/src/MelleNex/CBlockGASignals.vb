@@ -3,7 +3,7 @@ Imports CallaRo
 Imports PelviLix
 Imports DaldeVex
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 
     Partial Public Class CBlockGASignals
         Inherits CStrategyBlockBase

@@ -10,7 +10,7 @@ Imports PelviLix.modCurveFit
 Imports PelviLix.modSignals
 Imports PelviLix.modProfit
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Partial Public Class CBlockStops
     Inherits CStrategyBlockBase
     Implements IDisposable, System.Runtime.Serialization.ISerializable

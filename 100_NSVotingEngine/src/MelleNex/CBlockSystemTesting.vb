@@ -14,7 +14,7 @@ Imports C1.Win.C1Chart
 Imports CALMEVIA
 
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
     ''' <summary>
     ''' Strategy block that keeps its systems and their parameters in two tables named after
     ''' msUniqueID. It builds one TypeSystemInfo entry per authorized system row, and it optimizes

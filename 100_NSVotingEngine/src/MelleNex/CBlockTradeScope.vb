@@ -3,7 +3,7 @@ Imports System.Runtime.Serialization
 Imports CallaRo
 Imports PelviLix
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Strategy block that votes through a CTradeScope. When it is serialized, it carries its five data
 ''' tables and an INI snapshot of its own and the CTradeScope settings, not the individual fields.

@@ -6,7 +6,7 @@ Imports PelviLix
 Imports CALMEVIA
 Imports System.IO
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' One market filter, stored as the attributes of a single MarketFilter element. It owns a script
 ''' instance that is created on first use and released by DisposeVBA or Dispose.

@@ -5,7 +5,7 @@ Imports CallaRo
 Imports PelviLix
 Imports CALMEVIA
 Imports System.Xml
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Single shared store of market filters keyed by name. Each filter is kept as
 ''' "&lt;name&gt;.mf.txt" in one folder, and a Settings file lives there too.

@@ -6,7 +6,7 @@ Imports CallaRo
 Imports PelviLix
 Imports CALMEVIA
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Public Class CDSSSignalRank : Implements IDisposable
 #Region "Class Members"
     Private msName As String = String.Empty

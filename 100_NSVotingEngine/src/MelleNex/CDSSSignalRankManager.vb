@@ -7,7 +7,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Xml
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Public Class CDSSSignalRankManager : Implements IDisposable
 	Private Const CURRENT_DSS_SR_FILE_VERSION As Integer = 1
 

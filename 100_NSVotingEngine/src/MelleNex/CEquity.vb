@@ -8,7 +8,7 @@ Imports dao
 Imports System.IO
 Imports VB = Microsoft.VisualBasic
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Partial Public Class CEquity
 	Implements System.IDisposable, IDPCache
 #Region "Member Variables"

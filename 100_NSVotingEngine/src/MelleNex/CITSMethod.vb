@@ -7,7 +7,7 @@ Imports CALMEVIA
 Imports System.Xml
 Imports System.IO
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Holds one trading method: its automatic-analysis and allocation settings, its market states in
 ''' list order, and a flat copy of every state's parameters in that same order.

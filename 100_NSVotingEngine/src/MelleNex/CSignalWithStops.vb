@@ -8,7 +8,7 @@ Imports System.Collections.Generic
 Imports CallaRo.modOTError
 Imports PelviLix
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 
     Public Class CSignalWithStops
         Inherits CGraphBase

@@ -4,7 +4,7 @@ Imports NSVotingEngine
 Imports CallaRo
 Imports PelviLix
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Partial Public Class CStrategyManager
 	Inherits CStrategyBlockBase
 	Implements IStrategyManager

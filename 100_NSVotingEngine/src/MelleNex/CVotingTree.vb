@@ -8,7 +8,7 @@ Imports dao
 Imports PelviLix
 Imports NorriVo
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Node of a voting tree: a strategy block plus its connected child trees. Each block is stored in
 ''' its own settings section named by its UniqueID, and links refer to children by that ID.

@@ -1,5 +1,5 @@
 Imports NSVotingEngine
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Partial Class frmBlockGASignalsProbe
  Inherits CallaRo.frmBase
 

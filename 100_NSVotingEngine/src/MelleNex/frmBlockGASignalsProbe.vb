@@ -6,7 +6,7 @@ Imports DaldeVex
 Imports C1.Win.C1TrueDBGrid
 
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Shows how a GA rule judged one signal: per-gene results against the rule's required bins, the
 ''' fitness and target settings, and the rule's statistics.

@@ -5,7 +5,7 @@ Imports PelviLix.modProfit
 Imports CallaRo
 Imports CallaRo.modLocalize
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Diagnostic dialog for a single bar, nRec. It shows the entry, exit and re-entry decisions made
 ''' on that bar, using the long, short, X and stop icons.

@@ -1,5 +1,5 @@
 Imports NSVotingEngine
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmStrategyPromptOTXPress
     Inherits CallaRo.frmBase

@@ -2,7 +2,7 @@ Imports NSVotingEngine
 Imports CallaRo
 Imports PelviLix
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 <ComClass("CAA88B06-A4C4-47C1-A4BD-7CB56105BA41", "F57F8B7B-A63E-469A-9461-1CAE26EA5AD6", "1670DF96-4BC6-4364-9EF3-88E650C296AB")> _
 Public Class frmStrategyPromptOTXPress
     Inherits CallaRo.frmBase

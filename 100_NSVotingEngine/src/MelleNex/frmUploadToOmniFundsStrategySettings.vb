@@ -1,5 +1,5 @@
 Imports NSVotingEngine
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 Public Class frmUploadToOmniFundsStrategySettings
 
     Private msPrevServerSystemName As String
