@@ -16,7 +16,6 @@ Imports System.Security.Permissions
 
     Private Const BLOCK_NAME As String = "TradePlans"
     Private Const INITIAL_TPORDER_SIZE As Integer = 10
-    Private Const MIN_QUANTITY As Single = 0.000001F
 
     Friend msStrategyPath As String ' Allow access by Binary Serialization function to member variables
     Private msStrategyDisplayName As String

@@ -630,12 +630,12 @@ Partial Public Class CStrategyManager
     ''' Index follows the SortedList key order, not the order periods were added. An index out of
     ''' range throws.
     ''' </summary>
-    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
+    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod Implements IStrategyManager.Period
         Get
             Return CType(mcolPeriods.GetByIndex(nIndex), CPeriod)
         End Get
     End Property
-    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod Implements IStrategyManager.Period
         Get
             ' The lookup relies on the list's key comparison matching on periodicity and
             ' compression, not on the stored instance.

@@ -36,7 +36,6 @@ Partial Public Class CStrategyManager
 #End Region
 
 #Region " Result Variables "
-    Private moResultsMgr As PrilaVikStoreAPI.CResultsMgr
     Private moResultsMgrDSS As PrilaVikStoreAPI.CResultsMgr
 #End Region
 
@@ -50,11 +49,6 @@ Partial Public Class CStrategyManager
 #End Region
 
     Private mcolPeriods As SortedList
-
-    'MVT Blocks
-    Private moVote As CBlockVoting
-    Private moRanking As CBlockSystemRanking
-    Private moStops As CBlockStops
 
 #Region " Other Variables "
     Private mdChangedBackTest As Date
@@ -73,15 +67,12 @@ Partial Public Class CStrategyManager
     Private Const INI_ITEM_DATE_TEST_PERIOD As String = "Test Period Date"
 
     Private mbLoadingStrategies As Boolean
-    Private mbExitOnReversingSignals As Boolean
-    Private mbUseReinforcingSignals As Boolean
     Private msBadSystemNames As String
 
     Private mbValidateStrategySystemsCalled As Boolean
     Private mbMarketState As Boolean
     Private msMarketStateSymbol As String
     Private moSWMarketState As CVBAFuncBool
-    Private mbAIStrategy As Boolean
 
 #End Region
 

@@ -15,8 +15,6 @@ Partial Friend Class frmBlockGASignals
     ''' <summary>
     ''' These editors are created when the form is constructed, before InitializeComponent runs.
     ''' </summary>
-    Public ctlAIEditor1 As New ctlAIEditor
-    Public ctlAIDataFilters1 As New ctlAIEditor
     Public ctlAITarget1 As New ctlAITarget
 
     ''' <summary>

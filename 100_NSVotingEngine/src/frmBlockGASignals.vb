@@ -83,8 +83,8 @@ Partial Friend Class frmBlockGASignals
     ''' Both editors are of type ctlAIEditor, so a handler bound to events of both receives either
     ''' one as the sender.
     ''' </summary>
-    Friend WithEvents ctlAIEditor1 As ctlAIEditor
-    Friend WithEvents ctlAIDataFilters1 As ctlAIEditor
+    Friend WithEvents ctlAIEditor1 As New ctlAIEditor
+    Friend WithEvents ctlAIDataFilters1 As New ctlAIEditor
     ''' <summary>
     ''' Until assigned this holds the enum member whose value is zero, and the three counts below
     ''' start at zero.

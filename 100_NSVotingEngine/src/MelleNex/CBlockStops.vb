@@ -18,11 +18,6 @@ Partial Public Class CBlockStops
 #Region " Private Variables "
 
 #Region " Stop Variables "
-    Private mcolStops As SortedList                                 ' The list of available stops
-    Private mbReversingSignals As Boolean                           ' Place Reversing Signal Stops
-    Private mtEntryExecution As TypeEntryExecution
-    Private mtExitExecution As TypeExitExecution
-    Private mbMechanicalExits As Boolean                            ' Use Mechanical Exits
 #End Region
 
 #End Region

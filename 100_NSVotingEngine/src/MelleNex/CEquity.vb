@@ -12,12 +12,7 @@ Namespace Global.NSVotingEngine
 Partial Public Class CEquity
 	Implements System.IDisposable, IDPCache
 #Region "Member Variables"
-    Private Const SIMULATION_AUTO_RESULTS_TABLE = "Simulation_AutomaticResults_V3"
-    Private Const SIMULATION_AUTO_RESULTS_TABLE_RIGHT_EDGE = "Simulation_AutomaticResults_RightEdge_V3"
 
-    Private moDBResults As dao.Database
-    Private mdMinDateLoadOrders As Date
-    Private mdMaxDateLoadOrders As Date
 #End Region
 
 #Region "Easy Test Analysis"
