@@ -18,7 +18,7 @@ Imports PelviLix.modSignals
 ''' (Tolerance) bars; the vote method picks the direction and the conflict resolution decides when
 ''' both directions fired.
 ''' </summary>
-<Serializable()> Public Class CBlockVoting
+<Serializable()> Friend Class CBlockVoting
     Inherits CStrategyBlockBase
     Implements ISerializable
 
