@@ -971,7 +971,7 @@ Public MustInherit Class CPlottableBase
 		End Get
 	End Property
 
-	Public Overridable ReadOnly Property Name() As String
+	Public Overridable ReadOnly Property Name() As String Implements INSPlottable.Name
 		Get
 			Return msName
 		End Get
@@ -1504,7 +1504,7 @@ Public MustInherit Class CPlottableBase
         End Set
     End Property
 
-    Public Overridable ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public Overridable ReadOnly Property ParameterName(ByVal nIndex As Integer) As String Implements INSPlottable.ParameterName
         Get
             Return masParamName(nIndex)
         End Get

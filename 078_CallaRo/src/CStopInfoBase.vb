@@ -16,6 +16,9 @@ Public MustInherit Class CStopInfoBase
 
   Public MustOverride ReadOnly Property NumStops() As Integer Implements INSStopInfo.NumStops
 
+  ''' <summary>The name of stop nStop</summary>
+  Public MustOverride ReadOnly Property Name(ByVal nStop As Integer) As String
+
 
   ''' <summary>
   ''' Protected, so only subclasses can be created.

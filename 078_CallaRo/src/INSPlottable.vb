@@ -25,6 +25,8 @@ Public Interface INSPlottable
 
     ReadOnly Property ShortName() As String
 
+    ReadOnly Property Name() As String
+
     ReadOnly Property Abbreviation() As String
 
     ReadOnly Property Description() As String
@@ -35,6 +37,8 @@ Public Interface INSPlottable
 
     'Parameters --------------------------------------------------------
     Property NumParameters() As Integer
+
+    ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
 
     ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
 

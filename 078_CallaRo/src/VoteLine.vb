@@ -31,6 +31,8 @@ Public MustInherit Class CVotingSignalsBase
     Public MustOverride Property HasTracks() As Boolean Implements INSVotingSignals.HasTracks
     Public MustOverride Property HasVote() As Boolean Implements INSVotingSignals.HasVote
     Public MustOverride Property NumChildSignals() As Integer Implements INSVotingSignals.NumChildSignals
+    ''' <summary>How many times the blocks have worked the signals of a timeframe (100's blocks count their passes)</summary>
+    Public MustOverride Property TickCount(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
     Public MustOverride Function NumFilters(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements INSVotingSignals.NumFilters
     Public MustOverride Function NumTracks(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements INSVotingSignals.NumTracks
     Public MustOverride ReadOnly Property UniqueId() As String Implements INSVotingSignals.UniqueId
