@@ -89,35 +89,6 @@ Public Module modCommGlobal
 
     End Function
 
-    Public Function DecryptTripleDES(ByVal anData() As Byte) As String
-        Dim oTripleDES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
-        Dim sInput As New System.Text.StringBuilder
-        Dim ms As MemoryStream
-
-        Dim byteHash() As Byte
-        Dim byteKey() As Byte
-        Dim byteIV() As Byte
-
-        byteHash = ASCIIEncoding.ASCII.GetBytes(FENVELIO_3DESKEY.ToCharArray)
-        byteIV = ASCIIEncoding.ASCII.GetBytes(FENVELIO_IV.ToCharArray)
-
-        ReDim byteKey(anData.Length - 1)
-
-
-        ms = New MemoryStream(anData)
-        oTripleDES.Key = byteHash
-        Dim c As New CryptoStream(ms, oTripleDES.CreateDecryptor(byteHash, byteIV), CryptoStreamMode.Read)
-        c.Read(byteKey, 0, byteKey.Length)
-
-        Dim sRes As String = UnicodeEncoding.Unicode.GetString(byteKey)
-        Dim nInd As Integer = InStr(sRes, Chr(0))
-        If nInd > 0 Then
-            sRes = Left(sRes, nInd - 1)
-        End If
-
-        Return sRes
-    End Function
-
 #End Region
 
 #Region "Data Communication Enums"

@@ -1012,8 +1012,8 @@ Public Class CADOConnection
 	'            Also check that if bHasDefaultValue is False, there is
 	'            no default value in the DB.
 	'**************************************************************************
-	Public Function FieldTypeCheck(ByVal sTable As String, ByVal sColumn As String, ByVal nDBType As OleDbType, ByVal nLength As Integer,
-								   ByVal bRequired As Boolean, ByVal bHasDefaultValue As Boolean, ByVal oDefault As Object) As Boolean
+	Public Function FieldTypeCheck(ByVal sTable As String, ByVal sColumn As String, ByVal nDBType As OleDbType, Optional ByVal nLength As Integer = 0,
+								   Optional ByVal bRequired As Boolean = False, Optional ByVal bHasDefaultValue As Boolean = False, Optional ByVal oDefault As Object = Nothing) As Boolean
 		Dim sMsg As String
 		Dim dtSchema As DataTable
 		Dim bRet As Boolean
@@ -1088,7 +1088,7 @@ Public Class CADOConnection
 		End Try
 	End Function
 
-	Public Function PrimaryKeyCheck(ByVal sTable As String, ByVal asColumns() As String) As Boolean
+	Public Function PrimaryKeyCheck(ByVal sTable As String, ByVal ParamArray asColumns() As String) As Boolean
 		Dim nField As Integer
 		Dim bColumnMatch As Boolean
 		Dim sMsg As String

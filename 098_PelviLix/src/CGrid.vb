@@ -787,6 +787,15 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        ' Other names (100's grids)
+        None = enuMultiSelectNoModify
+        RowSelect = enuMultiSelectNoModify
+        Simple = enuMultiSelectSimple
+        OneSimpleSelection = enuMultiSelectSimple
+        flxMultiSelectSimple = enuMultiSelectSimple
+        miSimple_MS = enuMultiSelectSimple
+        Extended = enuMultiSelectExtended
+        RowSelectandCellRange = enuMultiSelectExtended
     End Enum
 
 End Class

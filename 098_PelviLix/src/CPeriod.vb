@@ -233,6 +233,7 @@ Partial Public Class CPeriod
         enuShortTL
         enuXShort
         enuXShortTL
+        enuNsOptimize = enuShort
     End Enum
 
     ''' <summary>

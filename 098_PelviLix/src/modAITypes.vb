@@ -4,6 +4,18 @@ Public Class modAITypes
         enuGeneticAlgorithm = 1
         enuFuzzyLogic = 2
         enuTradeScope = 3
+        ''' <summary>The consensus matrix (100's "Consensus" block)</summary>
+        enuAIConsensus = 4
+        ' Other names (100's AI blocks and editors)
+        Scoring = enuNeuralNetwork
+        Neural = enuNeuralNetwork
+        Continous = enuNeuralNetwork
+        GASignals = enuGeneticAlgorithm
+        AIType_AIGene = enuGeneticAlgorithm
+        aitGAInput = enuGeneticAlgorithm
+        atMultiGA = enuGeneticAlgorithm
+        Index = enuGeneticAlgorithm
+        TradeScope = enuTradeScope
     End Enum
 
 
@@ -49,6 +61,12 @@ Public Class modAITypes
         enuEqualSamples = 0
         enuEqualSize = 1
         enuCustomBoundaries = 2
+        EqualSampleSize = enuEqualSamples
+        EQUAL_SAMPLE = enuEqualSamples
+        EqualBinSize = enuEqualSize
+        EQUAL_SIZE = enuEqualSize
+        Custom = enuCustomBoundaries
+        CUSTOM_BOUNDARY = enuCustomBoundaries
     End Enum
     ''' <summary>
     ''' Being a Structure, assignment copies every field and the nested tBinSettings. abUserData is
@@ -215,6 +233,26 @@ Public Class modAITypes
         enuBoth = 0
         enuLong = 1
         enuShort = 2
+        ' Other names; a neutral input counts for both sides
+        LongsAndShorts = enuBoth
+        enuAIBoth = enuBoth
+        nAIBoth = enuBoth
+        Neutral = enuBoth
+        asNeutral = enuBoth
+        enuAINoSignal = enuBoth
+        enuAISignalNone = enuBoth
+        [Long] = enuLong
+        Longs = enuLong
+        enuAILong = enuLong
+        enuAILongSignal = enuLong
+        nAILong = enuLong
+        asLongSignals = enuLong
+        [Short] = enuShort
+        Shorts = enuShort
+        enuAIShort = enuShort
+        enuAIShortSignal = enuShort
+        nAIShort = enuShort
+        asShortSignals = enuShort
     End Enum
 
     ''' <summary>
@@ -229,6 +267,29 @@ Public Class modAITypes
         enuSymbol = 5
         enuGroup = 6
         enuFilter = 7
+        ''' <summary>A percentage and a dollar index (the GA's date and dollar-index genes)</summary>
+        AIPercent = 8
+        AIDollarIndex = 9
+        ' Other names (100's AI blocks)
+        [Boolean] = enuBinary
+        enuAIBoolean = enuBinary
+        enuAIBooleanType = enuBinary
+        enuAIBinaryConstant = enuBinary
+        AINominal = enuBinary
+        enuAISignal = enuTrinary
+        SignalState = enuTrinary
+        AIOrdinal = enuTrinary
+        enuAIMeasuredIndicatorValue = enuContinuous
+        enuAINeuralNetwork = enuContinuous
+        SeriesRate = enuContinuous
+        InstantMaxMin = enuContinuous
+        InstantMinMax = enuContinuous
+        AIInterval = enuContinuous
+        AIRatio = enuContinuous
+        mnuSymbolID = enuSymbol
+        enuAISymbolCompare = enuSymbol
+        mnuGroupID = enuGroup
+        enuAIGroupCompare = enuGroup
     End Enum
 
 

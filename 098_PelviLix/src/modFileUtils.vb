@@ -13,6 +13,8 @@ Public Module modFileUtils
         enuAlwaysOverwrite = 2
         enuOverwriteWhenReadOnly = 3
         enuOverwriteIfOlder = 4
+        None = enuDontOverwrite
+        Overwrite = enuAlwaysOverwrite
     End Enum
 
     ''' <summary>Copies all the files in a directory to another directory.</summary>

@@ -14,7 +14,7 @@ Public Module modMathUtils
 		ComparePrices = CompareSingles(fPrice1, fPrice2, PRICE_EPSILON)
 	End Function
 
-	Public Function CompareDoubleToSingle(ByVal dDouble As Double, ByVal fSingle As Single, ByVal dPrecision As Double) As Integer
+	Public Function CompareDoubleToSingle(ByVal dDouble As Double, ByVal fSingle As Single, Optional ByVal dPrecision As Double = 0.00001) As Integer
 		CompareDoubleToSingle = CompareDoubles(dDouble, fSingle, dPrecision)
 	End Function
 

@@ -886,7 +886,7 @@ Public Module modOptionsUtils
   ''' Returns an empty string for anything that is not an OSI symbol. Weekly expiries show month
   ''' and day; monthly expiries show month and two-digit year.
   ''' </summary>
-  Public Function OptionContractDescriptionShort(ByVal sContractSymbol As String, ByVal bIncludeUnderlyingSymbol As Boolean, ByVal bDisplayYear As Boolean) As String
+  Public Function OptionContractDescriptionShort(ByVal sContractSymbol As String, Optional ByVal bIncludeUnderlyingSymbol As Boolean = True, Optional ByVal bDisplayYear As Boolean = True) As String
     Dim sDescriptor As String = String.Empty
     Dim sUnderlyingSymbol As String = String.Empty
     Dim bCall As Boolean

@@ -114,6 +114,29 @@ Public Module modSignals
     enuShort = -1
     eBuy = enuLong
     eSell = enuShort
+    ' Other names of the same signs (100's blocks)
+    [Long] = enuLong
+    [Short] = enuShort
+    SS_LONG = enuLong
+    Long_Sig = enuLong
+    eLong = enuLong
+    enuUp = enuLong
+    enuSigSignPos = enuLong
+    Bullish = enuLong
+    eSigEntry = enuLong
+    Short_Sig = enuShort
+    eShort = enuShort
+    enuDn = enuShort
+    enuSigSignNeg = enuShort
+    Bearish = enuShort
+    SS_NONE = enuNone
+    N_A_Sig = enuNone
+    Neutral = enuNone
+    [Nothing] = enuNone
+    eNone = enuNone
+    eNA = enuNone
+    enuNoSig = enuNone
+    enuNeutral = enuNone
   End Enum
 
   Public Function ConvertSignalsToArray(ByVal anSig() As Integer, ByVal anRec() As Integer, _
