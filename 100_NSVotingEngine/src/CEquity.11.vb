@@ -87,7 +87,7 @@ Partial Public Class CEquity
     ''' dCurDate.
     ''' </summary>
     Public Function AutomaticATS_IsMarketStateEnabledForDate(oParameters As CEquityParameters, oMethod As CITSMethod, dCurDate As Date, sMarketState As String) As Boolean
-        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod)
+        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod, 1)
         Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim dMonthLastDate As Date = oTradePeriod.MakeTradeDate(oDefaultTradePeriod.MakeTradeDate(dCurDate).AddSeconds(-1))
 
@@ -95,7 +95,7 @@ Partial Public Class CEquity
     End Function
 
     Public Function AutomaticATS_IsStrategyEnabledForDate(oParameters As CEquityParameters, oMarketState As CITSMarketState, dCurDate As Date, sStrategy As String) As Boolean
-        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMarketState.Method.AutoAnalysisPeriod)
+        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMarketState.Method.AutoAnalysisPeriod, 1)
         Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim dMonthLastDate As Date = oTradePeriod.MakeTradeDate(oDefaultTradePeriod.MakeTradeDate(dCurDate).AddSeconds(-1))
 
@@ -103,7 +103,7 @@ Partial Public Class CEquity
     End Function
 
     Public Function AutomaticATS_IsStrategySymbolEnabledForDate(oParameters As CEquityParameters, oMethod As CITSMethod, dCurDate As Date, sStrategy As String, sSymbol As String) As Boolean
-        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod)
+        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod, 1)
         Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim dMonthLastDate As Date = oTradePeriod.MakeTradeDate(oDefaultTradePeriod.MakeTradeDate(dCurDate).AddSeconds(-1))
 
@@ -111,7 +111,7 @@ Partial Public Class CEquity
     End Function
 
     Private Sub AutomaticATS_SetStrategiesUsedForMarketState(oParameters As CEquityParameters, oMarketState As CITSMarketState, dCurDate As Date)
-        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMarketState.Method.AutoAnalysisPeriod)
+        Dim oDefaultTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMarketState.Method.AutoAnalysisPeriod, 1)
         Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim dMonthLastDate As Date = oTradePeriod.MakeTradeDate(oDefaultTradePeriod.MakeTradeDate(dCurDate).AddSeconds(-1))
 
@@ -259,7 +259,7 @@ Partial Public Class CEquity
     ''' end is appended to colScalarStats.
     ''' </summary>
     Private Sub AutomaticATS_CalculateIncrementalStats(oParameters As CEquityParameters, dStartDate As Date, dMinStartDate As Date, oMethod As CITSMethod, oMarketState As CITSMarketState, sStrategy As String, sSymbol As String, colScalarStats As SortedList(Of Date, List(Of CScalarStatInfo)), oEquityRunDetails As CEquityRunDetails, aoTrades As CTradeInfo(), colTradesByTradeId As SortedList(Of Integer, CEquityOrder()), colParam As SortedList(Of String, Single), oLogScalarCalc As StreamWriter)
-        Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod)
+        Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod, 1)
         Dim oCurTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim dMonthStartDateNext As Date = oTradePeriod.MakeTradeDate(dStartDate)
         Dim dMonthLastDateNext As Date = oCurTradePeriod.MakeTradeDate(dMonthStartDateNext.AddSeconds(-1))
@@ -405,7 +405,7 @@ Partial Public Class CEquity
         Dim dMonthFirstDate As Date
         Dim dMonthStartDateNext As Date
         Dim dMonthLastDateNext As Date
-        Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod)
+        Dim oTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oMethod.AutoAnalysisPeriod, 1)
         Dim oCurTradePeriod As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(oParameters.nPeriodicity, oParameters.nCompression)
         Dim aoScalars As List(Of CScalarStatInfo)
         Dim oScalarInfoToCopy As CScalarStatInfo

@@ -89,7 +89,7 @@ Partial Public Class CEquity
 
       'We need at least two dates - One day for exit and one day to run signals of current day (may not need that)
       'We take one day for clues because there are strategies that use clues for exits
-      adSimDates(0) = goTradePeriodMgr.get_DefaultTP(nPeriodicity, nCompression).DateBarsAfter(adSimDates(1), -1)
+      adSimDates(0) = goTradePeriodMgr.DefaultTP(nPeriodicity, nCompression).DateBarsAfter(adSimDates(1), -1)
 
 
       For Each oState As CITSMarketState In oMethod.MarketStates
@@ -503,7 +503,7 @@ Partial Public Class CEquity
                   sLogMsg = String.Format("{0} - Run method at rigth edge failed to get a DP for {1}.", Now.ToString(), oGenericPosition.Symbol)
                   sLogInfo.AppendLine(sLogMsg)
                Else
-                  oEntry.LastStockPrice = oDP.get_Close(oDP.NumRec - 1)
+                  oEntry.LastStockPrice = oDP.Close(oDP.NumRec - 1)
 
                   If Not oEntry.oTradeOnSymbolX Is Nothing AndAlso oEntry.oTradeOnSymbolX.nSymbolType = enuSymbolType.enuOption Then
                      oOption = oDP.OptionData.GetHistOptionContract(oEntry.oTradeOnSymbolX.sSymbol)
@@ -512,7 +512,7 @@ Partial Public Class CEquity
                         ' the option symbol.
                         oOption = oDP.OptionData.BuildHistContractFromOptionSymbol(oEntry.oTradeOnSymbolX.sSymbol)
                      End If
-                     oEntry.LastPrice = oOption.get_HistClose(oDP, oDP.NumRec - 1)
+                     oEntry.LastPrice = oOption.HistClose(oDP, oDP.NumRec - 1)
                   Else
                      oEntry.LastPrice = oEntry.LastStockPrice
                   End If
