@@ -564,6 +564,7 @@ Public Enum enuPlotType
     enuPlotPattern = enuPlotTypePatterns
     enuPricePlot = enuPlotTypeSystem
     ePlotSystem = enuPlotTypeSystem
+    enuPCDSysPlotSignal = enuPlotTypeSystem
     PlotTypeOrders = enuPlotTypeTradePlans
     tradePlans = enuPlotTypeTradePlans
 End Enum

@@ -334,6 +334,8 @@ Public Enum enuAITrain
     AINotSupported = enuAITrainNone
     AISupported = enuAITrainFull
     aitLearn = enuAITrainFull
+    ''' <summary>Trained: nothing left to train (100's upload checks)</summary>
+    Trained = enuAITrainNone
     Allowed = enuAITrainFull
     Disabled = enuAITrainNone
     Disallowed = enuAITrainNone
