@@ -137,6 +137,7 @@ Public Module modSignals
     eNA = enuNone
     enuNoSig = enuNone
     enuNeutral = enuNone
+    NoSignal = enuNone
   End Enum
 
   Public Function ConvertSignalsToArray(ByVal anSig() As Integer, ByVal anRec() As Integer, _
