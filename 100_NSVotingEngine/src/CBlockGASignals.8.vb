@@ -489,6 +489,7 @@ Partial Public Class CBlockGASignals
 
     Friend Enum enuCannedAccuracy
         enuCustom
+        enuCANDefault = enuCustom
         enuLow
         enuMedium
         enuHigh

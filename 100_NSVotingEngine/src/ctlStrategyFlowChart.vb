@@ -15,6 +15,8 @@ Partial Public Class ctlStrategyFlowChart
 
   ' Event for when we change the setup or the timeframes.
   Public Event NumBlockChanged As NumBlockChangedEventHandler
+  ''' <summary>The number of blocks on the flowchart changed (the delegate was in no file)</summary>
+  Public Delegate Sub NumBlockChangedEventHandler(ByVal nNumBlocks As Integer)
 
 #Region " Private Constants "
 
