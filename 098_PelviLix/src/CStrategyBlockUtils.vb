@@ -298,8 +298,8 @@ Public Class CStrategyBlockUtils
     ''' selects the last To bar inside a longer From bar. bExactMatch turns a non-aligned fallback
     ''' into -1.
     ''' </summary>
-    Public Shared Function ConvertRecord(ByVal oDPFrom As COTDPBase, _
-                                      ByVal oDPTo As COTDPBase, _
+    Public Shared Function ConvertRecord(ByVal oDPFrom As CNSDPBase, _
+                                      ByVal oDPTo As CNSDPBase, _
                                       ByVal nRecFrom As Integer, _
                                       ByVal bExactMatch As Boolean, _
                                       ByVal bUpperInterval As Boolean) As Integer
