@@ -30,7 +30,7 @@ Partial Public Class CBlockTradePlans
                     oCondition.ConditionType = ITradeCondition.enuConditionType.kStopOrder Then
                     ' Only compiled VBA stops are prepared. Other stop types, and VBA stops that
                     ' did not compile, keep their own settings.
-                    If Not oCondition.Stop Is Nothing AndAlso TypeOf oCondition.Stop Is CVBAStop AndAlso CType(oCondition.Stop, CVBAStop).Compiled Then
+                    If Not oCondition.Stop Is Nothing AndAlso TypeOf oCondition.Stop Is CALMEVIA.CVBAStop AndAlso CType(oCondition.Stop, CALMEVIA.CVBAStop).Compiled Then
                         ' Saved values are copied only when the parameter counts match. Even then,
                         ' a value is copied only at positions where the saved name equals the
                         ' stop's parameter name, ignoring case; any other position keeps the
