@@ -630,7 +630,7 @@ Friend Module modAIUtils
 
     ''' <summary>
     ''' The stops a block's targets are measured with (the N-bar and next pivot point stops in their
-    ''' settings, see ctlOptimizationMetrics), and the trade plan when the block's settings chose one
+    ''' settings, see ctlOptimizationMetrics); a trade plan the block holds measures them instead
     ''' </summary>
     Friend Sub InitStops(ByVal oIni As CIni, ByVal sStrategyPath As String, ByRef oTradePlans As CBlockTradePlans, ByRef oStops As CBlockStops,
                          ByRef oStopNBar As CStopBase, ByRef oStopNPP As CStopBase, ByRef bTradePlan As Boolean, ByVal bInitStops As Boolean)
@@ -642,8 +642,7 @@ Friend Module modAIUtils
             If oStopNPP.Enabled Then oStops.AddStop(oStopNPP)
             If oStopNBar.Enabled Then oStops.AddStop(oStopNBar)
         End If
-        bTradePlan = oIni.LoadData("General", "TradePlan", False)
-        If bTradePlan AndAlso oTradePlans Is Nothing Then oTradePlans = New CBlockTradePlans
+        bTradePlan = oTradePlans IsNot Nothing
     End Sub
 
     ''' <summary>Saves a target stop's settings as ctlOptimizationMetrics reads them</summary>
