@@ -53,7 +53,7 @@ Public Class COrderStrategy
     ''' <summary>
     ''' The advisor (vote) score at the signal entry record.
     ''' </summary>
-    Public nADV As Integer
+    Public nADV As Short
 
     Public nFulcrumRec As Integer
     Public nFulcrumEndRec As Integer
@@ -259,7 +259,7 @@ Public Class COrderStrategy
         fAPR = oBin.ReadSingle
         fHighestHigh = oBin.ReadSingle
         fLowestLow = oBin.ReadSingle
-        nADV = oBin.ReadInt32
+        nADV = oBin.ReadInt16
         ' A fulcrum record of 0 or less means no fulcrum and is kept; an unmapped one becomes -1
         ' without dropping the order.
         nFulcrumRec = oBin.ReadInt32
