@@ -195,7 +195,7 @@ Public Class CBlockClassicARM2R2Voting
         ' A non-null delAddParam means the Strategy Wizard wants parameters; GetParameterList adds
         ' none, so the request is refused.
         If delAddParam IsNot Nothing Then
-            MsgBox(TL("This block does not have any parameters which can be added to a Strategy Wizard experiment.", New Object() {}), MsgBoxStyle.Information + MsgBoxStyle.OkOnly, TL("Strategy Wizard", New Object() {}))
+            MsgBox(TL("This block does not have any parameters which can be added to a Strategy Wizard experiment.", New Object() {}), MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, TL("Strategy Wizard", New Object() {}))
             Return False
         End If
 

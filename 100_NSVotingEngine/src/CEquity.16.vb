@@ -412,7 +412,7 @@ Public Class CEquityComparer
         ' The loop relies on enum values running contiguously from 0 to NUM_ENUM_VALUES - 1.
         ' Matching is case-insensitive against the names in the current language, and an unmatched
         ' string gives enuNone.
-        For n = 0 To enuPortSimCompareField.NUM_ENUM_VALUES - 1
+        For n = enuPortSimCompareField.enuStart To enuPortSimCompareField.enuEnd
             If StrComp(sField, PortSimCompareFieldToString(n), CompareMethod.Text) = 0 Then Return n
         Next
         Return enuPortSimCompareField.enuNone

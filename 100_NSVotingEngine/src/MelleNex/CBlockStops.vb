@@ -243,7 +243,7 @@ Partial Public Class CBlockStops
     ''' exit are rewritten, the exit bar is flagged, and nEntryRec moves to the exit bar for the
     ''' next trade.
     ''' </summary>
-    Private Sub TradeCalculate(ByVal bLong As Boolean, ByVal bUseRepeatingSignals As Boolean, ByVal bAllTrades As Boolean, ByVal nExitExecution As enumExitExecution, ByVal oDP As CNSDPBase, ByVal nEnd As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef tExits As tPSTD, ByRef fLossLevel As Single, ByRef sLossStop As String, ByRef fProfitLevel As Single, ByRef sProfitStop As String, ByRef anSig() As Integer, ByVal anExitSig() As Integer, ByRef nState As enuSignalState, ByRef asStops() As String, ByRef afStopLevels() As Single, ByRef abStopActive() As Boolean)
+    Private Sub TradeCalculate(ByVal bLong As Boolean, ByVal bUseRepeatingSignals As Boolean, ByVal bAllTrades As Boolean, ByVal nExitExecution As enumExitExecution, ByVal oDP As CNSDPBase, ByVal nEnd As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef tExits As tPSTD, Optional ByRef fLossLevel As Single = 0, Optional ByRef sLossStop As String = Nothing, Optional ByRef fProfitLevel As Single = 0, Optional ByRef sProfitStop As String = Nothing, Optional ByRef anSig() As Integer = Nothing, Optional ByVal anExitSig() As Integer = Nothing, Optional ByRef nState As enuSignalState = enuSignalState.None, Optional ByRef asStops() As String = Nothing, Optional ByRef afStopLevels() As Single = Nothing, Optional ByRef abStopActive() As Boolean = Nothing)
         Dim nCount As Integer
         Dim nSigExit As Integer
         nSigExit = tExits.sigExit
