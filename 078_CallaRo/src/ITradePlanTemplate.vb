@@ -61,7 +61,7 @@ Imports System.Runtime.InteropServices
     Function CompareTo(ByVal oTemplate As ITradePlanTemplate) As Integer
     Sub SetTradeInfo(ByVal sAccountName As String, ByVal fInitialQuantity As Single, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sTPExchange As String)
     Function Validate(ByVal oOrderSupport As IOrderSupport, ByRef bOptionOrderTemplate As Boolean, ByRef nError As ITradePlan.enuValidationError, ByRef sError As String) As Boolean
-    Function ValidateForStrategies(ByRef nError As ITradePlan.enuValidationError, ByRef sError As String) As Boolean
+    Function ValidateForStrategies(Optional ByRef nError As ITradePlan.enuValidationError = ITradePlan.enuValidationError.enuNoError, Optional ByRef sError As String = Nothing) As Boolean
     Sub GetEntryExitOrderTypes(ByRef bMOOEntry As Boolean, ByRef bMOCEntry As Boolean, ByRef bMOOExit As Boolean, ByRef bMOCExit As Boolean)
 
     Property TemplateName() As String
