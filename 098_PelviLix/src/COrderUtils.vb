@@ -1002,7 +1002,7 @@ Public Class COrderUtils
     ''' </summary>
     Public Shared Function GetPriceFromOffset(ByVal oDP As CNSDPBase, ByVal nCalcRec As Integer, ByVal nATRPeriods As Integer, _
                                               ByVal dOffset As Double, ByVal nDirection As IOrder.enuOffsetDirection, _
-                                              ByVal nUnit As IOrder.enuOffsetUnit, ByVal dEntry As Double, ByVal bRound As Boolean) As Double
+                                              ByVal nUnit As IOrder.enuOffsetUnit, ByVal dEntry As Double, Optional ByVal bRound As Boolean = True) As Double
 
         Dim fOffset As Single
         Dim dReturn As Double
@@ -1151,7 +1151,7 @@ Public Class COrderUtils
     Public Shared Function GetPriceFromOffset(ByVal oDP As CNSDPBase, ByVal oOption As IOption, ByVal nCalcRec As Integer, ByVal nATRPeriods As Integer, _
                                              ByVal dOffset As Double, ByVal nDirection As IOrder.enuOffsetDirection, _
                                              ByVal nUnit As IOrder.enuOffsetUnit, ByVal dEntry As Double, ByVal bLong As Boolean, _
-                                             ByVal bRound As Boolean) As Double
+                                             Optional ByVal bRound As Boolean = True) As Double
         Dim fOffset As Single
         Dim dReturn As Double
         Dim dFairValue As Double
