@@ -474,6 +474,6 @@ Partial Public Class CStrategyManager
     End Function
     Private Class CCachedStrategyInfo
         Public StrategyFileDate As Date
-        Public StrategyRecord As TypeStrategyRecord
+        Public Property StrategyRecord As TypeStrategyRecord
     End Class
 End Class

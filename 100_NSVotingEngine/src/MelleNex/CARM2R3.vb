@@ -235,7 +235,7 @@ Namespace Global.NSVotingEngine
                 ' and network 0's gain is reported. Gains 0.8 and -0.3 add "1 network: Gain=0.80"
                 ' and one hit.
                 If ((adblGain(0) > 0) And (adblGain(1) < 0)) Then
-                    sTemp = "1 network: Gain=" & Format(adblGain(0), "0.00") & vbCrLf
+                    sTemp = "1 network: Gain=" & Strings.Format(adblGain(0), "0.00") & vbCrLf
                     oKBOutput.skbInfo = oKBOutput.skbInfo & sTemp
                     oKBOutput.nGHits += 1
                 End If
@@ -244,7 +244,7 @@ Namespace Global.NSVotingEngine
             If (Signal = "S") Then
                 ' A short signal needs the opposite split and reports network 1's gain.
                 If ((adblGain(0) < 0) And (adblGain(1) > 0)) Then
-                    sTemp = "2 network: Gain=" & Format(adblGain(1), "0.00") & vbCrLf
+                    sTemp = "2 network: Gain=" & Strings.Format(adblGain(1), "0.00") & vbCrLf
                     oKBOutput.skbInfo = oKBOutput.skbInfo & sTemp
                     oKBOutput.nGHits += 1
                 End If
