@@ -2816,6 +2816,12 @@ Public Class CVotingSignals
         ''' Stats per back-test end date, filled by CalcTrackStatistics and SetTrackStatistics.
         ''' </summary>
         Public colDynamicStats As Dictionary(Of Date, TypeSysStats)
+        ''' <summary>
+        ''' The vote line's long and short scores by record, kept by the constructor that reads the
+        ''' vote line (LongVote and ShortVote read them).
+        ''' </summary>
+        Public anLongVotes() As Short
+        Public anShortVotes() As Short
 
         Public Sub New(ByVal sSystem As String, ByVal bPassed As Boolean, ByVal bForced As Boolean, _
                        ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, _
@@ -2884,6 +2890,8 @@ Public Class CVotingSignals
             Dim n As Integer
 
             nNumSignals = oSignals.VotedSignals(oPeriod.Periodicity, oPeriod.Compression, anSig, anRec, atPatternInfo, anLongScores, anShortScores)
+            anLongVotes = anLongScores
+            anShortVotes = anShortScores
             colDynamicStats = New Dictionary(Of Date, TypeSysStats)
             sSystem = oSignals.UniqueID
             Me.nPeriodicity = oPeriod.Periodicity
@@ -2910,6 +2918,32 @@ Public Class CVotingSignals
         Public Sub New(ByVal oBinReader As BinaryReader, ByVal adOriginalDates() As Date, ByVal adActualDates() As Date)
             FromBinary(oBinReader, adOriginalDates, adActualDates)
         End Sub
+
+        ''' <summary>The vote line of oSignals, with its scores</summary>
+        Public Sub New(ByVal oSignals As CVotingSignalsBase, ByVal oPeriod As CPeriod)
+            Me.New(oSignals, oPeriod, Nothing, Nothing)
+        End Sub
+
+        ''' <summary>Another name of Signal: the sign of the signal at nRec</summary>
+        Public ReadOnly Property Value(ByVal nRec As Integer) As modSignals.enuSigSign
+            Get
+                Return Signal(nRec)
+            End Get
+        End Property
+
+        Public ReadOnly Property LongVote(ByVal nRec As Integer) As Short
+            Get
+                If anLongVotes Is Nothing OrElse nRec < 0 OrElse nRec >= anLongVotes.Length Then Return 0
+                Return anLongVotes(nRec)
+            End Get
+        End Property
+
+        Public ReadOnly Property ShortVote(ByVal nRec As Integer) As Short
+            Get
+                If anShortVotes Is Nothing OrElse nRec < 0 OrElse nRec >= anShortVotes.Length Then Return 0
+                Return anShortVotes(nRec)
+            End Get
+        End Property
 
         ''' <summary>
         ''' Signals, records and dynamic stats go into new arrays and a new dictionary, so later
