@@ -45,6 +45,17 @@ Public Class CGAUserFilter
     ''' This iteration is a kind of restart point for the simulation.
     ''' </summary>
     Public MaxIterationsWithoutImprovement As Integer
+
+    ''' <summary>
+    ''' A user's data filter for the GA blocks: its name, the strategy it applies to (empty or "ALL"
+    ''' for every one, else a strategy name's start) and the GA block's id in it, its side (1 long,
+    ''' -1 short, else both) and its True/False value per record.
+    ''' </summary>
+    Public Name As String = ""
+    Public Strategy As String = ""
+    Public GABlockId As Integer
+    Public Direction As Integer
+    Public Values() As Boolean
 #End Region
 
 End Class
