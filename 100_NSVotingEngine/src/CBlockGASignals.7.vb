@@ -941,7 +941,7 @@ Partial Public Class CBlockGASignals
 
         If oConn.FieldExists(sTable, "NumBarsAgo1") = True Then
             ' If it already exists, then we already converted it.
-            Log("ConvertFrom2004R1to2004R2: field NumBarsAgo1 already exists in " & sTable)
+            modOTError.Log("ConvertFrom2004R1to2004R2: field NumBarsAgo1 already exists in " & sTable)
             ' An existing NumBarsAgo1 ends the conversion here, so NumBarsAgo2 and the old
             ' field are left as they are.
             Return
@@ -957,7 +957,7 @@ Partial Public Class CBlockGASignals
         ' Check to see if the second field exists
         If oConn.FieldExists(sTable, "NumBarsAgo2") = True Then
             ' If it already exists, then we already converted it.
-            Log("ConvertFrom2004R1to2004R2: field NumBarsAgo2 already exists in " & sTable)
+            modOTError.Log("ConvertFrom2004R1to2004R2: field NumBarsAgo2 already exists in " & sTable)
             ' At this point NumBarsAgo1 has been added but the old NumBarsAgo field is kept.
             Return
         End If

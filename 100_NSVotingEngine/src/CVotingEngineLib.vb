@@ -215,7 +215,7 @@ Public Class CVotingEngineLib
     '* Description: checks if an error has occured in any of the classes
     '*
     '*******************************************************************************
-    Public Function ErrorOccurred() As Boolean Implements CallaRo.IOTVBAScriptNotify.ErrorOccurred
+    Public Function ErrorOccurred() As Boolean
         ErrorOccurred = modOTError.ErrorOccurred Or _
                         moIndicatorsLib.ErrorOccurred() Or _
                         moStopsLib.ErrorOccurred() Or _
