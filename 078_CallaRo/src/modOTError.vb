@@ -80,6 +80,11 @@ Public Module modOTError
         mbErrorOccurred = False
     End Sub
 
+    ''' <summary>Flags (or clears) an error that was logged without an exception</summary>
+    Public Sub SetErrorOccurred(ByVal bErrorOccurred As Boolean)
+        mbErrorOccurred = bErrorOccurred
+    End Sub
+
     Public Function TaskErrorOccurred() As Boolean
         Return moTaskException IsNot Nothing
     End Function
