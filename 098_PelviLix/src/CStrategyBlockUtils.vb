@@ -63,7 +63,7 @@ Public Class CStrategyBlockUtils
     Public Shared Function GetOptimizationIntervals(ByVal oDP As CNSDPBase, _
                                                ByVal tSettings As CallaRo.TypeAnalyzeSettings, _
                                                ByRef nBegBT As Integer, ByRef nLenBT As Integer, _
-                                               ByRef nBegFT As Integer, ByRef nLenFT As Integer) As Boolean
+                                               Optional ByRef nBegFT As Integer = 0, Optional ByRef nLenFT As Integer = 0) As Boolean
         Dim nEndBT As Integer
         Dim nEndFT As Integer
         Dim bCalcNeeded As Boolean
