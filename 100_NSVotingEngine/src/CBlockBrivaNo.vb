@@ -51,7 +51,7 @@ Public Class CBlockBrivaNo
         mdSettingsDate = Now()
     End Sub
 
-    <Security.Permissions.SecurityPermission(Security.Permissions.SecurityAction.Demand, SerializationFormatter:=True)>
+    <System.Security.Permissions.SecurityPermission(System.Security.Permissions.SecurityAction.Demand, SerializationFormatter:=True)>
     Protected Sub GetObjectData(oData As SerializationInfo, oContext As StreamingContext) Implements ISerializable.GetObjectData
         Dim oIni As New CIni
 

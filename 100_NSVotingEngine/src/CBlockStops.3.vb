@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Windows.Forms
 Imports CallaRo
 Imports CallaRo.INSIndicators
-Imports CallaRo.INorriVo
+Imports enuEntryCalcOptions = CallaRo.INorriVo.enuEntryCalcOptions
 Imports NorriVo
 Imports PelviLix
 Imports PelviLix.CADOConnection.CTableIndexes

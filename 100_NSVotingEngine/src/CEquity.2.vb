@@ -30,7 +30,7 @@ Partial Public Class CEquity
 #Region "Methods"
 
   Private Sub SortEquityOrders(ByVal aoEquityOrders() As CEquityOrder, _
-                               ByVal atSortOrder() As typePortSimCompareField, ByVal bReUseIntradayMoney As Boolean)
+                               ByVal atSortOrder() As typePortSimCompareField, Optional ByVal bReUseIntradayMoney As Boolean = False)
 
     ' A null order array is left as is; an empty one passes through the sort and FixSort without
     ' change.

@@ -285,29 +285,29 @@ Partial Public Class CEquity
             For nIndex As Integer = 0 To dvView.Count - 1
                 If (oBaseMethod.ParameterOptimized(nIndex) <> CBool(dvView(nIndex).Item("Optimize"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterOptimized(nIndex) = CBool(dvView(nIndex).Item("Optimize"))
+                    oBaseMethod.SetParameterOptimized(nIndex, CBool(dvView(nIndex).Item("Optimize")))
                 End If
                 ' Values are converted to Single before comparing and storing. Differences smaller
                 ' than Single precision do not count as a change.
                 If (oBaseMethod.ParameterMinValue(nIndex) <> CSng(dvView(nIndex).Item("Min"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterMinValue(nIndex) = CSng(dvView(nIndex).Item("Min"))
+                    oBaseMethod.SetParameterMinValue(nIndex, CSng(dvView(nIndex).Item("Min")))
                 End If
                 If (oBaseMethod.ParameterMaxValue(nIndex) <> CSng(dvView(nIndex).Item("Max"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterMaxValue(nIndex) = CSng(dvView(nIndex).Item("Max"))
+                    oBaseMethod.SetParameterMaxValue(nIndex, CSng(dvView(nIndex).Item("Max")))
                 End If
                 If (oBaseMethod.ParameterIncrementValue(nIndex) <> CSng(dvView(nIndex).Item("Increment"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterIncrementValue(nIndex) = CSng(dvView(nIndex).Item("Increment"))
+                    oBaseMethod.SetParameterIncrementValue(nIndex, CSng(dvView(nIndex).Item("Increment")))
                 End If
                 If (oBaseMethod.ParameterFixedValue(nIndex) <> CSng(dvView(nIndex).Item("Default"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterFixedValue(nIndex) = CSng(dvView(nIndex).Item("Default"))
+                    oBaseMethod.SetParameterFixedValue(nIndex, CSng(dvView(nIndex).Item("Default")))
                 End If
                 If (oBaseMethod.ParameterOptimizedValue(nIndex) <> CSng(dvView(nIndex).Item("Optimized Value"))) Then
                     bHasChanged = True
-                    oBaseMethod.ParameterOptimizedValue(nIndex) = CSng(dvView(nIndex).Item("Optimized Value"))
+                    oBaseMethod.SetParameterOptimizedValue(nIndex, CSng(dvView(nIndex).Item("Optimized Value")))
                 End If
             Next
 

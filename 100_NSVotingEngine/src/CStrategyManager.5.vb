@@ -252,7 +252,7 @@ Partial Public Class CStrategyManager
         Dim tStats As TSTATS
         ' With no orders, no advice is built and no dialog is shown, even when bShowForm is set.
         If nNumSigsY <= 0 Then Return 0
-        nNumVotedY = oSignals.VotedSignals(nPeriodicity, nCompression, anSignals, anSignaledRec, , apEntry, apEntry)
+        nNumVotedY = oSignals.VotedSignals(nPeriodicity, nCompression, anSignals, anSignaledRec, Nothing, apEntry, apEntry)
 
         ReDim apoOrderFinal(apoOrders.GetLength(0) - 1)
         apoOrders.CopyTo(apoOrderFinal, 0)

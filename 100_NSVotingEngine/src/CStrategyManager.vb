@@ -212,7 +212,7 @@ Partial Public Class CStrategyManager
         Dim sUniqueID As String = oStrategy.UniqueID
         DirectCast(oStrategy, IDisposable).Dispose()
         mcolStrategies.Remove(sPath)
-        CIDE.DeleteProjectScripts(enuVBACompileProject.enuStrategyVBA, sUniqueID)
+        CIDE.DeleteProjectScripts(enuVBACompileProject.enuStrategyVBA, sUniqueID, Nothing)
         ' The enabled flag is keyed by the bare strategy name, not the full path.
         DisableStrategy(Path.GetFileNameWithoutExtension(sPath))
 

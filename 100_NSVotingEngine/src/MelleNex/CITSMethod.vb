@@ -47,6 +47,7 @@ Public Class CITSMethod
 		enuOVStability = 3
 		enuOVConsistency = 4
 		enuHans = 6
+		enuDradefen = enuHans
 		enuMark1 = 7
 		enuMark2 = 8
 	End Enum
