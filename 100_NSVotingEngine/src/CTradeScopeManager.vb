@@ -7,9 +7,7 @@ Imports System.IO
 ''' <summary>
 ''' Registered COM clients bind to these GUIDs, so they must stay unchanged.
 ''' </summary>
-<System.Runtime.InteropServices.Guid("672089C6-0191-48BB-8EC4-04712F0FE71C"), _
- System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
- ComClass("672089C6-0191-48BB-8EC4-04712F0FE71C", "308CA566-ED15-4D2B-952F-6C594E9820E8"), _
+<ComClass("672089C6-0191-48BB-8EC4-04712F0FE71C", "308CA566-ED15-4D2B-952F-6C594E9820E8"), _
  System.Runtime.InteropServices.ComVisible(True)> Public Class CTradeScopeManager
 
     'Path to the TradeScope Directory

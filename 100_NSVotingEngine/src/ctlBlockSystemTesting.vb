@@ -616,7 +616,7 @@ Friend Class ctlBlockSystemTesting
         ' Parameters are rebuilt from a freshly created system object, so the values are that
         ' system's own defaults.
         sSystem = modSDK.gcolAllSystems.Item(sSystemBaseName)
-        nPlottableSystem = CreateSystemObject(sSystem)
+        nPlottableSystem = CVotingEngineLib.CreateSystemObject(sSystem)
 
         mdvParameters.RowFilter = "Name='" & SQLFixup(sName) & "'"
         ' Removes every parameter row of this system before adding the defaults, so no stale rows

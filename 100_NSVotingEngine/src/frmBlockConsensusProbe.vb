@@ -318,7 +318,7 @@ Friend Class frmBlockConsensusProbe
         ' we need to tell the user what kind of object it is predicting
         If oStopNBar.Enabled Then
             lblTarget.Text = TL("Target: N-bars")
-            lblTargetInfo.Text = TL("Number of bars: " & oStopNBar.ParameterValue(CStopNBars.enuPBDefaults.NBars).ToString)
+            lblTargetInfo.Text = TL("Number of bars: " & oStopNBar.ParameterValue(0).ToString)
         ElseIf oStopNPP.Enabled Then
             lblTarget.Text = TL("Target: Next Pivot Point")
             ' A term not listed leaves the designer text in place.

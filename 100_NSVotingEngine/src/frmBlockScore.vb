@@ -267,8 +267,8 @@ Friend Class frmBlockScore
             oForm.Dispose()
 
             'Set NNReset variables
-            mbNNResetLong = mbNNResetLong Or oForm.Changed(True)
-            mbNNResetShort = mbNNResetShort Or oForm.Changed(False)
+            mbNNResetLong = mbNNResetLong Or oForm.NNReset(True)
+            mbNNResetShort = mbNNResetShort Or oForm.NNReset(False)
 
             'Refresh
             ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.Continous, False, False, True, False, False, Nothing, Nothing)
