@@ -796,6 +796,7 @@ Public Class CGrid
         miSimple_MS = enuMultiSelectSimple
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
+        NonContiguous = enuMultiSelectExtended
     End Enum
 
 End Class
