@@ -1,5 +1,5 @@
 // Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
-// members that the project's code calls (098 PelviLix CGrid.vb), under the names the callers spell,
+// members that the project's code calls (098 PelviLix CGrid.vb, 033's and 100's forms), under the names the callers spell,
 // and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
 // split, and keeps its selected rows in the DataGridView's row selection.
 using System;
@@ -19,10 +19,13 @@ namespace C1.Win.C1TrueDBGrid.BaseGrid
 
 namespace C1.Win.C1TrueDBGrid
 {
-    public enum MultiSelectEnum { None }
-    public enum MarqueeEnum { NoMarquee }
-    public enum RowSizingEnum { None }
-    public enum FlatModeEnum { Standard }
+    public enum MultiSelectEnum { None, Simple, Extended }
+    public enum MarqueeEnum { NoMarquee, HighlightRow, HighlightRowRaiseCell, FloatingEditor }
+    public enum RowSizingEnum { None, NoneRowSizeMode = None }
+    public enum FlatModeEnum { Standard, Off, System }
+    public enum DirectionAfterEnterEnum { MoveNone, MoveRight, MoveDown }
+    public enum CellTipEnum { NoCellTips, Anchored, Floating }
+    public enum AlignHorzEnum { General, Near, Center, Far }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
 
@@ -154,6 +157,8 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         /// <summary>Binds the grid to a data source (a DataView, DataTable ...) and one of its lists.</summary>
+        public void SetDataBinding(object dataSource, string dataMember) => SetDataBinding(dataSource, dataMember, false);
+
         public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
         {
             // The grid's columns are made here, one a field of the source, and kept from then on
@@ -177,6 +182,118 @@ namespace C1.Win.C1TrueDBGrid
 
         /// <summary>The value in the cell of that row and column.</summary>
         public new object this[int row, int col] => Rows[row].Cells[col].Value;
+
+        /// <summary>The value in the cell of that row and the column of that name.</summary>
+        public object this[int row, string col] => Rows[row].Cells[FindColumn(col).Index].Value;
+
+        /// <summary>The data source's row shown in the grid's row (the grid keeps the source's order).</summary>
+        public int RowBookmark(int row) => row;
+
+        /// <summary>Whether a cell is being edited; False ends the edit, keeping what was typed.</summary>
+        public bool EditActive
+        {
+            get => IsCurrentCellInEditMode;
+            set
+            {
+                if (value) BeginEdit(true);
+                else if (IsCurrentCellInEditMode) EndEdit();
+            }
+        }
+
+        /// <summary>Writes the edited cell's value to the data source.</summary>
+        public void UpdateData()
+        {
+            if (IsCurrentCellInEditMode) EndEdit();
+            BindingContext?[DataSource, DataMember]?.EndCurrentEdit();
+        }
+
+        /// <summary>Deletes the current row from the data source.</summary>
+        public void Delete()
+        {
+            if (CurrentCell == null || CurrentCell.RowIndex < 0 || CurrentCell.RowIndex >= DataRowCount) return;
+            DataGridViewRow r = Rows[CurrentCell.RowIndex];
+            if (r.DataBoundItem is System.Data.DataRowView) ((System.Data.DataRowView)r.DataBoundItem).Delete();
+            else Rows.Remove(r);
+        }
+
+        /// <summary>Where the cursor goes after Enter; and whether it wraps to the next row at the last column.</summary>
+        public DirectionAfterEnterEnum DirectionAfterEnter { get; set; } = DirectionAfterEnterEnum.MoveRight;
+        public bool WrapCellPointer { get; set; }
+        public bool AllowVerticalSplit { get; set; }
+
+        /// <summary>Tips over cells: FetchCellTips gives their text.</summary>
+        public CellTipEnum CellTips
+        {
+            get => cellTips;
+            set { cellTips = value; ShowCellToolTips = value != CellTipEnum.NoCellTips; }
+        }
+        private CellTipEnum cellTips = CellTipEnum.NoCellTips;
+
+        /// <summary>A column's value is about to be written (Cancel keeps the old), and has been.</summary>
+        public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+        public event EventHandler<ColEventArgs> AfterColUpdate;
+
+        /// <summary>A column's heading was clicked; a cell of an owner-drawn column is to be drawn; a cell's tip is wanted; the edited text changed.</summary>
+        public event EventHandler<ColEventArgs> HeadClick;
+        public event EventHandler<OwnerDrawCellEventArgs> OwnerDrawCell;
+        public event EventHandler<FetchCellTipsEventArgs> FetchCellTips;
+        public event EventHandler Change;
+
+        internal readonly HashSet<DataGridViewColumn> ownerDrawn = new HashSet<DataGridViewColumn>();
+
+        protected override void OnCellValidating(DataGridViewCellValidatingEventArgs e)
+        {
+            base.OnCellValidating(e);
+            if (e.RowIndex < 0 || e.ColumnIndex < 0 || !IsCurrentCellInEditMode) return;
+            object oldValue = Rows[e.RowIndex].Cells[e.ColumnIndex].Value;
+            if (Equals(Convert.ToString(oldValue), Convert.ToString(e.FormattedValue))) return;
+            BeforeColUpdateEventArgs args = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex, oldValue);
+            BeforeColUpdate?.Invoke(this, args);
+            if (args.Cancel)
+            {
+                e.Cancel = true;
+                CancelEdit();
+                EndEdit();
+            }
+        }
+
+        protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
+        {
+            base.OnCellValueChanged(e);
+            if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
+                AfterColUpdate?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
+
+        protected override void OnCurrentCellDirtyStateChanged(EventArgs e)
+        {
+            base.OnCurrentCellDirtyStateChanged(e);
+            if (IsCurrentCellDirty) Change?.Invoke(this, EventArgs.Empty);
+        }
+
+        protected override void OnColumnHeaderMouseClick(DataGridViewCellMouseEventArgs e)
+        {
+            base.OnColumnHeaderMouseClick(e);
+            if (e.ColumnIndex >= 0) HeadClick?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
+
+        protected override void OnCellPainting(DataGridViewCellPaintingEventArgs e)
+        {
+            base.OnCellPainting(e);
+            if (e.Handled || e.RowIndex < 0 || e.ColumnIndex < 0 || OwnerDrawCell == null || !ownerDrawn.Contains(base.Columns[e.ColumnIndex])) return;
+            OwnerDrawCellEventArgs args = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, e.RowIndex, e.ColumnIndex,
+                new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), Convert.ToString(e.FormattedValue), new Style(e.CellStyle));
+            OwnerDrawCell(this, args);
+            e.Handled = args.Handled;
+        }
+
+        protected override void OnCellToolTipTextNeeded(DataGridViewCellToolTipTextNeededEventArgs e)
+        {
+            base.OnCellToolTipTextNeeded(e);
+            if (cellTips == CellTipEnum.NoCellTips || e.RowIndex < 0 || e.ColumnIndex < 0 || FetchCellTips == null) return;
+            FetchCellTipsEventArgs args = new FetchCellTipsEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.RowIndex, e.ColumnIndex);
+            FetchCellTips(this, args);
+            if (args.CellTip != null) e.ToolTipText = Convert.ToString(args.CellTip);
+        }
 
         // Settings of the designer that this grid keeps but does not act on: it prints nothing,
         // shows no images, group-by area or filter bar, and fetches no row styles.
@@ -317,6 +434,21 @@ namespace C1.Win.C1TrueDBGrid
         internal IEnumerable<DataGridViewColumn> GridColumns => base.Columns.Cast<DataGridViewColumn>();
 
         internal int DataRowCount => Rows.Count - (NewRowIndex >= 0 ? 1 : 0);
+
+        internal readonly Dictionary<DataGridViewColumn, string> filterText = new Dictionary<DataGridViewColumn, string>();
+
+        /// <summary>With the split's filter on, the bound DataView shows the rows whose columns start with their filter text.</summary>
+        internal void ApplyFilter()
+        {
+            System.Data.DataView view = DataSource as System.Data.DataView ?? (DataSource as System.Data.DataTable)?.DefaultView;
+            if (view == null) return;
+            List<string> parts = new List<string>();
+            if (splits[0].FilterActive)
+                foreach (KeyValuePair<DataGridViewColumn, string> f in filterText)
+                    if (!string.IsNullOrEmpty(f.Value))
+                        parts.Add("Convert([" + f.Key.DataPropertyName + "], 'System.String') LIKE '" + f.Value.Replace("'", "''") + "*'");
+            view.RowFilter = string.Join(" AND ", parts);
+        }
     }
 
     public class SplitCollection : IEnumerable
@@ -358,6 +490,14 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumnCollection DisplayColumns { get; }
 
         public ViewRowCollection Rows { get; }
+
+        /// <summary>Rows are filtered by the columns' FilterText (on the bound DataView).</summary>
+        public bool FilterActive
+        {
+            get => filterActive;
+            set { filterActive = value; grid.ApplyFilter(); }
+        }
+        private bool filterActive;
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -377,10 +517,12 @@ namespace C1.Win.C1TrueDBGrid
     /// <summary>How a column is shown: a view of one DataGridView column.</summary>
     public class C1DisplayColumn
     {
+        private readonly C1TrueDBGrid grid;
         private readonly DataGridViewColumn column;
 
         internal C1DisplayColumn(C1TrueDBGrid grid, DataGridViewColumn column)
         {
+            this.grid = grid;
             this.column = column;
             DataColumn = new C1DataColumn(grid, column);
         }
@@ -415,6 +557,15 @@ namespace C1.Win.C1TrueDBGrid
         public Style HeadingStyle => new Style(column.HeaderCell.Style);
 
         public C1DataColumn DataColumn { get; }
+
+        /// <summary>The grid's OwnerDrawCell draws this column's cells.</summary>
+        public bool OwnerDraw
+        {
+            get => grid.ownerDrawn.Contains(column);
+            set { if (value) grid.ownerDrawn.Add(column); else grid.ownerDrawn.Remove(column); }
+        }
+
+        public override string ToString() => Name;
     }
 
     /// <summary>A column's data: a view of one DataGridView column.</summary>
@@ -430,6 +581,23 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public object CellValue(int row) => grid.Rows[row].Cells[column.Index].Value;
+
+        /// <summary>The cell's value in that row as the grid shows it.</summary>
+        public string CellText(int row) => Convert.ToString(grid.Rows[row].Cells[column.Index].FormattedValue);
+
+        /// <summary>The data source's field the column shows.</summary>
+        public string DataField
+        {
+            get => column.DataPropertyName;
+            set => column.DataPropertyName = value;
+        }
+
+        /// <summary>The text the split's filter matches this column's values against.</summary>
+        public string FilterText
+        {
+            get { string s; return grid.filterText.TryGetValue(column, out s) ? s : ""; }
+            set { grid.filterText[column] = value; grid.ApplyFilter(); }
+        }
 
         /// <summary>The column's value in the current row, as text.</summary>
         public string Text => Convert.ToString(CellValue(grid.Row));
@@ -493,6 +661,8 @@ namespace C1.Win.C1TrueDBGrid
         public C1DataColumn this[string name] => new C1DataColumn(grid, grid.FindColumn(name));
 
         public C1DataColumn this[int index] => new C1DataColumn(grid, grid.GridColumns.ElementAt(index));
+
+        public int Count => grid.ColumnCount;
     }
 
     /// <summary>Colours of a column's cells or heading.</summary>
@@ -512,6 +682,22 @@ namespace C1.Win.C1TrueDBGrid
             get => style.ForeColor;
             set => style.ForeColor = value;
         }
+
+        public Font Font
+        {
+            get => style.Font ?? Control.DefaultFont;
+            set => style.Font = value;
+        }
+
+        public AlignHorzEnum HorizontalAlignment
+        {
+            get => style.Alignment == DataGridViewContentAlignment.MiddleCenter ? AlignHorzEnum.Center :
+                   style.Alignment == DataGridViewContentAlignment.MiddleRight ? AlignHorzEnum.Far :
+                   style.Alignment == DataGridViewContentAlignment.MiddleLeft ? AlignHorzEnum.Near : AlignHorzEnum.General;
+            set => style.Alignment = value == AlignHorzEnum.Center ? DataGridViewContentAlignment.MiddleCenter :
+                   value == AlignHorzEnum.Far ? DataGridViewContentAlignment.MiddleRight :
+                   value == AlignHorzEnum.Near ? DataGridViewContentAlignment.MiddleLeft : DataGridViewContentAlignment.NotSet;
+        }
     }
 
     public class ViewRowCollection
@@ -526,14 +712,19 @@ namespace C1.Win.C1TrueDBGrid
             get
             {
                 if (index < 0 || index >= Count) throw new ArgumentOutOfRangeException(nameof(index));
-                return new ViewRow();
+                return new ViewRow(grid.Rows[index]);
             }
         }
     }
 
     public class ViewRow
     {
+        private readonly DataGridViewRow row;
+        internal ViewRow(DataGridViewRow row) { this.row = row; }
+
         public RowTypeEnum RowType => RowTypeEnum.DataRow;
+
+        public bool Visible => row.Visible;
     }
 
     /// <summary>The selected rows' indexes, lowest first, read from and written to the DataGridView's selection.</summary>
@@ -572,9 +763,54 @@ namespace C1.Win.C1TrueDBGrid
     {
         public BeforeColUpdateEventArgs(C1DisplayColumn column) { Column = column; }
 
+        public BeforeColUpdateEventArgs(C1DisplayColumn column, int colIndex, object oldValue) { Column = column; ColIndex = colIndex; OldValue = oldValue; }
+
         public C1DisplayColumn Column { get; }
 
+        public int ColIndex { get; }
+
+        /// <summary>The column's value before the edit.</summary>
+        public object OldValue { get; }
+
         public bool Cancel { get; set; }
+    }
+
+    public class ColEventArgs : EventArgs
+    {
+        public ColEventArgs(C1DisplayColumn column, int colIndex) { Column = column; ColIndex = colIndex; }
+
+        public C1DisplayColumn Column { get; }
+
+        public int ColIndex { get; }
+    }
+
+    /// <summary>A cell to draw: its place, row, column, text and style; Handled when the handler drew it.</summary>
+    public class OwnerDrawCellEventArgs : EventArgs
+    {
+        public OwnerDrawCellEventArgs(Graphics graphics, Rectangle cellRect, int row, int col, C1DisplayColumn column, string text, Style style)
+        {
+            Graphics = graphics; CellRect = cellRect; Row = row; Col = col; Column = column; Text = text; Style = style;
+        }
+
+        public Graphics Graphics { get; }
+        public Rectangle CellRect { get; }
+        public int Row { get; }
+        public int Col { get; }
+        public C1DisplayColumn Column { get; }
+        public string Text { get; set; }
+        public Style Style { get; }
+        public bool Handled { get; set; }
+    }
+
+    /// <summary>The tip wanted for a cell.</summary>
+    public class FetchCellTipsEventArgs : EventArgs
+    {
+        public FetchCellTipsEventArgs(C1DisplayColumn column, int row, int colIndex) { Column = column; Row = row; ColIndex = colIndex; }
+
+        public C1DisplayColumn Column { get; }
+        public int Row { get; }
+        public int ColIndex { get; }
+        public object CellTip { get; set; }
     }
 
     public class CancelEventArgs : EventArgs
