@@ -207,11 +207,13 @@ namespace C1.Win.C1TrueDBGrid
             BindingContext?[DataSource, DataMember]?.EndCurrentEdit();
         }
 
-        /// <summary>Deletes the current row from the data source.</summary>
-        public void Delete()
+        /// <summary>Deletes the current row (or the row given) from the data source.</summary>
+        public void Delete() => Delete(CurrentCell != null ? CurrentCell.RowIndex : -1);
+
+        public void Delete(int row)
         {
-            if (CurrentCell == null || CurrentCell.RowIndex < 0 || CurrentCell.RowIndex >= DataRowCount) return;
-            DataGridViewRow r = Rows[CurrentCell.RowIndex];
+            if (row < 0 || row >= DataRowCount) return;
+            DataGridViewRow r = Rows[row];
             if (r.DataBoundItem is System.Data.DataRowView) ((System.Data.DataRowView)r.DataBoundItem).Delete();
             else Rows.Remove(r);
         }
@@ -599,8 +601,19 @@ namespace C1.Win.C1TrueDBGrid
             set { grid.filterText[column] = value; grid.ApplyFilter(); }
         }
 
-        /// <summary>The column's value in the current row, as text.</summary>
-        public string Text => Convert.ToString(CellValue(grid.Row));
+        /// <summary>The column's value in the current row, as text; set, it is the text being edited (or the cell's value).</summary>
+        public string Text
+        {
+            get => grid.IsCurrentCellInEditMode && grid.CurrentCell.ColumnIndex == column.Index && grid.EditingControl != null
+                ? grid.EditingControl.Text : Convert.ToString(CellValue(grid.Row));
+            set
+            {
+                if (grid.IsCurrentCellInEditMode && grid.CurrentCell.ColumnIndex == column.Index && grid.EditingControl != null)
+                    grid.EditingControl.Text = value;
+                else
+                    grid.Rows[grid.Row].Cells[column.Index].Value = value;
+            }
+        }
 
         /// <summary>How values are shown: a .NET format, or VB's named ones ("Short Time" ...).</summary>
         public string NumberFormat
@@ -787,13 +800,13 @@ namespace C1.Win.C1TrueDBGrid
     /// <summary>A cell to draw: its place, row, column, text and style; Handled when the handler drew it.</summary>
     public class OwnerDrawCellEventArgs : EventArgs
     {
-        public OwnerDrawCellEventArgs(Graphics graphics, Rectangle cellRect, int row, int col, C1DisplayColumn column, string text, Style style)
+        public OwnerDrawCellEventArgs(Graphics graphics, RectangleF cellRect, int row, int col, C1DisplayColumn column, string text, Style style)
         {
             Graphics = graphics; CellRect = cellRect; Row = row; Col = col; Column = column; Text = text; Style = style;
         }
 
         public Graphics Graphics { get; }
-        public Rectangle CellRect { get; }
+        public RectangleF CellRect { get; }
         public int Row { get; }
         public int Col { get; }
         public C1DisplayColumn Column { get; }
