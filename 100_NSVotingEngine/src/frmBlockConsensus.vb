@@ -104,7 +104,7 @@ Friend Class frmBlockConsensus
         moStopNPP = oStopNPP
         Dim sProject As String = IO.Path.GetFileNameWithoutExtension(sPath)
         Dim bEditable As Boolean = Not BlockReadOnly AndAlso delAddParam Is Nothing
-        ctlAIEditor1.Initialize(colInputs, sProject, sVBARootName & "Input", Not bEditable, modAITypes.enuAIType.enuAIConsensus, False, False, True, False, False, Nothing, delAddParam)
+        ctlAIEditor1.Initialize(colInputs, sProject, sVBARootName & "Input", Not bEditable, enuAIType.enuAIConsensus, False, False, True, False, False, Nothing, delAddParam)
         ctlAITarget1.Initialize(sProject, sVBARootName & "Target", oStopNBar, oStopNPP, nTargetType, False, bResearch, fTargetParameter, sVBATargetLong, sVBATargetShort,
                                 0, False, 0, False, 0, delAddParam)
         ctlLongMatrix.Initialize(oLongMatrix, bEditable, bResearch, delAddParam)
