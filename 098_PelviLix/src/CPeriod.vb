@@ -234,6 +234,10 @@ Partial Public Class CPeriod
         enuXShort
         enuXShortTL
         enuNsOptimize = enuShort
+        ' Another name of a member, as 065's matrix writes it (the timeframe in its training description)
+        enuLong = enuRegular
+        ' The long (full) description under the name 026 gives it
+        CPD_LONG = enuRegular
     End Enum
 
     ''' <summary>

@@ -253,6 +253,14 @@ Public Class modAITypes
         enuAIShortSignal = enuShort
         nAIShort = enuShort
         asShortSignals = enuShort
+        ' Other names 026 gives the same sides
+        eLongShort = enuBoth
+        eLong = enuLong
+        eShort = enuShort
+        TypeSignalLongOnly = enuLong
+        TypeSignalShortOnly = enuShort
+        AI_LONG_SIGNAL = enuLong
+        AI_SHORT_SIGNAL = enuShort
     End Enum
 
     ''' <summary>
@@ -268,8 +276,8 @@ Public Class modAITypes
         enuGroup = 6
         enuFilter = 7
         ''' <summary>A percentage and a dollar index (the GA's date and dollar-index genes)</summary>
-        AIPercent = 8
-        AIDollarIndex = 9
+        AIPercent = 12
+        AIDollarIndex = 13
         ' Other names (100's AI blocks)
         [Boolean] = enuBinary
         enuAIBoolean = enuBinary
@@ -290,6 +298,15 @@ Public Class modAITypes
         enuAISymbolCompare = enuSymbol
         mnuGroupID = enuGroup
         enuAIGroupCompare = enuGroup
+        ' Other names 026 gives the types above: a measurement is a continuous value, a trade
+        ' filter the filter type
+        eMeasurement = enuContinuous
+        eTradeFilter = enuFilter
+        ' Input types of their own that 026 names (its server uploads and input tracking)
+        eSignalNoCurrent = 8
+        ePTR = 9
+        enuCandlestickPattern = 10
+        enuTALibPattern = 11
     End Enum
 
 
