@@ -7,6 +7,10 @@ Public Class CGADataSet
         enuAll = 0
         enuSymbol = 1
         enuTimeSlices = 2
+        ' The names 100's GA Signals block gives no validation (all samples in one set) and a fixed
+        ' number of validation bars (the time slices)
+        NONE = enuAll
+        FIXED = enuTimeSlices
     End Enum
     Public mfDataSampleRatio As Single = 1
     Public mnDatasetMethod As EnumDataSetMethod = EnumDataSetMethod.enuAll

@@ -261,6 +261,25 @@ Partial Public Class CGeneticAlgorithm
         enuMaxActiveGenes
         enuMinBIT
         enuMaxBIT
+        ' Other names 100's GA Signals block gives the metrics above (the bars in trade are the
+        ' minimum's; its hit rate, the one it keeps from a custom hit rate, is enuAbsHit)
+        PPT = enuPPT
+        HitRate = enuHR
+        enuAbsHit = enuHR
+        APR = enuAPR
+        Hits = enuHits
+        Deviation = enuStDev
+        SNR = enuSNR
+        Excursion = enuExcursion
+        WildersRisk = enuWildersRisk
+        BarsInTrade = enuMinBIT
+        ' Metrics of their own that the block names, which no constraint of the GA measures
+        Accuracy = 13
+        ProfitFactor = 14
+        SumPL = 15
+        NoSignals = 16
+        ' No metric (rules loaded with no adjustment)
+        glNone = -1
     End Enum
 
 
@@ -273,12 +292,30 @@ Partial Public Class CGeneticAlgorithm
         enuWildersRisk
         enuOmniLanguageFormula
         enuEquityCurve
+        ' Other names 100's GA Signals block gives them (the formula is its VBA target)
+        ProfitPerTrade = enuProfit
+        APR = enuAPR
+        HitRate = enuHitRate
+        Neural_SignalToNoise = enuSignalToNoise
+        Excursion = enuExcursion
+        WilderRisk = enuWildersRisk
+        Formula = enuOmniLanguageFormula
+        VBATarget = enuOmniLanguageFormula
+        EquityCurve = enuEquityCurve
     End Enum
 
     Public Enum enuRunFor
         enuBoth
         enuLongs
         enuShorts
+        ' Other names 100's GA Signals block gives them
+        Both = enuBoth
+        Longs = enuLongs
+        [Long] = enuLongs
+        RunLong = enuLongs
+        Shorts = enuShorts
+        [Short] = enuShorts
+        RunShort = enuShorts
     End Enum
 
     ''' <summary>
@@ -292,6 +329,13 @@ Partial Public Class CGeneticAlgorithm
         enuGroup
         ' The continuous (floating-point) type under the name LoadGrid gives it
         GT_FLOAT = enuContinuous
+        ' The names 100's GA Signals block gives the nominal, ordinal and quantitative types, and
+        ' two types of its own (its date and dollar-index genes)
+        Categorical = enuBinary
+        Ordinal = enuTrinary
+        Quantitative = enuContinuous
+        [Date] = 6
+        DollarIndex = 7
     End Enum
 
     Public Enum enuDynamicStepType
@@ -301,6 +345,14 @@ Partial Public Class CGeneticAlgorithm
         enuQuarterly
         enuBiyearly
         enuYearly
+        ' Other names 100's GA Signals block gives the steps, and its step at landmarks
+        enuEDST_Daily = enuDaily
+        enuEDST_Weekly = enuWeekly
+        enuEDST_Monthly = enuMonthly
+        enuEDST_Quarterly = enuQuarterly
+        enuEDST_HalfYear = enuBiyearly
+        enuEDST_Yearly = enuYearly
+        eLandMarks = 6
     End Enum
 
 #End Region '" Public Types "

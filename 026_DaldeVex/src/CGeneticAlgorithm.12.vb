@@ -628,4 +628,205 @@ Partial Public Class CGeneticAlgorithm
 
 #End Region
 
+#Region "Inputs"
+
+    ''' <summary>
+    ''' Brings in new inputs (colNewInputs, each on the sides of its signal) and takes genes out of a
+    ''' side (anDeleteLong, anDeleteShort: their rules columns, as GetGeneMapping numbers them): each
+    ''' side's knowledge base follows the new order of its genes (RemapGenes), and the new inputs
+    ''' join the input-tracking table. With colGenes (auto inputs) the genes table takes the change
+    ''' too, and the caller reloads its genes from it; without (the block's input editor) the caller
+    ''' keeps the genes. The run IDs, iteration and creation date the callers pass (-1, -1, 0 and any
+    ''' date from the editor) are not used by the GA.
+    ''' </summary>
+    Public Sub ReplaceInputs(ByVal colNewInputs As SortedList(Of String, CInputTracking), ByVal colGenes As Collection,
+                             ByVal nRunIDLong As Integer, ByVal nRunIDShort As Integer, ByVal nIteration As Integer,
+                             ByVal anDeleteLong As SortedList(Of Integer, Integer), ByVal anDeleteShort As SortedList(Of Integer, Integer),
+                             ByVal dtCreationDate As Date)
+        Dim colMapping As SortedList(Of Integer, Integer)
+        Dim anDelete As SortedList(Of Integer, Integer)
+        Dim lOldGenes As List(Of Integer)
+
+        For Each bLong As Boolean In New Boolean() {True, False}
+            anDelete = If(bLong, anDeleteLong, anDeleteShort)
+            Using oConn As CADOConnection = OpenKB()
+                colMapping = GetGeneMapping(oConn, bLong)
+            End Using
+            lOldGenes = Enumerable.Range(1, colMapping.Count).Where(Function(n) Not anDelete.ContainsValue(n)).ToList()
+            lOldGenes.AddRange(From oInput In colNewInputs.Values Where oInput.mnSignal <> If(bLong, enuAISignalType.enuShort, enuAISignalType.enuLong) Select 0)
+            If lOldGenes.Count <> colMapping.Count OrElse lOldGenes.Contains(0) Then RemapGenes(bLong, lOldGenes.ToArray())
+
+            If colGenes IsNot Nothing Then
+                Using oConn As CADOConnection = OpenKB()
+                    For Each nNumber As Integer In colMapping.Keys.Where(Function(n) anDelete.ContainsValue(colMapping(n)))
+                        ' A gene of both sides stays on the other one
+                        oConn.ExecuteNonQuery("UPDATE [" & SQLFixup(msName & GENES_TABLE) & "] SET [Signal] = " & If(bLong, "2", "1") & " WHERE [Number] = " & nNumber & " AND [Signal] = 0")
+                        oConn.ExecuteNonQuery("DELETE FROM [" & SQLFixup(msName & GENES_TABLE) & "] WHERE [Number] = " & nNumber & " AND [Signal] = " & If(bLong, "1", "2"))
+                    Next
+                End Using
+            End If
+        Next
+
+        If colNewInputs.Count > 0 Then CInputTracking.SaveServerInputs(msPath, msName, colNewInputs)
+        If colGenes Is Nothing OrElse colNewInputs.Count = 0 Then Exit Sub
+        Using oConn As CADOConnection = OpenKB()
+            Dim oMax As Object = oConn.ExecuteScalar("SELECT MAX([Number]) FROM [" & SQLFixup(msName & GENES_TABLE) & "]")
+            Dim nNumber As Integer = If(IsDBNull(oMax) OrElse oMax Is Nothing, 0, CInt(oMax))
+            For Each oInput As CInputTracking In colNewInputs.Values
+                nNumber += 1
+                Dim asColumns As New List(Of String) From {"Number", "Measurement", "Symbol", "Timeframe", "Dynamic", "Tolerance", "Signal", "Req",
+                                                           "PreserveGeneLong", "PreserveGeneShort", "FrequencyDomain", "FDFormula", "FDParent", "Type", "DisabledLong", "DisabledShort"}
+                Dim aoValues As New List(Of Object) From {nNumber, oInput.msInput, oInput.msInputSymbol, 0, False, 0, CInt(oInput.mnSignal), False,
+                                                          False, False, False, "", 0, CInt(oInput.mnInputType), False, False}
+                For Each sStat As String In New String() {"Iterations", "Used", "Removed", "DeltaFitness", "StDev", "DeltaPPT", "StdevPPT", "DeltaHR", "StdevHR", "DeltaEC", "StdevEC"}
+                    asColumns.AddRange({sStat & "Long", sStat & "Short"})
+                    aoValues.AddRange({0, 0})
+                Next
+                InsertRow(oConn, msName & GENES_TABLE, asColumns, aoValues)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An input's signal changed from nSignalOld to nSignalNew (its rules and grid values were
+    ''' cleared by the caller): it leaves the knowledge base of a side it no longer trades and joins
+    ''' that of a side it now trades, in the place its Number gives it among the side's genes.
+    ''' </summary>
+    Public Sub ChangeGeneSignal(ByVal nInput As Integer, ByVal tInput As TypeInput, ByVal nSignalOld As enuAISignalType,
+                                ByVal nSignalNew As enuAISignalType, ByVal dCutoffDate As Date)
+        Dim colMapping As SortedList(Of Integer, Integer)
+        Dim lOldGenes As List(Of Integer)
+
+        For Each bLong As Boolean In New Boolean() {True, False}
+            Dim nOther As enuAISignalType = If(bLong, enuAISignalType.enuShort, enuAISignalType.enuLong)
+            If (nSignalOld <> nOther) = (nSignalNew <> nOther) Then Continue For
+            Using oConn As CADOConnection = OpenKB()
+                colMapping = GetGeneMapping(oConn, bLong)
+            End Using
+            lOldGenes = Enumerable.Range(1, colMapping.Count).ToList()
+            If nSignalNew = nOther Then
+                If colMapping.ContainsKey(nInput) Then lOldGenes.Remove(colMapping(nInput))
+            Else
+                lOldGenes.Insert(colMapping.Keys.Where(Function(n) n < nInput).Count(), 0)
+            End If
+            RemapGenes(bLong, lOldGenes.ToArray())
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Auto inputs: for each side it runs, the server's inputs join the tracking table, the inputs
+    ''' to try next are taken from it (AutoInputsNumInputReplacement, the ExploratoryPercent share
+    ''' drawn at random, checked to compile through delValidateInput), and the side's genes past
+    ''' AutoInputsMaxInputs make room for them: those that added least to the fitness go first
+    ''' (with DeleteByUsedStatistic those used least); required and preserved genes stay.
+    ''' </summary>
+    Public Sub DoAutoInputs(ByVal colGenes As Collection, ByVal delValidateInput As CInputTracking.DelegateValidateInput)
+        Dim nExploration As Integer = CInt(mnAutoInputsNumInputReplacement * mfAutoInputs_ExploratoryPercent)
+        Dim colNew As SortedList(Of String, CInputTracking)
+        Dim colMapping As SortedList(Of Integer, Integer)
+        Dim anDelete As New SortedList(Of Integer, Integer)
+
+        For Each bLong As Boolean In New Boolean() {True, False}
+            If mnRunFor = If(bLong, enuRunFor.enuShorts, enuRunFor.enuLongs) Then Continue For
+            If CGAServer.NCLubServerEnabled() Then CInputTracking.SaveServerInputs(msPath, msName, CGAServer.DownloadInputs(mnAutoInputs_DownloadTable, bLong))
+            colNew = CInputTracking.GetInputsToTry(msPath, msName, bLong, colGenes, mnFitnessType, mnAutoInputsNumInputReplacement - nExploration, nExploration, delValidateInput)
+            If colNew.Count = 0 Then Continue For
+
+            Using oConn As CADOConnection = OpenKB()
+                colMapping = GetGeneMapping(oConn, bLong)
+            End Using
+            anDelete.Clear()
+            For Each tGene As TypeInput In (From t As TypeInput In colGenes
+                                            Where t.nSignal <> If(bLong, enuAISignalType.enuShort, enuAISignalType.enuLong) AndAlso Not t.bRequired AndAlso
+                                                  Not If(bLong, t.bPreserveLong, t.bPreserveShort) AndAlso colMapping.ContainsKey(t.nNumber)
+                                            Order By If(mbAutoInputs_DeleteByUsedStatistic, CDbl(If(bLong, t.nUsedLong, t.nUsedShort)), If(bLong, t.dDeltaFitnessLong, t.dDeltaFitnessShort))).
+                                            Take(CountInputs(colGenes, bLong) + colNew.Count - mnAutoInputsMaxInputs)
+                anDelete.Add(colMapping(tGene.nNumber), colMapping(tGene.nNumber))
+            Next
+            DeleteRules(bLong, anDelete)
+            ReplaceInputs(colNew, colGenes, -1, -1, 0, If(bLong, anDelete, New SortedList(Of Integer, Integer)), If(bLong, New SortedList(Of Integer, Integer), anDelete), Now)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A side's genes in a new order: anOldGene(n) is the rules column the gene n + 1 had, 0 for a
+    ''' gene new to the side (don't care, -1, in every rule; no grid bounds until it is trained). The
+    ''' rules, grid, statistics and disabled-genes tables follow; the samples, whose columns are the
+    ''' genes, are dropped (the next run collects them again).
+    ''' </summary>
+    Private Sub RemapGenes(ByVal bLong As Boolean, ByVal anOldGene() As Integer)
+        Dim sRules As String = msName & If(bLong, LONG_RULES_TABLE, SHORT_RULES_TABLE)
+        Dim colNew As New Dictionary(Of Integer, Integer)
+        Dim adtRules As New List(Of DataTable)
+        Dim acolRows As New List(Of Dictionary(Of String, DataRow))
+        Dim nGenes As Integer = anOldGene.Length
+        Dim KeyOf = Function(dr As DataRow) CStr(dr("ID")) & If(mbDynamic, "|" & CDate(dr("Date")).ToString("o"), "")
+
+        For n As Integer = 0 To nGenes - 1
+            If anOldGene(n) > 0 Then colNew(anOldGene(n)) = n + 1
+        Next
+        Using oConn As CADOConnection = OpenKB()
+            RenumberRows(oConn, msName & If(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE), "ID", colNew)
+            RenumberRows(oConn, msName & If(bLong, LONG_STATS_TABLE, SHORT_STATS_TABLE), "Gene", colNew)
+            RenumberRows(oConn, msName & If(bLong, LONG_DISABLEDGENES_TABLE, SHORT_DISABLEDGENES_TABLE), "Gene", colNew)
+            Do While oConn.TableExists(sRules & If(adtRules.Count > 0, (adtRules.Count + 1).ToString, ""))
+                adtRules.Add(oConn.GetDataTable("SELECT * FROM [" & SQLFixup(sRules & If(adtRules.Count > 0, (adtRules.Count + 1).ToString, "")) & "]", sRules))
+                acolRows.Add(adtRules.Last.Rows.Cast(Of DataRow).ToDictionary(KeyOf))
+            Loop
+        End Using
+        DeleteSamples()
+        If adtRules.Count = 0 Then Exit Sub
+
+        CreateRulesTable(bLong, nGenes, True)
+        Using oConn As CADOConnection = OpenKB()
+            For Each dr As DataRow In adtRules(0).Rows
+                Dim sKey As String = KeyOf(dr)
+                Dim aoGenes() As Object = anOldGene.Select(Function(nOld) If(nOld = 0, CObj(-1), acolRows((nOld - 1) \ MAX_GENES_PER_TABLE)(sKey)("Gene" & nOld))).ToArray()
+                For nTable As Integer = 1 To Math.Max(1, (nGenes + MAX_GENES_PER_TABLE - 1) \ MAX_GENES_PER_TABLE)
+                    Dim asColumns As New List(Of String)
+                    Dim aoValues As New List(Of Object)
+                    For Each oCol As DataColumn In adtRules(0).Columns
+                        If oCol.ColumnName.StartsWith("Gene") OrElse (nTable > 1 AndAlso oCol.ColumnName <> "ID" AndAlso oCol.ColumnName <> "Date") Then Continue For
+                        asColumns.Add(oCol.ColumnName) : aoValues.Add(dr(oCol))
+                    Next
+                    For nGene As Integer = (nTable - 1) * MAX_GENES_PER_TABLE To Math.Min(nGenes, nTable * MAX_GENES_PER_TABLE) - 1
+                        asColumns.Add("Gene" & (nGene + 1)) : aoValues.Add(aoGenes(nGene))
+                    Next
+                    InsertRow(oConn, sRules & If(nTable > 1, nTable.ToString, ""), asColumns, aoValues)
+                Next
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Gives each row of a table keyed by gene the gene's new number; the rows of genes not in
+    ''' colNew go.
+    ''' </summary>
+    Private Sub RenumberRows(ByVal oConn As CADOConnection, ByVal sTable As String, ByVal sKey As String, ByVal colNew As Dictionary(Of Integer, Integer))
+        If Not oConn.TableExists(sTable) Then Exit Sub
+        Using dt As DataTable = oConn.GetDataTable("SELECT * FROM [" & SQLFixup(sTable) & "]", sTable)
+            oConn.ExecuteNonQuery("DELETE FROM [" & SQLFixup(sTable) & "]")
+            For Each dr As DataRow In dt.Rows
+                If Not colNew.ContainsKey(CInt(dr(sKey))) Then Continue For
+                dr(sKey) = colNew(CInt(dr(sKey)))
+                InsertRow(oConn, sTable, (From c As DataColumn In dt.Columns Select c.ColumnName).ToList(), dr.ItemArray.ToList())
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Inserts one row.
+    ''' </summary>
+    Private Shared Sub InsertRow(ByVal oConn As CADOConnection, ByVal sTable As String, ByVal asColumns As List(Of String), ByVal aoValues As List(Of Object))
+        Using oCmd As New OleDbCommand("INSERT INTO [" & SQLFixup(sTable) & "] ([" & String.Join("], [", asColumns) & "])" &
+                                       " VALUES (" & String.Join(", ", Enumerable.Repeat("?", aoValues.Count)) & ")", oConn.Connection)
+            For Each o As Object In aoValues
+                oCmd.Parameters.AddWithValue("?", o)
+            Next
+            oCmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+#End Region
+
 End Class
