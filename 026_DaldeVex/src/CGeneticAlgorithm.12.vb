@@ -595,6 +595,23 @@ Partial Public Class CGeneticAlgorithm
     End Function
 
     ''' <summary>
+    ''' The bin of a value of a side's gene (its place among the side's genes) by the grid LoadGrid
+    ''' loaded: for a continuous gene the number of its bounds at or below the value, as
+    ''' RescaleDataSet bins the samples; another type's value is its bin.
+    ''' </summary>
+    Public Function Discretize(ByVal bLong As Boolean, ByVal nGene As Integer, ByVal fValue As Single) As Integer
+        Dim anType() As enuGeneType = If(bLong, manTypeLong, manTypeShort)
+        Dim afGrid(,) As Single = If(bLong, mafGridLong, mafGridShort)
+        Dim nBin As Integer
+
+        If anType(nGene) <> enuGeneType.enuContinuous Then Return CInt(fValue)
+        Do While nBin < mnDiscretization - 1 AndAlso fValue >= afGrid(nGene, nBin)
+            nBin += 1
+        Loop
+        Return nBin
+    End Function
+
+    ''' <summary>
     ''' Writes a side's gene types and bounds to its grid table: the rows of dEndDate in a dynamic
     ''' GA, else all. bKeepExisting leaves a grid already saved for the date as it is.
     ''' </summary>
