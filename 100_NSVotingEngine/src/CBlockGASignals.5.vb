@@ -503,7 +503,7 @@ Partial Public Class CBlockGASignals
             ' Expert votes are checked only when there are child signals; with none, every record
             ' is open to matching.
             bCheckSignal = (oSignals.NumChildSignals <= 0)
-            oSignals.VotedSignals(nPeriodicity, oDP.Compression, anSigRec, anListIndex, tarPatternSystemInfo, anScoreLists, anListScores, anTradeScores)
+            oSignals.VotedSignals(nPeriodicity, oDP.Compression, anSigRec, anListIndex, tarPatternSystemInfo, anScoreLists, anListScores)
         End If
 
         anTypeOffset = modMiningUtils.GetSignalTypes(mcolGenes)

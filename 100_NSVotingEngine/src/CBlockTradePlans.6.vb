@@ -196,7 +196,7 @@ Partial Public Class CBlockTradePlans
                Else
                   Dim fGross As Single = EvmeRen.COrders.CalculateProfitPercentUnWeighted(aoOrders(S), oDP.Symbol, oDP.Country, _
                                                                                                     oDP.Exchange, oDP.SymbolType, _
-                                                                                                    oDP.ProfitData.PriceFactor, aoOrders(S).fMargin)
+                                                                                                    oDP.ProfitData.PriceFactor, aoOrders(S).fMargin, False)
                   ' Stored as a percentage: a fraction of 0.035 becomes 3.5.
                   aoOrders(S).fProfitPctGross = fGross * 100
                   ' Differs from the call above only by the trailing True; its result is stored as

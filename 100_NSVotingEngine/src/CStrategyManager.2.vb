@@ -119,7 +119,7 @@ Partial Public Class CStrategyManager
         ' No results database for this pass means nothing to clean.
         If oDBResults Is Nothing Then Exit Sub
         oOrders = New COrders(oDBResults)
-        oOrders.Initialize()
+        oOrders.InitializeDB("", "")
 
         Try
             ' * Comprehensively cleanup the results db             
@@ -212,7 +212,7 @@ Partial Public Class CStrategyManager
         Dim oOrders As COrders
 
         oOrders = New COrders(oDBResults)
-        oOrders.Initialize()
+        oOrders.InitializeDB("", "")
         ' Deletes from the default orders table first, then from each loaded strategy's table
         ' through ChangeOrdersTable.
         oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
@@ -236,7 +236,7 @@ Partial Public Class CStrategyManager
 
         oOrders = New COrders(oDBResults)
         Try
-            oOrders.Initialize(sStrategyName)
+            oOrders.InitializeDB(sStrategyName, "")
             oOrders.DeleteAllOrders()
 
         Finally
