@@ -94,7 +94,7 @@ Partial Friend Class frmBlockGASignals
 		Else
 			' The tab count comes from NumGenes for the side chosen by optViewLong, not from the
 			' number of inputs.
-			tabGenes.Text = String.Format("Genes ({0})", CountInputs(colInputs, optViewLong.Checked))
+			tabGenes.Text = String.Format("Genes ({0})", PelviLix.modMiningUtils.CountInputs(colInputs, optViewLong.Checked))
 		End If
 
 		' New samples are always needed after a change to the inputs, even when the caller asks
@@ -387,7 +387,7 @@ Partial Friend Class frmBlockGASignals
 		chkRerun.Checked = oGA.ReRun
 
 		If colInputs.Count <> 0 Then
-			tabGenes.Text = String.Format("Genes ({0})", CountInputs(colInputs, optViewLong.Checked))
+			tabGenes.Text = String.Format("Genes ({0})", PelviLix.modMiningUtils.CountInputs(colInputs, optViewLong.Checked))
 		End If
 		If colFilters.Count <> 0 Then
 			tabFilters.Text = String.Format("Data Filters ({0})", colFilters.Count)
