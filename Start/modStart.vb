@@ -12,6 +12,9 @@ Imports CallaRo
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
 '''   show Namespace.Class                   opens that form, or that control on a plain form
+'''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
+'''   data Reader [path [Symbol [save bars.csv | delete]]]
+'''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
 ''' </summary>
 Public Module modStart
 
@@ -153,8 +156,14 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "patterns"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
+                Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
+            Case "data"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
+                CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run or show")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns or data")
         End Select
         Return 0
     End Function
@@ -327,6 +336,16 @@ Public Module modStart
                 Return
             Case "TalleVan.frmExchangeHolidayEdit"
                 CBarFileDPMgr.TradePeriodMgr().DoHolidaySettings()
+                Return
+            Case "CyleZa.frmFileImportData"
+                ' The CSV import (086) opens its form, then imports the file it names
+                CBarFileDPMgr.Import(Console.Out)
+                Return
+            Case "CyleZa.frmFileImportDataAdvanced"
+                CBarFileDPMgr.TradePeriodMgr()
+                Using oImport As New CyleZa.CLSCSV
+                    oImport.ShowSettings()
+                End Using
                 Return
         End Select
         Dim oType As Type = Nothing

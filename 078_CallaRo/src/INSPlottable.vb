@@ -23,9 +23,9 @@ Public Interface INSPlottable
 
     Property Enabled() As Boolean
 
-    ReadOnly Property ShortName() As String
-
     ReadOnly Property Name() As String
+
+    ReadOnly Property ShortName() As String
 
     ReadOnly Property Abbreviation() As String
 

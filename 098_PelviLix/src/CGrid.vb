@@ -794,6 +794,7 @@ Public Class CGrid
         OneSimpleSelection = enuMultiSelectSimple
         flxMultiSelectSimple = enuMultiSelectSimple
         miSimple_MS = enuMultiSelectSimple
+        Custom = enuMultiSelectExtended
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended

@@ -138,6 +138,8 @@ Public Module modSignals
     enuNoSig = enuNone
     enuNeutral = enuNone
     NoSignal = enuNone
+    CNoDirection = enuNone
+    CBuySignal = enuLong
   End Enum
 
   Public Function ConvertSignalsToArray(ByVal anSig() As Integer, ByVal anRec() As Integer, _

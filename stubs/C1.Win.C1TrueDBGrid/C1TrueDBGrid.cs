@@ -1,5 +1,5 @@
 // Stand-in for ComponentOne's C1.Win.C1TrueDBGrid grid, written for this project. It holds only the
-// members that the project's code calls (098 PelviLix CGrid.vb, 033's and 100's forms), under the names the callers spell,
+// members that the project's code calls (098 PelviLix CGrid.vb, 033's, 089's and 100's grids ...), under the names the callers spell,
 // and does their work on WinForms' own DataGridView: the grid shows the rows of its DataSource, has one
 // split, and keeps its selected rows in the DataGridView's row selection.
 using System;
@@ -19,10 +19,10 @@ namespace C1.Win.C1TrueDBGrid.BaseGrid
 
 namespace C1.Win.C1TrueDBGrid
 {
-    public enum MultiSelectEnum { None, Simple, Extended }
+    public enum MultiSelectEnum { None, Simple, Extended, Custom }
     public enum MarqueeEnum { NoMarquee, HighlightRow, HighlightRowRaiseCell, FloatingEditor }
     public enum RowSizingEnum { None, NoneRowSizeMode = None }
-    public enum FlatModeEnum { Standard, Off, System }
+    public enum FlatModeEnum { Standard, Off, System, Flat }
     public enum DirectionAfterEnterEnum { MoveNone, MoveRight, MoveDown }
     public enum CellTipEnum { NoCellTips, Anchored, Floating }
     public enum AlignHorzEnum { General, Near, Center, Far }
@@ -165,6 +165,7 @@ namespace C1.Win.C1TrueDBGrid
             // (DataGridView's own would be made again on a new filter or binding context, losing
             // the widths and settings given meanwhile)
             AutoGenerateColumns = false;
+            if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
             base.Columns.Clear();
             object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
@@ -178,6 +179,17 @@ namespace C1.Win.C1TrueDBGrid
             }
             DataSource = dataSource;
             DataMember = dataMember ?? "";
+        }
+
+        /// <summary>The current column.</summary>
+        public int Col
+        {
+            get => CurrentCell != null ? CurrentCell.ColumnIndex : 0;
+            set
+            {
+                if (value < 0 || value >= ColumnCount || Rows.Count == 0) return;
+                CurrentCell = Rows[CurrentCell != null ? CurrentCell.RowIndex : 0].Cells[value];
+            }
         }
 
         /// <summary>The value in the cell of that row and column.</summary>
@@ -500,6 +512,7 @@ namespace C1.Win.C1TrueDBGrid
             set { filterActive = value; grid.ApplyFilter(); }
         }
         private bool filterActive;
+        public bool AllowRowSelect { get; set; } = true;
     }
 
     public class C1DisplayColumnCollection : IEnumerable
