@@ -664,11 +664,11 @@ Public Class CVotingEngineLib
                 End If
 
                 ' Add the library of CIndicatorObject to the oPlottable so we can use the correct wizard for changing Indicators GUI options.
-                If TypeOf oPlot Is CallaRo.CIndicatorBase _
+                If TypeOf oPlot Is CallaRo.CIndicatorBase AndAlso oPlot.Name IsNot Nothing _
                 AndAlso gcolAllIndicatorObjects.ContainsKey(oPlot.Name) Then
                     oPlot.Library = gcolAllIndicatorObjects(oPlot.Name).Library
 
-                ElseIf TypeOf oPlot Is CallaRo.CSystemBase _
+                ElseIf TypeOf oPlot Is CallaRo.CSystemBase AndAlso oPlot.ShortName IsNot Nothing _
                 AndAlso gcolAllSystemObjects.ContainsKey(oPlot.ShortName) Then
                     oPlot.Library = gcolAllSystemObjects(oPlot.ShortName).Library
 

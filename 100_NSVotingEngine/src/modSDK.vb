@@ -506,7 +506,9 @@ Public Module modSDK
 					End If
 				End If
 				
-				If gcolAllSystems.Contains(oSystem.ShortName) Then
+				If oSystem.ShortName Is Nothing Then
+					Log(TL("System '%1', defined in %2, declares no name and is not valid!", sNames(x), sPath))
+				ElseIf gcolAllSystems.Contains(oSystem.ShortName) Then
 					Log(TL("System name is not unique! System '%1' is defined in: %2 and in %3", oSystem.ShortName, CStr(gcolAllSystems.Item(oSystem.ShortName)), sNames(x)))
 				Else
 					gcolAllSystems.Add(oSystem.ShortName, sNames(x))
