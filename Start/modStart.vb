@@ -22,7 +22,7 @@ Public Module modStart
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
-    Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+    Private ReadOnly moBaseTypes() As Type = {GetType(CPatternBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
         Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
@@ -68,12 +68,44 @@ Public Module modStart
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
     End Sub
 
-    ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
+    ''' <summary>
+    ''' The strategy engine (100's CVotingEngineLib), which loads the plug-ins as the platform had it
+    ''' do at its start: late bound, from the Dlls folder where the plug-ins that use it find it
+    ''' </summary>
+    Private moEngine As Object
+    ''' <summary>The file of the classes that the engine loaded and creates</summary>
+    Private Const ENGINE As String = ""
+    ''' <summary>The engine's strategy blocks</summary>
+    Private ReadOnly moBlocks As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>
+    ''' Loads the plug-ins through the strategy engine: its indicators, systems, stops and strategy
+    ''' blocks (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll, NSVotingEngine.dll, \Plugins\*.nsl*,
+    ''' the SDK folder's), while it hands the libraries and the language (085) what they create
+    ''' plottables with. The user's scripts are compiled first; the kinds the engine leaves to others
+    ''' (the pattern engine's patterns, the simulation methods and measurements) are found in the
+    ''' pattern libraries and the plug-ins
+    ''' </summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
+        Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
+        Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
+        FindScripts(sAppPath)
+        moEngine = Activator.CreateInstanceFrom(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll"), "NSVotingEngine.CVotingEngineLib").Unwrap()
+        moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
+        ' The engine's licence check, which the host creates before the engine starts (no licence
+        ' service answers it here: it refuses every feature)
+        Activator.CreateInstanceFrom(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll"), "NSVotingEngine.CSecurity")
+        moEngine.Initialize()
+        moEngine.InitVotingEngine(PelviLix.modAppUtils.AppPath)
+        Dim sFailed As String = moEngine.WaitInitVotingEngine()
+        If sFailed IsNot Nothing Then modOTError.Log("Start: the plug-in {0} could not be loaded", sFailed)
+        moEngine.GetSDKProgIDs(asIndicators, asIndicatorNames, asStops, asStopNames, asSystems, asSystemNames, asBlocks, asBlockNames)
+        moBlocks.UnionWith(asBlocks)
+        For Each sProgID As String In asIndicators.Concat(asStops).Concat(asSystems).Concat(asBlocks)
+            If Not moClasses.ContainsKey(sProgID) Then moClasses(sProgID) = ENGINE
+        Next
         Dim colFiles As New List(Of String)
-        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
-        ' and the pattern libraries, where 089's pattern engine loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
+        For Each sDll As String In {"SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -92,8 +124,6 @@ Public Module modStart
                 End Try
             Next
         Next
-        FindScripts(sAppPath)
-        InitSDK()
     End Sub
 
     ''' <summary>
@@ -114,37 +144,6 @@ Public Module modStart
             modOTError.LogException(ex)
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Hands the libraries and the language (085) what the strategy engine (100's InitVotingEngine)
-    ''' handed them once it had found the plottables: the delegate that creates a plottable by its
-    ''' ProgID, the indicators by name and by short name, and the systems by short name
-    ''' </summary>
-    Private Sub InitSDK()
-        Dim colIndicators As New SortedList(New CaseInsensitiveComparer), colIndicatorsByShortName As New SortedList(New CaseInsensitiveComparer), colSystems As New SortedList(New CaseInsensitiveComparer)
-        For Each sProgID As String In moClasses.Keys
-            Dim oPlottable As CPlottableBase = CreatePlottable(sProgID)
-            ' A plottable that declares no name (094's 13 systems) cannot be looked up by it
-            If oPlottable Is Nothing OrElse oPlottable.Name Is Nothing OrElse oPlottable.ShortName Is Nothing Then Continue For
-            If TypeOf oPlottable Is CIndicatorBase AndAlso Not colIndicators.Contains(oPlottable.Name) Then
-                colIndicators.Add(oPlottable.Name, sProgID)
-                If Not colIndicatorsByShortName.Contains(oPlottable.ShortName) Then colIndicatorsByShortName.Add(oPlottable.ShortName, sProgID)
-            ElseIf TypeOf oPlottable Is CSystemBase AndAlso Not colSystems.Contains(oPlottable.ShortName) Then
-                colSystems.Add(oPlottable.ShortName, sProgID)
-            End If
-        Next
-        Call New CBaseLib().InitSDK(AddressOf CreatePlottable, Nothing)
-        Call New VelsaNor.CLanguageLib().InitSDK(colIndicators, colIndicatorsByShortName, colSystems)
-    End Sub
-
-    ''' <summary>A plottable by its ProgID, or Nothing where the start found no such class (100's CreatePlottableObject)</summary>
-    Public Function CreatePlottable(ByVal sProgID As String) As CPlottableBase
-        Try
-            Return TryCast(CreateObject(sProgID), CPlottableBase)
-        Catch ex As ArgumentException
-            Return Nothing
-        End Try
-    End Function
 
     Public Function RunCommand(ByVal asArgs() As String, ByVal oOut As TextWriter) As Integer
         Select Case asArgs(0).ToLowerInvariant()
@@ -175,27 +174,48 @@ Public Module modStart
         ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
         If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBAINDICATORID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAIndicator(sFile, False, False)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASYSTEMID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBASystem(sFile)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASTOPID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAStop(sFile)
+        ' The engine's classes and the user's scripts are created by the engine
+        If sFile = ENGINE Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))
+        If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then Return moEngine.CreateVBAPlottableObject(sFile, sProgID, False)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 
+    ''' <summary>
+    ''' What the engine loaded: the plottables' libraries, then its indicators, systems, stops,
+    ''' strategy blocks and the user's scripts; then the pattern libraries' and plug-ins' other
+    ''' classes by file
+    ''' </summary>
     Private Sub List(ByVal oOut As TextWriter)
-        For Each sFile As String In moClasses.Values.Distinct()
-            oOut.WriteLine(Path.GetFileName(sFile))
-            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oObject As Object = CreateObject(sProgID)
-                If TypeOf oObject Is CLibraryBase Then
-                    oOut.WriteLine("  Library {0} ""{1}"" ({2})", oObject.LibraryID, oObject.Name, sProgID)
-                End If
-            Next
-            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
-                Dim oObject As Object = CreateObject(sProgID)
-                If TypeOf oObject Is CStrategyBlockBase Then oOut.WriteLine("  Block {0} ""{1}""", sProgID, oObject.Name())
-                Dim oPlottable As CPlottableBase = TryCast(oObject, CPlottableBase)
+        Dim colGroups As New SortedDictionary(Of String, List(Of Object()))(StringComparer.OrdinalIgnoreCase)
+        Dim colLibraries As New SortedSet(Of String)
+        For Each sProgID As String In moClasses.Keys
+            Dim oObject As Object = CreateObject(sProgID)
+            Dim oPlottable As CPlottableBase = TryCast(oObject, CPlottableBase)
+            Dim sGroup As String
+            If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then
+                sGroup = "5 Scripts"
+            ElseIf moClasses(sProgID) <> ENGINE Then
+                sGroup = "6 " & Path.GetFileName(moClasses(sProgID))
+            ElseIf TypeOf oObject Is CStrategyBlockBase Then
+                sGroup = "4 Strategy blocks"
+            Else
+                sGroup = If(TypeOf oObject Is CIndicatorBase, "1 Indicators", If(TypeOf oObject Is CSystemBase, "2 Systems", "3 Stops"))
+                If oPlottable.Library IsNot Nothing Then colLibraries.Add(String.Format("  Library {0} ""{1}""", oPlottable.Library.LibraryID, oPlottable.Library.Name))
+            End If
+            If Not colGroups.ContainsKey(sGroup) Then colGroups.Add(sGroup, New List(Of Object()))
+            colGroups(sGroup).Add(New Object() {sProgID, oObject})
+        Next
+        oOut.WriteLine("Libraries")
+        For Each sLibrary As String In colLibraries
+            oOut.WriteLine(sLibrary)
+        Next
+        For Each sGroup As String In colGroups.Keys
+            oOut.WriteLine(sGroup.Substring(2))
+            For Each aoItem As Object() In colGroups(sGroup)
+                If TypeOf aoItem(1) Is CStrategyBlockBase Then oOut.WriteLine("  Block {0} ""{1}""", aoItem(0), aoItem(1).Name())
+                Dim oPlottable As CPlottableBase = TryCast(aoItem(1), CPlottableBase)
                 If oPlottable Is Nothing Then Continue For
-                oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), sProgID, oPlottable.ShortName, oPlottable.Name)
+                oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), aoItem(0), oPlottable.ShortName, oPlottable.Name)
                 For n As Integer = 0 To oPlottable.NumParameters - 1
                     oOut.WriteLine("    {0} = {1}", oPlottable.ParameterName(n), oPlottable.ParameterValue(n))
                 Next
