@@ -75,7 +75,7 @@ Public MustInherit Class CStopBase
   ''' </summary>
   Public Sub InitializeStop(ByVal bUseClosePrice As Boolean, ByVal bStopLossType As Boolean, ByVal nUnit As enuPriceUnit, _
     ByVal bUseCalcOption As Boolean, ByVal bPriceBased As Boolean, ByVal bUseActiveOption As Boolean, _
-    ByVal nEntryCalcOption As INorriVo.enuEntryCalcOptions, ByVal bHasThreshold As Boolean)
+    Optional ByVal nEntryCalcOption As INorriVo.enuEntryCalcOptions = INorriVo.enuEntryCalcOptions.enuHighLow, Optional ByVal bHasThreshold As Boolean = False)
 
     mbUseClosePrice = bUseClosePrice
     mbStopLossType = bStopLossType
