@@ -90,6 +90,7 @@ Public Module modStart
         Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
         Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
         FindScripts(sAppPath)
+        If Not File.Exists(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll")) Then Exit Sub
         moEngine = Activator.CreateInstanceFrom(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll"), "NSVotingEngine.CVotingEngineLib").Unwrap()
         moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
         ' The engine's licence check, which the host creates before the engine starts (no licence
@@ -170,9 +171,7 @@ Public Module modStart
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
         Dim sFile As String = Nothing
-        ' The language (085) names the indicator engine's classes in the platform's namespace for it,
-        ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
-        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
+        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then Return moEngine.CreatePlottableObject(sProgID)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
         ' The engine's classes and the user's scripts are created by the engine
         If sFile = ENGINE Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))

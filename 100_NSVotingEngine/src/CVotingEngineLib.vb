@@ -695,6 +695,9 @@ Public Class CVotingEngineLib
         Dim oPlot As CallaRo.CPlottableBase = Nothing
         Dim sPath As String
 
+        ' The language (085) names the indicator engine's classes in the platform's namespace for
+        ' it, 078's INDI_NAMESPACE (NSIndi): here 084's GartaRa
+        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If sProgID.IndexOf(".") < 0 Then
             ' Find first match based on short-form name
             sPath = FindPathByClassName(gcolAllIndicatorsPath, sProgID, sProgID)

@@ -57,7 +57,7 @@ Public Class NSMoneyZoneTwoTests
         ' the period's volume: January's rows 99 to 101 two bars long, the others under a bar; the value line 0 over January, 99 after it
         Assert.Equal({"PlotPriceMultiPolyLine 1", "0 2024-01-01 0 colour FF0000", "22 2024-01-31 0 colour FF0000", "PlotPriceMultiPolyLine 2", "22 2024-01-31 99 colour FF0000", "28 2024-02-08 99 colour FF0000", "23 PlotPriceLine 23=99 to 25=99", "23 PlotPriceLine 23=100 to 25=100", "23 PlotPriceLine 23=101 to 25=101",
                       "23 PlotPriceLine 23=102 to 23=102", "23 PlotPriceLine 23=103 to 23=103", "23 PlotPriceLine 23=104 to 23=104", "23 PlotPriceLine 23=105 to 23=105"},
-                     RunOnBars("NSMoneyZoneTwo.CVolumeAtPrice", masBounce, "1", "2"))
+                     Drawn("NSMoneyZoneTwo.CVolumeAtPrice", masBounce, 1, 2))
     End Sub
 
     ' Weekdays from Monday 2024-01-01: three weeks at 100 (High 101, Low 99), then 99, 98, 97, 96, 95
@@ -67,8 +67,58 @@ Public Class NSMoneyZoneTwoTests
     <Fact>
     Public Sub ValueLineIsEachWeeksPointOfControlFromItsBoundary()
         ' Weekly periods of 5 days: 100 from the first Monday (bar 5); the week that falls to 99 moves it to 99 on bar 15
-        Dim afValue()() As Single = FilterOnBars("NSMoneyZoneTwo.CValueLine", masWeeks, 1, 2, 5, 1, 1)
+        Dim afValue()() As Single = Filtered("NSMoneyZoneTwo.CValueLine", masWeeks, 1, 2, 5, 1, 1)
         Assert.Equal({0, 100, 100, 99}, {afValue(0)(4), afValue(0)(5), afValue(0)(14), afValue(0)(15)})
     End Sub
+
+    ' The strategy engine (100) leaves Money Zone 2's indicators out while the licence service
+    ' refuses Money Zone 2 (as it does here), so the start does not find them; they are created
+    ' from the plug-in itself, given the bars as the start gives them
+    Private Shared Function Indicator(ByVal sProgID As String, ByVal afParams() As Single) As CallaRo.CIndicatorBase
+        StartTests.FindPlugins()
+        Assert.Throws(Of ArgumentException)(Function() Start.modStart.CreateObject(sProgID))
+        Dim oIndicator As CallaRo.CIndicatorBase = CType(Activator.CreateInstanceFrom(IO.Path.Combine(StartTests.AppFolder(), "Plugins", "NSMoneyZoneTwo.nsl.dll"), sProgID).Unwrap(), CallaRo.CIndicatorBase)
+        For n As Integer = 0 To afParams.Length - 1
+            oIndicator.ParameterValue(n) = afParams(n)
+        Next
+        Return oIndicator
+    End Function
+
+    Private Shared Function Bars(ByVal asBars As IEnumerable(Of String)) As CallaRo.CDP
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "P" & Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllLines(sFile, asBars.Select(Function(s) s & ",1000"))
+        Dim oMgr As New Start.CBarFileDPMgr(IO.Path.GetTempPath())
+        CallaRo.modMain.goIOTDPMgr = oMgr
+        Return oMgr.LoadBarFile(sFile)
+    End Function
+
+    ' What the indicator draws, in the lines the start's run prints
+    Private Shared Function Drawn(ByVal sProgID As String, ByVal asBars As IEnumerable(Of String), ByVal ParamArray afParams() As Single) As String()
+        Dim oIndicator As CallaRo.CIndicatorBase = Indicator(sProgID, afParams)
+        Dim oDP As CallaRo.CDP = Bars(asBars)
+        Dim oPlot As New ChartPlot.CChartPlot
+        Dim asLines As New List(Of String)
+        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oIndicator.Name, oIndicator.PlotType, CallaRo.enuPCDChartZone.enuChartZonePricePlot)
+        oIndicator.Plot(oDP, New GartaRa.CIndicatorLib, oPlot, Nothing)
+        For Each oLine As ChartPlot.CChartPlot.CLine In oPlot.Lines
+            asLines.Add(oLine.Name)
+            For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
+                Dim nColor As Integer
+                asLines.Add(String.Format("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), "")))
+            Next
+        Next
+        For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
+            asLines.Add(String.Format("{0} {1} {2}", oMark.Record, oMark.Name, oMark.Text))
+        Next
+        Return asLines.ToArray()
+    End Function
+
+    ' The indicator's long and short values per bar (GetEntryFilterData)
+    Private Shared Function Filtered(ByVal sProgID As String, ByVal asBars As IEnumerable(Of String), ByVal ParamArray afParams() As Single) As Single()()
+        Dim oIndicator As CallaRo.CIndicatorBase = Indicator(sProgID, afParams)
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing
+        Assert.True(oIndicator.GetEntryFilterData(Bars(asBars), New GartaRa.CIndicatorLib, afLong, afShort, False))
+        Return {afLong, afShort}
+    End Function
 
 End Class
