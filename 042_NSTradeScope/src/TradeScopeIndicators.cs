@@ -12,6 +12,39 @@ namespace NSTradeScope
 	/// </summary>
 	public class CTradeScopeProbability : CIndicatorBase // TradeScope Probability indicator
 	{
+		// Written for this project (the class had no constructor, so it declared no name, lines or
+		// parameters), in the form of CTradeScopeBias' below, from what Plot and GetEntryFilterData
+		// read: parameter 0 the symbol flag, 1 the segments from the middle, 2 the TradeScope's name.
+		public CTradeScopeProbability()
+		{
+			string sDescription = "TradeScope Probability Indicator";
+			string[] sPlotOutput = new string[]{"Long Probability", "Short Probability"};
+			Color[] kColor = new Color[]{Color.Green, Color.Red};
+			enuLineStyle[] eLineType = new enuLineStyle[]{enuLineStyle.Solid, enuLineStyle.Solid};
+			short[] iLineWidth = new short[]{1, 1};
+			string[] sParameterNames = new string[]{"Symbol", "Segments", "TradeScope Name"};
+			enuParamType[] eParamType = new enuParamType[]{enuParamType.Symbol, enuParamType.enuParamTypeInteger, enuParamType.Str};
+			float[] defVal = new float[]{0, 1, 0};
+			float[] minVal = new float[]{-1, 0, 0};
+			float[] maxVal = new float[]{0, 10, 0};
+			float[] maxOpt = new float[]{-1, 10, 0};
+			float[] optStart = new float[]{0, 0, 0};
+			float[] optStep = new float[]{1, 1, 1};
+			bool[] optimize = new bool[]{false, false, false};
+			bool[] hasSlider = new bool[]{false, false, false};
+			int[] arrayLength = new int[]{2};
+			string[] arrayVals = new string[]{"Breakout"};
+			this.SeparateArrays = true;
+
+			InitializeIndicator(enuIndicatorType.Line);
+			InitializeDescription("TradeScope Probability", "TSP", sDescription);
+			InitializeDisplaySettings(2, sPlotOutput, kColor, eLineType, iLineWidth);
+			InitializeParameters(sParameterNames.Length, sParameterNames, eParamType, defVal);
+			InitializeParametersString(arrayLength.Length, arrayLength, arrayVals);
+			InitializeParameterDisplaySettings(minVal, maxVal, hasSlider);
+			InitializeOptimization(maxOpt, optStart, optStep, optimize);
+		}
+
 		public override bool ValidParameters(ref string sErrorDescription)
 		{
 			string sName;
@@ -19,7 +52,7 @@ namespace NSTradeScope
 			
 			// Loading by name is only a readiness check: an untrained model rejects the
 			// parameters.
-			sName = this.ParameterValueString(2);
+			sName = this.get_ParameterValueString(2);
 			oTradeScope = new NSVotingEngine.CTradeScope(sName, "", false);
 			if (!(oTradeScope.Trained(false)))
 			{
@@ -53,8 +86,8 @@ namespace NSTradeScope
 				afNull[iBar] = System.Convert.ToSingle(100);
 			}
 			
-			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afLongIndicator, ArrLineColor[0], (enuLineStyle)(ArrLineType[0]), ArrLineWidth[0], ref afNaN, ref afNull);
-			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afShortIndicator, ArrLineColor[1], (enuLineStyle)(ArrLineType[1]), ArrLineWidth[1], ref afNaN, ref afNull);
+			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afLongIndicator, ArrLineColor[0], (enuLineStyle)(ArrLineStyle[0]), ArrLineWidth[0], ref afNaN, ref afNull);
+			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afShortIndicator, ArrLineColor[1], (enuLineStyle)(ArrLineStyle[1]), ArrLineWidth[1], ref afNaN, ref afNull);
 			oPlot.PlotFullScaleAuto(ref afNaN, ref afNull);
 		}
 		
@@ -68,7 +101,7 @@ namespace NSTradeScope
 			int iIndex;
 			int iBar;
 			
-			sName = this.ParameterValueString(2);
+			sName = this.get_ParameterValueString(2);
 			oTradeScope = new NSVotingEngine.CTradeScope(sName, "", false);
 			if (!(oTradeScope.Trained(false))) return false;
 			oTradeScope.InitializeIndicator();
@@ -172,7 +205,7 @@ namespace NSTradeScope
 			string sName;
 			NSVotingEngine.CTradeScope oTradeScope;
 			
-			sName = ParameterValueString(1);
+			sName = get_ParameterValueString(1);
 			oTradeScope = new NSVotingEngine.CTradeScope(sName, "", false);
 			if (!(oTradeScope.Trained(false)))
 			{
@@ -194,7 +227,7 @@ namespace NSTradeScope
 
 			// The signal array also fills both range arguments, so the scale follows the bias
 			// values themselves.
-			oPlot.PlotFullHistogram(0, oDP.NumRec - 1, 0, ref afSignalLine, ArrLineColor[0], (enuLineStyle)(ArrLineType[0]), ArrLineWidth[0], ref afSignalLine, ref afSignalLine);
+			oPlot.PlotFullHistogram(0, oDP.NumRec - 1, 0, ref afSignalLine, ArrLineColor[0], (enuLineStyle)(ArrLineStyle[0]), ArrLineWidth[0], ref afSignalLine, ref afSignalLine);
 			oPlot.PlotFullScaleAuto(ref afSignalLine, ref afSignalLine);
 		}
 		
@@ -214,7 +247,7 @@ namespace NSTradeScope
 			bool bFound;
 			int iProbability;
 			
-			sName = this.ParameterValueString(1);
+			sName = this.get_ParameterValueString(1);
 			oTradeScope = new NSVotingEngine.CTradeScope(sName, "", false);
 			if (!(oTradeScope.Trained(false))) return false;
 			oTradeScope.InitializeIndicator();
