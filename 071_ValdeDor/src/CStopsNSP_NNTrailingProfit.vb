@@ -35,7 +35,7 @@ Public Class CStopsNSP_NNTrailingProfit
 
 		Me.InitializeDescription("NN NSP Trailing Profit Stop", "NN NSP Trailing Profit Stop", sDescrip, "NNNSPTP")
 
-		Me.InitializeDisplaySettings(2, , anLineColor, anLineStyle, , modStops.gofrmPictures.picTrailingProfit.Image)
+		Me.InitializeDisplaySettings(2, Nothing, anLineColor, anLineStyle, Nothing, modStops.gofrmPictures.picTrailingProfit.Image)
 
 		Me.InitializeParameters(5, asParamNames, anParamTypes, afDefault)
 
