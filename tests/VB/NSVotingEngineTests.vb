@@ -1,0 +1,32 @@
+Imports System.IO
+Imports CallaRo
+Imports Xunit
+
+' 100's strategy engine as the start loads the plug-ins through it (FindPlugins: InitVotingEngine,
+' WaitInitVotingEngine) and creates the plottables and blocks with it.
+Public Class NSVotingEngineTests
+
+    <Fact>
+    Public Sub TheStartCreatesThePluginsAndBlocksThroughTheEngine()
+        StartTests.FindPlugins()
+        ' A strategy block of the engine's own file, and an indicator, which the engine hands out wrapped
+        Dim oBlock As CStrategyBlockBase = CType(Start.modStart.CreateObject("NSVotingEngine.CBlockGASignals"), CStrategyBlockBase)
+        Assert.Equal("GA Signals", oBlock.Name())
+        Assert.IsType(Of VelsaNor.CIndicatorWrapper)(Start.modStart.CreateObject("GartaRa.CSimpleMovAvg"))
+        ' The libraries and the language create plottables with the engine's CreatePlottableObject
+        ' (InitSDK), under the language's names of the indicator engine's classes too
+        Assert.IsType(Of VelsaNor.CIndicatorWrapper)(modMain.gdelCreatePlottable("NSIndi.CSimpleMovAvg"))
+        Dim oOut As New StringWriter
+        Start.modStart.RunCommand({"list"}, oOut)
+        Assert.Contains("  Block NSVotingEngine.CBlockTradeScope ""TradeScope""", oOut.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ASystemThatDeclaresNoNameIsLeftOut()
+        ' 094's CSystemCCID has no constructor: the engine logs it as not valid and loads the others
+        StartTests.FindPlugins()
+        Assert.Throws(Of ArgumentException)(Function() Start.modStart.CreateObject("BraveLor.CSystemCCID"))
+        Assert.IsAssignableFrom(Of CSystemBase)(Start.modStart.CreateObject("BraveLor.CSystemCCIC"))
+    End Sub
+
+End Class
