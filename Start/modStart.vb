@@ -20,9 +20,13 @@ Public Module modStart
 
     ''' <summary>A plottable or library class that the start found: its assembly file</summary>
     Private ReadOnly moClasses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Each file's library classes, as 100's GetLibraryByPath takes them (three files hold an ElbeLor.CSystemsLib)</summary>
+    Private ReadOnly moLibraries As New HashSet(Of Tuple(Of String, String))
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
-    Private ReadOnly moBaseTypes() As Type = {GetType(CPatternBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+    Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+    ''' <summary>The kinds that the engine loads and creates</summary>
+    Private ReadOnly moEngineKinds() As Type = {GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CStrategyBlockBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
         Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
@@ -73,40 +77,40 @@ Public Module modStart
     ''' do at its start: late bound, from the Dlls folder where the plug-ins that use it find it
     ''' </summary>
     Private moEngine As Object
-    ''' <summary>The file of the classes that the engine loaded and creates</summary>
-    Private Const ENGINE As String = ""
-    ''' <summary>The engine's strategy blocks</summary>
+    ''' <summary>The classes the engine loaded and creates (its indicators, systems, stops and blocks), and its blocks</summary>
+    Private ReadOnly moEngineClasses As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly moBlocks As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>
     ''' Loads the plug-ins through the strategy engine: its indicators, systems, stops and strategy
     ''' blocks (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll, NSVotingEngine.dll, \Plugins\*.nsl*,
     ''' the SDK folder's), while it hands the libraries and the language (085) what they create
-    ''' plottables with. The user's scripts are compiled first; the kinds the engine leaves to others
-    ''' (the pattern engine's patterns, the simulation methods and measurements) are found in the
-    ''' pattern libraries and the plug-ins
+    ''' plottables with. The user's scripts are compiled first. The files are read for what the list
+    ''' shows of them (each class's file, the libraries) and for the kinds the engine leaves to others
+    ''' (the pattern libraries' patterns, which 089's pattern engine loads, the simulation methods and
+    ''' measurements); a class the engine left out is not offered
     ''' </summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
-        Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
-        Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
-        FindScripts(sAppPath)
-        If Not File.Exists(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll")) Then Exit Sub
-        moEngine = Activator.CreateInstanceFrom(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll"), "NSVotingEngine.CVotingEngineLib").Unwrap()
-        moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
-        ' The engine's licence check, which the host creates before the engine starts (no licence
-        ' service answers it here: it refuses every feature)
-        Activator.CreateInstanceFrom(Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll"), "NSVotingEngine.CSecurity")
-        moEngine.Initialize()
-        moEngine.InitVotingEngine(PelviLix.modAppUtils.AppPath)
-        Dim sFailed As String = moEngine.WaitInitVotingEngine()
-        If sFailed IsNot Nothing Then modOTError.Log("Start: the plug-in {0} could not be loaded", sFailed)
-        moEngine.GetSDKProgIDs(asIndicators, asIndicatorNames, asStops, asStopNames, asSystems, asSystemNames, asBlocks, asBlockNames)
-        moBlocks.UnionWith(asBlocks)
-        For Each sProgID As String In asIndicators.Concat(asStops).Concat(asSystems).Concat(asBlocks)
-            If Not moClasses.ContainsKey(sProgID) Then moClasses(sProgID) = ENGINE
-        Next
+        Dim sEngine As String = Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll")
         Dim colFiles As New List(Of String)
-        For Each sDll As String In {"SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
+        FindScripts(sAppPath)
+        If File.Exists(sEngine) Then
+            Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
+            Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
+            moEngine = Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CVotingEngineLib").Unwrap()
+            moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
+            ' The engine's licence check, which the host creates before the engine starts (no licence
+            ' service answers it here: it refuses every feature)
+            Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CSecurity")
+            moEngine.Initialize()
+            moEngine.InitVotingEngine(PelviLix.modAppUtils.AppPath)
+            Dim sFailed As String = moEngine.WaitInitVotingEngine()
+            If sFailed IsNot Nothing Then modOTError.Log("Start: the plug-in {0} could not be loaded", sFailed)
+            moEngine.GetSDKProgIDs(asIndicators, asIndicatorNames, asStops, asStopNames, asSystems, asSystemNames, asBlocks, asBlockNames)
+            moEngineClasses.UnionWith(asIndicators.Concat(asStops).Concat(asSystems).Concat(asBlocks))
+            moBlocks.UnionWith(asBlocks)
+        End If
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "NSVotingEngine.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -117,13 +121,19 @@ Public Module modStart
                 Try
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
+                            If Array.IndexOf(moEngineKinds, oBaseType) >= 0 AndAlso Not moEngineClasses.Contains(asNames(n)) Then Continue For
                             moClasses(asNames(n)) = sFile
+                            If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
                     End If
                 Catch ex As Exception
                     modOTError.Log("Start: {0} not loaded: {1}", sFile, ex.Message)
                 End Try
             Next
+        Next
+        ' The engine's classes of other files (the SDK folder's)
+        For Each sProgID As String In moEngineClasses
+            If Not moClasses.ContainsKey(sProgID) Then moClasses(sProgID) = sEngine
         Next
     End Sub
 
@@ -171,50 +181,28 @@ Public Module modStart
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
         Dim sFile As String = Nothing
-        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then Return moEngine.CreatePlottableObject(sProgID)
+        ' The language's (085) NSIndi.* classes are the engine's to name (078's INDI_NAMESPACE)
+        If moEngine IsNot Nothing AndAlso sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then Return moEngine.CreatePlottableObject(sProgID)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
         ' The engine's classes and the user's scripts are created by the engine
-        If sFile = ENGINE Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))
+        If moEngineClasses.Contains(sProgID) Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))
         If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then Return moEngine.CreateVBAPlottableObject(sFile, sProgID, False)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 
-    ''' <summary>
-    ''' What the engine loaded: the plottables' libraries, then its indicators, systems, stops,
-    ''' strategy blocks and the user's scripts; then the pattern libraries' and plug-ins' other
-    ''' classes by file
-    ''' </summary>
     Private Sub List(ByVal oOut As TextWriter)
-        Dim colGroups As New SortedDictionary(Of String, List(Of Object()))(StringComparer.OrdinalIgnoreCase)
-        Dim colLibraries As New SortedSet(Of String)
-        For Each sProgID As String In moClasses.Keys
-            Dim oObject As Object = CreateObject(sProgID)
-            Dim oPlottable As CPlottableBase = TryCast(oObject, CPlottableBase)
-            Dim sGroup As String
-            If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then
-                sGroup = "5 Scripts"
-            ElseIf moClasses(sProgID) <> ENGINE Then
-                sGroup = "6 " & Path.GetFileName(moClasses(sProgID))
-            ElseIf TypeOf oObject Is CStrategyBlockBase Then
-                sGroup = "4 Strategy blocks"
-            Else
-                sGroup = If(TypeOf oObject Is CIndicatorBase, "1 Indicators", If(TypeOf oObject Is CSystemBase, "2 Systems", "3 Stops"))
-                If oPlottable.Library IsNot Nothing Then colLibraries.Add(String.Format("  Library {0} ""{1}""", oPlottable.Library.LibraryID, oPlottable.Library.Name))
-            End If
-            If Not colGroups.ContainsKey(sGroup) Then colGroups.Add(sGroup, New List(Of Object()))
-            colGroups(sGroup).Add(New Object() {sProgID, oObject})
-        Next
-        oOut.WriteLine("Libraries")
-        For Each sLibrary As String In colLibraries
-            oOut.WriteLine(sLibrary)
-        Next
-        For Each sGroup As String In colGroups.Keys
-            oOut.WriteLine(sGroup.Substring(2))
-            For Each aoItem As Object() In colGroups(sGroup)
-                If TypeOf aoItem(1) Is CStrategyBlockBase Then oOut.WriteLine("  Block {0} ""{1}""", aoItem(0), aoItem(1).Name())
-                Dim oPlottable As CPlottableBase = TryCast(aoItem(1), CPlottableBase)
+        For Each sFile As String In moClasses.Values.Distinct()
+            oOut.WriteLine(Path.GetFileName(sFile))
+            For Each tLibrary As Tuple(Of String, String) In moLibraries.Where(Function(t) t.Item1 = sFile)
+                Dim oLibrary As CLibraryBase = Activator.CreateInstanceFrom(sFile, tLibrary.Item2).Unwrap()
+                oOut.WriteLine("  Library {0} ""{1}"" ({2})", oLibrary.LibraryID, oLibrary.Name, tLibrary.Item2)
+            Next
+            For Each sProgID As String In moClasses.Keys.Where(Function(s) moClasses(s) = sFile)
+                Dim oObject As Object = CreateObject(sProgID)
+                If TypeOf oObject Is CStrategyBlockBase Then oOut.WriteLine("  Block {0} ""{1}""", sProgID, oObject.Name())
+                Dim oPlottable As CPlottableBase = TryCast(oObject, CPlottableBase)
                 If oPlottable Is Nothing Then Continue For
-                oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), aoItem(0), oPlottable.ShortName, oPlottable.Name)
+                oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), sProgID, oPlottable.ShortName, oPlottable.Name)
                 For n As Integer = 0 To oPlottable.NumParameters - 1
                     oOut.WriteLine("    {0} = {1}", oPlottable.ParameterName(n), oPlottable.ParameterValue(n))
                 Next
@@ -266,7 +254,10 @@ Public Module modStart
         If Not oPlottable.ValidParameters(sError) Then Throw New ArgumentException(sError)
         Dim oIndicators As New GartaRa.CIndicatorLib
         Dim oPlot As New ChartPlot.CChartPlot
-        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
+        ' The chart's graph manager, 098's CGDIPlus on a picture of the chart (027's pairs chart measures its labels on it)
+        Dim oGraph As New PelviLix.CGDIPlus
+        oGraph.Initialize(New Windows.Forms.PictureBox With {.Width = 800, .Height = 600})
+        oPlot.Initialize(oGraph, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
             Dim oSignals As New PelviLix.CSignals
@@ -336,7 +327,8 @@ Public Module modStart
             oOut.WriteLine(oLine.Name)
             For Each oValue As KeyValuePair(Of Integer, Single) In oLine.Values
                 Dim nColor As Integer
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}{3}", oValue.Key, oDP.Date(oValue.Key), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
+                ' A line drawn ahead of the bars (a cloud led forward) names its records past the last bar +1, +2 ...
+                oOut.WriteLine("{0} {1} {2}{3}", oValue.Key, If(oValue.Key < oDP.NumRec, oDP.Date(oValue.Key).ToString("yyyy-MM-dd"), "+" & (oValue.Key - oDP.NumRec + 1)), oValue.Value, If(oLine.Colors.TryGetValue(oValue.Key, nColor), " colour " & Hex(nColor), ""))
             Next
         Next
         For Each oMark As ChartPlot.CChartPlot.CMark In oPlot.Marks
