@@ -10,10 +10,12 @@ Imports Xunit
 Public Class NSTradeScopeTests
     Implements IDisposable
 
-    Private ReadOnly msPath As String = Path.Combine(StartTests.AppFolder(), "TradeScope", "Breakout.otd")
+    Private ReadOnly msPath As String
 
     Public Sub New()
         StartTests.FindPlugins()
+        ' Where CTradeScope looks (UserAppPath, which other tests may have moved)
+        msPath = Path.Combine(modAppUtils.UserAppPath, "TradeScope", "Breakout.otd")
         Directory.CreateDirectory(Path.GetDirectoryName(msPath))
         File.Delete(msPath)
         Call New dao.DBEngine().CreateDatabase(msPath, "").Close()
