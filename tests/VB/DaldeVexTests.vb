@@ -12,6 +12,9 @@ Public Class DaldeVexTests
 
     Private ReadOnly msDir As String = Path.Combine(Path.GetTempPath(), "DaldeVexTests" & Guid.NewGuid().ToString("N"))
     Private ReadOnly msPath As String = Path.Combine(msDir, "GA.otd")
+    ' The start's busy pointer and progress line, which the tests after these find again
+    Private ReadOnly moProcess As IOTProcessStatus = modMain.goProcess
+    Private ReadOnly moMouse As INSMouse = modMain.goMouse
 
     Public Sub New()
         Directory.CreateDirectory(msDir)
@@ -22,8 +25,8 @@ Public Class DaldeVexTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        modMain.goProcess = Nothing
-        modMain.goMouse = Nothing
+        modMain.goProcess = moProcess
+        modMain.goMouse = moMouse
         Directory.Delete(msDir, True)
     End Sub
 

@@ -76,8 +76,13 @@ Public Class StartTests
         File.WriteAllLines(sFile, {"Date,Open,High,Low,Close,Volume", "2024-01-01,1,2,0,1,100", "2024-01-02,1,x,0,1,100"})
         Dim oError As Exception = Assert.Throws(Of FormatException)(Sub() Start.modStart.Run("NSXSuite.CSystemPRCX", sFile, {}, New StringWriter))
         Assert.Contains("line 3", oError.Message)
-        ' From the command line: a message and a non-zero exit code
-        Assert.Equal(1, Start.modStart.Main({"run", "NSXSuite.CSystemPRCX", sFile}))
+        ' From the command line: a message and a non-zero exit code. Main opens the profile of its
+        ' own folder (the test host's), so the start's is opened again for the tests that follow
+        Try
+            Assert.Equal(1, Start.modStart.Main({"run", "NSXSuite.CSystemPRCX", sFile}))
+        Finally
+            Start.modStart.OpenProfile(AppFolder())
+        End Try
     End Sub
 
     <Fact>
