@@ -34,14 +34,20 @@ Public Module modStart
         modOTError.SilentReport = True
         OpenProfile(sAppPath)
         FindPlugins(sAppPath)
-        If asArgs.Length > 0 Then Return RunLine(asArgs)
-        ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
-        Dim sLine As String = Console.ReadLine()
-        While Not String.IsNullOrEmpty(sLine)
-            RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
-            sLine = Console.ReadLine()
-        End While
-        Return 0
+        Dim oDataLib As PrilaVik.CNSDataLib = InitDataLibrary(sAppPath)
+        Try
+            If asArgs.Length > 0 Then Return RunLine(asArgs)
+            ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
+            Dim sLine As String = Console.ReadLine()
+            While Not String.IsNullOrEmpty(sLine)
+                RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+                sLine = Console.ReadLine()
+            End While
+            Return 0
+        Finally
+            ' As the platform ended it on closing (its threads stop)
+            If oDataLib IsNot Nothing Then oDataLib.Terminate()
+        End Try
     End Function
 
     ' Runs one command: 0, or 1 where it ends in an error, which it reports
@@ -71,6 +77,25 @@ Public Module modStart
         PelviLix.modUtilityMain.goProfile = New PelviLix.CProfile("Start")
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
     End Sub
+
+    ''' <summary>
+    ''' The data library (082) set going as the platform did: its data under OmniData, the start's
+    ''' data manager and indicator library, and its OmniScans (the fundamentals)
+    ''' </summary>
+    Public Function InitDataLibrary(ByVal sAppPath As String) As PrilaVik.CNSDataLib
+        Dim oDataLib As New PrilaVik.CNSDataLib
+        Try
+            oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+            PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
+            PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+        Catch ex As Exception
+            ' Without its databases beside the start (Database\Vendors.otd ...) it stays out; the other commands run
+            modOTError.LogException(ex)
+            oDataLib.Terminate()
+            Return Nothing
+        End Try
+        Return oDataLib
+    End Function
 
     ''' <summary>
     ''' The strategy engine (100's CVotingEngineLib), which loads the plug-ins as the platform had it
@@ -166,6 +191,9 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "download"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: download symbols.txt")
+                Download(asArgs(1), oOut)
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
@@ -177,6 +205,23 @@ Public Module modStart
         End Select
         Return 0
     End Function
+
+    ''' <summary>
+    ''' The platform's data update of a list of symbols (one a line, an index with a leading $): each
+    ''' downloaded from the data server into the local database (082's CBatchDownload.DownloadSymbol)
+    ''' </summary>
+    Private Sub Download(ByVal sListFile As String, ByVal oOut As TextWriter)
+        Dim oBatch As New PrilaVik.CBatchDownload
+        oBatch.Initialize(Path.Combine(PelviLix.modAppUtils.AppPath, "OmniData"), "OMNIDATA_USER", "OMNIDATA_PASSWORD", False)
+        ' Symbols come one by one, without the history packages installed (the platform's partial batch download)
+        If Not oBatch.IsSetForPartialBatchDownload("US", enuSymbolType.STOCK) Then oBatch.SetForPartialBatchDownload("US", enuSymbolType.STOCK, True)
+        PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
+        PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
+        For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
+            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK))
+            oOut.WriteLine("{0} {1}", sSymbol, If(bDone, "downloaded", "not downloaded"))
+        Next
+    End Sub
 
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
