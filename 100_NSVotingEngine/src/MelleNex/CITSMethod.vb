@@ -7,7 +7,7 @@ Imports CALMEVIA
 Imports System.Xml
 Imports System.IO
 
-Namespace Global.MelleNex
+Namespace Global.NSVotingEngine
 ''' <summary>
 ''' Holds one trading method: its automatic-analysis and allocation settings, its market states in
 ''' list order, and a flat copy of every state's parameters in that same order.
@@ -47,6 +47,7 @@ Public Class CITSMethod
 		enuOVStability = 3
 		enuOVConsistency = 4
 		enuHans = 6
+		enuDradefen = enuHans
 		enuMark1 = 7
 		enuMark2 = 8
 	End Enum
