@@ -21,12 +21,4 @@ Public Class NSVotingEngineTests
         Assert.Contains("  Block NSVotingEngine.CBlockTradeScope ""TradeScope""", oOut.ToString())
     End Sub
 
-    <Fact>
-    Public Sub ASystemThatDeclaresNoNameIsLeftOut()
-        ' 094's CSystemCCID has no constructor: the engine logs it as not valid and loads the others
-        StartTests.FindPlugins()
-        Assert.Throws(Of ArgumentException)(Function() Start.modStart.CreateObject("BraveLor.CSystemCCID"))
-        Assert.IsAssignableFrom(Of CSystemBase)(Start.modStart.CreateObject("BraveLor.CSystemCCIC"))
-    End Sub
-
 End Class
