@@ -11,7 +11,8 @@ Imports CallaRo
 '''   list                                   the libraries and their plottables with parameters
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
-'''   show Namespace.Class                   opens that form, or that control on a plain form
+'''   show Namespace.Class [Strategy [Block]] opens that form, or that control on a plain form (the
+'''                                          strategy engine's on a strategy: modScreens)
 '''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
 '''   data Reader [path [Symbol [save bars.csv | delete]]]
 '''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
@@ -189,8 +190,8 @@ Public Module modStart
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]")
                 Run(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), oOut)
             Case "show"
-                If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
-                Show(asArgs(1))
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class [Strategy [Block]]")
+                Show(asArgs(1), asArgs.Skip(2).ToArray())
             Case "download"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: download symbols.txt")
                 Download(asArgs(1), oOut)
@@ -384,7 +385,9 @@ Public Module modStart
     End Sub
 
     ''' <summary>Opens a form, or a control on a plain form, until it is closed</summary>
-    Public Sub Show(ByVal sClass As String)
+    Public Sub Show(ByVal sClass As String, Optional ByVal asArgs() As String = Nothing)
+        ' The strategy engine's screens open on a strategy (modScreens)
+        If asArgs IsNot Nothing AndAlso asArgs.Length > 0 Then modScreens.ShowStrategyScreen(sClass, asArgs) : Return
         ' The trade-period manager's forms open as the program opens them, through the manager on its
         ' exchange database: the exchanges (and from there an exchange's sessions, the symbols
         ' database's country) and the holidays

@@ -1,0 +1,43 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+
+''' <summary>
+''' The strategy engine's screens (100) opened as the platform opened them, on a strategy of
+''' UserAppPath\Strategies that the engine's strategy manager loads for the start's profile:
+'''   show NSVotingEngine.frmStrategyMain Name        the strategy editor (CStrategyMain.EditSettings)
+'''   show NSVotingEngine.frmBlockX Name Block        a block's settings (its EditSettings); what
+'''                                                   its OK changed is saved to the strategy file
+''' </summary>
+Public Module modScreens
+
+    Public Sub ShowStrategyScreen(ByVal sClass As String, ByVal asArgs() As String)
+        Dim sAppPath As String = PelviLix.modAppUtils.UserAppPath
+        Dim sName As String = Path.GetFileNameWithoutExtension(asArgs(0))
+        Dim sPath As String = sAppPath & "\Strategies\" & sName & ".ots"
+        Dim sProfilePath As String = Path.Combine(PelviLix.modAppUtils.AppPath, "PROFILES", "Start.otp")
+        Directory.CreateDirectory(Path.Combine(sAppPath, "Strategies"))
+        ' A new strategy: its file made as CIni makes a settings database where it is missing
+        If Not File.Exists(sPath) Then Call New PelviLix.CIni(sPath, "INI").Dispose()
+        ' The strategy manager, set up as the platform's goVote on the start's profile and its results database
+        Dim oManager As Object = Activator.CreateInstance(EngineType("NSVotingEngine.CStrategyManager"))
+        oManager.ProfilePath = sProfilePath
+        PelviLix.modUtilityMain.goVote = oManager
+        oManager.LoadSettings("", sProfilePath, Path.Combine(sAppPath, "Results", "Start.otr"), "")
+        Dim oStrategy As Object = oManager.AddStrategy(sPath, True)
+        If String.Equals(sClass, "NSVotingEngine.frmStrategyMain", StringComparison.OrdinalIgnoreCase) Then
+            oStrategy.EditSettings("Start", sPath, Nothing)
+            Return
+        End If
+        If asArgs.Length < 2 Then Throw New ArgumentException("usage: show " & sClass & " Strategy Block")
+        Dim oBlock As Object = oStrategy.GetVotingTree().GetStrategies()(asArgs(1))
+        If oBlock Is Nothing Then Throw New ArgumentException("the strategy '" & sName & "' has no block '" & asArgs(1) & "'")
+        If oBlock.EditSettings("Start", sPath, Nothing) Then oStrategy.SaveSettings(sPath, False)
+    End Sub
+
+    Private Function EngineType(ByVal sName As String) As Type
+        Return AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(sName)).First(Function(t) t IsNot Nothing)
+    End Function
+
+End Module
