@@ -31,6 +31,7 @@ Partial Public Class ctlStrategyFlowChart
                             ByVal sTemplate As String, ByVal bDynOptimized As Boolean, ByVal sNotes As String, ByVal sTitle As String,
                             ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal delAddBlock As CStrategyBlockBase.DelegateAddStrategyMakerBlock)
         mbEditMode = True
+        lblAdvisorVoting.Visible = False
         mdelAddParam = delAddParam
         mdelAddBlock = delAddBlock
         SetStrategy(sStrategyPath, sProfilePath, sResultsPath, oTree, sProfileName, sStrategyName, colAllTimeFrames, colEnabledTimeFrames, bAllTimeFrames, bDynOptimized)
@@ -96,10 +97,8 @@ Partial Public Class ctlStrategyFlowChart
         Dim nDepth As Integer
 
         If sBlockID.Length > 0 Then msBlockID = sBlockID
-        For Each oLabel As Control In pnlBlocks.Controls
-            If TypeOf oLabel Is Label AndAlso oLabel.Name.StartsWith("lblctl") Then
-                oLabel.Visible = moDisabledBlockTypes Is Nothing OrElse Not moDisabledBlockTypes.Contains(oLabel.Name.Substring(3))
-            End If
+        For Each oPair In moPalette
+            oPair.Key.Visible = moDisabledBlockTypes Is Nothing OrElse Not moDisabledBlockTypes.Contains(oPair.Value.Name.Substring(3))
         Next
         pnlFlowChart.Controls.Clear()
         If moTree Is Nothing OrElse moTree.moBlock Is Nothing Then
@@ -126,7 +125,7 @@ Partial Public Class ctlStrategyFlowChart
     Private Function PlaceBlock(ByVal oTree As CVotingTree, ByVal nLevel As Integer, ByVal nDepth As Integer, ByRef nColumn As Integer) As Single
         Dim afChildren As New List(Of Single)
         Dim fColumn As Single
-        Dim oLabel As New ctlBlockLabel
+        Dim oLabel As New ctlBlock
 
         For Each oChild As CVotingTree In oTree.maoTree
             If oChild IsNot Nothing AndAlso oChild.moBlock IsNot Nothing Then afChildren.Add(PlaceBlock(oChild, nLevel + 1, nDepth, nColumn))
@@ -137,23 +136,127 @@ Partial Public Class ctlStrategyFlowChart
         Else
             fColumn = afChildren.Average()
         End If
-        oLabel.Text = oTree.moBlock.Name()
+        oLabel.Initialize(oTree.moBlock.UniqueID, oTree.moBlock.Name(), Drawing.Point.Empty, nLevel, mbEditMode, False)
         oLabel.Tag = oTree
         oLabel.Font = New Drawing.Font(Me.Font.FontFamily, mfFontSize)
         oLabel.Size = New Drawing.Size(mnCurrentBlockWidth, mnCurrentBlockHeight)
-        oLabel.Location = New Drawing.Point(CInt(mnSpacingX + fColumn * (mnCurrentBlockWidth + mnSpacingX)), mnSpacingY + (nDepth - 1 - nLevel) * (mnCurrentBlockHeight + mnSpacingY))
+        oLabel.Location = New Drawing.Point(CInt(mnSpacingX + fColumn * (mnCurrentBlockWidth + mnSpacingX)), mnVerticalLineOffSet + mnSpacingY + (nDepth - 1 - nLevel) * (mnCurrentBlockHeight + mnSpacingY))
         oLabel.BackColor = If(String.Compare(oTree.moBlock.UniqueID, msBlockID, True) = 0, Drawing.Color.LightSkyBlue, Drawing.Color.White)
         If Not mbEditMode AndAlso moSignals IsNot Nothing Then ToolTip1.SetToolTip(oLabel, BlockSignalText(oTree.moBlock.UniqueID))
         AddHandler oLabel.MouseDown, AddressOf Block_MouseDown
+        AddHandler oLabel.MouseUp, AddressOf Block_MouseUp
+        AddHandler oLabel.DoubleClick, AddressOf Block_DoubleClick
+        AddHandler oLabel.DeleteBlock, Sub(oBlock As ctlBlock) TestDeletingBlock(oBlock.Name)
         pnlFlowChart.Controls.Add(oLabel)
         Return fColumn
     End Function
 
     Private Sub Block_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
-        msBlockID = CType(CType(sender, ctlBlockLabel).Tag, CVotingTree).moBlock.UniqueID
+        msBlockID = CType(CType(sender, ctlBlock).Tag, CVotingTree).moBlock.UniqueID
+        mbDragging = mbEditMode AndAlso e.Button = MouseButtons.Left
         For Each oLabel As Control In pnlFlowChart.Controls
             oLabel.BackColor = If(String.Compare(CType(oLabel.Tag, CVotingTree).moBlock.UniqueID, msBlockID, True) = 0, Drawing.Color.LightSkyBlue, Drawing.Color.White)
         Next
+    End Sub
+
+    ' A block dragged onto another block moves there: it then feeds that block
+    Private Sub Block_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim oTarget As Control = pnlFlowChart.GetChildAtPoint(pnlFlowChart.PointToClient(Cursor.Position))
+        If mbDragging AndAlso oTarget IsNot Nothing AndAlso oTarget IsNot sender Then
+            TestMovingBlock(msBlockID, "", "", "", CType(oTarget.Tag, CVotingTree).moBlock.UniqueID)
+        End If
+        mbDragging = False
+    End Sub
+
+    ' A block's settings, edited on its own form (saved with the strategy when the editor's OK saves it)
+    Private Sub Block_DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
+        If Not mbEditMode Then Exit Sub
+        If CType(CType(sender, ctlBlock).Tag, CVotingTree).moBlock.EditSettings(msProfileName, msStrategyPath, mdelAddBlock) Then ReInitialize("")
+    End Sub
+
+    ''' <summary>The palette: each block type's label laid over its placeholder, and the ProgID it adds</summary>
+    Private ReadOnly moPalette As New Dictionary(Of ctlBlockLabel, Label)
+    Private ReadOnly moPaletteProgIDs As New Dictionary(Of ctlBlockLabel, String)
+
+    Private Sub ctlStrategyFlowChart_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Dim aoPalette(,) As Object = {{ctlBlockSystemTesting, lblctlBlockSystemTesting, "CBlockSystemTesting"}, {ctlBlockARM2R2, lblctlBlockARM2R2, "CBlockARM2R2"},
+            {ctlBlockARM2R3, lblctlBlockARM2R3, "CBlockARM2R3"}, {ctlBlockConfirmation, lblctlBlockConfirmation, "CBlockConfirmation"},
+            {ctlBlockVoting, lblctlBlockVoting, "CBlockClassicOTVoting"}, {ctlBlockFilters, lblctlBlockFilters, "CBlockFilter"},
+            {ctlBlockSeasonality, lblctlBlockSeasonality, "CBlockSeasonality"}, {ctlBlockGASignals, lblctlBlockGASignals, "CBlockGASignals"},
+            {ctlBlockPerformance, lblctlBlockPerformance, "CBlockSystemRanking"}, {ctlBlockOrders, lblctlBlockOrders, "CBlockStops"},
+            {ctlBlockScoring, lblctlBlockScoring, "CBlockScoring"}, {ctlBlockTradePlans, lblctlBlockTradePlans, "CBlockTradePlans"},
+            {ctlBlockFulcrum, lblctlBlockFulcrum, "CBlockFulcrum"}, {ctlBlockNSP31, lblctlBlockNSP31, "CBlockNSP"}, {ctlBlockNSP33, lblctlBlockNSP33, "CBlockNSP33"},
+            {ctlBlockNSP35, lblctlBlockNSP35, "CBlockNSP35"}, {ctlBlockNSP41, lblctlBlockNSP41, "CBlockNSP41"}, {ctlBlockConsensus, lblctlBlockConsensus, "CBlockConsensus"},
+            {ctlBlockRTTrading, lblctlBlockRTTrading, "CBlockRTTrading"}, {ctlBlockTradeScope, lblctlBlockTradeScope, "CBlockTradeScope"},
+            {ctlBlockExpectancy, lblctlBlockExpectancy, "CBlockExpectancy"}, {ctlBlockBrivaNo, lblctlBlockBrivaNo, "CBlockBrivaNo"}}
+        Dim oBlock As ctlBlockLabel
+
+        moDragCursor = New Cursor(GetType(ctlStrategyFlowChart).Assembly.GetManifestResourceStream(DRAG_CURSOR_PATH))
+        For n As Integer = 0 To aoPalette.GetLength(0) - 1
+            oBlock = CType(aoPalette(n, 0), ctlBlockLabel)
+            ctlBase.SetControlSize(oBlock, CType(aoPalette(n, 1), Label))
+            oBlock.Text = CVotingEngineLib.CreateStrategyBlock("NSVotingEngine." & CStr(aoPalette(n, 2))).Name()
+            moPalette(oBlock) = CType(aoPalette(n, 1), Label)
+            moPaletteProgIDs(oBlock) = "NSVotingEngine." & CStr(aoPalette(n, 2))
+            AddHandler oBlock.MouseDown, AddressOf Palette_MouseDown
+            AddHandler oBlock.MouseUp, AddressOf Palette_MouseUp
+        Next
+        ReInitialize("")
+    End Sub
+
+    ' A palette block chosen: a click on the chart (or a drop there) adds it
+    Private Sub Palette_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If Not mbEditMode Then Exit Sub
+        msAddProgID = moPaletteProgIDs(CType(sender, ctlBlockLabel))
+        pnlFlowChart.Cursor = moDragCursor
+    End Sub
+
+    Private Sub Palette_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If pnlFlowChart.ClientRectangle.Contains(pnlFlowChart.PointToClient(Cursor.Position)) Then pnlFlowChart_Click(pnlFlowChart, e)
+    End Sub
+
+    ' Adds the chosen palette block, connected to the selected block; else a click clears the selection
+    Private Sub pnlFlowChart_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pnlFlowChart.Click
+        pnlFlowChart.Select()
+        If msAddProgID.Length > 0 Then
+            TestAddingBlock(msAddProgID)
+            msAddProgID = ""
+        ElseIf msBlockID.Length > 0 Then
+            msBlockID = ""
+            ReInitialize("")
+        End If
+        pnlFlowChart.Cursor = Cursors.Default
+    End Sub
+
+    Private Sub pnlFlowChart_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pnlFlowChart.MouseUp
+        mbDragging = False
+    End Sub
+
+    ' Delete takes the selected block out, as the block's Delete menu does (for the same licence)
+    Private Sub pnlFlowChart_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles pnlFlowChart.KeyDown
+        If e.KeyCode = Keys.Delete AndAlso mbEditMode AndAlso msBlockID.Length > 0 AndAlso goSecurity.AuthorizedEditFlowchart() Then TestDeletingBlock(msBlockID)
+    End Sub
+
+    ' A click beside the palette's blocks drops the choice
+    Private Sub pnlBlocks_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pnlBlocks.Click
+        msAddProgID = ""
+        pnlFlowChart.Cursor = Cursors.Default
+    End Sub
+
+    Private Sub pnlBlocks_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles pnlBlocks.Resize
+        For Each oPair In moPalette
+            ctlBase.SetControlSize(oPair.Key, oPair.Value)
+        Next
+    End Sub
+
+    ' All timeframes: the grid's choices are not used
+    Private Sub optTimeframeAll_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles optTimeframeAll.CheckedChanged
+        tdbTimeframes.Enabled = Not optTimeframeAll.Checked
+    End Sub
+
+    ' Only the Enabled column is edited
+    Private Sub tdbTimeframes_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbTimeframes.BeforeColUpdate
+        e.Cancel = e.ColIndex <> 0
     End Sub
 
     ' The links: from each block's label to the label of the block it feeds
@@ -312,6 +415,9 @@ Partial Public Class ctlStrategyFlowChart
             sUniqueID = oBlock.Name().Replace(" ", "") & nNumber
             nNumber += 1
         Loop While moTree.Exists(sUniqueID)
+        ' A new block's settings: its defaults, and its tables in the strategy file, as a loaded block has them
+        oBlock.UniqueID = sUniqueID
+        oBlock.LoadSettings(msStrategyPath, msProfilePath, msResultsPath, "")
         If moTree.moBlock Is Nothing Then
             moTree.moBlock = oBlock
             oBlock.UniqueID = sUniqueID
