@@ -1,0 +1,95 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+
+' 100's screens as the start opens them (show NSVotingEngine.X Strategy [Block], modScreens): each
+' test answers the dialogs as a user would, through the forms' own handlers, and reads back what the
+' code saved.
+Public Class VotingScreensTests
+
+    ' Runs each step on the next form of its name that is shown, while the start's dialogs run
+    Private Shared Sub OnForms(ByVal ParamArray aoSteps() As Tuple(Of String, Action(Of Object)))
+        Dim oSteps As New Queue(Of Tuple(Of String, Action(Of Object)))(aoSteps)
+        Dim oIdle As EventHandler = Nothing
+        oIdle = Sub(s, e)
+                    If oSteps.Count = 0 Then RemoveHandler Application.Idle, oIdle : Exit Sub
+                    Dim oForm As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = oSteps.Peek().Item1)
+                    If oForm IsNot Nothing Then oSteps.Dequeue().Item2.Invoke(oForm)
+                End Sub
+        AddHandler Application.Idle, oIdle
+    End Sub
+
+    Private Shared Function [Step](ByVal sForm As String, ByVal delStep As Action(Of Object)) As Tuple(Of String, Action(Of Object))
+        Return Tuple.Create(sForm, delStep)
+    End Function
+
+    Private Shared Function Control(ByVal oForm As Object, ByVal sName As String) As Object
+        Return CType(oForm, Control).Controls.Find(sName, True).First()
+    End Function
+
+    Private Shared Function StrategyFile(ByVal sName As String) As String
+        Return Path.Combine(StartTests.AppFolder(), "Strategies", sName & ".ots")
+    End Function
+
+    ' The editor adds Orders, then Systems and Filter each connected to the block selected before
+    ' (the block just added), then moves Filter to feed Orders; OK saves the tree. Opened again, the
+    ' chart lays the last block out at the bottom and the two that feed it side by side above it.
+    <Fact>
+    Public Sub TheEditorSavesTheBlocksItAddsConnectsAndMovesAndLaysThemOutAgain()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim aoLabels() As Control = Nothing
+        StartTests.FindPlugins()
+        OnForms([Step]("frmStrategyMain", Sub(f)
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockStops")
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockSystemTesting")
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockFilter")
+                                                 f.TestMovingBlock("Filter1", "", "", "", "Orders1")
+                                                 Control(f, "cmdOK").PerformClick()
+                                             End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmStrategyMain", {sName})
+
+        Using oIni As New PelviLix.CIni(StrategyFile(sName), "_VotingTree")
+            Assert.Equal("Orders1", oIni.LoadData("Start", "Section", ""))
+            Assert.Equal(2, CInt(oIni.LoadData("Orders1", "NumConnections", 0)))
+            Assert.Equal("Systems1", oIni.LoadData("Orders1", "Link_0", ""))
+            Assert.Equal("Filter1", oIni.LoadData("Orders1", "Link_1", ""))
+            Assert.Equal("NSVotingEngine.CBlockFilter", oIni.LoadData("Filter1", "ProgID", ""))
+        End Using
+
+        OnForms([Step]("frmStrategyMain", Sub(f)
+                                                 aoLabels = CType(Control(f, "pnlFlowChart"), Control).Controls.Cast(Of Control)().OrderBy(Function(o) o.Name).ToArray()
+                                                 Control(f, "cmdCancel").PerformClick()
+                                             End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmStrategyMain", {sName})
+        Assert.Equal({"Filter1", "Orders1", "Systems1"}, aoLabels.Select(Function(o) o.Name))
+        Assert.Equal(aoLabels(0).Top, aoLabels(2).Top)
+        Assert.True(aoLabels(1).Top > aoLabels(0).Bottom)
+        Assert.True(aoLabels(2).Left < aoLabels(1).Left AndAlso aoLabels(1).Left < aoLabels(0).Left)
+    End Sub
+
+    ' A block's settings form (show ... Strategy Block): the Expectancy block's minimum hit rate
+    ' switched on at 55 %, OK; the strategy file then holds the block's new settings (55 % as 0.55)
+    <Fact>
+    Public Sub ABlocksFormAppliesItsValuesToTheBlockAndTheStrategyFileKeepsThem()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        StartTests.FindPlugins()
+        OnForms([Step]("frmStrategyMain", Sub(f)
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockStops")
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockExpectancy")
+                                                 Control(f, "cmdOK").PerformClick()
+                                             End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmStrategyMain", {sName})
+        OnForms([Step]("frmBlockExpectancy", Sub(f)
+                                                    Control(f, "chkMinHitRate").Checked = True
+                                                    Control(f, "numMinHitRate").Value = 55D
+                                                    Control(f, "cmdOk").PerformClick()
+                                                End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockExpectancy", {sName, "Expectancy1"})
+
+        Using oIni As New PelviLix.CIni(StrategyFile(sName), "Expectancy1")
+            Assert.True(CBool(oIni.LoadData("General", "MinHitRateEnabled", False)))
+            Assert.Equal(0.55F, CSng(oIni.LoadData("General", "MinHitRate", 0.0F)), 3)
+        End Using
+    End Sub
+
+End Class
