@@ -234,8 +234,9 @@ Public Class frmITSEditor
 		' Initialize runs again.
 		Me.chkSetPortSimTradesinFL.Checked = CITSManager.Instance.UsePortSimTradesInATColumns
 		LoadData(mdtMethodsITS)
-		InitGrids()
+		' Bound first: the grid has the columns InitGrids locks only once bound (no saved layout here)
 		InitData()
+		InitGrids()
 		' If the default method is not in the list, Find returns -1, so the first row is selected
 		' instead.
 		Dim iRow As Integer = Me.mdvMethodsITS.Find(CITSManager.Instance.DefaultMethod)

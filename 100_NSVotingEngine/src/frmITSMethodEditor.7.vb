@@ -10,6 +10,7 @@ Partial Public Class frmITSMethodEditor
 
     ' The sub-ranker of the current market state and ranker rows, or Nothing
     Private Function CurrentSubRanker() As CITSSubRanker
+        If moMethod Is Nothing Then Return Nothing ' the form is still being made (InitializeComponent sets the sort orders)
         Dim sName As String = CType(tdbMarketState.Columns("MarketState").CellValue(tdbMarketState.Row), String)
         Dim oMarketState As CITSMarketState = moMethod.GetMarketState(sName)
         If oMarketState Is Nothing OrElse oMarketState.Rankers.Count = 0 Then Return Nothing

@@ -43,7 +43,7 @@ Partial Public Class frmITSMethodEditor
     Private moOriginalMethod As CITSMethod
     Private mbITSEntitled As Boolean
     Private mbNewMethod As Boolean
-    Private moTabPages As List(Of TabPage)
+    Private moTabPages As New List(Of TabPage)
 
 
     Private mbMarketStateSelectionChanging As Boolean
