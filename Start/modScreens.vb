@@ -14,10 +14,10 @@ Public Module modScreens
 
     Public Sub ShowStrategyScreen(ByVal sClass As String, ByVal asArgs() As String)
         Dim sAppPath As String = PelviLix.modAppUtils.UserAppPath
+        InitSettings()
         Dim sName As String = Path.GetFileNameWithoutExtension(asArgs(0))
         Dim sPath As String = sAppPath & "\Strategies\" & sName & ".ots"
         Dim sProfilePath As String = Path.Combine(PelviLix.modAppUtils.AppPath, "PROFILES", "Start.otp")
-        Directory.CreateDirectory(Path.Combine(sAppPath, "Strategies"))
         ' A new strategy: its file made as CIni makes a settings database where it is missing
         If Not File.Exists(sPath) Then Call New PelviLix.CIni(sPath, "INI").Dispose()
         ' The strategy manager, set up as the platform's goVote on the start's profile and its results database
@@ -34,6 +34,17 @@ Public Module modScreens
         Dim oBlock As Object = oStrategy.GetVotingTree().GetStrategies()(asArgs(1))
         If oBlock Is Nothing Then Throw New ArgumentException("the strategy '" & sName & "' has no block '" & asArgs(1) & "'")
         If oBlock.EditSettings("Start", sPath, Nothing) Then oStrategy.SaveSettings(sPath, False)
+    End Sub
+
+    ''' <summary>
+    ''' The program's settings (form positions, grid layouts) that the engine's screens keep through
+    ''' goGlobals.goIni, which the shell set: here the start's profile settings
+    ''' </summary>
+    Public Sub InitSettings()
+        If PelviLix.modUtilityMain.goGlobals.goIni Is Nothing Then PelviLix.modUtilityMain.goGlobals.goIni = PelviLix.modUtilityMain.goProfileIni
+        ' The user's folders of strategies and trading methods, as the install laid them out
+        Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "Strategies"))
+        Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ITS"))
     End Sub
 
     Private Function EngineType(ByVal sName As String) As Type

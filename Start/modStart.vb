@@ -388,6 +388,7 @@ Public Module modStart
     Public Sub Show(ByVal sClass As String, Optional ByVal asArgs() As String = Nothing)
         ' The strategy engine's screens open on a strategy (modScreens)
         If asArgs IsNot Nothing AndAlso asArgs.Length > 0 Then modScreens.ShowStrategyScreen(sClass, asArgs) : Return
+        If sClass.StartsWith("NSVotingEngine.") Then modScreens.InitSettings()
         ' The trade-period manager's forms open as the program opens them, through the manager on its
         ' exchange database: the exchanges (and from there an exchange's sessions, the symbols
         ' database's country) and the holidays
