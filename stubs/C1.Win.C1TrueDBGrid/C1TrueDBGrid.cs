@@ -25,6 +25,7 @@ namespace C1.Win.C1TrueDBGrid
     public enum FlatModeEnum { Standard }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
+    public enum ForeGroundPicturePositionEnum { LeftOfText, RightOfText }
 
     public class C1TrueDBGrid : BaseGrid.Frame
     {
@@ -332,6 +333,20 @@ namespace C1.Win.C1TrueDBGrid
 
         public object CellValue(int row) => grid.Rows[row].Cells[column.Index].Value;
 
+        /// <summary>The field of the data source that the column shows.</summary>
+        public string DataField
+        {
+            get => column.DataPropertyName;
+            set => column.DataPropertyName = value;
+        }
+
+        /// <summary>A value the caller keeps with the column.</summary>
+        public object Tag
+        {
+            get => column.Tag;
+            set => column.Tag = value;
+        }
+
         /// <summary>The sort mark shown in the column's heading (the data is sorted by its source).</summary>
         public SortDirEnum SortDirection
         {
@@ -379,6 +394,27 @@ namespace C1.Win.C1TrueDBGrid
         {
             get => style.ForeColor;
             set => style.ForeColor = value;
+        }
+
+        /// <summary>A picture shown beside the text (kept with the cell style; the DataGridView draws none).</summary>
+        public Image ForegroundImage
+        {
+            get => (style.Tag as Picture)?.Image;
+            set => Pic().Image = value;
+        }
+
+        public ForeGroundPicturePositionEnum ForeGroundPicturePosition
+        {
+            get => (style.Tag as Picture)?.Position ?? ForeGroundPicturePositionEnum.LeftOfText;
+            set => Pic().Position = value;
+        }
+
+        private Picture Pic() => (Picture)(style.Tag = style.Tag as Picture ?? new Picture());
+
+        private class Picture
+        {
+            public Image Image;
+            public ForeGroundPicturePositionEnum Position;
         }
     }
 
