@@ -2,8 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports CallaRo
-Imports CallaRo.IAccount
-Imports CallaRo.ICommissions
 Imports PelviLix
 
 
@@ -99,7 +97,7 @@ Public Class CAccount
     ''' Transactions, the stock, option and day-trading buying power figures, totals and equity
     ''' statistics take no part.
     ''' </summary>
-    Public Function CompareTo(ByVal oObject As Object) As Integer
+    Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
         Dim nBuffer As Integer
         ' Nothing sorts before any account; any other type that is not an IAccount raises
         ' ArgumentException.
@@ -405,6 +403,46 @@ Public Class CAccount
 
     End Sub
 
+    Public Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IAccount.ToBinary
+        Dim oTransaction As TypeAccountTransaction
+
+        CBinaryUtils.StringToBinary(Me.msAccountName, oWriter)
+        CBinaryUtils.StringToBinary(Me.msAccountNumber, oWriter)
+        CBinaryUtils.StringToBinary(Me.msBank, oWriter)
+        CBinaryUtils.StringToBinary(Me.msBranch, oWriter)
+        CBinaryUtils.StringToBinary(Me.msCustomerInfo, oWriter)
+        oWriter.Write(CShort(Me.mnAccountType))
+        oWriter.Write(Me.mbDefaultAccount)
+        moCommissions.ToBinary(oWriter)
+        oWriter.Write(Me.mdCredit)
+        oWriter.Write(Me.mdCurrentCash)
+        oWriter.Write(Me.mdCurrentBP)
+        oWriter.Write(Me.mdCurrentEquity)
+        oWriter.Write(Me.mdLongPositionsValue)
+        oWriter.Write(Me.mdShortPositionsValue)
+        oWriter.Write(Me.mdCurrentExcess)
+        oWriter.Write(Me.mdRealizedPL)
+        oWriter.Write(Me.mdMargin)
+        oWriter.Write(Me.mdMorningBP)
+        oWriter.Write(Me.mdMorningCash)
+        oWriter.Write(Me.mdMorningEquity)
+        oWriter.Write(Me.mdMorningExcess)
+        oWriter.Write(Me.mdMorningOvernightBP)
+        oWriter.Write(Me.mdOpeningBalance)
+        oWriter.Write(Me.mfQuantityToday)
+        oWriter.Write(CShort(Me.mnTaxType))
+        oWriter.Write(Me.mnTradesToday)
+        oWriter.Write(Me.mbRequireNotificationConfirmation)
+        oWriter.Write(Me.matTransactions.Length)
+        For Each oTransaction In Me.matTransactions
+            oWriter.Write(oTransaction.dTransDate.ToOADate())
+            oWriter.Write(CShort(oTransaction.nTransType))
+            oWriter.Write(oTransaction.dAmount)
+            CBinaryUtils.StringToBinary(oTransaction.sMemo, oWriter)
+        Next
+
+    End Sub
+
     ''' <summary>
     ''' Relies on matTransactions never being Nothing. The field initializer and ClearTransactions
     ''' both leave a zero-length array rather than Nothing.
@@ -433,7 +471,7 @@ Public Class CAccount
     ''' IndexOutOfRangeException. Fields are written through the array element itself, so the change
     ''' sticks even if TypeAccountTransaction is a structure.
     ''' </summary>
-    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String)
+    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String) Implements IAccount.EditTransaction
         Me.matTransactions(nTransactionNumber).dTransDate = dTransDate
         Me.matTransactions(nTransactionNumber).nTransType = nTransType
         Me.matTransactions(nTransactionNumber).dAmount = dAmount
@@ -445,7 +483,7 @@ Public Class CAccount
     ''' move down one slot and the last slot is dropped. For example, deleting index 1 of 5 moves
     ''' entries 2 to 4 into 1 to 3 and leaves length 4.
     ''' </summary>
-    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer)
+    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer) Implements IAccount.DeleteTransaction
         Dim nCounter As Integer
 
         For nCounter = nTransactionNumber + 1 To Me.matTransactions.Length - 1

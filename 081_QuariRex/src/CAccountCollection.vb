@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports CallaRo.IAccount
 
 ''' <summary>
 ''' Thread-safe map from account name to account. Every read and write goes through moAccountsLock.
@@ -164,7 +163,7 @@ Public Class CAccountCollection
 		End Try
 	End Function
 
-    Private Property Item(ByVal sAccountName As String) As CallaRo.IAccount Implements CallaRo.IAccountCollection.Item
+    Private Property Item(ByVal sAccountName As String) As CallaRo.IAccount Implements CallaRo.IAccountCollection.Account
 		Get
 			moAccountsLock.EnterReadLock()
 			Try

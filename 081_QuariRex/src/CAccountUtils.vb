@@ -1,4 +1,3 @@
-Imports CallaRo.IAccount
 Imports CallaRo.modLocalize
 
 ''' <summary>

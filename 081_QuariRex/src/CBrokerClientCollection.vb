@@ -95,7 +95,7 @@ Public Class CBrokerClientCollection
 		End Get
 	End Property
 
-	Private Property Item(ByVal sBrokerName As String) As CallaRo.IBrokerClient Implements CallaRo.IBrokerClientCollection.Item
+	Private Property Item(ByVal sBrokerName As String) As CallaRo.IBrokerClient Implements CallaRo.IBrokerClientCollection.Client
 		Get
 			If ContainsClient(sBrokerName) = True Then
 				Return CType(Dictionary.Item(sBrokerName), CallaRo.IBrokerClient)

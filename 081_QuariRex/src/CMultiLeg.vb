@@ -114,6 +114,17 @@ Public Class CMultiLeg
         End If
     End Sub
 
+    Sub ToBinary(ByVal oWriter As BinaryWriter) Implements IMultiLeg.ToBinary
+        CBinaryUtils.StringToBinary(msSymbol, oWriter)
+        oWriter.Write(CShort(mnSymbolType))
+        oWriter.Write(CShort(mnOrderAction))
+        oWriter.Write(mdLastPrice)
+        oWriter.Write(mfQuantity)
+        If mnSymbolType = CallaRo.enuSymbolType.Option Then
+            moOption.ToBinary(oWriter)
+        End If
+    End Sub
+
     Property Symbol() As String Implements IMultiLeg.Symbol
         Get
             Return msSymbol

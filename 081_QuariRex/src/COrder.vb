@@ -522,6 +522,59 @@ Public Class COrder
 
    End Sub
 
+   Private Sub ToBinary(ByVal oWriter As BinaryWriter) Implements IOrder.ToBinary
+
+      CBinaryUtils.StringToBinary(msAccountName, oWriter)
+      CBinaryUtils.StringToBinary(msSymbol, oWriter)
+      CBinaryUtils.StringToBinary(msCountry, oWriter)
+      CBinaryUtils.StringToBinary(msExchange, oWriter)
+      oWriter.Write(CShort(mnSymbolType))
+      CBinaryUtils.StringToBinary(msUnderlyerSymbol, oWriter)
+      CBinaryUtils.StringToBinary(msUnderlyerCountry, oWriter)
+      CBinaryUtils.StringToBinary(msUnderlyerExchange, oWriter)
+      oWriter.Write(CShort(mnUnderlyerSymbolType))
+      oWriter.Write(CShort(mnPeriodicity))
+      oWriter.Write(mnCompression)
+      CBinaryUtils.StringToBinary(msOrderNumber, oWriter)
+      CBinaryUtils.StringToBinary(msToken, oWriter)
+      CBinaryUtils.StringToBinary(msMessage, oWriter)
+      CBinaryUtils.StringToBinary(msRoute, oWriter)
+      oWriter.Write(CShort(mnOrderClass))
+      oWriter.Write(CShort(mnOrderAction))
+      oWriter.Write(CShort(mnOrderType))
+      oWriter.Write(CShort(mnOrderEvent))
+      oWriter.Write(CShort(mnTimeInForce))
+      oWriter.Write(mnTimeLimit)
+      oWriter.Write(mbAcknowledged)
+      oWriter.Write(mdBarExecutedDate.ToOADate())
+      oWriter.Write(mdBarSubmittedDate.ToOADate())
+      oWriter.Write(mdOrderDate.ToOADate())
+      oWriter.Write(mdExecutionDate.ToOADate())
+      oWriter.Write(mdOrderAtTime.ToOADate())
+      oWriter.Write(mdExecutionPrice)
+      oWriter.Write(mdPriceFactor)
+      oWriter.Write(mdMargin)
+      oWriter.Write(mdLastPrice)
+      oWriter.Write(mdLimitPrice)
+      oWriter.Write(mdStopPrice)
+      oWriter.Write(mfQuantity)
+      oWriter.Write(mfQuantityFilled)
+      oWriter.Write(mdCommission)
+      oWriter.Write(mbSubmitted)
+      If (mnSymbolType = enuSymbolType.Option) Then
+         moOption.ToBinary(oWriter)
+      End If
+
+      oWriter.Write(mbMultiLeg)
+      oWriter.Write(mnNumMultiLegs)
+      If (mbMultiLeg) Then
+         For Each oMultiLeg As IMultiLeg In mlistMultiLegs
+            oMultiLeg.ToBinary(oWriter)
+         Next
+      End If
+
+   End Sub
+
 #End Region
 
 #Region " Private & protected members "
@@ -871,11 +924,7 @@ Public Class COrder
       End Set
    End Property
 
-   ''' <summary>
-   ''' This member is not part of IOrder. In this class it is set only by FromBinary or by friend
-   ''' code.
-   ''' </summary>
-   Friend Property TimeLimit() As Integer
+   Friend Property TimeLimit() As Integer Implements IOrder.TimeLimit
       Get
          Return mnTimeLimit
       End Get

@@ -136,7 +136,7 @@ Public Class COrderHistoryList
     ''' <summary>
     ''' An out-of-range get returns Nothing, and an out-of-range set is ignored.
     ''' </summary>
-    Private Property Orders(ByVal nIndex As Integer) As IOrder Implements IOrderHistoryList.Item
+    Private Property Orders(ByVal nIndex As Integer) As IOrder Implements IOrderHistoryList.Order
         Get
             moOrdersLock.EnterReadLock()
             Try

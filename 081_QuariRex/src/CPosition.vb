@@ -79,7 +79,7 @@ Public Class CPosition
 
     End Function
 
-    Public Function CompareTo(oObject As Object) As Integer
+    Public Function CompareTo(oObject As Object) As Integer Implements IComparable.CompareTo
 
         Dim oPosition As IPosition
         Dim nResult As Integer
@@ -379,6 +379,58 @@ Public Class CPosition
         If mnSymbolType = enuSymbolType.enuOption Then
             moOption = New COption
             moOption.FromBinary(oReader)
+        End If
+
+    End Sub
+
+    Private Sub ToBinary(oWriter As System.IO.BinaryWriter) Implements IPosition.ToBinary
+
+        CBinaryUtils.StringToBinary(msManagerID, oWriter)
+        CBinaryUtils.StringToBinary(msAccountName, oWriter)
+        CBinaryUtils.StringToBinary(msSymbol, oWriter)
+        CBinaryUtils.StringToBinary(msCountry, oWriter)
+        CBinaryUtils.StringToBinary(msExchange, oWriter)
+        oWriter.Write(CShort(mnSymbolType))
+        CBinaryUtils.StringToBinary(msUnderlyerSymbol, oWriter)
+        CBinaryUtils.StringToBinary(msUnderlyerCountry, oWriter)
+        CBinaryUtils.StringToBinary(msUnderlyerExchange, oWriter)
+        oWriter.Write(CShort(mnUnderlyerSymbolType))
+        oWriter.Write(CShort(mnPeriodicity))
+        oWriter.Write(mnCompression)
+        oWriter.Write(mdBarEntryDate.ToOADate())
+        oWriter.Write(mdBarExitDate.ToOADate())
+        oWriter.Write(mdEntryDate.ToOADate())
+        oWriter.Write(mdExitDate.ToOADate())
+        oWriter.Write(mfCloseableQuantity)
+        oWriter.Write(mfPendingBuyQuantity)
+        oWriter.Write(mfPendingSellQuantity)
+        oWriter.Write(mdPriceFactor)
+        oWriter.Write(mdMargin)
+        oWriter.Write(mdEntryPrice)
+        oWriter.Write(mdExitPrice)
+        oWriter.Write(mdCurrentPL)
+        oWriter.Write(mdRealizedPL)
+        oWriter.Write(mdCurrentCommission)
+        oWriter.Write(mdLastPrice)
+        oWriter.Write(mnAdvisor)
+        CBinaryUtils.StringToBinary(msMemo, oWriter)
+
+        'Write the transactions.
+        oWriter.Write(matTransactions.Length)
+        For Each pTran As IPosition.TypePositionTransaction In matTransactions
+            CBinaryUtils.StringToBinary(pTran.sOrderNumber, oWriter)
+            oWriter.Write(pTran.dTransDate.ToOADate())
+            oWriter.Write(CShort(pTran.nOrderAction))
+            oWriter.Write(CShort(pTran.nOrderType))
+            oWriter.Write(pTran.fQuantity)
+            oWriter.Write(pTran.dPrice)
+            oWriter.Write(pTran.dCommission)
+            oWriter.Write(pTran.dAmount)
+            oWriter.Write(pTran.bMultiLeg)
+        Next
+
+        If mnSymbolType = enuSymbolType.enuOption Then
+            moOption.ToBinary(oWriter)
         End If
 
     End Sub
@@ -794,7 +846,7 @@ Public Class CPosition
         End Get
     End Property
 
-    Private ReadOnly Property Transactions(ByVal nIndex As Integer) As IPosition.TypePositionTransaction Implements IPosition.Transactions
+    Private ReadOnly Property Transactions(ByVal nIndex As Integer) As IPosition.TypePositionTransaction Implements IPosition.Transaction
         Get
             Return matTransactions(nIndex)
         End Get

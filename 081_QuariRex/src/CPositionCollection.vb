@@ -295,7 +295,7 @@ Public Class CPositionCollection
         End Get
     End Property
 
-    Private ReadOnly Property SubPositions(sAccountName As String) As List(Of IPosition) Implements IPositionCollection.SubPositions
+    Private ReadOnly Property SubPositions(sAccountName As String) As List(Of IPosition) Implements IPositionCollection.SubPositionsByAccount
         Get
             Dim arrPositions As List(Of IPosition) = New List(Of IPosition)
             For Each oPositionMgr As IPositionManager In Positions
@@ -313,7 +313,7 @@ Public Class CPositionCollection
         End Get
     End Property
 
-    Private ReadOnly Property SubPositionsVB6(sAccountName As String) As IPosition() Implements IPositionCollection.SubPositionsVB6
+    Private ReadOnly Property SubPositionsVB6(sAccountName As String) As IPosition() Implements IPositionCollection.SubPositionsByAccountVB6
         Get
             Dim lstSubPositions = SubPositions(sAccountName)
             ' As in the overall version, zero matches give an empty array and never Nothing.
@@ -338,7 +338,7 @@ Public Class CPositionCollection
         End Get
     End Property
 
-    Private ReadOnly Property NumPositions(sAccountName As String) As Integer Implements IPositionCollection.NumPositions
+    Private ReadOnly Property NumPositions(sAccountName As String) As Integer Implements IPositionCollection.NumPositionsByAccount
         Get
             ' This counts managers whose account matches while ignoring case, using the same copy
             ' as PositionsByAccount.

@@ -40,7 +40,7 @@ Public Class CRouteCollection
         End If
     End Sub
 
-    Private Property IRouteCollection_Item(ByVal sRouteName As String) As CallaRo.IRoute Implements CallaRo.IRouteCollection.Item
+    Private Property IRouteCollection_Item(ByVal sRouteName As String) As CallaRo.IRoute Implements CallaRo.IRouteCollection.Route
         Get
             If Me.ContainsRoute(sRouteName) Then
                 Return DirectCast(Dictionary.Item(sRouteName), CallaRo.IRoute)

@@ -82,7 +82,7 @@ Public Class COrderNotificationCollection
         Return oNotifications
     End Function
 
-    Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal dDate As Date) As CallaRo.IOrderNotification Implements CallaRo.IOrderNotificationCollection.Item
+    Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal dDate As Date) As CallaRo.IOrderNotification Implements CallaRo.IOrderNotificationCollection.Notification
         Get
             Dim sKey As String
 
