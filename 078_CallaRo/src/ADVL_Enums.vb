@@ -1386,6 +1386,7 @@ Public Enum enuSymbolType
     DirectInvestment = 18
     enuEconomicReport = 19
     enuSwap = 20
+    kOptionStrip = 21
     apForex = enuSymbolTypeForex
     Basket = enuSymbolTypeComposite
     CalculatedIndex = enuSymbolTypeIndex
@@ -1578,7 +1579,6 @@ Public Enum enuSymbolType
     knSymtypeSpreadStock = enuSymbolTypeStockSpread
     knSymTypeStock = enuSymbolTypeStock
     kOption = enuSymbolTypeOption
-    kOptionStrip = enuSymbolTypeOption
     kSpotFX = enuSymbolTypeForex
     kStock = enuSymbolTypeStock
     mcForexQuantities = enuSymbolTypeForex
