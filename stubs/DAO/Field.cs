@@ -81,9 +81,11 @@ namespace dao
             return r;
         }
 
+        // As in DAO, the first AppendChunk after Edit or AddNew replaces the field's data; later ones
+        // in the same edit add to it.
         public void AppendChunk(object Val)
         {
-            var cur = Value;
+            var cur = Rs != null && !Rs.Dirty(Ordinal) ? DBNull.Value : Value;
             if (cur is string || (cur is DBNull && Val is string)) { Value = (cur is DBNull ? "" : (string)cur) + Convert.ToString(Val); return; }
             var add = Val is byte[] ? (byte[])Val : Val is string ? Encoding.Unicode.GetBytes((string)Val) : new byte[0];
             var old = cur is byte[] ? (byte[])cur : new byte[0];

@@ -173,6 +173,9 @@ namespace dao
 
         internal object GetValue(int i) { return editMode != EditModeEnum.dbEditNone ? buf[i] : Cur().V[i]; }
 
+        // Whether field i was set since AddNew or Edit (a first AppendChunk replaces, later ones append)
+        internal bool Dirty(int i) { return editMode != EditModeEnum.dbEditNone && dirty[i]; }
+
         internal void SetValue(int i, object v)
         {
             if (editMode == EditModeEnum.dbEditNone) throw Jet.Error(3020, "Update or CancelUpdate without AddNew or Edit.");
