@@ -8,8 +8,8 @@ Imports QuariRex
 Imports Xunit
 
 ' 081's brokerage objects as the brokers of 079 keep them: each test opens its own copy of the
-' brokerage database that the build lays out (out\Brokerage\Brokerage.otd), at the path CDBUtils
-' names in a UserAppPath of the test's own, and reads back through the storage classes what it wrote.
+' brokerage database that 081 ships (Database\Brokerage.otd), at the path CDBUtils names in a
+' UserAppPath of the test's own, and reads back through the storage classes what it wrote.
 Public Class QuariRexTests
     Implements IDisposable
 
@@ -20,7 +20,7 @@ Public Class QuariRexTests
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(msUserAppPath, "Brokerage"))
         PelviLix.modAppUtils.UserAppPath = msUserAppPath
-        File.Copy(Path.Combine(StartTests.AppFolder(), "Brokerage", "Brokerage.otd"), CDBUtils.BrokerageDBPath.Replace("\", Path.DirectorySeparatorChar))
+        File.Copy(Path.Combine(StartTests.AppFolder(), "..", "081_QuariRex", "Database", "Brokerage.otd"), CDBUtils.BrokerageDBPath.Replace("\", Path.DirectorySeparatorChar))
         moDB = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
     End Sub
 
