@@ -39,6 +39,7 @@ Partial Public Class CIDE
   ''' </summary>
   Private mnNotifyUniqueID As Integer
   Private moListener As CListener
+  Private WithEvents moIDE As frmIDE
   Private mbEnableCancelation As Boolean
   Private mcolNotify As New SortedList(Of Integer, IOTVBAScriptNotify)
   ''' <summary>
@@ -75,7 +76,7 @@ Partial Public Class CIDE
   Sub New()
     ' This check throws before any global is assigned, so a failed construction leaves goIDE and
     ' PelviLix.goCIDE as they were.
-    If Not Language.modConstants.gsIndicatorLib.EndsWith(GartaRa.CIndicatorLib.gsVERSION) Then
+    If Not VelsaNor._modConstants.gsIndicatorLib.EndsWith(GartaRa.CIndicatorLib.gsVERSION) Then
       Log("*********************** Language.modConstants.gsIndicatorLib has not been updated with the correct version numbers!")
       Throw New TypeLoadException("Language.modConstants.gsIndicatorLib has not been updated with the correct version numbers!")
     End If
@@ -246,10 +247,37 @@ Partial Public Class CIDE
     End If
   End Sub
 
+  ''' <summary>
+  ''' Written for this project (the bodies were in no file): opens the script IDE, made once and
+  ''' hidden when closed, with the scripts' folders (the default ones only with bAuthorizedPro) and
+  ''' its trace output on its Debug tab.
+  ''' </summary>
   Public Sub ShowIDE(ByVal bAuthorizedPro As Boolean) Implements ICIDE.ShowIDE
+    If moIDE Is Nothing Then
+      moIDE = New frmIDE
+      moIDE.InitializeEditorControl()
+      moListener = New CListener(moIDE)
+      Trace.Listeners.Add(moListener)
+    End If
+    moIDE.Initialize(bAuthorizedPro)
+    moIDE.SetFiles(GetScriptFiles(enumVBAScriptType.enuAll), bAuthorizedPro)
+    moIDE.Show()
   End Sub
 
   Public Sub HideIDE() Implements ICIDE.HideIDE
+    If moIDE IsNot Nothing Then moIDE.Hide()
+  End Sub
+
+  ' The IDE's build: the scripts compiled and the errors on its Build tab, one line each, which opens
+  ' the script at its line
+  Private Sub moIDE_Compile(ByVal sender As Object, ByVal nCompileType As enuVBACompileProject, ByVal sProject As String, ByVal bForce As Boolean, ByRef sErrors As String) Handles moIDE.Compile
+    Compile(nCompileType, sProject, False, False, False, bForce, Nothing, sErrors)
+    moIDE.ShowBuildMessage(sErrors, False)
+  End Sub
+
+  ' A script deleted in the IDE, with its parsed copy
+  Private Sub moIDE_Delete(ByVal sFileName As String) Handles moIDE.Delete
+    DeleteScriptWithFullPath(sFileName)
   End Sub
 
   Public Sub InitializeEditorControl()
@@ -346,6 +374,7 @@ Partial Public Class CIDE
   End Sub
 
   Private Sub DisplayRuntimeError(ByVal sStackTrace As String)
+    If moIDE IsNot Nothing Then moIDE.ShowRuntimeMessage(sStackTrace, True)
   End Sub
 #End Region
 
@@ -371,7 +400,7 @@ Partial Public Class CIDE
                           ByVal bAllowPartialCompile As Boolean, _
                           ByVal bForce As Boolean, _
                           ByVal dKnownModified As Date, _
-                          ByRef sErrorLog As String) As Boolean
+                          ByRef sErrorLog As String) As Boolean Implements ICIDE.Compile
 
     Dim oAllBuildTimer As Stopwatch = Stopwatch.StartNew()
     Dim oSetupTimer As Stopwatch = Stopwatch.StartNew
@@ -1162,6 +1191,12 @@ Partial Public Class CIDE
     End If
 
     If Not File.Exists(sSavedDll) Then
+      Return True
+    End If
+
+    ' A project's DLL that another program built in this user folder (tmpVBA<its name>_...) holds its
+    ' modules under that program's namespace, where this one finds none of them
+    If sProjectName <> modSDKWrapper.SDK_NAMESPACE AndAlso Not Path.GetFileName(sSavedDll).StartsWith(PREFIX & AppName() & "_", StringComparison.OrdinalIgnoreCase) Then
       Return True
     End If
 
