@@ -790,6 +790,12 @@ Public Class CGrid
         Custom = enuMultiSelectExtended
         Extended = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
+        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged)
+        None = enuMultiSelectSimple
+        Simple = enuMultiSelectSimple
+        SimpleSelect = enuMultiSelectSimple
+        SingleRowOnly = enuMultiSelectSimple
+        ExtendedSelect = enuMultiSelectExtended
     End Enum
 
 End Class
