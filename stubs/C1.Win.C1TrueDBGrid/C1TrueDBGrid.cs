@@ -191,8 +191,75 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>The value in the cell of that row and column.</summary>
         public new object this[int row, int col] => Rows[row].Cells[col].Value;
 
+        /// <summary>A column's value has been written.</summary>
+        public event EventHandler<ColEventArgs> AfterColUpdate;
+
+        /// <summary>A column's heading was clicked.</summary>
+        public event EventHandler<ColEventArgs> HeadClick;
+
+        protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
+        {
+            base.OnCellValueChanged(e);
+            if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
+                AfterColUpdate?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
+
+        protected override void OnColumnHeaderMouseClick(DataGridViewCellMouseEventArgs e)
+        {
+            base.OnColumnHeaderMouseClick(e);
+            if (e.ColumnIndex >= 0) HeadClick?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
+
+        /// <summary>A row's style is wanted (with FetchRowStyles), a cell's (its column's FetchStyle), a cell's text (its column's NumberFormat "FormatText Event").</summary>
+        public event EventHandler<FetchRowStyleEventArgs> FetchRowStyle;
+        public event EventHandler<FetchCellStyleEventArgs> FetchCellStyle;
+        public event EventHandler<FormatTextEventArgs> FormatText;
+
+        internal readonly HashSet<DataGridViewColumn> fetchStyle = new HashSet<DataGridViewColumn>();
+
+        /// <summary>A grid shown beneath the current row when it is expanded (a click on a row expands it, a second click collapses it).</summary>
+        public C1TrueDBGrid ChildGrid
+        {
+            get => childGrid;
+            set
+            {
+                childGrid = value;
+                if (value != null) value.Visible = false;
+            }
+        }
+        private C1TrueDBGrid childGrid;
+
+        public void ExpandChild()
+        {
+            if (childGrid == null || CurrentCell == null) return;
+            Rectangle r = GetRowDisplayRectangle(CurrentCell.RowIndex, false);
+            childGrid.Location = new Point(Left + 12, Top + r.Bottom);
+            childGrid.Visible = true;
+            childGrid.BringToFront();
+        }
+
+        public void CollapseChild()
+        {
+            if (childGrid != null) childGrid.Visible = false;
+        }
+
+        protected override void OnCellMouseClick(DataGridViewCellMouseEventArgs e)
+        {
+            base.OnCellMouseClick(e);
+            if (childGrid == null || e.RowIndex < 0 || e.Button != MouseButtons.Left) return;
+            if (childGrid.Visible && e.RowIndex == childRow) CollapseChild();
+            else { ExpandChild(); childRow = e.RowIndex; }
+        }
+        private int childRow = -1;
+
+        /// <summary>The height of the caption bar (the grid has none).</summary>
+        public int CaptionHeight => 0;
+
+        internal ScrollBar HorizontalBar => HorizontalScrollBar;
+        internal readonly HashSet<DataGridViewColumn> formatText = new HashSet<DataGridViewColumn>();
+
         // Settings of the designer that this grid keeps but does not act on: it prints nothing,
-        // shows no images, group-by area or filter bar, and fetches no row styles.
+        // shows no images, group-by area or filter bar.
         public string PropBag { get; set; }
         public PrintInfo PrintInfo { get; } = new PrintInfo();
         public PrintInfo PreviewInfo { get; } = new PrintInfo();
@@ -200,6 +267,7 @@ namespace C1.Win.C1TrueDBGrid
         public string GroupByCaption { get; set; }
         public bool FetchRowStyles { get; set; }
         public bool AllowColSelect { get; set; }
+        public bool AllowArrows { get; set; } = true;
         public bool AllowRowSelect { get; set; } = true;
         public bool AllowFilter { get; set; }
         public bool AllowUpdateOnBlur { get; set; }
@@ -230,6 +298,17 @@ namespace C1.Win.C1TrueDBGrid
                         e.Value = item.DisplayValue;
                         e.FormattingApplied = true;
                     }
+            if (e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            DataGridViewColumn column = base.Columns[e.ColumnIndex];
+            if (FetchRowStyles) FetchRowStyle?.Invoke(this, new FetchRowStyleEventArgs(e.RowIndex, new Style(e.CellStyle)));
+            if (fetchStyle.Contains(column)) FetchCellStyle?.Invoke(this, new FetchCellStyleEventArgs(new C1DisplayColumn(this, column), e.ColumnIndex, e.RowIndex, new Style(e.CellStyle)));
+            if (formatText.Contains(column) && FormatText != null)
+            {
+                FormatTextEventArgs args = new FormatTextEventArgs(new C1DataColumn(this, column), e.ColumnIndex, e.RowIndex, Convert.ToString(e.Value));
+                FormatText(this, args);
+                e.Value = args.Value;
+                e.FormattingApplied = true;
+            }
         }
 
         /// <summary>The selected rows changed (raised after the change; Cancel is not read).</summary>
@@ -373,6 +452,14 @@ namespace C1.Win.C1TrueDBGrid
         public ViewRowCollection Rows { get; }
 
         public bool AllowRowSelect { get; set; } = true;
+
+        public bool AllowColMove
+        {
+            get => grid.AllowColMove;
+            set => grid.AllowColMove = value;
+        }
+
+        public ScrollBar HScrollBar => grid.HorizontalBar;
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -394,8 +481,11 @@ namespace C1.Win.C1TrueDBGrid
     {
         private readonly DataGridViewColumn column;
 
+        private readonly C1TrueDBGrid grid;
+
         internal C1DisplayColumn(C1TrueDBGrid grid, DataGridViewColumn column)
         {
+            this.grid = grid;
             this.column = column;
             DataColumn = new C1DataColumn(grid, column);
         }
@@ -430,6 +520,13 @@ namespace C1.Win.C1TrueDBGrid
         public Style HeadingStyle => new Style(column.HeaderCell.Style);
 
         public C1DataColumn DataColumn { get; }
+
+        /// <summary>The grid's FetchCellStyle gives this column's cells their style.</summary>
+        public bool FetchStyle
+        {
+            get => grid.fetchStyle.Contains(column);
+            set { if (value) grid.fetchStyle.Add(column); else grid.fetchStyle.Remove(column); }
+        }
     }
 
     /// <summary>A column's data: a view of one DataGridView column.</summary>
@@ -466,11 +563,13 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>How values are shown: a .NET format, or VB's named ones ("Short Time" ...).</summary>
         public string NumberFormat
         {
-            get => column.DefaultCellStyle.Format;
+            get => grid.formatText.Contains(column) ? "FormatText Event" : column.DefaultCellStyle.Format;
             set
             {
+                if (value == "FormatText Event") grid.formatText.Add(column); else grid.formatText.Remove(column);
                 switch (value)
                 {
+                    case "FormatText Event": break;
                     case "Short Time": column.DefaultCellStyle.Format = "t"; break;
                     case "Long Time": column.DefaultCellStyle.Format = "T"; break;
                     case "Short Date": column.DefaultCellStyle.Format = "d"; break;
@@ -625,6 +724,53 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumn Column { get; }
 
         public bool Cancel { get; set; }
+    }
+
+    public class ColEventArgs : EventArgs
+    {
+        public ColEventArgs(C1DisplayColumn column, int colIndex) { Column = column; ColIndex = colIndex; }
+
+        public C1DisplayColumn Column { get; }
+
+        public int ColIndex { get; }
+    }
+
+    /// <summary>A row's style: the row (of the grid) and the style its cells are drawn with.</summary>
+    public class FetchRowStyleEventArgs : EventArgs
+    {
+        public FetchRowStyleEventArgs(int row, Style cellStyle) { Row = row; CellStyle = cellStyle; }
+
+        public int Row { get; }
+
+        public Style CellStyle { get; }
+    }
+
+    /// <summary>A cell's style: its column, row and the style it is drawn with.</summary>
+    public class FetchCellStyleEventArgs : EventArgs
+    {
+        public FetchCellStyleEventArgs(C1DisplayColumn column, int col, int row, Style cellStyle) { Column = column; Col = col; Row = row; CellStyle = cellStyle; }
+
+        public C1DisplayColumn Column { get; }
+
+        public int Col { get; }
+
+        public int Row { get; }
+
+        public Style CellStyle { get; }
+    }
+
+    /// <summary>A cell's text: its column, row and value, which the handler may replace.</summary>
+    public class FormatTextEventArgs : EventArgs
+    {
+        public FormatTextEventArgs(C1DataColumn column, int colIndex, int row, string value) { Column = column; ColIndex = colIndex; Row = row; Value = value; }
+
+        public C1DataColumn Column { get; }
+
+        public int ColIndex { get; }
+
+        public int Row { get; }
+
+        public string Value { get; set; }
     }
 
     public class CancelEventArgs : EventArgs
