@@ -615,3 +615,4 @@ EXPORT int GetWindowLongA(int hwnd, int index) { return 0; }
 EXPORT int EnableWindow(int hwnd, int enable) { return 0; }
 EXPORT int IsWindowVisible(int hwnd) { return 0; }
 EXPORT int GetDesktopWindow(void) { return 0; }
+EXPORT int FlashWindow(int hwnd, int invert) { return 0; }
