@@ -3,8 +3,6 @@ Option Compare Text
 Imports CallaRo
 Imports CallaRo.frmBase
 Imports CallaRo.modLocalize
-Imports CallaRo.IAccount
-Imports CallaRo.ICommissions
 
 Public Class frmAccountSetup
    Inherits CallaRo.frmBase

@@ -471,7 +471,7 @@ Public Class frmBrokerManager
     ''' A duplicate account name is ignored, but the combo box is still rebuilt and the account
     ''' details are refreshed.
     ''' </summary>
-    Public Sub AccountAdded(ByVal oAccount As IAccount)
+    Public Sub AccountAdded(ByVal oAccount As IAccount) Implements IAccountEventsNotify.AccountAdded
         Dim colAccounts As List(Of String)
 
         colAccounts = New List(Of String)
@@ -576,7 +576,7 @@ Public Class frmBrokerManager
     ''' <summary>
     ''' Unlike AccountDefaultChanged, this leaves the combo box selection unchanged.
     ''' </summary>
-    Public Sub AccountChanged(ByVal oAccount As IAccount)
+    Public Sub AccountChanged(ByVal oAccount As IAccount) Implements IAccountEventsNotify.AccountChanged
         Call ctlAccounts.ChangeAccount(oAccount)
         Call ctlCashTransactions.ChangeAccount(oAccount)
         Call ctlOpenOrders.ChangeAccount(oAccount)
@@ -586,7 +586,7 @@ Public Class frmBrokerManager
         Call ctlEquityCurve.ChangeAccount(oAccount)
     End Sub
 
-    Public Sub EquityCurveUpdated(ByVal oAccount As IAccount)
+    Public Sub EquityCurveUpdated(ByVal oAccount As IAccount) Implements IAccountEventsNotify.EquityCurveUpdated
         Call ctlEquityCurve.UpdateEquityCurve(oAccount)
     End Sub
 
@@ -640,7 +640,7 @@ Public Class frmBrokerManager
         Call ctlOpenOrders.AddOpenOrder(oOrder)
     End Sub
 
-    Public Sub OrderHistoryRemoved(ByVal oOrder As IOrder)
+    Public Sub OrderHistoryRemoved(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderHistoryRemoved
         Call ctlHistOrders.RemoveOrder(oOrder)
     End Sub
 

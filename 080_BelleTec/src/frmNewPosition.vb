@@ -217,7 +217,7 @@ Public Class frmNewPosition
         Dim bIsCall As Boolean
         Dim dtExpiration As Date
         Dim fStrikePrice As Single
-        Dim oDP As CallaRo.SolnoRex
+        Dim oDP As CallaRo.CNSDPBase
 
         If Me.txtSymbol.Text.Length = 0 Then
             MsgBox(CallaRo.modLocalize.TL("Please give a symbol before creating a position."), MsgBoxStyle.Information, CallaRo.modLocalize.TL("No Symbol Given"))

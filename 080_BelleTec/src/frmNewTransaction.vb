@@ -1,4 +1,3 @@
-Imports CallaRo.IOrder
 Imports CallaRo.modBrokerSDK
 Imports CallaRo.modLocalize
 Imports PelviLix.COrderUtils

@@ -148,21 +148,21 @@ Public Class frmNotifyConfirm
 
     End Sub
 
-    Public Sub AddNotification(ByVal oNotification As IOrderNotification, ByVal bOpen As Boolean) Implements IOrderNotificationEventsNotify.AddNotification
+    Public Sub AddNotification(ByVal oNotification As IOrderNotification, ByVal bOpen As Boolean)
         Me.ctlNotifyConfirm.AddNotification(oNotification, bOpen)
     End Sub
 
 
-    Public Sub AddConfirmation(ByVal oConfirmation As IOrder, ByVal bOpen As Boolean) Implements IOrderNotificationEventsNotify.AddConfirmation
+    Public Sub AddConfirmation(ByVal oConfirmation As IOrder, ByVal bOpen As Boolean)
         Me.ctlNotifyConfirm.AddConfirmation(oConfirmation, bOpen)
     End Sub
 
-    Public Sub RemoveNotification(ByVal oNotification As IOrderNotification, ByVal bOpen As Boolean) Implements IOrderNotificationEventsNotify.RemoveNotification
+    Public Sub RemoveNotification(ByVal oNotification As IOrderNotification, ByVal bOpen As Boolean)
         Me.ctlNotifyConfirm.RemoveNotification(oNotification, bOpen)
     End Sub
 
 
-    Public Sub RemoveConfirmation(ByVal oConfirmation As IOrder, ByVal bopen As Boolean) Implements IOrderNotificationEventsNotify.RemoveConfirmation
+    Public Sub RemoveConfirmation(ByVal oConfirmation As IOrder, ByVal bopen As Boolean)
         Me.ctlNotifyConfirm.RemoveConfirmation(oConfirmation, bopen)
     End Sub
 
