@@ -619,3 +619,4 @@ EXPORT int IsWindowVisible(int hwnd) { return 0; }
 EXPORT int GetDesktopWindow(void) { return 0; }
 EXPORT int SendMessageA(int hwnd, int msg, int wparam, void *lparam) { return 0; }
 EXPORT int PostMessageA(int hwnd, int msg, int wparam, int lparam) { return 0; }
+EXPORT int FlashWindow(int hwnd, int invert) { return 0; }
