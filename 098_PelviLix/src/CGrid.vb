@@ -796,6 +796,13 @@ Public Class CGrid
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
+        ' 096's grids: one row a click (One, Single, SingleSelect, ListOnchange), and the cell-edited
+        ' grids of the plan editor, whose selection the grid does not change (SingleCell)
+        One = enuMultiSelectSimple
+        [Single] = enuMultiSelectSimple
+        SingleSelect = enuMultiSelectSimple
+        ListOnchange = enuMultiSelectSimple
+        SingleCell = enuMultiSelectNoModify
     End Enum
 
 End Class

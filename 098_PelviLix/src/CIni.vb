@@ -798,6 +798,19 @@ TRY_TO_OPEN_AGAIN:
         End If
     End Function
 
+    ''' <summary>
+    ''' The same, with the type named (LoadData(Of Single)(...), as 096's option finder settings
+    ''' call it): a stored value is converted to T.
+    ''' </summary>
+    <Runtime.InteropServices.ComVisible(False)> Public Function LoadData(Of T)(ByVal sSection As String, ByVal sItem As String, ByVal oDefault As T) As T
+        mnLoadCount += 1
+        If (mcolData.ContainsKey(sSection) AndAlso mcolData(sSection).ContainsKey(sItem)) Then
+            Return CType(Convert.ChangeType(mcolData(sSection)(sItem), If(GetType(T).IsEnum, [Enum].GetUnderlyingType(GetType(T)), GetType(T)), Globalization.CultureInfo.InvariantCulture), T)
+        Else
+            Return oDefault
+        End If
+    End Function
+
     Public Function LoadData(ByVal sSection As String, ByVal sItem As String, ByVal abDefault() As Byte) As Byte()
         mnLoadCount += 1
 

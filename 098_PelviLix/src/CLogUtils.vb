@@ -30,6 +30,10 @@ Public Class CLogUtils
         enuNormal = 1
         enuMedium = 2
         enuHigh = 3
+        ' Other names (096's trading screens: Always logs at every setting, Normal and Daily are the routine entries)
+        Always = enuHigh
+        Normal = enuNormal
+        enuDaily = enuNormal
     End Enum
 
     Public Enum enuLogFile

@@ -13,6 +13,13 @@ Public Module modUtilityMain
 	Friend Const PROJECT_NAME_SHORT As String = "Utility"   'No Spaces
 	Friend Const PROJECT_NAMESPACE As String = "PelviLix"
 
+	''' <summary>
+	''' Whose texts a TL call translates (096's option finder passes Client, the program's own texts).
+	''' </summary>
+	Public Enum enuLocalizeType
+		Client
+	End Enum
+
 #Region "Global Variables - General"
 
 	''' <summary>
