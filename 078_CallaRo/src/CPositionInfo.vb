@@ -33,6 +33,8 @@ Public Class CPositionInfo
     Public Property Volume As Single
     Public Property LegID As Integer
     Public Property OrderClass As IOrder.enuOrderClass
+    ''' <summary>A position the plan already holds (096's option finder keeps these and drops the others).</summary>
+    Public Property Open As Boolean
 
     Public Sub New(ByVal oDP As CNSDPBase, ByVal bHistorical As Boolean)
         moDP = oDP

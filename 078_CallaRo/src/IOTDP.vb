@@ -136,4 +136,12 @@ Public Interface IOTDP
   ''' </summary>
   Function ArrFundamentalsSingle(ByVal nFundamental As enuFundamentalHistoricalField) As Single()
 
+  ''' <summary>
+  ''' The properties a chart's graph of the profile gives through IOTGraph.GetProperties (096's option
+  ''' finder asks for the outline drawn on the chart, Graphpoly). The chart is the host's.
+  ''' </summary>
+  Enum enuDPGraphProperties
+    Graphpoly = 1
+  End Enum
+
 End Interface
