@@ -30,6 +30,16 @@ Public Module modBrokerageUtility
         enuTradePlan
         enuTradeLog
         enuOptionFinder
+        ' Other names (096's trading screens; the trade summary is the trade log)
+        QuickTrade = enuQuickTrade
+        QuickInterface = enuQuickTrade
+        TradeManager = enuTradeManager
+        TradeManagerInterface = enuTradeManager
+        TradePlan = enuTradePlan
+        TradePlanInterface = enuTradePlan
+        TradeLog = enuTradeLog
+        TradeSummaryInterface = enuTradeLog
+        OptionFinder = enuOptionFinder
     End Enum
 
 #End Region
