@@ -194,6 +194,10 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>A column's value has been written.</summary>
         public event EventHandler<ColEventArgs> AfterColUpdate;
 
+        /// <summary>A cell's edited value is about to be written (Cancel keeps the old one); a row's values have been written.</summary>
+        public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+        public event EventHandler AfterUpdate;
+
         /// <summary>A column's heading was clicked.</summary>
         public event EventHandler<ColEventArgs> HeadClick;
 
@@ -721,7 +725,14 @@ namespace C1.Win.C1TrueDBGrid
     {
         public BeforeColUpdateEventArgs(C1DisplayColumn column) { Column = column; }
 
+        public BeforeColUpdateEventArgs(C1DisplayColumn column, int colIndex, object oldValue) : this(column) { ColIndex = colIndex; OldValue = oldValue; }
+
         public C1DisplayColumn Column { get; }
+
+        public int ColIndex { get; }
+
+        /// <summary>The cell's value before the edit.</summary>
+        public object OldValue { get; }
 
         public bool Cancel { get; set; }
     }
