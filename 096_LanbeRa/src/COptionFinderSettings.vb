@@ -73,6 +73,8 @@ Public Class COptionFinderSettings
     ''' instance starts with it False.
     ''' </summary>
     Private mbDirty As Boolean
+    ' The ini section Load and Save use (it was in no file)
+    Private Const SECTION_SETTINGS As String = "OptionFinderSettings"
 
     ''' <summary>
     ''' Defaults for a new instance. Load passes its own default for each key, and those are not
@@ -1202,6 +1204,13 @@ Public Class COptionFinderSettings
             mfMaxPriceAtExpiration = fMaxPriceAtExpiration
         End Set
     End Property
+    ''' <summary>Whether the finder's filter box starts checked (the filters the settings apply).</summary>
+    Friend ReadOnly Property DefaultApplyFilters() As Boolean
+        Get
+            Return mbApplyFilters
+        End Get
+    End Property
+
     Property OptionFinderDirection() As IOptionFinderSettings.enuOptionFinderDirection _
         Implements IOptionFinderSettings.OptionFinderDirection
         Get

@@ -1,5 +1,4 @@
 Imports CallaRo
-Imports CallaRo.IOrder
 
 ''' <summary>
 ''' Plain holder for one order's settings. No setter validates values or checks them against each

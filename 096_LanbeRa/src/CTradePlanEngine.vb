@@ -271,7 +271,7 @@ Public Class COptionSearchSettings
     ''' Scalars go through the property setters, so the clone reports Dirty whenever a value differs
     ''' from the field defaults. The source's Dirty flag itself is not copied.
     ''' </summary>
-    Public Function Clone() As IOptionSearchSettings
+    Public Function Clone() As IOptionSearchSettings Implements IOptionSearchSettings.Clone
         Dim oClone As New COptionSearchSettings
         oClone.SearchOptionSpace = mbSearchOptionSpace
         oClone.SearchObjective = mnSearchObjective
@@ -298,7 +298,7 @@ Public Class COptionSearchSettings
     ''' Returns 0 only when every scalar matches and both lists have the same count and matching
     ''' items in the same order. A reordered list counts as different.
     ''' </summary>
-    Public Function CompareTo(oSettings As IOptionSearchSettings) As Integer
+    Public Function CompareTo(oSettings As IOptionSearchSettings) As Integer Implements IOptionSearchSettings.CompareTo
         Dim nCompare As Integer = oSettings.SearchOptionSpace.CompareTo(mbSearchOptionSpace)
         If (Not nCompare = 0) Then Return nCompare
         nCompare = oSettings.AllowCrossATM.CompareTo(mbAllowCrossATM)

@@ -504,7 +504,7 @@ Partial Public Class ctlOptionFinder
 
     End Sub
 
-    Private Sub cmdUnderlier_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdResetUnderlier.Click, cmdSellUnderlier.Click
+    Private Sub cmdUnderlier_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdResetUnderlier.Click, cmdSellUnderlier.Click, cmdBuyUnderlier.Click
 
         ' IsNumeric accepts decimals, and CInt then rounds to even, so "2.5" becomes 2 and "0.4"
         ' becomes 0 and is rejected.

@@ -14,9 +14,9 @@ Imports NSIndicators.mod2
 Partial Public Class ctlOptionFinder
     Inherits CallaRo.ctlBase
 
-    Friend Delegate Sub OnCancelEventHandler()
-    Friend Delegate Sub OnTradeEventHandler(ByVal oTradePlan As ITradePlan, ByVal bCopyLong As Boolean)
-    Friend Delegate Sub OnTradePlanEventHandler(ByVal oTradePlan As ITradePlan, ByVal bCopyLong As Boolean)
+    Public Delegate Sub OnCancelEventHandler()
+    Public Delegate Sub OnTradeEventHandler(ByVal oTradePlan As ITradePlan, ByVal bCopyLong As Boolean)
+    Public Delegate Sub OnTradePlanEventHandler(ByVal oTradePlan As ITradePlan, ByVal bCopyLong As Boolean)
 
     Private Sub tdbPrices_FetchRowStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchRowStyleEventArgs) Handles tdbPrices.FetchRowStyle
         ' Rows just above the last row are the newest positions. With RowCount 10 and

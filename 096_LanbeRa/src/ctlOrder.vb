@@ -1,6 +1,5 @@
 Imports CallaRo
 Imports PelviLix
-Imports CallaRo.IOrder
 ''' <summary>
 ''' Edits one order of a trade plan and reports changes, deletion and wizard parameter clicks to its
 ''' host by order index.

@@ -11,6 +11,7 @@ Partial Public Class ctlTradePlanEditor
     ''' to refresh after a change to the plan.
     ''' </summary>
     Friend Event OnRefreshChart As OnRefreshChartEventHandler
+    Friend Delegate Sub OnRefreshChartEventHandler()
     ''' <summary>
     ''' The section and item names together form the key of a stored setting. Renaming either one
     ''' stops values saved under the old names from being read.

@@ -6,7 +6,6 @@ Imports QuariRex.CDBUtils
 Imports CallaRo
 Imports PelviLix
 Imports CallaRo.modStringFuncs
-Imports CallaRo.ITradePlan
 Imports CallaRo.CNSDPBase
 
 Partial Friend Class ctlTradePlanViewer

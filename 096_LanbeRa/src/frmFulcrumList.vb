@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports CallaRo
-Imports CallaRo.IFulcrum
 Imports C1.Win.C1TrueDBGrid
 Imports QuariRex
 
