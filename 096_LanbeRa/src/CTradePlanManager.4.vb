@@ -508,7 +508,7 @@ Partial Public Class CTradePlanManager
             If bAllBaskets OrElse String.Compare(oPair.Value, sBasket, True) = 0 Then
                 Dim asKey() As String = oPair.Key.Split("|"c)
                 If asKey.Length >= 6 AndAlso String.Compare(asKey(1), sAccount, True) = 0 Then
-                    moClient.CloseEntirePosition(asKey(1), asKey(2), asKey(3), asKey(4), CType(CInt(asKey(5)), enuSymbolType), sError)
+                    moClient.CloseEntirePosition(asKey(1), asKey(2), asKey(3), asKey(4), CType(CInt(asKey(5)), enuSymbolType), False, sError)
                     mcolBaskets.Remove(oPair.Key)
                 End If
             End If
@@ -587,7 +587,7 @@ Partial Public Class CTradePlanManager
         For Each oPair In mcolThrottleTrades.ToList
             If (bAllThrottleTrades OrElse String.Compare(oPair.Value.sThrottleID, sThrottleID, True) = 0) AndAlso String.Compare(oPair.Value.sAccount, sAccount, True) = 0 Then
                 With oPair.Value.oSymbol
-                    moClient.CloseEntirePosition(sAccount, .sSymbol, .sCountry, .sExchange, .nSymbolType, sError)
+                    moClient.CloseEntirePosition(sAccount, .sSymbol, .sCountry, .sExchange, .nSymbolType, False, sError)
                 End With
                 mcolThrottleTrades.Remove(oPair.Key)
             End If

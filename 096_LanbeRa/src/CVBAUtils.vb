@@ -64,7 +64,7 @@ Friend Class CVBAUtils
                 oErrors = CIDE.GetFailedFileVBAErrorMsg(sFailures)
                 CIDE.DeleteFailedScripts(oErrors, enumVBAScriptType.ConditionScripts, sVBAKey)
 
-                sErrorMsg = CIDE.ConvertErrorMsgIntoString(oErrors, bIncludeFunctionNames:=False, bIncludeStepNumbers:=True, sDefaultStepText:="Trade Plans")
+                sErrorMsg = CIDE.ConvertErrorMsgIntoString(oErrors, False, True, "Trade Plans")
                 Return False
             End If
         End If

@@ -344,7 +344,7 @@ Friend Class ctlGlobalOrderInfo
     ''' <summary>
     ''' bEither is passed alongside the plan because the plan itself exposes only LongSide.
     ''' </summary>
-    Friend WriteOnly Property TradePlan(ByVal bEither As Boolean) As ITradePlan
+    Friend WriteOnly Property TradePlan(Optional ByVal bEither As Boolean = False) As ITradePlan
         Set(ByVal oTradePlan As ITradePlan)
             UpdateTradePlan(oTradePlan, bEither)
         End Set

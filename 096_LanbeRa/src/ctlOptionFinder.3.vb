@@ -78,7 +78,7 @@ Partial Public Class ctlOptionFinder
 			oIniProfile.Dispose()
 
 			'turn off IV for now
-			moDP.GetDPCalculation(enuDPCalculationType.IVCalc).ParameterValue(0) = 0
+			moDP.GetDPCalculation(enuDPCalculationType.IVCalc, enuTerm.enuTermMedium, Nothing).ParameterValue(0) = 0
 			moSettings.IVMultiplier = 0
 
 			'default checkbox value
@@ -189,7 +189,7 @@ Partial Public Class ctlOptionFinder
 		If mbRunningFinder Then Exit Sub
 		mbRunningFinder = True
 
-		modMain.goMouse.Busy()
+		CallaRo.modMain.goMouse.Busy()
 		Try
 			EnableFinderUI(True)
 			mbAutoDirection = bAutoDirection
@@ -261,7 +261,7 @@ Partial Public Class ctlOptionFinder
 			End If
 		Finally
 
-			modMain.goMouse.Done()
+			CallaRo.modMain.goMouse.Done()
 
 			mbRunningFinder = False
 		End Try
@@ -277,7 +277,7 @@ Partial Public Class ctlOptionFinder
 
 	Public Sub RecalcRisk()
 		'always save the profile
-		modMain.goMouse.Busy()
+		CallaRo.modMain.goMouse.Busy()
 
 		Try
 			If moSettings.Dirty Then moSettings.Save(CDBUtils.BrokerageDBPath(), CDBUtils.INITableName())
@@ -287,7 +287,7 @@ Partial Public Class ctlOptionFinder
 
 			moGridPositions_SelectionChanged()
 		Finally
-			modMain.goMouse.Done()
+			CallaRo.modMain.goMouse.Done()
 		End Try
 	End Sub
 

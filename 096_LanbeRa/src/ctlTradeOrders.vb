@@ -1646,7 +1646,7 @@ Public Class ctlTradeOrders
     End Sub
 
 #Region "IOTDataNotify Interface Implementation"
-    Public ReadOnly Property Name() As String Implements IOTDataNotify.Name
+    Private ReadOnly Property NotifyName() As String Implements IOTDataNotify.Name
         Get
             Return "TradePlanEngine.ctlTradeOrders"
         End Get

@@ -1157,7 +1157,7 @@ Public Class ctlTradePositions
 #End Region
 
 #Region "Implements IOTDataNotify"
-    Public ReadOnly Property Name As String Implements IOTDataNotify.Name
+    Private ReadOnly Property NotifyName As String Implements IOTDataNotify.Name
         Get
             Return "TradePlanEngine.ctlTradePositions"
         End Get

@@ -961,7 +961,7 @@ Public Class frmTradeQuick
     ''' <summary>
     ''' Identifies this listener to the data manager.
     ''' </summary>
-    ReadOnly Property Name As String Implements CallaRo.IOTDataNotify.Name
+    Private ReadOnly Property NotifyName As String Implements CallaRo.IOTDataNotify.Name
         Get
             Return "TradePlanEngine.frmTradeQuick"
         End Get

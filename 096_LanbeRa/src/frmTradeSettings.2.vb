@@ -9,7 +9,7 @@ Partial Public Class frmTradeSettings
     Friend Sub Initialize(ByVal nTradeInterface As QuariRex.modBrokerageUtility.enuTradeInterface, ByVal nOrderType As CallaRo.IOrder.enuOrderType,
                           ByVal nQuickOrderType As CallaRo.IOrder.enuOrderType, ByVal anOrderTIFs() As CallaRo.IOrder.enuTimeInForce,
                           ByVal nOrderTIF As CallaRo.IOrder.enuTimeInForce, ByVal bUseTradeConfirm As Boolean, ByVal bPaperBased As Boolean)
-        mlistDefaultOrderTypes = New List(Of CallaRo.IOrder.enuOrderType) From {CallaRo.IOrder.enuOrderType.enuMarket, CallaRo.IOrder.enuOrderType.enuLimit, CallaRo.IOrder.enuOrderType.enuStop, CallaRo.IOrder.enuOrderType.enuStopLimit}
+        mlistDefaultOrderTypes = New List(Of CallaRo.IOrder.enuOrderType) From {CallaRo.IOrder.enuOrderType.enuMarket, CallaRo.IOrder.enuOrderType.enuLimit, CallaRo.IOrder.enuOrderType.enuStopMarket, CallaRo.IOrder.enuOrderType.enuStopLimit}
         For Each oCombo As ComboBox In {cmbDefaultOrderTypesWhenDragging, cmbDefaultOrderTypesWhenClicking}
             oCombo.DropDownStyle = ComboBoxStyle.DropDownList
             oCombo.Items.Clear()
