@@ -1,6 +1,6 @@
 // Stand-in for the remote trade server, written for this project: the server itself is an outside
-// program and is not rebuilt. It serves the contract of stubs/SWLiveBase over WCF (net.tcp, no
-// security) so that 081's CSWLiveTradeServerAPI can connect, log in, keep alive, and add, update,
+// program and is not rebuilt. It serves the contract of stubs/SWLiveBase over WCF (binary messages
+// over TCP, no security) so that 081's CSWLiveTradeServerAPI can connect, log in, keep alive, and add, update,
 // list and recall trade plans. It keeps the plans in memory while it runs, gives each added plan the
 // next ID, accepts any login that names a user, and prints each call.
 //     mono SWLiveTradeServer.exe [port]     (default 8732: net.tcp://localhost:8732/SWLiveTradeServer)
@@ -47,9 +47,18 @@ namespace SWLiveTradeServer
         public static ServiceHost Start(int nPort)
         {
             var oHost = new ServiceHost(typeof(Server), new Uri("net.tcp://localhost:" + nPort + "/SWLiveTradeServer"));
-            oHost.AddServiceEndpoint(typeof(ITradeServer), new NetTcpBinding(SecurityMode.None), "");
+            oHost.AddServiceEndpoint(typeof(ITradeServer), Binding(), "");
             oHost.Open();
             return oHost;
+        }
+
+        /// <summary>Binary messages over TCP, with no security: net.tcp's binding less its transaction flow, whose
+        /// Mono version leaves an ambient transaction (Transaction.Current) on each thread that opens a host or
+        /// makes a call, which the database connections made later on that thread join.</summary>
+        public static System.ServiceModel.Channels.Binding Binding()
+        {
+            return new System.ServiceModel.Channels.CustomBinding(new System.ServiceModel.Channels.BinaryMessageEncodingBindingElement(),
+                                                                  new System.ServiceModel.Channels.TcpTransportBindingElement());
         }
 
         static void Main(string[] args)

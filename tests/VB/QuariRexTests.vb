@@ -312,6 +312,8 @@ Public Class QuariRexTests
                 oServer.Disconnect()
             End Try
             Assert.False(oServer.Connected)
+            ' The calls leave no ambient transaction on this thread for later database connections to join
+            Assert.Null(Transactions.Transaction.Current)
         End Using
     End Sub
 
