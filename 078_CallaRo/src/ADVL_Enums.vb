@@ -148,7 +148,7 @@ Public Enum enuParamType
     [Default] = enuParamTypeFloat
     [Double] = enuParamTypeFloat
     eBar = enuParamTypeInteger
-    eDisplayEnum = enuParamTypeEnum
+    eDisplayEnum = enuParamTypeString
     eFixed = enuParamTypeFloat
     eInteger = enuParamTypeInteger
     eLong = enuParamTypeInteger
@@ -188,7 +188,7 @@ Public Enum enuParamType
     Float = enuParamTypeFloat
     Fractional = enuParamTypeFloat
     General = enuParamTypeFloat
-    gn_DOUBLE = enuParamTypeFloat
+    gn_DOUBLE = enuParamTypeString
     gn_LONG = enuParamTypeInteger
     gnPARAM_STRING = enuParamTypeString
     GreaterThanOne = enuParamTypeFloat
@@ -375,6 +375,7 @@ Public Enum enuPeriodicity
     Block5min = enuPeriodMinutes
     cnsNPClosingData = enuPeriodDaily
     Daily = enuPeriodDaily
+    timeDaily = enuPeriodDaily
     DailykEODIntraday = enuPeriodDaily
     day = enuPeriodDaily
     Day1 = enuPeriodDaily
@@ -564,6 +565,7 @@ Public Enum enuPlotType
     enuPlotPattern = enuPlotTypePatterns
     enuPricePlot = enuPlotTypeSystem
     ePlotSystem = enuPlotTypeSystem
+    enuPCDSysPlotSignal = enuPlotTypeSystem
     PlotTypeOrders = enuPlotTypeTradePlans
     tradePlans = enuPlotTypeTradePlans
 End Enum
@@ -759,6 +761,7 @@ Public Enum enuProfileMode
     gnENDOFDAY_PROFILE = enuEOD
     gnREALTIME_PROFILE = enuRT
     gnTEST_PROFILE = enuTest
+    PM_DEBUG_MODE = enuTest
     PROFILE_MODE_OLD = enuEOD
     RealTime = enuRT
     RealTimeAuto = enuRT
@@ -780,6 +783,9 @@ Public Enum enuProfileType
     PROFILE_TYPE_FUND = enuFunds
     PROFILE_TYPE_FUTURES = enuFutures
     PROFILE_TYPE_STOCK = enuStocks
+    UNDEFINED = enuInvalid
+    USFunds = enuFunds
+    USStocks = enuStocks
 End Enum
 
 
@@ -1308,6 +1314,7 @@ Public Enum enuSymbolClass
     enuSymbolClassGroup = enuGroup
     enuSymbolClassNone = enuInvalid
     ETF = enuETF
+    Fund = enuETF
     Group = enuGroup
     Parent = enuETF
     SectorFund = enuDefault
@@ -1386,7 +1393,7 @@ Public Enum enuSymbolType
     DirectInvestment = 18
     enuEconomicReport = 19
     enuSwap = 20
-    kOptionStrip = 21
+    OptionStrip = 21
     apForex = enuSymbolTypeForex
     Basket = enuSymbolTypeComposite
     CalculatedIndex = enuSymbolTypeIndex
@@ -1457,8 +1464,8 @@ Public Enum enuSymbolType
     enuInvalid = enuSymbolTypeInvalid
     enuJapanFutures = enuSymbolTypeFuture
     enuJapanTraded = enuSymbolTypeStock
-    enuKondor = enuSymbolTypeStock
-    enuLKondor = enuSymbolTypeStock
+    enuKondor = 21
+    enuLKondor = 22
     eNull = enuSymbolTypeNotSet
     enuMGStockNumber = enuSymbolTypeStock
     enuMutualFunds = enuSymbolTypeFund
@@ -1546,7 +1553,7 @@ Public Enum enuSymbolType
     gr_Funds = enuSymbolTypeFund
     gr_Indices = enuSymbolTypeIndex
     gr_NASDAQ = enuSymbolTypeGroup
-    gr_NYSE = enuSymbolTypeGroup
+    gr_NYSE = enuSymbolTypeStock
     Group1 = enuSymbolTypeGroup
     Index = enuSymbolTypeIndex
     IndexOption = enuSymbolTypeOption
@@ -1579,6 +1586,7 @@ Public Enum enuSymbolType
     knSymtypeSpreadStock = enuSymbolTypeStockSpread
     knSymTypeStock = enuSymbolTypeStock
     kOption = enuSymbolTypeOption
+    kOptionStrip = OptionStrip
     kSpotFX = enuSymbolTypeForex
     kStock = enuSymbolTypeStock
     mcForexQuantities = enuSymbolTypeForex
@@ -1625,6 +1633,7 @@ Public Enum enuSymbolType
     Spread = enuSymbolTypeStockSpread
     SpreadStock = enuSymbolTypeStockSpread
     ssContract = enuSymbolTypeOption
+    ST_EQUITY = enuSymbolTypeStock
     Statgroup = enuSymbolTypeGroup
     stBasketOrSpread = enuSymbolTypeStockSpread
     stContinuous = enuSymbolTypeFuture
@@ -2000,6 +2009,8 @@ Public Enum enuTradingSession
     enuTradingSession_RTH = enuRTH
     enuTradingSessionPostMarket = enuPostMarket
     enuTradingSessionPreMarket = enuPreMarket
+    enuTradingSession_Premarket = enuPreMarket
+    enuTradingSession_PostMarket = enuPostMarket
     PostMarket = enuPostMarket
     PreMarket = enuPreMarket
     RegularTradingSession = enuRTH

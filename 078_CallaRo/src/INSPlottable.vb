@@ -23,6 +23,8 @@ Public Interface INSPlottable
 
     Property Enabled() As Boolean
 
+    ReadOnly Property Name() As String
+
     ReadOnly Property ShortName() As String
 
     ReadOnly Property Abbreviation() As String
@@ -35,6 +37,8 @@ Public Interface INSPlottable
 
     'Parameters --------------------------------------------------------
     Property NumParameters() As Integer
+
+    ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
 
     ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
 

@@ -787,7 +787,16 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        ' Other names (100's grids)
+        None = enuMultiSelectNoModify
+        RowSelect = enuMultiSelectNoModify
+        Simple = enuMultiSelectSimple
+        OneSimpleSelection = enuMultiSelectSimple
+        flxMultiSelectSimple = enuMultiSelectSimple
+        miSimple_MS = enuMultiSelectSimple
+        Custom = enuMultiSelectExtended
         Extended = enuMultiSelectExtended
+        RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
     End Enum
 

@@ -63,7 +63,7 @@ Public Class CStrategyBlockUtils
     Public Shared Function GetOptimizationIntervals(ByVal oDP As CNSDPBase, _
                                                ByVal tSettings As CallaRo.TypeAnalyzeSettings, _
                                                ByRef nBegBT As Integer, ByRef nLenBT As Integer, _
-                                               ByRef nBegFT As Integer, ByRef nLenFT As Integer) As Boolean
+                                               Optional ByRef nBegFT As Integer = 0, Optional ByRef nLenFT As Integer = 0) As Boolean
         Dim nEndBT As Integer
         Dim nEndFT As Integer
         Dim bCalcNeeded As Boolean
@@ -298,8 +298,8 @@ Public Class CStrategyBlockUtils
     ''' selects the last To bar inside a longer From bar. bExactMatch turns a non-aligned fallback
     ''' into -1.
     ''' </summary>
-    Public Shared Function ConvertRecord(ByVal oDPFrom As COTDPBase, _
-                                      ByVal oDPTo As COTDPBase, _
+    Public Shared Function ConvertRecord(ByVal oDPFrom As CNSDPBase, _
+                                      ByVal oDPTo As CNSDPBase, _
                                       ByVal nRecFrom As Integer, _
                                       ByVal bExactMatch As Boolean, _
                                       ByVal bUpperInterval As Boolean) As Integer

@@ -215,7 +215,7 @@ Public Class CVotingEngineLib
     '* Description: checks if an error has occured in any of the classes
     '*
     '*******************************************************************************
-    Public Function ErrorOccurred() As Boolean Implements CallaRo.IOTVBAScriptNotify.ErrorOccurred
+    Public Function ErrorOccurred() As Boolean
         ErrorOccurred = modOTError.ErrorOccurred Or _
                         moIndicatorsLib.ErrorOccurred() Or _
                         moStopsLib.ErrorOccurred() Or _
@@ -664,11 +664,11 @@ Public Class CVotingEngineLib
                 End If
 
                 ' Add the library of CIndicatorObject to the oPlottable so we can use the correct wizard for changing Indicators GUI options.
-                If TypeOf oPlot Is CallaRo.CIndicatorBase _
+                If TypeOf oPlot Is CallaRo.CIndicatorBase AndAlso oPlot.Name IsNot Nothing _
                 AndAlso gcolAllIndicatorObjects.ContainsKey(oPlot.Name) Then
                     oPlot.Library = gcolAllIndicatorObjects(oPlot.Name).Library
 
-                ElseIf TypeOf oPlot Is CallaRo.CSystemBase _
+                ElseIf TypeOf oPlot Is CallaRo.CSystemBase AndAlso oPlot.ShortName IsNot Nothing _
                 AndAlso gcolAllSystemObjects.ContainsKey(oPlot.ShortName) Then
                     oPlot.Library = gcolAllSystemObjects(oPlot.ShortName).Library
 
@@ -695,6 +695,9 @@ Public Class CVotingEngineLib
         Dim oPlot As CallaRo.CPlottableBase = Nothing
         Dim sPath As String
 
+        ' The language (085) names the indicator engine's classes in the platform's namespace for
+        ' it, 078's INDI_NAMESPACE (NSIndi): here 084's GartaRa
+        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
         If sProgID.IndexOf(".") < 0 Then
             ' Find first match based on short-form name
             sPath = FindPathByClassName(gcolAllIndicatorsPath, sProgID, sProgID)

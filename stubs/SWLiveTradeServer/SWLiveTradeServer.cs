@@ -3,7 +3,7 @@
 // over TCP, no security) so that 081's CSWLiveTradeServerAPI can connect, log in, keep alive, and add, update,
 // list and recall trade plans. It keeps the plans in memory while it runs, gives each added plan the
 // next ID, accepts any login that names a user, and prints each call.
-//     mono SWLiveTradeServer.exe [port]     (default 8732: net.tcp://localhost:8732/SWLiveTradeServer)
+//     mono SWLiveTradeServer.exe [port]     (default 8733: net.tcp://localhost:8733/SWLiveTradeServer)
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -63,7 +63,7 @@ namespace SWLiveTradeServer
 
         static void Main(string[] args)
         {
-            int nPort = args.Length > 0 ? int.Parse(args[0]) : 8732;
+            int nPort = args.Length > 0 ? int.Parse(args[0]) : 8733;
             using (ServiceHost oHost = Start(nPort))
             {
                 Console.WriteLine("Trade server stand-in at " + oHost.BaseAddresses[0] + " (Enter ends it)");
