@@ -795,22 +795,6 @@ namespace C1.Win.C1TrueDBGrid
             set => style.ForeColor = value;
         }
 
-        public Font Font
-        {
-            get => style.Font ?? Control.DefaultFont;
-            set => style.Font = value;
-        }
-
-        public AlignHorzEnum HorizontalAlignment
-        {
-            get => style.Alignment == DataGridViewContentAlignment.MiddleCenter ? AlignHorzEnum.Center :
-                   style.Alignment == DataGridViewContentAlignment.MiddleRight ? AlignHorzEnum.Far :
-                   style.Alignment == DataGridViewContentAlignment.MiddleLeft ? AlignHorzEnum.Near : AlignHorzEnum.General;
-            set => style.Alignment = value == AlignHorzEnum.Center ? DataGridViewContentAlignment.MiddleCenter :
-                   value == AlignHorzEnum.Far ? DataGridViewContentAlignment.MiddleRight :
-                   value == AlignHorzEnum.Near ? DataGridViewContentAlignment.MiddleLeft : DataGridViewContentAlignment.NotSet;
-        }
-
         /// <summary>A picture shown beside the text (kept with the cell style; the DataGridView draws none).</summary>
         public Image ForegroundImage
         {
@@ -830,6 +814,22 @@ namespace C1.Win.C1TrueDBGrid
         {
             public Image Image;
             public ForeGroundPicturePositionEnum Position;
+        }
+
+        public Font Font
+        {
+            get => style.Font ?? Control.DefaultFont;
+            set => style.Font = value;
+        }
+
+        public AlignHorzEnum HorizontalAlignment
+        {
+            get => style.Alignment == DataGridViewContentAlignment.MiddleCenter ? AlignHorzEnum.Center :
+                   style.Alignment == DataGridViewContentAlignment.MiddleRight ? AlignHorzEnum.Far :
+                   style.Alignment == DataGridViewContentAlignment.MiddleLeft ? AlignHorzEnum.Near : AlignHorzEnum.General;
+            set => style.Alignment = value == AlignHorzEnum.Center ? DataGridViewContentAlignment.MiddleCenter :
+                   value == AlignHorzEnum.Far ? DataGridViewContentAlignment.MiddleRight :
+                   value == AlignHorzEnum.Near ? DataGridViewContentAlignment.MiddleLeft : DataGridViewContentAlignment.NotSet;
         }
     }
 
