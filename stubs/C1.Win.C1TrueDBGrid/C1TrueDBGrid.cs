@@ -28,6 +28,7 @@ namespace C1.Win.C1TrueDBGrid
     public enum AlignHorzEnum { General, Near, Center, Far }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
+    public enum ColumnMergeEnum { None, Free, Restricted }
     public enum ForeGroundPicturePositionEnum { LeftOfText, RightOfText }
 
     public class C1TrueDBGrid : BaseGrid.Frame
@@ -194,10 +195,41 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         /// <summary>The value in the cell of that row and column.</summary>
-        public new object this[int row, int col] => Rows[row].Cells[col].Value;
+        public new object this[int row, int col]
+        {
+            get => Rows[row].Cells[col].Value;
+            set => Rows[row].Cells[col].Value = value;
+        }
 
         /// <summary>The value in the cell of that row and the column of that name.</summary>
-        public object this[int row, string col] => Rows[row].Cells[FindColumn(col).Index].Value;
+        public object this[int row, string col]
+        {
+            get => Rows[row].Cells[FindColumn(col).Index].Value;
+            set => Rows[row].Cells[FindColumn(col).Index].Value = value;
+        }
+
+        /// <summary>Whether the user may add rows (the new row at the end) and delete them (Delete key).</summary>
+        public bool AllowAddNew
+        {
+            get => AllowUserToAddRows;
+            set => AllowUserToAddRows = value;
+        }
+
+        public bool AllowDelete
+        {
+            get => AllowUserToDeleteRows;
+            set => AllowUserToDeleteRows = value;
+        }
+
+        /// <summary>The width of the record selectors (the row headers).</summary>
+        public int RecordSelectorWidth
+        {
+            get => RowHeadersWidth;
+            set => RowHeadersWidth = Math.Max(4, value);
+        }
+
+        /// <summary>Whether rows may be dragged out of the grid (kept; the caller starts the drag from its mouse events).</summary>
+        public bool AllowDrag { get; set; }
 
         /// <summary>The data source's row shown in the grid's row (the grid keeps the source's order).</summary>
         public int RowBookmark(int row) => row;
@@ -218,6 +250,24 @@ namespace C1.Win.C1TrueDBGrid
         {
             if (IsCurrentCellInEditMode) EndEdit();
             BindingContext?[DataSource, DataMember]?.EndCurrentEdit();
+            RaiseAfterUpdate();
+        }
+
+        // A cell's value was changed since the row was last written: AfterUpdate is raised when it
+        // is (UpdateData, or leaving the row).
+        private bool rowChanged;
+
+        private void RaiseAfterUpdate()
+        {
+            if (!rowChanged) return;
+            rowChanged = false;
+            AfterUpdate?.Invoke(this, EventArgs.Empty);
+        }
+
+        protected override void OnRowValidated(DataGridViewCellEventArgs e)
+        {
+            base.OnRowValidated(e);
+            RaiseAfterUpdate();
         }
 
         /// <summary>Deletes the current row (or the row given) from the data source.</summary>
@@ -276,6 +326,7 @@ namespace C1.Win.C1TrueDBGrid
         protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
         {
             base.OnCellValueChanged(e);
+            if (e.RowIndex >= 0 && e.ColumnIndex >= 0) rowChanged = true;
             if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
                 AfterColUpdate?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
         }
@@ -583,6 +634,9 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public ScrollBar HScrollBar => grid.HorizontalBar;
+
+        /// <summary>The split's cells' style (the grid's default cell style).</summary>
+        public Style Style => new Style(grid.DefaultCellStyle);
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -657,6 +711,9 @@ namespace C1.Win.C1TrueDBGrid
             set { if (value) grid.ownerDrawn.Add(column); else grid.ownerDrawn.Remove(column); }
         }
 
+        /// <summary>Whether equal neighbouring values show as one cell (kept; each cell is drawn).</summary>
+        public ColumnMergeEnum Merge { get; set; }
+
         public override string ToString() => Name;
     }
 
@@ -682,6 +739,36 @@ namespace C1.Win.C1TrueDBGrid
         {
             get => column.DataPropertyName;
             set => column.DataPropertyName = value;
+        }
+
+        /// <summary>The column's heading.</summary>
+        public string Caption
+        {
+            get => column.HeaderText;
+            set => column.HeaderText = value;
+        }
+
+        /// <summary>The column's value in the current row: while its cell is edited, the edited value
+        /// (which BeforeColUpdate may replace before it is written); else the cell's.</summary>
+        public object Value
+        {
+            get
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                    return cell.EditedFormattedValue;
+                return CellValue(grid.Row);
+            }
+            set
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                {
+                    if (grid.EditingControl != null) { grid.EditingControl.Text = Convert.ToString(value); return; }
+                    if (cell is IDataGridViewEditingCell) { ((IDataGridViewEditingCell)cell).EditingCellFormattedValue = value; return; }
+                }
+                grid.Rows[grid.Row].Cells[column.Index].Value = value;
+            }
         }
 
         /// <summary>A value the caller keeps with the column.</summary>
