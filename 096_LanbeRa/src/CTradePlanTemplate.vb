@@ -95,7 +95,7 @@ Public Class CTradePlanTemplate
     End Function
 
     ''' <summary>As Validate, for a strategy's block (no broker).</summary>
-    Public Function ValidateForStrategies(ByRef nError As ITradePlan.enuValidationError, ByRef sError As String) As Boolean Implements ITradePlanTemplate.ValidateForStrategies
+    Public Function ValidateForStrategies(Optional ByRef nError As ITradePlan.enuValidationError = ITradePlan.enuValidationError.enuNoError, Optional ByRef sError As String = Nothing) As Boolean Implements ITradePlanTemplate.ValidateForStrategies
         Dim bOption As Boolean
         Return Validate(Nothing, bOption, nError, sError)
     End Function

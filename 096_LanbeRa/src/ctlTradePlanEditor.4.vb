@@ -33,7 +33,7 @@ Partial Public Class ctlTradePlanEditor
     AddOrder()
   End Sub
 
-  Private Sub chkCloseAll_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub chkCloseAll_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCloseAll.CheckedChanged
     If mbInit = True Then Exit Sub
     moTradePlan.CloseAllOnComplete = chkCloseAll.Checked
   End Sub
