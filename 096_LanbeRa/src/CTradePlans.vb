@@ -20,7 +20,40 @@ Public Class CTradePlans
     Friend Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
         msBroker = If(sBroker, "")
         moBrokerageDB = oBrokerageDB
-        If moBrokerageDB IsNot Nothing Then SetupQueryDefs()
+        If moBrokerageDB IsNot Nothing Then
+            EnsureTables(moBrokerageDB)
+            SetupQueryDefs()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The brokerage database that 081 ships holds neither the plans' table nor the fulcrums'
+    ''' (079's database updates, which added them, are not built): they are made here, empty, where
+    ''' missing, with the columns those updates leave ([Fulcrums] as CFulcrumData reads and writes
+    ''' it).
+    ''' </summary>
+    Friend Shared Sub EnsureTables(ByVal oDB As dao.Database)
+        If Not PelviLix.modDBUtils.DAOTableExists(oDB, TRADE_PLANS_TABLE) Then
+            oDB.Execute("CREATE TABLE [TradePlans] ([Brokerage] TEXT(255) NOT NULL, [AccountName] TEXT(255) NOT NULL, " &
+                        "[Symbol] TEXT(50) NOT NULL, [Country] TEXT(50) NOT NULL, [Exchange] TEXT(50) NOT NULL, [SymbolType] INT NOT NULL, " &
+                        "[Periodicity] INT NOT NULL, [Compression] INT NOT NULL, [TPExchange] TEXT(50), [TradePlanData] IMAGE, " &
+                        "[Active] BIT NOT NULL, [TradePlanID] LONG, " &
+                        "PRIMARY KEY ([Brokerage], [Symbol], [Country], [Exchange], [SymbolType], [Periodicity], [Compression], [AccountName]))")
+        End If
+        If Not PelviLix.modDBUtils.DAOTableExists(oDB, "Fulcrums") Then
+            oDB.Execute("CREATE TABLE [Fulcrums] ([FulcrumID] COUNTER, [State] INT NOT NULL, [ArmedCondition] INT NOT NULL, " &
+                        "[ATRPeriods] INT NOT NULL, [Broker] TEXT(255) NOT NULL, [Symbol] TEXT(50) NOT NULL, [Country] TEXT(50) NOT NULL, " &
+                        "[Exchange] TEXT(50) NOT NULL, [SymbolType] INT NOT NULL, [Periodicity] INT NOT NULL, [Compression] INT NOT NULL, " &
+                        "[AccountName] TEXT(255) NOT NULL, [AlwaysActive] BIT NOT NULL, [Date1] DATE NOT NULL, [Date2] DATE NOT NULL, " &
+                        "[DateActivated] DATE NOT NULL, [DateExpired] DATE NOT NULL, [FulcrumCushionActive] BIT NOT NULL, " &
+                        "[FulcrumCushion] SINGLE NOT NULL, [FulcrumCushionUnit] INT NOT NULL, [FulcrumUpperCushionLevel] SINGLE NOT NULL, " &
+                        "[FulcrumLowerCushionLevel] SINGLE NOT NULL, [FulcrumLevel] SINGLE NOT NULL, [PeriodsActive] INT NOT NULL, " &
+                        "[PeriodsRemaining] INT NOT NULL, [Price1] SINGLE NOT NULL, [Price2] SINGLE NOT NULL, [InitialQuantity] SINGLE NOT NULL, " &
+                        "[TradeCondition] INT NOT NULL, [TradePlan] TEXT(255) NOT NULL, [ArmedRule] INT NOT NULL, [TradeRule] INT NOT NULL, " &
+                        "[TradingCushionActive] BIT NOT NULL, [TradingCushion] SINGLE NOT NULL, [TradingCushionUnit] INT NOT NULL, " &
+                        "[TradingUpperCushionLevel] SINGLE NOT NULL, [TradingLowerCushionLevel] SINGLE NOT NULL, " &
+                        "[ReActivateCount] INT NOT NULL, [ArmWithinZone] BIT NOT NULL, PRIMARY KEY ([FulcrumID]))")
+        End If
     End Sub
 
     ''' <summary>The key of a plan: account and symbol.</summary>
