@@ -7,7 +7,7 @@ Friend Class CFulcrumData : Implements IDisposable
 	Public Sub New(ByVal sDBPath As String)
         ' Mode=Share Deny None lets other processes open the same database file while this
         ' connection is held.
-        Dim Connect As String = "Provider=""" & "Microsoft.Jet.OLEDB.4.0" & ";Jet OLEDB:Engine Type=5" & ";Jet OLEDB:Compact Without Replica Repair=False" & ";Jet OLEDB:Create System Database=False" & ";Jet OLEDB:Database Locking Mode=1" & ";Jet OLEDB:Don't Copy Locale on Compact=False" & ";Jet OLEDB:Encrypt Database=False" & ";Jet OLEDB:Global Bulk Transactions=1" & ";Jet OLEDB:Global Partial Bulk Ops=2" & ";Jet OLEDB:Registry Path=" & ";Jet OLEDB:SFP=False" & ";Jet OLEDB:System database=" & ";Extended Properties=" & ";Mode=Share Deny None" & ";Persist Security Info=False" & ";Data Source=" & sDBPath
+        Dim Connect As String = "Provider=" & "Microsoft.Jet.OLEDB.4.0" & ";Jet OLEDB:Engine Type=5" & ";Jet OLEDB:Compact Without Replica Repair=False" & ";Jet OLEDB:Create System Database=False" & ";Jet OLEDB:Database Locking Mode=1" & ";Jet OLEDB:Don't Copy Locale on Compact=False" & ";Jet OLEDB:Encrypt Database=False" & ";Jet OLEDB:Global Bulk Transactions=1" & ";Jet OLEDB:Global Partial Bulk Ops=2" & ";Jet OLEDB:Registry Path=" & ";Jet OLEDB:SFP=False" & ";Jet OLEDB:System database=" & ";Extended Properties=" & ";Mode=Share Deny None" & ";Persist Security Info=False" & ";Data Source=" & sDBPath
 		moConn = New OleDbConnection(Connect)
 		' The connection opens here and stays open until Dispose. Opening fails with an exception
 		' if the file can't be reached.

@@ -49,6 +49,7 @@ Partial Public Class CTradePlanManager
         moThreadSynch = oThreadSynch
         moBrokerageDB = oBrokerageDB
         moTradePlans = New CTradePlans(If(oClient Is Nothing, "", oClient.Broker), If(oClient Is Nothing, Nothing, oBrokerageDB))
+        If oClient Is Nothing AndAlso oBrokerageDB IsNot Nothing Then CTradePlans.EnsureTables(oBrokerageDB)
         If moClient IsNot Nothing Then
             moClient.AdviseOrderEvents(Me, msOrderHandle)
             moClient.AdvisePositionEvents(Me, msPositionHandle)
