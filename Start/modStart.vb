@@ -405,6 +405,9 @@ Public Module modStart
                     oImport.ShowSettings()
                 End Using
                 Return
+            Case "LanbeRa.frmTradeManager", "LanbeRa.frmTradeQuick", "LanbeRa.frmTemplateManager", "LanbeRa.frmTradeBasket", "LanbeRa.frmFulcrumList", "LanbeRa.ctlOptionFinder"
+                ShowTrading(sClass)
+                Return
         End Select
         Dim oType As Type = Nothing
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
@@ -435,6 +438,29 @@ Public Module modStart
             oForm.Controls.Add(oControl)
         End If
         Application.Run(oForm)
+    End Sub
+
+    ''' <summary>
+    ''' The trading windows (096) open as the platform opened them, through the trade-plan manager
+    ''' (the brokerage engine's where it runs, else one of the templates and the brokerage database
+    ''' alone) on the start's bars (bars.csv beside it): the trade manager on a plan from the default template, quick trade,
+    ''' the template manager, the basket of the bars' symbol, the fulcrum list, the option finder
+    ''' </summary>
+    Private Sub ShowTrading(ByVal sClass As String)
+        Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
+        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
+        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
+        Dim sError As String = ""
+        Select Case sClass
+            Case "LanbeRa.frmTradeManager" : oManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError)
+            Case "LanbeRa.frmTradeQuick" : oManager.ShowQuickTrade(oDP)
+            Case "LanbeRa.frmTemplateManager" : oManager.ManageTemplates(False, sError)
+            Case "LanbeRa.frmTradeBasket" : oManager.DisplayBasketUI("Start", {oDP.Symbol}, {oDP.Country}, {oDP.Exchange}, {oDP.SymbolType}, {oDP.Symbol})
+            Case "LanbeRa.frmFulcrumList" : oManager.FulcrumManager.ShowFulcrumList()
+            Case "LanbeRa.ctlOptionFinder" : oManager.ShowOptionFinder(oDP, Nothing)
+        End Select
+        If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
+        Application.Run(Application.OpenForms(Application.OpenForms.Count - 1))
     End Sub
 
 End Module
