@@ -154,4 +154,23 @@ Public Class LanbeRaTests
         Assert.Equal(1, moManager.CompletedPlans("A1", aoCompleted))
     End Sub
 
+    <Fact>
+    Public Sub RuleConditionIsCompiledThroughTheScriptLanguageAndPlacesItsOrderWhereItHolds()
+        Dim sError As String = ""
+        ' The step's exit rule, compiled as a script (099), tested on the bars from the step's start
+        SaveTemplate("Breakout", NewStep(ITradeCondition.enuConditionType.enuBoth, "Close > 102", 0, NewOrder(IOrder.enuOrderAction.Buy, 100)))
+        Dim oFlat As CDP = StartTests.LoadBars({100, 101, 102, 101})
+        Assert.True(moManager.CreateTradePlanAuto(oFlat, 3, 101, "", "Breakout", "", "A1", IOrder.enuOrderAction.Buy, 10, False, "Test", sError), sError)
+        Assert.Empty(moBroker.Orders)
+        Assert.False(moManager.ActiveTradePlan("A1", oFlat.Symbol, oFlat.Country, oFlat.Exchange, oFlat.SymbolType).Steps(0).Conditions(0).ConditionMet)
+
+        Dim oRising As CDP = StartTests.LoadBars({100, 101, 102, 104})
+        Assert.True(moManager.CreateTradePlanAuto(oRising, 3, 104, "", "Breakout", "", "A1", IOrder.enuOrderAction.Buy, 10, False, "Test", sError), sError)
+        Assert.Equal(1, moBroker.Orders.Count)
+        Assert.Equal({oRising.Symbol, "10"}, {moBroker.Orders(0).sSymbol, CStr(moBroker.Orders(0).fQuantity)})
+        Dim oCondition As ITradeCondition = moManager.ActiveTradePlan("A1", oRising.Symbol, oRising.Country, oRising.Exchange, oRising.SymbolType).Steps(0).Conditions(0)
+        Assert.True(oCondition.ConditionMet)
+        Assert.Equal(oRising.Date(3), oCondition.DateSatisfied)
+    End Sub
+
 End Class
