@@ -262,12 +262,32 @@ Public Class QuariRexTests
         Assert.Equal(#4/19/2024#, oRead.OptionContract.ExpirationDate)
     End Sub
 
+    ' Under Mono, once a SOAP client (101's) has run in an application domain other than the default
+    ' one, as the test runner's is, System.Web takes the domain's configuration over, where WCF finds
+    ' no client endpoints (the program runs in the default domain, which keeps its own): the domain's
+    ' own configuration system, back for the call
+    Private Shared Function WithOwnConfiguration(ByVal oSystem As Object) As Object
+        Dim oChange As MethodInfo = GetType(System.Configuration.ConfigurationManager).GetMethod("ChangeConfigurationSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        If oChange Is Nothing Then Return Nothing
+        If oSystem Is Nothing Then oSystem = Activator.CreateInstance(GetType(System.Configuration.ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)
+        Return oChange.Invoke(Nothing, {oSystem})
+    End Function
+
     ' The trade server's stand-in on a free local port: a plan is sent on connection, listed, and
     ' recalled; it arrives with the account's equity to the cent, its entry price to the tick and its
     ' position's transaction as an executed order
     <Fact>
     Public Sub TradePlanIsTransmittedToTheServerAndRecalled()
         StartTests.FindPlugins()
+        Dim oConfiguration As Object = WithOwnConfiguration(Nothing)
+        Try
+            TransmitAndRecall()
+        Finally
+            If oConfiguration IsNot Nothing Then WithOwnConfiguration(oConfiguration)
+        End Try
+    End Sub
+
+    Private Shared Sub TransmitAndRecall()
         Dim oPort As New TcpListener(IPAddress.Loopback, 0)
         oPort.Start()
         Dim nPort As Integer = CType(oPort.LocalEndpoint, IPEndPoint).Port
