@@ -65,6 +65,7 @@ Public Class VotingScreensTests
         Assert.Equal(aoLabels(0).Top, aoLabels(2).Top)
         Assert.True(aoLabels(1).Top > aoLabels(0).Bottom)
         Assert.True(aoLabels(2).Left < aoLabels(1).Left AndAlso aoLabels(1).Left < aoLabels(0).Left)
+        File.Delete(StrategyFile(sName))
     End Sub
 
     ' A block's settings form (show ... Strategy Block): the Expectancy block's minimum hit rate
@@ -90,6 +91,7 @@ Public Class VotingScreensTests
             Assert.True(CBool(oIni.LoadData("General", "MinHitRateEnabled", False)))
             Assert.Equal(0.55F, CSng(oIni.LoadData("General", "MinHitRate", 0.0F)), 3)
         End Using
+        File.Delete(StrategyFile(sName))
     End Sub
 
 End Class
