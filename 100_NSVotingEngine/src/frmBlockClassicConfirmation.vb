@@ -110,7 +110,7 @@ Friend Class frmBlockClassicConfirmation
     End Sub
 
 
-    Private Sub ctlBlockSystemTesting1_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ctlBlockSystemTesting1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlBlockSystemTesting1.Click
 
         'commandButtons and option groups don't automatically get focus when
         'you click on them.
