@@ -168,6 +168,8 @@ namespace C1.Win.C1TrueDBGrid
             // the widths and settings given meanwhile)
             AutoGenerateColumns = false;
             if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
+            // The columns set before the grid was bound (see FindColumn) give their settings to the fields of their names
+            var layout = GridColumns.Where(col => LayoutTag.Equals(col.Tag)).ToDictionary(col => col.Name, StringComparer.OrdinalIgnoreCase);
             base.Columns.Clear();
             object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
@@ -177,6 +179,8 @@ namespace C1.Win.C1TrueDBGrid
             {
                 DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
                 c.Name = c.DataPropertyName = c.HeaderText = p.Name;
+                DataGridViewColumn l;
+                if (layout.TryGetValue(p.Name, out l)) { c.Visible = l.Visible; c.ReadOnly = l.ReadOnly; c.Width = l.Width; }
                 base.Columns.Add(c);
             }
             DataSource = dataSource;
@@ -555,8 +559,18 @@ namespace C1.Win.C1TrueDBGrid
                     || string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase)
                     || string.Equals(c.HeaderText, name, StringComparison.OrdinalIgnoreCase))
                     return c;
+            // Not bound yet: the column stands for the one of the designer's saved layout (its
+            // PropBag, not to be had here), which the grid's binding then fills
+            if (DataSource == null)
+            {
+                var c = new DataGridViewTextBoxColumn { Name = name, DataPropertyName = name, HeaderText = name, Tag = LayoutTag };
+                base.Columns.Add(c);
+                return c;
+            }
             throw new ArgumentException("No column named '" + name + "'.", nameof(name));
         }
+
+        static readonly string LayoutTag = "C1.Layout";
 
         internal IEnumerable<DataGridViewColumn> GridColumns => base.Columns.Cast<DataGridViewColumn>();
 
