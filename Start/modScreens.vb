@@ -17,15 +17,9 @@ Public Module modScreens
         InitSettings()
         Dim sName As String = Path.GetFileNameWithoutExtension(asArgs(0))
         Dim sPath As String = sAppPath & "\Strategies\" & sName & ".ots"
-        Dim sProfilePath As String = Path.Combine(PelviLix.modAppUtils.AppPath, "PROFILES", "Start.otp")
         ' A new strategy: its file made as CIni makes a settings database where it is missing
         If Not File.Exists(sPath) Then Call New PelviLix.CIni(sPath, "INI").Dispose()
-        ' The strategy manager, set up as the platform's goVote on the start's profile and its results database
-        Dim oManager As Object = Activator.CreateInstance(EngineType("NSVotingEngine.CStrategyManager"))
-        oManager.ProfilePath = sProfilePath
-        PelviLix.modUtilityMain.goVote = oManager
-        oManager.LoadSettings("", sProfilePath, Path.Combine(sAppPath, "Results", "Start.otr"), "")
-        Dim oStrategy As Object = oManager.AddStrategy(sPath, True)
+        Dim oStrategy As Object = NewStrategyManager().AddStrategy(sPath, True)
         If String.Equals(sClass, "NSVotingEngine.frmStrategyMain", StringComparison.OrdinalIgnoreCase) Then
             oStrategy.EditSettings("Start", sPath, Nothing)
             Return
@@ -42,10 +36,21 @@ Public Module modScreens
     ''' </summary>
     Public Sub InitSettings()
         If PelviLix.modUtilityMain.goGlobals.goIni Is Nothing Then PelviLix.modUtilityMain.goGlobals.goIni = PelviLix.modUtilityMain.goProfileIni
+        If PelviLix.modUtilityMain.goVote Is Nothing Then NewStrategyManager()
         ' The user's folders of strategies and trading methods, as the install laid them out
         Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "Strategies"))
         Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ITS"))
     End Sub
+
+    ' The strategy manager, set up as the platform's goVote on the start's profile and its results database
+    Private Function NewStrategyManager() As Object
+        Dim sProfilePath As String = Path.Combine(PelviLix.modAppUtils.AppPath, "PROFILES", "Start.otp")
+        Dim oManager As Object = Activator.CreateInstance(EngineType("NSVotingEngine.CStrategyManager"))
+        oManager.ProfilePath = sProfilePath
+        PelviLix.modUtilityMain.goVote = oManager
+        oManager.LoadSettings("", sProfilePath, Path.Combine(PelviLix.modAppUtils.UserAppPath, "Results", "Start.otr"), "")
+        Return oManager
+    End Function
 
     Private Function EngineType(ByVal sName As String) As Type
         Return AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(sName)).First(Function(t) t IsNot Nothing)
