@@ -1625,7 +1625,7 @@ Public Enum enuSymbolType
     OT_STOCK = enuSymbolTypeStock
     PairTrader = enuSymbolTypeStockSpread
     RatioSpread = enuSymbolTypeStockSpread
-    SCANNABLE = cALLTYPES
+    SCANNABLE = enuSymbolTypeStock
     secOption = enuSymbolTypeOption
     secStock = enuSymbolTypeStock
     Security = enuSymbolTypeStock
