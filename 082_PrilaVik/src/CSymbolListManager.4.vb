@@ -710,6 +710,15 @@ Partial Public Class CSymbolListManager
 
     Private Sub OpenProfileDatabase()
 
+        ' The profile's lists table (ListId, IsAnalyzed), made where the profile has none yet, opened
+        ' as a table for the Seek of Get/SetProfileListAnalyzed on its primary key
+        Dim oDB As dao.Database = goDBEngine().OpenDatabase(msUserDatabase, False)
+        If Not DAOTableExists(oDB, msProfileListTable) Then
+            oDB.Execute(String.Format("CREATE TABLE [{0}] ([ListId] TEXT(20) NOT NULL, [IsAnalyzed] BIT, PRIMARY KEY ([ListId]))", msProfileListTable))
+        End If
+        mrsProfileLists = oDB.OpenRecordset(msProfileListTable, dao.RecordsetTypeEnum.dbOpenTable)
+        mrsProfileLists.Index = "PrimaryKey"
+
     End Sub
 
     Private Sub CloseProfileDatabase()

@@ -1,6 +1,8 @@
 ' Written for this project from its caller LoadAllLists: the folders and the lists of the system
-' lists database (the tables that AddFolderToDB and AddNewSymbolListToDB write), the lists by the
-' order of their names in each folder, the list scripts loaded as LoadOmniScript reads them.
+' lists database (the tables that AddFolderToDB and AddNewSymbolListToDB write), each list read by
+' SetListData; the list's type, which no column keeps, from its ID as GetNewID gives them (static
+' lists from MYSYMBOLS_LIST_ID_START down, custom lists below 0, pair-trader lists custom lists of
+' the PairTrader folder, system lists above 0).
 Partial Public Class CSymbolListManager
 
     Private Function LoadLists(ByVal colFolders As CSymbolListFolderCollection) As Boolean
@@ -24,18 +26,15 @@ Partial Public Class CSymbolListManager
                 Dim oFolder As CSymbolListFolder = FindFolderByID(colFolders, CStr(rs.Fields("FolderID").Value))
                 If oFolder IsNot Nothing Then
                     Dim oList As New CSymbolList(CStr(rs.Fields("ListName").Value), oFolder.FolderID)
-                    oList.ListID = CStr(rs.Fields("ListID").Value)
-                    oList.IsEditable = CBool(rs.Fields("IsEditable").Value)
-                    oList.IsViewable = CBool(rs.Fields("IsViewable").Value)
-                    oList.IsDeletable = CBool(rs.Fields("IsDeletable").Value)
-                    oList.IsQueryBased = CBool(rs.Fields("IsQueryBased").Value)
-                    oList.BasedOn = CStr(ScreenForNull(rs.Fields("BasedOn").Value, ""))
-                    oList.Periodicity = CType(ScreenForNull(rs.Fields("Periodicity").Value, enuPeriodicity.Daily), enuPeriodicity)
-                    oList.Compression = CInt(ScreenForNull(rs.Fields("Compression").Value, 1))
-                    oList.Count = CInt(ScreenForNull(rs.Fields("TotalCount").Value, 0))
-                    Dim sScript As String = CStr(ScreenForNull(rs.Fields("Script").Value, ""))
-                    If sScript <> "" Then LoadOmniScript(sScript, oList, True)
-                    oList.IsAnalyzed = CBool(ScreenForNull(rs.Fields("IsAnalyzed").Value, False))
+                    Dim nID As Integer = CInt(rs.Fields("ListID").Value)
+                    If nID <= MYSYMBOLS_LIST_ID_START Then
+                        oList.ListType = IOmniScansList.enuListType.nsStatList
+                    ElseIf nID < 0 Then
+                        oList.ListType = If(oFolder.IsPairTraderFolder, IOmniScansList.enuListType.nsPairTrader, IOmniScansList.enuListType.nsCustList)
+                    Else
+                        oList.ListType = IOmniScansList.enuListType.nsSysList
+                    End If
+                    SetListData(oList, rs, False)
                     oFolder.AddList(oList)
                 End If
                 rs.MoveNext()
