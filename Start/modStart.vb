@@ -84,8 +84,10 @@ Public Module modStart
         Dim oDataLib As New PrilaVik.CNSDataLib
         Try
             oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+            ' The platform's data feed setting: OmniData (the scans load their bars from its local database)
+            PelviLix.modUtilityMain.goGlobals.OmniDataFeedSelected = True
             PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
-            PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+            PelviLix.modUtilityMain.goOmniScans.Initialize(PelviLix.modUtilityMain.goProfile.ProfileDatabase, enuSymbolType.STOCK, False)
         Catch ex As Exception
             ' Without its databases beside the start (Database\Vendors.otd ...) it stays out; the other commands run
             modOTError.LogException(ex)
@@ -211,7 +213,12 @@ Public Module modStart
         PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
         PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
         For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
-            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK))
+            Dim nType As enuSymbolType = If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK)
+            ' The symbol is added to the symbols database where it lacks it, so that its last bar is kept there (the lists' scans read it)
+            Dim oSymbols As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", nType)
+            Dim bAdded As Boolean = oSymbols.CheckAddSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType), False, 0)
+            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", nType)
+            If bAdded AndAlso Not bDone Then oSymbols.DeleteSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType))
             oOut.WriteLine("{0} {1}", sSymbol, If(bDone, "downloaded", "not downloaded"))
         Next
     End Sub
@@ -428,6 +435,8 @@ Public Module modStart
             oControl.Dock = DockStyle.Fill
             oForm.Controls.Add(oControl)
         End If
+        ' OmniScans' screen is set going by its host, as the platform set it going (its lists, menus and handlers)
+        If TypeOf oObject Is PrilaVik.ctlOmniScans Then CType(oObject, PrilaVik.ctlOmniScans).Initialize(IntPtr.Zero)
         Application.Run(oForm)
     End Sub
 
