@@ -25,6 +25,8 @@ Public Module modStart
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+    ''' <summary>The kinds that the engine loads and creates</summary>
+    Private ReadOnly moEngineKinds() As Type = {GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CStrategyBlockBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
         Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
@@ -97,12 +99,45 @@ Public Module modStart
         Return oDataLib
     End Function
 
-    ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
+    ''' <summary>
+    ''' The strategy engine (100's CVotingEngineLib), which loads the plug-ins as the platform had it
+    ''' do at its start: late bound, from the Dlls folder where the plug-ins that use it find it
+    ''' </summary>
+    Private moEngine As Object
+    ''' <summary>The classes the engine loaded and creates (its indicators, systems, stops and blocks), and its blocks</summary>
+    Private ReadOnly moEngineClasses As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly moBlocks As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>
+    ''' Loads the plug-ins through the strategy engine: its indicators, systems, stops and strategy
+    ''' blocks (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll, NSVotingEngine.dll, \Plugins\*.nsl*,
+    ''' the SDK folder's), while it hands the libraries and the language (085) what they create
+    ''' plottables with. The user's scripts are compiled first. The files are read for what the list
+    ''' shows of them (each class's file, the libraries) and for the kinds the engine leaves to others
+    ''' (the pattern libraries' patterns, which 089's pattern engine loads, the simulation methods and
+    ''' measurements); a class the engine left out is not offered
+    ''' </summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
+        Dim sEngine As String = Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll")
         Dim colFiles As New List(Of String)
-        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
-        ' and the pattern libraries, where 089's pattern engine loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
+        FindScripts(sAppPath)
+        If File.Exists(sEngine) Then
+            Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
+            Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
+            moEngine = Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CVotingEngineLib").Unwrap()
+            moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
+            ' The engine's licence check, which the host creates before the engine starts (no licence
+            ' service answers it here: it refuses every feature)
+            Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CSecurity")
+            moEngine.Initialize()
+            moEngine.InitVotingEngine(PelviLix.modAppUtils.AppPath)
+            Dim sFailed As String = moEngine.WaitInitVotingEngine()
+            If sFailed IsNot Nothing Then modOTError.Log("Start: the plug-in {0} could not be loaded", sFailed)
+            moEngine.GetSDKProgIDs(asIndicators, asIndicatorNames, asStops, asStopNames, asSystems, asSystemNames, asBlocks, asBlockNames)
+            moEngineClasses.UnionWith(asIndicators.Concat(asStops).Concat(asSystems).Concat(asBlocks))
+            moBlocks.UnionWith(asBlocks)
+        End If
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "NSVotingEngine.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -113,6 +148,7 @@ Public Module modStart
                 Try
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
+                            If Array.IndexOf(moEngineKinds, oBaseType) >= 0 AndAlso Not moEngineClasses.Contains(asNames(n)) Then Continue For
                             moClasses(asNames(n)) = sFile
                             If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
@@ -122,8 +158,10 @@ Public Module modStart
                 End Try
             Next
         Next
-        FindScripts(sAppPath)
-        InitSDK()
+        ' The engine's classes of other files (the SDK folder's)
+        For Each sProgID As String In moEngineClasses
+            If Not moClasses.ContainsKey(sProgID) Then moClasses(sProgID) = sEngine
+        Next
     End Sub
 
     ''' <summary>
@@ -144,37 +182,6 @@ Public Module modStart
             modOTError.LogException(ex)
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Hands the libraries and the language (085) what the strategy engine (100's InitVotingEngine)
-    ''' handed them once it had found the plottables: the delegate that creates a plottable by its
-    ''' ProgID, the indicators by name and by short name, and the systems by short name
-    ''' </summary>
-    Private Sub InitSDK()
-        Dim colIndicators As New SortedList(New CaseInsensitiveComparer), colIndicatorsByShortName As New SortedList(New CaseInsensitiveComparer), colSystems As New SortedList(New CaseInsensitiveComparer)
-        For Each sProgID As String In moClasses.Keys
-            Dim oPlottable As CPlottableBase = CreatePlottable(sProgID)
-            ' A plottable that declares no name (094's 13 systems) cannot be looked up by it
-            If oPlottable Is Nothing OrElse oPlottable.Name Is Nothing OrElse oPlottable.ShortName Is Nothing Then Continue For
-            If TypeOf oPlottable Is CIndicatorBase AndAlso Not colIndicators.Contains(oPlottable.Name) Then
-                colIndicators.Add(oPlottable.Name, sProgID)
-                If Not colIndicatorsByShortName.Contains(oPlottable.ShortName) Then colIndicatorsByShortName.Add(oPlottable.ShortName, sProgID)
-            ElseIf TypeOf oPlottable Is CSystemBase AndAlso Not colSystems.Contains(oPlottable.ShortName) Then
-                colSystems.Add(oPlottable.ShortName, sProgID)
-            End If
-        Next
-        Call New CBaseLib().InitSDK(AddressOf CreatePlottable, Nothing)
-        Call New VelsaNor.CLanguageLib().InitSDK(colIndicators, colIndicatorsByShortName, colSystems)
-    End Sub
-
-    ''' <summary>A plottable by its ProgID, or Nothing where the start found no such class (100's CreatePlottableObject)</summary>
-    Public Function CreatePlottable(ByVal sProgID As String) As CPlottableBase
-        Try
-            Return TryCast(CreateObject(sProgID), CPlottableBase)
-        Catch ex As ArgumentException
-            Return Nothing
-        End Try
-    End Function
 
     Public Function RunCommand(ByVal asArgs() As String, ByVal oOut As TextWriter) As Integer
         Select Case asArgs(0).ToLowerInvariant()
@@ -226,13 +233,12 @@ Public Module modStart
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
         Dim sFile As String = Nothing
-        ' The language (085) names the indicator engine's classes in the platform's namespace for it,
-        ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
-        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
+        ' The language's (085) NSIndi.* classes are the engine's to name (078's INDI_NAMESPACE)
+        If moEngine IsNot Nothing AndAlso sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then Return moEngine.CreatePlottableObject(sProgID)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBAINDICATORID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAIndicator(sFile, False, False)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASYSTEMID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBASystem(sFile)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASTOPID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAStop(sFile)
+        ' The engine's classes and the user's scripts are created by the engine
+        If moEngineClasses.Contains(sProgID) Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))
+        If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then Return moEngine.CreateVBAPlottableObject(sFile, sProgID, False)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 

@@ -1504,7 +1504,7 @@ Public MustInherit Class CPlottableBase
         End Set
     End Property
 
-    Public Overridable ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public Overridable ReadOnly Property ParameterName(ByVal nIndex As Integer) As String Implements INSPlottable.ParameterName
         Get
             Return masParamName(nIndex)
         End Get

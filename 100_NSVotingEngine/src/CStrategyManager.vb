@@ -16,13 +16,13 @@ Partial Public Class CStrategyManager
     Implements PelviLix.IStrategyManager
 
 #Region " Public Events "
-    Public Event BestStrategyChanged(ByVal sStrategyPath As String)
+    Public Event BestStrategyChanged As BestStrategyChangedEventHandler
     ''' <summary>
     ''' Raised with a strategy UniqueID or a server strategy name rather than a file path, whatever
     ''' the parameter name says.
     ''' </summary>
-    Public Event StrategyAdded(ByVal sStrategyPath As String)
-    Public Event StrategyRemoved(ByVal sStrategyPath As String)
+    Public Event StrategyAdded As StrategyAddedEventHandler
+    Public Event StrategyRemoved As StrategyRemovedEventHandler
 #End Region
 
 #Region "Private Variables"
@@ -36,7 +36,6 @@ Partial Public Class CStrategyManager
 #End Region
 
 #Region " Result Variables "
-    Private moResultsMgr As PrilaVikStoreAPI.CResultsMgr
     Private moResultsMgrDSS As PrilaVikStoreAPI.CResultsMgr
 #End Region
 
@@ -50,11 +49,6 @@ Partial Public Class CStrategyManager
 #End Region
 
     Private mcolPeriods As SortedList
-
-    'MVT Blocks
-    Private moVote As CBlockVoting
-    Private moRanking As CBlockSystemRanking
-    Private moStops As CBlockStops
 
 #Region " Other Variables "
     Private mdChangedBackTest As Date
@@ -73,15 +67,12 @@ Partial Public Class CStrategyManager
     Private Const INI_ITEM_DATE_TEST_PERIOD As String = "Test Period Date"
 
     Private mbLoadingStrategies As Boolean
-    Private mbExitOnReversingSignals As Boolean
-    Private mbUseReinforcingSignals As Boolean
     Private msBadSystemNames As String
 
     Private mbValidateStrategySystemsCalled As Boolean
     Private mbMarketState As Boolean
     Private msMarketStateSymbol As String
     Private moSWMarketState As CVBAFuncBool
-    Private mbAIStrategy As Boolean
 
 #End Region
 
@@ -221,7 +212,7 @@ Partial Public Class CStrategyManager
         Dim sUniqueID As String = oStrategy.UniqueID
         DirectCast(oStrategy, IDisposable).Dispose()
         mcolStrategies.Remove(sPath)
-        CIDE.DeleteProjectScripts(enuVBACompileProject.enuStrategyVBA, sUniqueID)
+        CIDE.DeleteProjectScripts(enuVBACompileProject.enuStrategyVBA, sUniqueID, Nothing)
         ' The enabled flag is keyed by the bare strategy name, not the full path.
         DisableStrategy(Path.GetFileNameWithoutExtension(sPath))
 
