@@ -2108,9 +2108,9 @@ Public Enum enuVBACompileProject
     enuITS_Specific = enuCompileITS
     enuITSMethod = enuCompileITS
     enuList = enuCompileLists
-    enuLists = enuCompileLists
+    enuLists = enuCompileAllLists
     enuNone = enuCompileInvalid
-    enuOmni_Online = enuCompileLists
+    enuOmni_Online = 28
     enuOmniVestScans = enuCompileLists
     enuOptionTargets = enuCompileOptionTargets
     enuQuickIndicators = enuCompileQuickIndicators

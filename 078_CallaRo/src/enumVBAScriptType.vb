@@ -33,6 +33,9 @@ Public Enum enumVBAScriptType
     enuITSMarketState
     enuSWMarketState
     enuInternalIndicator
+    ' The lists' technical formulas (VBA\Lists\<list>, "#TechnicalFormula"): a type of 099's CIDE
+    ' within the range whose directives it reads
+    enuLists
     enuNamedFormulaMarketState
     enuNamedFormulaTradeFiltering
     enuNamedFormulaTradeRanking
@@ -43,10 +46,9 @@ Public Enum enumVBAScriptType
     enuEndEnum = enuNamedFormulaTradeRanking
     enuAny
     ' Script types of their own in 099's CIDE: a strategy's Boolean signals and Float trade scripts
-    ' (VBA\Strategies\<strategy>\Boolean and \Float) and the lists (VBA\Lists\<list>)
+    ' (VBA\Strategies\<strategy>\Boolean and \Float)
     enuSignals
     enuTrades
-    enuLists
     ALL = enuAny
     BuyToCloseTargetFormula = enuTradePlans
     ConditionScripts = enuTradePlans
@@ -85,7 +87,7 @@ Public Enum enumVBAScriptType
     enuStrategyWizard = enuSystem
     enuSystems = enuSystem
     enuTechnicalFormula = enuTechFormula
-    enuTechnicalScripts = enuTechFormula
+    enuTechnicalScripts = enuLists
     enuTemp = enuFloatFunc
     enuTempShort = enuFloatFunc
     enuTradeScopesBoolen = enuTradeScopeBool
