@@ -566,7 +566,8 @@ Partial Public Class CIDE
   Private Shared Function GetScriptFiles(ByVal sDirectory As String, ByVal bIncludeVBNetFiles As Boolean) As String()
     Dim asScriptFiles() As String
 
-    asScriptFiles = Directory.GetFiles(sDirectory, "*" & CIDE.VBA_EXTENSION)
+    ' The extension matched without regard to letter case, as Windows matches it (082's scans write .TXT)
+    asScriptFiles = Directory.GetFiles(sDirectory).Where(Function(s) Path.GetExtension(s).Equals(CIDE.VBA_EXTENSION, StringComparison.OrdinalIgnoreCase)).ToArray()
     If bIncludeVBNetFiles Then
       Dim asaVBNetFiles() As String = Directory.GetFiles(sDirectory, "*" & CIDE.VBNET_EXTENSION)
       ' Copy the accepted files
