@@ -480,6 +480,19 @@ namespace dao
                 s = "DELETE FROM " + m.Groups[1].Value + " WHERE rowid IN (SELECT " + m.Groups[1].Value + ".rowid FROM " + m.Groups[1].Value
                     + " " + m.Groups[2].Value + m.Groups[3].Value + ")";
 
+            // INSERT INTO t SELECT a AS x, u.b FROM ... with fewer values than t has columns: Jet fills
+            // the columns the select names (the others take their defaults), SQLite none
+            m = Regex.Match(s, @"^INSERT\s+INTO\s+" + NameRx + @"\s+SELECT\s+(?!\*)(.+?)\s+FROM\s+(.*)$", RxO);
+            if (m.Success)
+            {
+                var cols = new List<string>();
+                foreach (var c in Jet.SplitTop(m.Groups[2].Value)) cols.Add(Jet.Unbracket(Regex.Match(c.Trim(), NameRx + "$", RxO).Groups[1].Value));
+                var have = new List<string>();
+                foreach (var r in Rows("PRAGMA table_info(" + Lit(Jet.Unbracket(m.Groups[1].Value)) + ")")) have.Add(Convert.ToString(r[1]));
+                if (cols.Count < have.Count && cols.TrueForAll(c => have.Exists(h => string.Equals(h, c, StringComparison.OrdinalIgnoreCase))))
+                    s = "INSERT INTO " + m.Groups[1].Value + " ([" + string.Join("], [", cols) + "]) SELECT " + m.Groups[2].Value + " FROM " + m.Groups[3].Value;
+            }
+
             if (!failOnError)
             {
                 s = Regex.Replace(s, @"^INSERT\s+INTO\b", "INSERT OR IGNORE INTO", RegexOptions.IgnoreCase);
