@@ -241,7 +241,7 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
         enuFloatArray = 2
         enuBoolArray = 3
         enuNone = 4
-        enuBoolean = enuBoolArray
+        enuBoolean = enuTechnicalFormula
         enuBooleanDynamic = 5
     End Enum
 #End Region
