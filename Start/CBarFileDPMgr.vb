@@ -169,8 +169,11 @@ Public Class CBarFileDPMgr
         Return oDP
     End Function
 
+    ' A new data profile of the symbol in the timeframe, with no bars: its caller fills it (082's scans)
     Public Function CreateDP(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oTimeframe As IPeriod) As IOTDP Implements IOTDPMgr.CreateDP
-        Return GetDPEx(sSymbol, sCountry, sExchange, nSymbolType, Nothing, oTimeframe.Periodicity, oTimeframe.Compression, False)
+        Dim oDP As New CDP
+        oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(oTimeframe.Periodicity, oTimeframe.Compression), GetTradePeriod(sSymbol, sCountry, sExchange, oTimeframe.Periodicity, oTimeframe.Compression), Me, Nothing, Nothing, False)
+        Return oDP
     End Function
 
     ' The bar files name no index, sector or group: every confirming symbol is the symbol itself

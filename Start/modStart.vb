@@ -88,6 +88,8 @@ Public Module modStart
             oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
             ' The platform's data feed setting: OmniData (the scans load their bars from its local database)
             PelviLix.modUtilityMain.goGlobals.OmniDataFeedSelected = True
+            ' No user to ask for the Dow Jones indexes' agreement: it stays unsigned (their history is cut at its date)
+            PelviLix.modUtilityMain.goGlobals.AskedForDJAgreement = True
             PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
             PelviLix.modUtilityMain.goOmniScans.Initialize(PelviLix.modUtilityMain.goProfile.ProfileDatabase, enuSymbolType.STOCK, False)
         Catch ex As Exception
