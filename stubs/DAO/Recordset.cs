@@ -187,7 +187,8 @@ namespace dao
 
         public void MoveFirst() { CancelUpdate(); if (visible == 0) throw Jet.NoCurrentRecord(); pos = NextVisible(0); }
         public void MoveLast(int Options = 0) { CancelUpdate(); if (visible == 0) throw Jet.NoCurrentRecord(); pos = PrevVisible(rows.Count - 1); }
-        public void MoveNext() { CancelUpdate(); if (EOF) throw Jet.NoCurrentRecord(); pos = NextVisible(pos + 1); }
+        // From a record just deleted, the last one left, it moves on to EOF as DAO does
+        public void MoveNext() { CancelUpdate(); if (pos >= rows.Count || (visible == 0 && pos < 0)) throw Jet.NoCurrentRecord(); pos = NextVisible(pos + 1); }
         public void MovePrevious() { CancelUpdate(); if (BOF) throw Jet.NoCurrentRecord(); pos = PrevVisible(pos - 1); }
 
         public void Move(int Rows, object StartBookmark = null)
