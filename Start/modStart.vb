@@ -45,7 +45,8 @@ Public Module modStart
             End While
             Return 0
         Finally
-            ' As the platform ended it on closing (its threads stop)
+            ' As the platform ended them on closing (OmniScans' lists, the library's threads)
+            TryCast(PelviLix.modUtilityMain.goOmniScans, PrilaVik.COmniScans)?.Terminate()
             If oDataLib IsNot Nothing Then oDataLib.Terminate()
         End Try
     End Function
