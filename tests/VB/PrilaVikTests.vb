@@ -31,6 +31,7 @@ Public Class PrilaVikTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        CType(PelviLix.modUtilityMain.goOmniScans, PrilaVik.COmniScans).Terminate()
         moDataLib.Terminate()
         moServer.Stop()
         PelviLix.modAppUtils.UserAppPath = StartTests.AppFolder()
@@ -79,5 +80,111 @@ Public Class PrilaVikTests
         Dim afRank() As Single = oMgr.GetFundamentalsSingle(msSymbol, "US", "", enuSymbolType.STOCK, enuFundamentalHistoricalField.ZacksRank, {#1/1/2024#, #1/3/2024#, #1/4/2024#, #1/9/2024#}, 4)
         Assert.Equal({Single.MinValue, 3.0F, 1.0F, 1.0F}, afRank)
     End Sub
+
+    ' OmniScans' lists as ctlOmniScans' handlers make them through the symbol-list manager: a folder
+    ' and a scan list made and renamed, the list cloned with its rules and symbols and moved, the
+    ' custom lists backed up, the clone deleted and the backup restored, which brings it back
+    <Fact>
+    Public Sub ListsAndFoldersAreMadeClonedAndRestored()
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Dim oOther As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Try
+            Assert.True(oMgr.RenameFolder(oFolder, msSymbol))
+            Dim oList As PrilaVik.CSymbolList = ScanList(oFolder, "B36M", 1D, 2D)
+            Assert.True(oMgr.RenameList(oList, msSymbol & " scan"))
+            Dim oClone As PrilaVik.CSymbolList = oMgr.CloneList(oList, oList.ListType, oFolder)
+            Assert.Equal("Copy of " & msSymbol & " scan", oClone.ListName)
+            Assert.Equal(1, oClone.CriteriaRules.Count)
+            Assert.Equal(ListSymbols(oList), ListSymbols(oClone))
+            Assert.True(oMgr.MoveList(oClone, oOther.FolderID))
+            Assert.Equal({oClone.ListID}, oOther.Lists.Cast(Of PrilaVik.CSymbolList).Select(Function(o) o.ListID))
+            Assert.True(oMgr.BackupOmniScan(True))
+            Assert.True(oMgr.DeleteList(oClone, True))
+            Assert.Null(oMgr.FindListByID(oMgr.Folders, oClone.ListID))
+            Assert.True(oMgr.RestoreFromBackup(True, True, True, False, True, False))
+            Dim oRestored As PrilaVik.CSymbolList = oMgr.FindListByID(oMgr.Folders, oClone.ListID)
+            Assert.Equal("Copy of " & msSymbol & " scan", oRestored.ListName)
+            Assert.Equal(oOther.FolderID, oRestored.FolderID)
+        Finally
+            For Each oDelete As PrilaVik.CSymbolListFolder In oMgr.Folders.Cast(Of PrilaVik.CSymbolListFolder).Where(Function(o) o.FolderID = oFolder.FolderID OrElse o.FolderID = oOther.FolderID).ToList()
+                oMgr.DeleteFolder(oDelete, True)
+            Next
+        End Try
+    End Sub
+
+    ' A fundamental range rule over the symbols database: of all stocks, those whose 36-month beta
+    ' lies within 1 to 2 pass
+    <Fact>
+    Public Sub FundamentalRangeScanPassesTheSymbolsInRange()
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
+        Dim asSymbol() As String = {msSymbol & "A", msSymbol & "B", msSymbol & "C"}
+        Dim afBeta() As Single = {1.5F, 3.0F, 0.5F}
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Try
+            For n As Integer = 0 To 2
+                oClientDB.CheckAddSymbol(New PrilaVik.TypeSymbol(asSymbol(n), "US", "", enuSymbolType.STOCK), False, 0)
+                oClientDB.ExecuteNonQuery(String.Format(Globalization.CultureInfo.InvariantCulture, "UPDATE [Symbols] SET [B36M] = {0} WHERE [Symbol] = '{1}'", afBeta(n), asSymbol(n)))
+            Next
+            Assert.Equal({msSymbol & "A"}, ListSymbols(ScanList(oFolder, "B36M", 1D, 2D)))
+        Finally
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+            For Each sSymbol As String In asSymbol
+                oClientDB.DeleteSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", enuSymbolType.STOCK))
+            Next
+        End Try
+    End Sub
+
+    ' A technical rule, a formula that 099 compiles, over the bars downloaded into the local
+    ' database (the scans' cache built anew from it): the symbols whose last close is above 150 pass
+    <Fact>
+    Public Sub TechnicalScanPassesTheSymbolsTheFormulaHolds()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt")
+        File.WriteAllLines(sList, New String() {})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        ' Bars up to the database's last date that the scans take: closes rising to 159, falling to 130
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
+        Dim dLast As Date = oClientDB.LastOmniScanEntitledDate.Date
+        For Each oBars In {Tuple.Create("U", 140.0F, 1.0F), Tuple.Create("D", 149.0F, -1.0F)}
+            File.WriteAllLines(Path.Combine(msFolder, msSymbol & oBars.Item1 & ".csv"), Enumerable.Range(0, 20).Select(Function(n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", dLast.AddDays(n - 19), oBars.Item2 + oBars.Item3 * n, oBars.Item2 + oBars.Item3 * n + 1, oBars.Item2 + oBars.Item3 * n - 1)))
+        Next
+        File.WriteAllLines(sList, {msSymbol & "U", msSymbol & "D"})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        File.Delete(Path.Combine(StartTests.AppFolder(), "OmniData", "US", "Stocks.osd"))
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Try
+            Dim oList As PrilaVik.CSymbolList = ScanList(oFolder, "C > 150", 0D, 0D)
+            Assert.Equal({msSymbol & "U"}, ListSymbols(oList))
+        Finally
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+            oClientDB.DeleteSymbol(New PrilaVik.TypeSymbol(msSymbol & "U", "US", "", enuSymbolType.STOCK))
+            oClientDB.DeleteSymbol(New PrilaVik.TypeSymbol(msSymbol & "D", "US", "", enuSymbolType.STOCK))
+        End Try
+    End Sub
+
+    ' A scan list in the folder over all stocks with one rule, analysed: a fundamental range of the
+    ' field, or a technical formula where the field is a formula (the bounds then unused)
+    Private Function ScanList(ByVal oFolder As PrilaVik.CSymbolListFolder, ByVal sField As String, ByVal decLower As Decimal, ByVal decUpper As Decimal) As PrilaVik.CSymbolList
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oList As PrilaVik.CSymbolList = oMgr.AddSymbolList(oFolder, IOmniScansList.enuListType.nsCustList, "")
+        Assert.True(oMgr.AddStartList(oList, "3"))
+        Dim oRule As PrilaVik.CCriteriaRule = oMgr.AddBlankRule(oList)
+        If sField.Contains(" ") Then
+            oMgr.UpdateRule_Text(oRule, PrilaVik.enuCriteriaRuleType.enuTechnicalFormula, sField)
+        Else
+            oMgr.UpdateRule_Range(oRule, PrilaVik.enuCriteriaRuleType.enuFundamentalRangeBoth, sField, sField, decLower, decUpper)
+        End If
+        Dim sErrors As String = ""
+        Assert.True(oMgr.AnalyzeList(oList, True, True, False, sErrors), sErrors)
+        Return oList
+    End Function
+
+    ' The list's symbols that this test made
+    Private Function ListSymbols(ByVal oList As PrilaVik.CSymbolList) As String()
+        Dim atSymbol() As PrilaVik.TypeSymbol = Nothing
+        Dim nNumSymbols As Integer
+        oList.GetSymbols(atSymbol, nNumSymbols, False)
+        Return atSymbol.Take(nNumSymbols).Select(Function(t) t.sSymbol).Where(Function(s) s.StartsWith(msSymbol)).OrderBy(Function(s) s).ToArray()
+    End Function
 
 End Class
