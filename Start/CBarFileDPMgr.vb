@@ -76,6 +76,8 @@ Public Class CBarFileDPMgr
             End If
             oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
             oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
+            ' A symbol of the data library's database has its options data from the library, as the platform gave a profile's
+            If TypeOf oReader Is PrilaVik.CLSNSData Then oDP.OptionData = PelviLix.modUtilityMain.goOptionsDataManager.LoadOptionable(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock)
             Return PairLegs(oDP)
         End With
     End Function
