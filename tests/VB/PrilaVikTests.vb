@@ -55,6 +55,33 @@ Public Class PrilaVikTests
         Assert.Equal("4 2024-01-05 13", asLines.Last())
     End Sub
 
+    ' A downloaded symbol's profile has its options data from the library; the server grants no
+    ' options entitlement, so the library's optionable holds no volatilities and the theoretical
+    ' call prices at 0 on every bar (without the data it draws nothing)
+    <Fact>
+    Public Sub OptionDataOfADownloadedSymbolComesFromTheLibrary()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt")
+        File.WriteAllLines(sList, {msSymbol})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        Dim oOut As New StringWriter
+        Start.modStart.Run("NSOptionSupportTwo.CTheoreticalCall", Path.Combine(StartTests.AppFolder(), "OmniData", msSymbol), {"10"}, oOut)
+        Dim asLines() As String = oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"0 2024-01-01 0", "1 2024-01-02 0", "2 2024-01-03 0", "3 2024-01-04 0", "4 2024-01-05 0"}, asLines.Skip(1).Take(5))
+    End Sub
+
+    ' The library's self-tests ask no server; their OmniScan setup check stops at the OmniScan
+    ' entitlement, which the stand-in server's login grants no one: the smoke tests count the setup
+    ' test, skip the start-list form test, and throw where failures are to be raised
+    <Fact>
+    Public Sub SelfTestsStopAtTheOmniScanEntitlement()
+        Dim nNumTests, nNumFailed As Integer
+        Dim oTesting As New PrilaVik.CTesting
+        oTesting.RunAllPrilaVikSmokeTests(False, nNumTests, nNumFailed)
+        Assert.Equal(2, nNumTests)
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() oTesting.RunOmniScanFullTests(True, nNumTests, nNumFailed))
+        Assert.Equal("TestOmniScanSetup Failed: OmniScan is not entitled for the current user.", ex.Message)
+    End Sub
+
     ' A quote of a day is the bar of that day, or the last one before it; a symbol with no bars is none
     <Fact>
     Public Sub QuoteIsTheBarOfTheDay()
