@@ -798,6 +798,18 @@ Public Class CGrid
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
+        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged; its
+        ' None and Simple are 100's above)
+        SimpleSelect = enuMultiSelectSimple
+        SingleRowOnly = enuMultiSelectSimple
+        ExtendedSelect = enuMultiSelectExtended
+        ' 096's grids: one row a click (One, Single, SingleSelect, ListOnchange), and the cell-edited
+        ' grids of the plan editor, whose selection the grid does not change (SingleCell)
+        One = enuMultiSelectSimple
+        [Single] = enuMultiSelectSimple
+        SingleSelect = enuMultiSelectSimple
+        ListOnchange = enuMultiSelectSimple
+        SingleCell = enuMultiSelectNoModify
     End Enum
 
 End Class
