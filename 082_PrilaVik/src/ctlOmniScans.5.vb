@@ -111,6 +111,14 @@ Partial Public Class ctlOmniScans
         If SelectedFolder IsNot Nothing Then SetFolderMenuProperties(SelectedFolder)
     End Sub
 
+    ' A right click on a list or a folder selects it and pops up its menu
+    Private Sub moTreeView_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles moTreeView.MouseUp
+        Dim oNode As TreeNode = If(e.Button = MouseButtons.Right, moTreeView.GetNodeAt(e.X, e.Y), Nothing)
+        If oNode Is Nothing Then Exit Sub
+        moTreeView.SelectedNode = oNode
+        If TypeOf oNode Is CNSTreeNodeSymbolList Then mnuListMenu.Show(moTreeView, e.Location) Else If TypeOf oNode Is CNSTreeNodeFolder Then mnuFolderMenu.Show(moTreeView, e.Location)
+    End Sub
+
     ' The editable folders the list can move to, after "New folder"
     Private Sub mnuList_MoveList_Popup(ByVal sender As Object, ByVal e As EventArgs) Handles mnuList_MoveList.Popup
         Do While mnuList_MoveList.MenuItems.Count > 2
