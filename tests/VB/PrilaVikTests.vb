@@ -189,6 +189,36 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A list exported to the file typed into the save dialog, and imported from it through the
+    ' open dialog, comes back as another list of the folder with its rule
+    <Fact>
+    Public Sub ExportedListIsImportedWithItsRule()
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Dim sFile As String = Path.Combine(msFolder, "list.otl")
+        ' The file dialog, once open, is given the file's path in its focused name box and accepted
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oDialog As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault(Function(o) o.Modal)
+                                    If oDialog Is Nothing OrElse oDialog.ActiveControl Is Nothing Then Exit Sub
+                                    oDialog.ActiveControl.Text = sFile
+                                    oDialog.AcceptButton.PerformClick()
+                                End Sub
+        oTimer.Start()
+        Try
+            Dim oList As PrilaVik.CSymbolList = ScanList(oFolder, "B36M", 1D, 2D)
+            Assert.True(oMgr.ExportList(oList))
+            Dim oImported As PrilaVik.CSymbolList = oMgr.ImportList(oFolder)
+            Assert.NotEqual(oList.ListID, oImported.ListID)
+            Assert.Equal({oList.ListID, oImported.ListID}, oFolder.Lists.Cast(Of PrilaVik.CSymbolList).Select(Function(o) o.ListID))
+            Dim oRule As PrilaVik.CCriteriaRule = oImported.CriteriaRules.Item(0)
+            Assert.Equal({"B36M", "1", "2"}, {oRule.FieldShortName, CStr(oRule.LowerValue), CStr(oRule.UpperValue)})
+        Finally
+            oTimer.Dispose()
+            oMgr.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
     ' A scan list in the folder over all stocks with one rule, analysed: a fundamental range of the
     ' field, or a technical formula where the field is a formula (the bounds then unused)
     Private Function ScanList(ByVal oFolder As PrilaVik.CSymbolListFolder, ByVal sField As String, ByVal decLower As Decimal, ByVal decUpper As Decimal) As PrilaVik.CSymbolList
