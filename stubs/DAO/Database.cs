@@ -340,9 +340,10 @@ namespace dao
                 foreach (var d in Jet.SplitTop(m.Groups[2].Value))
                 {
                     if (Regex.IsMatch(d, @"^(CONSTRAINT|PRIMARY|UNIQUE|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase)) { defs.Add(d); continue; }
-                    string col; bool counter;
-                    defs.Add(ColumnDef(d, false, out col, out counter));
+                    string col; bool counter, yesNo;
+                    defs.Add(ColumnDef(d, false, out col, out counter, out yesNo));
                     if (counter) extra.Add(CounterTrigger(t, col));
+                    if (yesNo) extra.Add(YesNoTrigger(t, col));
                 }
                 var res = new List<string> { "CREATE TABLE " + t + " (" + string.Join(", ", defs) + ")" };
                 res.AddRange(extra);
@@ -369,9 +370,10 @@ namespace dao
                             continue;
                         }
                         if (Regex.IsMatch(d, @"^(CONSTRAINT|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase)) continue;
-                        string col; bool counter;
-                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + ColumnDef(d, true, out col, out counter));
+                        string col; bool counter, yesNo;
+                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + ColumnDef(d, true, out col, out counter, out yesNo));
                         if (counter) { res.Add(CounterTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = rowid"); }
+                        if (yesNo) { res.Add(YesNoTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = 0 WHERE " + Jet.Q(col) + " IS NULL"); }
                     }
                     else
                     {
@@ -489,10 +491,11 @@ namespace dao
         }
 
         // One column of CREATE TABLE / ALTER TABLE ADD. Text columns compare without regard to
-        // case, as in Jet; COUNTER columns are filled by a trigger (see CounterTrigger).
-        static string ColumnDef(string def, bool forAdd, out string col, out bool counter)
+        // case, as in Jet; COUNTER columns are filled by a trigger (see CounterTrigger), and so are
+        // Yes/No columns, which Jet never leaves Null (see YesNoTrigger).
+        static string ColumnDef(string def, bool forAdd, out string col, out bool counter, out bool yesNo)
         {
-            counter = false;
+            counter = false; yesNo = false;
             var t = Jet.Tokenize(def);
             var sig = new List<int>();
             for (int i = 0; i < t.Count; i++) if (t[i].K != Jet.TK.Space) sig.Add(i);
@@ -522,9 +525,18 @@ namespace dao
                 default:
                     sqlType = type + (size == null ? "" : "(" + size + ")"); break;
             }
-            if (counter || (forAdd && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase)))
+            yesNo = Jet.TypeFromDecl(type, out _) == DataTypeEnum.dbBoolean && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase);
+            if (counter || yesNo || (forAdd && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase)))
                 rest = Regex.Replace(rest, @"\bNOT\s+NULL\b", "", RegexOptions.IgnoreCase);
             return (Jet.Q(col) + " " + sqlType + " " + rest.Trim()).Trim();
+        }
+
+        // A row that leaves a Yes/No column out holds No (False), as in Jet
+        static string YesNoTrigger(string table, string col)
+        {
+            string t = Jet.Q(table), c = Jet.Q(col);
+            return "CREATE TRIGGER IF NOT EXISTS [__dao_yesno_" + Jet.Unbracket(table) + "_" + col + "] AFTER INSERT ON " + t
+                 + " FOR EACH ROW WHEN NEW." + c + " IS NULL BEGIN UPDATE " + t + " SET " + c + " = 0 WHERE rowid = NEW.rowid; END";
         }
 
         static string CounterTrigger(string table, string col)
