@@ -226,7 +226,7 @@ Public Class CVotingTree
             ' A missing or empty ProgID leaves this node without a block.
             If Len(sProgID) = 0 Then Return
 
-            sProgID = CVotingEngineLib.ProgIDFixup(sProgID, "MelleNex")
+            sProgID = CVotingEngineLib.ProgIDFixup(sProgID, "NSVotingEngine")
             oTree.moBlock = CVotingEngineLib.CreateStrategyBlock(sProgID)
             ' The section name becomes the UniqueID, and SaveTree writes the section back under
             ' that same name.
