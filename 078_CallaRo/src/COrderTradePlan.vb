@@ -16,9 +16,10 @@ Public Class COrderTradePlan
     Public sExchange As String
     Public nSymbolType As enuSymbolType
     ''' <summary>
-    ''' True when the order trades the main symbol; otherwise oTradeOnSymbolX names what it trades.
+    ''' True when the order trades the main symbol (as the Orders block's plans, which name no
+    ''' other symbol, do); otherwise oTradeOnSymbolX names what it trades.
     ''' </summary>
-    Public bMainSymbol As Boolean
+    Public bMainSymbol As Boolean = True
     Public oTradeOnSymbolX As CSymbolX
     Public nLegID As Short
     Public nStep As Integer
