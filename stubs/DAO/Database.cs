@@ -37,6 +37,7 @@ namespace dao
             try { Conn.Open(); }
             catch (SqliteException e) { throw Jet.FromSqlite(e, null); }
             Exec("PRAGMA busy_timeout=10000");
+            Exec("PRAGMA synchronous=OFF");
         }
 
         public string Name { get { return name; } }
