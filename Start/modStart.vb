@@ -15,6 +15,8 @@ Imports CallaRo
 '''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
 '''   data Reader [path [Symbol [save bars.csv | delete]]]
 '''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
+'''   strategy file.ots [file.ots ...] bars.csv
+'''                                          runs a strategy, or the strategy manager over several (modStrategies)
 ''' </summary>
 Public Module modStart
 
@@ -200,8 +202,11 @@ Public Module modStart
             Case "data"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
+            Case "strategy"
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: strategy file.ots [file.ots ...] bars.csv")
+                Strategy(asArgs.Skip(1).Take(asArgs.Length - 2).ToArray(), asArgs.Last(), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns or data")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data or strategy")
         End Select
         Return 0
     End Function

@@ -1,0 +1,104 @@
+Imports System.IO
+Imports CallaRo
+Imports Xunit
+
+' 100's strategies run from the start (the `strategy` command, Start\modStrategies.vb) on strategy
+' files that the test makes with the engine's own calls: the voting tree saved, loaded into a
+' CStrategyMain by the strategy manager, its blocks' parameters set as the strategy finder sets
+' them (SetParameters) and the strategy saved.
+Public Class StrategiesTests
+
+    Private Shared msSystems As String
+
+    ' A strategy of blocks each connected to the one before it (the first is the last block), the
+    ' blocks' parameters set: block ID -> parameter (or system) -> value (or its settings)
+    Friend Shared Function NewStrategy(ByVal colParam As SortedList, ByVal ParamArray asProgIDs() As String) As String
+        StartTests.FindPlugins()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "S" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".ots")
+        ' A Systems block's first load writes the tables of all the plug-ins' systems (20 s here):
+        ' each strategy starts from a copy of a file where it has
+        If msSystems Is Nothing AndAlso asProgIDs.Length > 1 Then msSystems = NewStrategy(New SortedList, "NSVotingEngine.CBlockSystemTesting")
+        If msSystems IsNot Nothing Then File.Copy(msSystems, sFile)
+        Dim oTree As NSVotingEngine.CVotingTree = Nothing, oLast As NSVotingEngine.CVotingTree = Nothing
+        For n As Integer = 0 To asProgIDs.Length - 1
+            Dim oBlock As CStrategyBlockBase = CType(Start.modStart.CreateObject(asProgIDs(n)), CStrategyBlockBase)
+            Dim oNode As New NSVotingEngine.CVotingTree(oBlock, oBlock.Name().Replace(" ", "") & "1", If(n < asProgIDs.Length - 1, 1, 0))
+            If oTree Is Nothing Then oTree = oNode Else oLast.maoTree(0) = oNode
+            oLast = oNode
+        Next
+        oTree.Save(sFile, "_VotingTree")
+        Dim oStrategy As NSVotingEngine.CStrategyMain = Start.modStrategies.StrategyManager(StartTests.LoadBars({100})).AddStrategy(sFile, True)
+        oStrategy.SetParameters(colParam, False)
+        oStrategy.SaveSettings(sFile, False)
+        Return sFile
+    End Function
+
+    ' A system's settings as the strategy finder gives them
+    Friend Shared Function Setting(ByVal ParamArray aoKeyValue() As Object) As SortedList
+        Dim col As New SortedList
+        For n As Integer = 0 To aoKeyValue.Length - 1 Step 2
+            col.Add(aoKeyValue(n), aoKeyValue(n + 1))
+        Next
+        Return col
+    End Function
+
+    ' Closes that swing up and down (a period of 30 bars) round a slow rise
+    Friend Shared Function Swings(ByVal nBars As Integer) As Single()
+        Return Enumerable.Range(0, nBars).Select(Function(n) CSng(100 + n * 0.1 + 10 * Math.Sin(n * Math.PI / 15))).ToArray()
+    End Function
+
+    Friend Shared Function RunStrategies(ByVal afClose() As Single, ByVal ParamArray asFiles() As String) As String()
+        Dim sBars As String = StartTests.BarFile(afClose)
+        Dim oOut As New StringWriter
+        Start.modStart.RunCommand({"strategy"}.Concat(asFiles).Concat({sBars}).ToArray(), oOut)
+        File.Delete(sBars)
+        Return oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Private Shared ReadOnly MV2C As SortedList = Setting("Systems1", Setting("MV2-C", Setting("Enabled", True, "Optimize", False)))
+    Private Shared ReadOnly STOC As SortedList = Setting("Systems1", Setting("STO-C", Setting("Enabled", True, "Optimize", False)))
+    Private Shared ReadOnly SYSTEMS As String() = {"NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting"}
+
+    <Fact>
+    Public Sub ASystemsStrategyVotesTheSystemsSignalsAndOrdersThem()
+        Dim afClose() As Single = Swings(120)
+        Dim asLines() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS))
+        Dim asSystem() As String = StartTests.RunOn("BraveLor.CSystemMV2C", afClose).Where(Function(s) s.EndsWith("Long") OrElse s.EndsWith("Short")).ToArray()
+        Assert.Equal("Orders1", asLines(0))
+        ' The system's signals, voted by its one vote; each entered at its bar's close (the order on
+        ' the next bar), left at the open after the stop that ends it (Open = Close here)
+        Assert.Equal(asSystem.Select(Function(s) s.ToUpper()), asLines.Where(Function(s) s.EndsWith(" LONG") OrElse s.EndsWith(" SHORT")))
+        Dim asOrders() As String = asLines.Where(Function(s) s.StartsWith("order ")).ToArray()
+        Assert.Equal(asSystem.Length, asOrders.Length)
+        For n As Integer = 0 To asOrders.Length - 1
+            Dim asPart() As String = asOrders(n).Split(" "c), nSignal As Integer = CInt(asSystem(n).Split(" "c)(0))
+            Assert.Equal(asSystem(n).Split(" "c)(2), asPart(1))
+            Assert.Equal(nSignal + 1, CInt(asPart(2)))
+            Assert.Equal(afClose(nSignal), CSng(Val(asPart(4))), 3)
+            Assert.Equal(afClose(CInt(asPart(6))), CSng(Val(asPart(8))), 3)
+            Assert.Contains(asLines, Function(s) s.StartsWith(CInt(asPart(6)) - 1 & " ") AndAlso s.Contains(" EXIT: "))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheManagerRunsEachStrategyAsAloneAndVotesThem()
+        Dim afClose() As Single = Swings(120)
+        Dim sMV2C As String = NewStrategy(MV2C, SYSTEMS), sSTOC As String = NewStrategy(STOC, SYSTEMS)
+        Dim asLines() As String = RunStrategies(afClose, sMV2C, sSTOC)
+        Dim asNames() As String = {"All Strategies", Path.GetFileNameWithoutExtension(sMV2C), Path.GetFileNameWithoutExtension(sSTOC)}
+        ' The lines printed under each name (the strategies' in the order of their paths)
+        Dim colSection As New Dictionary(Of String, List(Of String)), sName As String = Nothing
+        For Each sLine As String In asLines
+            If asNames.Contains(sLine) Then sName = sLine : colSection(sName) = New List(Of String) Else colSection(sName).Add(sLine)
+        Next
+        Assert.Equal("All Strategies", asLines(0))
+        Assert.Equal(RunStrategies(afClose, sMV2C).Skip(1), colSection(asNames(1)))
+        Assert.Equal(RunStrategies(afClose, sSTOC).Skip(1), colSection(asNames(2)))
+        ' The vote's orders each enter with one of the strategies' orders
+        Dim asVoted() As String = colSection(asNames(0)).Where(Function(s) s.StartsWith("order ")).Select(Function(s) s.Split(" "c)(1) & " " & s.Split(" "c)(2)).ToArray()
+        Dim asOwn As IEnumerable(Of String) = colSection(asNames(1)).Concat(colSection(asNames(2))).Where(Function(s) s.StartsWith("order ")).Select(Function(s) s.Split(" "c)(1) & " " & s.Split(" "c)(2))
+        Assert.NotEmpty(asVoted)
+        Assert.Subset(New HashSet(Of String)(asOwn), New HashSet(Of String)(asVoted))
+    End Sub
+
+End Class
