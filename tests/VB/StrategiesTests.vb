@@ -101,4 +101,20 @@ Public Class StrategiesTests
         Assert.Subset(New HashSet(Of String)(asOwn), New HashSet(Of String)(asVoted))
     End Sub
 
+    ' "Expectancy" on the orders: a trade is kept only where the hit rate of the trades before it
+    ' reaches the minimum (in percent); the first trades, with none before them, go
+    <Fact>
+    Public Sub ExpectancyClearsTheTradesWhoseHitRateBeforeFallsShort()
+        Dim afClose() As Single = Swings(120)
+        Dim asBlocks() As String = {"NSVotingEngine.CBlockExpectancy"}.Concat(SYSTEMS).ToArray()
+        Dim asAll() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS)).Where(Function(s) s.StartsWith("order ")).ToArray()
+        Dim colRule As SortedList = Setting("MinHitRateEnabled", True, "NumTradesHitRate", 1, "MinHitRate", 0)
+        Dim colParam As SortedList = Setting("Expectancy1", colRule, "Systems1", MV2C("Systems1"))
+        ' Any hit rate: only the first trade goes
+        Assert.Equal(asAll.Skip(1), RunStrategies(afClose, NewStrategy(colParam, asBlocks)).Where(Function(s) s.StartsWith("order ")))
+        ' All of 100%: only the trade after the one winner (the long from bar 92) is kept
+        colRule("MinHitRate") = 100
+        Assert.Equal(asAll.Skip(4), RunStrategies(afClose, NewStrategy(colParam, asBlocks)).Where(Function(s) s.StartsWith("order ")))
+    End Sub
+
 End Class
