@@ -30,6 +30,10 @@ Public Class CLogUtils
         enuNormal = 1
         enuMedium = 2
         enuHigh = 3
+        ' Other names (096's trading screens: Always logs at every setting, Normal and Daily are the routine entries)
+        Always = enuHigh
+        Normal = enuNormal
+        enuDaily = enuNormal
     End Enum
 
     Public Enum enuLogFile
@@ -127,7 +131,7 @@ Public Class CLogUtils
     ''' set, Normal (1) is dropped and Medium and High are kept. The timestamp is taken when the
     ''' message is queued, not when it is written.
     ''' </summary>
-    Public Shared Sub LogIt(ByVal sLog As String, ByVal nFrequency As CLogUtils.enuLogFrequency)
+    Public Shared Sub LogIt(ByVal sLog As String, Optional ByVal nFrequency As CLogUtils.enuLogFrequency = enuLogFrequency.enuNormal)
         If nFrequency < mnFrequency Then Exit Sub
 
         '------------------------------

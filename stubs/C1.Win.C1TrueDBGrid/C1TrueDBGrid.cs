@@ -28,6 +28,8 @@ namespace C1.Win.C1TrueDBGrid
     public enum AlignHorzEnum { General, Near, Center, Far }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
+    public enum ColumnMergeEnum { None, Free, Restricted }
+    public enum ForeGroundPicturePositionEnum { LeftOfText, RightOfText }
 
     public class C1TrueDBGrid : BaseGrid.Frame
     {
@@ -193,10 +195,41 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         /// <summary>The value in the cell of that row and column.</summary>
-        public new object this[int row, int col] => Rows[row].Cells[col].Value;
+        public new object this[int row, int col]
+        {
+            get => Rows[row].Cells[col].Value;
+            set => Rows[row].Cells[col].Value = value;
+        }
 
         /// <summary>The value in the cell of that row and the column of that name.</summary>
-        public object this[int row, string col] => Rows[row].Cells[FindColumn(col).Index].Value;
+        public object this[int row, string col]
+        {
+            get => Rows[row].Cells[FindColumn(col).Index].Value;
+            set => Rows[row].Cells[FindColumn(col).Index].Value = value;
+        }
+
+        /// <summary>Whether the user may add rows (the new row at the end) and delete them (Delete key).</summary>
+        public bool AllowAddNew
+        {
+            get => AllowUserToAddRows;
+            set => AllowUserToAddRows = value;
+        }
+
+        public bool AllowDelete
+        {
+            get => AllowUserToDeleteRows;
+            set => AllowUserToDeleteRows = value;
+        }
+
+        /// <summary>The width of the record selectors (the row headers).</summary>
+        public int RecordSelectorWidth
+        {
+            get => RowHeadersWidth;
+            set => RowHeadersWidth = Math.Max(4, value);
+        }
+
+        /// <summary>Whether rows may be dragged out of the grid (kept; the caller starts the drag from its mouse events).</summary>
+        public bool AllowDrag { get; set; }
 
         /// <summary>The data source's row shown in the grid's row (the grid keeps the source's order).</summary>
         public int RowBookmark(int row) => row;
@@ -217,6 +250,24 @@ namespace C1.Win.C1TrueDBGrid
         {
             if (IsCurrentCellInEditMode) EndEdit();
             BindingContext?[DataSource, DataMember]?.EndCurrentEdit();
+            RaiseAfterUpdate();
+        }
+
+        // A cell's value was changed since the row was last written: AfterUpdate is raised when it
+        // is (UpdateData, or leaving the row).
+        private bool rowChanged;
+
+        private void RaiseAfterUpdate()
+        {
+            if (!rowChanged) return;
+            rowChanged = false;
+            AfterUpdate?.Invoke(this, EventArgs.Empty);
+        }
+
+        protected override void OnRowValidated(DataGridViewCellEventArgs e)
+        {
+            base.OnRowValidated(e);
+            RaiseAfterUpdate();
         }
 
         /// <summary>Deletes the current row (or the row given) from the data source.</summary>
@@ -246,6 +297,7 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>A column's value is about to be written (Cancel keeps the old), and has been.</summary>
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
         public event EventHandler<ColEventArgs> AfterColUpdate;
+        public event EventHandler AfterUpdate;
 
         /// <summary>A column's heading was clicked; a cell of an owner-drawn column is to be drawn; a cell's tip is wanted; the edited text changed.</summary>
         public event EventHandler<ColEventArgs> HeadClick;
@@ -274,6 +326,7 @@ namespace C1.Win.C1TrueDBGrid
         protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
         {
             base.OnCellValueChanged(e);
+            if (e.RowIndex >= 0 && e.ColumnIndex >= 0) rowChanged = true;
             if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
                 AfterColUpdate?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
         }
@@ -289,6 +342,54 @@ namespace C1.Win.C1TrueDBGrid
             base.OnColumnHeaderMouseClick(e);
             if (e.ColumnIndex >= 0) HeadClick?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
         }
+
+        /// <summary>A row's style is wanted (with FetchRowStyles), a cell's (its column's FetchStyle), a cell's text (its column's NumberFormat "FormatText Event").</summary>
+        public event EventHandler<FetchRowStyleEventArgs> FetchRowStyle;
+        public event EventHandler<FetchCellStyleEventArgs> FetchCellStyle;
+        public event EventHandler<FormatTextEventArgs> FormatText;
+
+        internal readonly HashSet<DataGridViewColumn> fetchStyle = new HashSet<DataGridViewColumn>();
+
+        /// <summary>A grid shown beneath the current row when it is expanded (a click on a row expands it, a second click collapses it).</summary>
+        public C1TrueDBGrid ChildGrid
+        {
+            get => childGrid;
+            set
+            {
+                childGrid = value;
+                if (value != null) value.Visible = false;
+            }
+        }
+        private C1TrueDBGrid childGrid;
+
+        public void ExpandChild()
+        {
+            if (childGrid == null || CurrentCell == null) return;
+            Rectangle r = GetRowDisplayRectangle(CurrentCell.RowIndex, false);
+            childGrid.Location = new Point(Left + 12, Top + r.Bottom);
+            childGrid.Visible = true;
+            childGrid.BringToFront();
+        }
+
+        public void CollapseChild()
+        {
+            if (childGrid != null) childGrid.Visible = false;
+        }
+
+        protected override void OnCellMouseClick(DataGridViewCellMouseEventArgs e)
+        {
+            base.OnCellMouseClick(e);
+            if (childGrid == null || e.RowIndex < 0 || e.Button != MouseButtons.Left) return;
+            if (childGrid.Visible && e.RowIndex == childRow) CollapseChild();
+            else { ExpandChild(); childRow = e.RowIndex; }
+        }
+        private int childRow = -1;
+
+        /// <summary>The height of the caption bar (the grid has none).</summary>
+        public int CaptionHeight => 0;
+
+        internal ScrollBar HorizontalBar => HorizontalScrollBar;
+        internal readonly HashSet<DataGridViewColumn> formatText = new HashSet<DataGridViewColumn>();
 
         protected override void OnCellPainting(DataGridViewCellPaintingEventArgs e)
         {
@@ -310,7 +411,7 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         // Settings of the designer that this grid keeps but does not act on: it prints nothing,
-        // shows no images, group-by area or filter bar, and fetches no row styles.
+        // shows no images, group-by area or filter bar.
         public string PropBag { get; set; }
         public PrintInfo PrintInfo { get; } = new PrintInfo();
         public PrintInfo PreviewInfo { get; } = new PrintInfo();
@@ -318,6 +419,7 @@ namespace C1.Win.C1TrueDBGrid
         public string GroupByCaption { get; set; }
         public bool FetchRowStyles { get; set; }
         public bool AllowColSelect { get; set; }
+        public bool AllowArrows { get; set; } = true;
         public bool AllowRowSelect { get; set; } = true;
         public bool AllowFilter { get; set; }
         public bool AllowUpdateOnBlur { get; set; }
@@ -348,6 +450,17 @@ namespace C1.Win.C1TrueDBGrid
                         e.Value = item.DisplayValue;
                         e.FormattingApplied = true;
                     }
+            if (e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            DataGridViewColumn column = base.Columns[e.ColumnIndex];
+            if (FetchRowStyles) FetchRowStyle?.Invoke(this, new FetchRowStyleEventArgs(e.RowIndex, new Style(e.CellStyle)));
+            if (fetchStyle.Contains(column)) FetchCellStyle?.Invoke(this, new FetchCellStyleEventArgs(new C1DisplayColumn(this, column), e.ColumnIndex, e.RowIndex, new Style(e.CellStyle)));
+            if (formatText.Contains(column) && FormatText != null)
+            {
+                FormatTextEventArgs args = new FormatTextEventArgs(new C1DataColumn(this, column), e.ColumnIndex, e.RowIndex, Convert.ToString(e.Value));
+                FormatText(this, args);
+                e.Value = args.Value;
+                e.FormattingApplied = true;
+            }
         }
 
         /// <summary>The selected rows changed (raised after the change; Cancel is not read).</summary>
@@ -513,6 +626,17 @@ namespace C1.Win.C1TrueDBGrid
         }
         private bool filterActive;
         public bool AllowRowSelect { get; set; } = true;
+
+        public bool AllowColMove
+        {
+            get => grid.AllowColMove;
+            set => grid.AllowColMove = value;
+        }
+
+        public ScrollBar HScrollBar => grid.HorizontalBar;
+
+        /// <summary>The split's cells' style (the grid's default cell style).</summary>
+        public Style Style => new Style(grid.DefaultCellStyle);
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -573,12 +697,22 @@ namespace C1.Win.C1TrueDBGrid
 
         public C1DataColumn DataColumn { get; }
 
+        /// <summary>The grid's FetchCellStyle gives this column's cells their style.</summary>
+        public bool FetchStyle
+        {
+            get => grid.fetchStyle.Contains(column);
+            set { if (value) grid.fetchStyle.Add(column); else grid.fetchStyle.Remove(column); }
+        }
+
         /// <summary>The grid's OwnerDrawCell draws this column's cells.</summary>
         public bool OwnerDraw
         {
             get => grid.ownerDrawn.Contains(column);
             set { if (value) grid.ownerDrawn.Add(column); else grid.ownerDrawn.Remove(column); }
         }
+
+        /// <summary>Whether equal neighbouring values show as one cell (kept; each cell is drawn).</summary>
+        public ColumnMergeEnum Merge { get; set; }
 
         public override string ToString() => Name;
     }
@@ -607,6 +741,43 @@ namespace C1.Win.C1TrueDBGrid
             set => column.DataPropertyName = value;
         }
 
+        /// <summary>The column's heading.</summary>
+        public string Caption
+        {
+            get => column.HeaderText;
+            set => column.HeaderText = value;
+        }
+
+        /// <summary>The column's value in the current row: while its cell is edited, the edited value
+        /// (which BeforeColUpdate may replace before it is written); else the cell's.</summary>
+        public object Value
+        {
+            get
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                    return cell.EditedFormattedValue;
+                return CellValue(grid.Row);
+            }
+            set
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                {
+                    if (grid.EditingControl != null) { grid.EditingControl.Text = Convert.ToString(value); return; }
+                    if (cell is IDataGridViewEditingCell) { ((IDataGridViewEditingCell)cell).EditingCellFormattedValue = value; return; }
+                }
+                grid.Rows[grid.Row].Cells[column.Index].Value = value;
+            }
+        }
+
+        /// <summary>A value the caller keeps with the column.</summary>
+        public object Tag
+        {
+            get => column.Tag;
+            set => column.Tag = value;
+        }
+
         /// <summary>The text the split's filter matches this column's values against.</summary>
         public string FilterText
         {
@@ -631,11 +802,13 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>How values are shown: a .NET format, or VB's named ones ("Short Time" ...).</summary>
         public string NumberFormat
         {
-            get => column.DefaultCellStyle.Format;
+            get => grid.formatText.Contains(column) ? "FormatText Event" : column.DefaultCellStyle.Format;
             set
             {
+                if (value == "FormatText Event") grid.formatText.Add(column); else grid.formatText.Remove(column);
                 switch (value)
                 {
+                    case "FormatText Event": break;
                     case "Short Time": column.DefaultCellStyle.Format = "t"; break;
                     case "Long Time": column.DefaultCellStyle.Format = "T"; break;
                     case "Short Date": column.DefaultCellStyle.Format = "d"; break;
@@ -707,6 +880,27 @@ namespace C1.Win.C1TrueDBGrid
         {
             get => style.ForeColor;
             set => style.ForeColor = value;
+        }
+
+        /// <summary>A picture shown beside the text (kept with the cell style; the DataGridView draws none).</summary>
+        public Image ForegroundImage
+        {
+            get => (style.Tag as Picture)?.Image;
+            set => Pic().Image = value;
+        }
+
+        public ForeGroundPicturePositionEnum ForeGroundPicturePosition
+        {
+            get => (style.Tag as Picture)?.Position ?? ForeGroundPicturePositionEnum.LeftOfText;
+            set => Pic().Position = value;
+        }
+
+        private Picture Pic() => (Picture)(style.Tag = style.Tag as Picture ?? new Picture());
+
+        private class Picture
+        {
+            public Image Image;
+            public ForeGroundPicturePositionEnum Position;
         }
 
         public Font Font
@@ -808,6 +1002,44 @@ namespace C1.Win.C1TrueDBGrid
         public C1DisplayColumn Column { get; }
 
         public int ColIndex { get; }
+    }
+
+    /// <summary>A row's style: the row (of the grid) and the style its cells are drawn with.</summary>
+    public class FetchRowStyleEventArgs : EventArgs
+    {
+        public FetchRowStyleEventArgs(int row, Style cellStyle) { Row = row; CellStyle = cellStyle; }
+
+        public int Row { get; }
+
+        public Style CellStyle { get; }
+    }
+
+    /// <summary>A cell's style: its column, row and the style it is drawn with.</summary>
+    public class FetchCellStyleEventArgs : EventArgs
+    {
+        public FetchCellStyleEventArgs(C1DisplayColumn column, int col, int row, Style cellStyle) { Column = column; Col = col; Row = row; CellStyle = cellStyle; }
+
+        public C1DisplayColumn Column { get; }
+
+        public int Col { get; }
+
+        public int Row { get; }
+
+        public Style CellStyle { get; }
+    }
+
+    /// <summary>A cell's text: its column, row and value, which the handler may replace.</summary>
+    public class FormatTextEventArgs : EventArgs
+    {
+        public FormatTextEventArgs(C1DataColumn column, int colIndex, int row, string value) { Column = column; ColIndex = colIndex; Row = row; Value = value; }
+
+        public C1DataColumn Column { get; }
+
+        public int ColIndex { get; }
+
+        public int Row { get; }
+
+        public string Value { get; set; }
     }
 
     /// <summary>A cell to draw: its place, row, column, text and style; Handled when the handler drew it.</summary>
