@@ -117,4 +117,14 @@ Public Class StrategiesTests
         Assert.Equal(asAll.Skip(4), RunStrategies(afClose, NewStrategy(colParam, asBlocks)).Where(Function(s) s.StartsWith("order ")))
     End Sub
 
+    ' The blocks behind a licence, which the licence service refuses: the composite "ARM2R2" votes
+    ' nothing, the "ARM2R2KB" filter leaves the vote as it was
+    <Fact>
+    Public Sub LicensedBlocksAnswerRefused()
+        Dim afClose() As Single = Swings(120)
+        Assert.Equal({"Orders1"}, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicARM2R2Voting", "NSVotingEngine.CBlockSystemTesting")))
+        Assert.Equal(RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS)),
+                     RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockARM2R2", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
+    End Sub
+
 End Class
