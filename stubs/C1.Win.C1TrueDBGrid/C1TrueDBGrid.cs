@@ -44,6 +44,9 @@ namespace C1.Win.C1TrueDBGrid
             splits = new SplitCollection(new Split(this));
             Columns = new C1DataColumnCollection(this);
             SelectedRows = new SelectedRowCollection(this);
+            // The grid's child controls are its vertical scroll bar, then its horizontal one (080's
+            // grids take them so)
+            if (Controls.Contains(VerticalScrollBar)) Controls.SetChildIndex(VerticalScrollBar, 0);
         }
 
         /// <summary>The grid's columns by data field or caption.</summary>
@@ -169,10 +172,12 @@ namespace C1.Win.C1TrueDBGrid
                 : System.ComponentModel.TypeDescriptor.GetProperties(list is IList && ((IList)list).Count > 0 ? ((IList)list)[0] : list);
             foreach (System.ComponentModel.PropertyDescriptor p in fields)
             {
-                DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                DataGridViewColumn c = designed.FirstOrDefault(d => string.Equals(d.Name, p.Name, StringComparison.OrdinalIgnoreCase))
+                    ?? (p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn());
                 c.Name = c.DataPropertyName = c.HeaderText = p.Name;
                 base.Columns.Add(c);
             }
+            designed.Clear();
             DataSource = dataSource;
             DataMember = dataMember ?? "";
         }
@@ -251,6 +256,35 @@ namespace C1.Win.C1TrueDBGrid
             else { ExpandChild(); childRow = e.RowIndex; }
         }
         private int childRow = -1;
+
+        // The grid's selected rows are those the user picks (mouse, keys) or the code chooses; the
+        // current row is not selected with it, as DataGridView does when it binds or moves it, unless
+        // it was chosen
+        internal bool userSelect;
+        private readonly HashSet<int> chosen = new HashSet<int>();
+
+        protected override void SetSelectedRowCore(int rowIndex, bool selected)
+        {
+            if (!selected || userSelect || chosen.Contains(rowIndex)) base.SetSelectedRowCore(rowIndex, selected);
+        }
+
+        /// <summary>Runs a selection by the user or the code, and keeps the rows it leaves selected as chosen.</summary>
+        internal void Choose(Action select)
+        {
+            bool was = userSelect;
+            userSelect = true;
+            try { select(); }
+            finally
+            {
+                userSelect = was;
+                chosen.Clear();
+                foreach (DataGridViewRow r in base.SelectedRows) chosen.Add(r.Index);
+            }
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) => Choose(() => base.OnMouseDown(e));
+
+        protected override void OnKeyDown(KeyEventArgs e) => Choose(() => base.OnKeyDown(e));
 
         /// <summary>The height of the caption bar (the grid has none).</summary>
         public int CaptionHeight => 0;
@@ -403,8 +437,18 @@ namespace C1.Win.C1TrueDBGrid
                     || string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase)
                     || string.Equals(c.HeaderText, name, StringComparison.OrdinalIgnoreCase))
                     return c;
+            // Before the grid is first bound, a column named is one of the designer's (its layout, the
+            // PropBag, is not to be had): it is kept with its settings for the field of that name
+            if (DataSource == null)
+            {
+                DataGridViewColumn c = designed.FirstOrDefault(d => string.Equals(d.Name, name, StringComparison.OrdinalIgnoreCase));
+                if (c == null) designed.Add(c = new DataGridViewTextBoxColumn { Name = name });
+                return c;
+            }
             throw new ArgumentException("No column named '" + name + "'.", nameof(name));
         }
+
+        private readonly List<DataGridViewColumn> designed = new List<DataGridViewColumn>();
 
         internal IEnumerable<DataGridViewColumn> GridColumns => base.Columns.Cast<DataGridViewColumn>();
 
@@ -574,6 +618,8 @@ namespace C1.Win.C1TrueDBGrid
                     case "Long Time": column.DefaultCellStyle.Format = "T"; break;
                     case "Short Date": column.DefaultCellStyle.Format = "d"; break;
                     case "General Date": column.DefaultCellStyle.Format = "G"; break;
+                    case "Currency": column.DefaultCellStyle.Format = "C"; break;
+                    case "Percent": column.DefaultCellStyle.Format = "P"; break;
                     default: column.DefaultCellStyle.Format = value; break;
                 }
             }
@@ -708,13 +754,13 @@ namespace C1.Win.C1TrueDBGrid
 
         public int Add(int row)
         {
-            grid.Rows[row].Selected = true;
+            grid.Choose(() => grid.Rows[row].Selected = true);
             return IndexOf(row);
         }
 
-        public void RemoveAt(int index) => grid.Rows[Indexes()[index]].Selected = false;
+        public void RemoveAt(int index) => grid.Choose(() => grid.Rows[Indexes()[index]].Selected = false);
 
-        public void Clear() => ((DataGridView)grid).ClearSelection();
+        public void Clear() => grid.Choose(() => ((DataGridView)grid).ClearSelection());
     }
 
     public class BeforeColUpdateEventArgs : EventArgs
