@@ -353,6 +353,8 @@ Public Module modStart
                 End Using
                 Return
         End Select
+        ' The brokerage screens open as the paper broker opened them, on the brokerage database
+        If modBrokerage.Show(sClass, Console.Out) Then Return
         Dim oType As Type = Nothing
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
             oType = oAssembly.GetType(sClass)

@@ -156,7 +156,7 @@ Public Class frmBrokerManager
 
             RaiseEvent OnAccountChanged(sAccountName)
 
-            lblNumberValue.Text = sAccountName
+            lblNumberValue.Text = mcolAccounts.Item(sAccountName)
             ' The number caption is blanked when the stored account number is empty.
             lblNumber.Text = CStr(IIf(mcolAccounts.Item(sAccountName) <> "", "Number:", ""))
 
