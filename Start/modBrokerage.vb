@@ -118,11 +118,11 @@ Public Module modBrokerage
         If TypeOf oForm Is BelleTec.frmAccountSetup Then
             Dim oAccount As CallaRo.IAccount = Broker().DefaultAccount.Clone()
             CType(oForm, BelleTec.frmAccountSetup).GetValues(oAccount)
-            Return String.Format("{0} {1} opening {2} cash {3} equity {4} buying power {5} margin {6} {7}", oAccount.AccountName, oAccount.AccountNumber, oAccount.OpeningBalance, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin, oAccount.TaxType)
+            Return String.Format("{0} {1} opening {2} cash {3} equity {4} buying power {5} margin {6} tax type {7}", oAccount.AccountName, oAccount.AccountNumber, oAccount.OpeningBalance, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin, CInt(oAccount.TaxType))
         ElseIf TypeOf oForm Is BelleTec.frmCash Then
             Dim tTransaction As CallaRo.IAccount.TypeAccountTransaction
             CType(oForm, BelleTec.frmCash).GetValues(tTransaction)
-            Return String.Format("{0:yyyy-MM-dd HH:mm} {1} {2} {3}", tTransaction.dTransDate, tTransaction.nTransType, tTransaction.dAmount, tTransaction.sMemo)
+            Return String.Format("{0:yyyy-MM-dd HH:mm} {1} {2} {3}", tTransaction.dTransDate, QuariRex.CAccountUtils.TransactionTypeToString(tTransaction.nTransType), tTransaction.dAmount, tTransaction.sMemo)
         ElseIf TypeOf oForm Is BelleTec.frmOrderConfirm Then
             Dim dDate As Date, dPrice As Double
             CType(oForm, BelleTec.frmOrderConfirm).GetValues(dDate, dPrice)
@@ -130,7 +130,7 @@ Public Module modBrokerage
         ElseIf TypeOf oForm Is BelleTec.frmOrderSetup Then
             Dim oOrder As CallaRo.IOrder = Order().Clone()
             CType(oForm, BelleTec.frmOrderSetup).GetValues(oOrder)
-            Return String.Format("{0} {1} {2} {3} limit {4} stop {5} {6}", oOrder.Symbol, oOrder.OrderAction, oOrder.OrderType, oOrder.Quantity, oOrder.LimitPrice, oOrder.StopPrice, oOrder.TimeInForce)
+            Return String.Format("{0} {1} {2} {3} limit {4} stop {5} {6}", oOrder.Symbol, PelviLix.COrderUtils.OrderActionToString(oOrder.OrderAction), PelviLix.COrderUtils.OrderTypeToString(oOrder.OrderType), oOrder.Quantity, oOrder.LimitPrice, oOrder.StopPrice, PelviLix.COrderUtils.OrderTIFToString(oOrder.TimeInForce))
         End If
         Dim oPosition As CallaRo.IPosition = Position().Clone()
         CObj(oForm).GetValues(oPosition)
