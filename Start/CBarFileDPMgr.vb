@@ -43,7 +43,7 @@ Public Class CBarFileDPMgr
     ''' <summary>
     ''' Reads a symbol's bars into a new data profile named after it, through the program's readers
     ''' (086): a bar file through the CSV import, or a symbol of a MetaStock folder (folder\Symbol)
-    ''' through the MetaStock reader
+    ''' through the MetaStock reader, or of the data library's database (OmniData\Symbol) through 082's
     ''' </summary>
     Public Function LoadBarFile(ByVal sFile As String) As CDP
         Dim sSymbol As String = Path.GetFileName(sFile)
@@ -53,13 +53,16 @@ Public Class CBarFileDPMgr
             sSymbol = Path.GetFileNameWithoutExtension(sFile)
             oReader = CSVImport(sFile)
             sPath = sFile
+        ElseIf String.Equals(Path.GetFileName(sPath), "OmniData", StringComparison.OrdinalIgnoreCase) Then
+            ' A symbol of the data library's local database (OmniData\Symbol, which its downloads fill): 082's reader of it
+            oReader = New PrilaVik.CLSNSData
         ElseIf Not oReader.ValidPath(sPath) Then
             Throw New FileNotFoundException("Bar file not found: " & sFile)
         End If
         Dim adDate() As Date = {}, af()() As Single = Enumerable.Repeat(New Single() {}, 6).ToArray(), dLast As Date
         Dim nNumRec As Integer
         With TradePeriodMgr()
-            nNumRec = oReader.LoadData(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, sPath, enuProfileMode.enuEOD, 0, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
+            nNumRec = oReader.LoadData(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, sPath, enuProfileMode.enuEOD, Integer.MaxValue, Now, enuPeriodicity.enuPeriodDaily, 1, adDate, af(0), af(1), af(2), af(3), af(4), af(5), dLast, dLast)
             TryCast(oReader, IDisposable)?.Dispose()
             If nNumRec = 0 AndAlso Not File.Exists(sFile) Then Throw New FileNotFoundException("No bars of " & sSymbol & " in " & sPath)
             Dim oDP As New CDP
@@ -204,11 +207,12 @@ Public Class CBarFileDPMgr
     End Function
 
     Public Function GetFundamentalsSingle(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Single() Implements IOTDPMgr.GetFundamentalsSingle
-        Return Nothing
+        ' The data library's fundamentals (082's OmniScans, from its local database), as the platform's data manager gave them
+        Return PelviLix.modUtilityMain.goOmniScans?.GetFundamentalsSingle(sSymbol, sCountry, sExchange, nSymbolType, nFundamental, adDates, nNumRec)
     End Function
 
     Public Function GetFundamentalsDate(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFundamental As enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Date() Implements IOTDPMgr.GetFundamentalsDate
-        Return Nothing
+        Return PelviLix.modUtilityMain.goOmniScans?.GetFundamentalsDate(sSymbol, sCountry, sExchange, nSymbolType, nFundamental, adDates, nNumRec)
     End Function
 
     ''' <summary>

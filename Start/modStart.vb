@@ -25,6 +25,8 @@ Public Module modStart
     ''' <summary>The errors of the last compile of the user's scripts, as CIDE gives them (VBAErrorMsg)</summary>
     Private msScriptErrors As String = ""
     Private ReadOnly moBaseTypes() As Type = {GetType(CLibraryBase), GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CPatternBase), GetType(CStrategyBlockBase), GetType(CMeasurementBase), GetType(CSimulationMethodBase)}
+    ''' <summary>The kinds that the engine loads and creates</summary>
+    Private ReadOnly moEngineKinds() As Type = {GetType(CSystemBase), GetType(CIndicatorBase), GetType(CStopBase), GetType(CStrategyBlockBase)}
 
     Public Function Main(ByVal asArgs() As String) As Integer
         Dim sAppPath As String = AppDomain.CurrentDomain.BaseDirectory
@@ -32,14 +34,20 @@ Public Module modStart
         modOTError.SilentReport = True
         OpenProfile(sAppPath)
         FindPlugins(sAppPath)
-        If asArgs.Length > 0 Then Return RunLine(asArgs)
-        ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
-        Dim sLine As String = Console.ReadLine()
-        While Not String.IsNullOrEmpty(sLine)
-            RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
-            sLine = Console.ReadLine()
-        End While
-        Return 0
+        Dim oDataLib As PrilaVik.CNSDataLib = InitDataLibrary(sAppPath)
+        Try
+            If asArgs.Length > 0 Then Return RunLine(asArgs)
+            ' No arguments: typed commands, one a line, until an empty line; an error ends only its line
+            Dim sLine As String = Console.ReadLine()
+            While Not String.IsNullOrEmpty(sLine)
+                RunLine(sLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries))
+                sLine = Console.ReadLine()
+            End While
+            Return 0
+        Finally
+            ' As the platform ended it on closing (its threads stop)
+            If oDataLib IsNot Nothing Then oDataLib.Terminate()
+        End Try
     End Function
 
     ' Runs one command: 0, or 1 where it ends in an error, which it reports
@@ -70,12 +78,64 @@ Public Module modStart
         PelviLix.modUtilityMain.goProfile.SetProfileIni(PelviLix.modUtilityMain.goProfileIni)
     End Sub
 
-    ''' <summary>Finds the classes of each plottable kind in the indicator engine and the plug-ins</summary>
+    ''' <summary>
+    ''' The data library (082) set going as the platform did: its data under OmniData, the start's
+    ''' data manager and indicator library, and its OmniScans (the fundamentals)
+    ''' </summary>
+    Public Function InitDataLibrary(ByVal sAppPath As String) As PrilaVik.CNSDataLib
+        Dim oDataLib As New PrilaVik.CNSDataLib
+        Try
+            oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+            PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
+            PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+        Catch ex As Exception
+            ' Without its databases beside the start (Database\Vendors.otd ...) it stays out; the other commands run
+            modOTError.LogException(ex)
+            oDataLib.Terminate()
+            Return Nothing
+        End Try
+        Return oDataLib
+    End Function
+
+    ''' <summary>
+    ''' The strategy engine (100's CVotingEngineLib), which loads the plug-ins as the platform had it
+    ''' do at its start: late bound, from the Dlls folder where the plug-ins that use it find it
+    ''' </summary>
+    Private moEngine As Object
+    ''' <summary>The classes the engine loaded and creates (its indicators, systems, stops and blocks), and its blocks</summary>
+    Private ReadOnly moEngineClasses As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly moBlocks As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>
+    ''' Loads the plug-ins through the strategy engine: its indicators, systems, stops and strategy
+    ''' blocks (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll, NSVotingEngine.dll, \Plugins\*.nsl*,
+    ''' the SDK folder's), while it hands the libraries and the language (085) what they create
+    ''' plottables with. The user's scripts are compiled first. The files are read for what the list
+    ''' shows of them (each class's file, the libraries) and for the kinds the engine leaves to others
+    ''' (the pattern libraries' patterns, which 089's pattern engine loads, the simulation methods and
+    ''' measurements); a class the engine left out is not offered
+    ''' </summary>
     Public Sub FindPlugins(ByVal sAppPath As String)
+        Dim sEngine As String = Path.Combine(sAppPath, "Dlls", "NSVotingEngine.dll")
         Dim colFiles As New List(Of String)
-        ' The indicator engine, the built-in systems and the built-in stops, where 100's modSDK loads them,
-        ' and the pattern libraries, where 089's pattern engine loads them
-        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
+        FindScripts(sAppPath)
+        If File.Exists(sEngine) Then
+            Dim asIndicators() As String = Nothing, asIndicatorNames() As String = Nothing, asStops() As String = Nothing, asStopNames() As String = Nothing
+            Dim asSystems() As String = Nothing, asSystemNames() As String = Nothing, asBlocks() As String = Nothing, asBlockNames() As String = Nothing
+            moEngine = Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CVotingEngineLib").Unwrap()
+            moEngine.InitError(Path.Combine(sAppPath, "Logs"), "OT.log")
+            ' The engine's licence check, which the host creates before the engine starts (no licence
+            ' service answers it here: it refuses every feature)
+            Activator.CreateInstanceFrom(sEngine, "NSVotingEngine.CSecurity")
+            moEngine.Initialize()
+            moEngine.InitVotingEngine(PelviLix.modAppUtils.AppPath)
+            Dim sFailed As String = moEngine.WaitInitVotingEngine()
+            If sFailed IsNot Nothing Then modOTError.Log("Start: the plug-in {0} could not be loaded", sFailed)
+            moEngine.GetSDKProgIDs(asIndicators, asIndicatorNames, asStops, asStopNames, asSystems, asSystemNames, asBlocks, asBlockNames)
+            moEngineClasses.UnionWith(asIndicators.Concat(asStops).Concat(asSystems).Concat(asBlocks))
+            moBlocks.UnionWith(asBlocks)
+        End If
+        For Each sDll As String In {"NSIndicators.dll", "BraveLor.dll", "NorriVo.dll", "NSVotingEngine.dll", "SeldaTia.dll", "SeldaTiaThree.dll", "TorveRo.dll"}
             If File.Exists(Path.Combine(sAppPath, "Dlls", sDll)) Then colFiles.Add(Path.Combine(sAppPath, "Dlls", sDll))
         Next
         If Directory.Exists(Path.Combine(sAppPath, "Plugins")) Then colFiles.AddRange(Directory.GetFiles(Path.Combine(sAppPath, "Plugins"), "*.nsl*"))
@@ -86,6 +146,7 @@ Public Module modStart
                 Try
                     If PelviLix.modTypeLibUtils.GetObjectsByBaseTypeNET(sFile, oBaseType, asNames, nCount) Then
                         For n As Integer = 0 To nCount - 1
+                            If Array.IndexOf(moEngineKinds, oBaseType) >= 0 AndAlso Not moEngineClasses.Contains(asNames(n)) Then Continue For
                             moClasses(asNames(n)) = sFile
                             If oBaseType Is GetType(CLibraryBase) Then moLibraries.Add(Tuple.Create(sFile, asNames(n)))
                         Next
@@ -95,8 +156,10 @@ Public Module modStart
                 End Try
             Next
         Next
-        FindScripts(sAppPath)
-        InitSDK()
+        ' The engine's classes of other files (the SDK folder's)
+        For Each sProgID As String In moEngineClasses
+            If Not moClasses.ContainsKey(sProgID) Then moClasses(sProgID) = sEngine
+        Next
     End Sub
 
     ''' <summary>
@@ -118,37 +181,6 @@ Public Module modStart
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Hands the libraries and the language (085) what the strategy engine (100's InitVotingEngine)
-    ''' handed them once it had found the plottables: the delegate that creates a plottable by its
-    ''' ProgID, the indicators by name and by short name, and the systems by short name
-    ''' </summary>
-    Private Sub InitSDK()
-        Dim colIndicators As New SortedList(New CaseInsensitiveComparer), colIndicatorsByShortName As New SortedList(New CaseInsensitiveComparer), colSystems As New SortedList(New CaseInsensitiveComparer)
-        For Each sProgID As String In moClasses.Keys
-            Dim oPlottable As CPlottableBase = CreatePlottable(sProgID)
-            ' A plottable that declares no name (094's 13 systems) cannot be looked up by it
-            If oPlottable Is Nothing OrElse oPlottable.Name Is Nothing OrElse oPlottable.ShortName Is Nothing Then Continue For
-            If TypeOf oPlottable Is CIndicatorBase AndAlso Not colIndicators.Contains(oPlottable.Name) Then
-                colIndicators.Add(oPlottable.Name, sProgID)
-                If Not colIndicatorsByShortName.Contains(oPlottable.ShortName) Then colIndicatorsByShortName.Add(oPlottable.ShortName, sProgID)
-            ElseIf TypeOf oPlottable Is CSystemBase AndAlso Not colSystems.Contains(oPlottable.ShortName) Then
-                colSystems.Add(oPlottable.ShortName, sProgID)
-            End If
-        Next
-        Call New CBaseLib().InitSDK(AddressOf CreatePlottable, Nothing)
-        Call New VelsaNor.CLanguageLib().InitSDK(colIndicators, colIndicatorsByShortName, colSystems)
-    End Sub
-
-    ''' <summary>A plottable by its ProgID, or Nothing where the start found no such class (100's CreatePlottableObject)</summary>
-    Public Function CreatePlottable(ByVal sProgID As String) As CPlottableBase
-        Try
-            Return TryCast(CreateObject(sProgID), CPlottableBase)
-        Catch ex As ArgumentException
-            Return Nothing
-        End Try
-    End Function
-
     Public Function RunCommand(ByVal asArgs() As String, ByVal oOut As TextWriter) As Integer
         Select Case asArgs(0).ToLowerInvariant()
             Case "list"
@@ -159,6 +191,9 @@ Public Module modStart
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
                 Show(asArgs(1))
+            Case "download"
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: download symbols.txt")
+                Download(asArgs(1), oOut)
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
@@ -171,16 +206,32 @@ Public Module modStart
         Return 0
     End Function
 
+    ''' <summary>
+    ''' The platform's data update of a list of symbols (one a line, an index with a leading $): each
+    ''' downloaded from the data server into the local database (082's CBatchDownload.DownloadSymbol)
+    ''' </summary>
+    Private Sub Download(ByVal sListFile As String, ByVal oOut As TextWriter)
+        Dim oBatch As New PrilaVik.CBatchDownload
+        oBatch.Initialize(Path.Combine(PelviLix.modAppUtils.AppPath, "OmniData"), "OMNIDATA_USER", "OMNIDATA_PASSWORD", False)
+        ' Symbols come one by one, without the history packages installed (the platform's partial batch download)
+        If Not oBatch.IsSetForPartialBatchDownload("US", enuSymbolType.STOCK) Then oBatch.SetForPartialBatchDownload("US", enuSymbolType.STOCK, True)
+        PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
+        PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
+        For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
+            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK))
+            oOut.WriteLine("{0} {1}", sSymbol, If(bDone, "downloaded", "not downloaded"))
+        Next
+    End Sub
+
     ''' <summary>Creates a class the start found, the way the strategy engine creates plottables</summary>
     Public Function CreateObject(ByVal sProgID As String) As Object
         Dim sFile As String = Nothing
-        ' The language (085) names the indicator engine's classes in the platform's namespace for it,
-        ' 078's INDI_NAMESPACE (NSIndi): 084's GartaRa
-        If sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then sProgID = GetType(GartaRa.CIndicatorLib).Namespace & sProgID.Substring(INDI_NAMESPACE.Length)
+        ' The language's (085) NSIndi.* classes are the engine's to name (078's INDI_NAMESPACE)
+        If moEngine IsNot Nothing AndAlso sProgID.StartsWith(INDI_NAMESPACE & ".", StringComparison.OrdinalIgnoreCase) Then Return moEngine.CreatePlottableObject(sProgID)
         If Not moClasses.TryGetValue(sProgID, sFile) Then Throw New ArgumentException("unknown class '" & sProgID & "' (see list)")
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBAINDICATORID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAIndicator(sFile, False, False)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASYSTEMID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBASystem(sFile)
-        If sProgID.StartsWith(CALMEVIA.CIDE.VBASTOPID, StringComparison.OrdinalIgnoreCase) Then Return New CALMEVIA.CVBAStop(sFile)
+        ' The engine's classes and the user's scripts are created by the engine
+        If moEngineClasses.Contains(sProgID) Then Return If(moBlocks.Contains(sProgID), moEngine.CreateStrategyBlock(sProgID), moEngine.CreatePlottableObject(sProgID))
+        If {CALMEVIA.CIDE.VBAINDICATORID, CALMEVIA.CIDE.VBASYSTEMID, CALMEVIA.CIDE.VBASTOPID}.Any(Function(s) sProgID.StartsWith(s, StringComparison.OrdinalIgnoreCase)) Then Return moEngine.CreateVBAPlottableObject(sFile, sProgID, False)
         Return Activator.CreateInstanceFrom(sFile, sProgID).Unwrap()
     End Function
 
@@ -254,6 +305,8 @@ Public Module modStart
         oPlot.Initialize(oGraph, oDP, oDP.Periodicity, oDP.Compression, oPlottable.Name, oPlottable.PlotType, enuPCDChartZone.enuChartZonePricePlot)
 
         If TypeOf oPlottable Is CSystemBase Then
+            ' A system whose library runs its pattern through the pattern engine (089) finds it going, as in the platform
+            If oPlottable.GetType().Assembly.GetReferencedAssemblies().Any(Function(a) a.Name = "JalmeRo") Then StartPatternEngine()
             Dim oSignals As New PelviLix.CSignals
             CType(oPlottable, IOTSystem).CreateSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators)
             For n As Integer = 0 To oSignals.NumberOfSignals - 1

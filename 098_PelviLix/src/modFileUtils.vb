@@ -10,9 +10,12 @@ Imports System.IO
 Public Module modFileUtils
     Public Enum enuOverwriteMode
         enuDontOverwrite = 1
+        eReplace = 2
         enuAlwaysOverwrite = 2
         enuOverwriteWhenReadOnly = 3
         enuOverwriteIfOlder = 4
+        None = enuDontOverwrite
+        Overwrite = enuAlwaysOverwrite
     End Enum
 
     ''' <summary>Copies all the files in a directory to another directory.</summary>
