@@ -799,8 +799,6 @@ Public Class CGrid
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
         ' Other names (080's grids: one row a click, the selection raised as SelectionChanged)
-        None = enuMultiSelectSimple
-        Simple = enuMultiSelectSimple
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
