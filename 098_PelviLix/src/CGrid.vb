@@ -788,7 +788,6 @@ Public Class CGrid
         enuMultiSelectSimple
         enuMultiSelectExtended
         ' Other names (100's grids)
-        None = enuMultiSelectNoModify
         RowSelect = enuMultiSelectNoModify
         Simple = enuMultiSelectSimple
         OneSimpleSelection = enuMultiSelectSimple
@@ -798,7 +797,9 @@ Public Class CGrid
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
-        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged)
+        ' Other names (080's and 096's grids: one row a click, the selection raised as SelectionChanged,
+        ' which 080's ctlOpenOrders and 096's ctlTradePlanViewer handle for grids made with None)
+        None = enuMultiSelectSimple
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
