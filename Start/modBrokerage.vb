@@ -37,6 +37,12 @@ Public Module modBrokerage
         Select Case sClass
             Case "BelleTec.frmBrokerManager" : oForm = BrokerManager()
             Case "BelleTec.frmNotifyConfirm" : oForm = NotifyConfirm()
+            Case "BelleTec.frmAlert"
+                ' The alert manager's alert of the default account's first open position, counting down 30 seconds
+                Dim oAlert As New BelleTec.frmAlert
+                oAlert.ShowAlert("Alert", Position().Symbol & " " & Position().LastPrice, 30)
+                Application.Run(oAlert)
+                Return True
             Case Else
                 oForm = Dialog(sClass)
                 If oForm Is Nothing Then Return False
@@ -109,6 +115,13 @@ Public Module modBrokerage
                 Dim oForm As New BelleTec.frmOrderSetup
                 oForm.Initialize(Order(), Broker().OrderSupport, True, False, False)
                 Return oForm
+            Case "BelleTec.frmAccountSelect"
+                ' The import's choice of account and folio: the broker's accounts, each with its number as its folio
+                Dim asNames() As String = Nothing
+                Broker().AccountCollection.GetAccountNames(asNames)
+                Dim oForm As New BelleTec.frmAccountSelect
+                oForm.Initialize(asNames, asNames.Select(Function(s) Broker().AccountCollection.Account(s).AccountNumber).ToArray())
+                Return oForm
         End Select
         Return Nothing
     End Function
@@ -127,6 +140,10 @@ Public Module modBrokerage
             Dim dDate As Date, dPrice As Double
             CType(oForm, BelleTec.frmOrderConfirm).GetValues(dDate, dPrice)
             Return String.Format("{0:yyyy-MM-dd HH:mm} {1}", dDate, dPrice)
+        ElseIf TypeOf oForm Is BelleTec.frmAccountSelect Then
+            Dim sAccount As String = Nothing, sFolio As String = Nothing
+            CType(oForm, BelleTec.frmAccountSelect).GetValues(sAccount, sFolio)
+            Return sAccount & " " & sFolio
         ElseIf TypeOf oForm Is BelleTec.frmOrderSetup Then
             Dim oOrder As CallaRo.IOrder = Order().Clone()
             CType(oForm, BelleTec.frmOrderSetup).GetValues(oOrder)
@@ -160,7 +177,7 @@ Public Module modBrokerage
     End Sub
 
     Public Sub PrintEvent(ByVal oOut As IO.TextWriter, ByVal sEvent As String, ByVal aoArguments() As Object)
-        oOut.WriteLine(sEvent & String.Concat(aoArguments.Select(Function(o) " " & If(TypeOf o Is CallaRo.IPosition, CType(o, CallaRo.IPosition).AccountName & " " & CType(o, CallaRo.IPosition).Symbol, If(TypeOf o Is CallaRo.IOrderNotification, CType(o, CallaRo.IOrderNotification).Symbol, Convert.ToString(o))))))
+        oOut.WriteLine(sEvent & String.Concat(aoArguments.Select(Function(o) " " & If(TypeOf o Is CallaRo.IPosition, CType(o, CallaRo.IPosition).AccountName & " " & CType(o, CallaRo.IPosition).Symbol, If(TypeOf o Is CallaRo.IOrderNotification, CType(o, CallaRo.IOrderNotification).Symbol, If(TypeOf o Is [Enum], Convert.ToString(CInt(o)), Convert.ToString(o)))))))
     End Sub
 
 End Module
