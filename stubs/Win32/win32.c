@@ -617,6 +617,6 @@ EXPORT int GetWindowLongA(int hwnd, int index) { return 0; }
 EXPORT int EnableWindow(int hwnd, int enable) { return 0; }
 EXPORT int IsWindowVisible(int hwnd) { return 0; }
 EXPORT int GetDesktopWindow(void) { return 0; }
-EXPORT int FlashWindow(int hwnd, int invert) { return 0; }
 EXPORT int SendMessageA(int hwnd, int msg, int wparam, void *lparam) { return 0; }
 EXPORT int PostMessageA(int hwnd, int msg, int wparam, int lparam) { return 0; }
+EXPORT int FlashWindow(int hwnd, int invert) { return 0; }
