@@ -85,6 +85,42 @@ Public Class LanbeRaTests
         End Function
     End Class
 
+    ''' <summary>
+    ''' An option chain of the test's own (082's contracts, quoted by the test), as the data profile's
+    ''' option data: a contract is picked by its distance in points from the stock price (in the
+    ''' money below it for a call) and found again by its symbol.
+    ''' </summary>
+    Private Class CTestChain
+        Inherits Runtime.Remoting.Proxies.RealProxy
+
+        Private ReadOnly mlistContracts As New List(Of IOptionContract)
+
+        Public Sub New()
+            MyBase.New(GetType(IOptionable))
+        End Sub
+
+        Public Sub AddCall(ByVal sSymbol As String, ByVal fBid As Single, ByVal fAsk As Single)
+            Dim oContract As New PrilaVik.COptionContract(sSymbol, "TST")
+            oContract.SetData(100, fBid, fAsk, 0, 0, 0, fAsk, 0, 500, 0, 0, 0, 0, 0, 0, 0, #1/1/2024#)
+            mlistContracts.Add(oContract)
+        End Sub
+
+        Public Overrides Function Invoke(ByVal oMessage As IMessage) As IMessage
+            Dim oCall As IMethodCallMessage = CType(oMessage, IMethodCallMessage)
+            Dim aoArgs() As Object = oCall.Args
+            Dim oValue As Object = Nothing
+            Select Case oCall.MethodName
+                Case "GetContractsByInTheMoney"
+                    Dim fStrike As Single = CSng(aoArgs(6)) + If(CBool(aoArgs(1)), -1, 1) * CSng(aoArgs(0))
+                    oValue = mlistContracts.FirstOrDefault(Function(o) o.Contract.Call = CBool(aoArgs(5)) AndAlso o.Contract.StrikePrice = fStrike)
+                Case "GetOptionContract" : oValue = mlistContracts.FirstOrDefault(Function(o) o.Contract.Symbol = CStr(aoArgs(0)))
+            End Select
+            Dim oReturn As Type = CType(oCall.MethodBase, Reflection.MethodInfo).ReturnType
+            If oValue Is Nothing AndAlso oReturn.IsValueType AndAlso oReturn IsNot GetType(Void) Then oValue = Activator.CreateInstance(oReturn)
+            Return New ReturnMessage(oValue, aoArgs, aoArgs.Length, oCall.LogicalCallContext, oCall)
+        End Function
+    End Class
+
     ''' <summary>A template named sName whose long plan has the steps given, saved through the manager.</summary>
     Private Sub SaveTemplate(ByVal sName As String, ByVal ParamArray aoSteps() As ITradeStep)
         Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
@@ -171,6 +207,52 @@ Public Class LanbeRaTests
         Dim oCondition As ITradeCondition = moManager.ActiveTradePlan("A1", oRising.Symbol, oRising.Country, oRising.Exchange, oRising.SymbolType).Steps(0).Conditions(0)
         Assert.True(oCondition.ConditionMet)
         Assert.Equal(oRising.Date(3), oCondition.DateSatisfied)
+    End Sub
+
+    ''' <summary>An option template whose long plan buys one call fPoints from the money (in it where bITM).</summary>
+    Private Shared Function CallTemplate(ByVal sName As String, ByVal fPoints As Single, ByVal bITM As Boolean) As ITradePlanTemplate
+        Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
+        Dim oOrder As ITradePlanOrder = NewOrder(IOrder.enuOrderAction.Buy, 100)
+        oOrder.OrderClass = IOrder.enuOrderClass.enuCall
+        oOrder.OptionOffset = IOptionable.enuMoneyOffset.enuPoints : oOrder.OptionOffsetAmount = fPoints : oOrder.OptionITM = bITM
+        oTemplate.TemplateName = sName
+        oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.eOption
+        oTemplate.LongPlan.AddTradeStep(NewStep(ITradeCondition.enuConditionType.enuOrder, Nothing, 0, oOrder))
+        Return oTemplate
+    End Function
+
+    ''' <summary>The option finder's search (COptionFinder.Find, as ctlOptionFinder runs it): each result's template and the value ranked.</summary>
+    Private Function RunFinder(ByVal oDP As CDP, ByVal listTemplates As List(Of ITradePlanTemplate), ByVal nObjective As IOptionSearchSettings.enuOptionSearchObjective, ByVal sValue As String) As String()
+        Const MEMBERS As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        Dim oFinderType As Type = GetType(CTradePlanManager).Assembly.GetType("LanbeRa.COptionFinder")
+        Dim oFinder As Object = Activator.CreateInstance(oFinderType, MEMBERS, Nothing, {moManager, oDP}, Nothing)
+        listTemplates(0).LongPlan.OptionSearchSettings.SearchObjective = nObjective
+        ' The chart's target: 110 ten days ahead; one set of contracts (100 shares)
+        Dim oResults As IEnumerable = CType(oFinderType.GetMethod("Find", MEMBERS).Invoke(oFinder, {listTemplates, New COptionFinderSettings, New Drawing.PointF() {New Drawing.PointF(10, 110)}, IOptionFinderSettings.enuOptionFinderDirection.Bullish, 100.0F, False, 0.0, IntPtr.Zero}), IEnumerable)
+        Return oResults.Cast(Of Object).Select(Function(o) CType(o.GetType().GetProperty("Template", MEMBERS).GetValue(o), ITradePlanTemplate).TemplateName & "=" &
+                                                   Math.Round(CDbl(o.GetType().GetProperty(sValue, MEMBERS).GetValue(o)), 3).ToString(Globalization.CultureInfo.InvariantCulture)).ToArray
+    End Function
+
+    <Fact>
+    Public Sub OptionFinderValuesEachTemplateOnTheChainAtTheTargetAndRanksByTheSearchObjective()
+        ' The stock at 100; calls expiring 16 Feb 2024 at 95, 100, 105 and 110, bought at their ask
+        Dim oDP As CDP = StartTests.LoadBars({98, 99, 100})
+        Dim oChain As New CTestChain
+        oChain.AddCall("TST   240216C00095000", 6.8, 7)
+        oChain.AddCall("TST   240216C00100000", 2.8, 3)
+        oChain.AddCall("TST   240216C00105000", 0.8, 1)
+        oChain.AddCall("TST   240216C00110000", 0.1, 0.2)
+        oDP.OptionData = CType(oChain.GetTransparentProxy(), IOptionable)
+        Dim listTemplates As New List(Of ITradePlanTemplate) From {CallTemplate("ATM", 0, False), CallTemplate("ITM", 5, True), CallTemplate("OTM", 5, False), CallTemplate("Far OTM", 10, False)}
+
+        ' At 110 at expiration, 100 shares of each: the 95 call paid 700 is worth 1500 (gain 800),
+        ' the 100 call paid 300 1000 (700), the 105 call paid 100 500 (400); the 110 call's ask
+        ' (0.20) is under the settings' lowest price (0.25): it is left out
+        Assert.Equal({"ITM=800", "ATM=700", "OTM=400"}, RunFinder(oDP, listTemplates, IOptionSearchSettings.enuOptionSearchObjective.enuGainDollar, "GainDollar"))
+        ' The worst loss is what was paid: gain over risk 800/700, 700/300, 400/100, the highest first
+        Assert.Equal({"OTM=4", "ATM=2.333", "ITM=1.143"}, RunFinder(oDP, listTemplates, IOptionSearchSettings.enuOptionSearchObjective.enuRewardRisk, "RewardRisk"))
+        ' The margin (what is paid, at most the risk), the lowest first
+        Assert.Equal({"OTM=100", "ATM=300", "ITM=700"}, RunFinder(oDP, listTemplates, IOptionSearchSettings.enuOptionSearchObjective.enuMargin, "Margin"))
     End Sub
 
 End Class
