@@ -209,6 +209,53 @@ Public Class LanbeRaTests
         Assert.Equal(oRising.Date(3), oCondition.DateSatisfied)
     End Sub
 
+    ''' <summary>The grid's rows as the window shows them: each row's cells of the columns named.</summary>
+    Private Shared Function GridRows(ByVal oForm As Form, ByVal sGrid As String, ByVal ParamArray asColumns() As String) As String()
+        Dim oGrid As DataGridView = CType(oForm.Controls.Find(sGrid, True).Single(), DataGridView)
+        Return oGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(",", asColumns.Select(Function(c) CStr(r.Cells(c).Value)))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub TemplateManagerListsTheSavedTemplatesWithTheFirstAsDefault()
+        Dim sError As String = ""
+        SaveTemplate("Pullback", New CTradeStep)
+        SaveTemplate("Breakout", New CTradeStep)
+        Assert.True(moManager.ManageTemplates(False, sError), sError)
+        Dim oForm As Form = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Name = "frmTemplateManager")
+        Try
+            Application.DoEvents()
+            ' No default saved: the first of the templates by name is the default
+            Assert.Equal({"Breakout,True", "Pullback,False"}, GridRows(oForm, "tdbSymbolBased", "Template Name", "Default"))
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FulcrumListShowsTheBrokersFulcrumsAndUntickingActivateMakesThemInactive()
+        ' A fulcrum of the test's broker, stored through the fulcrum table's own code
+        Dim oFulcrum As IFulcrum = moManager.FulcrumManager.InitializeFulcrum()
+        oFulcrum.Symbol = "TST" : oFulcrum.Country = "US" : oFulcrum.AccountName = "A1"
+        Dim oDataType As Type = GetType(CTradePlanManager).Assembly.GetType("LanbeRa.CFulcrumData")
+        Using oData As IDisposable = CType(Activator.CreateInstance(oDataType, QuariRex.CDBUtils.BrokerageDBPath), IDisposable)
+            Assert.True(CBool(oDataType.GetMethod("AddFulcrum").Invoke(oData, {oFulcrum})))
+        End Using
+
+        moManager.FulcrumManager.ShowFulcrumList()
+        Dim oForm As Form = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Name = "frmFulcrumList")
+        Try
+            Application.DoEvents()
+            Assert.Equal({oFulcrum.FulcrumID & ",TST,A1,1"}, GridRows(oForm, "tdbActiveFulcrums", "FulcrumID", "Symbol", "AccountName", "State"))
+            CType(oForm.Controls.Find("chkActivate", True).Single(), CheckBox).Checked = False
+            Assert.Equal({oFulcrum.FulcrumID & ",TST,A1,0"}, GridRows(oForm, "tdbActiveFulcrums", "FulcrumID", "Symbol", "AccountName", "State"))
+            Dim oRS As dao.Recordset = moDB.OpenRecordset("Select [State] From [Fulcrums]")
+            Assert.Equal(CInt(IFulcrum.enuFulcrumState.enuInactive), CInt(oRS.Fields("State").Value))
+            oRS.Close()
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
     ''' <summary>An option template whose long plan buys one call fPoints from the money (in it where bITM).</summary>
     Private Shared Function CallTemplate(ByVal sName As String, ByVal fPoints As Single, ByVal bITM As Boolean) As ITradePlanTemplate
         Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
