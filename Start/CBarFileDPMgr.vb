@@ -76,6 +76,8 @@ Public Class CBarFileDPMgr
             End If
             oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
             oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
+            ' A symbol of the data library's database has its options data from the library, as the platform gave a profile's
+            If TypeOf oReader Is PrilaVik.CLSNSData Then oDP.OptionData = PelviLix.modUtilityMain.goOptionsDataManager.LoadOptionable(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock)
             Return PairLegs(oDP)
         End With
     End Function
@@ -169,8 +171,11 @@ Public Class CBarFileDPMgr
         Return oDP
     End Function
 
+    ' A new data profile of the symbol in the timeframe, with no bars: its caller fills it (082's scans)
     Public Function CreateDP(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oTimeframe As IPeriod) As IOTDP Implements IOTDPMgr.CreateDP
-        Return GetDPEx(sSymbol, sCountry, sExchange, nSymbolType, Nothing, oTimeframe.Periodicity, oTimeframe.Compression, False)
+        Dim oDP As New CDP
+        oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, 0.01, New PelviLix.CPeriod(oTimeframe.Periodicity, oTimeframe.Compression), GetTradePeriod(sSymbol, sCountry, sExchange, oTimeframe.Periodicity, oTimeframe.Compression), Me, Nothing, Nothing, False)
+        Return oDP
     End Function
 
     ' The bar files name no index, sector or group: every confirming symbol is the symbol itself
