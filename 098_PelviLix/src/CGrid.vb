@@ -796,6 +796,9 @@ Public Class CGrid
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
+        ' Other names (079's alerts grids)
+        flxMultiSelectSimple = enuMultiSelectSimple
+        flxMultiSelectExtended = enuMultiSelectExtended
     End Enum
 
 End Class

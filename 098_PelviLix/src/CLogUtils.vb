@@ -127,7 +127,7 @@ Public Class CLogUtils
     ''' set, Normal (1) is dropped and Medium and High are kept. The timestamp is taken when the
     ''' message is queued, not when it is written.
     ''' </summary>
-    Public Shared Sub LogIt(ByVal sLog As String, ByVal nFrequency As CLogUtils.enuLogFrequency)
+    Public Shared Sub LogIt(ByVal sLog As String, Optional ByVal nFrequency As CLogUtils.enuLogFrequency = enuLogFrequency.enuNormal)
         If nFrequency < mnFrequency Then Exit Sub
 
         '------------------------------
