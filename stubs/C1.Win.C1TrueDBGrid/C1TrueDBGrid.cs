@@ -154,6 +154,8 @@ namespace C1.Win.C1TrueDBGrid
             return -1;
         }
 
+        public void SetDataBinding(object dataSource, string dataMember) => SetDataBinding(dataSource, dataMember, false);
+
         /// <summary>Binds the grid to a data source (a DataView, DataTable ...) and one of its lists.</summary>
         public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
         {
@@ -191,8 +193,23 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>The value in the cell of that row and column.</summary>
         public new object this[int row, int col] => Rows[row].Cells[col].Value;
 
+        /// <summary>The value in the cell of that row and the column of that name (079's frmEliteSettings).</summary>
+        public object this[int row, string col] { get => Rows[row].Cells[col].Value; set => Rows[row].Cells[col].Value = value; }
+
+        /// <summary>Whether a cell's drop-down opens as it is edited: the designer's setting, kept.</summary>
+        public bool EditDropDown { get; set; }
+
         /// <summary>A column's value has been written.</summary>
         public event EventHandler<ColEventArgs> AfterColUpdate;
+
+        /// <summary>A cell's edit has ended (079's frmEliteSettings).</summary>
+        public event EventHandler<ColEventArgs> AfterColEdit;
+
+        protected override void OnCellEndEdit(DataGridViewCellEventArgs e)
+        {
+            base.OnCellEndEdit(e);
+            if (e.ColumnIndex >= 0) AfterColEdit?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
 
         /// <summary>A column's heading was clicked.</summary>
         public event EventHandler<ColEventArgs> HeadClick;
@@ -444,6 +461,9 @@ namespace C1.Win.C1TrueDBGrid
 
         public string Name { get; set; } = "Split0";
 
+        /// <summary>The split's caption (079's alerts grids), kept.</summary>
+        public string Caption { get; set; }
+
         /// <summary>The split's size; the one split fills the grid whatever it holds.</summary>
         public int SplitSize { get; set; }
 
@@ -520,6 +540,9 @@ namespace C1.Win.C1TrueDBGrid
         public Style HeadingStyle => new Style(column.HeaderCell.Style);
 
         public C1DataColumn DataColumn { get; }
+
+        /// <summary>Whether the column's cells show a drop-down button (079's frmEliteSettings), kept.</summary>
+        public bool Button { get; set; }
 
         /// <summary>The grid's FetchCellStyle gives this column's cells their style.</summary>
         public bool FetchStyle
@@ -799,6 +822,8 @@ namespace C1.Win.C1TrueDBGrid
     /// <summary>A value of a column and the text shown for it.</summary>
     public class ValueItem
     {
+        public ValueItem() { }
+
         public ValueItem(string value, object displayValue) { Value = value; DisplayValue = displayValue; }
 
         public string Value { get; set; }
@@ -811,5 +836,10 @@ namespace C1.Win.C1TrueDBGrid
         public bool Translate { get; set; }
 
         public List<ValueItem> Values { get; } = new List<ValueItem>();
+
+        /// <summary>How the values are offered (a combo box ...), kept.</summary>
+        public PresentationEnum Presentation { get; set; }
     }
+
+    public enum PresentationEnum { Normal, RadioButton, ComboBox, SortedComboBox, CheckBox }
 }
