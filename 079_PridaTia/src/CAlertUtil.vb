@@ -1,6 +1,4 @@
 Imports CallaRo.modLocalize
-Imports CallaRo.IAlertManager
-Imports CallaRo.IAlert
 
 ''' <summary>
 ''' Shared helpers for alerts: display names, mapping to quote fields, collection keys and pattern
@@ -209,7 +207,7 @@ Friend Class CAlertUtil
    ''' result is Nothing and bNotFound stays True.
    ''' </summary>
    Public Shared Function GetPattern(ByVal atPatternInfo() As CallaRo.TypePatternInfo, ByRef bNotFound As Boolean) As CallaRo.TypePatternInfo
-      Dim nPatternPower As CallaRo.enuStrength
+      Dim nPatternPower As CallaRo.enuPatternPower
       Dim i As Integer
       Dim nLastIndex As Integer
       Dim dtDate As Date
@@ -280,7 +278,7 @@ Friend Class CAlertUtil
     ''' GetTimeStampPatternChecked.
     ''' </summary>
     Public Shared Function GetTimeStampPatternCheckedVT(ByVal sSymbol As String, _
-                                                        ByVal colAlerts As PelviLix.CNSCollection, _
+                                                        ByVal colAlerts As CallaRo.CNSCollection, _
                                                         ByVal nPeriod As CallaRo.enuPeriodicity, _
                                                         ByVal nCompression As Short) As Date
         Dim i As Integer

@@ -92,8 +92,8 @@ Public Class CBrokerManager
     Private moAlertManager As CAlertManager
     Private moDefaultClient As IBrokerClient
     Private moSWLiveTradeServer As CSWLiveTradeServerAPI
-    Private moGameControl As CGameControl
-    Private moLabControl As CLabControl
+    Private moGameControl As IGameControl
+    Private moLabControl As ILabControl
     Private moNotifyManager As CNotificationManager
     Private msChartID As String
 	Private mcolBrokerEventHandles As CCentralEventHandles
@@ -101,7 +101,7 @@ Public Class CBrokerManager
 	Private mcolOrderEventHandles As CCentralEventHandles
 	Private mcolPositionEventHandles As CCentralEventHandles
 
-    Private mcolBrokers As New CBrokerClientCollection
+    Private mcolBrokers As IBrokerClientCollection = New CBrokerClientCollection
 	''' <summary>
 	''' Keyed by the Broker value; filled by AddSDKBrokers.
 	''' </summary>
@@ -110,8 +110,8 @@ Public Class CBrokerManager
 	''' Keyed by the client Name.
 	''' </summary>
 	Private mcolSDKBrokersData As New Dictionary(Of String, CSDKBrokerData)(StringComparer.OrdinalIgnoreCase)
-	Private moDataManager As CDataManager
-	Private moAnalyzeManager As CAnalyzeManager
+	Private moDataManager As IDataManager
+	Private moAnalyzeManager As IAnalyzeManager
 	Private mbTradingIntoElite As Boolean
 
 	Private mbDisposing As Boolean 'True when we are in the process of disposing this object, but it is not quite completed.  Used to prevent infinite loops.
@@ -163,10 +163,18 @@ Public Class CBrokerManager
         ' both take it.
         moThreadSynch = New frmThreadSynch
         moSWLiveTradeServer = New CSWLiveTradeServerAPI(AddressOf moOTUtility.RelayEliteConnection, moThreadSynch)
+        moBrokerageDB = goDBEngine.OpenDatabase(CDBUtils.BrokerageDBPath)
 
         ' The global trade plan manager has no client, data manager or analyze manager. It serves
         ' CurrentTradePlanManager(False) when no real-world broker is connected.
         moDefaultTradePlanMgr = New CTradePlanManager(Nothing, Nothing, Nothing, moOTUtility, Nothing, moThreadSynch, moBrokerageDB, True)
+        ' The broker clients, the game and lab controls on the paper clients, and the default broker connected
+        AddSDKBrokers()
+        moGameControl = New CGameControl(moDataManager, moAnalyzeManager, mcolBrokers("Paper"), moOTUtility, moNotifyManager, moBrokerageDB)
+        moLabControl = New CLabControl(moDataManager, moAnalyzeManager, mcolBrokers("Paper-LabMode"), moOTUtility, moNotifyManager, goAlertManager, moBrokerageDB)
+        Dim oSettings As New CBrokerSettings(CDBUtils.BrokerageDBPath), sError As String = ""
+        SetDefaultBroker(oSettings.GetDefaultBroker(), False, sError)
+        oSettings.Dispose()
         goProcess.ProcessMajor = ""
 
     End Sub
@@ -579,7 +587,11 @@ Public Class CBrokerManager
     End Function
 
     Private Function EditSettings() As Boolean Implements IBrokerManager.EditSettings
-
+        ' The brokers' forex spot codes and contributors: the default of each
+        Dim colCodes As New SortedList From {{"Default", "Default"}}
+        Dim oSettings As New CBrokerSettings(CDBUtils.BrokerageDBPath)
+        EditSettings = oSettings.EditSettings(mcolBrokers, colCodes, colCodes)
+        oSettings.Dispose()
     End Function
 
     Private Sub RefreshEliteTraderAccounts() Implements IBrokerManager.RefreshEliteTraderAccounts
@@ -1067,7 +1079,7 @@ Public Class CBrokerManager
 		' Positions are re-synched for the new default account after the charts refresh, and then
 		' the trade throttle is refreshed.
 		SynchOpenPositions()
-		goBrokerManager.TradePlanManager?.RefreshTradeThrottle()
+		goBrokerManager.TradePlanManager?.RefreshTradeThrottle(False)
 	End Sub
 
 	' Occurs when an account has been removed.
@@ -1275,7 +1287,7 @@ Public Class CBrokerManager
 
 #Region "Elite Trader Methods"
 
-    Public Sub CreateEliteTraderDeferred()
+    Public Sub CreateEliteTraderDeferred() Implements IBrokerManager.CreateEliteTraderDeferred
 	End Sub
 
     Private Sub CreateEliteTraderDoIt(oState As Object)
@@ -1358,15 +1370,15 @@ Public Class CBrokerManager
         End Try
     End Sub
 
-    Friend Function EliteSupportsOrder(ByVal sAccount As String, ByVal nOrderType As IOrder.enuOrderType, ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType, ByRef sReason As String) As Boolean
+    Friend Function EliteSupportsOrder(ByVal sAccount As String, ByVal nOrderType As IOrder.enuOrderType, ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType, ByRef sReason As String) As Boolean Implements IBrokerManager.EliteSupportsOrder
         Return False
     End Function
 
-    Public Function EnableTradeView(ByVal bEnable As Boolean, ByVal bFromUI As Boolean) As Boolean
+    Public Function EnableTradeView(ByVal bEnable As Boolean, ByVal bFromUI As Boolean) As Boolean Implements IBrokerManager.EnableTradeView
         Return False
     End Function
 
-    Friend ReadOnly Property TradeViewEnabled() As Boolean
+    Friend ReadOnly Property TradeViewEnabled() As Boolean Implements IBrokerManager.TradeViewEnabled
         Get
             Return False
         End Get
@@ -1408,7 +1420,7 @@ Public Class CBrokerManager
 
 		' The throttle is closed through goBrokerManager before the old default client is cleared
 		' below.
-		If goBrokerManager.TradePlanManager IsNot Nothing Then goBrokerManager.TradePlanManager.CloseTradeThrottle()
+		If goBrokerManager.TradePlanManager IsNot Nothing Then goBrokerManager.TradePlanManager.CloseTradeThrottle(False)
 
 		'Disconnect from the current broker.
 

@@ -230,11 +230,11 @@ Public Class CDataManager
                 ' Continuous and portfolio symbols load without a path. Other symbols load only
                 ' when the symbol record has a "Path" field; otherwise nothing is loaded here.
                 If nSymbolType = enuSymbolType.stContinuous OrElse nSymbolType = enuSymbolType.stPortfolio Then
-                    oRTData.LoadData()
+                    oRTData.LoadData("", 0)
                 Else
                     oSymbol = moSignalWatch.GetSymbol(oRTData.Symbol, oRTData.Country)
                     If oSymbol IsNot Nothing Then
-                        If oSymbol.FieldExists("Path") Then
+                        If oSymbol.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
                             oRTData.LoadData(oSymbol.GetString("Path"), oSymbol.GetLong("source"))
                         End If
                         oSymbol.Dispose()
@@ -247,7 +247,7 @@ Public Class CDataManager
                 ' An empty series gets one more parameterless load. The returned series can still
                 ' have zero records.
                 If oDP.NumRec = 0 Then
-                    oRTData.LoadData()
+                    oRTData.LoadData("", 0)
                     oDP = oRTData.DP(nPeriodicity, nCompression)
                 End If
             End If
@@ -287,7 +287,7 @@ Public Class CDataManager
                 If oRTData.DP(enuPeriodicity.pcDay, 1) Is Nothing Then
                     oSymbol = moSignalWatch.GetSymbol(oRTData.Symbol, oRTData.Country)
                     If oSymbol IsNot Nothing Then
-                        If oSymbol.FieldExists("Path") Then
+                        If oSymbol.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
                             oRTData.LoadData(oSymbol.GetString("Path"), oSymbol.GetLong("source"))
                         End If
                         oSymbol.Dispose()

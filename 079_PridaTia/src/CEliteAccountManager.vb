@@ -44,7 +44,7 @@ Friend Class CEliteAccountManager
     ''' getter loads from the store only on the first read of an account; later reads come from the
     ''' cache.
     ''' </summary>
-    Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As EliteAccount
+    Default Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As EliteAccount
         Get
             Dim oIni As CIni
             Dim rEliteAcct As EliteAccount

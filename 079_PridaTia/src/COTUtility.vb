@@ -67,7 +67,7 @@ Partial Public Class COTUtility
   ''' Drops the references held here. After this, calls that reach moSignalWatch or the symbol
   ''' lists throw NullReferenceException, except RelayEliteConnection, which checks first.
   ''' </summary>
-  Public Sub Dispose()
+  Public Sub Dispose() Implements IDisposable.Dispose
 
     moSignalWatch = Nothing
     moOTAlertNotify = Nothing
@@ -233,7 +233,7 @@ Partial Public Class COTUtility
   Public Function IsTradeViewAccount(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
     Return (moEliteAccountSettings.IsTradeViewAccount(sBroker, sAccountName))
   End Function
-  Public Function GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByRef sEliteAccount As String, ByRef nEliteAccountID As Integer, ByRef bTradeView As Boolean) As Boolean
+  Public Function GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByRef sEliteAccount As String, ByRef nEliteAccountID As Integer, ByRef bTradeView As Boolean) As Boolean Implements CallaRo.IOTUtility.GetSendTradesToElite
 
     Dim eEliteAccount As EliteAccount = New EliteAccount
     ' The indexer result replaces the New instance. Because EliteAccount is a Structure, the
@@ -246,7 +246,7 @@ Partial Public Class COTUtility
     Return (eEliteAccount.bSendTrades)
 
   End Function
-  Public Sub SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal sEliteAccount As String, ByVal nEliteAccountID As Integer, ByVal bSend As Boolean, ByVal bTradeView As Boolean)
+  Public Sub SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal sEliteAccount As String, ByVal nEliteAccountID As Integer, ByVal bSend As Boolean, ByVal bTradeView As Boolean) Implements CallaRo.IOTUtility.SetSendTradesToElite
 
     Dim eEliteAccount As EliteAccount = New EliteAccount
     ' All four fields are set and the whole entry is stored, so each call overwrites every
@@ -314,11 +314,11 @@ Partial Public Class COTUtility
     Return moSignalWatch.IndicatorLib
   End Function
 
-  Public Sub RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+  Public Sub RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements CallaRo.IOTUtility.RefreshChart
     moSignalWatch.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
   End Sub
 
-  Public Sub RefreshCharts()
+  Public Sub RefreshCharts() Implements CallaRo.IOTUtility.RefreshCharts
     moSignalWatch.RefreshCharts()
   End Sub
 
@@ -383,7 +383,7 @@ Partial Public Class COTUtility
     Return moSignalWatch.GetGraph(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, nGraphType, nTag)
   End Function
 
-  Public Function SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As CallaRo.IOTGraph) As Boolean
+  Public Function SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As CallaRo.IOTGraph) As Boolean Implements CallaRo.IOTUtility.SelectGraph
     Return moSignalWatch.SelectGraph(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oGraph)
   End Function
 
@@ -391,7 +391,7 @@ Partial Public Class COTUtility
     Return moSignalWatch.GetMarketDate(oTP)
   End Function
 
-  Public Sub GetCurrentPC(ByRef nPeriodicity As CallaRo.enuPeriodicity, ByRef nCompression As Short)
+  Public Sub GetCurrentPC(ByRef nPeriodicity As CallaRo.enuPeriodicity, ByRef nCompression As Short) Implements CallaRo.IOTUtility.GetCurrentPC
     nPeriodicity = moSignalWatch.Periodicity
     nCompression = moSignalWatch.Compression
   End Sub
@@ -428,7 +428,7 @@ Partial Public Class COTUtility
     Return (nCount)
 
   End Function
-  Public Sub SetBroker(ByVal sBroker As String)
+  Public Sub SetBroker(ByVal sBroker As String) Implements CallaRo.IOTUtility.SetBroker
     moSignalWatch.SetBroker(sBroker)
   End Sub
 
@@ -466,11 +466,11 @@ Partial Public Class COTUtility
     moSignalWatch.NotificationsAlert(bEnable)
   End Sub
 
-  Public Sub PerformDalrizaSubCheck()
+  Public Sub PerformDalrizaSubCheck() Implements CallaRo.IOTUtility.PerformDalrizaSubCheck
     moSignalWatch.PerformDalrizaSubCheck()
   End Sub
 
-  Public Sub RefreshBrokerList()
+  Public Sub RefreshBrokerList() Implements CallaRo.IOTUtility.RefreshBrokerList
     moSignalWatch.RefreshBrokerList()
   End Sub
 
@@ -489,7 +489,7 @@ Partial Public Class COTUtility
     moSignalWatch.MainChartDetails(oWindow)
 
   End Sub
-  Public Function ResetOpenPositions() As Boolean
+  Public Function ResetOpenPositions() As Boolean Implements CallaRo.IOTUtility.ResetOpenPositions
 
     ' The Nothing check covers Dispose having cleared the list. Clearing forces the next
     ' SetFLPositionValue for each symbol to write its Pos code and refresh its row.
@@ -504,7 +504,7 @@ Partial Public Class COTUtility
   ''' underlying symbol. The codes written here are 0 flat, 1 long, 2 short, 6 pending buy and 7
   ''' pending sell.
   ''' </summary>
-  Public Sub SetFLPositionValue(ByVal oPosition As IPosition)
+  Public Sub SetFLPositionValue(ByVal oPosition As IPosition) Implements CallaRo.IOTUtility.SetFLPositionValue
 
     'Handles the setting of a position to a symbol in the FL.
     'sets what will be displayed and the color.
@@ -591,7 +591,7 @@ Partial Public Class COTUtility
       Else
         mcolPositionFLValues.Add(sKey, nLocalVal)
       End If
-      RefreshRowFL(oSymbol.Symbol)
+      myIOTUtilityRefreshRowFL(oSymbol.Symbol)
 
     Finally
       ' This runs on every exit from the Try, including the early return above.
@@ -600,7 +600,7 @@ Partial Public Class COTUtility
 
   End Sub
 
-  Public Sub RelayBrokerConnection(ByVal bConnection As Boolean)
+  Public Sub RelayBrokerConnection(ByVal bConnection As Boolean) Implements CallaRo.IOTUtility.RelayBrokerConnection
 
     ' Charts are refreshed after either the reconnect or the disconnect notice.
     If bConnection = True Then
@@ -610,13 +610,13 @@ Partial Public Class COTUtility
     End If
     moSignalWatch.RefreshCharts()
   End Sub
-  Public Sub RelayEliteConnection(ByVal bConnection As Boolean)
+  Public Sub RelayEliteConnection(ByVal bConnection As Boolean) Implements CallaRo.IOTUtility.RelayEliteConnection
     ' Returns quietly once Dispose has cleared the signal watch.
     If moSignalWatch Is Nothing Then Return
     moSignalWatch.EliteConnectionUpdate(bConnection)
   End Sub
 
-  Public Function DoBrokerageAgreementCheck() As Boolean
+  Public Function DoBrokerageAgreementCheck() As Boolean Implements CallaRo.IOTUtility.DoBrokerageAgreementCheck
     Return moSignalWatch.DoBrokerageAgreementCheck
   End Function
 
@@ -658,7 +658,7 @@ Partial Public Class COTUtility
 
   End Property
 
-  Public ReadOnly Property Mode() As enuMode
+  Public ReadOnly Property Mode() As enuMode Implements CallaRo.IOTUtility.Mode
     Get
       Return moSignalWatch.Mode
 
@@ -666,13 +666,13 @@ Partial Public Class COTUtility
 
   End Property
 
-  Public ReadOnly Property ProUser() As Boolean
+  Public ReadOnly Property ProUser() As Boolean Implements CallaRo.IOTUtility.ProUser
     Get
       Return goSecurity.AuthorizedPRO()
     End Get
   End Property
 
-  Public ReadOnly Property CustNum() As Integer
+  Public ReadOnly Property CustNum() As Integer Implements CallaRo.IOTUtility.CustNum
 
     Get
       Return mnCustNum
