@@ -161,9 +161,11 @@ namespace C1.Win.C1TrueDBGrid
         {
             // The grid's columns are made here, one a field of the source, and kept from then on
             // (DataGridView's own would be made again on a new filter or binding context, losing
-            // the widths and settings given meanwhile)
+            // the widths and settings given meanwhile); a column set up by name before the binding
+            // (where the designer's layout, not to be had, would have made it) keeps its settings
             AutoGenerateColumns = false;
             if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
+            List<DataGridViewColumn> before = base.Columns.Cast<DataGridViewColumn>().ToList();
             base.Columns.Clear();
             object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
@@ -173,6 +175,17 @@ namespace C1.Win.C1TrueDBGrid
             {
                 DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
                 c.Name = c.DataPropertyName = c.HeaderText = p.Name;
+                DataGridViewColumn set = before.FirstOrDefault(b => string.Equals(b.Name, p.Name, StringComparison.OrdinalIgnoreCase));
+                if (set != null)
+                {
+                    c.Width = set.Width; c.Visible = set.Visible; c.ReadOnly = set.ReadOnly;
+                    c.DefaultCellStyle = set.DefaultCellStyle; c.HeaderText = set.HeaderText;
+                    if (fetchStyle.Remove(set)) fetchStyle.Add(c);
+                    if (formatText.Remove(set)) formatText.Add(c);
+                    ValueItems items;
+                    if (valueItems.TryGetValue(set, out items)) { valueItems.Remove(set); valueItems[c] = items; }
+                    c.Tag = set.Tag;
+                }
                 base.Columns.Add(c);
             }
             DataSource = dataSource;
@@ -420,6 +433,13 @@ namespace C1.Win.C1TrueDBGrid
                     || string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase)
                     || string.Equals(c.HeaderText, name, StringComparison.OrdinalIgnoreCase))
                     return c;
+            // Before the binding, the column the designer's layout would have made, by its name
+            if (DataSource == null)
+            {
+                DataGridViewColumn c = new DataGridViewTextBoxColumn { Name = name, DataPropertyName = name, HeaderText = name };
+                base.Columns.Add(c);
+                return c;
+            }
             throw new ArgumentException("No column named '" + name + "'.", nameof(name));
         }
 
