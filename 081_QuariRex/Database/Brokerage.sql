@@ -41,3 +41,11 @@ CREATE TABLE [HistoricalNotifications] ([Brokerage] TEXT(255) NOT NULL, [Account
   [Compression] INT NOT NULL, [Date] DATE NOT NULL, [ProfitStopLevel] DOUBLE NOT NULL, [LossStopLevel] DOUBLE NOT NULL,
   [Acknowledged] BIT NOT NULL,
   PRIMARY KEY ([Brokerage], [AccountName], [Symbol], [Country], [Exchange], [SymbolType], [Periodicity], [Compression], [Date]));
+
+-- 079's CBrokerSettings: the broker accounts of the broker settings, with the columns that 079's
+-- database updates add to the table it makes (timeout; host, port and client ID; maximum leverage;
+-- forex spot code and contributor; primary exchange and default currency)
+CREATE TABLE [Brokers] ([Name] TEXT(255) NOT NULL, [Broker] TEXT(255) NOT NULL, [UserID] TEXT(255) NOT NULL,
+  [Password] TEXT(255) NOT NULL, [Default] BIT NOT NULL, [Timeout] SHORT, [Host] TEXT(255), [Port] SHORT, [ClientID] SHORT,
+  [MaxLeverage] SINGLE, [ForexSpotCode] TEXT(255), [ForexContributor] TEXT(255), [PrimaryExchange] TEXT(255),
+  [DefaultCurrency] TEXT(255), PRIMARY KEY ([Name]));
