@@ -44,6 +44,9 @@ namespace C1.Win.C1TrueDBGrid
             splits = new SplitCollection(new Split(this));
             Columns = new C1DataColumnCollection(this);
             SelectedRows = new SelectedRowCollection(this);
+            // The grid's first two child controls are its vertical and then its horizontal scroll bar (080's order grids take them so)
+            Controls.SetChildIndex(VerticalScrollBar, 0);
+            Controls.SetChildIndex(HorizontalScrollBar, 1);
         }
 
         /// <summary>The grid's columns by data field or caption.</summary>
