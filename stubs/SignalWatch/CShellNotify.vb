@@ -9,7 +9,8 @@ Imports CallaRo
 ''' <summary>
 ''' Stand-in for the platform shell's notify sinks that the brokerage engine is given (alerts fired,
 ''' fulcrums fired, broker connections: IAlertNotify, IFulcrumNotify, IBrokerEventsNotify ...),
-''' written for this project: each notice is written as a line to the start's output, the method's
+''' written for this project: each notice is written as a line to the start's output (the console's
+''' where no writer is given, as it stands when the notice comes), the method's
 ''' name and its arguments (an alert by its symbol, field, limit and the value that hit it; a
 ''' fulcrum by its symbol). Name answers "Shell".
 ''' </summary>
@@ -31,7 +32,8 @@ Public Class CShellNotify
     Public Overrides Function Invoke(ByVal oMessage As IMessage) As IMessage
         Dim oCall As IMethodCallMessage = CType(oMessage, IMethodCallMessage)
         If oCall.MethodName = "get_Name" Then Return New ReturnMessage("Shell", Nothing, 0, oCall.LogicalCallContext, oCall)
-        moOut.WriteLine(oCall.MethodName & " " & String.Join(" ", oCall.Args.Select(AddressOf Describe)))
+        Dim oOut As TextWriter = If(moOut, Console.Out)
+        oOut.WriteLine(oCall.MethodName & " " & String.Join(" ", oCall.Args.Select(AddressOf Describe)))
         Return New ReturnMessage(Nothing, Nothing, 0, oCall.LogicalCallContext, oCall)
     End Function
 
