@@ -6,10 +6,10 @@ Imports PelviLix
 
 ''' <summary>
 ''' The alert manager's store: one row of the Alerts table per alert, in the database whose path the
-''' manager is given, its AlertID the table's counter. The table is made where it is missing, with a
-''' column for each IAlert property (the old portfolio table's names where ImportAlerts reads them:
-''' Direction_Below, WAV Path). The class was in no folder and is written for this project from
-''' CAlertManager's calls.
+''' manager is given (made where it is missing), its AlertID the table's counter. The table is made
+''' where it is missing, with a column for each IAlert property (the old portfolio table's names
+''' where ImportAlerts reads them: Direction_Below, WAV Path). The class was in no folder and is
+''' written for this project from CAlertManager's calls.
 ''' </summary>
 Friend Class CAlertData
     Implements IDisposable
@@ -19,7 +19,12 @@ Friend Class CAlertData
     Private moDB As dao.Database
 
     Friend Sub New(ByVal sDBPath As String)
-        moDB = modUtility.goDBEngine.OpenDatabase(sDBPath)
+        ' The database is made where it is missing, as CIni makes a settings database
+        If IO.File.Exists(sDBPath) Then
+            moDB = modUtility.goDBEngine.OpenDatabase(sDBPath)
+        Else
+            moDB = modUtility.goDBEngine.CreateDatabase(sDBPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        End If
         If Not QuariRex.CDBUtils.TableExists(moDB, ALERTS_TABLE) Then
             moDB.Execute("CREATE TABLE [Alerts] ([AlertID] COUNTER PRIMARY KEY, [Symbol] TEXT(255), [Country] TEXT(50), [Exchange] TEXT(50), " &
                          "[SymbolType] LONG, [Periodicity] LONG, [Compression] SHORT, [Limit] SINGLE, [Direction_Below] BIT, [RTField] LONG, " &

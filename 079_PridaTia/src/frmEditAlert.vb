@@ -99,7 +99,7 @@ Friend Class frmEditAlert
     ''' </summary>
     Friend Sub GetValues(ByVal oAlert As IAlert)
         Dim oSymbol As LandeBex = Nothing
-        oAlert.Symbol = txtSymbol.Text.Trim().ToUpperInvariant()
+        oAlert.Symbol = txtSymbol.Text.Trim()
         If moOTUtility IsNot Nothing AndAlso moOTUtility.GetSymbolInfo(oAlert.Symbol, "", oSymbol) Then
             oAlert.Country = oSymbol.Country
             oAlert.Exchange = oSymbol.Exchange
