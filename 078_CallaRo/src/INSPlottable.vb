@@ -38,6 +38,8 @@ Public Interface INSPlottable
     'Parameters --------------------------------------------------------
     Property NumParameters() As Integer
 
+    ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+
     ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
 
     Property ParameterValue(ByVal nIndex As Integer) As Single

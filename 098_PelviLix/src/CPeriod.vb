@@ -233,6 +233,7 @@ Partial Public Class CPeriod
         enuShortTL
         enuXShort
         enuXShortTL
+        enuNsOptimize = enuShort
         ' Another name of a member, as 065's matrix writes it (the timeframe in its training description)
         enuLong = enuRegular
         ' The long (full) description under the name 026 gives it
