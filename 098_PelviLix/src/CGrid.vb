@@ -798,14 +798,12 @@ Public Class CGrid
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
-        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged)
-        None = enuMultiSelectSimple
-        Simple = enuMultiSelectSimple
+        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged; its
+        ' None and Simple are 100's above)
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
-        ' Other names (079's alerts grids)
-        flxMultiSelectSimple = enuMultiSelectSimple
+        ' Other names (079's alerts grids; its flxMultiSelectSimple is 100's above)
         flxMultiSelectExtended = enuMultiSelectExtended
     End Enum
 
