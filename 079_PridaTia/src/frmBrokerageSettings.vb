@@ -85,8 +85,8 @@ Friend Class frmBrokerageSettings
         Dim oRow As DataRow = mdtBrokers.Rows(lstBrokers.SelectedIndex)
         Dim sBroker As String = CStr(oRow("Broker"))
         Dim oClient As IBrokerClient = mcolBrokers(sBroker)
-        Dim sUserID As String = DecryptTripleDES(Convert.FromBase64String(CStr(oRow("UserID"))))
-        Dim sPassword As String = DecryptTripleDES(Convert.FromBase64String(CStr(oRow("Password"))))
+        Dim sUserID As String = PelviLix.DecryptTripleDES(Convert.FromBase64String(CStr(oRow("UserID"))))
+        Dim sPassword As String = PelviLix.DecryptTripleDES(Convert.FromBase64String(CStr(oRow("Password"))))
         Dim sHost As String = CStr(oRow("Host")), nPort As Integer = CInt(oRow("Port")), nClientID As Integer = CInt(oRow("ClientID")), nTimeout As Integer = CInt(oRow("Timeout"))
         Dim fMaxLeverage As Single = CSng(oRow("MaxLeverage")), bPreviewOrders As Boolean
         Dim sConsumerKey As String = "", sConsumerSecret As String = "", sOAuthToken As String = "", sOAuthTokenSecret As String = ""
