@@ -12,7 +12,7 @@ Imports CallaRo
 ''' (the day), the data objects of symbols (CRTData, over the start's bar files), the main window's
 ''' details (no window), and the shell's notices (charts, watch list, broker connection), which it
 ''' takes and drops. The brokerage agreement is not signed (False), and no symbol database is open
-''' (GetSymbol gives Nothing). Any other member throws. The interface is answered through a
+''' (GetSymbol gives Nothing); its stops are those the host gives it (Stops). Any other member throws. The interface is answered through a
 ''' transparent proxy, so that only these members are written.
 ''' </summary>
 Public Class CSignalWatch
@@ -24,6 +24,8 @@ Public Class CSignalWatch
     ''' <summary>The creator of plottables by ProgID, the indicator library</summary>
     Public CreatePlottable As Func(Of String, Object)
     Public IndicatorLib As CIndicatorLibBase
+    ''' <summary>The stops the shell offers (ProgID, name), as the host gives them (none by default)</summary>
+    Public ReadOnly Stops As New SortedList(Of String, String)
 
     Private ReadOnly moData As New Dictionary(Of String, CRTData)(StringComparer.OrdinalIgnoreCase)
 
@@ -72,6 +74,9 @@ Public Class CSignalWatch
                 Dim oData As CRTData = Data(CStr(aoArgs(0)), CStr(aoArgs(1)), CStr(aoArgs(2)), CType(aoArgs(3), enuSymbolType))
                 oData.Advise(TryCast(aoArgs(4), IOTDataNotify))
                 oResult = oData.RTData
+            Case "GetAllStops"
+                aoArgs(0) = Stops.Values.ToArray() : aoArgs(1) = Stops.Keys.ToArray()
+                oResult = Stops.Count
             Case "FreeDataReference", "FreeDataReferenceEx"
             Case "MainWindowDetails", "MainChartDetails" : aoArgs(0) = New CWindowInfo
             Case "MainHandle" : oResult = 0
