@@ -197,6 +197,8 @@ Public Module modStart
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
+            Case "broker"
+                modBrokerEngine.Broker(asArgs.Skip(1).ToArray(), oOut)
             Case "data"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
