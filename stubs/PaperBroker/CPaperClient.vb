@@ -10,7 +10,8 @@ Imports CallaRo
 ' holds for it (modPaperBroker.Connect), and its trade plans are followed by a trade-plan manager
 ' of its own (096's CTradePlanManager). It accepts an order and fills it at once: at its limit or
 ' stop price, else at the last price given, else at the close of the symbol's last bar (the start's
-' bar files), and reports it (submitted, executed, moved to the history) through the notification
+' bar files; without any price it stays open until the portfolio's update), and reports it
+' (submitted, executed, moved to the history) through the notification
 ' manager, which hands it to the notifies advised for this broker. Its views are 080's portfolio and
 ' notifications windows. What it does not rebuild (positions opened by fills, margin, commissions,
 ' multi-leg orders, account changes) it answers plainly.
@@ -73,25 +74,34 @@ Public Class CPaperClient
             oOrder.LastPrice = .dLastPrice : oOrder.LimitPrice = .dLimitPrice : oOrder.StopPrice = .dStopPrice : oOrder.TrailOffset = .dTrailOffset
             oOrder.OrderDate = Now : oOrder.Submitted = True
         End With
+        OpenOrderCollection.AddOrder(oOrder.OrderNumber, oOrder)
+        Using oOrders As New QuariRex.COrderDatabase(msBroker, moDB)
+            oOrders.Insert(oOrder, False)
+        End Using
         moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderSubmitted, oOrder)
         Fill(oOrder)
         Return True
     End Function
 
-    ' The fill: the whole quantity at the order's price, the last price, or the last bar's close
+    ' The fill of an open order: the whole quantity at the order's price, the last price, or the
+    ' last bar's close; without any of them it stays open
     Private Sub Fill(ByVal oOrder As IOrder)
         Dim dPrice As Double = If(oOrder.LimitPrice <> 0, oOrder.LimitPrice, If(oOrder.StopPrice <> 0, oOrder.StopPrice, oOrder.LastPrice))
         If dPrice = 0 AndAlso modMain.goIOTDPMgr IsNot Nothing Then
             Dim oDP As IOTDP = modMain.goIOTDPMgr.GetDPEx(oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, New tSymbol, enuPeriodicity.Daily, 1, False)
             If oDP IsNot Nothing AndAlso oDP.NumRec > 0 Then dPrice = oDP.Close(oDP.NumRec - 1)
         End If
+        If dPrice = 0 Then Exit Sub
+        OpenOrderCollection.RemoveOrder(oOrder.OrderNumber)
         oOrder.ExecutionPrice = dPrice : oOrder.ExecutionDate = Now
         oOrder.QuantityFilled = oOrder.Quantity : oOrder.QuantityFilledLast = oOrder.Quantity : oOrder.QuantityRemaining = 0
         oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
         HistOrderCollection.AddOrder(oOrder.OrderNumber, oOrder)
         Using oOrders As New QuariRex.COrderDatabase(msBroker, moDB)
+            oOrders.Remove(oOrder, False)
             oOrders.Insert(oOrder, True)
         End Using
+        moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
         moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderExecuted, oOrder)
         moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, oOrder)
     End Sub
@@ -160,11 +170,6 @@ Public Class CPaperClient
     ''' <summary>A vote for a symbol (the portfolio's update): its open orders are filled</summary>
     Private Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPrevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
         For Each oOrder As IOrder In OpenOrderCollection.Orders.Where(Function(o) String.Equals(o.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase)).ToList()
-            OpenOrderCollection.RemoveOrder(oOrder.OrderNumber)
-            Using oOrders As New QuariRex.COrderDatabase(msBroker, moDB)
-                oOrders.Remove(oOrder, False)
-            End Using
-            moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
             Fill(oOrder)
         Next
     End Sub
