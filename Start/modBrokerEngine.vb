@@ -32,6 +32,14 @@ Public Module modBrokerEngine
         Return PelviLix.modUtilityMain.goBrokerManager
     End Function
 
+    ''' <summary>Ends the engine (IBrokerManager.Shutdown), its default broker disconnected from the brokerage database first: the next use creates it again</summary>
+    Public Sub Shutdown()
+        If PelviLix.modUtilityMain.goBrokerManager Is Nothing Then Exit Sub
+        PelviLix.modUtilityMain.goBrokerManager.DefaultBroker?.Disconnect()
+        PelviLix.modUtilityMain.goBrokerManager.Shutdown()
+        PelviLix.modUtilityMain.goBrokerManager = Nothing
+    End Sub
+
     ''' <summary>Runs a job of the broker manager, then prints the default broker's accounts, positions and orders</summary>
     Public Sub Broker(ByVal asArgs() As String, ByVal oOut As TextWriter)
         Dim oManager As IBrokerManager = BrokerManager()

@@ -34,11 +34,7 @@ Public Class PridaTiaTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If PelviLix.modUtilityMain.goBrokerManager IsNot Nothing Then
-            PelviLix.modUtilityMain.goBrokerManager.DefaultBroker?.Disconnect()
-            PelviLix.modUtilityMain.goBrokerManager.Shutdown()
-            PelviLix.modUtilityMain.goBrokerManager = Nothing
-        End If
+        Start.modBrokerEngine.Shutdown()
         CallaRo.modMain.goIOTDPMgr = moOldDPMgr
         PelviLix.modAppUtils.UserAppPath = msOldUserAppPath
         Directory.Delete(msUserAppPath, True)
