@@ -444,13 +444,13 @@ Public Module modStart
 
     ''' <summary>
     ''' The trading windows (096) open as the platform opened them, through the trade-plan manager
-    ''' (the brokerage engine's where it runs, else one of the templates and the brokerage database
+    ''' (the brokerage engine's, started where it does not run, for its connected broker; else one of the templates and the brokerage database
     ''' alone) on the start's bars (bars.csv beside it): the trade manager on a plan from the default template, quick trade,
     ''' the template manager, the basket of the bars' symbol, the fulcrum list, the option finder
     ''' </summary>
     Private Sub ShowTrading(ByVal sClass As String)
         Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
-        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
+        Dim oManager As ITradePlanManager = modBrokerEngine.BrokerManager().TradePlanManager
         If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
         Dim sError As String = ""
         Select Case sClass
