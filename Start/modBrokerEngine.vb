@@ -24,6 +24,8 @@ Public Module modBrokerEngine
             oEngineLib.InitError(Path.Combine(PelviLix.modAppUtils.AppPath, "Logs"), "OT.log")
             If modMain.goIOTDPMgr Is Nothing Then modMain.goIOTDPMgr = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath)
             goSignalWatch = New SignalWatch.CSignalWatch
+            goSignalWatch.IndicatorLib = New GartaRa.CIndicatorLib
+            goSignalWatch.CreatePlottable = AddressOf CreateObject
             PelviLix.modUtilityMain.goBrokerManager = New PridaTia.CBrokerManager()
             PelviLix.modUtilityMain.goBrokerManager.Initialize(goSignalWatch.SignalWatch, modMain.goIOTDPMgr, SignalWatch.CShellNotify.Sink(Of IAlertNotify)(Nothing),
                 SignalWatch.CShellNotify.Sink(Of IFulcrumNotify)(Nothing), SignalWatch.CShellNotify.Sink(Of IOrderEventsNotify)(Nothing), SignalWatch.CShellNotify.Sink(Of IPositionEventsNotify)(Nothing),

@@ -64,7 +64,7 @@ Public Class CSignalWatch
             Case "get_AppPath" : oResult = PelviLix.modAppUtils.AppPath
             Case "get_Periodicity" : oResult = enuPeriodicity.Daily
             Case "get_Compression" : oResult = 1S
-            Case "get_IndicatorLib" : oResult = IndicatorLib
+            Case "IndicatorLib" : oResult = IndicatorLib
             Case "CreatePlottable" : oResult = CreatePlottable(CStr(aoArgs(0)))
             Case "LoadedPCs"
                 aoArgs(0) = New enuPeriodicity() {enuPeriodicity.Daily}
