@@ -2,10 +2,10 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' The brokerage screens (080_BelleTec) opened as the platform's paper broker opened them, until
-''' 079's broker manager and 096's trade-plan manager come in: on the accounts, orders, positions,
-''' confirmations and notifications that the brokerage database (081's, UserAppPath\Brokerage)
-''' holds for the paper broker (stubs/PaperBroker). A window prints each event it raises (what the
+''' The brokerage screens (080_BelleTec) opened as the platform's paper broker opened them: on the
+''' default broker of the brokerage engine (079, modBrokerEngine), the paper broker (stubs/PaperBroker),
+''' with the accounts, orders, positions, confirmations and notifications that the brokerage database
+''' (081's, UserAppPath\Brokerage) holds for it. A window prints each event it raises (what the
 ''' broker did in answer is not rebuilt); a dialog prints what it gives back on OK.
 ''' </summary>
 Public Module modBrokerage
@@ -13,21 +13,21 @@ Public Module modBrokerage
     Private moBrokerageDB As dao.Database
     Private moBroker As CallaRo.IBrokerClient
 
-    ''' <summary>The paper broker on the brokerage database, connected at its first use, and the broker manager holding it</summary>
+    ''' <summary>The brokerage engine's default broker (the engine made at its first use), and the brokerage database its notifications are read from</summary>
     Public Function Broker() As CallaRo.IBrokerClient
         If moBroker Is Nothing Then
             moBrokerageDB = PelviLix.modUtility.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath())
-            moBroker = PaperBroker.Connect(moBrokerageDB)
-            PelviLix.modUtilityMain.goBrokerManager = PaperBroker.BrokerManager(moBroker)
+            moBroker = modBrokerEngine.BrokerManager().DefaultBroker
         End If
         Return moBroker
     End Function
 
-    ''' <summary>Closes the broker's database: the next use connects again</summary>
+    ''' <summary>Closes the database and ends the engine: the next use starts it again</summary>
     Public Sub Disconnect()
         If moBrokerageDB IsNot Nothing Then moBrokerageDB.Close()
         moBrokerageDB = Nothing
         moBroker = Nothing
+        modBrokerEngine.Shutdown()
     End Sub
 
     ''' <summary>Opens a brokerage screen until it is closed; False for a class that is not one of them</summary>
