@@ -803,6 +803,8 @@ Public Class CGrid
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
+        ' Other names (079's alerts grids; its flxMultiSelectSimple is 100's above)
+        flxMultiSelectExtended = enuMultiSelectExtended
         ' 096's grids: one row a click (One, Single, SingleSelect, ListOnchange), and the cell-edited
         ' grids of the plan editor, whose selection the grid does not change (SingleCell)
         One = enuMultiSelectSimple
