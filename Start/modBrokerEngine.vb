@@ -16,6 +16,16 @@ Public Module modBrokerEngine
 
     Public goSignalWatch As SignalWatch.CSignalWatch
 
+    ''' <summary>The shell's signal watch (the stand-in), made at its first use; the shell set it as goGlobals.OTSignalWatch at its start</summary>
+    Public Function ShellSignalWatch() As IOTSignalWatch
+        If goSignalWatch Is Nothing Then
+            goSignalWatch = New SignalWatch.CSignalWatch
+            goSignalWatch.IndicatorLib = New GartaRa.CIndicatorLib
+            goSignalWatch.CreatePlottable = AddressOf CreateObject
+        End If
+        Return goSignalWatch.SignalWatch
+    End Function
+
     ''' <summary>The broker manager, created at its first use</summary>
     Public Function BrokerManager() As IBrokerManager
         If PelviLix.modUtilityMain.goBrokerManager Is Nothing Then
@@ -23,11 +33,8 @@ Public Module modBrokerEngine
             Dim oEngineLib As New PridaTia.CBrokerEngineLib()
             oEngineLib.InitError(Path.Combine(PelviLix.modAppUtils.AppPath, "Logs"), "OT.log")
             If modMain.goIOTDPMgr Is Nothing Then modMain.goIOTDPMgr = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath)
-            goSignalWatch = New SignalWatch.CSignalWatch
-            goSignalWatch.IndicatorLib = New GartaRa.CIndicatorLib
-            goSignalWatch.CreatePlottable = AddressOf CreateObject
             PelviLix.modUtilityMain.goBrokerManager = New PridaTia.CBrokerManager()
-            PelviLix.modUtilityMain.goBrokerManager.Initialize(goSignalWatch.SignalWatch, modMain.goIOTDPMgr, SignalWatch.CShellNotify.Sink(Of IAlertNotify)(Nothing),
+            PelviLix.modUtilityMain.goBrokerManager.Initialize(ShellSignalWatch(), modMain.goIOTDPMgr, SignalWatch.CShellNotify.Sink(Of IAlertNotify)(Nothing),
                 SignalWatch.CShellNotify.Sink(Of IFulcrumNotify)(Nothing), SignalWatch.CShellNotify.Sink(Of IOrderEventsNotify)(Nothing), SignalWatch.CShellNotify.Sink(Of IPositionEventsNotify)(Nothing),
                 SignalWatch.CShellNotify.Sink(Of IOrderNotificationEventsNotify)(Nothing), SignalWatch.CShellNotify.Sink(Of IBrokerEventsNotify)(Nothing), 0)
         End If

@@ -74,6 +74,7 @@ Public Module modStart
         PelviLix.modAppUtils.UserAppPath = sAppPath.TrimEnd("/"c, "\"c)
         Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
         PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals
+        PelviLix.modUtilityMain.goGlobals.OTSignalWatch = modBrokerEngine.ShellSignalWatch()
         ' The busy pointer and progress line, as the shell handed them to CBaseLib.InitError
         Dim oBusy As New PelviLix.CBusy
         modMain.goMouse = oBusy : modMain.goProcess = oBusy

@@ -12,7 +12,8 @@ Imports CallaRo
 ''' (the day), the data objects of symbols (CRTData, over the start's bar files), the main window's
 ''' details (no window), and the shell's notices (charts, watch list, broker connection), which it
 ''' takes and drops. The brokerage agreement is not signed (False), and no symbol database is open
-''' (GetSymbol gives Nothing); its stops are those the host gives it (Stops). Any other member throws. The interface is answered through a
+''' (GetSymbol gives Nothing); its stops are those the host gives it (Stops), and so are the symbols of
+''' its focus list (FocusList, one list, unnamed). Any other member throws. The interface is answered through a
 ''' transparent proxy, so that only these members are written.
 ''' </summary>
 Public Class CSignalWatch
@@ -26,6 +27,8 @@ Public Class CSignalWatch
     Public IndicatorLib As CIndicatorLibBase
     ''' <summary>The stops the shell offers (ProgID, name), as the host gives them (none by default)</summary>
     Public ReadOnly Stops As New SortedList(Of String, String)
+    ''' <summary>The symbols of the shell's focus list, as the host gives them (none by default)</summary>
+    Public ReadOnly FocusList As New List(Of tSymbol)
 
     Private ReadOnly moData As New Dictionary(Of String, CRTData)(StringComparer.OrdinalIgnoreCase)
 
@@ -77,6 +80,9 @@ Public Class CSignalWatch
             Case "GetAllStops"
                 aoArgs(0) = Stops.Values.ToArray() : aoArgs(1) = Stops.Keys.ToArray()
                 oResult = Stops.Count
+            Case "get_FLList" : oResult = ""
+            Case "GetListSymbols"
+                aoArgs(2) = FocusList.ToArray() : aoArgs(3) = FocusList.Count
             Case "FreeDataReference", "FreeDataReferenceEx"
             Case "MainWindowDetails", "MainChartDetails" : aoArgs(0) = New CWindowInfo
             Case "MainHandle" : oResult = 0

@@ -94,4 +94,35 @@ Public Class VotingScreensTests
         File.Delete(StrategyFile(sName))
     End Sub
 
+    ' The ITS editor's new method (show NSVotingEngine.frmITSEditor, New, a name and the first
+    ' allocation method): in the method editor the default market state's first allocation ratio
+    ' (Max Positions) gets the default 10, Save; the method's file keeps it with the state's ratios
+    <Fact>
+    Public Sub TheITSMethodEditorAppliesTheAllocationParametersAndTheMethodFileKeepsThem()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        StartTests.FindPlugins()
+        OnForms([Step]("frmITSEditor", Sub(f)
+                                              Control(f, "cmdNewMethod").PerformClick()
+                                              f.Close()
+                                          End Sub),
+                [Step]("frmITSAddMethod", Sub(f)
+                                                 Control(f, "txtName").Text = sName
+                                                 Control(f, "cmbAllocationMethods").SelectedIndex = 0
+                                                 Control(f, "cmdSave").PerformClick()
+                                             End Sub),
+                [Step]("frmITSMethodEditor", Sub(f)
+                                                    Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Control(f, "tdbAllocationParameters")
+                                                    oGrid.Row = 0
+                                                    oGrid.Columns("Default").Value = 10.0F
+                                                    Control(f, "cmdSave").PerformClick()
+                                                End Sub))
+        Start.modStart.Show("NSVotingEngine.frmITSEditor")
+
+        Dim sFile As String = Directory.GetFiles(Path.Combine(StartTests.AppFolder(), "ITS"), sName & ".*").Single()
+        Dim oRatio As XElement = XDocument.Load(sFile).Descendants("AllocationRatios").Single().Descendants("Parameter").First()
+        File.Delete(sFile)
+        Assert.Equal("Max Positions", oRatio.Attribute("Name").Value)
+        Assert.Equal("10", oRatio.Attribute("Def").Value)
+    End Sub
+
 End Class
