@@ -9,6 +9,7 @@ Imports System.IO
 '''   show NSVotingEngine.frmStrategyMain Name        the strategy editor (CStrategyMain.EditSettings)
 '''   show NSVotingEngine.frmBlockX Name Block        a block's settings (its EditSettings); what
 '''                                                   its OK changed is saved to the strategy file
+'''   show NSVotingEngine.frmBlockXAssistant Name Block  the block's assistant (its ClickVote, a plain click)
 ''' </summary>
 Public Module modScreens
 
@@ -27,6 +28,8 @@ Public Module modScreens
         If asArgs.Length < 2 Then Throw New ArgumentException("usage: show " & sClass & " Strategy Block")
         Dim oBlock As Object = oStrategy.GetVotingTree().GetStrategies()(asArgs(1))
         If oBlock Is Nothing Then Throw New ArgumentException("the strategy '" & sName & "' has no block '" & asArgs(1) & "'")
+        ' A block's assistant opens as a plain click on the block's vote in a chart opened it
+        If sClass.EndsWith("Assistant") Then oBlock.ClickVote(1S, 0S, sName, asArgs(1), Nothing, Nothing, Nothing, New CallaRo.TypeAnalyzeSettings, Nothing, CallaRo.enuPeriodicity.Daily, 1S, 0, sPath) : Return
         If oBlock.EditSettings("Start", sPath, Nothing) Then oStrategy.SaveSettings(sPath, False)
     End Sub
 
