@@ -465,8 +465,7 @@ Public Module modStart
     ''' </summary>
     Private Sub ShowTrading(ByVal sClass As String)
         Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
-        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
-        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
+        Dim oManager As ITradePlanManager = TradePlanManager()
         Dim sError As String = ""
         Select Case sClass
             Case "LanbeRa.frmTradeManager" : oManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError)
@@ -479,5 +478,17 @@ Public Module modStart
         If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
         Application.Run(Application.OpenForms(Application.OpenForms.Count - 1))
     End Sub
+
+    ''' <summary>
+    ''' The trade-plan manager: the brokerage engine's where it runs, else one of the templates and
+    ''' the brokerage database alone; the strategy engine is handed it and its fulcrum manager (the
+    ''' "TradePlans" and "Fulcrum" blocks work through them)
+    ''' </summary>
+    Friend Function TradePlanManager() As ITradePlanManager
+        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
+        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
+        If moEngine IsNot Nothing Then moEngine.SetTradePlanManager(oManager) : moEngine.SetFulcrumManager(oManager.FulcrumManager)
+        Return oManager
+    End Function
 
 End Module

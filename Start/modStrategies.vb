@@ -13,11 +13,12 @@ Imports CallaRo
 ''' </summary>
 Public Module modStrategies
 
-    ''' <summary>The strategy manager, set up as the platform's goVote: its profile, the bars' period</summary>
+    ''' <summary>The strategy manager, set up as the platform's goVote: its profile, the bars' period, the trade-plan manager</summary>
     Public Function StrategyManager(ByVal oDP As CDP) As Object
         Dim oVote As Object = modStart.CreateObject("NSVotingEngine.CStrategyManager")
         oVote.ProfilePath = ProfilePath()
         PelviLix.modUtilityMain.goVote = oVote
+        modStart.TradePlanManager()
         oVote.LoadSettings("", ProfilePath(), ResultsPath(), "")
         oVote.AddPeriod(New PelviLix.CPeriod(oDP.Periodicity, oDP.Compression))
         Return oVote

@@ -127,4 +127,13 @@ Public Class StrategiesTests
                      RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockARM2R2", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
     End Sub
 
+    ' "Fulcrum" works through the fulcrum manager the start hands the engine (096's, with the trade-plan
+    ' manager): it loads and orders the vote through its fulcrum
+    <Fact>
+    Public Sub FulcrumOrdersThroughTheStartsFulcrumManager()
+        Dim asLines() As String = RunStrategies(Swings(120), NewStrategy(MV2C, {"NSVotingEngine.CBlockFulcrum"}.Concat(SYSTEMS).ToArray()))
+        Assert.Equal("Fulcrum1", asLines(0))
+        Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
+    End Sub
+
 End Class
