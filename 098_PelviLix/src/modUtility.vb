@@ -95,6 +95,24 @@ Public Module modUtility
     Public Function goConditionsMgr() As CConditionManager
         Return moConditionsMgr
     End Function
+    ''' <summary>Opens the profile's results database (its strategies' results and orders), made where it is missing</summary>
+    <CLSCompliant(False)>
+    Public Function OpenDBResults(ByVal sPath As String) As DAO.Database
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+        Dim bNew As Boolean = Not IO.File.Exists(sPath)
+        If bNew Then moDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        moDBResults = moDBEngine.OpenDatabase(sPath)
+        If bNew Then
+            ' The conditions' table that CConditionManager seeks and fills through its queries
+            moDBResults.Execute("CREATE TABLE [ConditionInfo] ([ConditionIndex] COUNTER, [Condition] TEXT(255))")
+            moDBResults.Execute("CREATE UNIQUE INDEX [ConditionInfo_SEEK_CONDITIONS] ON [ConditionInfo] ([Condition])")
+            moDBResults.Execute("CREATE UNIQUE INDEX [ConditionInfo_SEEK_INDEX] ON [ConditionInfo] ([ConditionIndex])")
+            moDBResults.CreateQueryDef("ConditionInfo_INSERT_CONDITION", "PARAMETERS parCondition TEXT(255); INSERT INTO [ConditionInfo] ([Condition]) VALUES (parCondition)")
+            moDBResults.CreateQueryDef("ConditionInfo_DELETE_CONDITION", "PARAMETERS parCondition TEXT(255); DELETE FROM [ConditionInfo] WHERE [Condition] = parCondition")
+        End If
+        moConditionsMgr = New CConditionManager(moDBResults)
+        Return moDBResults
+    End Function
     <CLSCompliant(False)>
     Public Function goDBResultsDSS() As DAO.Database
         Return moDBResultsDSS
