@@ -119,7 +119,7 @@ Partial Public Class CEquity
         ' The table is emptied first so the rows written back from dtMethods are not added on top
         ' of the existing ones under the Name key.
         If bTableCreated Or bMethodsChanged Then
-            goDBResults.Execute("Delete From [" & SIMULATION_METHODS_TABLE & "]", DAO.RecordsetOptionEnum.dbFailOnError)
+            oConn.ExecuteNonQuery("Delete From [" & SIMULATION_METHODS_TABLE & "]")
             oConn.Update(CopyAdd(dtMethods), sSql)
         End If
 
