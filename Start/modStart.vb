@@ -210,6 +210,9 @@ Public Module modStart
             Case "strategy"
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: strategy file.ots [file.ots ...] bars.csv")
                 Strategy(asArgs.Skip(1).Take(asArgs.Length - 2).ToArray(), asArgs.Last(), oOut)
+            Case "portsim"
+                If asArgs.Length < 4 Then Throw New ArgumentException("usage: portsim <simulation method> file.ots bars.csv [bars.csv ...]")
+                PortfolioSimulation(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), 100000D, oOut)
             Case Else
                 Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data or strategy")
         End Select

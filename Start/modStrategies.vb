@@ -107,4 +107,46 @@ Public Module modStrategies
         Next
     End Sub
 
+    ''' <summary>
+    ''' The portfolio simulation (100's CEquity) of a strategy's orders on the bars of several
+    ''' symbols, as the engine's right-edge run starts it (CEquity.RunMethodOnRightEdge, without the
+    ''' broker's account and positions): the strategy run on each bar file and its orders saved to
+    ''' the results database (the signals' SaveOrders); a method of one market state that trades
+    ''' the strategy with the simulation method named (one of CITSManager.AllocationMethods); the
+    ''' method's last run set to the first bar, so the run replays every bar since
+    ''' (RunMethodRightEdgeEx) on the starting equity. Prints its log (each entry and exit with its
+    ''' shares) and the ending equity, cash and invested.
+    ''' </summary>
+    Public Function PortfolioSimulation(ByVal sAllocation As String, ByVal sFile As String, ByVal asBarFiles() As String, ByVal dEquity As Decimal, ByVal oOut As TextWriter) As String
+        Dim oDP As CDP = Nothing, oSignals As CVotingSignalsBase = Nothing
+        PelviLix.modUtility.OpenDBResults(ResultsPath())
+        Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ITS", "Log"))
+        PelviLix.modUtilityMain.goGlobals.gdbProfile = New PelviLix.CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & PelviLix.modUtilityMain.goProfile.ProfileDatabase)
+        For Each sBarFile As String In asBarFiles
+            oSignals = Strategy({sFile}, sBarFile, TextWriter.Null)
+            oDP = LoadBars(sBarFile)
+            oSignals.SaveOrders(oDP, PelviLix.modUtilityMain.goProfile.Name, oDP.Periodicity, oDP.Compression, AnalyzeSettings(oDP))
+        Next
+        Dim oEngine As Reflection.Assembly = PelviLix.modUtilityMain.goVote.GetType().Assembly
+        Dim oITS As Object = oEngine.GetType("NSVotingEngine.CITSManager").GetProperty("Instance").GetValue(Nothing)
+        Dim oMethodType As Type = oEngine.GetType("NSVotingEngine.CITSMethod")
+        Dim oMethod As Object = Activator.CreateInstance(oMethodType, "Start", [Enum].ToObject(oMethodType.GetNestedType("enuITSMethodType"), 1))
+        Dim oAllocation As CSimulationMethodBase = CType(oITS.AllocationMethods, IEnumerable(Of CSimulationMethodBase)).First(Function(o) o.GetType().FullName = sAllocation)
+        Dim oState As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState"), "Default", oMethod, oAllocation.Clone(True))
+        oState.StrategiesMethod = 2
+        oState.Strategies.Add(Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState+CStrategyRecord"), oSignals.UniqueId, True, True))
+        oMethod.AddMarketState(oState)
+        PelviLix.modUtilityMain.goProfileIni.SaveData("AutoTrade", "Start_LastMarketStateDate", oDP.Date(0))
+        Dim oEquity As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CEquity"), PelviLix.modUtility.goDBResults())
+        Dim listClosing As Object = Nothing, listOpening As Object = Nothing, sbLog As Text.StringBuilder = Nothing
+        Dim dEndingEquity As Decimal, dEndingCash As Decimal, dEndingInvested As Decimal, fLeverage As Single
+        oEquity.RunMethodRightEdgeEx(oMethod, modMain.goIOTDPMgr, Nothing, oDP.Date(oDP.NumRec - 1), oDP.Periodicity, oDP.Compression, oDP.Periodicity, oDP.Compression, False, True, True,
+                                     dEquity, dEquity, 0D, True, 1.0F, CSng(dEquity), Activator.CreateInstance(GetType(Dictionary(Of,)).MakeGenericType(GetType(String), oEngine.GetType("NSVotingEngine.CEquity+CGenericPositionInfo"))),
+                                     listClosing, listOpening, dEndingEquity, dEndingCash, dEndingInvested, fLeverage, sbLog)
+        oOut.Write(sbLog.ToString())
+        oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "equity {0} cash {1} invested {2}", dEndingEquity, dEndingCash, dEndingInvested))
+        Return sbLog.ToString()
+    End Function
+
 End Module
+
