@@ -186,6 +186,8 @@ Partial Public Class CEquity
         If colTradesByTradeId Is Nothing OrElse Not colTradesByTradeId.TryGetValue(oOrder.nTradeID, aoTradeOrders) Then aoTradeOrders = New CEquityOrder() {oOrder}
         If listAllocationMethods IsNot Nothing AndAlso listAllocationMethods.Count > 0 AndAlso listAllocationMethods(0) IsNot Nothing Then
             dInvestment = listAllocationMethods(0).CalculateInvestment(oDP, oParameters, oEquityDetails, aoTradeOrders, If(oOrder.dMargin <= 0, 1, oOrder.dMargin), aoOrders)
+            ' A method sized in shares (Fixed Trade Size) gives their number: their cost at the order's price
+            If listAllocationMethods(0).PositionUnit = enuPositionUnit.enuShares Then dInvestment *= OrderPrice(oOrder, oDP) * If(oOrder.dPriceFactor = 0, 1, oOrder.dPriceFactor) * If(oOrder.fCurrentExchangeRate = 0, 1, oOrder.fCurrentExchangeRate) * If(oOrder.dMargin <= 0, 1, oOrder.dMargin)
         Else
             dInvestment = oOrder.fInvestment
         End If
