@@ -113,11 +113,12 @@ Public Module modStrategies
     ''' broker's account and positions): the strategy run on each bar file and its orders saved to
     ''' the results database (the signals' SaveOrders); a method of one market state that trades
     ''' the strategy with the simulation method named (one of CITSManager.AllocationMethods); the
-    ''' method's last run set to the first bar, so the run replays every bar since
-    ''' (RunMethodRightEdgeEx) on the starting equity. Prints its log (each entry and exit with its
-    ''' shares) and the ending equity, cash and invested.
+    ''' method's last run set to the first bar, so the run goes from there to the market date (bar
+    ''' nBar's, the last bar's when it is -1; RunMethodRightEdgeEx) on the starting equity. Prints its
+    ''' log, the opening orders (the entries of the market date, sized by the simulation method) and
+    ''' the ending equity, cash and invested.
     ''' </summary>
-    Public Function PortfolioSimulation(ByVal sAllocation As String, ByVal sFile As String, ByVal asBarFiles() As String, ByVal dEquity As Decimal, ByVal oOut As TextWriter) As String
+    Public Function PortfolioSimulation(ByVal sAllocation As String, ByVal sFile As String, ByVal asBarFiles() As String, ByVal nBar As Integer, ByVal dEquity As Decimal, ByVal oOut As TextWriter) As String
         Dim oDP As CDP = Nothing, oSignals As CVotingSignalsBase = Nothing
         PelviLix.modUtility.OpenDBResults(ResultsPath())
         Directory.CreateDirectory(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ITS", "Log"))
@@ -140,10 +141,13 @@ Public Module modStrategies
         Dim oEquity As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CEquity"), PelviLix.modUtility.goDBResults())
         Dim listClosing As Object = Nothing, listOpening As Object = Nothing, sbLog As Text.StringBuilder = Nothing
         Dim dEndingEquity As Decimal, dEndingCash As Decimal, dEndingInvested As Decimal, fLeverage As Single
-        oEquity.RunMethodRightEdgeEx(oMethod, modMain.goIOTDPMgr, Nothing, oDP.Date(oDP.NumRec - 1), oDP.Periodicity, oDP.Compression, oDP.Periodicity, oDP.Compression, False, True, True,
+        oEquity.RunMethodRightEdgeEx(oMethod, modMain.goIOTDPMgr, Nothing, oDP.Date(If(nBar < 0, oDP.NumRec - 1, nBar)), oDP.Periodicity, oDP.Compression, oDP.Periodicity, oDP.Compression, False, True, True,
                                      dEquity, dEquity, 0D, True, 1.0F, CSng(dEquity), Activator.CreateInstance(GetType(Dictionary(Of,)).MakeGenericType(GetType(String), oEngine.GetType("NSVotingEngine.CEquity+CGenericPositionInfo"))),
                                      listClosing, listOpening, dEndingEquity, dEndingCash, dEndingInvested, fLeverage, sbLog)
         oOut.Write(sbLog.ToString())
+        For Each oOrder As Object In listOpening
+            oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "open {0} {1} {2} at {3:0.00} investment {4:0.00}", oOrder.Symbol, oOrder.Legs(0).Action, oOrder.Legs(0).Shares, oOrder.Legs(0).Price, oOrder.Investment))
+        Next
         oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "equity {0} cash {1} invested {2}", dEndingEquity, dEndingCash, dEndingInvested))
         Return sbLog.ToString()
     End Function

@@ -136,4 +136,42 @@ Public Class StrategiesTests
         Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
     End Sub
 
+    ' The portfolio simulation of a strategy's orders on two symbols (AAA, and BBB at half its
+    ' prices), to the bar where both enter (portsim bar=N): the simulation method sizes each entry
+    Private Shared Function PortSim(ByVal sMethod As String) As String()
+        Dim afClose() As Single = Swings(120), sFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Dim sStrategy As String = NewStrategy(MV2C, SYSTEMS)
+        Dim asOrder() As String = RunStrategies(afClose, sStrategy).First(Function(s) s.StartsWith("order ")).Split(" "c)
+        Directory.CreateDirectory(sFolder)
+        StartTests.WriteBars(Path.Combine(sFolder, "AAA.csv"), afClose)
+        StartTests.WriteBars(Path.Combine(sFolder, "BBB.csv"), afClose.Select(Function(f) f / 2).ToArray())
+        Dim oOut As New StringWriter
+        Start.modStart.RunCommand({"portsim", sMethod, sStrategy, Path.Combine(sFolder, "AAA.csv"), Path.Combine(sFolder, "BBB.csv"), "bar=" & asOrder(2)}, oOut)
+        Directory.Delete(sFolder, True)
+        Return {asOrder(4)}.Concat(oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Where(Function(s) s.StartsWith("open ") OrElse s.StartsWith("equity "))).ToArray()
+    End Function
+
+    ' Fixed Trade Size: 100 shares of each symbol at its entry price, paid from the cash
+    <Fact>
+    Public Sub PortfolioSimulationSizesTheEntriesOfTheMarketDate()
+        Dim asLines() As String = PortSim("NSVotingEngine.CSimulationFixedTradeSize")
+        Dim fPrice As Single = CSng(Val(asLines(0)))
+        Assert.Equal(4, asLines.Length)
+        Assert.Equal({"open", "AAA", "100"}, asLines(1).Split(" "c).Where(Function(s, n) n <> 2).Take(3))
+        Assert.Equal({"open", "BBB", "100"}, asLines(2).Split(" "c).Where(Function(s, n) n <> 2).Take(3))
+        Dim afInvested() As Double = asLines.Skip(1).Take(2).Select(Function(s) Val(s.Split(" "c).Last())).ToArray()
+        Assert.InRange(afInvested(0), 100 * fPrice - 0.5, 100 * fPrice + 0.5)
+        Assert.InRange(afInvested(1), 50 * fPrice - 0.5, 50 * fPrice + 0.5)
+        Assert.InRange(Val(asLines(3).Split(" "c)(3)), 99999.5 - afInvested.Sum(), 100000.5 - afInvested.Sum())
+    End Sub
+
+    ' % of Equity: each entry buys the whole shares that 10% of the equity pays for
+    <Fact>
+    Public Sub PercentOfEquitySizesByTheEquityNotByShares()
+        Dim asLines() As String = PortSim("NSVotingEngine.CSimulationPercentOfEquity")
+        Dim fPrice As Single = CSng(Val(asLines(0)))
+        Assert.Equal(CStr(Math.Floor(10000 / fPrice)), asLines(1).Split(" "c)(3))
+        Assert.Equal(CStr(Math.Floor(10000 / (fPrice / 2))), asLines(2).Split(" "c)(3))
+    End Sub
+
 End Class
