@@ -205,6 +205,8 @@ Public Module modStart
             Case "patterns"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: patterns bars.csv [edit]")
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
+            Case "broker"
+                modBrokerEngine.Broker(asArgs.Skip(1).ToArray(), oOut)
             Case "data"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
@@ -469,13 +471,14 @@ Public Module modStart
 
     ''' <summary>
     ''' The trading windows (096) open as the platform opened them, through the trade-plan manager
-    ''' (the brokerage engine's where it runs, else one of the templates and the brokerage database
+    ''' (the brokerage engine's, started where it does not run, for its connected broker; else one of the templates and the brokerage database
     ''' alone) on the start's bars (bars.csv beside it): the trade manager on a plan from the default template, quick trade,
     ''' the template manager, the basket of the bars' symbol, the fulcrum list, the option finder
     ''' </summary>
     Private Sub ShowTrading(ByVal sClass As String)
         Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
-        Dim oManager As ITradePlanManager = TradePlanManager()
+        Dim oManager As ITradePlanManager = modBrokerEngine.BrokerManager().TradePlanManager
+        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
         Dim sError As String = ""
         Select Case sClass
             Case "LanbeRa.frmTradeManager" : oManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError)
@@ -490,8 +493,8 @@ Public Module modStart
     End Sub
 
     ''' <summary>
-    ''' The trade-plan manager: the brokerage engine's where it runs, else one of the templates and
-    ''' the brokerage database alone; the strategy engine is handed it and its fulcrum manager (the
+    ''' The trade-plan manager: the brokerage engine's where it runs (as the trading windows start
+    ''' it), else one of the templates and the brokerage database alone; the strategy engine is handed it and its fulcrum manager (the
     ''' "TradePlans" and "Fulcrum" blocks work through them)
     ''' </summary>
     Friend Function TradePlanManager() As ITradePlanManager
