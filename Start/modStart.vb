@@ -218,7 +218,7 @@ Public Module modStart
                 Dim sBar As String = asArgs.FirstOrDefault(Function(s) s.StartsWith("bar="))
                 PortfolioSimulation(asArgs(1), asArgs(2), asArgs.Skip(3).Where(Function(s) Not s.StartsWith("bar=")).ToArray(), If(sBar Is Nothing, -1, CInt(sBar.Substring(4))), 100000D, oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data or strategy")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data, strategy or portsim")
         End Select
         Return 0
     End Function
