@@ -214,8 +214,12 @@ Public Module modStart
             Case "strategy"
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: strategy file.ots [file.ots ...] bars.csv")
                 Strategy(asArgs.Skip(1).Take(asArgs.Length - 2).ToArray(), asArgs.Last(), oOut)
+            Case "portsim"
+                If asArgs.Length < 4 Then Throw New ArgumentException("usage: portsim <simulation method> file.ots bars.csv [bars.csv ...] [bar=N]")
+                Dim sBar As String = asArgs.FirstOrDefault(Function(s) s.StartsWith("bar="))
+                PortfolioSimulation(asArgs(1), asArgs(2), asArgs.Skip(3).Where(Function(s) Not s.StartsWith("bar=")).ToArray(), If(sBar Is Nothing, -1, CInt(sBar.Substring(4))), 100000D, oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data or strategy")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data, strategy or portsim")
         End Select
         Return 0
     End Function
@@ -488,5 +492,17 @@ Public Module modStart
         If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
         Application.Run(Application.OpenForms(Application.OpenForms.Count - 1))
     End Sub
+
+    ''' <summary>
+    ''' The trade-plan manager: the brokerage engine's where it runs (as the trading windows start
+    ''' it), else one of the templates and the brokerage database alone; the strategy engine is handed it and its fulcrum manager (the
+    ''' "TradePlans" and "Fulcrum" blocks work through them)
+    ''' </summary>
+    Friend Function TradePlanManager() As ITradePlanManager
+        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
+        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
+        If moEngine IsNot Nothing Then moEngine.SetTradePlanManager(oManager) : moEngine.SetFulcrumManager(oManager.FulcrumManager)
+        Return oManager
+    End Function
 
 End Module
