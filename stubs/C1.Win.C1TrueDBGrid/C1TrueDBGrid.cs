@@ -100,14 +100,19 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>The current row.</summary>
         public int Row
         {
-            get => CurrentCell != null ? CurrentCell.RowIndex : 0;
+            get => pendingRow >= 0 ? pendingRow : CurrentCell != null ? CurrentCell.RowIndex : 0;
             set
             {
                 if (value < 0 || value >= Rows.Count) return;
                 int col = CurrentCell != null ? CurrentCell.ColumnIndex : FirstVisibleColumn();
-                if (col >= 0) CurrentCell = Rows[value].Cells[col];
+                // Where no whole row fits (a grid not yet laid out), Mono's DataGridView fails as it
+                // scrolls a row past the first into view: that row is made current once the grid has its size
+                pendingRow = col >= 0 && value > 0 && DisplayedRowCount(false) == 0 ? value : -1;
+                if (col >= 0 && pendingRow < 0) CurrentCell = Rows[value].Cells[col];
             }
         }
+
+        private int pendingRow = -1;
 
         /// <summary>The current row, as an index into the data source.</summary>
         public int Bookmark
@@ -176,6 +181,18 @@ namespace C1.Win.C1TrueDBGrid
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
                 ? ((System.ComponentModel.ITypedList)list).GetItemProperties(null)
                 : System.ComponentModel.TypeDescriptor.GetProperties(list is IList && ((IList)list).Count > 0 ? ((IList)list)[0] : list);
+            // Holding its fields, a grid whose designer's layout (PropBag) lists its columns shows those alone
+            if (holdFields && laidOut.Count > 0)
+            {
+                foreach (KeyValuePair<string, string> d in laidOut)
+                {
+                    DataGridViewColumn c = designed.FirstOrDefault(n => string.Equals(n.Name, d.Key, StringComparison.OrdinalIgnoreCase)) ?? new DataGridViewTextBoxColumn();
+                    c.Name = c.HeaderText = d.Key;
+                    c.DataPropertyName = d.Value;
+                    base.Columns.Add(c);
+                }
+                fields = new System.ComponentModel.PropertyDescriptorCollection(null);
+            }
             foreach (System.ComponentModel.PropertyDescriptor p in fields)
             {
                 DataGridViewColumn c = designed.FirstOrDefault(d => string.Equals(d.Name, p.Name, StringComparison.OrdinalIgnoreCase))
@@ -458,7 +475,21 @@ namespace C1.Win.C1TrueDBGrid
 
         // Settings of the designer that this grid keeps but does not act on: it prints nothing,
         // shows no images, group-by area or filter bar.
-        public string PropBag { get; set; }
+        public string PropBag
+        {
+            get => propBag;
+            set
+            {
+                // Of the layout, its data columns are read (caption and data field of each C1DataColumn)
+                propBag = value;
+                laidOut.Clear();
+                if (string.IsNullOrEmpty(value)) return;
+                foreach (System.Xml.Linq.XElement c in System.Xml.Linq.XElement.Parse(value).Descendants("C1DataColumn"))
+                    laidOut.Add(new KeyValuePair<string, string>((string)c.Attribute("Caption"), (string)c.Attribute("DataField")));
+            }
+        }
+        private string propBag;
+        private readonly List<KeyValuePair<string, string>> laidOut = new List<KeyValuePair<string, string>>();
         public PrintInfo PrintInfo { get; } = new PrintInfo();
         public PrintInfo PreviewInfo { get; } = new PrintInfo();
         public List<Image> Images { get; } = new List<Image>();
@@ -557,6 +588,7 @@ namespace C1.Win.C1TrueDBGrid
         {
             base.OnSizeChanged(e);
             FitLastColumn();
+            if (pendingRow >= 0 && DisplayedRowCount(false) > 0) Row = Math.Min(pendingRow, Rows.Count - 1);
         }
 
         private void ApplyColumnModes()
@@ -1034,6 +1066,8 @@ namespace C1.Win.C1TrueDBGrid
 
         public int Add(int row)
         {
+            // A row no longer in the grid (deleted meanwhile) is not selected
+            if (row < 0 || row >= grid.Rows.Count) return -1;
             grid.Choose(() => grid.Rows[row].Selected = true);
             return IndexOf(row);
         }
