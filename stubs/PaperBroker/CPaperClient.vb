@@ -294,8 +294,15 @@ Public Class CPaperClient
         End Get
     End Property
 
+    ' The paper support, with the broker's accounts (as a broker hands its accounts to its order support)
     Public Function OrderSupport() As IOrderSupport Implements IBrokerClient.OrderSupport
-        Return PelviLix.COrderUtils.GetBaseOrderSupport()
+        Dim oSupport As IOrderSupport = PelviLix.COrderUtils.GetBaseOrderSupport()
+        If AccountCollection IsNot Nothing Then
+            For Each oAccount As IAccount In AccountCollection.Accounts
+                oSupport.AddAccountSupport(oAccount.AccountName, oAccount.Margin, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.OpeningBalance, 0)
+            Next
+        End If
+        Return oSupport
     End Function
 
     Public Function SupportedMode(ByVal nMode As enuMode) As Boolean Implements IBrokerClient.SupportedMode
