@@ -198,8 +198,11 @@ Public Class CBarFileDPMgr
         Return TradePeriodMgr().GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, enuNSTimeZone.cnsTZSystemTime, Nothing)
     End Function
 
+    ' The symbol of the profile, as the program's symbol object (098's CSymbol) gives it
     Public Function GetSymbolObject(ByVal oDP As IOTDP) As LandeBex Implements IOTDPMgr.GetSymbolObject
-        Return Nothing
+        Dim oSymbol As LandeBex = New PelviLix.CSymbol
+        oSymbol.Initialize(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, "")
+        Return oSymbol
     End Function
 
     Public Function ResolveSymbol(ByRef tSymbolToResolve As tSymbol, ByRef tRefSymbol As tSymbol, ByRef tSymbolResolved As tSymbol) As Boolean Implements IOTDPMgr.ResolveSymbol
