@@ -474,6 +474,8 @@ Public Module modStart
     Private Sub ShowTrading(ByVal sClass As String)
         Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
         Dim oManager As ITradePlanManager = modBrokerEngine.BrokerManager().TradePlanManager
+        ' The program's settings, which the shell set and the windows keep (the basket's amounts)
+        If PelviLix.modUtilityMain.goGlobals.goIni Is Nothing Then PelviLix.modUtilityMain.goGlobals.goIni = PelviLix.modUtilityMain.goProfileIni
         If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
         Dim sError As String = ""
         Select Case sClass
