@@ -232,6 +232,27 @@ Public Class LanbeRaTests
     End Sub
 
     <Fact>
+    Public Sub TemplateManagersNewOpensTheEditorOnAPlanWhoseEntryGoesToItsFinalStep()
+        Dim sError As String = ""
+        Assert.True(moManager.ManageTemplates(False, sError), sError)
+        Dim oForm As Form = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Name = "frmTemplateManager")
+        Try
+            Application.DoEvents()
+            CType(oForm.Controls.Find("cmdNew", True).Single(), Button).PerformClick()
+            Dim oEditor As Form = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Controls.Find("tdbTPView", True).Any())
+            Application.DoEvents()
+            ' The new plan's steps: step 0's row, its entry condition going to step 1, the final step's
+            ' row (a step's own row has no next step); and the stop parameters' designer columns
+            Dim oPlanGrid As DataGridView = CType(oEditor.Controls.Find("tdbTPView", True).First(), DataGridView)
+            Assert.Equal({"0,-1", "0,1", "1,-1"}, oPlanGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("StepNumber").Value & "," & r.Cells("Next").Value))
+            Assert.Equal({"Parameter Name", "Value"}, CType(oEditor.Controls.Find("tdbStopParams", True).First(), DataGridView).Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name))
+            oEditor.Dispose()
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FulcrumListShowsTheBrokersFulcrumsAndUntickingActivateMakesThemInactive()
         ' A fulcrum of the test's broker, stored through the fulcrum table's own code
         Dim oFulcrum As IFulcrum = moManager.FulcrumManager.InitializeFulcrum()
