@@ -7,6 +7,13 @@ Imports Xunit
 ' CStrategyMain by the strategy manager, its blocks' parameters set as the strategy finder sets
 ' them (SetParameters) and the strategy saved.
 Public Class StrategiesTests
+    Implements IDisposable
+
+    ' The strategy manager that the start set up as goVote goes with the test (its periods are the
+    ' test's; the tests after it take the periods as CProfile.GetPeriod gives them without one)
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelviLix.modUtilityMain.goVote = Nothing
+    End Sub
 
     Private Shared msSystems As String
 

@@ -6,6 +6,13 @@ Imports Xunit
 ' test answers the dialogs as a user would, through the forms' own handlers, and reads back what the
 ' code saved.
 Public Class VotingScreensTests
+    Implements IDisposable
+
+    ' The strategy manager that the start set up as goVote goes with the test (its periods are the
+    ' test's; the tests after it take the periods as CProfile.GetPeriod gives them without one)
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelviLix.modUtilityMain.goVote = Nothing
+    End Sub
 
     ' Runs each step on the next form of its name that is shown, while the start's dialogs run
     Private Shared Sub OnForms(ByVal ParamArray aoSteps() As Tuple(Of String, Action(Of Object)))
