@@ -104,6 +104,15 @@ Public MustInherit Class CSystemBase
         '   measurements
     End Sub
 
+    ''' <summary>
+    ''' The system's entry-filter data (long and short arrays, and a stop where it gives one), as an
+    ''' indicator's GetEntryFilterData gives it (076's SignalsEngine asks each system). None by
+    ''' default: a system that gives some overrides this.
+    ''' </summary>
+    Public Overridable Function GetEntryFilterData(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByRef oStop As CStopBase, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean) As Boolean
+        Return False
+    End Function
+
 
 #Region " IOTSystem Returns Proper Types "
 

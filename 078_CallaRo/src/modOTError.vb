@@ -71,6 +71,25 @@ Public Module modOTError
         If bReport Then Report(sDescription)
     End Sub
 
+    ''' <summary>
+    ''' The forms 076 and 075 call: an error with its stack trace (which the exception's text holds)
+    ''' and whether it is reported silently, to the log alone, without a message box.
+    ''' </summary>
+    Public Sub LogError(ByVal ex As Exception, ByVal nErrorNr As Integer, ByVal sDescription As String, ByVal sStackTrace As String, ByVal bReport As Boolean, ByVal bSilent As Boolean)
+        LogError(ex, nErrorNr, sDescription, bReport, bSilent)
+    End Sub
+
+    Public Sub LogError(ByVal ex As Exception, ByVal nErrorNr As Integer, ByVal sDescription As String, ByVal bReport As Boolean, ByVal bSilent As Boolean)
+        LogError(ex, nErrorNr, sDescription, bReport AndAlso Not bSilent)
+        If bReport AndAlso bSilent Then WriteLine("Report: ", sDescription, Nothing)
+    End Sub
+
+    ''' <summary>The head of a log session: the program, its ID and version, the system and the user's line</summary>
+    Public Sub LogHeader(ByVal sInfo As String, ByVal sAppName As String, ByVal sAppID As String, ByVal sOSVersion As String, ByVal sVersion As String)
+        WriteLine("", "{0} {1} ({2}) on {3}", New Object() {sAppName, sVersion, sAppID, sOSVersion})
+        WriteLine("", sInfo, Nothing)
+    End Sub
+
     Public Sub Report(ByVal sMessage As String)
         WriteLine("Report: ", sMessage, Nothing)
         If Not SilentReport Then MsgBox(sMessage, MsgBoxStyle.Exclamation)
