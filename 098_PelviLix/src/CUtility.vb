@@ -227,4 +227,17 @@ Public Class CUtility
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Sends a log file (its path under the user's data folder) to the vendor's support (076's
+    ''' CPelriTec, at most hourly after an error). The vendor's service is not rebuilt: nothing is
+    ''' sent, and the answer says so.
+    ''' </summary>
+    Public Shared Sub SubmitLogFile(ByVal sLogFile As String, ByRef sError As String, ByRef bSuccess As Boolean, ByRef bSent As Boolean, ByRef sReply As String)
+        bSuccess = False
+        bSent = False
+        sError = "No log service to submit " & sLogFile & " to."
+        sReply = sError
+        modOTError.Log(sError)
+    End Sub
+
 End Class
