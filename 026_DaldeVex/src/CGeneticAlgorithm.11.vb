@@ -316,6 +316,10 @@ Partial Public Class CGeneticAlgorithm
         Shorts = enuShorts
         [Short] = enuShorts
         RunShort = enuShorts
+        ' Other names 076's profiles give them
+        All = enuBoth
+        LongTerm = enuLongs
+        ShortTerm = enuShorts
     End Enum
 
     ''' <summary>
