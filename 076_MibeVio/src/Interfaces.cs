@@ -164,7 +164,8 @@ namespace MibeVio
             /// </summary>
             public enum enuNorverixStatus : int
             {
-                enuNotSet, enuReady, enuNotReady, enuNotRunning, enuGeneralError, enuNeedsNewVersion, enuInTraining, enuInMaintenance
+                enuNotSet, enuReady, enuNotReady, enuNotRunning, enuGeneralError, enuNeedsNewVersion, enuInTraining, enuInMaintenance,
+                enuInitializationError
             }
             /// <summary>
             /// Explicit values let a stop property travel as the plain int stopStatId of GetStop;

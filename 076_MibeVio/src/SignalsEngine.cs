@@ -40,7 +40,7 @@ namespace MibeVio
                 throw new Exception("Signals Engine already initialized.");
 
             // Optimize startup performance 
-            m_dailyTP = modUtilityMain.goTradePeriodMgr.get_DefaultTP(enuPeriodicity.day, 1);
+            m_dailyTP = modUtilityMain.goTradePeriodMgr[enuPeriodicity.day, 1];
             int progress = 1;
             if (progressForm != null)
                 progressForm.UpdateProgress(progress++);
@@ -311,7 +311,7 @@ namespace MibeVio
             if (periodicity == enuPeriodicity.day)
                 return m_dailyTP;
             else
-                return modUtilityMain.goTradePeriodMgr.get_DefaultTP(periodicity, compression);
+                return modUtilityMain.goTradePeriodMgr[periodicity, compression];
         }
     }
 }

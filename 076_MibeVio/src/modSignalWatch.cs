@@ -755,9 +755,9 @@ namespace MibeVio
             get { throw new NotImplementedException(); }
         }
 
-        object IOTSignalWatch.get_GetField(string sSymbol, string sField)
+        object IOTSignalWatch.this[string sSymbol, string sField]
         {
-            throw new NotImplementedException();
+            get { throw new NotImplementedException(); }
         }
 
         string IOTSignalWatch.get_IniFile(string sFile, string sSection, string sItem)
