@@ -56,6 +56,8 @@ Public Class CGAUserFilter
     Public GABlockId As Integer
     Public Direction As Integer
     Public Values() As Boolean
+    ''' <summary>The date of each of Values (075's engine keeps a client's filter with its dates)</summary>
+    Public Dates() As Date
 #End Region
 
 End Class
