@@ -238,6 +238,9 @@ Partial Public Class CPeriod
         enuLong = enuRegular
         ' The long (full) description under the name 026 gives it
         CPD_LONG = enuRegular
+        ' The long and the short description under the names 075 gives them
+        ebdLong = enuRegular
+        Concise = enuShort
     End Enum
 
     ''' <summary>

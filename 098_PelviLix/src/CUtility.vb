@@ -171,6 +171,17 @@ Public Class CUtility
         RunningLowOnMemory = nAvailableMB < 200 OrElse (IntPtr.Size = 4 AndAlso nConsumedMB > 1536)
         If RunningLowOnMemory AndAlso bLog Then modOTError.Log("Running low on memory (Available={0} Mb, Consumed={1} Mb)", nAvailableMB, nConsumedMB)
     End Function
+
+    ''' <summary>
+    ''' The form 075's engine calls: low means under 200 MB free, or this process holding more than
+    ''' nMaxConsumedMB.
+    ''' </summary>
+    Public Function RunningLowOnMemory(ByVal bLog As Boolean, ByVal nMaxConsumedMB As Integer, ByRef nAvailableMB As Integer, ByRef nConsumedMB As Integer) As Boolean
+        nAvailableMB = CInt(AvailableMemory())
+        nConsumedMB = CInt(ConsumedMemory())
+        RunningLowOnMemory = nAvailableMB < 200 OrElse nConsumedMB > nMaxConsumedMB
+        If RunningLowOnMemory AndAlso bLog Then modOTError.Log("Running low on memory (Available={0} Mb, Consumed={1} Mb)", nAvailableMB, nConsumedMB)
+    End Function
 #End Region
 
 #Region "GA signals cache"
@@ -226,6 +237,29 @@ Public Class CUtility
         If Not bSilent Then MsgBox(sMessage & vbCrLf & sNames, MsgBoxStyle.Information, sTitle)
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' The results database that the strategies' results managers write to (goDBResults), which
+    ''' 075's training rebuilds per profile: UserAppPath\Results\<profile>.otd, made where missing.
+    ''' </summary>
+    Public Sub SetDBResults(ByVal oDB As DAO.Database)
+        modUtility.moDBResults = oDB
+    End Sub
+
+    Public Sub DeleteResults(ByVal sProfileName As String)
+        If IO.File.Exists(ResultsPath(sProfileName)) Then IO.File.Delete(ResultsPath(sProfileName))
+    End Sub
+
+    Public Sub InitializeResults(ByVal sProfileName As String)
+        Dim sPath As String = ResultsPath(sProfileName)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+        Dim oEngine As New DAO.DBEngine
+        SetDBResults(If(IO.File.Exists(sPath), oEngine.OpenDatabase(sPath), oEngine.CreateDatabase(sPath, "")))
+    End Sub
+
+    Private Shared Function ResultsPath(ByVal sProfileName As String) As String
+        Return modAppUtils.UserAppPath & "\Results\" & sProfileName & ".otd"
+    End Function
 
     ''' <summary>
     ''' Sends a log file (its path under the user's data folder) to the vendor's support (076's
