@@ -22,7 +22,8 @@ Public Module modOTError
 
     Public Sub InitError(ByVal sPath As String, ByVal sLogFile As String)
         If sPath <> "" AndAlso Not Directory.Exists(sPath) Then Directory.CreateDirectory(sPath)
-        msLogFile = Path.Combine(sPath, sLogFile)
+        ' The file is named below the folder, also where it begins with a separator ("\Logs\BrivaNo.log")
+        msLogFile = Path.Combine(sPath, sLogFile.TrimStart("\"c, "/"c))
     End Sub
 
     Public Sub Log(ByVal sFormat As String, ByVal ParamArray aoArgs() As Object)
