@@ -155,7 +155,9 @@ namespace MibeVio
             [Guid("E5222348-EAB1-4F6A-BDA0-6D63A3A56FB5")]
             public enum enuProductId
             {
-                enuUnknown, enuOmniTrader, enuVisualTrader, enuMetaStock, enuMetaTrader, enuTradeStation
+                enuUnknown, enuOmniTrader, enuVisualTrader, enuMetaStock, enuMetaTrader, enuTradeStation,
+                // Other names 075's engine gives them
+                UNDEFINED = enuUnknown, ebcProductMetaTrader = enuMetaTrader
             }
 
             /// <summary>
@@ -172,7 +174,10 @@ namespace MibeVio
             /// enuInvalid is -1 so it never collides with a real property or with enuNotSet.
             /// </summary>
             public enum enuNSStopProperty
-            { enuNotSet = 0, enuInvalid = -1, enuActive = 1, enuIsProfit = 2, anuIsLoss = 3, enuProfitLevel = 4, enuLossLevel = 5, enuProfitStopName = 6, enuLossStopName = 7 }
+            { enuNotSet = 0, enuInvalid = -1, enuActive = 1, enuIsProfit = 2, anuIsLoss = 3, enuProfitLevel = 4, enuLossLevel = 5, enuProfitStopName = 6, enuLossStopName = 7,
+              // Other names 075's engine gives them
+              StopActive = enuActive, StopIsProfit = enuIsProfit, StopIsLoss = anuIsLoss, StopProfitLevel = enuProfitLevel, StopLossLevel = enuLossLevel,
+              StopProfitName = enuProfitStopName, StopLossName = enuLossStopName }
             /// <summary>
             /// Members carry fixed numbers because clients pass them as the int statId of
             /// GetStatistic; renumbering or reordering breaks every connected client.
@@ -191,7 +196,11 @@ namespace MibeVio
                 enuStopLevel2 = 8,
                 enuStopName3 = 9,
                 enuStopLevel3 = 10,
-                enuBarsInTrade = 11
+                enuBarsInTrade = 11,
+                // Other names 075's engine gives them (its stops 1, 2 and 3: the profit, loss and trailing stops)
+                NumHits = enuNumHits, HitRate = enuHitRate, ProfitPerTrade = anuProfitPerTrade, GAFilter = enuGAFilter,
+                ProfitStop = enuStopName1, ProfitStopLevel = enuStopLevel1, LossStop = enuStopName2, LossStopLevel = enuStopLevel2,
+                TrailingStop = enuStopName3, TrailingStopLevel = enuStopLevel3, BarsHeld = enuBarsInTrade
             }
         
             #endregion

@@ -16,13 +16,11 @@ namespace MibeVio
         //
         // Constructor and Core Methods
         //
+        // The engine's endpoint by its name in the host program's configuration (binary messages over TCP on
+        // this machine, 10MB messages, as BrivaNo.exe serves it): Mono's WCF has no named pipes.
         public MibeVioServerChannel() : 
-            base(new NetNamedPipeBinding(), new EndpointAddress("net.pipe://localhost/brivaNo"))
+            base("MibeVioServer")
         {
-            NetNamedPipeBinding binding = (NetNamedPipeBinding)this.Endpoint.Binding;
-
-            binding.MaxReceivedMessageSize = 10485760; // 65536 * 160
-            binding.MaxBufferSize = 10485760;
         }
 
         //////////////////////////////////////////////////////////////////////////////

@@ -85,7 +85,7 @@ namespace MibeVio
 		public static enuPeriodicity GetLastTrainingPeriodicity(string profile)
 		{
 			// Defaults to daily when the profile has no entry yet.
-			return (enuPeriodicity)modDBUtils.StringToIntegerUS(CIni.LoadStringFromIni(SettingsFileName, "Training_" + profile, "LastPeriodicity", modDBUtils.NumericToUS((int)enuPeriodicity.DAILY)));
+			return (enuPeriodicity)modDBUtils.StringToIntegerUS(CIni.LoadStringFromIni(SettingsFileName, "Training_" + profile, "LastPeriodicity", modDBUtils.NumericToUS((int)enuPeriodicity.Daily)));
 		}
 		public static void SetLastTrainingPeriodicity(string profile, enuPeriodicity value)
 		{

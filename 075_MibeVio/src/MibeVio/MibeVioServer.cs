@@ -40,23 +40,17 @@ namespace MibeVio
 
         public void Start()
         {
-            // Open a named pipe host for Windows clients.
-            m_namedPipeHost = new ServiceHost(new MibeVioServer(this), new Uri("net.pipe://localhost/brivaNo"));
-            m_namedPipeHost.AddDefaultEndpoints();
-
-            foreach (System.ServiceModel.Description.ServiceEndpoint serviceEndpoint in m_namedPipeHost.Description.Endpoints)
-            {
-                NetNamedPipeBinding binding = (NetNamedPipeBinding)serviceEndpoint.Binding;
-                binding.MaxReceivedMessageSize = 10485760;  // 10MB
-                binding.MaxBufferSize = 10485760; // 10MB
-            }
+            // Open the host for Windows clients: its endpoint (binary messages over TCP on this machine, 10MB
+            // messages) is BrivaNo.exe.config's, for Mono's WCF has no named pipes (nor AddDefaultEndpoints).
+            m_namedPipeHost = new ServiceHost(new MibeVioServer(this));
 
             m_namedPipeHost.Open();
 
-            // Open a WebServices host for web clients.
+            // Open a WebServices host for web clients (a web service host: Mono's plain ServiceHost with the web
+            // binding leaves an ambient transaction on the thread, which every later database connection joins).
             try
             {
-                m_webHost = new ServiceHost(typeof(MibeVioServerWeb));
+                m_webHost = new System.ServiceModel.Web.WebServiceHost(typeof(MibeVioServerWeb));
                 m_webHost.Open();
             }
             catch (Exception ex)
@@ -733,7 +727,7 @@ namespace MibeVio
                         try
                         {
                             analyzeSettings = new TypeAnalyzeSettings();
-                            profileObj.ProfileObj.GetAnalyzeSettings(SignalsEngine.Instance.TradePeriodMgr.get_DefaultTP((enuPeriodicity)periodicity, compression),
+                            profileObj.ProfileObj.GetAnalyzeSettings(SignalsEngine.Instance.TradePeriodMgr[(enuPeriodicity)periodicity, compression],
                                                                      (enuPeriodicity)periodicity, compression, ref analyzeSettings);
 
                             Dictionary<string, UserFilter> gaFilters;
@@ -801,13 +795,13 @@ namespace MibeVio
                             {
                                 CVotingSignals childVotingSignals = (CVotingSignals)votingSignals.get_ChildSignals(i);
 
-                                string childStrategyId = GetStrategyId(childVotingSignals.UniqueID);
+                                string childStrategyId = GetStrategyId(childVotingSignals.UniqueId);
                                 int iChildStrategyId;
                                 if (!Int32.TryParse(childStrategyId, out iChildStrategyId))
                                     iChildStrategyId = 0;
 
                                 float[] childValues = new float[lastIndex - firstIndex + 1];
-                                ProcessStrategySignals(clientData, dp, childVotingSignals, analyzeSettings, profileObj, profile, profileObj.HasExits, childVotingSignals.UniqueID,
+                                ProcessStrategySignals(clientData, dp, childVotingSignals, analyzeSettings, profileObj, profile, profileObj.HasExits, childVotingSignals.UniqueId,
                                                        childStrategyId, iChildStrategyId, symbol, periodicity, compression, firstIndex, lastIndex,
                                                        firstDate, lastDate, currentPrice, currentVolume,
                                                        dates, originalDates, open, high, low, close, volume, false, ref childValues);
@@ -1531,6 +1525,12 @@ namespace MibeVio
                 }
             }
 
+            // The GA filter of each bar that GetSignals left (the statistic GetStatistic gives), as whole numbers
+            public int[] GetSignalsFilter(int clientId, string symbol, string profile, string strategy, enuPeriodicity periodicity, short compression, int numRec)
+            {
+                return (Array.ConvertAll(GetStatistic(clientId, symbol, profile, strategy, periodicity, compression, numRec, (int)enuNSStatistic.enuGAFilter), f => (int)f));
+            }
+
             public int[] GetPatternsBarsBack(int clientId, string symbol, string profile, string strategy, enuPeriodicity periodicity, short compression, int numRec)
             {
                 enuProductId productid = enuProductId.UNDEFINED;
@@ -1848,6 +1848,24 @@ namespace MibeVio
                 }
 
                 return (dp);
+            }
+
+            // The rest of the data provider: the running client's bars are cached as UsingSymbol caches them,
+            // the symbols and bars kept for training are the training-data store's.
+            public void AddDPToCache(string profile, CNSDPBase dp)
+            {
+                GetClientData("AddDPToCache", m_runningClientId).CachedDPs[dp.Symbol + ";" + (int)dp.Periodicity + ";" + dp.Compression.ToString()] = dp;
+            }
+
+            public List<SymbolInfo> GetSymbols(string profileName, string profilePath, enuPeriodicity periodicity, short compression)
+            {
+                return (TrainingDataMgr.Instance.GetSymbols(profileName, profilePath, periodicity, compression));
+            }
+
+            public int GetHistory(string profile, string symbol, string country, enuSymbolType symbolType, enuPeriodicity periodicity, short compression,
+                                  int numRecsToGet, out DateTime[] date, out float[] open, out float[] high, out float[] low, out float[] close, out float[] volume)
+            {
+                return (TrainingDataMgr.Instance.GetHistory(profile, symbol, country, symbolType, periodicity, compression, numRecsToGet, out date, out open, out high, out low, out close, out volume));
             }
 
             #endregion

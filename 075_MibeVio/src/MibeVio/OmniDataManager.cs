@@ -77,7 +77,7 @@ namespace MibeVio
 					//
 					modMain.goProcess.ProcessMajor = "Downloading data for " + symbol + "...";
 					// Symbols starting with "$" are downloaded as indexes, all others as stocks.
-					m_omniDataBatchDownload.DownloadSymbol(symbol, "US", string.Empty, symbol.StartsWith("$") ? enuSymbolType.INDEX : enuSymbolType.STOCK);
+					m_omniDataBatchDownload.DownloadSymbol(symbol, "US", string.Empty, symbol.StartsWith("$") ? enuSymbolType.Index : enuSymbolType.STOCK);
 				}
 			}
 			//

@@ -54,7 +54,7 @@ namespace MibeVio
                 // The result is ignored. An unknown profileName leaves profile null and fails on
                 // the next line.
                 StrategyAnalyzer.Instance.TryGetProfile(profileName, out profile);
-                profile.ProfileObj.GetAnalyzeSettings(SignalsEngine.Instance.TradePeriodMgr.get_DefaultTP(periodicity, compression), periodicity, compression, ref analyzeSettings);
+                profile.ProfileObj.GetAnalyzeSettings(SignalsEngine.Instance.TradePeriodMgr[periodicity, compression], periodicity, compression, ref analyzeSettings);
                 // Lets this session run up to GAMaxIterationsPerSession more iterations beyond
                 // those already done.
                 analyzeSettings.GAMaxTotalIterations = profile.GATotalIterations + EngineSettings.GAMaxIterationsPerSession;
@@ -145,7 +145,7 @@ namespace MibeVio
                             maVotingSignals.SaveOrders(symbolToAnalyze.DP, profileName, periodicity, compression, ref analyzeSettings);
                             for (int i = 0; i < maVotingSignals.NumChildSignals; ++i)
                             {
-                                maVotingSignals.get_ChildSignals(i).SaveOrders(symbolToAnalyze.DP, profileName, periodicity, compression, ref analyzeSettings);
+                                maVotingSignals[i].SaveOrders(symbolToAnalyze.DP, profileName, periodicity, compression, ref analyzeSettings);
                             }
                         }
                         ++symCount;
