@@ -246,10 +246,11 @@ namespace MibeVio
                     Directory.CreateDirectory(modAppUtils.UserAppPath + "Logs");
 
                 string appPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-                // The search starts one character before the end, so a trailing backslash would be
+                // The search starts one character before the end, so a trailing separator would be
                 // skipped, and the last folder is cut off. For example, "C:\App\Bin" becomes
-                // "C:\App". When index is 0 or -1 the path is kept as it is.
-                int index = appPath.LastIndexOf("\\", appPath.Length - 2);
+                // "C:\App". When index is 0 or -1 the path is kept as it is. (The folder's separator:
+                // the path that GetDirectoryName gives has the system's.)
+                int index = appPath.LastIndexOf(Path.DirectorySeparatorChar, appPath.Length - 2);
                 if (index > 0)
                     appPath = appPath.Substring(0, index);
 

@@ -40,6 +40,7 @@ namespace MibeVio
             CustomerNumber = modDBUtils.StringToIntegerUS(CIni.LoadStringFromIni(m_iniFile, "Settings", "CustNum", "0"));
 
             modUtilityMain.goGlobals = new CGlobals();
+            modUtilityMain.goGlobals.Utility = new CUtility();
             CBusy busy = new CBusy();
             modMain.goMouse = busy;
             modMain.goProcess = busy;

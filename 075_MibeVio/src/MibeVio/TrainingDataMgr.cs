@@ -146,8 +146,8 @@ namespace MibeVio
             if (!File.Exists(csvPath)) return 0;
             using (StreamReader reader = new StreamReader(csvPath))
             {
-                string[] lb = new string[] { "\r\n" };
-                // Splits only on CRLF, the line ending StreamWriter.WriteLine writes on Windows.
+                string[] lb = new string[] { Environment.NewLine };
+                // Splits only on the line ending StreamWriter.WriteLine writes (CRLF on Windows).
                 // Blank lines are dropped.
                 string[] lines = reader.ReadToEnd().Split(lb, StringSplitOptions.RemoveEmptyEntries);
                 if (lines.Length <= 1) return 0;
@@ -243,7 +243,7 @@ namespace MibeVio
                 numRecs = 0;
                 using (StreamReader reader = new StreamReader(filterPath))
                 {
-                    string[] lb = new string[] { "\r\n" };
+                    string[] lb = new string[] { Environment.NewLine };
                     string[] lines = reader.ReadToEnd().Split(lb, StringSplitOptions.RemoveEmptyEntries);
                     if (lines.Length <= 1)
                     {
