@@ -11,10 +11,13 @@ Imports CallaRo
 '''   list                                   the libraries and their plottables with parameters
 '''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
 '''                                          runs a system, indicator, stop or pattern on the bars
-'''   show Namespace.Class                   opens that form, or that control on a plain form
+'''   show Namespace.Class [Strategy [Block]] opens that form, or that control on a plain form (the
+'''                                          strategy engine's on a strategy: modScreens)
 '''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
 '''   data Reader [path [Symbol [save bars.csv | delete]]]
 '''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
+'''   strategy file.ots [file.ots ...] bars.csv
+'''                                          runs a strategy, or the strategy manager over several (modStrategies)
 ''' </summary>
 Public Module modStart
 
@@ -45,7 +48,8 @@ Public Module modStart
             End While
             Return 0
         Finally
-            ' As the platform ended it on closing (its threads stop)
+            ' As the platform ended them on closing (OmniScans' lists, the library's threads)
+            TryCast(PelviLix.modUtilityMain.goOmniScans, PrilaVik.COmniScans)?.Terminate()
             If oDataLib IsNot Nothing Then oDataLib.Terminate()
         End Try
     End Function
@@ -86,8 +90,12 @@ Public Module modStart
         Dim oDataLib As New PrilaVik.CNSDataLib
         Try
             oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
+            ' The platform's data feed setting: OmniData (the scans load their bars from its local database)
+            PelviLix.modUtilityMain.goGlobals.OmniDataFeedSelected = True
+            ' No user to ask for the Dow Jones indexes' agreement: it stays unsigned (their history is cut at its date)
+            PelviLix.modUtilityMain.goGlobals.AskedForDJAgreement = True
             PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans
-            PelviLix.modUtilityMain.goOmniScans.Initialize("", enuSymbolType.STOCK, False)
+            PelviLix.modUtilityMain.goOmniScans.Initialize(PelviLix.modUtilityMain.goProfile.ProfileDatabase, enuSymbolType.STOCK, False)
         Catch ex As Exception
             ' Without its databases beside the start (Database\Vendors.otd ...) it stays out; the other commands run
             modOTError.LogException(ex)
@@ -189,8 +197,8 @@ Public Module modStart
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]")
                 Run(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), oOut)
             Case "show"
-                If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class")
-                Show(asArgs(1))
+                If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class [Strategy [Block]]")
+                Show(asArgs(1), asArgs.Skip(2).ToArray())
             Case "download"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: download symbols.txt")
                 Download(asArgs(1), oOut)
@@ -200,8 +208,11 @@ Public Module modStart
             Case "data"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
+            Case "strategy"
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: strategy file.ots [file.ots ...] bars.csv")
+                Strategy(asArgs.Skip(1).Take(asArgs.Length - 2).ToArray(), asArgs.Last(), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns or data")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data or strategy")
         End Select
         Return 0
     End Function
@@ -218,7 +229,12 @@ Public Module modStart
         PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
         PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
         For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
-            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK))
+            Dim nType As enuSymbolType = If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK)
+            ' The symbol is added to the symbols database where it lacks it, so that its last bar is kept there (the lists' scans read it)
+            Dim oSymbols As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", nType)
+            Dim bAdded As Boolean = oSymbols.CheckAddSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType), False, 0)
+            Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", nType)
+            If bAdded AndAlso Not bDone Then oSymbols.DeleteSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType))
             oOut.WriteLine("{0} {1}", sSymbol, If(bDone, "downloaded", "not downloaded"))
         Next
     End Sub
@@ -384,7 +400,10 @@ Public Module modStart
     End Sub
 
     ''' <summary>Opens a form, or a control on a plain form, until it is closed</summary>
-    Public Sub Show(ByVal sClass As String)
+    Public Sub Show(ByVal sClass As String, Optional ByVal asArgs() As String = Nothing)
+        ' The strategy engine's screens open on a strategy (modScreens)
+        If asArgs IsNot Nothing AndAlso asArgs.Length > 0 Then modScreens.ShowStrategyScreen(sClass, asArgs) : Return
+        If sClass.StartsWith("NSVotingEngine.") Then modScreens.InitSettings()
         ' The trade-period manager's forms open as the program opens them, through the manager on its
         ' exchange database: the exchanges (and from there an exchange's sessions, the symbols
         ' database's country) and the holidays
@@ -405,7 +424,12 @@ Public Module modStart
                     oImport.ShowSettings()
                 End Using
                 Return
+            Case "LanbeRa.frmTradeManager", "LanbeRa.frmTradeQuick", "LanbeRa.frmTemplateManager", "LanbeRa.frmTradeBasket", "LanbeRa.frmFulcrumList", "LanbeRa.ctlOptionFinder"
+                ShowTrading(sClass)
+                Return
         End Select
+        ' The brokerage screens open as the paper broker opened them, on the brokerage database
+        If modBrokerage.Show(sClass, Console.Out) Then Return
         Dim oType As Type = Nothing
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
             oType = oAssembly.GetType(sClass)
@@ -434,7 +458,32 @@ Public Module modStart
             oControl.Dock = DockStyle.Fill
             oForm.Controls.Add(oControl)
         End If
+        ' OmniScans' screen is set going by its host, as the platform set it going (its lists, menus and handlers)
+        If TypeOf oObject Is PrilaVik.ctlOmniScans Then CType(oObject, PrilaVik.ctlOmniScans).Initialize(IntPtr.Zero)
         Application.Run(oForm)
+    End Sub
+
+    ''' <summary>
+    ''' The trading windows (096) open as the platform opened them, through the trade-plan manager
+    ''' (the brokerage engine's where it runs, else one of the templates and the brokerage database
+    ''' alone) on the start's bars (bars.csv beside it): the trade manager on a plan from the default template, quick trade,
+    ''' the template manager, the basket of the bars' symbol, the fulcrum list, the option finder
+    ''' </summary>
+    Private Sub ShowTrading(ByVal sClass As String)
+        Dim oDP As CDP = New CBarFileDPMgr(PelviLix.modAppUtils.AppPath).LoadBarFile(Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv"))
+        Dim oManager As ITradePlanManager = If(PelviLix.modUtilityMain.goBrokerManager IsNot Nothing, PelviLix.modUtilityMain.goBrokerManager.TradePlanManager, Nothing)
+        If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
+        Dim sError As String = ""
+        Select Case sClass
+            Case "LanbeRa.frmTradeManager" : oManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError)
+            Case "LanbeRa.frmTradeQuick" : oManager.ShowQuickTrade(oDP)
+            Case "LanbeRa.frmTemplateManager" : oManager.ManageTemplates(False, sError)
+            Case "LanbeRa.frmTradeBasket" : oManager.DisplayBasketUI("Start", {oDP.Symbol}, {oDP.Country}, {oDP.Exchange}, {oDP.SymbolType}, {oDP.Symbol})
+            Case "LanbeRa.frmFulcrumList" : oManager.FulcrumManager.ShowFulcrumList()
+            Case "LanbeRa.ctlOptionFinder" : oManager.ShowOptionFinder(oDP, Nothing)
+        End Select
+        If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
+        Application.Run(Application.OpenForms(Application.OpenForms.Count - 1))
     End Sub
 
 End Module

@@ -788,7 +788,6 @@ Public Class CGrid
         enuMultiSelectSimple
         enuMultiSelectExtended
         ' Other names (100's grids)
-        None = enuMultiSelectNoModify
         RowSelect = enuMultiSelectNoModify
         Simple = enuMultiSelectSimple
         OneSimpleSelection = enuMultiSelectSimple
@@ -798,13 +797,19 @@ Public Class CGrid
         Extended = enuMultiSelectExtended
         RowSelectandCellRange = enuMultiSelectExtended
         NonContiguous = enuMultiSelectExtended
-        ' Other names (080's grids: one row a click, the selection raised as SelectionChanged; its
-        ' None and Simple are 100's above)
+        ' Other names (080's and 096's grids: one row a click, the selection raised as SelectionChanged,
+        ' which 080's ctlOpenOrders and 096's ctlTradePlanViewer handle for grids made with None)
+        None = enuMultiSelectSimple
         SimpleSelect = enuMultiSelectSimple
         SingleRowOnly = enuMultiSelectSimple
         ExtendedSelect = enuMultiSelectExtended
-        ' Other names (079's alerts grids; its flxMultiSelectSimple is 100's above)
-        flxMultiSelectExtended = enuMultiSelectExtended
+        ' 096's grids: one row a click (One, Single, SingleSelect, ListOnchange), and the cell-edited
+        ' grids of the plan editor, whose selection the grid does not change (SingleCell)
+        One = enuMultiSelectSimple
+        [Single] = enuMultiSelectSimple
+        SingleSelect = enuMultiSelectSimple
+        ListOnchange = enuMultiSelectSimple
+        SingleCell = enuMultiSelectNoModify
     End Enum
 
 End Class

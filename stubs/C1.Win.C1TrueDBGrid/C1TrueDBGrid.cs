@@ -28,6 +28,7 @@ namespace C1.Win.C1TrueDBGrid
     public enum AlignHorzEnum { General, Near, Center, Far }
     public enum RowTypeEnum { DataRow }
     public enum SortDirEnum { None, Ascending, Descending }
+    public enum ColumnMergeEnum { None, Free, Restricted }
     public enum ForeGroundPicturePositionEnum { LeftOfText, RightOfText }
 
     public class C1TrueDBGrid : BaseGrid.Frame
@@ -47,9 +48,9 @@ namespace C1.Win.C1TrueDBGrid
             splits = new SplitCollection(new Split(this));
             Columns = new C1DataColumnCollection(this);
             SelectedRows = new SelectedRowCollection(this);
-            // The grid's first two child controls are its vertical and then its horizontal scroll bar (080's order grids take them so)
-            Controls.SetChildIndex(VerticalScrollBar, 0);
-            Controls.SetChildIndex(HorizontalScrollBar, 1);
+            // The grid's child controls are its vertical scroll bar, then its horizontal one (080's
+            // grids take them so)
+            if (Controls.Contains(VerticalScrollBar)) Controls.SetChildIndex(VerticalScrollBar, 0);
         }
 
         /// <summary>The grid's columns by data field or caption.</summary>
@@ -167,11 +168,9 @@ namespace C1.Win.C1TrueDBGrid
         {
             // The grid's columns are made here, one a field of the source, and kept from then on
             // (DataGridView's own would be made again on a new filter or binding context, losing
-            // the widths and settings given meanwhile); a column set up by name before the binding
-            // (where the designer's layout, not to be had, would have made it) keeps its settings
+            // the widths and settings given meanwhile)
             AutoGenerateColumns = false;
             if (BindingContext == null) BindingContext = new BindingContext();   // a grid on no form shows its rows too
-            List<DataGridViewColumn> before = base.Columns.Cast<DataGridViewColumn>().ToList();
             base.Columns.Clear();
             object list = dataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)dataSource).GetList() : dataSource;
             System.ComponentModel.PropertyDescriptorCollection fields = list is System.ComponentModel.ITypedList
@@ -179,21 +178,12 @@ namespace C1.Win.C1TrueDBGrid
                 : System.ComponentModel.TypeDescriptor.GetProperties(list is IList && ((IList)list).Count > 0 ? ((IList)list)[0] : list);
             foreach (System.ComponentModel.PropertyDescriptor p in fields)
             {
-                DataGridViewColumn c = p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn();
+                DataGridViewColumn c = designed.FirstOrDefault(d => string.Equals(d.Name, p.Name, StringComparison.OrdinalIgnoreCase))
+                    ?? (p.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn());
                 c.Name = c.DataPropertyName = c.HeaderText = p.Name;
-                DataGridViewColumn set = before.FirstOrDefault(b => string.Equals(b.Name, p.Name, StringComparison.OrdinalIgnoreCase));
-                if (set != null)
-                {
-                    c.Width = set.Width; c.Visible = set.Visible; c.ReadOnly = set.ReadOnly;
-                    c.DefaultCellStyle = set.DefaultCellStyle; c.HeaderText = set.HeaderText;
-                    if (fetchStyle.Remove(set)) fetchStyle.Add(c);
-                    if (formatText.Remove(set)) formatText.Add(c);
-                    ValueItems items;
-                    if (valueItems.TryGetValue(set, out items)) { valueItems.Remove(set); valueItems[c] = items; }
-                    c.Tag = set.Tag;
-                }
                 base.Columns.Add(c);
             }
+            designed.Clear();
             DataSource = dataSource;
             DataMember = dataMember ?? "";
         }
@@ -210,7 +200,11 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         /// <summary>The value in the cell of that row and column.</summary>
-        public new object this[int row, int col] => Rows[row].Cells[col].Value;
+        public new object this[int row, int col]
+        {
+            get => Rows[row].Cells[col].Value;
+            set => Rows[row].Cells[col].Value = value;
+        }
 
         /// <summary>The value in the cell of that row and the column of that name.</summary>
         public object this[int row, string col]
@@ -218,6 +212,29 @@ namespace C1.Win.C1TrueDBGrid
             get => Rows[row].Cells[FindColumn(col).Index].Value;
             set => Rows[row].Cells[FindColumn(col).Index].Value = value;
         }
+
+        /// <summary>Whether the user may add rows (the new row at the end) and delete them (Delete key).</summary>
+        public bool AllowAddNew
+        {
+            get => AllowUserToAddRows;
+            set => AllowUserToAddRows = value;
+        }
+
+        public bool AllowDelete
+        {
+            get => AllowUserToDeleteRows;
+            set => AllowUserToDeleteRows = value;
+        }
+
+        /// <summary>The width of the record selectors (the row headers).</summary>
+        public int RecordSelectorWidth
+        {
+            get => RowHeadersWidth;
+            set => RowHeadersWidth = Math.Max(4, value);
+        }
+
+        /// <summary>Whether rows may be dragged out of the grid (kept; the caller starts the drag from its mouse events).</summary>
+        public bool AllowDrag { get; set; }
 
         /// <summary>The data source's row shown in the grid's row (the grid keeps the source's order).</summary>
         public int RowBookmark(int row) => row;
@@ -238,6 +255,24 @@ namespace C1.Win.C1TrueDBGrid
         {
             if (IsCurrentCellInEditMode) EndEdit();
             BindingContext?[DataSource, DataMember]?.EndCurrentEdit();
+            RaiseAfterUpdate();
+        }
+
+        // A cell's value was changed since the row was last written: AfterUpdate is raised when it
+        // is (UpdateData, or leaving the row).
+        private bool rowChanged;
+
+        private void RaiseAfterUpdate()
+        {
+            if (!rowChanged) return;
+            rowChanged = false;
+            AfterUpdate?.Invoke(this, EventArgs.Empty);
+        }
+
+        protected override void OnRowValidated(DataGridViewCellEventArgs e)
+        {
+            base.OnRowValidated(e);
+            RaiseAfterUpdate();
         }
 
         /// <summary>Deletes the current row (or the row given) from the data source.</summary>
@@ -267,6 +302,7 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>A column's value is about to be written (Cancel keeps the old), and has been.</summary>
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
         public event EventHandler<ColEventArgs> AfterColUpdate;
+        public event EventHandler AfterUpdate;
 
         /// <summary>A column's heading was clicked; a cell of an owner-drawn column is to be drawn; a cell's tip is wanted; the edited text changed.</summary>
         public event EventHandler<ColEventArgs> HeadClick;
@@ -292,21 +328,10 @@ namespace C1.Win.C1TrueDBGrid
             }
         }
 
-        /// <summary>Whether a cell's drop-down opens as it is edited: the designer's setting, kept.</summary>
-        public bool EditDropDown { get; set; }
-
-        /// <summary>A cell's edit has ended (079's frmEliteSettings).</summary>
-        public event EventHandler<ColEventArgs> AfterColEdit;
-
-        protected override void OnCellEndEdit(DataGridViewCellEventArgs e)
-        {
-            base.OnCellEndEdit(e);
-            if (e.ColumnIndex >= 0) AfterColEdit?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
-        }
-
         protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
         {
             base.OnCellValueChanged(e);
+            if (e.RowIndex >= 0 && e.ColumnIndex >= 0) rowChanged = true;
             if (e.RowIndex >= 0 && e.ColumnIndex >= 0)
                 AfterColUpdate?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
         }
@@ -365,12 +390,40 @@ namespace C1.Win.C1TrueDBGrid
         }
         private int childRow = -1;
 
+        // The grid's selected rows are those the user picks (mouse, keys) or the code chooses; the
+        // current row is not selected with it, as DataGridView does when it binds or moves it, unless
+        // it was chosen
+        internal bool userSelect;
+        private readonly HashSet<int> chosen = new HashSet<int>();
+
+        protected override void SetSelectedRowCore(int rowIndex, bool selected)
+        {
+            if (!selected || userSelect || chosen.Contains(rowIndex)) base.SetSelectedRowCore(rowIndex, selected);
+        }
+
+        /// <summary>Runs a selection by the user or the code, and keeps the rows it leaves selected as chosen.</summary>
+        internal void Choose(Action select)
+        {
+            bool was = userSelect;
+            userSelect = true;
+            try { select(); }
+            finally
+            {
+                userSelect = was;
+                chosen.Clear();
+                foreach (DataGridViewRow r in base.SelectedRows) chosen.Add(r.Index);
+            }
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) => Choose(() => base.OnMouseDown(e));
+
+        protected override void OnKeyDown(KeyEventArgs e) => Choose(() => base.OnKeyDown(e));
+
         /// <summary>The height of the caption bar (the grid has none).</summary>
         public int CaptionHeight => 0;
 
         internal ScrollBar HorizontalBar => HorizontalScrollBar;
         internal readonly HashSet<DataGridViewColumn> formatText = new HashSet<DataGridViewColumn>();
-
 
         protected override void OnCellPainting(DataGridViewCellPaintingEventArgs e)
         {
@@ -536,15 +589,18 @@ namespace C1.Win.C1TrueDBGrid
                     || string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase)
                     || string.Equals(c.HeaderText, name, StringComparison.OrdinalIgnoreCase))
                     return c;
-            // Before the binding, the column the designer's layout would have made, by its name
+            // Before the grid is first bound, a column named is one of the designer's (its layout, the
+            // PropBag, is not to be had): it is kept with its settings for the field of that name
             if (DataSource == null)
             {
-                DataGridViewColumn c = new DataGridViewTextBoxColumn { Name = name, DataPropertyName = name, HeaderText = name };
-                base.Columns.Add(c);
+                DataGridViewColumn c = designed.FirstOrDefault(d => string.Equals(d.Name, name, StringComparison.OrdinalIgnoreCase));
+                if (c == null) designed.Add(c = new DataGridViewTextBoxColumn { Name = name });
                 return c;
             }
             throw new ArgumentException("No column named '" + name + "'.", nameof(name));
         }
+
+        private readonly List<DataGridViewColumn> designed = new List<DataGridViewColumn>();
 
         internal IEnumerable<DataGridViewColumn> GridColumns => base.Columns.Cast<DataGridViewColumn>();
 
@@ -599,9 +655,6 @@ namespace C1.Win.C1TrueDBGrid
 
         public string Name { get; set; } = "Split0";
 
-        /// <summary>The split's caption (079's alerts grids), kept.</summary>
-        public string Caption { get; set; }
-
         /// <summary>The split's size; the one split fills the grid whatever it holds.</summary>
         public int SplitSize { get; set; }
 
@@ -625,6 +678,9 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public ScrollBar HScrollBar => grid.HorizontalBar;
+
+        /// <summary>The split's cells' style (the grid's default cell style).</summary>
+        public Style Style => new Style(grid.DefaultCellStyle);
     }
 
     public class C1DisplayColumnCollection : IEnumerable
@@ -685,9 +741,6 @@ namespace C1.Win.C1TrueDBGrid
 
         public C1DataColumn DataColumn { get; }
 
-        /// <summary>Whether the column's cells show a drop-down button (079's frmEliteSettings), kept.</summary>
-        public bool Button { get; set; }
-
         /// <summary>The grid's FetchCellStyle gives this column's cells their style.</summary>
         public bool FetchStyle
         {
@@ -701,6 +754,9 @@ namespace C1.Win.C1TrueDBGrid
             get => grid.ownerDrawn.Contains(column);
             set { if (value) grid.ownerDrawn.Add(column); else grid.ownerDrawn.Remove(column); }
         }
+
+        /// <summary>Whether equal neighbouring values show as one cell (kept; each cell is drawn).</summary>
+        public ColumnMergeEnum Merge { get; set; }
 
         public override string ToString() => Name;
     }
@@ -727,6 +783,36 @@ namespace C1.Win.C1TrueDBGrid
         {
             get => column.DataPropertyName;
             set => column.DataPropertyName = value;
+        }
+
+        /// <summary>The column's heading.</summary>
+        public string Caption
+        {
+            get => column.HeaderText;
+            set => column.HeaderText = value;
+        }
+
+        /// <summary>The column's value in the current row: while its cell is edited, the edited value
+        /// (which BeforeColUpdate may replace before it is written); else the cell's.</summary>
+        public object Value
+        {
+            get
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                    return cell.EditedFormattedValue;
+                return CellValue(grid.Row);
+            }
+            set
+            {
+                DataGridViewCell cell = grid.CurrentCell;
+                if (grid.IsCurrentCellInEditMode && cell != null && cell.ColumnIndex == column.Index)
+                {
+                    if (grid.EditingControl != null) { grid.EditingControl.Text = Convert.ToString(value); return; }
+                    if (cell is IDataGridViewEditingCell) { ((IDataGridViewEditingCell)cell).EditingCellFormattedValue = value; return; }
+                }
+                grid.Rows[grid.Row].Cells[column.Index].Value = value;
+            }
         }
 
         /// <summary>A value the caller keeps with the column.</summary>
@@ -771,6 +857,8 @@ namespace C1.Win.C1TrueDBGrid
                     case "Long Time": column.DefaultCellStyle.Format = "T"; break;
                     case "Short Date": column.DefaultCellStyle.Format = "d"; break;
                     case "General Date": column.DefaultCellStyle.Format = "G"; break;
+                    case "Currency": column.DefaultCellStyle.Format = "C"; break;
+                    case "Percent": column.DefaultCellStyle.Format = "P"; break;
                     default: column.DefaultCellStyle.Format = value; break;
                 }
             }
@@ -840,22 +928,6 @@ namespace C1.Win.C1TrueDBGrid
             set => style.ForeColor = value;
         }
 
-        public Font Font
-        {
-            get => style.Font ?? Control.DefaultFont;
-            set => style.Font = value;
-        }
-
-        public AlignHorzEnum HorizontalAlignment
-        {
-            get => style.Alignment == DataGridViewContentAlignment.MiddleCenter ? AlignHorzEnum.Center :
-                   style.Alignment == DataGridViewContentAlignment.MiddleRight ? AlignHorzEnum.Far :
-                   style.Alignment == DataGridViewContentAlignment.MiddleLeft ? AlignHorzEnum.Near : AlignHorzEnum.General;
-            set => style.Alignment = value == AlignHorzEnum.Center ? DataGridViewContentAlignment.MiddleCenter :
-                   value == AlignHorzEnum.Far ? DataGridViewContentAlignment.MiddleRight :
-                   value == AlignHorzEnum.Near ? DataGridViewContentAlignment.MiddleLeft : DataGridViewContentAlignment.NotSet;
-        }
-
         /// <summary>A picture shown beside the text (kept with the cell style; the DataGridView draws none).</summary>
         public Image ForegroundImage
         {
@@ -875,6 +947,22 @@ namespace C1.Win.C1TrueDBGrid
         {
             public Image Image;
             public ForeGroundPicturePositionEnum Position;
+        }
+
+        public Font Font
+        {
+            get => style.Font ?? Control.DefaultFont;
+            set => style.Font = value;
+        }
+
+        public AlignHorzEnum HorizontalAlignment
+        {
+            get => style.Alignment == DataGridViewContentAlignment.MiddleCenter ? AlignHorzEnum.Center :
+                   style.Alignment == DataGridViewContentAlignment.MiddleRight ? AlignHorzEnum.Far :
+                   style.Alignment == DataGridViewContentAlignment.MiddleLeft ? AlignHorzEnum.Near : AlignHorzEnum.General;
+            set => style.Alignment = value == AlignHorzEnum.Center ? DataGridViewContentAlignment.MiddleCenter :
+                   value == AlignHorzEnum.Far ? DataGridViewContentAlignment.MiddleRight :
+                   value == AlignHorzEnum.Near ? DataGridViewContentAlignment.MiddleLeft : DataGridViewContentAlignment.NotSet;
         }
     }
 
@@ -928,13 +1016,13 @@ namespace C1.Win.C1TrueDBGrid
 
         public int Add(int row)
         {
-            grid.Rows[row].Selected = true;
+            grid.Choose(() => grid.Rows[row].Selected = true);
             return IndexOf(row);
         }
 
-        public void RemoveAt(int index) => grid.Rows[Indexes()[index]].Selected = false;
+        public void RemoveAt(int index) => grid.Choose(() => grid.Rows[Indexes()[index]].Selected = false);
 
-        public void Clear() => ((DataGridView)grid).ClearSelection();
+        public void Clear() => grid.Choose(() => ((DataGridView)grid).ClearSelection());
     }
 
     public class BeforeColUpdateEventArgs : EventArgs
@@ -1055,8 +1143,6 @@ namespace C1.Win.C1TrueDBGrid
     /// <summary>A value of a column and the text shown for it.</summary>
     public class ValueItem
     {
-        public ValueItem() { }
-
         public ValueItem(string value, object displayValue) { Value = value; DisplayValue = displayValue; }
 
         public string Value { get; set; }
@@ -1069,10 +1155,5 @@ namespace C1.Win.C1TrueDBGrid
         public bool Translate { get; set; }
 
         public List<ValueItem> Values { get; } = new List<ValueItem>();
-
-        /// <summary>How the values are offered (a combo box ...), kept.</summary>
-        public PresentationEnum Presentation { get; set; }
     }
-
-    public enum PresentationEnum { Normal, RadioButton, ComboBox, SortedComboBox, CheckBox }
 }

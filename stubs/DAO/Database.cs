@@ -37,6 +37,7 @@ namespace dao
             try { Conn.Open(); }
             catch (SqliteException e) { throw Jet.FromSqlite(e, null); }
             Exec("PRAGMA busy_timeout=10000");
+            Exec("PRAGMA synchronous=OFF");
         }
 
         public string Name { get { return name; } }
@@ -340,9 +341,10 @@ namespace dao
                 foreach (var d in Jet.SplitTop(m.Groups[2].Value))
                 {
                     if (Regex.IsMatch(d, @"^(CONSTRAINT|PRIMARY|UNIQUE|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase)) { defs.Add(d); continue; }
-                    string col; bool counter;
-                    defs.Add(ColumnDef(d, false, out col, out counter));
+                    string col; bool counter, yesNo;
+                    defs.Add(ColumnDef(d, false, out col, out counter, out yesNo));
                     if (counter) extra.Add(CounterTrigger(t, col));
+                    if (yesNo) extra.Add(YesNoTrigger(t, col));
                 }
                 var res = new List<string> { "CREATE TABLE " + t + " (" + string.Join(", ", defs) + ")" };
                 res.AddRange(extra);
@@ -369,9 +371,10 @@ namespace dao
                             continue;
                         }
                         if (Regex.IsMatch(d, @"^(CONSTRAINT|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase)) continue;
-                        string col; bool counter;
-                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + ColumnDef(d, true, out col, out counter));
+                        string col; bool counter, yesNo;
+                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + ColumnDef(d, true, out col, out counter, out yesNo));
                         if (counter) { res.Add(CounterTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = rowid"); }
+                        if (yesNo) { res.Add(YesNoTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = 0 WHERE " + Jet.Q(col) + " IS NULL"); }
                     }
                     else
                     {
@@ -480,6 +483,19 @@ namespace dao
                 s = "DELETE FROM " + m.Groups[1].Value + " WHERE rowid IN (SELECT " + m.Groups[1].Value + ".rowid FROM " + m.Groups[1].Value
                     + " " + m.Groups[2].Value + m.Groups[3].Value + ")";
 
+            // INSERT INTO t SELECT a AS x, u.b FROM ... with fewer values than t has columns: Jet fills
+            // the columns the select names (the others take their defaults), SQLite none
+            m = Regex.Match(s, @"^INSERT\s+INTO\s+" + NameRx + @"\s+SELECT\s+(?!\*)(.+?)\s+FROM\s+(.*)$", RxO);
+            if (m.Success)
+            {
+                var cols = new List<string>();
+                foreach (var c in Jet.SplitTop(m.Groups[2].Value)) cols.Add(Jet.Unbracket(Regex.Match(c.Trim(), NameRx + "$", RxO).Groups[1].Value));
+                var have = new List<string>();
+                foreach (var r in Rows("PRAGMA table_info(" + Lit(Jet.Unbracket(m.Groups[1].Value)) + ")")) have.Add(Convert.ToString(r[1]));
+                if (cols.Count < have.Count && cols.TrueForAll(c => have.Exists(h => string.Equals(h, c, StringComparison.OrdinalIgnoreCase))))
+                    s = "INSERT INTO " + m.Groups[1].Value + " ([" + string.Join("], [", cols) + "]) SELECT " + m.Groups[2].Value + " FROM " + m.Groups[3].Value;
+            }
+
             if (!failOnError)
             {
                 s = Regex.Replace(s, @"^INSERT\s+INTO\b", "INSERT OR IGNORE INTO", RegexOptions.IgnoreCase);
@@ -489,10 +505,11 @@ namespace dao
         }
 
         // One column of CREATE TABLE / ALTER TABLE ADD. Text columns compare without regard to
-        // case, as in Jet; COUNTER columns are filled by a trigger (see CounterTrigger).
-        static string ColumnDef(string def, bool forAdd, out string col, out bool counter)
+        // case, as in Jet; COUNTER columns are filled by a trigger (see CounterTrigger), and so are
+        // Yes/No columns, which Jet never leaves Null (see YesNoTrigger).
+        static string ColumnDef(string def, bool forAdd, out string col, out bool counter, out bool yesNo)
         {
-            counter = false;
+            counter = false; yesNo = false;
             var t = Jet.Tokenize(def);
             var sig = new List<int>();
             for (int i = 0; i < t.Count; i++) if (t[i].K != Jet.TK.Space) sig.Add(i);
@@ -522,9 +539,18 @@ namespace dao
                 default:
                     sqlType = type + (size == null ? "" : "(" + size + ")"); break;
             }
-            if (counter || (forAdd && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase)))
+            yesNo = Jet.TypeFromDecl(type, out _) == DataTypeEnum.dbBoolean && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase);
+            if (counter || yesNo || (forAdd && !Regex.IsMatch(rest, @"\bDEFAULT\b", RegexOptions.IgnoreCase)))
                 rest = Regex.Replace(rest, @"\bNOT\s+NULL\b", "", RegexOptions.IgnoreCase);
             return (Jet.Q(col) + " " + sqlType + " " + rest.Trim()).Trim();
+        }
+
+        // A row that leaves a Yes/No column out holds No (False), as in Jet
+        static string YesNoTrigger(string table, string col)
+        {
+            string t = Jet.Q(table), c = Jet.Q(col);
+            return "CREATE TRIGGER IF NOT EXISTS [__dao_yesno_" + Jet.Unbracket(table) + "_" + col + "] AFTER INSERT ON " + t
+                 + " FOR EACH ROW WHEN NEW." + c + " IS NULL BEGIN UPDATE " + t + " SET " + c + " = 0 WHERE rowid = NEW.rowid; END";
         }
 
         static string CounterTrigger(string table, string col)
