@@ -328,6 +328,18 @@ namespace C1.Win.C1TrueDBGrid
             }
         }
 
+        /// <summary>Whether a cell's drop-down opens as it is edited: the designer's setting, kept.</summary>
+        public bool EditDropDown { get; set; }
+
+        /// <summary>A cell's edit has ended (079's frmEliteSettings).</summary>
+        public event EventHandler<ColEventArgs> AfterColEdit;
+
+        protected override void OnCellEndEdit(DataGridViewCellEventArgs e)
+        {
+            base.OnCellEndEdit(e);
+            if (e.ColumnIndex >= 0) AfterColEdit?.Invoke(this, new ColEventArgs(new C1DisplayColumn(this, base.Columns[e.ColumnIndex]), e.ColumnIndex));
+        }
+
         protected override void OnCellValueChanged(DataGridViewCellEventArgs e)
         {
             base.OnCellValueChanged(e);
@@ -655,6 +667,9 @@ namespace C1.Win.C1TrueDBGrid
 
         public string Name { get; set; } = "Split0";
 
+        /// <summary>The split's caption (079's alerts grids), kept.</summary>
+        public string Caption { get; set; }
+
         /// <summary>The split's size; the one split fills the grid whatever it holds.</summary>
         public int SplitSize { get; set; }
 
@@ -740,6 +755,9 @@ namespace C1.Win.C1TrueDBGrid
         public Style HeadingStyle => new Style(column.HeaderCell.Style);
 
         public C1DataColumn DataColumn { get; }
+
+        /// <summary>Whether the column's cells show a drop-down button (079's frmEliteSettings), kept.</summary>
+        public bool Button { get; set; }
 
         /// <summary>The grid's FetchCellStyle gives this column's cells their style.</summary>
         public bool FetchStyle
@@ -1143,6 +1161,8 @@ namespace C1.Win.C1TrueDBGrid
     /// <summary>A value of a column and the text shown for it.</summary>
     public class ValueItem
     {
+        public ValueItem() { }
+
         public ValueItem(string value, object displayValue) { Value = value; DisplayValue = displayValue; }
 
         public string Value { get; set; }
@@ -1155,5 +1175,10 @@ namespace C1.Win.C1TrueDBGrid
         public bool Translate { get; set; }
 
         public List<ValueItem> Values { get; } = new List<ValueItem>();
+
+        /// <summary>How the values are offered (a combo box ...), kept.</summary>
+        public PresentationEnum Presentation { get; set; }
     }
+
+    public enum PresentationEnum { Normal, RadioButton, ComboBox, SortedComboBox, CheckBox }
 }
