@@ -2,13 +2,13 @@ Imports System.Reflection
 Imports CallaRo
 Imports Xunit
 
-' 028_NSRS1: its stop helpers and picture form, from the plug-in the start finds (the part has no
-' plottable and keeps its module and form to itself).
+' 028_NSRS1: its stop helpers and picture form, from its library (the part has no plottable and keeps
+' its module and form to itself: it is laid out in Dlls, not among the plug-ins).
 Public Class NSRS1Tests
 
     Private Shared Function PluginType(ByVal sName As String) As Type
         StartTests.FindPlugins()
-        Return AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(sName)).First(Function(t) t IsNot Nothing)
+        Return Type.GetType(sName & ", NSRS1", True)
     End Function
 
     <Fact>
