@@ -28,7 +28,7 @@ Public Class LanbeRaTests
     Public Sub Dispose() Implements IDisposable.Dispose
         moManager.Dispose()
         moDB.Close()
-        PelviLix.modAppUtils.UserAppPath = Nothing
+        PelviLix.modAppUtils.UserAppPath = StartTests.AppFolder()
         Directory.Delete(msUserAppPath, True)
     End Sub
 

@@ -26,7 +26,7 @@ Public Class QuariRexTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         moDB.Close()
-        PelviLix.modAppUtils.UserAppPath = Nothing
+        PelviLix.modAppUtils.UserAppPath = StartTests.AppFolder()
         Directory.Delete(msUserAppPath, True)
     End Sub
 
