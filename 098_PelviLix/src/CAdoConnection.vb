@@ -1013,7 +1013,7 @@ Public Class CADOConnection
 	'            no default value in the DB.
 	'**************************************************************************
 	Public Function FieldTypeCheck(ByVal sTable As String, ByVal sColumn As String, ByVal nDBType As OleDbType, Optional ByVal nLength As Integer = 0,
-								   Optional ByVal bRequired As Boolean = False, Optional ByVal bHasDefaultValue As Boolean = False, Optional ByVal oDefault As Object = Nothing) As Boolean
+								   Optional ByVal bRequired As Boolean = True, Optional ByVal bHasDefaultValue As Boolean = False, Optional ByVal oDefault As Object = Nothing) As Boolean
 		Dim sMsg As String
 		Dim dtSchema As DataTable
 		Dim bRet As Boolean
