@@ -372,7 +372,12 @@ namespace dao
                         }
                         if (Regex.IsMatch(d, @"^(CONSTRAINT|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase)) continue;
                         string col; bool counter, yesNo;
-                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + ColumnDef(d, true, out col, out counter, out yesNo));
+                        string def = ColumnDef(d, true, out col, out counter, out yesNo);
+                        res.Add("ALTER TABLE " + t + " ADD COLUMN " + def);
+                        // Jet adds a Required column (the rows there hold Null until set); SQLite takes
+                        // NOT NULL only with a default, so the rule goes into the table's schema after
+                        if (!counter && !yesNo && Regex.IsMatch(d, @"\bNOT\s+NULL\b", RegexOptions.IgnoreCase) && !Regex.IsMatch(d, @"\bDEFAULT\b", RegexOptions.IgnoreCase))
+                            res.AddRange(new[] { "PRAGMA writable_schema=ON", "UPDATE sqlite_master SET sql = replace(sql, " + Lit(def) + ", " + Lit(def + " NOT NULL") + ") WHERE type='table' AND name=" + Lit(tn) + " COLLATE NOCASE", "PRAGMA writable_schema=RESET" });
                         if (counter) { res.Add(CounterTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = rowid"); }
                         if (yesNo) { res.Add(YesNoTrigger(t, col)); res.Add("UPDATE " + t + " SET " + Jet.Q(col) + " = 0 WHERE " + Jet.Q(col) + " IS NULL"); }
                     }
