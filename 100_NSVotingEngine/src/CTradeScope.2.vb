@@ -60,6 +60,8 @@ Partial Public Class CTradeScope
         Dim afGrid(,) As Single
         Dim nNumBounds As Integer
 
+        ' A scope without a grid has no bins yet (its lookup then reads none)
+        If (manBins Is Nothing) Then ReDim manBins(mnNumVariables)
         If (Not System.IO.File.Exists(msPath)) Then Return False
         Using oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=" & msPath)
             oConn.Open()
