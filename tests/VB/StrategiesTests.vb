@@ -125,13 +125,15 @@ Public Class StrategiesTests
     End Sub
 
     ' The blocks behind a licence, which the licence service refuses: the composite "ARM2R2" votes
-    ' nothing, the "ARM2R2KB" filter leaves the vote as it was
+    ' nothing, the "ARM2R2KB" filter and "TradeScope" (its scope made on load, TradeScope2) leave
+    ' the vote as it was
     <Fact>
     Public Sub LicensedBlocksAnswerRefused()
         Dim afClose() As Single = Swings(120)
         Assert.Equal({"Orders1"}, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicARM2R2Voting", "NSVotingEngine.CBlockSystemTesting")))
-        Assert.Equal(RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS)),
-                     RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockARM2R2", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
+        Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS))
+        Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockARM2R2", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
+        Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockTradeScope", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
     End Sub
 
     ' "Fulcrum" works through the fulcrum manager the start hands the engine (096's, with the trade-plan
@@ -141,6 +143,44 @@ Public Class StrategiesTests
         Dim asLines() As String = RunStrategies(Swings(120), NewStrategy(MV2C, {"NSVotingEngine.CBlockFulcrum"}.Concat(SYSTEMS).ToArray()))
         Assert.Equal("Fulcrum1", asLines(0))
         Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
+    End Sub
+
+    ' "TradePlans" on the plan of the template that the template manager's New makes (a market
+    ' entry leading to the plan's final step), saved through the start's trade-plan manager: a new
+    ' block takes the default template and keeps it in the strategy file. The first vote enters on
+    ' the next bar at its open (the order's value signed by its side) and is held to the last bar
+    <Fact>
+    Public Sub TradePlansEntersTheVoteByItsTemplatesPlan()
+        StartTests.FindPlugins()
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath())
+        Dim oManager As New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, oDB, False)
+        Dim oTemplate As ITradePlanTemplate = oManager.EmptyTemplate(), oCondition As ITradeCondition = New LanbeRa.CTradeCondition, oOrder As ITradePlanOrder = New LanbeRa.CTradePlanOrder
+        oOrder.OrderClass = IOrder.enuOrderClass.eEquityOrder : oOrder.OrderType = IOrder.enuOrderType.Market : oOrder.OrderAction = IOrder.enuOrderAction.OpenLong
+        oOrder.QuantityPercent = PelviLix.COrderUtils.DefaultQuantity
+        oCondition.ConditionType = ITradeCondition.enuConditionType.Conditional : oCondition.NextStep = 1 : oCondition.Orders.Add(oOrder)
+        oTemplate.LongPlan.Steps(0).Conditions.Add(oCondition)
+        oTemplate.LongPlan.AddTradeStep(New LanbeRa.CTradeStep)
+        oTemplate.ShortPlan = oManager.CloneTradePlan(oTemplate.LongPlan)
+        oTemplate.ShortPlan.SetPlanDirection(IOrder.enuOrderAction.OpenShort)
+        oTemplate.CopyLong = True : oTemplate.TemplateName = "Market"
+        Dim sError As String = "", sFile As String = Path.Combine(PelviLix.modAppUtils.UserAppPath, "TradePlans", "Market.ott"), sStrategy As String
+        Assert.True(oManager.SaveTemplate(oTemplate, sError), sError)
+        Try
+            sStrategy = NewStrategy(MV2C, {"NSVotingEngine.CBlockTradePlans"}.Concat(SYSTEMS.Skip(1)).ToArray())
+        Finally
+            File.Delete(sFile.Replace("\", Path.DirectorySeparatorChar))
+            oManager.Dispose()
+            oDB.Close()
+        End Try
+        Dim afClose() As Single = Swings(120)
+        Dim asLines() As String = RunStrategies(afClose, sStrategy)
+        Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS.Skip(1).ToArray())).Skip(1).First().Split(" "c)
+        Dim nEntry As Integer = CInt(asVote(0)) + 1, fSide As Single = If(asVote(2) = "LONG", 1, -1)
+        Assert.Equal({"TradePlans1", String.Join(" ", asVote), nEntry & " " & asLines(2).Split(" "c)(1) & " ORDER: Enter " & If(fSide > 0, "Long", "Short") & ";Trade Plan", "119 2024-04-29 EXIT: In Trade"}, asLines.Take(4))
+        Dim asOrder() As String = asLines.Single(Function(s) s.StartsWith("order ")).Split(" "c)
+        Assert.Equal({CStr(nEntry), "119"}, {asOrder(2), asOrder(6)})
+        Assert.Equal(fSide * afClose(nEntry), CSng(Val(asOrder(4))), 3)
+        Assert.Equal(afClose(119), CSng(Val(asOrder(8))), 3)
     End Sub
 
     ' The portfolio simulation of a strategy's orders on two symbols (AAA, and BBB at half its
