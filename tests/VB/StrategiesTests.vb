@@ -136,6 +136,19 @@ Public Class StrategiesTests
         Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockTradeScope", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
     End Sub
 
+    ' Blocks that with their default settings pass the vote on as it was: "Filter" (no filters),
+    ' "SimpleConfirmation" (nothing to confirm with), "Seasonality", "RT Trading", "Performance",
+    ' "Advisor Filtering", "Consensus" (no matrix: ARM4 refuses its training and scoring) and
+    ' "NN Score" (its own new tables; no inputs: ARM2 refuses its training and scoring)
+    <Fact>
+    Public Sub BlocksWithTheirDefaultsPassTheVoteOn()
+        Dim afClose() As Single = Swings(120)
+        Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS))
+        For Each sBlock As String In {"Filter", "Confirmation", "Seasonality", "RTTrading", "SystemRanking", "AdvisorFiltering", "Consensus", "Scoring"}
+            Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, {SYSTEMS(0), "NSVotingEngine.CBlock" & sBlock}.Concat(SYSTEMS.Skip(1)).ToArray())))
+        Next
+    End Sub
+
     ' "Fulcrum" works through the fulcrum manager the start hands the engine (096's, with the trade-plan
     ' manager): it loads and orders the vote through its fulcrum
     <Fact>
@@ -143,6 +156,22 @@ Public Class StrategiesTests
         Dim asLines() As String = RunStrategies(Swings(120), NewStrategy(MV2C, {"NSVotingEngine.CBlockFulcrum"}.Concat(SYSTEMS).ToArray()))
         Assert.Equal("Fulcrum1", asLines(0))
         Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
+    End Sub
+
+    ' "Confirm" (systems of its own confirming the vote below it) keeps the vote's signals that one
+    ' of its systems' signals of the same side confirms, from the tolerance before to the bar
+    <Fact>
+    Public Sub ConfirmKeepsTheSignalsItsSystemsConfirmWithinTheTolerance()
+        Dim afClose() As Single = Swings(120)
+        Dim colConfirm As SortedList = Setting("STO-C", STOC("Systems1")("STO-C"), "ToleranceBefore", 5)
+        Dim asLines() As String = RunStrategies(afClose, NewStrategy(Setting("Confirm1", colConfirm, "Systems1", MV2C("Systems1")), "NSVotingEngine.CBlockClassicConfirmation", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting"))
+        Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS.Skip(1).ToArray())).Skip(1).ToArray()
+        Dim asWith() As String = RunStrategies(afClose, NewStrategy(STOC, SYSTEMS.Skip(1).ToArray())).Skip(1).ToArray()
+        Dim asKept() As String = asVote.Where(Function(v) asWith.Any(Function(w) w.Split(" "c)(2) = v.Split(" "c)(2) AndAlso CInt(w.Split(" "c)(0)) <= CInt(v.Split(" "c)(0)) AndAlso CInt(w.Split(" "c)(0)) >= CInt(v.Split(" "c)(0)) - 5)).ToArray()
+        Assert.Equal("Confirm1", asLines(0))
+        Assert.NotEmpty(asKept)
+        Assert.NotEqual(asVote.Length, asKept.Length)
+        Assert.Equal(asKept, asLines.Skip(1))
     End Sub
 
     ' "TradePlans" on the plan of the template that the template manager's New makes (a market
