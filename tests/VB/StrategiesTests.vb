@@ -138,13 +138,14 @@ Public Class StrategiesTests
 
     ' Blocks that with their default settings pass the vote on as it was: "Filter" (no filters),
     ' "SimpleConfirmation" (nothing to confirm with), "Seasonality", "RT Trading", "Performance",
-    ' "Advisor Filtering", "Consensus" (no matrix: ARM4 refuses its training and scoring) and
-    ' "NN Score" (its own new tables; no inputs: ARM2 refuses its training and scoring)
+    ' "Advisor Filtering", "Consensus" (no matrix: ARM4 refuses its training and scoring), "NN
+    ' Score" (its own new tables; no inputs: ARM2 refuses its training and scoring) and "GA
+    ' Signals" (untrained: ARM3 or ARM5 train it)
     <Fact>
     Public Sub BlocksWithTheirDefaultsPassTheVoteOn()
         Dim afClose() As Single = Swings(120)
         Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS))
-        For Each sBlock As String In {"Filter", "Confirmation", "Seasonality", "RTTrading", "SystemRanking", "AdvisorFiltering", "Consensus", "Scoring"}
+        For Each sBlock As String In {"Filter", "Confirmation", "Seasonality", "RTTrading", "SystemRanking", "AdvisorFiltering", "Consensus", "Scoring", "GASignals"}
             Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, {SYSTEMS(0), "NSVotingEngine.CBlock" & sBlock}.Concat(SYSTEMS.Skip(1)).ToArray())))
         Next
     End Sub
