@@ -550,12 +550,13 @@ namespace dao
             return (Jet.Q(col) + " " + sqlType + " " + rest.Trim()).Trim();
         }
 
-        // A row that leaves a Yes/No column out holds No (False), as in Jet
+        // A row that leaves a Yes/No column out holds No (False), and one that gives it another
+        // value than 0 holds Yes (-1), as in Jet
         static string YesNoTrigger(string table, string col)
         {
             string t = Jet.Q(table), c = Jet.Q(col);
             return "CREATE TRIGGER IF NOT EXISTS [__dao_yesno_" + Jet.Unbracket(table) + "_" + col + "] AFTER INSERT ON " + t
-                 + " FOR EACH ROW WHEN NEW." + c + " IS NULL BEGIN UPDATE " + t + " SET " + c + " = 0 WHERE rowid = NEW.rowid; END";
+                 + " FOR EACH ROW WHEN NEW." + c + " IS NULL OR NEW." + c + " NOT IN (0, -1) BEGIN UPDATE " + t + " SET " + c + " = CASE WHEN " + c + " IS NULL OR " + c + " = 0 THEN 0 ELSE -1 END WHERE rowid = NEW.rowid; END";
         }
 
         static string CounterTrigger(string table, string col)
