@@ -124,6 +124,9 @@ namespace System.Data.OleDb
             var db = Db("ExecuteReader");
             object[] args;
             string sql = dao.Jet.TranslateExpr(Bound(db, out args));
+            // Schema only (a command builder's): Jet prepares the query without running it, so the
+            // rows' order plays no part (a name there that no column has would be a parameter)
+            if ((behavior & CommandBehavior.SchemaOnly) != 0) sql = Regex.Replace(sql, @"\s+ORDER\s+BY\s+[^()']*$", "", RegexOptions.IgnoreCase);
             var c = db.Cmd(sql, args);
             try { return new OleDbDataReader(c.ExecuteReader(), connection, behavior); }
             catch (SqliteException e) { c.Dispose(); throw OleDbException.From(dao.Jet.FromSqlite(e, sql)); }
