@@ -126,7 +126,8 @@ Public Class StrategiesTests
 
     ' The blocks behind a licence, which the licence service refuses: the composite "ARM2R2" votes
     ' nothing, the "ARM2R2KB" filter and "TradeScope" (its scope made on load, TradeScope2) leave
-    ' the vote as it was
+    ' the vote as it was; "Orders" with a stop to optimise (031's Fixed Loss, by COptimizator)
+    ' needs RunAdvancedStrategies: refused, it clears the vote
     <Fact>
     Public Sub LicensedBlocksAnswerRefused()
         Dim afClose() As Single = Swings(120)
@@ -134,6 +135,7 @@ Public Class StrategiesTests
         Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS))
         Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockARM2R2", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
         Assert.Equal(asVote, RunStrategies(afClose, NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockTradeScope", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")))
+        Assert.Equal({"Orders1"}, RunStrategies(afClose, NewStrategy(Setting("Orders1", Setting("Fixed Loss Stop", Setting("Enabled", True, "Optimize", True)), "Systems1", MV2C("Systems1")), SYSTEMS)))
     End Sub
 
     ' Blocks that with their default settings pass the vote on as it was: "Filter" (no filters),
