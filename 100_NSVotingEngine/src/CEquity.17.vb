@@ -90,6 +90,7 @@ Partial Public Class CEquity
             dCost = dShares * fPrice * dFactor * dMargin
             With oEquityDetails
                 .dCurrentCash -= dCost + oOrder.fCommissions
+                If .dCurrentBP > 0 Then .dCurrentBP = Math.Max(.dCurrentBP - dCost, 0)
                 .dCurrentInvested += dCost
                 .dABSInvested += dCost
                 .nNumOpenPositions += 1
@@ -302,8 +303,16 @@ Partial Public Class CEquity
             Next
         Next
         aoEquityOrders = listOrders.OrderBy(Function(o) o.dDate).ToArray()
-        dOptimalF = 0
+        dOptimalF = OptimalF(colTradesByTradeId.Values.Where(Function(a) a.Length > 1).Select(Function(a) (CDbl(a.Last().fCurrentPrice) / a(0).fCurrentPrice - 1) * If(a(0).bLong, 1, -1)).ToList())
         Return aoEquityOrders.Length > 0
+    End Function
+
+    ''' <summary>
+    ''' The optimal f of trades' returns: the fraction of equity (0 to 1, in hundredths) whose
+    ''' compounding over them (the product of 1 + f * return) is greatest.
+    ''' </summary>
+    Private Shared Function OptimalF(ByVal listReturns As List(Of Double)) As Double
+        Return Enumerable.Range(0, 101).Select(Function(n) n / 100).OrderByDescending(Function(f) listReturns.Aggregate(1.0, Function(d, r) d * Math.Max(0, 1 + f * r))).First()
     End Function
 
     Private Shared Function NewEquityOrder(ByVal oData As EvmeRen.COrderData, ByVal oRecord As EvmeRen.COrderRecord, ByVal sStrategy As String, ByVal nTradeID As Integer,
@@ -568,6 +577,30 @@ Partial Public Class CEquity
 #End Region
 
 #Region "Runs"
+
+    ''' <summary>
+    ''' The portfolio simulation over the parameters' date range (the run whose caller is in no
+    ''' file): the methods' strategies' orders loaded from the results database, the range's trade
+    ''' dates, each enabled method run over them (RunEquitySimulation), and the runs' statistics
+    ''' (aoStats, a method each).
+    ''' </summary>
+    Public Function RunSimulation(ByVal colMethods As IList(Of CITSMethod), ByVal oParameters As CEquityParameters, ByVal oDPManager As IOTDPMgr,
+                                  ByVal oSignalWatch As IOTSignalWatch, ByRef aoStats() As CEquityStatistics) As CEquityRunDetails()
+        Dim listOrders As New List(Of CEquityOrder), dOptimalF As Double, dsEquityData As DataSet = Nothing
+        mcolMethods = colMethods
+        SetTestBoundaries(oSignalWatch, oDPManager, Nothing, oParameters)
+        mdMinDate = oParameters.dStartDate : mdMinDateLoadOrders = mdMinDate : mdMaxDate = oParameters.dEndDate : mdMaxDateLoadOrders = mdMaxDate
+        For Each sStrategy As String In colMethods.SelectMany(Function(o) o.MarketStates).SelectMany(Function(o) o.EnabledStrategies).Distinct(StringComparer.OrdinalIgnoreCase)
+            Dim aoOrders() As CEquityOrder = Nothing
+            If LoadStrategyOrders(oParameters, sStrategy, String.Empty, oParameters.dStartDate, oParameters.dEndDate, True, aoOrders, mcolEquityOrdersBytradeID, dOptimalF, oParameters.sList) Then listOrders.AddRange(aoOrders)
+        Next
+        Dim adSimDates() As Date = CreateDates(oParameters.dStartDate, oParameters.dEndDate, oParameters.oDefaultTP)
+        ReDim maoEquityResults(colMethods.Count - 1)
+        RunEquitySimulation(oDPManager, oSignalWatch, mcolDPs, listOrders.OrderBy(Function(o) o.dDate).ToArray(), oParameters, adSimDates, adSimDates, adSimDates, adSimDates, dOptimalF, Nothing, False, False, maoEquityResults)
+        aoStats = colMethods.Select(Function(o) New CEquityStatistics).ToArray()
+        CalculateStats(maoEquityResults, oParameters, aoStats, dsEquityData)
+        Return maoEquityResults
+    End Function
 
     ''' <summary>
     ''' Runs the market states over the simulated dates. The concurrent run loop is in no file, so the

@@ -125,7 +125,7 @@ Partial Public Class CEquity
         End If
         'Trace statement -- End.
 
-        oEquityDetails.dOptimalF = dOptimalF
+        oEquityDetails.dOptimalF = dOptimalFOrig
 
         ' Carries the optimized parameters of the best run into this run's details.
         If oBestEquity IsNot Nothing Then oEquityDetails.tOptimizedParams = oBestEquity.tOptimizedParams

@@ -982,7 +982,7 @@ Public Class CITSMarketState
     End Sub
 
     ''' <summary>
-    ''' Applies the allocation ratios to the ranked entries: at most Max Positions positions (0: any),
+    ''' Applies the allocation ratios to the ranked entries of the bar (from dCurrentDate to dNextDate): at most Max Positions positions (0: any),
     ''' of which at most Long % long and Short % short (0: none), and at most Max New Positions new
     ''' ones a bar (0: any); the open positions count where CountOpenPositions is set. Exits pass.
     ''' </summary>
@@ -995,6 +995,7 @@ Public Class CITSMarketState
         Dim nNew As Integer = 0
         Dim colOrders As New List(Of CEquityOrder)
         For Each oOrder As CEquityOrder In If(aoEquityOrders, New CEquityOrder() {})
+            If Not oOrder.bExit AndAlso (oOrder.dDate < dCurrentDate OrElse oOrder.dDate >= dNextDate) Then Continue For
             If oOrder.bExit OrElse Not oOrder.bNewPosition Then
                 colOrders.Add(oOrder)
                 Continue For
