@@ -137,8 +137,9 @@ Public Module modStrategies
         oState.StrategiesMethod = 2
         oState.Strategies.Add(Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState+CStrategyRecord"), oSignals.UniqueId, True, True))
         oMethod.AddMarketState(oState)
-        PelviLix.modUtilityMain.goProfileIni.SaveData("AutoTrade", "Start_LastMarketStateDate", oDP.Date(0))
         Dim oEquity As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CEquity"), PelviLix.modUtility.goDBResults())
+        If nBar < 0 Then Return SimulationRun(oEquity, oMethod, oDP, dEquity, oOut)
+        PelviLix.modUtilityMain.goProfileIni.SaveData("AutoTrade", "Start_LastMarketStateDate", oDP.Date(0))
         Dim listClosing As Object = Nothing, listOpening As Object = Nothing, sbLog As Text.StringBuilder = Nothing
         Dim dEndingEquity As Decimal, dEndingCash As Decimal, dEndingInvested As Decimal, fLeverage As Single
         oEquity.RunMethodRightEdgeEx(oMethod, modMain.goIOTDPMgr, Nothing, oDP.Date(If(nBar < 0, oDP.NumRec - 1, nBar)), oDP.Periodicity, oDP.Compression, oDP.Periodicity, oDP.Compression, False, True, True,
@@ -150,6 +151,37 @@ Public Module modStrategies
         Next
         oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "equity {0} cash {1} invested {2}", dEndingEquity, dEndingCash, dEndingInvested))
         Return sbLog.ToString()
+    End Function
+
+    ''' <summary>
+    ''' The portfolio simulation over the bars' dates (CEquity.RunSimulation) on the profile's
+    ''' equity parameters, from dEquity without leverage: prints each entry and exit (date, symbol,
+    ''' action, shares, price, investment, net profit, equity), the ending equity and cash and the
+    ''' run's statistics.
+    ''' </summary>
+    Private Function SimulationRun(ByVal oEquity As Object, ByVal oMethod As Object, ByVal oDP As CDP, ByVal dEquity As Decimal, ByVal oOut As TextWriter) As String
+        Dim oParameters As CEquityParameters, aoStats() As CEquityStatistics = Nothing
+        Using oIni As New PelviLix.CIni(PelviLix.modUtilityMain.goGlobals.gdbProfile.Name, "INI")
+            oParameters = oEquity.LoadEquityParameters(oIni, "EquityParameters", Nothing)
+        End Using
+        With oParameters
+            .dblStartingBalance = dEquity : .dblMaxAmount = dEquity : .fLeverage = 1 : .nTestPeriod = enuSimulationPeriod.enuDateRange : .sList = ""
+            .nPeriodicity = oDP.Periodicity : .nBasePeriodicity = oDP.Periodicity : .nCompression = oDP.Compression : .nBaseCompression = oDP.Compression
+            .dStartDate = oDP.Date(0) : .dEndDate = oDP.Date(oDP.NumRec - 1)
+        End With
+        oMethod.Enabled = True
+        Dim colMethods As Object = Activator.CreateInstance(GetType(List(Of)).MakeGenericType(oMethod.GetType()))
+        colMethods.Add(oMethod)
+        Dim oRun As CEquityRunDetails = oEquity.RunSimulation(colMethods, oParameters, modMain.goIOTDPMgr, Nothing, aoStats)(0)
+        For Each oEntry As CEntryDetails In oRun.aoEntryDetails.Where(Function(o) o IsNot Nothing)
+            oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} {1} {2} {3} at {4:0.00} investment {5:0.00} profit {6:0.00} equity {7:0.00}",
+                                         oEntry.TransDate, oEntry.Symbol, oEntry.Action, oEntry.Shares, oEntry.TransPrice, oEntry.Investment, oEntry.NetProfit, oEntry.CurrentEquity))
+        Next
+        With aoStats(0)
+            oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "equity {0:0.00} cash {1:0.00} net profit {2:0.00} ROI {3:0.00}% trades {4} hit rate {5:0.00} max drawdown {6:0.00}%",
+                                         .dblEndingEquity, .dblEndingCash, .dblNetProfit, .fROI, .nNumberOfTrades, .dblHR, .fMaxDrawDownPercent))
+        End With
+        Return String.Empty
     End Function
 
 End Module
