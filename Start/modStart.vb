@@ -215,11 +215,14 @@ Public Module modStart
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: strategy file.ots [file.ots ...] bars.csv")
                 Strategy(asArgs.Skip(1).Take(asArgs.Length - 2).ToArray(), asArgs.Last(), oOut)
             Case "portsim"
-                If asArgs.Length < 4 Then Throw New ArgumentException("usage: portsim <simulation method> file.ots bars.csv [bars.csv ...] [bar=N]")
+                If asArgs.Length < 4 Then Throw New ArgumentException("usage: portsim <simulation method | ITS method> file.ots bars.csv [bars.csv ...] [bar=N]")
                 Dim sBar As String = asArgs.FirstOrDefault(Function(s) s.StartsWith("bar="))
                 PortfolioSimulation(asArgs(1), asArgs(2), asArgs.Skip(3).Where(Function(s) Not s.StartsWith("bar=")).ToArray(), If(sBar Is Nothing, -1, CInt(sBar.Substring(4))), 100000D, oOut)
+            Case "dss"
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: dss file.ots bars.csv")
+                DSS(asArgs(1), asArgs(2), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data, strategy or portsim")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data, strategy, portsim or dss")
         End Select
         Return 0
     End Function

@@ -111,10 +111,11 @@ Public Module modStrategies
     ''' The portfolio simulation (100's CEquity) of a strategy's orders on the bars of several
     ''' symbols, as the engine's right-edge run starts it (CEquity.RunMethodOnRightEdge, without the
     ''' broker's account and positions): the strategy run on each bar file and its orders saved to
-    ''' the results database (the signals' SaveOrders); a method of one market state that trades
-    ''' the strategy with the simulation method named (one of CITSManager.AllocationMethods); the
-    ''' method's last run set to the first bar, so the run goes from there to the market date (bar
-    ''' nBar's, the last bar's when it is -1; RunMethodRightEdgeEx) on the starting equity. Prints its
+    ''' the results database (the signals' SaveOrders); the ITS method of that name (CITSManager's),
+    ''' else a method of one market state that trades the strategy with the simulation method named
+    ''' (one of CITSManager.AllocationMethods); with nBar -1 the run over the bars' dates
+    ''' (SimulationRun), else the method's last run set to the first bar, so the run goes from there
+    ''' to the market date (bar nBar's; RunMethodRightEdgeEx) on the starting equity. Prints its
     ''' log, the opening orders (the entries of the market date, sized by the simulation method) and
     ''' the ending equity, cash and invested.
     ''' </summary>
@@ -131,15 +132,18 @@ Public Module modStrategies
         Dim oEngine As Reflection.Assembly = PelviLix.modUtilityMain.goVote.GetType().Assembly
         Dim oITS As Object = oEngine.GetType("NSVotingEngine.CITSManager").GetProperty("Instance").GetValue(Nothing)
         Dim oMethodType As Type = oEngine.GetType("NSVotingEngine.CITSMethod")
-        Dim oMethod As Object = Activator.CreateInstance(oMethodType, "Start", [Enum].ToObject(oMethodType.GetNestedType("enuITSMethodType"), 1))
-        Dim oAllocation As CSimulationMethodBase = CType(oITS.AllocationMethods, IEnumerable(Of CSimulationMethodBase)).First(Function(o) o.GetType().FullName = sAllocation)
-        Dim oState As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState"), "Default", oMethod, oAllocation.Clone(True))
-        oState.StrategiesMethod = 2
-        oState.Strategies.Add(Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState+CStrategyRecord"), oSignals.UniqueId, True, True))
-        oMethod.AddMarketState(oState)
+        Dim oMethod As Object = Nothing
+        If Not oITS.TryGetMethod(sAllocation, oMethod) Then
+            oMethod = Activator.CreateInstance(oMethodType, "Start", [Enum].ToObject(oMethodType.GetNestedType("enuITSMethodType"), 1))
+            Dim oAllocation As CSimulationMethodBase = CType(oITS.AllocationMethods, IEnumerable(Of CSimulationMethodBase)).First(Function(o) o.GetType().FullName = sAllocation)
+            Dim oState As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState"), "Default", oMethod, oAllocation.Clone(True))
+            oState.StrategiesMethod = 2
+            oState.Strategies.Add(Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CITSMarketState+CStrategyRecord"), oSignals.UniqueId, True, True))
+            oMethod.AddMarketState(oState)
+        End If
         Dim oEquity As Object = Activator.CreateInstance(oEngine.GetType("NSVotingEngine.CEquity"), PelviLix.modUtility.goDBResults())
         If nBar < 0 Then Return SimulationRun(oEquity, oMethod, oDP, dEquity, oOut)
-        PelviLix.modUtilityMain.goProfileIni.SaveData("AutoTrade", "Start_LastMarketStateDate", oDP.Date(0))
+        PelviLix.modUtilityMain.goProfileIni.SaveData("AutoTrade", oMethod.Name & "_LastMarketStateDate", oDP.Date(0))
         Dim listClosing As Object = Nothing, listOpening As Object = Nothing, sbLog As Text.StringBuilder = Nothing
         Dim dEndingEquity As Decimal, dEndingCash As Decimal, dEndingInvested As Decimal, fLeverage As Single
         oEquity.RunMethodRightEdgeEx(oMethod, modMain.goIOTDPMgr, Nothing, oDP.Date(If(nBar < 0, oDP.NumRec - 1, nBar)), oDP.Periodicity, oDP.Compression, oDP.Periodicity, oDP.Compression, False, True, True,
@@ -184,5 +188,49 @@ Public Module modStrategies
         Return String.Empty
     End Function
 
-End Module
+    ''' <summary>
+    ''' The DSS signal ranks and market filters on a strategy's signals: the ranks of
+    ''' UserAppPath\DSS\SignalRanks (*.sr.txt) and the filters of DSS\MarketBalance (*.mf.txt),
+    ''' loaded and their scripts compiled through 099 as the DSS settings load them (100's
+    ''' CDSSSignalRankManager, CDSSMarketFilterManager); the strategy run on the bars as `strategy`
+    ''' runs it; then each rank's value at each long and short signal (its longs' or shorts'
+    ''' function), the signals in the rank's order, and each market filter's value there (on the
+    ''' bars of its symbol beside the bar file, else on these) with its limits.
+    ''' </summary>
+    Public Sub DSS(ByVal sFile As String, ByVal sBarFile As String, ByVal oOut As TextWriter)
+        Dim oSignals As CVotingSignalsBase = Strategy({sFile}, sBarFile, oOut), oDP As CDP = LoadBars(sBarFile)
+        Dim oEngine As Reflection.Assembly = PelviLix.modUtilityMain.goVote.GetType().Assembly
+        Dim oRanks As Object = oEngine.GetType("NSVotingEngine.CDSSSignalRankManager").GetProperty("Instance").GetValue(Nothing)
+        Dim oFilters As Object = oEngine.GetType("NSVotingEngine.CDSSMarketFilterManager").GetProperty("Instance").GetValue(Nothing)
+        oRanks.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\SignalRanks")
+        oFilters.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\MarketBalance")
+        Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing, atInfo() As TypePatternSystemInfo = Nothing, anLong() As Short = Nothing, anShort() As Short = Nothing
+        Dim nSignals As Integer = oSignals.VotedSignals(oDP.Periodicity, oDP.Compression, anSig, anRec, atInfo, anLong, anShort)
+        Dim listSignals As List(Of Tuple(Of Integer, String)) = Enumerable.Range(0, nSignals).Select(Function(n) Tuple.Create(anRec(n), PelviLix.modSignals.SigMaskToString(anSig(n)).TrimEnd(","c))).Where(Function(t) t.Item2 = "LONG" OrElse t.Item2 = "SHORT").ToList()
+        For Each oRank As Object In oRanks.SignalRanks
+            For Each sSide As String In {"LONG", "SHORT"}
+                Dim afValue() As Single = Values(If(sSide = "LONG", oRank.LongsFunctionInstance, oRank.ShortsFunctionInstance), oDP)
+                Dim nOrder As Integer = If(If(sSide = "LONG", oRank.SortingOrderLongsAscending, oRank.SortingOrderShortsAscending), 1, -1)
+                For Each t As Tuple(Of Integer, String) In listSignals.Where(Function(o) o.Item2 = sSide).OrderBy(Function(o) nOrder * afValue(o.Item1))
+                    oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "rank {0} {1} {2:yyyy-MM-dd} {3} {4}", oRank.Name, t.Item1, oDP.Date(t.Item1), sSide, afValue(t.Item1)))
+                Next
+            Next
+        Next
+        For Each oFilter As Object In oFilters.MarketFilters
+            Dim oFilterDP As CDP = If(oFilter.Symbol = "", oDP, LoadBars(Path.Combine(Path.GetDirectoryName(Path.GetFullPath(sBarFile)), oFilter.Symbol & ".csv")))
+            Dim afValue() As Single = Values(oFilter.FunctionInstance, oFilterDP)
+            For Each t As Tuple(Of Integer, String) In listSignals
+                oOut.WriteLine(String.Format(Globalization.CultureInfo.InvariantCulture, "filter {0} {1} {2:yyyy-MM-dd} {3} {4} max longs {5} max shorts {6}", oFilter.Name, t.Item1, oDP.Date(t.Item1), t.Item2,
+                                             afValue(oFilterDP.FindRecordByDate(oDP.Date(t.Item1))), oFilter.MaxLongs, oFilter.MaxShorts))
+            Next
+        Next
+    End Sub
 
+    ' A DSS script's values on the bars (its compiled function, an indicator)
+    Private Function Values(ByVal oFunction As CIndicatorBase, ByVal oDP As CDP) As Single()
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing
+        oFunction.GetEntryFilterData(oDP, New GartaRa.CIndicatorLib, afLong, afShort, False)
+        Return afLong
+    End Function
+
+End Module

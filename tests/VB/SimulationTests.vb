@@ -65,4 +65,73 @@ Public Class SimulationTests
         Next
     End Sub
 
+    ' An ITS method of two market states (Fixed Trade Size, then % of Equity) saved by the engine and
+    ' loaded as the manager loads the ITS folder's methods: the licence service refuses ITS, so the
+    ' method keeps its first state only, and its Fixed Trade Size sizes the run's trades
+    <Fact>
+    Public Sub ITSMethodRunsItsFirstMarketStateOnly()
+        StartTests.FindPlugins()
+        Dim oMethod As New NSVotingEngine.CITSMethod("TwoStates", NSVotingEngine.CITSMethod.enuITSMethodType.enuITS), aasOrders()() As String = Nothing
+        For Each sState As String In {"First:FixedTradeSize", "Second:PercentOfEquity"}
+            Dim oState As New NSVotingEngine.CITSMarketState(sState.Split(":"c)(0), oMethod, NSVotingEngine.CITSManager.Instance.AllocationMethods.First(Function(o) o.GetType().Name = "CSimulation" & sState.Split(":"c)(1)).Clone(True))
+            oState.StrategiesMethod = NSVotingEngine.CITSMarketState.enuITSStrategiesMethod.enuUserSelection
+            oState.Strategies.Add(New NSVotingEngine.CITSMarketState.CStrategyRecord("Orders1", True, True))
+            oMethod.AddMarketState(oState)
+        Next
+        Directory.CreateDirectory(NSVotingEngine.CITSManager.Instance.ITSPath)
+        oMethod.Save(True, True)
+        Dim oLoaded As New NSVotingEngine.CITSMethod
+        Assert.True(oLoaded.Load(oMethod.FileName))
+        NSVotingEngine.CITSManager.Instance.AddMethod(oLoaded)
+        Try
+            Assert.Equal({"First"}, oLoaded.MarketStates.Select(Function(o) o.Name))
+            Dim asLines() As String = PortSim("TwoStates", aasOrders)
+            Dim asTrades() As String = asLines.Where(Function(s) s.Contains(" at ")).ToArray()
+            Assert.Equal(4 * (aasOrders(0).Length - 1), asTrades.Length)
+            Assert.All(asTrades, Sub(s) Assert.True(s.Contains(" 100 at ") OrElse s.Contains(" 0 at "), s))
+        Finally
+            NSVotingEngine.CITSManager.Instance.RemoveMethod("TwoStates")
+        End Try
+    End Sub
+
+    ' A DSS signal rank (longs: twice the close, descending) and a market filter (the close), made
+    ' and compiled as the DSS settings add them, run from the start (`dss`) on the strategy's
+    ' signals: the rank gives each long signal its value at the signal's bar, highest first, and the
+    ' filter its value there with its limits
+    <Fact>
+    Public Sub DSSRankAndFilterRunOnTheStrategysSignals()
+        StartTests.FindPlugins()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8), afClose() As Single = StrategiesTests.Swings(120)
+        Dim oRanks As NSVotingEngine.CDSSSignalRankManager = NSVotingEngine.CDSSSignalRankManager.Instance, oFilters As NSVotingEngine.CDSSMarketFilterManager = NSVotingEngine.CDSSMarketFilterManager.Instance
+        oRanks.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\SignalRanks")
+        oFilters.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\MarketBalance")
+        Dim oRank As New NSVotingEngine.CDSSSignalRank(sName) With {.LongsFormula = "Close * 2", .ShortsFormula = "Close", .SortingOrderLongsAscending = False}
+        oRank.Save(oRanks.GetSignalRankFileName(sName))
+        oRanks.AddSignalRank(oRank)
+        Dim oFilter As New NSVotingEngine.CDSSMarketFilter(sName) With {.Formula = "Close", .MaxLongs = 2, .Symbol = ""}
+        oFilter.Save(oFilters.GetMarketFilterFileName(sName))
+        oFilters.AddMarketFilter(oFilter)
+        Try
+            Assert.True(oRanks.Compile() AndAlso oFilters.Compile())
+            If msStrategy Is Nothing Then msStrategy = StrategiesTests.NewStrategy(MV2C, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")
+            Dim sBars As String = StartTests.BarFile(afClose), oOut As New StringWriter
+            Start.modStart.RunCommand({"dss", msStrategy, sBars}, oOut)
+            File.Delete(sBars)
+            Dim asLines() As String = oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+            Dim anLongs() As Integer = asLines.Where(Function(s) s.EndsWith(" LONG")).Select(Function(s) CInt(s.Split(" "c)(0))).ToArray()
+            Dim asRanked() As String = asLines.Where(Function(s) s.StartsWith("rank " & sName & " ") AndAlso s.Contains(" LONG ")).ToArray()
+            Assert.NotEmpty(anLongs)
+            Assert.Equal(anLongs.OrderByDescending(Function(n) afClose(n)).Select(Function(n) n.ToString()), asRanked.Select(Function(s) s.Split(" "c)(2)))
+            Assert.All(asRanked, Sub(s) Assert.Equal(2 * afClose(CInt(s.Split(" "c)(2))), CSng(Val(s.Split(" "c)(5))), 3))
+            Dim asFiltered() As String = asLines.Where(Function(s) s.StartsWith("filter " & sName & " ") AndAlso s.Contains(" LONG ")).ToArray()
+            Assert.Equal(anLongs.Select(Function(n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0} max longs 2 max shorts 0", afClose(n))), asFiltered.Select(Function(s) String.Join(" ", s.Split(" "c).Skip(5))))
+        Finally
+            oRanks.RemoveSignalRank(sName)
+            oFilters.RemoveMarketFilter(sName)
+            For Each sScript As String In Directory.GetFiles(Path.Combine(StartTests.AppFolder(), "VBA"), "__" & sName & "*", SearchOption.AllDirectories)
+                File.Delete(sScript)
+            Next
+        End Try
+    End Sub
+
 End Class
