@@ -134,4 +134,19 @@ Public Class SimulationTests
         End Try
     End Sub
 
+    ' NN % of Equity gives each entry its score's share of the equity, with no cap (more than half of
+    ' it here); the entries of one bar together are held to the buying power (the cash left)
+    <Fact>
+    Public Sub EntriesOfABarStayWithinTheBuyingPower()
+        Dim aasOrders()() As String = Nothing
+        Dim asEntries() As String = PortSim("NSVotingEngine.CSimulationNNPercentOfEquity", aasOrders).Where(Function(s) s.Contains(" at ") AndAlso Not s.Contains(" 0 at ")).ToArray()
+        Assert.Equal(2 * (aasOrders(0).Length - 1), asEntries.Length)
+        For Each oBar As IGrouping(Of String, String) In asEntries.GroupBy(Function(s) s.Split(" "c)(0))
+            Dim adInvested() As Double = oBar.Select(Function(s) Val(s.Split(" "c)(Array.IndexOf(s.Split(" "c), "investment") + 1))).ToArray()
+            Dim dEquity As Double = Val(oBar.First().Split(" "c).Last())
+            Assert.InRange(adInvested(0), dEquity / 2, dEquity)
+            Assert.InRange(adInvested.Sum(), 0, dEquity)
+        Next
+    End Sub
+
 End Class
