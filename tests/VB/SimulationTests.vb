@@ -9,10 +9,13 @@ Public Class SimulationTests
 
     Private ReadOnly moVote As Object = PelviLix.modUtilityMain.goVote
     Private ReadOnly moDPMgr As CallaRo.IOTDPMgr = CallaRo.modMain.goIOTDPMgr
+    Private ReadOnly moGlobals As PelviLix.CGlobals = PelviLix.modUtilityMain.goGlobals
+    Private ReadOnly moProfileDB As PelviLix.CADOConnection = If(moGlobals Is Nothing, Nothing, moGlobals.gdbProfile)
 
     Public Sub Dispose() Implements IDisposable.Dispose
         PelviLix.modUtilityMain.goVote = moVote
         CallaRo.modMain.goIOTDPMgr = moDPMgr
+        If moGlobals IsNot Nothing Then moGlobals.gdbProfile = moProfileDB
     End Sub
 
     Private Shared msStrategy As String
