@@ -124,9 +124,21 @@ namespace System.Data.OleDb
             var db = Db("ExecuteReader");
             object[] args;
             string sql = dao.Jet.TranslateExpr(Bound(db, out args));
-            var c = db.Cmd(sql, args);
-            try { return new OleDbDataReader(c.ExecuteReader(), connection, behavior); }
-            catch (SqliteException e) { c.Dispose(); throw OleDbException.From(dao.Jet.FromSqlite(e, sql)); }
+            for (;;)
+            {
+                var c = db.Cmd(sql, args);
+                try { return new OleDbDataReader(c.ExecuteReader(), connection, behavior); }
+                catch (SqliteException e)
+                {
+                    c.Dispose();
+                    // Jet takes a name that is no field for a parameter, and describes the columns
+                    // without its value: a schema is read with the name as an unset parameter (NULL)
+                    Match m = Regex.Match(e.Message, @"no such column: ([\w$]+)");
+                    string unset = m.Success ? Regex.Replace(sql, @"(?<![\w\[.])" + Regex.Escape(m.Groups[1].Value) + @"(?![\w\]])", "NULL") : sql;
+                    if ((behavior & CommandBehavior.SchemaOnly) == 0 || unset == sql) throw OleDbException.From(dao.Jet.FromSqlite(e, sql));
+                    sql = unset;
+                }
+            }
         }
     }
 
