@@ -186,7 +186,8 @@ namespace C1.Win.C1TrueDBGrid
             {
                 foreach (KeyValuePair<string, string> d in laidOut)
                 {
-                    DataGridViewColumn c = designed.FirstOrDefault(n => string.Equals(n.Name, d.Key, StringComparison.OrdinalIgnoreCase)) ?? new DataGridViewTextBoxColumn();
+                    DataGridViewColumn c = designed.FirstOrDefault(n => string.Equals(n.Name, d.Key, StringComparison.OrdinalIgnoreCase))
+                        ?? (fields.Find(d.Value, true)?.PropertyType == typeof(bool) ? new DataGridViewCheckBoxColumn() : (DataGridViewColumn)new DataGridViewTextBoxColumn());
                     c.Name = c.HeaderText = d.Key;
                     c.DataPropertyName = d.Value;
                     base.Columns.Add(c);
