@@ -11,8 +11,8 @@ Imports CallaRo.modLocalize
 Friend Class ctlBlockStopsExits
     Inherits CallaRo.ctlBase
 
-    Friend WithEvents tdbStops As New C1.Win.C1TrueDBGrid.C1TrueDBGrid With {.Dock = DockStyle.Fill}
-    Friend WithEvents tdbParameters As New C1.Win.C1TrueDBGrid.C1TrueDBGrid With {.Dock = DockStyle.Fill}
+    Friend WithEvents tdbStops As New C1.Win.C1TrueDBGrid.C1TrueDBGrid With {.Name = "tdbStops", .Dock = DockStyle.Fill}
+    Friend WithEvents tdbParameters As New C1.Win.C1TrueDBGrid.C1TrueDBGrid With {.Name = "tdbParameters", .Dock = DockStyle.Fill}
     Friend mdelAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter
 
     Private ReadOnly fraExecution As New GroupBox With {.Dock = DockStyle.Top, .Height = 96}
@@ -40,6 +40,10 @@ Friend Class ctlBlockStopsExits
         Controls.Add(oSplit)
         Controls.Add(fraExecution)
         Size = New Size(460, 340)
+        ' The grids' layouts, as the designer gave a grid its saved layout
+        Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(ctlBlockStopsExits))
+        tdbStops.PropBag = resources.GetString("tdbStops.PropBag")
+        tdbParameters.PropBag = resources.GetString("tdbParameters.PropBag")
     End Sub
 
     Protected Overrides Sub TranslateForm()

@@ -34,6 +34,10 @@ Public Class VotingScreensTests
         Return CType(oForm, Control).Controls.Find(sName, True).First()
     End Function
 
+    Private Shared Function AllControls(ByVal oControl As Control) As IEnumerable(Of Control)
+        Return oControl.Controls.Cast(Of Control)().SelectMany(Function(o) {o}.Concat(AllControls(o)))
+    End Function
+
     Private Shared Function StrategyFile(ByVal sName As String) As String
         Return Path.Combine(StartTests.AppFolder(), "Strategies", sName & ".ots")
     End Function
@@ -97,6 +101,43 @@ Public Class VotingScreensTests
         Using oIni As New PelviLix.CIni(StrategyFile(sName), "Expectancy1")
             Assert.True(CBool(oIni.LoadData("General", "MinHitRateEnabled", False)))
             Assert.Equal(0.55F, CSng(oIni.LoadData("General", "MinHitRate", 0.0F)), 3)
+        End Using
+        File.Delete(StrategyFile(sName))
+    End Sub
+
+    ' The Orders block's form (show ... Strategy Orders1): on its Exits page the first stop enabled
+    ' in the stops' grid, its first parameter's default set to 7 in the parameters' grid and exits
+    ' by Stop market, OK; the strategy file then holds the stop enabled, its parameter's new
+    ' default and the exit execution (Stop market, 2)
+    <Fact>
+    Public Sub TheOrdersFormAppliesItsGridsAndExecutionToTheBlockAndTheStrategyFileKeepsThem()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim sStop As String = Nothing, sParameter As String = Nothing
+        StartTests.FindPlugins()
+        OnForms([Step]("frmStrategyMain", Sub(f)
+                                                 f.TestAddingBlock("NSVotingEngine.CBlockStops")
+                                                 Control(f, "cmdOK").PerformClick()
+                                             End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmStrategyMain", {sName})
+        OnForms([Step]("frmBlockStops", Sub(f)
+                                               Dim oStops As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Control(f, "tdbStops")
+                                               Dim oParameters As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Control(f, "tdbParameters")
+                                               sStop = oStops.Columns("Stop").Value
+                                               oStops.Columns("Enabled").Value = True
+                                               oParameters.Row = 0
+                                               sParameter = oParameters.Columns("Parameter").Value
+                                               oParameters.Columns("Default").Value = 7.0F
+                                               AllControls(f).OfType(Of RadioButton)().First(Function(o) o.Text = "Stop market").Checked = True
+                                               Control(f, "cmdOK").PerformClick()
+                                           End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockStops", {sName, "Orders1"})
+
+        Using oIni As New PelviLix.CIni(StrategyFile(sName), "Orders1")
+            Assert.Equal(2, CInt(oIni.LoadData("Execution", "ExitExecution", 0)))
+        End Using
+        Using oConn As New PelviLix.CADOConnection(PelviLix.CADOConnection.FormatDSNJET(StrategyFile(sName)))
+            Assert.True(CBool(oConn.GetDataTable("SELECT * FROM [Orders1_Stops]", "Stops").Select("Stop = '" & sStop & "'").Single()("Enabled")))
+            Assert.Equal(7.0F, CSng(oConn.GetDataTable("SELECT * FROM [Orders1_Parameters]", "Parameters").Select("Stop = '" & sStop & "' AND ParameterName = '" & sParameter & "'").Single()("DefaultValue")))
         End Using
         File.Delete(StrategyFile(sName))
     End Sub
