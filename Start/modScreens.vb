@@ -10,6 +10,8 @@ Imports System.IO
 '''   show NSVotingEngine.frmBlockX Name Block        a block's settings (its EditSettings); what
 '''                                                   its OK changed is saved to the strategy file
 '''   show NSVotingEngine.frmBlockXAssistant Name Block  the block's assistant (its ClickVote, a plain click)
+'''   show NSVotingEngine.frmBlockXProbe Name Block [bar]  the block's vote probe on a run of the strategy
+'''   show NSVotingEngine.frmVotingAdvisor Name [bar]        the voting advisor on a run of the strategy
 ''' </summary>
 Public Module modScreens
 
@@ -20,6 +22,18 @@ Public Module modScreens
         Dim sPath As String = sAppPath & "\Strategies\" & sName & ".ots"
         ' A new strategy: its file made as CIni makes a settings database where it is missing
         If Not File.Exists(sPath) Then Call New PelviLix.CIni(sPath, "INI").Dispose()
+        ' A vote probe (and GA Signals' scatter, from its probe) and the voting advisor open on a run's
+        ' signals as a click on a vote in the chart opened them: the strategy run on the start's bars
+        ' as the strategy command runs it, then the strategy manager's ClickVote at the bar given (else
+        ' the last), a shift-click on the block's vote, a plain click on the strategies' vote (advisor)
+        If sClass.EndsWith("Probe") OrElse sClass.EndsWith("Scatter") OrElse sClass.EndsWith("Advisor") Then
+            Dim sBars As String = Path.Combine(PelviLix.modAppUtils.AppPath, "bars.csv")
+            Dim oSignals As CallaRo.CVotingSignalsBase = modStrategies.Strategy({sPath}, sBars, TextWriter.Null)
+            Dim oDP As CallaRo.CDP = modStrategies.LoadBars(sBars)
+            Dim sBlock As String = If(sClass.EndsWith("Advisor"), "", asArgs(1))
+            CObj(PelviLix.modUtilityMain.goVote).ClickVote(1S, If(sBlock = "", 0S, 1S), sName, sBlock, oDP, Nothing, oSignals, modStrategies.AnalyzeSettings(oDP), Nothing, oDP.Periodicity, oDP.Compression, If(IsNumeric(asArgs.Last()), CInt(asArgs.Last()), oDP.NumRec - 1), sPath)
+            Return
+        End If
         Dim oStrategy As Object = NewStrategyManager().AddStrategy(sPath, True)
         If String.Equals(sClass, "NSVotingEngine.frmStrategyMain", StringComparison.OrdinalIgnoreCase) Then
             oStrategy.EditSettings("Start", sPath, Nothing)

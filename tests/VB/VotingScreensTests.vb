@@ -142,6 +142,24 @@ Public Class VotingScreensTests
         File.Delete(StrategyFile(sName))
     End Sub
 
+    ' A vote probe (show ... Strategy Block bar) on a run of the start's sample strategy on its bars:
+    ' at bar 31 the vote block's probe counts its two systems as sources and the one that voted, a
+    ' long (RSI-C's, the strategy's long signal of that bar)
+    <Fact>
+    Public Sub TheVoteProbeCountsTheVotesOfTheRunAtItsBar()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim asCounts() As String = Nothing
+        StartTests.FindPlugins()
+        File.Copy(StrategyFile("Sample"), StrategyFile(sName))
+        OnForms([Step]("frmBlockClassicOTVotingProbe", Sub(f)
+                                                              asCounts = {"lblNumSignals", "lblNumLongs", "lblNumShorts", "LblNumSources"}.Select(Function(s) CStr(Control(f, s).Text)).ToArray()
+                                                              Control(f, "cmdOK").PerformClick()
+                                                          End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockClassicOTVotingProbe", {sName, "Vote1", "31"})
+        File.Delete(StrategyFile(sName))
+        Assert.Equal({"# of Signals: 1", "# of Long Signals: 1", "# of Short Signals: 0", "# of Sources: 2"}, asCounts)
+    End Sub
+
     ' The ITS editor's new method (show NSVotingEngine.frmITSEditor, New, a name and the first
     ' allocation method): in the method editor the default market state's first allocation ratio
     ' (Max Positions) gets the default 10, Save; the method's file keeps it with the state's ratios

@@ -244,9 +244,9 @@ Friend Class frmBlockStopsProbe
                         ' "1" and "-1" are the codes that tdbStops_OwnerDrawCell turns into long
                         ' and short icons. With no signal on nRec the cell stays empty and is
                         ' drawn as text.
-                        drRow(5) = "1"
+                        drRow("Signal") = "1"
                     ElseIf SigSign(oTrack.anSig(nS)) = enuSigSign.enuShort Then
-                        drRow(5) = "-1"
+                        drRow("Signal") = "-1"
                     End If
                 End If
             Next nS
@@ -266,8 +266,7 @@ Friend Class frmBlockStopsProbe
         tdbStops.SetDataBinding(mdtStops, "", True)
         tdbStops.Columns("Signal").DataField = "Signal"
 
-        ' Index 5 must be the added Signal column, which holds only when dtStops has exactly five
-        ' columns.
+        ' Index 5 is the Signal column of the grid's layout
         tdbStops.Splits.Item(0).DisplayColumns.Item(5).OwnerDraw = True
         tdbStops.Splits.Item(0).FilterActive = True
         tdbStops.Columns(0).FilterText = "True"
