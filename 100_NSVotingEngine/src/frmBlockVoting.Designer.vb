@@ -82,5 +82,5 @@ Partial Class frmBlockVoting
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents ctlBlockVoting1 As ctlBlockVoting
+    Friend WithEvents ctlBlockVoting1 As New ctlBlockVoting
 End Class
