@@ -30,7 +30,7 @@ Partial Public Class ctlTrade
 
     Friend Sub Initialize(ByVal oPositionMgr As IPositionManager, ByVal oSymbol As LandeBex, ByVal oDataManager As IDataManager, ByVal oDP As CNSDPBase, ByVal oOTUtility As IOTUtility,
                           ByVal oOrderSupport As IOrderSupport, ByVal colStops As SortedList, ByVal oIni As CIni, ByVal nAdvisor As Integer)
-        Dim listStops As New List(Of String) From {"No Condition"}
+        Dim listStops As New List(Of CStopInfo) From {New CStopInfo("No Condition", "")}
         mbInitializing = True
         Try
             moPositionMgr = oPositionMgr
@@ -46,13 +46,14 @@ Partial Public Class ctlTrade
             mcolQuickStops = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each sName As String In mcolStops.Keys
                 mcolShownStops(sName) = New CStopInfo(sName, CStr(mcolStops(sName)))
-                listStops.Add(sName)
+                listStops.Add(mcolShownStops(sName))
             Next
             For Each t In QuickStops()
                 If mcolStops.ContainsKey(t.Item3) Then mcolQuickStops(t.Item3) = CStr(mcolStops(t.Item3))
                 t.Item1.Enabled = mcolQuickStops.ContainsKey(t.Item3)
                 If oIni IsNot Nothing Then t.Item2.Text = CStr(oIni.LoadData(INI_SECTION_QUICK_STOPS, t.Item3, If(t.Item2.Name.Contains("Percent"), 5.0!, 1.0!)))
             Next
+            cmbStops.DisplayMember = "Name" : cmbStops.ValueMember = "Name"
             cmbStops.DataSource = listStops
             InitAccounts(oOrderSupport)
             lblSymbol.Text = If(oDP Is Nothing, "", oDP.Symbol)
@@ -149,7 +150,7 @@ Partial Public Class ctlTrade
     Private Sub ShowConditionStop(ByVal oCondition As ITradeCondition)
         RemoveHandler cmbStops.SelectedIndexChanged, AddressOf cmbStops_SelectedIndexChanged
         Try
-            If oCondition IsNot Nothing AndAlso oCondition.Stop IsNot Nothing AndAlso cmbStops.Items.Contains(oCondition.StopInfo.sName) Then
+            If oCondition IsNot Nothing AndAlso oCondition.Stop IsNot Nothing AndAlso mcolShownStops.ContainsKey(oCondition.StopInfo.sName) Then
                 cmbStops.SelectedValue = oCondition.StopInfo.sName
             Else
                 cmbStops.SelectedValue = "No Condition"
