@@ -320,7 +320,16 @@ Public Class CPaperClient
     End Function
     Public Function CancelOrder(ByVal sOrderNumber As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrder
     End Function
+    ''' <summary>The account's open orders of the symbol cancelled: out of the open orders and the brokerage database</summary>
     Public Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrders
+        Using oOrders As New QuariRex.COrderDatabase(msBroker, moDB)
+            For Each oOrder As IOrder In OpenOrderCollection.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
+                OpenOrderCollection.RemoveOrder(oOrder.OrderNumber)
+                oOrders.Remove(oOrder, False)
+                moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
+            Next
+        End Using
+        Return True
     End Function
     Public Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrders
     End Function
