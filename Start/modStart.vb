@@ -481,6 +481,8 @@ Public Module modStart
         Dim oManager As ITradePlanManager = modBrokerEngine.BrokerManager().TradePlanManager
         ' The program's settings, which the shell set and the windows keep (the basket's amounts)
         If PelviLix.modUtilityMain.goGlobals.goIni Is Nothing Then PelviLix.modUtilityMain.goGlobals.goIni = PelviLix.modUtilityMain.goProfileIni
+        ' The shell's main periodicity (its chart's), of which the windows ask the symbols' data: the start's bars'
+        PelviLix.modUtilityMain.goGlobals.MainPeriodicity = oDP.Period.Periodicity : PelviLix.modUtilityMain.goGlobals.MainCompression = oDP.Period.Compression
         If oManager Is Nothing Then oManager = New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, PelviLix.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath()), False)
         Dim sError As String = ""
         Select Case sClass
