@@ -43,7 +43,7 @@ Public Class PridaTiaTests
     Private Shared Sub AddAccount(ByVal oDB As dao.Database, ByVal sName As String, ByVal bDefault As Boolean)
         Dim oAccount As IAccount = New CAccount
         oAccount.AccountName = sName : oAccount.AccountNumber = sName & "-1" : oAccount.DefaultAccount = bDefault
-        oAccount.OpeningBalance = 10000 : oAccount.CurrentCash = 10000 : oAccount.CurrentEquity = 10000
+        oAccount.OpeningBalance = 10000 : oAccount.CurrentCash = 10000 : oAccount.CurrentEquity = 10000 : oAccount.CurrentBP = 11000
         Using oAccounts As New CAccountDatabase("Paper", oDB)
             oAccounts.Add(oAccount)
         End Using
@@ -140,6 +140,105 @@ Public Class PridaTiaTests
             Assert.Equal("tpOpenPositionInfo", CType(oForm.Controls.Find("tabBrokerAreas", True).Single(), TabControl).SelectedTab.Name)
         Finally
             oForm.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>The XYZ bars as the start loads a bar file, the trade confirmation turned off as its "do not show again" leaves it</summary>
+    Private Function XYZ() As CNSDPBase
+        Using oIni As New PelviLix.CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+            oIni.SaveData("Brokerage Options", "Use Trade Confirmation", False)
+        End Using
+        Return New Start.CBarFileDPMgr(msUserAppPath).LoadBarFile(Path.Combine(msUserAppPath, "XYZ.csv"))
+    End Function
+
+    ''' <summary>The filled orders of the brokerage database: number, symbol, action, quantity filled and price</summary>
+    Private Shared Function FilledOrders() As String()
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Dim colOrders As IOrderCollection = New COrderCollection
+        Using oOrders As New COrderDatabase("Paper", oDB)
+            oOrders.LoadHistOrders(colOrders)
+        End Using
+        oDB.Close()
+        Return colOrders.Orders.Select(Function(o) String.Join(" ", o.OrderNumber, o.Symbol, PelviLix.COrderUtils.OrderActionToString(o.OrderAction), o.QuantityFilled, o.ExecutionPrice)).ToArray()
+    End Function
+
+    ''' <summary>A control of the window by name (a designer's) or, for one made in code, by its field</summary>
+    Private Shared Function Find(Of T As Control)(ByVal oParent As Control, ByVal sName As String) As T
+        Dim oFound As Control = oParent.Controls.Find(sName, True).FirstOrDefault()
+        If oFound Is Nothing Then oFound = CType(oParent.GetType().GetProperty(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oParent), Control)
+        Return CType(oFound, T)
+    End Function
+
+    <Fact>
+    Public Sub TradeManagersPlanFromTheShippedTemplateIsSubmittedAndItsOrderFilledInTheBrokerageDatabase()
+        ' The template that ships (the template manager's New, saved from the editor): a market buy of the plan's quantity
+        Directory.CreateDirectory(Path.Combine(msUserAppPath, "TradePlans"))
+        Directory.CreateDirectory(Path.Combine(msUserAppPath, "Profiles"))   ' where the allocation keeps the profile's settings
+        File.Copy(Path.Combine(StartTests.AppFolder(), "..", "096_LanbeRa", "TradePlans", "Market.ott"), Path.Combine(msUserAppPath, "TradePlans", "Market.ott"))
+        Dim oDP As CNSDPBase = XYZ(), sError As String = ""
+        Assert.True(Manager().TradePlanManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError), sError)
+        Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeManager)().Single()
+        Try
+            Assert.Equal("Market", Find(Of ComboBox)(oForm, "cmbTemplates").Text)
+            ' The trade plan area: the plan's quantity edited to 30 and submitted
+            Find(Of RadioButton)(oForm, "optTradePlan").Checked = True
+            Dim oOrderInfo As Control = Find(Of Control)(oForm, "ctlGlobalOrderInfo")
+            Find(Of TextBox)(oOrderInfo, "txtInitialQuantity").Text = "30"
+            Find(Of Button)(oOrderInfo, "cmdSubmit").PerformClick()
+
+            ' The paper broker filled it at the last close (its number follows the open order 1); the plan is done
+            Assert.Equal({"2 XYZ Buy 30 12.5"}, FilledOrders())
+            Assert.Null(Manager().TradePlanManager.ActiveTradePlan("A1", oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType))
+            ' and the completed plan's cancelling of the symbol's open orders (none left) raised no alert
+            Assert.Empty(Application.OpenForms.OfType(Of BelleTec.frmAlert)())
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub QuickTradesOrderIsSubmittedAndFilledInTheBrokerageDatabase()
+        Dim oDP As CNSDPBase = XYZ()
+        Manager().TradePlanManager.ShowQuickTrade(oDP)
+        Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeQuick)().Single()
+        Try
+            Find(Of TextBox)(Find(Of Control)(oForm, "ctlOrderQuick"), "txtQuantity").Text = "40"
+            Find(Of Button)(oForm, "cmdSubmit").PerformClick()
+
+            Assert.Equal({"2 XYZ Buy 40 12.5"}, FilledOrders())
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BasketSizesItsTradeFromItsShareOfTheBuyingPowerInIncrements()
+        Dim oOldIni As PelviLix.CIni = PelviLix.modUtilityMain.goGlobals.goIni
+        Dim nOldPeriodicity As enuPeriodicity = PelviLix.modUtilityMain.goGlobals.MainPeriodicity, nOldCompression As Short = PelviLix.modUtilityMain.goGlobals.MainCompression
+        Dim oDP As CNSDPBase = XYZ()
+        ' As the start sets them: the program's settings and the main periodicity, the bars'
+        PelviLix.modUtilityMain.goGlobals.goIni = New PelviLix.CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+        PelviLix.modUtilityMain.goGlobals.MainPeriodicity = enuPeriodicity.Daily : PelviLix.modUtilityMain.goGlobals.MainCompression = 1
+        Try
+            Manager().TradePlanManager.DisplayBasketUI("Test", {"XYZ"}, {oDP.Country}, {oDP.Exchange}, {oDP.SymbolType}, {"XYZ"})
+            Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeBasket)().Single()
+            Try
+                ' Long, at the settings' defaults: 10% of the buying power for the basket, in increments of 10
+                Find(Of RadioButton)(oForm, "optLong").Checked = True
+                Dim oOrders As DataTable = CType(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOrders").DataSource, DataView).Table
+                Dim dEnd As Date = Now.AddSeconds(10)
+                While CInt(oOrders.Rows(0)("Qty")) = 0 AndAlso Now < dEnd
+                    Application.DoEvents()
+                End While
+                ' 10% of 11,000 is 1,100; at the last close 12.5 that buys 88, 90 in tens
+                Assert.Equal({"12.5", "90", "1125"}, {CStr(oOrders.Rows(0)("Last")), CStr(oOrders.Rows(0)("Qty")), CStr(oOrders.Rows(0)("Net"))})
+            Finally
+                oForm.Dispose()
+            End Try
+        Finally
+            PelviLix.modUtilityMain.goGlobals.goIni.Dispose()
+            PelviLix.modUtilityMain.goGlobals.goIni = oOldIni
+            PelviLix.modUtilityMain.goGlobals.MainPeriodicity = nOldPeriodicity : PelviLix.modUtilityMain.goGlobals.MainCompression = nOldCompression
         End Try
     End Sub
 
