@@ -169,12 +169,16 @@ Public Class PridaTiaTests
         Return CType(oFound, T)
     End Function
 
+    ''' <summary>The template that ships (the template manager's New, saved from the editor: a market buy of the plan's quantity), where the build lays it out</summary>
+    Private Sub ShipTemplate()
+        Directory.CreateDirectory(Path.Combine(msUserAppPath, "TradePlans"))
+        File.Copy(Path.Combine(StartTests.AppFolder(), "..", "096_LanbeRa", "TradePlans", "Market.ott"), Path.Combine(msUserAppPath, "TradePlans", "Market.ott"))
+    End Sub
+
     <Fact>
     Public Sub TradeManagersPlanFromTheShippedTemplateIsSubmittedAndItsOrderFilledInTheBrokerageDatabase()
-        ' The template that ships (the template manager's New, saved from the editor): a market buy of the plan's quantity
-        Directory.CreateDirectory(Path.Combine(msUserAppPath, "TradePlans"))
+        ShipTemplate()
         Directory.CreateDirectory(Path.Combine(msUserAppPath, "Profiles"))   ' where the allocation keeps the profile's settings
-        File.Copy(Path.Combine(StartTests.AppFolder(), "..", "096_LanbeRa", "TradePlans", "Market.ott"), Path.Combine(msUserAppPath, "TradePlans", "Market.ott"))
         Dim oDP As CNSDPBase = XYZ(), sError As String = ""
         Assert.True(Manager().TradePlanManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError), sError)
         Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeManager)().Single()
@@ -212,9 +216,10 @@ Public Class PridaTiaTests
     End Sub
 
     <Fact>
-    Public Sub BasketSizesItsTradeFromItsShareOfTheBuyingPowerInIncrements()
+    Public Sub BasketSizesItsTradeFromItsShareOfTheBuyingPowerInIncrementsAndSubmitsItOnTheTemplateChosen()
         Dim oOldIni As PelviLix.CIni = PelviLix.modUtilityMain.goGlobals.goIni
         Dim nOldPeriodicity As enuPeriodicity = PelviLix.modUtilityMain.goGlobals.MainPeriodicity, nOldCompression As Short = PelviLix.modUtilityMain.goGlobals.MainCompression
+        ShipTemplate()
         Dim oDP As CNSDPBase = XYZ()
         ' As the start sets them: the program's settings and the main periodicity, the bars'
         PelviLix.modUtilityMain.goGlobals.goIni = New PelviLix.CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
@@ -232,6 +237,11 @@ Public Class PridaTiaTests
                 End While
                 ' 10% of 11,000 is 1,100; at the last close 12.5 that buys 88, 90 in tens
                 Assert.Equal({"12.5", "90", "1125"}, {CStr(oOrders.Rows(0)("Last")), CStr(oOrders.Rows(0)("Qty")), CStr(oOrders.Rows(0)("Net"))})
+
+                ' Submitted on the shipped template: its plan buys the 90, which the paper broker fills
+                Find(Of ComboBox)(oForm, "cmbTradeplan").SelectedItem = "Market"
+                Find(Of Button)(oForm, "cmdSubmitOrders").PerformClick()
+                Assert.Equal({"2 XYZ Buy 90 12.5"}, FilledOrders())
             Finally
                 oForm.Dispose()
             End Try
