@@ -177,33 +177,13 @@ Public Class StrategiesTests
         Assert.Equal(asKept, asLines.Skip(1))
     End Sub
 
-    ' "TradePlans" on the plan of the template that the template manager's New makes (a market
-    ' entry leading to the plan's final step), saved through the start's trade-plan manager: a new
-    ' block takes the default template and keeps it in the strategy file. The first vote enters on
-    ' the next bar at its open (the order's value signed by its side) and is held to the last bar
+    ' "TradePlans" on the plan of the template that ships (096's Market, made by the template
+    ' manager's New: a market entry leading to the plan's final step), the start's default: a new
+    ' block takes it and keeps it in the strategy file. The first vote enters on the next bar at its
+    ' open (the order's value signed by its side) and is held to the last bar
     <Fact>
     Public Sub TradePlansEntersTheVoteByItsTemplatesPlan()
-        StartTests.FindPlugins()
-        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath())
-        Dim oManager As New LanbeRa.CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, oDB, False)
-        Dim oTemplate As ITradePlanTemplate = oManager.EmptyTemplate(), oCondition As ITradeCondition = New LanbeRa.CTradeCondition, oOrder As ITradePlanOrder = New LanbeRa.CTradePlanOrder
-        oOrder.OrderClass = IOrder.enuOrderClass.eEquityOrder : oOrder.OrderType = IOrder.enuOrderType.Market : oOrder.OrderAction = IOrder.enuOrderAction.OpenLong
-        oOrder.QuantityPercent = PelviLix.COrderUtils.DefaultQuantity
-        oCondition.ConditionType = ITradeCondition.enuConditionType.Conditional : oCondition.NextStep = 1 : oCondition.Orders.Add(oOrder)
-        oTemplate.LongPlan.Steps(0).Conditions.Add(oCondition)
-        oTemplate.LongPlan.AddTradeStep(New LanbeRa.CTradeStep)
-        oTemplate.ShortPlan = oManager.CloneTradePlan(oTemplate.LongPlan)
-        oTemplate.ShortPlan.SetPlanDirection(IOrder.enuOrderAction.OpenShort)
-        oTemplate.CopyLong = True : oTemplate.TemplateName = "Market"
-        Dim sError As String = "", sFile As String = Path.Combine(PelviLix.modAppUtils.UserAppPath, "TradePlans", "Market.ott"), sStrategy As String
-        Assert.True(oManager.SaveTemplate(oTemplate, sError), sError)
-        Try
-            sStrategy = NewStrategy(MV2C, {"NSVotingEngine.CBlockTradePlans"}.Concat(SYSTEMS.Skip(1)).ToArray())
-        Finally
-            File.Delete(sFile.Replace("\", Path.DirectorySeparatorChar))
-            oManager.Dispose()
-            oDB.Close()
-        End Try
+        Dim sStrategy As String = NewStrategy(MV2C, {"NSVotingEngine.CBlockTradePlans"}.Concat(SYSTEMS.Skip(1)).ToArray())
         Dim afClose() As Single = Swings(120)
         Dim asLines() As String = RunStrategies(afClose, sStrategy)
         Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS.Skip(1).ToArray())).Skip(1).First().Split(" "c)
