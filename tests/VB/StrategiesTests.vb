@@ -177,6 +177,67 @@ Public Class StrategiesTests
         Assert.Equal(asKept, asLines.Skip(1))
     End Sub
 
+    ' Runs each step on the next form of its name that the start shows, in the dialogs' idle loop
+    Private Shared Sub OnForms(ByVal ParamArray aoSteps() As Tuple(Of String, Action(Of Object)))
+        Dim oSteps As New Queue(Of Tuple(Of String, Action(Of Object)))(aoSteps)
+        Dim oIdle As EventHandler = Nothing
+        oIdle = Sub(s, e)
+                    If oSteps.Count = 0 Then RemoveHandler System.Windows.Forms.Application.Idle, oIdle : Exit Sub
+                    Dim oForm As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().LastOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = oSteps.Peek().Item1)
+                    If oForm IsNot Nothing Then oSteps.Dequeue().Item2.Invoke(oForm)
+                End Sub
+        AddHandler System.Windows.Forms.Application.Idle, oIdle
+    End Sub
+
+    Private Shared Function FormControl(ByVal oForm As Object, ByVal sName As String) As Object
+        Return CType(oForm, System.Windows.Forms.Control).Controls.Find(sName, True).First()
+    End Function
+
+    ' A strategy made by NewStrategy, in UserAppPath\Strategies where the start's screens open it
+    Private Shared Function UserStrategy(ByVal colParam As SortedList, ByVal ParamArray asProgIDs() As String) As String
+        Dim sFile As String = Path.Combine(StartTests.AppFolder(), "Strategies", "T" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".ots")
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        File.Copy(NewStrategy(colParam, asProgIDs), sFile)
+        Return sFile
+    End Function
+
+    ' "Orders" with its re-entry set in its form (show NSVotingEngine.frmBlockStops Strategy
+    ' Orders1): "Re-enter trades if stopped out", once (N-Times, 1 by default), at any loss (Max
+    ' Loss 100000), while the stop's exit is within 10 bars of the signal that began the trade (Time
+    ' Limit). The shorts, stopped by Fixed Loss 8 bars after their signals, are entered again on the
+    ' bar after their exit at the exit bar's close, and the re-entry, stopped at once, is not; the
+    ' longs, stopped by Rule of Eights 12 bars after theirs, are not
+    <Fact>
+    Public Sub OrdersReEntersTheTradesItsStopsEndByItsReEntryRule()
+        Dim afClose() As Single = Swings(120)
+        Dim sFile As String = UserStrategy(MV2C, SYSTEMS)
+        Dim asBefore() As String = RunStrategies(afClose, sFile).Where(Function(s) s.StartsWith("order ")).ToArray()
+        OnForms(Tuple.Create("frmBlockStops", New Action(Of Object)(Sub(f)
+                                                                        FormControl(f, "optReentryReenter").Checked = True
+                                                                        Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = FormControl(f, "tdbReEntryParameters")
+                                                                        oGrid.Row = 1
+                                                                        oGrid.Columns("Default").Value = 100000.0F
+                                                                        oGrid.Row = 2
+                                                                        oGrid.Columns("Default").Value = 10.0F
+                                                                        FormControl(f, "cmdOK").PerformClick()
+                                                                    End Sub)))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockStops", {Path.GetFileNameWithoutExtension(sFile), "Orders1"})
+        Dim asAfter() As String = RunStrategies(afClose, sFile).Where(Function(s) s.StartsWith("order ")).ToArray()
+        File.Delete(sFile)
+        Dim asExpected As New List(Of String)
+        For Each sOrder As String In asBefore
+            Dim asPart() As String = sOrder.Split(" "c)
+            asExpected.Add(asPart(1) & " " & asPart(2))
+            If CInt(asPart(6)) - (CInt(asPart(2)) - 1) < 10 Then asExpected.Add(asPart(1) & " " & (CInt(asPart(6)) + 1))
+        Next
+        Assert.Equal({"Short", "Long", "Short", "Long", "Short"}, asBefore.Select(Function(s) s.Split(" "c)(1)))
+        Assert.Equal(asExpected, asAfter.Select(Function(s) s.Split(" "c)(1) & " " & s.Split(" "c)(2)))
+        For n As Integer = 1 To asAfter.Length - 1
+            Dim asPart() As String = asAfter(n).Split(" "c), nExit As Integer = CInt(asAfter(n - 1).Split(" "c)(6))
+            If CInt(asPart(2)) = nExit + 1 Then Assert.Equal(afClose(nExit), CSng(Val(asPart(4))), 3)
+        Next
+    End Sub
+
     ' "TradePlans" on the plan of the template that ships (096's Market, made by the template
     ' manager's New: a market entry leading to the plan's final step), the start's default: a new
     ' block takes it and keeps it in the strategy file. The first vote enters on the next bar at its
