@@ -2117,7 +2117,7 @@ Public Enum enuVBACompileProject
     enuSetup = enuCompileSetups
     enuSetups = enuCompileSetups
     enuStops = enuCompileUserDefined
-    enuStrategies = enuCompileStrategies
+    enuStrategies = enuCompileAllStrategies
     enuStrategy = enuCompileStrategies
     enuStrategyVBA = enuCompileStrategies
     enuStrategyWizard = enuCompileWizard
