@@ -201,6 +201,40 @@ Public Class StrategiesTests
         Return sFile
     End Function
 
+    Private Shared Function FormControls(ByVal oControl As System.Windows.Forms.Control) As IEnumerable(Of System.Windows.Forms.Control)
+        Return oControl.Controls.Cast(Of System.Windows.Forms.Control)().SelectMany(Function(o) {o}.Concat(FormControls(o)))
+    End Function
+
+    ' "Filter" on the vote, with a filter made in its form (show NSVotingEngine.frmBlockFilter
+    ' Strategy Filter1): Add Filter, named in its input box, its long condition "Close > 111" and
+    ' short "Close < 100" (scripts, compiled on OK); the vote's longs on bars closing above 111 and
+    ' its shorts on bars closing below 100 are kept, the others removed
+    <Fact>
+    Public Sub FilterRemovesTheVotesItsConditionsReject()
+        Dim afClose() As Single = Swings(120)
+        Dim asVote() As String = RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS.Skip(1).ToArray())).Skip(1).ToArray()
+        Dim sFile As String = UserStrategy(MV2C, {"NSVotingEngine.CBlockFilter"}.Concat(SYSTEMS.Skip(1)).ToArray())
+        Dim delCondition As Func(Of Object, String, System.Windows.Forms.Control) = Function(f, s) FormControls(f).First(Function(o) o.Text = s).Parent.Controls.OfType(Of System.Windows.Forms.TextBox)().First()
+        OnForms(Tuple.Create("frmBlockFilter", New Action(Of Object)(Sub(f)
+                                                                         FormControls(f).OfType(Of System.Windows.Forms.Button)().First(Function(o) o.Text = "Add Filter").PerformClick()
+                                                                         delCondition(f, "Long condition:").Text = "Close > 111"
+                                                                         delCondition(f, "Short condition:").Text = "Close < 100"
+                                                                         FormControls(f).OfType(Of System.Windows.Forms.Button)().First(Function(o) o.Text = "&OK").PerformClick()
+                                                                     End Sub)),
+                Tuple.Create("Form", New Action(Of Object)(Sub(f)
+                                                               FormControls(f).OfType(Of System.Windows.Forms.TextBox)().First().Text = "Level"
+                                                               FormControls(f).OfType(Of System.Windows.Forms.Button)().First(Function(o) o.Text = "OK").PerformClick()
+                                                           End Sub)))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockFilter", {Path.GetFileNameWithoutExtension(sFile), "Filter1"})
+        Dim asLines() As String = RunStrategies(afClose, sFile)
+        File.Delete(sFile)
+        Directory.Delete(Path.Combine(StartTests.AppFolder(), "VBA", "Strategies", Path.GetFileNameWithoutExtension(sFile)), True)
+        Dim asKept() As String = asVote.Where(Function(v) If(v.EndsWith(" LONG"), afClose(CInt(v.Split(" "c)(0))) > 111, afClose(CInt(v.Split(" "c)(0))) < 100)).ToArray()
+        Assert.Equal("Filter1", asLines(0))
+        Assert.NotEqual(asVote.Length, asKept.Length)
+        Assert.Equal(asKept, asLines.Skip(1))
+    End Sub
+
     ' "Orders" with its re-entry set in its form (show NSVotingEngine.frmBlockStops Strategy
     ' Orders1): "Re-enter trades if stopped out", once (N-Times, 1 by default), at any loss (Max
     ' Loss 100000), while the stop's exit is within 10 bars of the signal that began the trade (Time
