@@ -66,6 +66,9 @@ Public Module modStrategies
         oSymbol.Initialize(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, "Start")
         For Each sFile As String In asFiles
             oStrategy = oVote.AddStrategy(Path.GetFullPath(sFile), True)
+            ' Its scripts (a Filter's conditions ...) compiled where out of date, as the manager's load compiled them (LoadVerifyCompileStrategy)
+            Dim sName As String = Path.GetFileNameWithoutExtension(sFile)
+            If CALMEVIA.CIDE.GetInstance().MustCompileProject(sName, enuVBACompileProject.Strategy, True, PelviLix.modDBUtils.RoundDateToSeconds(oStrategy.SettingsDate), New List(Of String)) Then oStrategy.CompileStrategy(sName, True, False)
         Next
         If asFiles.Length = 1 Then
             oStrategy.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, tSettings, oSymbol, Nothing, oSignals, Nothing, Nothing)
