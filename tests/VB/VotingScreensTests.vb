@@ -160,6 +160,29 @@ Public Class VotingScreensTests
         Assert.Equal({"# of Signals: 1", "# of Long Signals: 1", "# of Short Signals: 0", "# of Sources: 2"}, asCounts)
     End Sub
 
+    ' The Classic Confirmation probe (show ... Strategy Confirm1 bar) on a run of Orders, Confirm,
+    ' Vote and Systems on the start's bars: at bar 31 the vote below (Systems' RSI-C) brings a long
+    ' that the block's own systems confirm within its tolerance (a bar before): RSI-C's long at the
+    ' bar counts, MV2-C, silent in the window, is listed as a source without a vote; the result long
+    <Fact>
+    Public Sub TheConfirmationProbeCountsTheSourcesThatConfirmTheVoteWithinTheTolerance()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim asLabels() As String = Nothing, aoRows()() As Object = Nothing
+        Dim colParam As SortedList = StrategiesTests.Setting("Systems1", StrategiesTests.Setting("RSI-C", StrategiesTests.Setting("Enabled", True, "Optimize", False)),
+                                                             "Confirm1", StrategiesTests.Setting("RSI-C", StrategiesTests.Setting("Enabled", True, "Optimize", False), "MV2-C", StrategiesTests.Setting("Enabled", True, "Optimize", False)))
+        Dim sFile As String = StrategiesTests.NewStrategy(colParam, "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicConfirmation", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")
+        File.Move(sFile, StrategyFile(sName))
+        OnForms([Step]("frmBlockClassicConfirmationProbe", Sub(f)
+                                                                  asLabels = {"lblToleranceBefore", "lblLongs", "lblShorts"}.Select(Function(s) CStr(Control(f, s).Text)).ToArray()
+                                                                  aoRows = CType(Control(f, "tdbConfirm").DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(o) o.ItemArray).ToArray()
+                                                                  Control(f, "cmdOK").PerformClick()
+                                                              End Sub))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockClassicConfirmationProbe", {sName, "Confirm1", "31"})
+        File.Delete(StrategyFile(sName))
+        Assert.Equal({"Before Signal: 1", "# of Longs: 1", "# of Shorts: 0"}, asLabels)
+        Assert.Equal({"MV2-C-D|", "Result|1", "RSI-C-D|1", "Signal|1"}, aoRows.Select(Function(a) a(0) & "|" & a(2).ToString()).OrderBy(Function(s) s))
+    End Sub
+
     ' The ITS editor's new method (show NSVotingEngine.frmITSEditor, New, a name and the first
     ' allocation method): in the method editor the default market state's first allocation ratio
     ' (Max Positions) gets the default 10, Save; the method's file keeps it with the state's ratios
