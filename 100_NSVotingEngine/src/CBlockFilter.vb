@@ -386,6 +386,7 @@ Imports CallaRo
 
         If EditSettingsEx Then
             fEditSet.GetValues(mnFilterMethod, mfFilterPct, msSymbol, mnTimeframe, moStopNBar, moStopNPP, mbReversingSignals, mnOptimizeBy, mnHigherTimeframesMethod)
+            moStops.ReversingSignals = mbReversingSignals
             If Not mbDirty Then
                 SaveINISettings(oChangesIniNow)
                 mbDirty = (oChangesIni.CompareTo(oChangesIniNow) <> 0)

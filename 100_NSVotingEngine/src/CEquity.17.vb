@@ -315,6 +315,18 @@ Partial Public Class CEquity
         Return Enumerable.Range(0, 101).Select(Function(n) n / 100).OrderByDescending(Function(f) listReturns.Aggregate(1.0, Function(d, r) d * Math.Max(0, 1 + f * r))).First()
     End Function
 
+    ''' <summary>
+    ''' The strategies of the results database's orders (COrders' tables, Orders_ and the strategy)
+    ''' that an enabled market state of the methods trades by its own rule (IsStrategyEnabled: its
+    ''' selection, the portfolio simulation's setting or all strategies)
+    ''' </summary>
+    Private Function TradedStrategies(ByVal colMethods As IEnumerable(Of CITSMethod)) As List(Of String)
+        If moDBResults Is Nothing Then Return New List(Of String)
+        moDBResults.TableDefs.Refresh()
+        Return moDBResults.TableDefs.Cast(Of dao.TableDef)().Where(Function(o) o.Name.StartsWith("Orders_", StringComparison.OrdinalIgnoreCase)).Select(Function(o) o.Name.Substring(7)).
+            Where(Function(s) colMethods.SelectMany(Function(o) o.MarketStates).Any(Function(o) o.Enabled AndAlso o.IsStrategyEnabled(s))).ToList()
+    End Function
+
     Private Shared Function NewEquityOrder(ByVal oData As EvmeRen.COrderData, ByVal oRecord As EvmeRen.COrderRecord, ByVal sStrategy As String, ByVal nTradeID As Integer,
                                            ByVal dDate As Date, ByVal fPrice As Single, ByVal bExit As Boolean, ByVal nOrderType As IOrder.enuOrderType,
                                            ByVal oTradeOnSymbolX As CSymbolX) As CEquityOrder
@@ -333,13 +345,9 @@ Partial Public Class CEquity
                                           ByRef aoEquityOrders() As CEquityOrder, ByRef colTradesByTradeId As SortedList(Of Integer, CEquityOrder()),
                                           ByRef dOptimalF As Double, ByRef dMinDateLoadOrders As Date)
         Dim listOrders As New List(Of CEquityOrder)
-        Dim setStrategies As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         colTradesByTradeId = New SortedList(Of Integer, CEquityOrder())
-        For Each oMarketState As CITSMarketState In oMethod.MarketStates
-            If oMarketState.Enabled Then setStrategies.UnionWith(oMarketState.EnabledStrategies)
-        Next
-        For Each sStrategy As String In setStrategies
+        For Each sStrategy As String In TradedStrategies({oMethod})
             Dim aoOrders() As CEquityOrder = Nothing
             If LoadStrategyOrders(oParameters, sStrategy, String.Empty, Date.MinValue, dMarketDate, bIgnoreTradePlan, aoOrders, colTradesByTradeId, dOptimalF, oParameters.sList) Then listOrders.AddRange(aoOrders)
         Next
@@ -590,7 +598,7 @@ Partial Public Class CEquity
         mcolMethods = colMethods
         SetTestBoundaries(oSignalWatch, oDPManager, Nothing, oParameters)
         mdMinDate = oParameters.dStartDate : mdMinDateLoadOrders = mdMinDate : mdMaxDate = oParameters.dEndDate : mdMaxDateLoadOrders = mdMaxDate
-        For Each sStrategy As String In colMethods.SelectMany(Function(o) o.MarketStates).SelectMany(Function(o) o.EnabledStrategies).Distinct(StringComparer.OrdinalIgnoreCase)
+        For Each sStrategy As String In TradedStrategies(colMethods)
             Dim aoOrders() As CEquityOrder = Nothing
             If LoadStrategyOrders(oParameters, sStrategy, String.Empty, oParameters.dStartDate, oParameters.dEndDate, True, aoOrders, mcolEquityOrdersBytradeID, dOptimalF, oParameters.sList) Then listOrders.AddRange(aoOrders)
         Next

@@ -129,6 +129,7 @@ Public Class ctlOptimizationMetrics
     ''' <summary>
     ''' Makes the two stops (the next-pivot-point stop enabled by default where bNPPDefault) with
     ''' their stored settings, and the stops block that measures the signals with the enabled ones
+    ''' (and on reversing signals where set)
     ''' </summary>
     Public Shared Sub LoadSettings(ByVal oIni As CIni, ByRef oStops As CBlockStops, ByRef oStopNBar As CStopBase, ByRef oStopNPP As CStopBase, ByVal bNPPDefault As Boolean,
                                    ByRef bReversingSignals As Boolean, ByVal bReversingDefault As Boolean, ByRef nOptimizeBy As enuCalculationType, ByVal nOptimizeByDefault As enuCalculationType)
@@ -141,6 +142,7 @@ Public Class ctlOptimizationMetrics
         bReversingSignals = oIni.LoadData("General", "ReversingSignal", bReversingDefault)
         nOptimizeBy = CType(oIni.LoadData("General", "OptimizeBy", CInt(nOptimizeByDefault)), enuCalculationType)
         oStops = New CBlockStops
+        oStops.ReversingSignals = bReversingSignals
         If oStopNPP.Enabled Then oStops.AddStop(oStopNPP)
         If oStopNBar.Enabled Then oStops.AddStop(oStopNBar)
     End Sub

@@ -77,7 +77,6 @@ Partial Class frmITSAddMethod
         'cmdSave
         '
         Me.cmdSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.cmdSave.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.cmdSave.Location = New System.Drawing.Point(205, 117)
         Me.cmdSave.Name = "cmdSave"
         Me.cmdSave.Size = New System.Drawing.Size(75, 23)

@@ -54,7 +54,7 @@ Public Class frmITSAddMethod
         ' Registered only after Save returns; if Save throws, the manager never gets the method.
         CITSManager.Instance.AddMethod(method)
 
-        Me.Close()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Protected Overrides Sub TranslateForm()

@@ -363,6 +363,7 @@ Namespace Global.NSVotingEngine
       oIniAfter = New CIni
       SaveINISettings(oIniBefore)
       oCtl.GetValues(mnMinAdvisor, mnCutoffType, moStopNBar, moStopNPP, mbReversingSignals, mnOptimizeBy)
+      moStops.ReversingSignals = mbReversingSignals
       SaveINISettings(oIniAfter)
       ' Dirty is set by comparing INI snapshots taken before and after reading the dialog. A block
       ' that is already dirty stays dirty.

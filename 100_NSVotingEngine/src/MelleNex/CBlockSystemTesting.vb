@@ -872,6 +872,7 @@ Namespace Global.NSVotingEngine
             Dim oIni As New CIni
 
             oCtl.GetValues(msSymbol, mnTimeframe, mnHigherTimeframesMethod, moStopNBar, moStopNPP, mbReversingSignals, mnOptimizeBy, mnAcceptableSignals)
+            moStops.ReversingSignals = mbReversingSignals
             If Not mbDirty Then
                 SaveINISettings(oIni)
                 mbDirty = (oIniBefore.CompareTo(oIni) <> 0)
