@@ -97,6 +97,25 @@ Public Class SimulationTests
         End Try
     End Sub
 
+    ' A new method as the ITS editor's Add Method makes it (frmITSAddMethod: one market state "Default"
+    ' of Fixed Trade Size, its strategies the portfolio simulation's settings, All Strategies by
+    ' default) trades the strategy it is run with, 100 shares each
+    <Fact>
+    Public Sub ANewITSMethodTradesTheStrategyOfThePortfolioSimulationsSettings()
+        StartTests.FindPlugins()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8), aasOrders()() As String = Nothing
+        Dim oMethod As New NSVotingEngine.CITSMethod(sName, NSVotingEngine.CITSMethod.enuITSMethodType.enuITS)
+        oMethod.AddMarketState(New NSVotingEngine.CITSMarketState("Default", oMethod, NSVotingEngine.CITSManager.Instance.AllocationMethods.First(Function(o) o.GetType().Name = "CSimulationFixedTradeSize").Clone(True)))
+        NSVotingEngine.CITSManager.Instance.AddMethod(oMethod)
+        Try
+            Dim asTrades() As String = PortSim(sName, aasOrders).Where(Function(s) s.Contains(" at ")).ToArray()
+            Assert.Equal(4 * (aasOrders(0).Length - 1), asTrades.Length)
+            Assert.All(asTrades, Sub(s) Assert.True(s.Contains(" 100 at ") OrElse s.Contains(" 0 at "), s))
+        Finally
+            NSVotingEngine.CITSManager.Instance.RemoveMethod(sName)
+        End Try
+    End Sub
+
     ' A DSS signal rank (longs: twice the close, descending) and a market filter (the close), made
     ' and compiled as the DSS settings add them, run from the start (`dss`) on the strategy's
     ' signals: the rank gives each long signal its value at the signal's bar, highest first, and the

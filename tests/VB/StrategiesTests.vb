@@ -235,6 +235,25 @@ Public Class StrategiesTests
         Assert.Equal(asKept, asLines.Skip(1))
     End Sub
 
+    ' "Systems" with "Exit at the next pivot point" unchecked in its form (show
+    ' NSVotingEngine.frmBlockSystemTesting Strategy Systems1) measures each system's trade to its
+    ' reversing signal ("Exit on reversing signals", checked by default): the vote keeps all of
+    ' MV2-C's signals, the opposite ones too
+    <Fact>
+    Public Sub SystemsExitingOnReversingSignalsKeepTheOppositeSignals()
+        Dim afClose() As Single = Swings(120)
+        Dim sFile As String = UserStrategy(MV2C, SYSTEMS)
+        OnForms(Tuple.Create("frmBlockSystemTesting", New Action(Of Object)(Sub(f)
+                                                                               FormControls(f).OfType(Of System.Windows.Forms.CheckBox)().First(Function(o) o.Text = "Exit at the next pivot point").Checked = False
+                                                                               FormControl(f, "cmdOK").PerformClick()
+                                                                           End Sub)))
+        Start.modScreens.ShowStrategyScreen("NSVotingEngine.frmBlockSystemTesting", {Path.GetFileNameWithoutExtension(sFile), "Systems1"})
+        Dim asLines() As String = RunStrategies(afClose, sFile)
+        File.Delete(sFile)
+        Dim asSystem() As String = StartTests.RunOn("BraveLor.CSystemMV2C", afClose).Where(Function(s) s.EndsWith("Long") OrElse s.EndsWith("Short")).ToArray()
+        Assert.Equal(asSystem.Select(Function(s) s.ToUpper()), asLines.Where(Function(s) s.EndsWith(" LONG") OrElse s.EndsWith(" SHORT")))
+    End Sub
+
     ' "Orders" with its re-entry set in its form (show NSVotingEngine.frmBlockStops Strategy
     ' Orders1): "Re-enter trades if stopped out", once (N-Times, 1 by default), at any loss (Max
     ' Loss 100000), while the stop's exit is within 10 bars of the signal that began the trade (Time

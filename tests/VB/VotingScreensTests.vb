@@ -214,4 +214,23 @@ Public Class VotingScreensTests
         Assert.Equal("10", oRatio.Attribute("Def").Value)
     End Sub
 
+    ' The ITS editor's New with an empty name: Save warns and the dialog stays open (its Cancel then
+    ' closes it), and no method is opened
+    <Fact>
+    Public Sub AddMethodWithAnEmptyNameStaysOpenAndOpensNoMethod()
+        Dim sWarning As String = Nothing
+        StartTests.FindPlugins()
+        OnForms([Step]("frmITSEditor", Sub(f)
+                                              Control(f, "cmdNewMethod").PerformClick()
+                                              f.Close()
+                                          End Sub),
+                [Step]("frmITSAddMethod", Sub(f) Control(f, "cmdSave").PerformClick()),
+                [Step]("frmITSAddMethod", Sub(f)
+                                                 sWarning = Control(f, "lblWarning").Text
+                                                 Control(f, "cmdClose").PerformClick()
+                                             End Sub))
+        Start.modStart.Show("NSVotingEngine.frmITSEditor")
+        Assert.Equal("Please enter a name.", sWarning)
+    End Sub
+
 End Class
