@@ -7,7 +7,7 @@ CREATE TABLE [Symbols] ([Symbol] TEXT(30) NOT NULL, [Country] TEXT(5), [Type] SH
   [Low] SINGLE, [Close] SINGLE, [Volume] SINGLE, [PrevClose] SINGLE, [Classification] TEXT(10),
   [OmniDataClass] LONG, [FamilyID] LONG, [CategoryID] LONG, [InverseSymbol] TEXT(30), [B36M] SINGLE,
   [Optionable] TEXT(2), [ZGSector] LONG, [ZGGroup] LONG, [ZGSubGroup] LONG, [MGSECT] LONG, [MG_IG2] LONG,
-  [MG_IG3] LONG, PRIMARY KEY ([Symbol]));
+  [MG_IG3] LONG, [ScanSortValue] DOUBLE, PRIMARY KEY ([Symbol]));
 -- The files the client asks the distribution server for at the next update
 CREATE TABLE [FileRequests] ([DateRecorded] DATE NOT NULL, [FileName] TEXT(255) NOT NULL, [FileType] LONG NOT NULL, [Reason] TEXT(255));
 -- The symbols whose cached data was found corrupted (enuCorruptedData)

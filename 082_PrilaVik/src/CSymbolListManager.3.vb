@@ -295,7 +295,8 @@ Partial Public Class CSymbolListManager
     ''' Reads a value between two data points. The whole part of decValue picks the point and the
     ''' fraction moves toward the next point. For example, 12.25 with points[12]=10 and
     ''' points[13]=18 gives 10 + 8*0.25 = 12. If there is a fraction, the array must hold index
-    ''' nPoint+1.
+    ''' nPoint+1. A field without data points (the shipped database has none) reads each percentile
+    ''' as its value, as the range finder shows it.
     ''' </summary>
     Public Function GetDataPointValue(ByVal adDataPoints() As Double, ByVal decValue As Decimal) As Double
 
@@ -308,6 +309,7 @@ Partial Public Class CSymbolListManager
         ElseIf (decValue > 100) Then
             decValue = 100
         End If
+        If adDataPoints Is Nothing Then Return decValue
 
         If (decPercent > 0) Then
             Dim nOriginal As Double = adDataPoints(nPoint)

@@ -1,8 +1,9 @@
 ' Written for this project from their callers: the menu and button handlers that
 ' ctlOmniScans.ctl.2.vb joins with AddHandler (lists and folders: add, delete, clone, rename,
 ' export, import, backup, restore, convert), the criteria-rule helpers of ctlOmniScans.3.vb
-' (OnAddCriteriaRule, CriteriaRuleUpdated, DisplayCompileErrors). Each does its work through the
-' symbol-list manager (goSymbolListManager) and shows the lists again.
+' (OnAddCriteriaRule, CriteriaRuleUpdated, DisplayCompileErrors) and the panes of the selected
+' list's start lists and rules. Each does its work through the symbol-list manager
+' (goSymbolListManager) and shows the lists again.
 Partial Public Class ctlOmniScans
 
 #Region "Lists"
@@ -24,6 +25,7 @@ Partial Public Class ctlOmniScans
         AddTreeViewNodes()
         Me.ctlNSTreeview.RefreshSymbolCount(False)
         If sSelectListID <> "" Then SetSelectedList(sSelectListID, False)
+        ShowListDefinition(-1)
     End Sub
 
     Private Sub OnAddList(ByVal sender As Object, ByVal e As EventArgs)
@@ -175,22 +177,48 @@ Partial Public Class ctlOmniScans
 
 #Region "Criteria rules"
 
-    ''' <summary>Adds a rule of the type to the selected list; True when it was added</summary>
+    ''' <summary>Adds a rule of the type to the selected list, shown selected; True when it was added</summary>
     Private Function OnAddCriteriaRule(ByVal nRuleType As enuCriteriaRuleType) As Boolean
         Dim oList As CSymbolList = SelectedList
         If oList Is Nothing OrElse Not oList.IsEditable Then Return False
         Dim oRule As CCriteriaRule = goSymbolListManager.AddBlankRule(oList)
         If oRule Is Nothing Then Return False
         oRule.CriteriaRuleTypeTemp = nRuleType
+        ShowListDefinition(oList.CriteriaRules.Count - 1)
         Return True
     End Function
 
-    ''' <summary>The selected list's last rule takes the given rule's definition, and the list is analysed again</summary>
+    ''' <summary>The rule selected in the list's rules takes the given rule's definition, and the list is analysed again</summary>
     Private Sub CriteriaRuleUpdated(ByVal oCriteriaRule As CCriteriaRule)
+        If SelectedRule Is Nothing OrElse oCriteriaRule Is Nothing Then Exit Sub
+        oCriteriaRule.CopyTo(SelectedRule, True)
+        ListDefinitionUpdated(SelectedRuleIndex)
+    End Sub
+
+    ''' <summary>The selected list's rules and start lists saved, the list analysed again and shown with its counts (the rule at the index selected); its sort stays as it is</summary>
+    Private Sub ListDefinitionUpdated(ByVal nSelectRule As Integer)
         Dim oList As CSymbolList = SelectedList
-        If oList Is Nothing OrElse oCriteriaRule Is Nothing OrElse oList.CriteriaRules.Count = 0 Then Exit Sub
-        oCriteriaRule.CopyTo(oList.CriteriaRules.Item(oList.CriteriaRules.Count - 1), True)
-        SortCriteriaRuleUpdated(oList.CriteriaRules.Item(oList.CriteriaRules.Count - 1), True)
+        Dim sErrorMsg As String = ""
+        goSymbolListManager.UpdateOmniScript(oList, False)
+        If Not goSymbolListManager.AnalyzeList(oList, True, True, True, sErrorMsg) Then DisplayCompileErrors(sErrorMsg)
+        mbUserListsChanged = mbUserListsChanged Or oList.IsUserList
+        ctlNSTreeview.RefreshSymbolCount(False)
+        ShowListDefinition(nSelectRule)
+        RaiseEvent ListRecalculated(oList.ListID)
+    End Sub
+
+    ''' <summary>The selected list's start lists and rules in their panes, with their counts (the rule at the index selected)</summary>
+    Private Sub ShowListDefinition(ByVal nSelectRule As Integer)
+        lvStartLists.Items.Clear()
+        lvCriteriaRules.Items.Clear()
+        If SelectedList Is Nothing Then Exit Sub
+        For Each oStartList As CSymbolList In SelectedList.StartLists
+            lvStartLists.Items.Add(New ListViewItem({oStartList.ListName, oStartList.CountText}))
+        Next
+        For Each oRule As CCriteriaRule In SelectedList.CriteriaRules
+            lvCriteriaRules.Items.Add(New ListViewItem({oRule.RuleDisplayText, oRule.SymbolDisplay, oRule.Timeframe.ToString(), oRule.SymbolCountText}))
+        Next
+        If nSelectRule >= 0 AndAlso nSelectRule < lvCriteriaRules.Items.Count Then lvCriteriaRules.Items(nSelectRule).Selected = True
     End Sub
 
     ''' <summary>The errors of a scan's formula, as the compiler gave them</summary>

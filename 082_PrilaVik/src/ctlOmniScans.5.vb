@@ -1,8 +1,9 @@
 ' Written for this project: the handlers of ctlOmniScans' menus, tree and panels that no file joined
 ' (../shared/EVENTS.md), from the names of the controls and the members the class has for them:
-' the criteria rules of the selected list (add, edit, delete, move), its start lists, the menus'
-' items shown for the node they pop up on, the library's rules, moving a list, the tree's check
-' boxes (a list analysed or not) and the panels' layout.
+' the criteria rules of the selected list (add, edit, delete, move: the list saved and analysed
+' again), its start lists, the list selected in the tree shown, the menus' items shown for the node
+' they pop up on, the library's rules, moving a list, the tree's check boxes (a list analysed or
+' not) and the panels' layout.
 Partial Public Class ctlOmniScans
 
     ' The index of the selected rule of the list's rules, or -1
@@ -26,34 +27,37 @@ Partial Public Class ctlOmniScans
         If SelectedRuleIndex >= 0 Then EditRule(SelectedRuleIndex)
     End Sub
 
-    ' A fundamental rule in the fundamental rule editor, a technical one as a formula
+    ' The selected rule (nIndex): a fundamental one in the fundamental rule editor, which hands on the
+    ' rule at each of its updates, a technical one as a formula
     Private Sub EditRule(ByVal nIndex As Integer)
         Dim oRule As CCriteriaRule = SelectedList.CriteriaRules.Item(nIndex)
         If oRule.IsTechnicalRule OrElse oRule.CriteriaRuleTypeTemp = enuCriteriaRuleType.enuTechnicalFormula Then
             Dim sFormula As String = InputBox(TL("Technical formula of the rule:"), TL("Technical Criteria"), oRule.RuleText).Trim()
-            If sFormula <> "" Then SortCriteriaRuleUpdated(goSymbolListManager.UpdateRule_Text(oRule, enuCriteriaRuleType.enuTechnicalFormula, sFormula), True)
+            If sFormula <> "" Then CriteriaRuleUpdated(goSymbolListManager.UpdateRule_Text(oRule, enuCriteriaRuleType.enuTechnicalFormula, sFormula))
         Else
-            Using frm As New frmFundamentalRuleEditor
-                frm.Initialize(oRule, False)
-                If frm.ShowDialog(Me) = DialogResult.OK Then
-                    frm.CurrentCriteriaRule.CopyTo(oRule, True)
-                    SortCriteriaRuleUpdated(oRule, True)
-                End If
-            End Using
+            mfrmFundamentalEditor = New frmFundamentalRuleEditor
+            mfrmFundamentalEditor.Initialize(oRule, False)
+            mfrmFundamentalEditor.ShowDialog(Me)
+            mfrmFundamentalEditor.Dispose()
+            mfrmFundamentalEditor = Nothing
         End If
         ShowLists(SelectedList.ListID)
     End Sub
 
+    Private Sub mfrmFundamentalEditor_UpdateCriteriaRule(ByRef oCriteriaRule As CCriteriaRule) Handles mfrmFundamentalEditor.UpdateCriteriaRule
+        CriteriaRuleUpdated(oCriteriaRule)
+    End Sub
+
     Private Sub mnuDeleteCriteriaRule_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDeleteCriteriaRule.Click
-        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex >= 0 AndAlso goSymbolListManager.DeleteRule(SelectedList, SelectedRuleIndex) Then ShowLists(SelectedList.ListID)
+        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex >= 0 AndAlso goSymbolListManager.DeleteRule(SelectedList, SelectedRuleIndex) Then ListDefinitionUpdated(-1)
     End Sub
 
     Private Sub mnuMoveCriteriaRuleUp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuMoveCriteriaRuleUp.Click
-        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex > 0 AndAlso goSymbolListManager.MoveRuleUp(SelectedList, SelectedRuleIndex) Then ShowLists(SelectedList.ListID)
+        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex > 0 AndAlso goSymbolListManager.MoveRuleUp(SelectedList, SelectedRuleIndex) Then ListDefinitionUpdated(SelectedRuleIndex - 1)
     End Sub
 
     Private Sub mnuMoveCriteriaRuleDown_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuMoveCriteriaRuleDown.Click
-        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex >= 0 AndAlso goSymbolListManager.MoveRuleDown(SelectedList, SelectedRuleIndex) Then ShowLists(SelectedList.ListID)
+        If SelectedList IsNot Nothing AndAlso SelectedRuleIndex >= 0 AndAlso goSymbolListManager.MoveRuleDown(SelectedList, SelectedRuleIndex) Then ListDefinitionUpdated(SelectedRuleIndex + 1)
     End Sub
 
     Private Sub mnuCriteriaRules_Popup(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCriteriaRules.Popup
@@ -91,7 +95,7 @@ Partial Public Class ctlOmniScans
     Private Sub mnuDeleteStartList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDeleteStartList.Click
         Dim oList As CSymbolList = SelectedList
         If oList Is Nothing OrElse lvStartLists.SelectedIndices.Count = 0 Then Exit Sub
-        If goSymbolListManager.DeleteStartList(oList, oList.StartLists.Item(lvStartLists.SelectedIndices(0))) Then ShowLists(oList.ListID)
+        If goSymbolListManager.DeleteStartList(oList, oList.StartLists.Item(lvStartLists.SelectedIndices(0))) Then ListDefinitionUpdated(-1)
     End Sub
 
     Private Sub mnuStartLists_Popup(ByVal sender As Object, ByVal e As EventArgs) Handles mnuStartLists.Popup
@@ -117,6 +121,11 @@ Partial Public Class ctlOmniScans
         If oNode Is Nothing Then Exit Sub
         moTreeView.SelectedNode = oNode
         If TypeOf oNode Is CNSTreeNodeSymbolList Then mnuListMenu.Show(moTreeView, e.Location) Else If TypeOf oNode Is CNSTreeNodeFolder Then mnuFolderMenu.Show(moTreeView, e.Location)
+    End Sub
+
+    ' A list selected in the tree shows its start lists and rules
+    Private Sub moTreeView_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles moTreeView.AfterSelect
+        ShowListDefinition(-1)
     End Sub
 
     ' The editable folders the list can move to, after "New folder"

@@ -353,7 +353,8 @@ Public Class frmFundamentalRuleEditor
         End If
 
         mbClosingOnPurpose = True
-        Me.Hide()
+        ' Closed as a dialog, not hidden: a modal form hidden under Mono leaves its owner disabled
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
 
     '**************************************************************************************************
