@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Windows.Forms
 Imports CallaRo
 Imports Xunit
 
@@ -219,6 +220,87 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A technical rule added on OmniScans' screen (Add Rule, Technical Formula, the formula typed into
+    ' its box) is the list's rule and the list is scanned; its sort stays as it was
+    <Fact>
+    Public Sub TechnicalRuleAddedOnTheScreenIsScannedNotSorted()
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(NewScanList(oFolder))
+        Dim nScans As Integer
+        AddHandler oCtl.ListRecalculated, Sub(s) nScans += 1
+        Dim sSort As String = oCtl.SelectedList.SortCriteria.RuleText
+        Try
+            Using Answer(Of Windows.Forms.Form)(Sub(f)
+                                                    f.ActiveControl.Text = "C > 150"
+                                                    f.AcceptButton.PerformClick()
+                                                End Sub)
+                ClickMenu(oCtl, "mnuAddTechFormulaRule")
+            End Using
+            Assert.Equal({"C > 150"}, oCtl.SelectedList.CriteriaRules.Cast(Of PrilaVik.CCriteriaRule).Select(Function(o) o.RuleText))
+            Assert.Equal(1, nScans)
+            Assert.Equal(sSort, oCtl.SelectedList.SortCriteria.RuleText)
+        Finally
+            oCtl.FindForm().Dispose()
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
+    ' A fundamental range rule made in the editor that Add Rule, Fundamental Range opens (the 36-month
+    ' beta between 1 and 2, OK) is saved and scanned: of all stocks, the one within the range passes,
+    ' and the screen is enabled again
+    <Fact>
+    Public Sub FundamentalRuleMadeInTheEditorIsSavedAndScanned()
+        Dim asSymbol() As String = SymbolsWithBetas(0.5F, 1.5F, 3.0F)
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(NewScanList(oFolder))
+        Try
+            Using Answer(Of PrilaVik.frmFundamentalRuleEditor)(Sub(f)
+                                                                  Dim oRange As Object = Member(f, "ctlFundamentalRange")
+                                                                  Member(oRange, "cboField").SetSelectedField("B36M", True)
+                                                                  Member(oRange, "chkPercent").Checked = False
+                                                                  oRange.LowerValue = 1D
+                                                                  oRange.UpperValue = 2D
+                                                                  Member(f, "cmdOK").PerformClick()
+                                                              End Sub)
+                ClickMenu(oCtl, "mnuAddFundamentalRangeRule")
+            End Using
+            Assert.Equal({asSymbol(1)}, ListSymbols(oCtl.SelectedList))
+            Assert.Contains("Beta (36 months) 1 To 2</CriteriaRule>", oCtl.SelectedList.Script)
+            Assert.True(oCtl.FindForm().Enabled)
+        Finally
+            oCtl.FindForm().Dispose()
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+            DeleteSymbols(asSymbol)
+        End Try
+    End Sub
+
+    ' A list shown on OmniScans' screen shows its start list and its rules; the second rule selected
+    ' and deleted there, the list is scanned again on the first alone
+    <Fact>
+    Public Sub ListShowsItsStartListsAndRulesAndARuleIsDeletedThere()
+        Dim asSymbol() As String = SymbolsWithBetas(1.2F, 1.5F, 3.0F)
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Dim oList As PrilaVik.CSymbolList = ScanList(oFolder, "B36M", 1D, 2D)
+        oMgr.UpdateRule_Range(oMgr.AddBlankRule(oList), PrilaVik.enuCriteriaRuleType.enuFundamentalRangeBoth, "B36M", "B36M", 1.4D, 4D)
+        Assert.True(oMgr.AnalyzeList(oList, True, True, False, ""))
+        Assert.Equal({asSymbol(1)}, ListSymbols(oList))
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(oList)
+        Try
+            Dim lvStartLists As ListView = Member(oCtl, "lvStartLists"), lvCriteriaRules As ListView = Member(oCtl, "lvCriteriaRules")
+            Assert.Equal({"All Stocks"}, lvStartLists.Items.Cast(Of ListViewItem).Select(Function(o) o.Text))
+            Assert.Equal({"B36M 1 To 2", "B36M 1.4 To 4"}, lvCriteriaRules.Items.Cast(Of ListViewItem).Select(Function(o) o.Text))
+            lvCriteriaRules.Items(1).Selected = True
+            ClickMenu(oCtl, "mnuDeleteCriteriaRule")
+            Assert.Equal({"B36M 1 To 2"}, lvCriteriaRules.Items.Cast(Of ListViewItem).Select(Function(o) o.Text))
+            Assert.Equal({asSymbol(0), asSymbol(1)}, ListSymbols(oList))
+        Finally
+            oCtl.FindForm().Dispose()
+            oMgr.DeleteFolder(oFolder, True)
+            DeleteSymbols(asSymbol)
+        End Try
+    End Sub
+
     ' A scan list in the folder over all stocks with one rule, analysed: a fundamental range of the
     ' field, or a technical formula where the field is a formula (the bounds then unused)
     Private Function ScanList(ByVal oFolder As PrilaVik.CSymbolListFolder, ByVal sField As String, ByVal decLower As Decimal, ByVal decUpper As Decimal) As PrilaVik.CSymbolList
@@ -235,6 +317,65 @@ Public Class PrilaVikTests
         Assert.True(oMgr.AnalyzeList(oList, True, True, False, sErrors), sErrors)
         Return oList
     End Function
+
+    ' A scan list in the folder over all stocks, with no rule yet
+    Private Function NewScanList(ByVal oFolder As PrilaVik.CSymbolListFolder) As PrilaVik.CSymbolList
+        Dim oList As PrilaVik.CSymbolList = PrilaVik.modPrilaVikMain.goSymbolListManager.AddSymbolList(oFolder, IOmniScansList.enuListType.nsCustList, "")
+        Assert.True(PrilaVik.modPrilaVikMain.goSymbolListManager.AddStartList(oList, "3"))
+        Return oList
+    End Function
+
+    ' OmniScans' screen as the start shows it (the control on a plain form, set going by its host),
+    ' with the list selected
+    Private Function ShowOmniScans(ByVal oList As PrilaVik.CSymbolList) As PrilaVik.ctlOmniScans
+        Dim oCtl As New PrilaVik.ctlOmniScans With {.Dock = DockStyle.Fill}
+        Dim oForm As New Form
+        oForm.Controls.Add(oCtl)
+        oForm.Show()
+        oCtl.Initialize(IntPtr.Zero)
+        oCtl.SetSelectedList(oList.ListID, False)
+        Return oCtl
+    End Function
+
+    ' A menu item of the screen clicked
+    Private Sub ClickMenu(ByVal oCtl As PrilaVik.ctlOmniScans, ByVal sMenu As String)
+        CType(Member(oCtl, sMenu), MenuItem).PerformClick()
+    End Sub
+
+    ' A member of the form or control that its own code reads
+    Private Function Member(ByVal o As Object, ByVal sName As String) As Object
+        Return o.GetType().GetProperty(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
+    End Function
+
+    ' The dialog of the type that opens next, answered by the action once it is shown
+    Private Function Answer(Of T As Form)(ByVal oAction As Action(Of T)) As Windows.Forms.Timer
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oDialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Modal)
+                                    If oDialog Is Nothing OrElse oDialog.ActiveControl Is Nothing Then Exit Sub
+                                    oTimer.Stop()
+                                    oAction(oDialog)
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
+    ' Stocks of the symbols database that this test makes, with their 36-month betas
+    Private Function SymbolsWithBetas(ByVal ParamArray afBeta() As Single) As String()
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
+        Dim asSymbol() As String = afBeta.Select(Function(f, n) msSymbol & Chr(65 + n)).ToArray()
+        For n As Integer = 0 To afBeta.Length - 1
+            oClientDB.CheckAddSymbol(New PrilaVik.TypeSymbol(asSymbol(n), "US", "", enuSymbolType.STOCK), False, 0)
+            oClientDB.ExecuteNonQuery(String.Format(Globalization.CultureInfo.InvariantCulture, "UPDATE [Symbols] SET [B36M] = {0} WHERE [Symbol] = '{1}'", afBeta(n), asSymbol(n)))
+        Next
+        Return asSymbol
+    End Function
+
+    Private Sub DeleteSymbols(ByVal asSymbol() As String)
+        For Each sSymbol As String In asSymbol
+            PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK).DeleteSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", enuSymbolType.STOCK))
+        Next
+    End Sub
 
     ' The list's symbols that this test made
     Private Function ListSymbols(ByVal oList As PrilaVik.CSymbolList) As String()
