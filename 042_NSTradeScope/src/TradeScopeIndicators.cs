@@ -23,7 +23,7 @@ namespace NSTradeScope
 			enuLineStyle[] eLineType = new enuLineStyle[]{enuLineStyle.Solid, enuLineStyle.Solid};
 			short[] iLineWidth = new short[]{1, 1};
 			string[] sParameterNames = new string[]{"Symbol", "Segments", "TradeScope Name"};
-			enuParamType[] eParamType = new enuParamType[]{enuParamType.Symbol, enuParamType.enuParamTypeInteger, enuParamType.Str};
+			enuParamType[] eParamType = new enuParamType[]{enuParamType.Boolean, enuParamType.enuParamTypeInteger, enuParamType.Str};
 			float[] defVal = new float[]{0, 1, 0};
 			float[] minVal = new float[]{-1, 0, 0};
 			float[] maxVal = new float[]{0, 10, 0};
@@ -178,7 +178,7 @@ namespace NSTradeScope
 			// Parameter 1 is the TradeScope name. It is read as a string parameter, not from the
 			// float values.
 			string[] sParameterNames = new string[]{"Symbol", "TradeScope Name"};
-			enuParamType[] eParamType = new enuParamType[]{enuParamType.Symbol, enuParamType.Str};
+			enuParamType[] eParamType = new enuParamType[]{enuParamType.Boolean, enuParamType.Str};
 			float[] defVal = new float[]{0};
 			float[] minVal = new float[]{-1};
 			float[] maxVal = new float[]{0};
