@@ -91,6 +91,9 @@ Public Class CSystemMACM
 
         'Generate signals
         For lRec = lLastMacdPeriod To lEndRec
+            ' A bar where the MACD or its signal line has no value (Single.MinValue) takes no part
+            ' in a crossing
+            If afMacd(lRec) = Single.MinValue Or afSig(lRec) = Single.MinValue Then Continue For
             ' The last values start at zero, so the first tested bar cannot signal. A cross needs
             ' the previous stored relation to be strictly opposite.
             If afMacd(lRec) > afSig(lRec) And fLastMacd < fLastSig Then
