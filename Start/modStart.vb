@@ -300,7 +300,10 @@ Public Module modStart
         modMain.goIOTDPMgr = oMgr
         Dim oDP As CDP = oMgr.LoadBarFile(sBarFile)
         If File.Exists(sProgID) Then sProgID = CALMEVIA.CIDE.GetVBAProgID(Path.GetFullPath(sProgID))
-        Dim aoErrors() As CALMEVIA.CIDE.VBAErrorMsg = CALMEVIA.CIDE.GetFailedFileVBAErrorMsg(msScriptErrors).Where(Function(t) moClasses.ContainsKey(sProgID) AndAlso String.Equals(t.sName, Path.GetFileName(moClasses(sProgID)), StringComparison.OrdinalIgnoreCase)).ToArray()
+        ' A script project is built whole or not at all (the global folders' scripts, Indicators, Systems, Stops ..., are one, each
+        ' other folder one): a script whose project did not build ends with that project's errors
+        Dim asProject() As String = If(moClasses.ContainsKey(sProgID), {CALMEVIA.CIDE.GetScriptFilesForProject(enuVBACompileProject.enuGlobal, ""), CALMEVIA.CIDE.GetScriptFilesForProject(enuVBACompileProject.enuCustom, Path.GetFileName(Path.GetDirectoryName(moClasses(sProgID))))}.FirstOrDefault(Function(a) a.Any(Function(s) Path.GetFullPath(s) = Path.GetFullPath(moClasses(sProgID)))), Nothing)
+        Dim aoErrors() As CALMEVIA.CIDE.VBAErrorMsg = CALMEVIA.CIDE.GetFailedFileVBAErrorMsg(msScriptErrors).Where(Function(t) asProject IsNot Nothing AndAlso asProject.Any(Function(s) String.Equals(Path.GetFileName(s), t.sName, StringComparison.OrdinalIgnoreCase))).ToArray()
         If aoErrors.Length > 0 Then Throw New ArgumentException(CALMEVIA.CIDE.ConvertErrorMsgIntoString(aoErrors, True, True, "Script").Trim())
         Dim oPlottable As CPlottableBase = TryCast(CreateObject(sProgID), CPlottableBase)
         If oPlottable Is Nothing Then Throw New ArgumentException("'" & sProgID & "' is not a plottable")
