@@ -61,6 +61,14 @@ Public Class BraveLorTests
     End Sub
 
     <Fact>
+    Public Sub MACMTakesNoCrossingFromBarsWithoutASignalLine()
+        ' 240 bars of a sine wave (40 bars a turn): the signal line has its first value on bar 33,
+        ' over the MACD, which climbs over it on bar 35
+        Dim afClose() As Single = Enumerable.Range(0, 240).Select(Function(n) CSng(100 + 10 * Math.Sin(n * Math.PI / 20))).ToArray()
+        Assert.Equal("35 2024-02-05 Long", StartTests.RunOn("BraveLor.CSystemMACM", afClose)(0))
+    End Sub
+
+    <Fact>
     Public Sub StochasticSystemsSmoothByTheirDPeriodsAndSlowing()
         ' %D Periods 3 and Slowing 1: %K unslowed falls under 80 a bar earlier (bar 34, 19 / 24 of the
         ' 14-bar range) and climbs over 20 on bar 46; %D is its 3-bar average, so %K crosses it

@@ -77,6 +77,46 @@ Public Class CALMEVIATests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AGoodScriptBesideABrokenOneEndsTheRunWithItsProjectsErrors()
+        ' A project is built whole or not at all: Good has no build while Broken does not compile
+        WriteScript("Broken", "#Indicator" & vbCrLf & "Return Close * Four")
+        WriteScript("Good", "#Indicator" & vbCrLf & "Return Close")
+        Try
+            Start.modStart.FindPlugins(StartTests.AppFolder())
+            Dim oError As Exception = Assert.Throws(Of ArgumentException)(Function() StartTests.RunOn("VBAIndicator.Good", New Single() {1, 2, 3}))
+            Assert.Equal("Script: Broken.txt;  Line Num : 2;  Description: 'Four' is not declared. It may be inaccessible due to its protection level.", oError.Message)
+        Finally
+            DeleteProject()
+            Start.modStart.FindPlugins(StartTests.AppFolder())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheIDEOpensWithItsBuildingBlocksAndItsCompileListsAScriptsErrors()
+        WriteScript("Broken", "#Indicator" & vbCrLf & "Return Close * Four")
+        Dim asBlocks() As String = Nothing, sBuild As String = Nothing
+        ' Once the IDE shows: its building blocks, its Compile's Build tab, then closed (hidden), which ends the show
+        Dim oIdle As EventHandler = Sub()
+                                        RemoveHandler Windows.Forms.Application.Idle, oIdle
+                                        Dim oIDE As Windows.Forms.Form = Windows.Forms.Application.OpenForms.OfType(Of CALMEVIA.frmIDE)().First()
+                                        asBlocks = CType(oIDE.Controls.Find("lvBlocks", True)(0), Windows.Forms.ListView).Items.Cast(Of Windows.Forms.ListViewItem)().Select(Function(o) o.Text).ToArray()
+                                        CType(oIDE.Controls.Find("cmdCompile", True)(0), Windows.Forms.Button).PerformClick()
+                                        sBuild = oIDE.Controls.Find("txtBuild", True)(0).Text
+                                        oIDE.Hide()
+                                    End Sub
+        AddHandler Windows.Forms.Application.Idle, oIdle
+        Try
+            Start.modStart.RunCommand({"show", "CALMEVIA.frmIDE"}, New StringWriter)
+            ' 042's TradeScope Bias among them, whose parameters' defaults the blocks write
+            Assert.Contains("TSB", asBlocks)
+            Assert.Contains("FileName: Broken.txt; Line: 2;", sBuild)
+        Finally
+            RemoveHandler Windows.Forms.Application.Idle, oIdle
+            DeleteProject()
+        End Try
+    End Sub
+
     ' Writes a script into this test's script project under the start's VBA folder: its path
     Private Shared Function WriteScript(ByVal sName As String, ByVal sScript As String) As String
         Dim sFile As String = Path.Combine(StartTests.AppFolder(), "VBA", PROJECT, sName & ".txt")

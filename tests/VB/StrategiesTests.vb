@@ -156,9 +156,17 @@ Public Class StrategiesTests
     ' manager): it loads and orders the vote through its fulcrum
     <Fact>
     Public Sub FulcrumOrdersThroughTheStartsFulcrumManager()
-        Dim asLines() As String = RunStrategies(Swings(120), NewStrategy(MV2C, {"NSVotingEngine.CBlockFulcrum"}.Concat(SYSTEMS).ToArray()))
-        Assert.Equal("Fulcrum1", asLines(0))
-        Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
+        Try
+            Dim asLines() As String = RunStrategies(Swings(120), NewStrategy(MV2C, {"NSVotingEngine.CBlockFulcrum"}.Concat(SYSTEMS).ToArray()))
+            Assert.Equal("Fulcrum1", asLines(0))
+            Assert.NotEmpty(asLines.Where(Function(s) s.StartsWith("order ")))
+        Finally
+            ' Its position scripts ("Return C") land among the global project's systems (VBA\Systems),
+            ' where they do not compile, and that project is built whole or not at all
+            For Each sFile As String In Directory.GetFiles(Path.Combine(StartTests.AppFolder(), "VBA", "Systems"), "*__Fulcrum1__Position*")
+                File.Delete(sFile)
+            Next
+        End Try
     End Sub
 
     ' "Confirm" (systems of its own confirming the vote below it) keeps the vote's signals that one
