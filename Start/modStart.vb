@@ -497,7 +497,10 @@ Public Module modStart
             Case "LanbeRa.ctlOptionFinder" : oManager.ShowOptionFinder(oDP, Nothing)
         End Select
         If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
-        Application.Run(Application.OpenForms(Application.OpenForms.Count - 1))
+        ' Closed (or submitted), a trading window is hidden, as the manager keeps it: that ends it here
+        Dim oForm As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+        AddHandler oForm.VisibleChanged, Sub(oSender, e) If Not oForm.Visible Then Application.ExitThread()
+        Application.Run(oForm)
     End Sub
 
     ''' <summary>
