@@ -12,8 +12,9 @@ Imports CallaRo
 ' stop price, else at the last price given, else at the close of the symbol's last bar (the start's
 ' bar files; without any price it stays open until the portfolio's update), and reports it
 ' (submitted, executed, moved to the history) through the notification
-' manager, which hands it to the notifies advised for this broker. Its views are 080's portfolio and
-' notifications windows. What it does not rebuild (positions opened by fills, margin, commissions,
+' manager, which hands it to the notifies advised for this broker. Its views are 080's portfolio
+' window (an order cancelled there is cancelled, a position closed is sold or covered at once, as
+' an order is filled, and moved to the history) and notifications window. What it does not rebuild (positions opened by fills, margin, commissions,
 ' multi-leg orders, account changes) it answers plainly.
 
 ''' <summary>The paper broker client</summary>
@@ -106,7 +107,7 @@ Public Class CPaperClient
         moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, oOrder)
     End Sub
 
-    ''' <summary>The portfolio window (080) on the broker's accounts, orders and positions</summary>
+    ''' <summary>The portfolio window (080) on the broker's accounts, orders and positions; its order and position requests are the broker's to carry out, and it is told what changed</summary>
     Private Function Portfolio() As BelleTec.frmBrokerManager
         Dim oForm As New BelleTec.frmBrokerManager
         oForm.Initialize(False, False, False, False, Me, TradePlanManager, Nothing, 0)
@@ -115,6 +116,15 @@ Public Class CPaperClient
         oForm.HistOrdersAdded(HistOrderCollection)
         oForm.OpenPositionsAdded(OpenPositionCollection)
         oForm.HistPositionsAdded(HistPositionCollection)
+        AdviseOrderEvents(oForm, "") : AdvisePositionEvents(oForm, "")
+        AddHandler oForm.OnCancelOrder, Sub(sOrderNumber As String)
+                                            Dim sError As String = ""
+                                            If Not CancelOrder(sOrderNumber, sError) Then oForm.ShowError(sError)
+                                        End Sub
+        AddHandler oForm.OnClosePosition, Sub(sAccountName As String, sManagerID As String, sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType)
+                                              Dim sError As String = ""
+                                              If Not CloseEntirePosition(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, False, sError) Then oForm.ShowError(sError)
+                                          End Sub
         Return oForm
     End Function
 
@@ -318,17 +328,22 @@ Public Class CPaperClient
     End Function
     Public Function ReplaceOrder(ByVal sOrderNumber As String, ByVal oOrderDetails As CTypePlaceOrderDetails, ByRef sError As String) As Boolean Implements IBrokerClient.ReplaceOrder
     End Function
+    ''' <summary>The open order cancelled: out of the open orders and the brokerage database</summary>
     Public Function CancelOrder(ByVal sOrderNumber As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrder
-    End Function
-    ''' <summary>The account's open orders of the symbol cancelled: out of the open orders and the brokerage database</summary>
-    Public Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrders
+        Dim oOrder As IOrder = OpenOrderCollection.Order(sOrderNumber)
+        If oOrder Is Nothing Then sError = "No open order " & sOrderNumber : Return False
+        OpenOrderCollection.RemoveOrder(sOrderNumber)
         Using oOrders As New QuariRex.COrderDatabase(msBroker, moDB)
-            For Each oOrder As IOrder In OpenOrderCollection.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-                OpenOrderCollection.RemoveOrder(oOrder.OrderNumber)
-                oOrders.Remove(oOrder, False)
-                moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
-            Next
+            oOrders.Remove(oOrder, False)
         End Using
+        moNotify.NotifyOrderEvent(msBroker, QuariRex.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
+        Return True
+    End Function
+    ''' <summary>The account's open orders of the symbol cancelled</summary>
+    Public Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrders
+        For Each oOrder As IOrder In OpenOrderCollection.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
+            CancelOrder(oOrder.OrderNumber, sError)
+        Next
         Return True
     End Function
     Public Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelOrders
@@ -337,9 +352,35 @@ Public Class CPaperClient
     End Function
     Public Function CancelAllOrdersInAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelAllOrdersInAccount
     End Function
+    ''' <summary>The account's position in the underlyer closed: its open orders cancelled, each sub-position closed, the position moved to the history</summary>
     Public Function CloseEntirePosition(ByVal sAccountName As String, ByVal sUnderlyer As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal bIgnoreCancelFailure As Boolean, ByRef sError As String) As Boolean Implements IBrokerClient.CloseEntirePosition
+        Dim oPosition As IPositionManager = OpenPositionCollection.Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
+        If oPosition Is Nothing Then sError = "No open position in " & sUnderlyer : Return False
+        CancelOrders(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sError)
+        For Each oSubPosition As IPosition In oPosition.Positions
+            If Not CloseSubPosition(oSubPosition, sError) Then Return False
+        Next
+        OpenPositionCollection.RemovePosition(oPosition)
+        Using oPositions As New QuariRex.CPositionDatabase(msBroker, moDB)
+            oPositions.Remove(oPosition, False)
+            QuariRex.CBrokerUtils.AddHistPosition(oPosition, HistPositionCollection, oPositions)
+        End Using
+        Return True
     End Function
+    ''' <summary>The sub-position closed by a market order of its quantity, filled at once (at the last close of its symbol)</summary>
     Public Function CloseSubPosition(ByVal oSubPosition As IPosition, ByRef sError As String) As Boolean Implements IBrokerClient.CloseSubPosition
+        Dim oDetails As New CTypePlaceOrderDetails With {.sAccountName = oSubPosition.AccountName, .sSymbol = oSubPosition.Symbol, .OptionContract = oSubPosition.OptionContract,
+            .nOrderAction = If(oSubPosition.CloseableQuantity < 0, IOrder.enuOrderAction.BuyToCover, IOrder.enuOrderAction.Sell), .fQuantity = Math.Abs(oSubPosition.CloseableQuantity),
+            .nOrderType = IOrder.enuOrderType.Market, .nOrderTIF = IOrder.enuTimeInForce.Day, .sOrderRoute = PelviLix.COrderUtils.DefaultRoute}
+        PlaceOrder(oDetails, "", Nothing)
+        Dim oOrder As IOrder = HistOrderCollection.Order(CStr(mnNextOrder))
+        If oOrder Is Nothing Then sError = "No price to close " & oSubPosition.Symbol & " at" : Return False
+        QuariRex.CBrokerUtils.AddPositionTransaction(oSubPosition, oOrder)
+        oSubPosition.ExitPrice = oOrder.ExecutionPrice : oSubPosition.ExitDate = oOrder.ExecutionDate
+        oSubPosition.CloseableQuantity = 0 : oSubPosition.AggregateQuantity = 0 : oSubPosition.PendingSellQuantity = 0 : oSubPosition.PendingBuyQuantity = 0
+        moNotify.NotifyPositionEvent(msBroker, QuariRex.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
+        moNotify.NotifyPositionEvent(msBroker, QuariRex.CNotificationManager.enuPositionEvent.enuPositionHistoryAdded, oSubPosition)
+        Return True
     End Function
     Public Function CloseAllPositionsInAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements IBrokerClient.CloseAllPositionsInAccount
     End Function
