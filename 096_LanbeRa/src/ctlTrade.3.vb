@@ -207,11 +207,12 @@ Partial Public Class ctlTrade
         If nStep = ctlNextConditions.Step Then ctlNextConditions.UpdateCondition(moTradePlan, maoPositions, moDP, moIndicatorLib, nCondition)
     End Sub
 
-    Friend Sub UpdateOrder(ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nOrder As Integer)
+    ''' <summary>The views of the order follow it; the quick order box too, unless the change was typed there (bQuickOrder False)</summary>
+    Friend Sub UpdateOrder(ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nOrder As Integer, Optional ByVal bQuickOrder As Boolean = True)
         If nStep = ctlCurrentConditions.Step Then ctlCurrentConditions.UpdateOrder(moTradePlan, maoPositions, moSymbol, moDP, moIndicatorLib, nCondition, nOrder)
         If nStep = ctlNextConditions.Step Then ctlNextConditions.UpdateOrder(moTradePlan, maoPositions, moSymbol, moDP, moIndicatorLib, nCondition, nOrder)
         If ctlTradeOrders.Step = nStep AndAlso ctlTradeOrders.Condition = nCondition Then ctlTradeOrders.UpdateOrder(moTradePlan, maoPositions, moSymbol, moDP, moIndicatorLib, nOrder)
-        If ctlOrderQuick.Step = nStep AndAlso ctlOrderQuick.Condition = nCondition AndAlso ctlOrderQuick.Order = nOrder Then ctlOrderQuick.RefreshOrderData()
+        If bQuickOrder AndAlso ctlOrderQuick.Step = nStep AndAlso ctlOrderQuick.Condition = nCondition AndAlso ctlOrderQuick.Order = nOrder Then ctlOrderQuick.RefreshOrderData()
     End Sub
 
     ''' <summary>Expanded, the current and next conditions show.</summary>
@@ -394,9 +395,9 @@ Partial Public Class ctlTrade
         DeleteOrder(oArgs.StepIndex, oArgs.ConditionIndex, oArgs.OrderIndex)
     End Sub
 
-    ''' <summary>An order edited in the quick order box: its row, its condition and the chart follow.</summary>
+    ''' <summary>An order edited in the quick order box: its row, its condition and the chart follow (the box, being typed in, is not set back).</summary>
     Private Sub ctlOrderQuick_OnOrderUpdated(ByVal ctlSender As ctlOrderQuick, ByVal oArgs As ctlOrderQuick.CEventArgs) Handles ctlOrderQuick.OnOrderUpdated
-        UpdateOrder(oArgs.StepIndex, oArgs.ConditionIndex, oArgs.OrderIndex)
+        UpdateOrder(oArgs.StepIndex, oArgs.ConditionIndex, oArgs.OrderIndex, False)
         ConditionUpdated(oArgs.StepIndex, oArgs.ConditionIndex)
     End Sub
 
