@@ -494,7 +494,10 @@ Public Module modStart
             Case "LanbeRa.frmTemplateManager" : oManager.ManageTemplates(False, sError)
             Case "LanbeRa.frmTradeBasket" : oManager.DisplayBasketUI("Start", {oDP.Symbol}, {oDP.Country}, {oDP.Exchange}, {oDP.SymbolType}, {oDP.Symbol})
             Case "LanbeRa.frmFulcrumList" : oManager.FulcrumManager.ShowFulcrumList()
-            Case "LanbeRa.ctlOptionFinder" : oManager.ShowOptionFinder(oDP, Nothing)
+            Case "LanbeRa.ctlOptionFinder"
+                ' The bars' options data, the options data manager's (082), as the platform gave a profile's
+                oDP.OptionData = PelviLix.modUtilityMain.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, enuSymbolType.enuSymbolTypeStock)
+                oManager.ShowOptionFinder(oDP, Nothing)
         End Select
         If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
         ' Closed (or submitted), a trading window is hidden, as the manager keeps it: that ends it here
