@@ -62,7 +62,7 @@ Public Class BelleTecTests
 
     Private Shared Function NewOrder(ByVal sNumber As String, ByVal nAction As IOrder.enuOrderAction, ByVal dPrice As Double) As IOrder
         Dim oOrder As IOrder = New COrder
-        oOrder.AccountName = "A1" : oOrder.OrderNumber = sNumber
+        oOrder.AccountName = "A1" : oOrder.OrderNumber = sNumber : oOrder.Token = PaperBroker.modPaperBroker.BROKER & "-" & sNumber
         oOrder.Symbol = "MSFT" : oOrder.Country = "US" : oOrder.Exchange = "NASDAQ"
         oOrder.UnderlyerSymbol = "MSFT" : oOrder.UnderlyerCountry = "US" : oOrder.UnderlyerExchange = "NASDAQ"
         oOrder.SymbolType = enuSymbolType.enuStock : oOrder.UnderlyerSymbolType = enuSymbolType.enuStock
@@ -101,6 +101,17 @@ Public Class BelleTecTests
         Assert.Equal("Deposit", Cell(oForm, "tdbCashTransactions", 0, "Type"))
         Assert.Equal("Buy", Cell(oForm, "tdbHistOrders", 0, "Order Action"))
         Assert.Equal("Sell", Cell(oForm, "tdbOpenOrders", 0, "Order Action"))
+    End Sub
+
+    <Fact>
+    Public Sub PortfolioShowsEachOpenOrderByItsToken()
+        ' A second open order, its token set as the paper broker sets it (README's recipe)
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Call New COrderDatabase(PaperBroker.modPaperBroker.BROKER, oDB).Insert(NewOrder("3", IOrder.enuOrderAction.Sell, 28), False)
+        oDB.Close()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+
+        Assert.Equal({"Paper-2", "Paper-3"}, {Cell(oForm, "tdbOpenOrders", 0, "Order Token"), Cell(oForm, "tdbOpenOrders", 1, "Order Token")})
     End Sub
 
     <Fact>

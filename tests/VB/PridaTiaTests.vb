@@ -130,6 +130,101 @@ Public Class PridaTiaTests
         Assert.Equal({"A1", "B1"}, Manager().DefaultBroker.AccountCollection.Accounts.Select(Function(o) o.AccountName).OrderBy(Function(s) s).ToArray())
     End Sub
 
+    ''' <summary>Runs a call during which each visible window of type T is closed (hidden, as the broker keeps it); a call still waiting 5 seconds on is ended: False</summary>
+    Private Shared Function EndsOnceClosed(Of T As Form)(ByVal oCall As Action) As Boolean
+        Dim nTicks As Integer
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    nTicks += 1
+                                    For Each oForm As Form In Application.OpenForms.OfType(Of T)().Where(Function(f) f.Visible).ToList()
+                                        oForm.Close()
+                                    Next
+                                    If nTicks = 25 Then Application.ExitThread()
+                                End Sub
+        oTimer.Start()
+        Try
+            oCall()
+        Finally
+            oTimer.Dispose()
+            For Each oForm As Form In Application.OpenForms.OfType(Of T)().ToList()
+                oForm.Dispose()
+            Next
+        End Try
+        Return nTicks < 25
+    End Function
+
+    <Fact>
+    Public Sub TheBrokerCommandGoesOnOnceItsWindowIsClosed()
+        Dim oOut As New StringWriter
+        Assert.True(EndsOnceClosed(Of BelleTec.frmBrokerManager)(Sub() Start.modBrokerEngine.Broker({"accounts"}, oOut)))
+        Assert.Contains("account A1 cash 10000 equity 10000", oOut.ToString())
+    End Sub
+
+    ''' <summary>Runs a call during which each message box is answered with the button named; the boxes' captions</summary>
+    Private Shared Function Answering(ByVal sButton As String, ByVal oCall As Action) As List(Of String)
+        Dim listCaptions As New List(Of String)
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
+                                        listCaptions.Add(oBox.Text)
+                                        oBox.Controls.OfType(Of Button)().First(Function(o) o.Text.Replace("&", "") = sButton).PerformClick()
+                                    Next
+                                End Sub
+        oTimer.Start()
+        Try
+            oCall()
+        Finally
+            oTimer.Dispose()
+        End Try
+        Return listCaptions
+    End Function
+
+    ''' <summary>A click on the grid's first row (it is selected, and the buttons that act on it enabled)</summary>
+    Private Shared Sub ClickFirstRow(ByVal oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+        Dim oRect As Drawing.Rectangle = oGrid.GetRowDisplayRectangle(0, False)
+        Dim oArgs As New MouseEventArgs(MouseButtons.Left, 1, oRect.X + 5, oRect.Y + 5, 0)
+        For Each sEvent As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(Control).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oGrid, {oArgs})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PortfolioWindowsCancelOrderAndClosePositionAreCarriedOutInTheBrokerageDatabase()
+        ' A long of 100 XYZ (whose last close is 12.5)
+        Dim oBuy As IOrder = NewOrder("9", "XYZ", IOrder.enuOrderType.Market, 0)
+        oBuy.UnderlyerSymbol = "XYZ" : oBuy.UnderlyerCountry = "US" : oBuy.UnderlyerSymbolType = enuSymbolType.enuStock
+        Dim oPositionMgr As IPositionManager = CBrokerUtils.CreatePosition(oBuy), oPosition As IPosition = CBrokerUtils.CreateSubPosition(oBuy)
+        oPosition.CloseableQuantity = 100 : oPositionMgr.AddPosition(oPosition)
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Call New CPositionDatabase("Paper", oDB).Insert(oPositionMgr, False)
+        oDB.Close()
+
+        Manager().ShowPositionInfo()
+        Dim oForm As Form = Application.OpenForms.OfType(Of BelleTec.frmBrokerManager)().Single()
+        Try
+            ' Close Position on its row: sold at the last close, the position moved to the history
+            ClickFirstRow(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenPositions"))
+            Find(Of Button)(oForm, "cmdClosePosition").PerformClick()
+            Assert.Equal({"2 XYZ Sell 100 12.5"}, FilledOrders())
+            ' Cancel Order on the open order's row, confirmed: out of the open orders
+            Find(Of TabControl)(oForm, "tabBrokerAreas").SelectedTab = Find(Of TabPage)(oForm, "tpOpenOrderInfo")
+            ClickFirstRow(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenOrders"))
+            Assert.Equal({"Confirm Order Cancellation"}, Answering("Yes", Sub() Find(Of Button)(oForm, "cmdCancelOrder").PerformClick()))
+            Assert.Empty(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenPositions").Rows)
+            Assert.Empty(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenOrders").Rows)
+        Finally
+            oForm.Dispose()
+        End Try
+        oDB = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Dim colOpen As IOrderCollection = New COrderCollection, colPositions As IPositionCollection = New CPositionCollection, colHistPositions As IPositionHistCollection = New CPositionHistCollection
+        Call New COrderDatabase("Paper", oDB).LoadOpenOrders(colOpen)
+        Call New CPositionDatabase("Paper", oDB).LoadOpenPositions(colPositions)
+        Call New CPositionDatabase("Paper", oDB).LoadHistPositions(colHistPositions)
+        oDB.Close()
+        Assert.Equal({0, 0}, {colOpen.NumOrders, colPositions.NumPositions})
+        Assert.Equal(12.5, colHistPositions.SubPositions.Single().ExitPrice)
+    End Sub
+
     <Fact>
     Public Sub ThePositionViewIsThePortfolioWindowOfTheConnectedBroker()
         Manager().ShowPositionInfo()
@@ -195,6 +290,52 @@ Public Class PridaTiaTests
             Assert.Null(Manager().TradePlanManager.ActiveTradePlan("A1", oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType))
             ' and the completed plan's cancelling of the symbol's open orders (none left) raised no alert
             Assert.Empty(Application.OpenForms.OfType(Of BelleTec.frmAlert)())
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TradeManagersLimitPriceTypedIsTheOrdersPrice()
+        ShipTemplate()
+        Directory.CreateDirectory(Path.Combine(msUserAppPath, "Profiles"))
+        ' A third bar (an order's levels are priced from the bar before)
+        File.AppendAllText(Path.Combine(msUserAppPath, "XYZ.csv"), "2024-03-05,12.5,13,12,12.8,1000" & vbLf)
+        Dim oDP As CNSDPBase = XYZ(), sError As String = ""
+        Assert.True(Manager().TradePlanManager.CreateTradePlan(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), IOrder.enuOrderAction.Buy, "Start", False, False, sError), sError)
+        Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeManager)().Single()
+        Try
+            Dim oTrade As Control = Find(Of Control)(oForm, "ctlTrade"), oQuick As Control = Find(Of Control)(oTrade, "ctlOrderQuick")
+            Find(Of TextBox)(oQuick, "txtQuantity").Text = "10"
+            Find(Of ComboBox)(oQuick, "cmbOrderType").SelectedIndex = 1
+            ' 41.10 typed key by key, each at the cursor
+            Dim oLimit As TextBox = Find(Of TextBox)(oQuick, "txtLimitPrice")
+            For Each c As Char In "41.10"
+                oLimit.SelectedText = c
+            Next
+            Find(Of Button)(oTrade, "cmdSubmit").PerformClick()
+
+            Assert.Equal({"2 XYZ Buy 10 41.1"}, FilledOrders())
+        Finally
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OptionFinderOpensOnTheShippedOptionTemplateAndTheLicenceRefusesItsData()
+        ' The templates that ship, where the build lays them out
+        Directory.CreateDirectory(Path.Combine(msUserAppPath, "TradePlans"))
+        For Each sFile As String In Directory.GetFiles(Path.Combine(StartTests.AppFolder(), "..", "096_LanbeRa", "TradePlans"))
+            File.Copy(sFile, Path.Combine(msUserAppPath, "TradePlans", Path.GetFileName(sFile)))
+        Next
+        Dim oDP As CNSDPBase = XYZ()
+        ' The bars' options data as the options data manager gives it without the licence: none
+        oDP.OptionData = New PrilaVik.COptionable(oDP.Symbol, oDP.Country, oDP.Exchange)
+
+        Assert.Equal({"Options Download Failure"}, Answering("OK", Sub() Manager().TradePlanManager.ShowOptionFinder(oDP, Nothing)))
+        Dim oForm As Form = Application.OpenForms.OfType(Of LanbeRa.frmTradeManager)().Single()
+        Try
+            Assert.Equal({"Option"}, Find(Of ComboBox)(oForm, "cmbTemplates").Items.Cast(Of String)())
         Finally
             oForm.Dispose()
         End Try
