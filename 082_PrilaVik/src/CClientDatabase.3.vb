@@ -118,6 +118,10 @@ Partial Public Class CClientDatabase
         tInfo.dEndDate = CDate(ScreenForNull(oRow("EndDate"), #1/1/1900#))
         tInfo.tLastBar.SetQuote(CSng(ScreenForNull(oRow("Open"), 0.0)), CSng(ScreenForNull(oRow("High"), 0.0)), CSng(ScreenForNull(oRow("Low"), 0.0)), CSng(ScreenForNull(oRow("Close"), 0.0)), CSng(ScreenForNull(oRow("Volume"), 0.0)))
         tInfo.fPrevClose = CSng(ScreenForNull(oRow("PrevClose"), 0.0))
+        ' The sector, group and subgroup ids as GetSymbols reads them: Zacks' or Morningstar's, by the globals' choice
+        Dim asColumns() As String = If(goGlobals.ZacksGroupData, {"ZGSector", "ZGGroup", "ZGSubGroup"}, {"MGSECT", "MG_IG2", "MG_IG3"})
+        Dim asIDs() As String = asColumns.Select(Function(s) If(CInt(ScreenForNull(oRow(s), 0)) > 0, asColumns(0).Substring(0, 2) & CInt(oRow(s)), "")).ToArray()
+        tInfo.sSector = asIDs(0) : tInfo.sGroup = asIDs(1) : tInfo.sSubGroup = asIDs(2)
         Return True
     End Function
 
