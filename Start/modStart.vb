@@ -93,6 +93,8 @@ Public Module modStart
             oDataLib.Initialize(sAppPath.TrimEnd("/"c, "\"c), Path.Combine(sAppPath, "OmniData"), New CBarFileDPMgr(sAppPath), New GartaRa.CIndicatorLib, Nothing)
             ' The platform's data feed setting: OmniData (the scans load their bars from its local database)
             PelviLix.modUtilityMain.goGlobals.OmniDataFeedSelected = True
+            ' The library's reader of its database, which the indicators ask for a symbol's group (008)
+            PelviLix.modUtilityMain.goGlobals.goLSNSData = New PrilaVik.CLSNSData
             ' No user to ask for the Dow Jones indexes' agreement: it stays unsigned (their history is cut at its date)
             PelviLix.modUtilityMain.goGlobals.AskedForDJAgreement = True
             PelviLix.modUtilityMain.goOmniScans = New PrilaVik.COmniScans

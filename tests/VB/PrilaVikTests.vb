@@ -32,6 +32,7 @@ Public Class PrilaVikTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CType(PelviLix.modUtilityMain.goOmniScans, PrilaVik.COmniScans).Terminate()
+        PelviLix.modUtilityMain.goGlobals.goLSNSData = Nothing
         moDataLib.Terminate()
         moServer.Stop()
         PelviLix.modAppUtils.UserAppPath = StartTests.AppFolder()
@@ -67,6 +68,29 @@ Public Class PrilaVikTests
         Start.modStart.Run("NSOptionSupportTwo.CTheoreticalCall", Path.Combine(StartTests.AppFolder(), "OmniData", msSymbol), {"10"}, oOut)
         Dim asLines() As String = oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal({"0 2024-01-01 0", "1 2024-01-02 0", "2 2024-01-03 0", "3 2024-01-04 0", "4 2024-01-05 0"}, asLines.Skip(1).Take(5))
+    End Sub
+
+    ' 008's group strength asks the library's reader (the globals' goLSNSData) for the symbol's group
+    ' in its symbols database (Morningstar's MG_IG2 12, as the vendor's symbol update sets it) and
+    ' reads the group's bars beside the bar file (MG12.csv), the market strength $SPX.csv: 50 rising
+    ' bars give each a trend intensity of 100 on the last bar, where the symbol's own falls
+    <Fact>
+    Public Sub GroupAndMarketStrengthReadTheGroupsAndTheIndexsBars()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt"), sSQL As String = Path.Combine(msFolder, "group.sql"), sBars As String = Path.Combine(msFolder, "Bars")
+        File.WriteAllLines(sList, {msSymbol})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        File.WriteAllLines(sSQL, {"UPDATE [Symbols] SET [MG_IG2] = 12 WHERE [Symbol] = '" & msSymbol & "'"})
+        PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock).ProcessSQLCommands(sSQL)
+        Directory.CreateDirectory(sBars)
+        Dim afRise() As Single = Enumerable.Range(0, 50).Select(Function(n) CSng(100 + n)).ToArray()
+        StartTests.WriteBars(Path.Combine(sBars, "MG12.csv"), afRise)
+        StartTests.WriteBars(Path.Combine(sBars, "$SPX.csv"), afRise)
+        StartTests.WriteBars(Path.Combine(sBars, msSymbol & ".csv"), afRise.Reverse().ToArray())
+        For Each sClass As String In {"NSSnapAnalyzer.CGroupStrength", "NSSnapAnalyzer.CMarketStrength"}
+            Dim oOut As New StringWriter
+            Start.modStart.Run(sClass, Path.Combine(sBars, msSymbol & ".csv"), {}, oOut)
+            Assert.Contains("49 2024-02-19 100", oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
+        Next
     End Sub
 
     ' The library's self-tests ask no server; their OmniScan setup check stops at the OmniScan
