@@ -350,11 +350,16 @@ Public Module modStart
             ' each bar leaves it, and ends on the bar that the scan exits on (its CalculateParam, where
             ' it writes one, works back from a level to its parameter, and changes the stop)
             Dim bExitScan As Boolean = OwnMethod(oStop, "CalculateExit")
+            ' A stop on positions is handed them, as the trade plans hand theirs (096's TestStop): one
+            ' share of the bar file's symbol, bought (or shorted) at bar entry=N's close, quoted at the last bar's
+            Dim aoPositions() As CPositionInfo = Nothing
+            Dim fLast As Single = oDP.Close(oDP.NumRec - 1)
+            If oStop.PositionBased Then aoPositions = {New CPositionInfo(oDP, False) With {.Symbol = oDP.Symbol, .Country = oDP.Country, .Exchange = oDP.Exchange, .SymbolType = oDP.SymbolType, .Quantity = If(bLong, 1, -1), .EntryPrice = oDP.Close(nEntry), .Bid = fLast, .Ask = fLast, .Last = fLast}}
             For n As Integer = nEntry To oDP.NumRec - 1
                 Dim fLevel As Single = 0
                 If bExitScan Then
                     Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = n}
-                    oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+                    oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, aoPositions, tExit)
                     fLevel = If(tExit.fCurrentLossLevel <> 0, tExit.fCurrentLossLevel, tExit.fCurrentProfitLevel)
                     If tExit.nSigExit <> 0 Then
                         oOut.WriteLine("{0} {1:yyyy-MM-dd} {2} exit", tExit.nExitBar, oDP.Date(tExit.nExitBar), fLevel)
@@ -368,7 +373,7 @@ Public Module modStart
             If Not bExitScan Then
                 ' The exit: the stop moves the exit bar back from the last bar to where it closes the position
                 Dim tExit As New INorriVo.TypeExitInfo With {.nExitBar = oDP.NumRec - 1}
-                oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, tExit)
+                oStop.CalculateExit(bLong, oDP, oIndicators, nEntry, oDP.Close(nEntry), False, Nothing, Nothing, aoPositions, tExit)
                 If tExit.nSigExit <> 0 Then oOut.WriteLine("exit {0} {1:yyyy-MM-dd} {2}", tExit.nExitBar, oDP.Date(tExit.nExitBar), tExit.nSigExit)
             End If
         ElseIf TypeOf oPlottable Is CPatternBase Then

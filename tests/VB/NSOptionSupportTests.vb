@@ -2,8 +2,8 @@ Imports CallaRo
 Imports Xunit
 
 ' 029_NSOptionSupport: the position stops, which the strategy engine asks for the exit of a trade
-' plan with its legs (CalculateExit with the positions; the start has none to give, so from the
-' start they set no level), and the up trailing stop, which the start runs. Daily bars of closes
+' plan with its legs (CalculateExit with the positions; the start hands one leg, a share of the
+' bar file's symbol), and the up trailing stop, which the start runs. Daily bars of closes
 ' one point apart (High = Close + 1, Low = Close - 1); the legs are stock of the bar file's symbol
 ' (or a call on it) bought or sold at the entry close of bar 10.
 Public Class NSOptionSupportTests
@@ -66,8 +66,9 @@ Public Class NSOptionSupportTests
         ' A share sold short at 99 loses value as the price rises: 103.95, reached on bar 28
         oDP = StartTests.LoadBars(mafRise.Select(Function(f) 200 - f).ToArray())
         Assert.Equal({"10 103.95", "28 103.95 exit"}, Steps(Scan(MakeStop("CStops_PositionFixedLoss", 5), oDP, False, 10, Stock(oDP, -1, 99))))
-        ' From the start, which has no position to give: no level and no exit
-        Assert.DoesNotContain(StartTests.RunOn("NSOptionSupport.CStops_PositionFixedLoss", mafRise, "5", "entry=10"), Function(s) Not s.EndsWith(" 0"))
+        ' From the start, which hands a share of the bar file's symbol bought at the entry close
+        Dim asLines() As String = StartTests.RunOn("NSOptionSupport.CStops_PositionFixedLoss", mafRise, "5", "entry=10")
+        Assert.Equal({"10 2024-01-11 95.95", "29 2024-01-30 95.95 exit"}, {asLines.First(), asLines.Last()})
     End Sub
 
     <Fact>
