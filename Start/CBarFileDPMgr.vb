@@ -97,16 +97,23 @@ Public Class CBarFileDPMgr
     ''' <summary>
     ''' The program's CSV import (CLSCSV) for a bar file, with the settings of its form (stored in the
     ''' user's OT.otd): a file without a header line gets the form's default header for as many fields
-    ''' as it has, and no copy of it is exported. Its lines are checked first, for the import tells of
-    ''' a bad line in a message box (a user's), where the start ends with an error.
+    ''' as it has, and no copy of it is exported. Its field separator is the one of the settings where
+    ''' its lines hold it, else a comma or a bar, which the import is then set to. Its lines are checked
+    ''' first, by that separator, for the import tells of a bad line in a message box (a user's), where
+    ''' the start ends with an error.
     ''' </summary>
     Private Function CSVImport(ByVal sFile As String) As ICyleZa
         Dim nFields As Integer = 6
         Dim nLine As Integer = 0
-        For Each sLine As String In File.ReadAllLines(sFile)
+        Dim asLines() As String = File.ReadAllLines(sFile)
+        Dim sSeparator As String
+        Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+            sSeparator = If({CStr(oIni.LoadData("FileImportAdvanced", "Separator", ",")), ",", "|"}.FirstOrDefault(Function(s) asLines.Any(Function(l) l.Contains(s))), ",")
+        End Using
+        For Each sLine As String In asLines
             nLine += 1
             If sLine.Trim() = "" Then Continue For
-            Dim asField() As String = sLine.Split(","c)
+            Dim asField() As String = sLine.Split(sSeparator.ToCharArray())
             Dim dDate As Date
             If Not Date.TryParse(asField(0), CultureInfo.InvariantCulture, DateTimeStyles.None, dDate) Then
                 If nLine = 1 Then Continue For ' header
@@ -122,7 +129,8 @@ Public Class CBarFileDPMgr
             nFields = asField.Length
         Next
         Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
-            oIni.SaveData("FileImportAdvanced", "FileHeader", String.Join(",", {"Date", "Open", "High", "Low", "Close", "Volume", "OpenInt"}.Take(nFields)))
+            oIni.SaveData("FileImportAdvanced", "FileHeader", String.Join(sSeparator, {"Date", "Open", "High", "Low", "Close", "Volume", "OpenInt"}.Take(nFields)))
+            oIni.SaveData("FileImportAdvanced", "Separator", sSeparator)
             oIni.SaveData("FileImport", "CombineFiles", False)
         End Using
         Dim oImport As New CyleZa.CLSCSV

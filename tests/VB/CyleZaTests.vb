@@ -173,6 +173,25 @@ Public Class CyleZaTests
         Directory.Delete(Path.GetDirectoryName(sFile), True)
     End Sub
 
+    ' run after the advanced settings keep | for the separator: the start checks a bar file, and the
+    ' import reads it, by the one separator its lines hold (the settings', else a comma)
+    <Fact>
+    Public Sub RunReadsCommaAndBarFilesAfterTheSeparatorIsSaved()
+        Dim sFolder As String = NewFolder()
+        File.WriteAllLines(Path.Combine(sFolder, "C.csv"), {"Date,Open,High,Low,Close,Volume", "2024-01-02,10,11,9,10.5,100", "2024-01-03,11,12,10,11.5,200"})
+        File.WriteAllLines(Path.Combine(sFolder, "P.csv"), {"2024-01-02|10|11|9|10.5|100", "2024-01-03|11|12|10|11.5|200"})
+        Dim asMessages As New List(Of String), asLast As New List(Of String)
+        Dim RunOn = Sub(sFile As String)
+                        Dim oOut As New StringWriter
+                        Start.modStart.Run("GartaRa.CSimpleMovAvg", Path.Combine(sFolder, sFile), {"2"}, oOut)
+                        asLast.Add(oOut.ToString().Trim().Split(ControlChars.Lf).Last().Trim())
+                    End Sub
+        WithImportSettings("|", "Windows Format", Sub() WithForms(Sub() Array.ForEach({"C.csv", "P.csv", "C.csv"}, RunOn), Function(oForm) False, asMessages))
+        Assert.Empty(asMessages)
+        Assert.Equal({"1 2024-01-03 11", "1 2024-01-03 11", "1 2024-01-03 11"}, asLast)
+        Directory.Delete(sFolder, True)
+    End Sub
+
     ' The date formats of the import's settings: six digits are yymmdd (years under 70 in the 2000s)
     ' or ddmmyy; a date that does not fit the format is told of and nothing is imported
     <Theory>
