@@ -72,6 +72,11 @@ Public Module modStrategies
         Next
         If asFiles.Length = 1 Then
             oStrategy.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, tSettings, oSymbol, Nothing, oSignals, Nothing, Nothing)
+            ' Its statistics, as the manager's analysis takes them after each strategy's (CalcVotedStatistics
+            ' over the settings' test ranges): the orders saved from them carry their bars per year
+            Dim nBegBT, nLenBT, nBegFT, nLenFT As Integer
+            PelviLix.CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, nBegBT, nLenBT, nBegFT, nLenFT)
+            oSignals.CalcVotedStatistics(oDP, oDP.TradePeriodPC.NumBarsPerYear, oSymbol, oDP.ProfitData, oDP.Periodicity, oDP.Compression, If(tSettings.bStatsAtLastBar, oDP.NumRec - 1, oDP.FindRecordByDate(tSettings.dStatsDate)), nBegBT, nLenBT, nBegFT, nLenFT, False, tSettings)
             PrintSignals(oSignals, oDP, oOut)
         Else
             tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.acAllUsing

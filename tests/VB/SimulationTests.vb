@@ -68,6 +68,23 @@ Public Class SimulationTests
         Next
     End Sub
 
+    ' The orders that portsim saves carry the bars a year of the engine's statistics (the bars' trade
+    ' period's), so that 093's report gives their return a year: the trades' net profit % over their bars
+    <Fact>
+    Public Sub SavedOrdersReportTheirReturnAYear()
+        Dim aasOrders()() As String = Nothing, oData As New CallaRo.CSFData
+        PortSim("NSVotingEngine.CSimulationFixedTradeSize", aasOrders)
+        Dim oDP As CallaRo.CDP = StartTests.LoadBars(StrategiesTests.Swings(120))
+        Dim oDetail As New EvmeRen.CPerformanceDetail(PelviLix.modUtility.goDBResults())
+        Assert.True(oDetail.Initialize("Start", "Orders1", oDP.Periodicity, oDP.Compression, Start.modStrategies.AnalyzeSettings(oDP)))
+        oDetail.GetReportData(oData)
+        Dim oBoth As SortedList = oData.GetReportData()("BT Both")
+        ' 260 weekdays a year: the trades' net profit % a trade times their number, over their bars
+        Assert.Equal(8, oBoth("NumberofTrades"))
+        Assert.Equal(260 * CSng(oBoth("AvgNetProfitTrade")) * 8 / CInt(oBoth("TotalTradeLength")), CSng(oBoth("AvgTradeAPR")), 2)
+        oDetail.Dispose()
+    End Sub
+
     ' An ITS method of two market states (Fixed Trade Size, then % of Equity) saved by the engine and
     ' loaded as the manager loads the ITS folder's methods: the licence service refuses ITS, so the
     ' method keeps its first state only, and its Fixed Trade Size sizes the run's trades
