@@ -207,9 +207,14 @@ Public MustInherit Class CNSDPBase
         End Get
     End Property
 
-    ' The last record whose date is at or before dDate; -1 when dDate is before the first bar
+    ' The last record whose date is at or before dDate; -1 when dDate is before the first bar. On
+    ' intraday bars a day's trade date (its session's open), where the session opens before the
+    ' day's first bar, finds that first bar
     Public Function FindRecordByDate(ByVal dDate As Date) As Integer Implements INSDP.FindRecordByDate
-        Return FindRecord(madDate, dDate)
+        Dim nRec As Integer = FindRecord(madDate, dDate)
+        Dim oDaily As INSTradePeriodPC = If(nRec + 1 < mlNumRec AndAlso (nRec < 0 OrElse madDate(nRec) <> dDate) AndAlso Periodicity < enuPeriodicity.enuPeriodDaily, TradePeriod(enuPeriodicity.enuPeriodDaily, 1), Nothing)
+        If oDaily IsNot Nothing AndAlso oDaily.MakeTradeDate(dDate) = dDate AndAlso oDaily.MakeTradeDate(madDate(nRec + 1)) = dDate Then nRec += 1
+        Return nRec
     End Function
 
     Public Function FindRecordByCloseDate(ByVal dDate As Date) As Integer Implements INSDP.FindRecordByCloseDate

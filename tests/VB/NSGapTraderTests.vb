@@ -14,6 +14,15 @@ Public Class NSGapTraderTests
     End Sub
 
     <Fact>
+    Public Sub GapOpenOnIntradayBarsTakesTheDaysOpenFromItsFirstBar()
+        ' Half-hour bars: the 3rd opens 103 over the close of 101 and closes lower, the 4th opens 99
+        ' under 102.3 and closes higher (the day's open, not the day before's last bar's)
+        Assert.Equal({"2 2024-01-03 Short", "4 2024-01-04 Long"}, RunOnBars("NSGapTrader.CSystemOpenGap", {
+            "2024-01-02 09:30,100,101,99,100.5", "2024-01-02 10:00,100.5,101.5,100,101",
+            "2024-01-03 09:30,103,103.5,101.5,102", "2024-01-03 10:00,102,102.5,101.8,102.3", "2024-01-04 09:30,99,100.5,98.5,100"}))
+    End Sub
+
+    <Fact>
     Public Sub GapDistanceIsTheCloseLessThePriorClose()
         Assert.Equal({"PlotFullIndicator 1", "0 2024-01-01 0", "1 2024-01-02 1", "2 2024-01-03 -0.5", "3 2024-01-04 0.3000031", "4 2024-01-05 -3.800003"},
                      RunOnBars("NSGapTrader.CIndicatorGapDistance", masGaps))
