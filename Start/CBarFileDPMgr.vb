@@ -74,7 +74,14 @@ Public Class CBarFileDPMgr
                 .MarketDate = adDate(nNumRec - 1)
                 .FixedMarketDate = True
             End If
-            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, Nothing, Nothing, False)
+            ' The symbol's type as the symbols database holds it (a future of its Futures table), else a
+            ' stock; its COT reports from its COT file beside the bars (Symbol.cot), where there is one
+            Dim nType As enuSymbolType = enuSymbolType.enuSymbolTypeStock
+            Using oSymbol As New PelviLix.CSymbol
+                If oSymbol.FindSymbol(sSymbol) Then nType = oSymbol.SymType
+            End Using
+            Dim sCOT As String = Path.ChangeExtension(sFile, ".cot")
+            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, nType, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, If(File.Exists(sCOT), New CCOTFile(sCOT, sSymbol, .DefaultExchange), Nothing), Nothing, False)
             oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
             ' A symbol of the data library's database has its options data from the library, as the platform gave a profile's
             If TypeOf oReader Is PrilaVik.CLSNSData Then oDP.OptionData = PelviLix.modUtilityMain.goOptionsDataManager.LoadOptionable(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock)
@@ -205,6 +212,27 @@ Public Class CBarFileDPMgr
         Return oSymbol
     End Function
 
+    ''' <summary>
+    ''' The `symbol` command: the symbol's record in the symbols database, through the program's symbol
+    ''' object (098's CSymbol): added as the type (Stock, Future ...) where the database lacks it, and
+    ''' its number fields set (a future's Margin and PFactor, its price factor); it prints them as a
+    ''' new symbol object reads them back
+    ''' </summary>
+    Public Shared Sub Symbol(ByVal sSymbol As String, ByVal sType As String, ByVal asFields() As String, ByVal oOut As TextWriter)
+        TradePeriodMgr()
+        Dim nType As enuSymbolType = CType([Enum].Parse(GetType(enuSymbolType), sType, True), enuSymbolType)
+        Using oSymbol As New PelviLix.CSymbol
+            oSymbol.AddNew(sSymbol, sSymbol, nType, "", "")
+            For Each sField As String In asFields
+                CType(oSymbol, LandeBex).SetDouble(sField.Split("="c)(0), Double.Parse(sField.Split("="c)(1), CultureInfo.InvariantCulture))
+            Next
+        End Using
+        Dim oRead As LandeBex = New PelviLix.CSymbol
+        oRead.Initialize(sSymbol, "", "", nType, "")
+        oOut.WriteLine("{0} {1} margin {2} price factor {3}", oRead.Symbol, PelviLix.CSymbol.ConvertSymbolTypeToString(oRead.SymbolType), oRead.Margin, oRead.PriceFactor)
+        oRead.Dispose()
+    End Sub
+
     Public Function ResolveSymbol(ByRef tSymbolToResolve As tSymbol, ByRef tRefSymbol As tSymbol, ByRef tSymbolResolved As tSymbol) As Boolean Implements IOTDPMgr.ResolveSymbol
         tSymbolResolved = tSymbolToResolve
         Return File.Exists(Path.Combine(msFolder, tSymbolToResolve.sSymbol & ".csv"))
@@ -292,5 +320,79 @@ Public Class CBarFileDPMgr
             PrintBars(n, ad, af, oOut)
         End Using
     End Sub
+
+End Class
+
+''' <summary>
+''' The COT reports of a symbol, made by the data manager from its COT file beside its bar file
+''' (Symbol.cot): a report a line, oldest first, its date and the six figures:
+''' Date,CommercialLong,CommercialShort,NonCommercialLong,NonCommercialShort,UnreportableLong,UnreportableShort
+''' </summary>
+Friend Class CCOTFile
+    Inherits CCOTCommodityDataBase
+
+    Private ReadOnly madDate() As Date
+    Private ReadOnly mafFigure()() As Single
+
+    Public Sub New(ByVal sFile As String, ByVal sSymbol As String, ByVal sExchange As String)
+        Dim aasField()() As String = File.ReadAllLines(sFile).Where(Function(s) s.Trim() <> "").Select(Function(s) s.Split(","c)).ToArray()
+        madDate = aasField.Select(Function(a) Date.Parse(a(0), CultureInfo.InvariantCulture)).ToArray()
+        mafFigure = aasField.Select(Function(a) a.Skip(1).Select(Function(f) Single.Parse(f, CultureInfo.InvariantCulture)).ToArray()).ToArray()
+        Commodity = sSymbol
+        Exchange = sExchange
+        Description = sSymbol
+    End Sub
+
+    Public Overrides ReadOnly Property Commodity As String
+    Public Overrides ReadOnly Property Exchange As String
+    Public Overrides ReadOnly Property Description As String
+
+    Public Overrides ReadOnly Property NumRecs As Integer
+        Get
+            Return madDate.Length
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property [Date](ByVal nRec As Integer) As Date
+        Get
+            Return madDate(nRec)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property CommercialLong(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(0)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property CommercialShort(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(1)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property NonCommercialLong(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(2)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property NonCommercialShort(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(3)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property UnreportableLong(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(4)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property UnreportableShort(ByVal nRec As Integer) As Single
+        Get
+            Return mafFigure(nRec)(5)
+        End Get
+    End Property
 
 End Class

@@ -14,6 +14,7 @@ Imports CallaRo
 '''   show Namespace.Class [Strategy [Block]] opens that form, or that control on a plain form (the
 '''                                          strategy engine's on a strategy: modScreens)
 '''   patterns bars.csv [edit]               analyses the bars with the pattern engine (089)
+'''   symbol Symbol Type [Field=value ...]   adds the symbol to the symbols database, sets its fields (CBarFileDPMgr.Symbol)
 '''   data Reader [path [Symbol [save bars.csv | delete]]]
 '''                                          a data reader's lists, symbols, bars (CBarFileDPMgr.Data)
 '''   strategy file.ots [file.ots ...] bars.csv
@@ -75,6 +76,8 @@ Public Module modStart
         Directory.CreateDirectory(Path.Combine(sAppPath, "PROFILES"))
         PelviLix.modUtilityMain.goGlobals = New PelviLix.CGlobals
         PelviLix.modUtilityMain.goGlobals.OTSignalWatch = modBrokerEngine.ShellSignalWatch()
+        ' The symbols database that the program keeps (each symbol's record: a future's margin and price factor)
+        PelviLix.modUtilityMain.goGlobals.gdbSymbols = PelviLix.goDBEngine().OpenDatabase(Path.Combine(sAppPath, "Database", "Symbols.otd"))
         ' The busy pointer and progress line, as the shell handed them to CBaseLib.InitError
         Dim oBusy As New PelviLix.CBusy
         modMain.goMouse = oBusy : modMain.goProcess = oBusy
@@ -208,6 +211,9 @@ Public Module modStart
                 Patterns(asArgs(1), asArgs.Skip(2).Contains("edit"), oOut)
             Case "broker"
                 modBrokerEngine.Broker(asArgs.Skip(1).ToArray(), oOut)
+            Case "symbol"
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: symbol Symbol Type [Field=value ...]")
+                CBarFileDPMgr.Symbol(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), oOut)
             Case "data"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: data Reader [path [Symbol [save bars.csv | delete]]]")
                 CBarFileDPMgr.Data(asArgs.Skip(1).ToArray(), oOut)
@@ -222,7 +228,7 @@ Public Module modStart
                 If asArgs.Length < 3 Then Throw New ArgumentException("usage: dss file.ots bars.csv")
                 DSS(asArgs(1), asArgs(2), oOut)
             Case Else
-                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, data, strategy, portsim or dss")
+                Throw New ArgumentException("unknown command '" & asArgs(0) & "': list, run, show, patterns, symbol, data, strategy, portsim or dss")
         End Select
         Return 0
     End Function

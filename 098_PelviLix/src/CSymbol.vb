@@ -300,9 +300,9 @@ Public Class CSymbol
             symCheck.Dispose()
         End If
 
-        ' Cached name, exchange, country and price figures are loaded only when some source holds
-        ' the symbol.
-        If mbInDatabase Or mbInFocusList Then SetCommonFields()
+        ' Cached name, exchange, country and price figures: a symbol that no source holds keeps
+        ' their defaults.
+        SetCommonFields()
 
 
     End Sub
@@ -334,11 +334,22 @@ Public Class CSymbol
     End Sub
     Private Sub SetInDatabaseFlag()
 
+        Dim dbField As dao.Field
+
         mbInDatabase = False
         If msSymbol = "" Then
             Exit Sub
         End If
-        mbInDatabase = True
+        ' The symbol's row of its table in the symbols database, sought by its key, and the names
+        ' of the table's fields between bars
+        mrsDatabase = goGlobals.gdbSymbols.OpenRecordset(msTable, dao.RecordsetTypeEnum.dbOpenTable)
+        mrsDatabase.Index = "PrimaryKey"
+        mrsDatabase.Seek("=", msSymbol)
+        msDatabaseFields = "|"
+        For Each dbField In mrsDatabase.Fields
+            msDatabaseFields &= UCase$(dbField.Name) & "|"
+        Next
+        mbInDatabase = Not mrsDatabase.NoMatch
 
     End Sub
 

@@ -383,58 +383,6 @@ Public Class GartaRaTests
                      StartTests.RunOn("GartaRa.CPivotPoints", {10, 12, 11, 14, 13, 15, 12}, "1"))
     End Sub
 
-    ' Reports of net commercial longs on the given dates (the other groups flat)
-    Private Class CCOTReports
-        Inherits CCOTCommodityDataBase
-        Private ReadOnly madDate() As Date, mafNet() As Single
-        Public Sub New(ByVal adDate() As Date, ByVal afNet() As Single)
-            madDate = adDate : mafNet = afNet
-        End Sub
-        Public Overrides ReadOnly Property Commodity As String = "C"
-        Public Overrides ReadOnly Property Exchange As String = "X"
-        Public Overrides ReadOnly Property Description As String = "C"
-        Public Overrides ReadOnly Property NumRecs As Integer
-            Get
-                Return madDate.Length
-            End Get
-        End Property
-        Public Overrides ReadOnly Property [Date](ByVal nRec As Integer) As Date
-            Get
-                Return madDate(nRec)
-            End Get
-        End Property
-        Public Overrides ReadOnly Property CommercialLong(ByVal nRec As Integer) As Single
-            Get
-                Return mafNet(nRec)
-            End Get
-        End Property
-        Public Overrides ReadOnly Property CommercialShort(ByVal nRec As Integer) As Single
-            Get
-                Return 0
-            End Get
-        End Property
-        Public Overrides ReadOnly Property NonCommercialLong(ByVal nRec As Integer) As Single
-            Get
-                Return 0
-            End Get
-        End Property
-        Public Overrides ReadOnly Property NonCommercialShort(ByVal nRec As Integer) As Single
-            Get
-                Return 0
-            End Get
-        End Property
-        Public Overrides ReadOnly Property UnreportableLong(ByVal nRec As Integer) As Single
-            Get
-                Return 0
-            End Get
-        End Property
-        Public Overrides ReadOnly Property UnreportableShort(ByVal nRec As Integer) As Single
-            Get
-                Return 0
-            End Get
-        End Property
-    End Class
-
     <Fact>
     Public Sub COTIndexPlacesEachReportInTheRangeOfTheLastPeriods()
         ' Daily bars from 29 Dec 2023; weekly reports from 1 Jan (bar 3), nets 10, 50, 30, 40 (the
@@ -442,13 +390,38 @@ Public Class GartaRaTests
         ' 30..50 and 40 in 30..40, each held through its week; none before the first report
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "COT" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllLines(sFile, Enumerable.Range(0, 32).Select(Function(n) String.Format("{0:yyyy-MM-dd},10,11,9,10,1000", #12/29/2023#.AddDays(n))))
+        ' The reports in the symbol's COT file beside its bars (date and six figures a line), which the data manager reads
+        File.WriteAllLines(Path.ChangeExtension(sFile, ".cot"), {"2024-01-01,10,0,0,0,0,0", "2024-01-08,50,0,0,0,0,0", "2024-01-15,30,0,0,0,0,0", "2024-01-22,40,0,0,0,0,0", "2024-01-29,0,0,0,0,0,0"})
         Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
-        oDP.UpdateCOTData(New CCOTReports({#1/1/2024#, #1/8/2024#, #1/15/2024#, #1/22/2024#, #1/29/2024#}, {10, 50, 30, 40, 0}))
+        File.Delete(Path.ChangeExtension(sFile, ".cot"))
         Dim oCOT As New CCOTIndex, afLong() As Single = Nothing, afShort() As Single = Nothing
         oCOT.ParameterValue(0) = 2
         Assert.True(oCOT.GetEntryFilterData(oDP, moLib, afLong, afShort, False))
         Dim afWeeks() As Single = {0, 100, 0, 100}
         AssertValues(Enumerable.Range(0, 31).Select(Function(n) If(n < 3 OrElse n > 24, 0, afWeeks((n - 3) \ 7))).ToArray(), afLong)
+    End Sub
+
+    <Fact>
+    Public Sub CommoditySelectionIndexTakesTheMarginAndPriceFactorOfTheFutureInTheSymbolsDatabase()
+        ' The symbol command adds the future with margin 2500 and price factor 50: over 3 periods the
+        ' index is the library's for those (ADXR x average true range x 50 / sqrt(2500) / 151 x 100)
+        Dim sSymbol As String = "F" & Guid.NewGuid().ToString("N")
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), sSymbol & ".csv")
+        Dim afClose() As Single = {10, 11, 13, 12, 14, 15, 14, 16, 18, 17, 19, 20}
+        StartTests.WriteBars(sFile, afClose)
+        StartTests.FindPlugins()
+        Start.modStart.RunCommand({"symbol", sSymbol, "Future", "Margin=2500", "PFactor=50"}, New StringWriter)
+        Dim afCSI() As Single = Plotted(StartTests.RunFile("GartaRa.CCommoditySelectionIndex", sFile, "3"), afClose.Length)(0)
+        Dim afExpected() As Single = Nothing
+        Assert.True(moLib.indCommoditySelectionIndex(0, afClose.Length, afClose.Select(Function(f) f + 1).ToArray(), afClose.Select(Function(f) f - 1).ToArray(), afClose, 2500, 50, 3, 1, afExpected))
+        Assert.Contains(afExpected, Function(f) f > 0)
+        AssertValues(afExpected, afCSI)
+        ' The symbols database given back as found
+        With PelviLix.modUtilityMain.goGlobals.gdbSymbols.OpenRecordset("Futures")
+            .Index = "PrimaryKey"
+            .Seek("=", sSymbol)
+            .Delete()
+        End With
     End Sub
 
 End Class
