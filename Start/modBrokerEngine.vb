@@ -70,11 +70,7 @@ Public Module modBrokerEngine
             Case Else : Throw New ArgumentException("usage: broker list | connect Name | import Portfolio.otd | update | sync | accounts | positions | orders | notifications")
         End Select
         ' A view the broker opened shows until it is closed (closed, it is hidden, as the broker keeps it)
-        If Application.OpenForms.Count > 0 Then
-            Dim oView As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-            AddHandler oView.VisibleChanged, Sub(oSender, e) If Not oView.Visible Then Application.ExitThread()
-            Application.Run(oView)
-        End If
+        If Application.OpenForms.Count > 0 Then modStart.RunUntilHidden(Application.OpenForms(Application.OpenForms.Count - 1))
         Dim oClient As IBrokerClient = oManager.DefaultBroker
         If oClient Is Nothing OrElse Not oClient.Connected Then
             oOut.WriteLine("no broker connected")

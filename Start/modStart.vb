@@ -517,7 +517,11 @@ Public Module modStart
         End Select
         If Application.OpenForms.Count = 0 Then Throw New ArgumentException(sClass & " did not open: " & sError)
         ' Closed (or submitted), a trading window is hidden, as the manager keeps it: that ends it here
-        Dim oForm As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+        RunUntilHidden(Application.OpenForms(Application.OpenForms.Count - 1))
+    End Sub
+
+    ''' <summary>Shows the window until it is closed or hidden (a window that the program keeps is hidden when closed)</summary>
+    Friend Sub RunUntilHidden(ByVal oForm As Form)
         AddHandler oForm.VisibleChanged, Sub(oSender, e) If Not oForm.Visible Then Application.ExitThread()
         Application.Run(oForm)
     End Sub
