@@ -377,9 +377,10 @@ Public Class CParser
     End Sub
 
     ''' <summary>
-    ''' Maps every generated line, header and footer included, to a source line. Header and footer
-    ''' lines and lines past the array map to -1. A -1 entry in the array maps to the last known
-    ''' source line plus one, e.g. {5, -1} gives 5 and 6, and a leading -1 gives 1.
+    ''' Maps every generated line, header and footer included, to a source line, both counted from
+    ''' 1 as the compiler's errors and the parser's own count them. Header and footer lines and
+    ''' lines past the array map to -1. A -1 entry in the array maps to the last known source line,
+    ''' e.g. {5, -1} gives 6 and 6, and a leading -1 gives 1.
     ''' </summary>
     Private Shared Sub CreateLineNumbers( _
         colLineNumbers As SortedList(Of Integer, Integer), _
@@ -401,12 +402,12 @@ Public Class CParser
             If i >= nLineStart AndAlso i - nLineStart < anLineNumbers.Length Then
                 If anLineNumbers(i - nLineStart) >= 0 Then
                     nLined = anLineNumbers(i - nLineStart)
-                    colLineNumbers.Add(i, nLined)
+                    colLineNumbers.Add(i + 1, nLined + 1)
                 Else
-                    colLineNumbers.Add(i, nLined + 1)
+                    colLineNumbers.Add(i + 1, nLined + 1)
                 End If
             Else
-                colLineNumbers.Add(i, -1)
+                colLineNumbers.Add(i + 1, -1)
             End If
         Next
 

@@ -78,6 +78,17 @@ Public Class CALMEVIATests
     End Sub
 
     <Fact>
+    Public Sub AnUndeclaredNameInAnAssignmentIsReportedOnItsLine()
+        ' 048 moves the name into a temporary, whose generated line is followed by one of the same script line
+        WriteScript("Product", "#Indicator" & vbCrLf & "Dim K As Single" & vbCrLf & "K = Close * Mystery" & vbCrLf & "Return K")
+        Try
+            Assert.Equal({"Product.txt 3 'Mystery' is not declared. It may be inaccessible due to its protection level. "}, Errors("Product.txt"))
+        Finally
+            DeleteProject()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AGoodScriptBesideABrokenOneEndsTheRunWithItsProjectsErrors()
         ' A project is built whole or not at all: Good has no build while Broken does not compile
         WriteScript("Broken", "#Indicator" & vbCrLf & "Return Close * Four")

@@ -48,8 +48,8 @@ Public Class DorleRixTests
         Assert.Equal("For Bar = 0 To NumRec-1", asCode(nLine - 1))
         Assert.Contains("afSMA_3 = SMA(Avg, Periods)", asCode)
         Assert.Contains("Return afSMA_3", asCode)
-        ' The line map leads a generated line back to its script line (counted from 0)
-        Assert.Equal(3, colLines(nLine))
+        ' The line map leads a generated line back to its script line (both counted from 1)
+        Assert.Equal(4, colLines(nLine + 1))
     End Sub
 
     <Fact>
