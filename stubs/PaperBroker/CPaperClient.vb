@@ -41,7 +41,7 @@ Public Class CPaperClient
         Disconnect()
         moDB = PelviLix.modUtility.goDBEngine().OpenDatabase(QuariRex.CDBUtils.BrokerageDBPath())
         moBroker = modPaperBroker.Connect(moDB, msBroker)
-        mnNextOrder = OpenOrderCollection.NumOrders + HistOrderCollection.NumOrders
+        mnNextOrder = OpenOrderCollection.Orders.Concat(HistOrderCollection.Orders).Select(Function(o) CInt(Val(o.OrderNumber))).DefaultIfEmpty().Max()
         ' Its trade plans are followed by a trade-plan manager of its own (096), on the broker manager's data
         With PelviLix.modUtilityMain.goBrokerManager
             moTradePlanManager = New LanbeRa.CTradePlanManager(Me, .DataManager, .AnalyzeManager, .OTUtility, Nothing, New PelviLix.frmThreadSynch, moDB, True)
@@ -352,10 +352,11 @@ Public Class CPaperClient
     End Function
     Public Function CancelAllOrdersInAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements IBrokerClient.CancelAllOrdersInAccount
     End Function
-    ''' <summary>The account's position in the underlyer closed: its open orders cancelled, each sub-position closed, the position moved to the history</summary>
+    ''' <summary>The account's position in the underlyer closed: its open orders cancelled, each sub-position closed, the position moved to the history (refused, with nothing changed, where there is no price to close at)</summary>
     Public Function CloseEntirePosition(ByVal sAccountName As String, ByVal sUnderlyer As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal bIgnoreCancelFailure As Boolean, ByRef sError As String) As Boolean Implements IBrokerClient.CloseEntirePosition
         Dim oPosition As IPositionManager = OpenPositionCollection.Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
         If oPosition Is Nothing Then sError = "No open position in " & sUnderlyer : Return False
+        If oPosition.Positions.Any(Function(o) If(modMain.goIOTDPMgr?.GetDPEx(o.Symbol, o.Country, o.Exchange, o.SymbolType, New tSymbol, enuPeriodicity.Daily, 1, False)?.NumRec, 0) = 0) Then sError = "No price to close " & sUnderlyer & " at" : Return False
         CancelOrders(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sError)
         For Each oSubPosition As IPosition In oPosition.Positions
             If Not CloseSubPosition(oSubPosition, sError) Then Return False

@@ -225,6 +225,46 @@ Public Class PridaTiaTests
         Assert.Equal(12.5, colHistPositions.SubPositions.Single().ExitPrice)
     End Sub
 
+    ''' <summary>The open orders of the brokerage database: their numbers</summary>
+    Private Shared Function OpenOrders() As String()
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Dim colOrders As IOrderCollection = New COrderCollection
+        Call New COrderDatabase("Paper", oDB).LoadOpenOrders(colOrders)
+        oDB.Close()
+        Return colOrders.Orders.Select(Function(o) o.OrderNumber).OrderBy(Function(s) s).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ANewOrderIsNumberedPastTheHighestOrderNumberAndTheOpenOrdersKeepTheirs()
+        ' Open orders 1 and 3 (order 2 cancelled in an earlier run)
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Call New COrderDatabase("Paper", oDB).Insert(NewOrder("3", "ABC", IOrder.enuOrderType.Limit, 30), False)
+        oDB.Close()
+
+        Manager().DefaultBroker.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "XYZ", .nOrderAction = IOrder.enuOrderAction.Buy, .fQuantity = 10, .nOrderType = IOrder.enuOrderType.Market}, "", Nothing)
+
+        Assert.Equal({"4 XYZ Buy 10 12.5"}, FilledOrders())
+        Assert.Equal({"1", "3"}, OpenOrders())
+    End Sub
+
+    <Fact>
+    Public Sub AClosePositionWithoutAPriceIsRefusedBeforeAnyOrderIsCancelledOrPlaced()
+        ' A position in NOBARS (no bar file, so no price) and its open sell order 2
+        Dim oSell As IOrder = NewOrder("2", "NOBARS", IOrder.enuOrderType.Limit, 30)
+        oSell.UnderlyerSymbol = "NOBARS" : oSell.UnderlyerCountry = "US" : oSell.UnderlyerSymbolType = enuSymbolType.enuStock
+        Dim oPositionMgr As IPositionManager = CBrokerUtils.CreatePosition(oSell), oPosition As IPosition = CBrokerUtils.CreateSubPosition(oSell)
+        oPosition.CloseableQuantity = 100 : oPositionMgr.AddPosition(oPosition)
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Call New CPositionDatabase("Paper", oDB).Insert(oPositionMgr, False)
+        Call New COrderDatabase("Paper", oDB).Insert(oSell, False)
+        oDB.Close()
+        Dim sError As String = ""
+
+        Assert.False(Manager().DefaultBroker.CloseEntirePosition("A1", "NOBARS", "US", "", enuSymbolType.enuStock, False, sError))
+        Assert.Equal("No price to close NOBARS at", sError)
+        Assert.Equal({"1", "2"}, OpenOrders())
+    End Sub
+
     <Fact>
     Public Sub ThePositionViewIsThePortfolioWindowOfTheConnectedBroker()
         Manager().ShowPositionInfo()
