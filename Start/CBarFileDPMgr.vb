@@ -344,6 +344,8 @@ Friend Class CCOTFile
 
     Public Sub New(ByVal sFile As String, ByVal sSymbol As String, ByVal sExchange As String)
         Dim aasField()() As String = File.ReadAllLines(sFile).Where(Function(s) s.Trim() <> "").Select(Function(s) s.Split(","c)).ToArray()
+        ' A first line that is not a date is a header, as the bar files' check takes it
+        If aasField.Length > 0 AndAlso Not Date.TryParse(aasField(0)(0), CultureInfo.InvariantCulture, DateTimeStyles.None, Nothing) Then aasField = aasField.Skip(1).ToArray()
         madDate = aasField.Select(Function(a) Date.Parse(a(0), CultureInfo.InvariantCulture)).ToArray()
         mafFigure = aasField.Select(Function(a) a.Skip(1).Select(Function(f) Single.Parse(f, CultureInfo.InvariantCulture)).ToArray()).ToArray()
         Commodity = sSymbol

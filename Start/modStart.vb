@@ -242,14 +242,15 @@ Public Module modStart
     Private Sub Download(ByVal sListFile As String, ByVal oOut As TextWriter)
         Dim oBatch As New PrilaVik.CBatchDownload
         oBatch.Initialize(Path.Combine(PelviLix.modAppUtils.AppPath, "OmniData"), "OMNIDATA_USER", "OMNIDATA_PASSWORD", False)
-        ' Symbols come one by one, without the history packages installed (the platform's partial batch download)
-        If Not oBatch.IsSetForPartialBatchDownload("US", enuSymbolType.STOCK) Then oBatch.SetForPartialBatchDownload("US", enuSymbolType.STOCK, True)
         PelviLix.modUtilityMain.goOmniDataDownload = New PrilaVik.CEODNSData
         PelviLix.modUtilityMain.goOmniDataDownload.Initialize("OMNIDATA_USER", "OMNIDATA_PASSWORD", 15, 1, 1)
         For Each sSymbol As String In File.ReadAllLines(sListFile).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
             Dim nType As enuSymbolType = If(sSymbol.StartsWith("$"), enuSymbolType.INDEX, enuSymbolType.STOCK)
-            ' The symbol is added to the symbols database where it lacks it, so that its last bar is kept there (the lists' scans read it)
-            Dim oSymbols As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", nType)
+            ' Symbols come one by one, without the history packages installed (the platform's partial batch download of the symbol's type)
+            If Not oBatch.IsSetForPartialBatchDownload("US", nType) Then oBatch.SetForPartialBatchDownload("US", nType, True)
+            ' The symbol is added to the symbols database where it lacks it, so that its last bar is kept there (the lists' scans read it):
+            ' the stock database's, which keeps the symbols table of an index too, as the platform's lists add theirs
+            Dim oSymbols As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
             Dim bAdded As Boolean = oSymbols.CheckAddSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType), False, 0)
             Dim bDone As Boolean = oBatch.DownloadSymbol(sSymbol, "US", "", nType)
             If bAdded AndAlso Not bDone Then oSymbols.DeleteSymbol(New PrilaVik.TypeSymbol(sSymbol, "US", "", nType))

@@ -5,6 +5,7 @@
 CREATE TABLE [VendorsList] ([VendorID] LONG NOT NULL, [VendorName] TEXT(50) NOT NULL, PRIMARY KEY ([VendorID]));
 INSERT INTO [VendorsList] VALUES (1, 'DTN');
 INSERT INTO [VendorsList] VALUES (4, 'IQFeed');
+INSERT INTO [VendorsList] VALUES (11, 'PrilaVik');
 INSERT INTO [VendorsList] VALUES (15, 'Xenith');
 
 -- One row a vendor (Index = VendorID). Futures: comma-separated tokens [B] base, [M] month letter,
@@ -29,9 +30,9 @@ INSERT INTO [SymbolTranslation] VALUES ('SP', 4, 6, 'SPX');
 INSERT INTO [SymbolTranslation] VALUES ('EURJPY', 15, 11, 'EURJPY');
 
 -- Index symbols: one column a vendor, named as in VendorsList.
-CREATE TABLE [Indexes] ([OTSymbol] TEXT(20) NOT NULL, [DTN] TEXT(20), [IQFeed] TEXT(20), [Xenith] TEXT(20), PRIMARY KEY ([OTSymbol]));
-INSERT INTO [Indexes] VALUES ('$SPX', 'SPX.XO', 'SPX.XO', '.SPX');
-INSERT INTO [Indexes] VALUES ('$DJI', 'DJI.X', '', '.DJI');
+CREATE TABLE [Indexes] ([OTSymbol] TEXT(20) NOT NULL, [DTN] TEXT(20), [IQFeed] TEXT(20), [Xenith] TEXT(20), [PrilaVik] TEXT(20), PRIMARY KEY ([OTSymbol]));
+INSERT INTO [Indexes] VALUES ('$SPX', 'SPX.XO', 'SPX.XO', '.SPX', NULL);
+INSERT INTO [Indexes] VALUES ('$DJI', 'DJI.X', '', '.DJI', NULL);
 
 -- Prefix, suffix or replacement (old|new) of a country's symbols, by vendor, exchange (* any) and type.
 CREATE TABLE [CountrySpecificSymbols] ([VendorID] LONG NOT NULL, [CountryCode] TEXT(2) NOT NULL, [Exchange] TEXT(20) NOT NULL,

@@ -285,9 +285,10 @@ Partial Public Class CClientDatabase
 
     Public Property IsSetForPartialBatchDownload() As Boolean
         Get
-            ' Partial batch download applies only to stock and commodity databases. The setter
-            ' still stores the flag for other types, but the getter reports False.
-            If (mnType = enuSymbolType.Stock) OrElse (mnType = enuSymbolType.Commodity) Then
+            ' Partial batch download applies only to stock and commodity databases, and to the index's,
+            ' the stock database's file. The setter still stores the flag for other types, but the
+            ' getter reports False.
+            If (mnType = enuSymbolType.Stock) OrElse (mnType = enuSymbolType.Index) OrElse (mnType = enuSymbolType.Commodity) Then
                 Return mbSetForPartialDownload
             Else
                 Return False

@@ -1253,9 +1253,11 @@ TRY_TO_OPEN_AGAIN:
         End If
 
         ' An item missing from the cache may still have a row, such as one of type 0 or one with a
-        ' null value, because BuildDataList skips both. The row is looked up first so a second row
-        ' with the same Section and Item is not added.
+        ' null value, because BuildDataList skips both, or one that another CIni on the same table
+        ' added since (082's symbols databases of two types on one file). The row is looked up
+        ' first, in the table read again, so a second row with the same Section and Item is not added.
         If bAddNew = True Then
+            mrsData.Requery()
             mrsData.FindFirst("Section='" & modDBUtils.SQLFixup(sSection) & "' AND Item='" & modDBUtils.SQLFixup(sItem) & "'")
             If mrsData.NoMatch = False Then
                 mrsData.Edit()

@@ -402,6 +402,26 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub COTFileWithAHeaderLineGivesTheSameCOTIndex()
+        ' The COT file with the header line that the README writes, and without it: the same values
+        StartTests.FindPlugins()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "COT" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllLines(sFile, Enumerable.Range(0, 16).Select(Function(n) String.Format("{0:yyyy-MM-dd},10,11,9,10,1000", #12/29/2023#.AddDays(n))))
+        Dim asReports() As String = {"2024-01-01,10,0,0,0,0,0", "2024-01-08,50,0,0,0,0,0", "2024-01-15,30,0,0,0,0,0"}
+        Dim aafLong As New List(Of Single())
+        For Each asLines As String() In {asReports, {"Date,CommercialLong,CommercialShort,NonCommercialLong,NonCommercialShort,UnreportableLong,UnreportableShort"}.Concat(asReports).ToArray()}
+            File.WriteAllLines(Path.ChangeExtension(sFile, ".cot"), asLines)
+            Dim oCOT As New CCOTIndex, afLong() As Single = Nothing, afShort() As Single = Nothing
+            oCOT.ParameterValue(0) = 2
+            Assert.True(oCOT.GetEntryFilterData(New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile), moLib, afLong, afShort, False))
+            aafLong.Add(afLong)
+        Next
+        File.Delete(Path.ChangeExtension(sFile, ".cot"))
+        Assert.Contains(100.0F, aafLong(0))
+        AssertValues(aafLong(0), aafLong(1))
+    End Sub
+
+    <Fact>
     Public Sub CommoditySelectionIndexTakesTheMarginAndPriceFactorOfTheFutureInTheSymbolsDatabase()
         ' The symbol command adds the future with margin 2500 and price factor 50: over 3 periods the
         ' index is the library's for those (ADXR x average true range x 50 / sqrt(2500) / 151 x 100)

@@ -57,6 +57,22 @@ Public Class PrilaVikTests
         Assert.Equal("4 2024-01-05 13", asLines.Last())
     End Sub
 
+    ' An index of the list (a leading $) is downloaded as the stocks are, its type set for the partial
+    ' batch download too, and runs from the local database
+    <Fact>
+    Public Sub DownloadedIndexRunsFromTheLocalDatabase()
+        Dim sIndex As String = "$" & msSymbol, sList As String = Path.Combine(msFolder, "symbols.txt")
+        StartTests.WriteBars(Path.Combine(msFolder, sIndex & ".csv"), {20, 22, 24, 26, 28})
+        File.WriteAllLines(sList, {sIndex, msSymbol})
+        Dim oOut As New StringWriter
+        Start.modStart.RunCommand({"download", sList}, oOut)
+        Assert.Equal({sIndex & " downloaded", msSymbol & " downloaded"}, oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
+        oOut = New StringWriter
+        Start.modStart.Run("GartaRa.CSimpleMovAvg", Path.Combine(StartTests.AppFolder(), "OmniData", sIndex), {"3"}, oOut)
+        ' (24 + 26 + 28) / 3 on the last bar
+        Assert.Equal("4 2024-01-05 26", oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Last())
+    End Sub
+
     ' A downloaded symbol's profile has its options data from the library; the server grants no
     ' options entitlement, so the library's optionable holds no volatilities and the theoretical
     ' call prices at 0 on every bar (without the data it draws nothing)
