@@ -484,8 +484,10 @@ Public Module modStart
             oControl.Dock = DockStyle.Fill
             oForm.Controls.Add(oControl)
         End If
-        ' OmniScans' screen is set going by its host, as the platform set it going (its lists, menus and handlers)
+        ' OmniScans' screen is set going by its host, as the platform set it going (its lists, menus and handlers),
+        ' and its messages (compile errors, questions) are shown by the host, whose answer it takes
         If TypeOf oObject Is PrilaVik.ctlOmniScans Then CType(oObject, PrilaVik.ctlOmniScans).Initialize(IntPtr.Zero)
+        If TypeOf oObject Is PrilaVik.ctlOmniScans Then AddHandler CType(oObject, PrilaVik.ctlOmniScans).MessageBox, Sub(sMessage As String, nButtons As Integer, sTitle As String, ByRef nResult As Integer) nResult = MsgBox(sMessage, CType(nButtons, MsgBoxStyle), sTitle)
         Application.Run(oForm)
     End Sub
 

@@ -198,20 +198,23 @@ Partial Public Class ctlOmniScans
     ''' <summary>The selected list's rules and start lists saved, the list analysed again and shown with its counts (the rule at the index selected); its sort stays as it is</summary>
     Private Sub ListDefinitionUpdated(ByVal nSelectRule As Integer)
         Dim oList As CSymbolList = SelectedList
-        Dim sErrorMsg As String = ""
+        Dim sErrorMsg As String = "", bRuleFailed, bSortFailed As Boolean
         goSymbolListManager.UpdateOmniScript(oList, False)
-        If Not goSymbolListManager.AnalyzeList(oList, True, True, True, sErrorMsg) Then DisplayCompileErrors(sErrorMsg)
+        If Not goSymbolListManager.AnalyzeList(oList, True, True, sErrorMsg, nSelectRule, True, bRuleFailed, bSortFailed) Then DisplayCompileErrors(sErrorMsg)
         mbUserListsChanged = mbUserListsChanged Or oList.IsUserList
         ctlNSTreeview.RefreshSymbolCount(False)
         ShowListDefinition(nSelectRule)
         RaiseEvent ListRecalculated(oList.ListID)
     End Sub
 
-    ''' <summary>The selected list's start lists and rules in their panes, with their counts (the rule at the index selected)</summary>
+    ''' <summary>The selected list's sort, start lists and rules in their panes, with their counts (the rule at the index selected)</summary>
     Private Sub ShowListDefinition(ByVal nSelectRule As Integer)
         lvStartLists.Items.Clear()
         lvCriteriaRules.Items.Clear()
         If SelectedList Is Nothing Then Exit Sub
+        txtSortCriteria.Text = If(SelectedList.SortCriteria Is Nothing, "", SelectedList.SortCriteria.RuleText)
+        numTopMembers.Value = If(SelectedList.TopSymbolsCount <= 0, 1, SelectedList.TopSymbolsCount)
+        cmbSortOrder.SelectedIndex = If(SelectedList.SortOrder.StartsWith("A"), 0, 1)
         For Each oStartList As CSymbolList In SelectedList.StartLists
             lvStartLists.Items.Add(New ListViewItem({oStartList.ListName, oStartList.CountText}))
         Next

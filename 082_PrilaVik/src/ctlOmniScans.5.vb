@@ -88,7 +88,7 @@ Partial Public Class ctlOmniScans
         If oList Is Nothing Then Exit Sub
         Using frm As New frmSelectSymbolList
             frm.Initialize(goSymbolListManager.Folders, oList)
-            If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.SelectedList IsNot Nothing AndAlso goSymbolListManager.AddStartList(oList, frm.SelectedList) Then ShowLists(oList.ListID)
+            If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.SelectedList IsNot Nothing AndAlso goSymbolListManager.AddStartList(oList, frm.SelectedList) Then ListDefinitionUpdated(-1)
         End Using
     End Sub
 

@@ -325,6 +325,69 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A technical rule added on the screen whose formula does not compile (a parenthesis left open)
+    ' is not saved silently: the compiler's errors of that rule go to the host's message box
+    <Fact>
+    Public Sub TechnicalRuleThatDoesNotCompileShowsItsErrors()
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(NewScanList(oFolder))
+        Dim sShown As String = ""
+        AddHandler oCtl.MessageBox, Sub(sMessage As String, nButtons As Integer, sTitle As String, ByRef nResult As Integer) sShown = sTitle & ": " & sMessage
+        Try
+            Using Answer(Of Form)(Sub(f)
+                                      f.ActiveControl.Text = "NOSUCHFN(C"
+                                      f.AcceptButton.PerformClick()
+                                  End Sub)
+                ClickMenu(oCtl, "mnuAddTechFormulaRule")
+            End Using
+            Assert.Contains("The current Criteria Rule:" & vbCrLf & vbTab & "Line: 2; Missing closing parenthesis ')'.", sShown)
+            Assert.StartsWith("Scan Errors: ", sShown)
+        Finally
+            oCtl.FindForm().Dispose()
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
+    ' A start list added on the screen (Add Start List, All Stocks chosen) is saved and the list is
+    ' scanned over it at once: of the stocks, the one within the rule's beta range passes
+    <Fact>
+    Public Sub StartListAddedOnTheScreenIsScanned()
+        Dim asSymbol() As String = SymbolsWithBetas(0.5F, 1.5F, 3.0F)
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Dim oList As PrilaVik.CSymbolList = oMgr.AddSymbolList(oFolder, IOmniScansList.enuListType.nsCustList, "")
+        oMgr.UpdateRule_Range(oMgr.AddBlankRule(oList), PrilaVik.enuCriteriaRuleType.enuFundamentalRangeBoth, "B36M", "B36M", 1D, 2D)
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(oList)
+        Try
+            Using Answer(Of PrilaVik.frmSelectSymbolList)(Sub(f)
+                                                             Dim lstLists As ListBox = f.Controls.OfType(Of ListBox).First()
+                                                             lstLists.SelectedIndex = lstLists.FindStringExact("Summary \ All Stocks")
+                                                             f.AcceptButton.PerformClick()
+                                                         End Sub)
+                ClickMenu(oCtl, "mnuAddStartList")
+            End Using
+            Assert.Equal({asSymbol(1)}, ListSymbols(oList))
+        Finally
+            oCtl.FindForm().Dispose()
+            oMgr.DeleteFolder(oFolder, True)
+            DeleteSymbols(asSymbol)
+        End Try
+    End Sub
+
+    ' A list shown on the screen shows its own sort in the Sort pane: a new list's formula, top 30
+    ' and descending order
+    <Fact>
+    Public Sub ListShowsItsSortInTheSortPane()
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        Dim oCtl As PrilaVik.ctlOmniScans = ShowOmniScans(NewScanList(oFolder))
+        Try
+            Assert.Equal({"AVG(C,10)*AVG(V,10)", "30", "Descending"}, {CType(Member(oCtl, "txtSortCriteria"), Control).Text, CStr(Member(oCtl, "numTopMembers").Value), CStr(Member(oCtl, "cmbSortOrder").Text)})
+        Finally
+            oCtl.FindForm().Dispose()
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
     ' A scan list in the folder over all stocks with one rule, analysed: a fundamental range of the
     ' field, or a technical formula where the field is a formula (the bounds then unused)
     Private Function ScanList(ByVal oFolder As PrilaVik.CSymbolListFolder, ByVal sField As String, ByVal decLower As Decimal, ByVal decUpper As Decimal) As PrilaVik.CSymbolList
