@@ -310,12 +310,7 @@ Partial Public Class ctlOmniScans
         Dim oList As CSymbolList = New CSymbolList("TEMP")
         oList.SetDefaultSortProperties()
 
-        txtSortCriteria.Text = oList.SortCriteria.RuleText
-        ' A default top count of zero or less is shown as 1.
-        numTopMembers.Value = If(oList.TopSymbolsCount <= 0, 1, oList.TopSymbolsCount)
-        ' Index 0 is ascending and 1 is descending, the same mapping ApplySort and cmbSortOrder
-        ' use.
-        cmbSortOrder.SelectedIndex = TIIf(oList.SortOrder.StartsWith("A"), 0, 1)
+        ShowSort(oList)
 
         ApplySort(True)
     End Sub

@@ -207,14 +207,22 @@ Partial Public Class ctlOmniScans
         RaiseEvent ListRecalculated(oList.ListID)
     End Sub
 
+    ''' <summary>The list's sort formula, top count and order in the Sort pane</summary>
+    Private Sub ShowSort(ByVal oList As CSymbolList)
+        txtSortCriteria.Text = If(oList.SortCriteria Is Nothing, "", oList.SortCriteria.RuleText)
+        ' A default top count of zero or less is shown as 1.
+        numTopMembers.Value = If(oList.TopSymbolsCount <= 0, 1, oList.TopSymbolsCount)
+        ' Index 0 is ascending and 1 is descending, the same mapping ApplySort and cmbSortOrder
+        ' use.
+        cmbSortOrder.SelectedIndex = TIIf(oList.SortOrder.StartsWith("A"), 0, 1)
+    End Sub
+
     ''' <summary>The selected list's sort, start lists and rules in their panes, with their counts (the rule at the index selected)</summary>
     Private Sub ShowListDefinition(ByVal nSelectRule As Integer)
         lvStartLists.Items.Clear()
         lvCriteriaRules.Items.Clear()
         If SelectedList Is Nothing Then Exit Sub
-        txtSortCriteria.Text = If(SelectedList.SortCriteria Is Nothing, "", SelectedList.SortCriteria.RuleText)
-        numTopMembers.Value = If(SelectedList.TopSymbolsCount <= 0, 1, SelectedList.TopSymbolsCount)
-        cmbSortOrder.SelectedIndex = If(SelectedList.SortOrder.StartsWith("A"), 0, 1)
+        ShowSort(SelectedList)
         For Each oStartList As CSymbolList In SelectedList.StartLists
             lvStartLists.Items.Add(New ListViewItem({oStartList.ListName, oStartList.CountText}))
         Next

@@ -84,14 +84,18 @@ Public Class CPaperClient
         Return True
     End Function
 
+    ' The close of the symbol's last bar (the start's bar files), 0 where it has none
+    Private Function LastClose(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Double
+        If modMain.goIOTDPMgr Is Nothing Then Return 0
+        Dim oDP As IOTDP = modMain.goIOTDPMgr.GetDPEx(sSymbol, sCountry, sExchange, nSymbolType, New tSymbol, enuPeriodicity.Daily, 1, False)
+        Return If(oDP IsNot Nothing AndAlso oDP.NumRec > 0, oDP.Close(oDP.NumRec - 1), 0)
+    End Function
+
     ' The fill of an open order: the whole quantity at the order's price, the last price, or the
     ' last bar's close; without any of them it stays open
     Private Sub Fill(ByVal oOrder As IOrder)
         Dim dPrice As Double = If(oOrder.LimitPrice <> 0, oOrder.LimitPrice, If(oOrder.StopPrice <> 0, oOrder.StopPrice, oOrder.LastPrice))
-        If dPrice = 0 AndAlso modMain.goIOTDPMgr IsNot Nothing Then
-            Dim oDP As IOTDP = modMain.goIOTDPMgr.GetDPEx(oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, New tSymbol, enuPeriodicity.Daily, 1, False)
-            If oDP IsNot Nothing AndAlso oDP.NumRec > 0 Then dPrice = oDP.Close(oDP.NumRec - 1)
-        End If
+        If dPrice = 0 Then dPrice = LastClose(oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType)
         If dPrice = 0 Then Exit Sub
         OpenOrderCollection.RemoveOrder(oOrder.OrderNumber)
         oOrder.ExecutionPrice = dPrice : oOrder.ExecutionDate = Now
@@ -356,7 +360,7 @@ Public Class CPaperClient
     Public Function CloseEntirePosition(ByVal sAccountName As String, ByVal sUnderlyer As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal bIgnoreCancelFailure As Boolean, ByRef sError As String) As Boolean Implements IBrokerClient.CloseEntirePosition
         Dim oPosition As IPositionManager = OpenPositionCollection.Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
         If oPosition Is Nothing Then sError = "No open position in " & sUnderlyer : Return False
-        If oPosition.Positions.Any(Function(o) If(modMain.goIOTDPMgr?.GetDPEx(o.Symbol, o.Country, o.Exchange, o.SymbolType, New tSymbol, enuPeriodicity.Daily, 1, False)?.NumRec, 0) = 0) Then sError = "No price to close " & sUnderlyer & " at" : Return False
+        If oPosition.Positions.Any(Function(o) LastClose(o.Symbol, o.Country, o.Exchange, o.SymbolType) = 0) Then sError = "No price to close " & sUnderlyer & " at" : Return False
         CancelOrders(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sError)
         For Each oSubPosition As IPosition In oPosition.Positions
             If Not CloseSubPosition(oSubPosition, sError) Then Return False
