@@ -75,13 +75,14 @@ Public Class CBarFileDPMgr
                 .FixedMarketDate = True
             End If
             ' The symbol's type as the symbols database holds it (a future of its Futures table), else a
-            ' stock; its COT reports from its COT file beside the bars (Symbol.cot), where there is one
+            ' stock; its COT reports from its COT file beside the bars (Symbol.cot), and its seasonality
+            ' grid from its grid file (Symbol.grd), where there is one
             Dim nType As enuSymbolType = enuSymbolType.enuSymbolTypeStock
             Using oSymbol As New PelviLix.CSymbol
                 If oSymbol.FindSymbol(sSymbol) Then nType = oSymbol.SymType
             End Using
-            Dim sCOT As String = Path.ChangeExtension(sFile, ".cot")
-            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, nType, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, If(File.Exists(sCOT), New CCOTFile(sCOT, sSymbol, .DefaultExchange), Nothing), Nothing, False)
+            Dim sCOT As String = Path.ChangeExtension(sFile, ".cot"), sGrid As String = Path.ChangeExtension(sFile, ".grd")
+            oDP.Initialize(sSymbol, .DefaultCountry, .DefaultExchange, nType, 0.01, oPeriod, GetTradePeriod(sSymbol, .DefaultCountry, .DefaultExchange, oPeriod.Periodicity, oPeriod.Compression), Me, If(File.Exists(sCOT), New CCOTFile(sCOT, sSymbol, .DefaultExchange), Nothing), If(File.Exists(sGrid), New CGridFile(sGrid, sSymbol), Nothing), False)
             oDP.SetPriceArr(nNumRec, af(0), af(1), af(2), af(3), af(4), adDate, af(5))
             ' A symbol of the data library's database has its options data from the library, as the platform gave a profile's
             If TypeOf oReader Is PrilaVik.CLSNSData Then oDP.OptionData = PelviLix.modUtilityMain.goOptionsDataManager.LoadOptionable(sSymbol, .DefaultCountry, .DefaultExchange, enuSymbolType.enuSymbolTypeStock)
@@ -402,6 +403,36 @@ Friend Class CCOTFile
     Public Overrides ReadOnly Property UnreportableShort(ByVal nRec As Integer) As Single
         Get
             Return mafFigure(nRec)(5)
+        End Get
+    End Property
+
+End Class
+
+''' <summary>
+''' The seasonality grid of a symbol, made by the data manager from its grid file beside its bar file
+''' (Symbol.grd): a value a line, the first for the year's first day, the last for its last day
+''' </summary>
+Friend Class CGridFile
+    Inherits CSeasonalityBase
+
+    Private ReadOnly mafValue() As Single
+
+    Public Sub New(ByVal sFile As String, ByVal sSymbol As String)
+        mafValue = File.ReadAllLines(sFile).Where(Function(s) s.Trim() <> "").Select(Function(s) Single.Parse(s, CultureInfo.InvariantCulture)).ToArray()
+        Commodity = sSymbol
+    End Sub
+
+    Public Overrides ReadOnly Property Commodity As String
+
+    Public Overrides ReadOnly Property Data As Single()
+        Get
+            Return mafValue
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property NumRecs As Integer
+        Get
+            Return mafValue.Length
         End Get
     End Property
 

@@ -444,4 +444,15 @@ Public Class GartaRaTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub SeasonalityGivesTheGridValueAtEachBarsDayOfTheYear()
+        ' The grid file beside the bars (Symbol.grd), 367 values 0, 0.5, 1 ... a line: in 2024 (a
+        ' leap year) day d of the year is line d (d / 366 x 366), bars from 1 Jan
+        Dim sFile As String = StartTests.BarFile({10, 11, 12, 13, 14})
+        File.WriteAllLines(Path.ChangeExtension(sFile, ".grd"), Enumerable.Range(0, 367).Select(Function(n) (n / 2).ToString(Globalization.CultureInfo.InvariantCulture)))
+        Dim asOutput() As String = StartTests.RunFile("GartaRa.CSeasonalityIndicator", sFile)
+        File.Delete(Path.ChangeExtension(sFile, ".grd"))
+        AssertValues({0.5, 1, 1.5, 2, 2.5}, Plotted(asOutput, 5)(0))
+    End Sub
+
 End Class
