@@ -284,7 +284,7 @@ Public Module modStart
                 If oPlottable Is Nothing Then Continue For
                 oOut.WriteLine("  {0} {1} ""{2}"" ({3})", Kind(oPlottable), sProgID, oPlottable.ShortName, oPlottable.Name)
                 For n As Integer = 0 To oPlottable.NumParameters - 1
-                    oOut.WriteLine("    {0} = {1}", oPlottable.ParameterName(n), oPlottable.ParameterValue(n))
+                    oOut.WriteLine("    {0} = {1}", oPlottable.ParameterName(n), If(oPlottable.ParameterType(n) = enuParamType.enuParamTypeString, oPlottable.ParameterValueString(n), CObj(oPlottable.ParameterValue(n))))
                 Next
             Next
         Next
@@ -326,9 +326,11 @@ Public Module modStart
                 bLong = False
             Else
                 Dim fValue As Single
-                If Not Single.TryParse(sParam, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, fValue) Then Throw New ArgumentException("parameter '" & sParam & "' is not a number")
+                ' A string parameter (a reference symbol, a strategy's name) takes its text, as the platform's parameter editor set it
+                Dim bString As Boolean = nParam < oPlottable.NumParameters AndAlso oPlottable.ParameterType(nParam) = enuParamType.enuParamTypeString
+                If Not bString AndAlso Not Single.TryParse(sParam, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, fValue) Then Throw New ArgumentException("parameter '" & sParam & "' is not a number")
                 If nParam >= oPlottable.NumParameters Then Throw New ArgumentException(String.Format("{0} takes {1} parameters (see list)", sProgID, oPlottable.NumParameters))
-                oPlottable.ParameterValue(nParam) = fValue
+                If bString Then oPlottable.ParameterValueString(nParam) = sParam Else oPlottable.ParameterValue(nParam) = fValue
                 nParam += 1
             End If
         Next

@@ -262,8 +262,8 @@ Public Class GartaRaTests
         Directory.CreateDirectory(sFolder)
         StartTests.WriteBars(Path.Combine(sFolder, "$SPX.csv"), {10, 10, 11, 11, 10})
         Dim afClose() As Single = {10, 11, 12, 13, 14}
-        AssertValues({FLT_FLOOR, FLT_FLOOR, 12 / 11.0F, 130 / 121.0F, 77 / 60.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "0", "2"), 5)(0))
-        AssertValues({FLT_FLOOR, FLT_FLOOR, 536 / 495.0F, 1706 / 1485.0F, 5864 / 4455.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "0", "1"), 5)(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 12 / 11.0F, 130 / 121.0F, 77 / 60.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "$SPX", "2"), 5)(0))
+        AssertValues({FLT_FLOOR, FLT_FLOOR, 536 / 495.0F, 1706 / 1485.0F, 5864 / 4455.0F}, Plotted(StartTests.RunIn(sFolder, "GartaRa.CRelativeStrength", afClose, "2", "$SPX", "1"), 5)(0))
     End Sub
 
     <Fact>
@@ -442,6 +442,17 @@ Public Class GartaRaTests
             .Seek("=", sSymbol)
             .Delete()
         End With
+    End Sub
+
+    <Fact>
+    Public Sub BetaIsTakenAgainstTheReferenceSymbolGiven()
+        ' REF.csv beside the bar file, given as the reference symbol (a string parameter) in place of
+        ' $SPX: the closes' returns are twice REF's (+100%, -50% against +50%, -25%), a beta of 2
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "BETA" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sFolder)
+        StartTests.WriteBars(Path.Combine(sFolder, "REF.csv"), {8, 12, 9, 13.5, 10.125, 15.1875})
+        Dim afBeta() As Single = Plotted(StartTests.RunIn(sFolder, "GartaRa.CBeta", {8, 16, 8, 16, 8, 16}, "2", "REF"), 6)(0)
+        AssertValues({2, 2}, afBeta.Skip(4).ToArray())
     End Sub
 
 End Class
