@@ -846,7 +846,7 @@ Public Class COmniScans
         End If
 
         'must be a special cases to handle
-        If nFundamental = enuFundamentalHistoricalField.EarningsDate OrElse nFundamental = enuFundamentalHistoricalField.EarningsDateBefore Then
+        If nFundamental = enuFundamentalHistoricalField.EarningsDate OrElse nFundamental = enuFundamentalHistoricalField.EarningsDateBefore OrElse nFundamental = enuFundamentalHistoricalField.FinancialDaystoEarnings Then
 
             'special case for earnings dates
             Dim adValues() As Date = oClientDB.GetFundamentalsTypeDate(sSymbol, sField, adDates)
@@ -946,9 +946,9 @@ Public Class COmniScans
                 Return "GMRG"
             Case enuFundamentalHistoricalField.LTMProfitMargin
                 Return "LTMPMRG"
-            ' Both earnings variants read the same column and share one cache entry under that
-            ' field name.
-            Case enuFundamentalHistoricalField.EarningsDate, enuFundamentalHistoricalField.EarningsDateBefore
+            ' The earnings variants and the days to earnings read the same column and share one
+            ' cache entry under that field name.
+            Case enuFundamentalHistoricalField.EarningsDate, enuFundamentalHistoricalField.EarningsDateBefore, enuFundamentalHistoricalField.FinancialDaystoEarnings
                 Return "EarningsDate"
             Case enuFundamentalHistoricalField.EarningsEstimate
                 Return "EarningsEstimate"

@@ -488,4 +488,20 @@ Public Class PrilaVikTests
         Return atSymbol.Take(nNumSymbols).Select(Function(t) t.sSymbol).Where(Function(s) s.StartsWith(msSymbol)).OrderBy(Function(s) s).ToArray()
     End Function
 
+    ' Days to Earnings run from the start: the whole days from each bar (in UTC at 05:00, as the
+    ' import brings it) to the earnings date that the fundamentals history of the local database (its
+    ' EarningsDate column, one column a field) holds for the symbol on that day, none before its first row
+    <Fact>
+    Public Sub DaysToEarningsCountTheDaysToTheEarningsDates()
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK), oOut As New StringWriter, bField As Boolean
+        Using oReader As Data.OleDb.OleDbDataReader = oClientDB.GetDataReader("SELECT * FROM [FundamentalsHistory]")
+            bField = Enumerable.Range(0, oReader.FieldCount).Any(Function(n) oReader.GetName(n) = "EarningsDate")
+        End Using
+        If Not bField Then oClientDB.ExecuteNonQuery("ALTER TABLE [FundamentalsHistory] ADD COLUMN [EarningsDate] DATE")
+        oClientDB.ExecuteNonQuery("INSERT INTO [FundamentalsHistory] (Symbol, [Date], EarningsDate) VALUES ('" & msSymbol & "', #1/2/2024#, #1/4/2024#)")
+        oClientDB.ExecuteNonQuery("INSERT INTO [FundamentalsHistory] (Symbol, [Date], EarningsDate) VALUES ('" & msSymbol & "', #1/5/2024#, #1/8/2024#)")
+        Start.modStart.Run("GartaRa.CDaysToEarnings", Path.Combine(msFolder, msSymbol & ".csv"), {}, oOut)
+        Assert.Equal({"1 2024-01-02 1", "2 2024-01-03 0", "3 2024-01-04 0", "4 2024-01-05 2"}, oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Skip(2))
+    End Sub
+
 End Class
