@@ -9,7 +9,7 @@ Imports CallaRo
 ''' where the program looks for them (\Dlls\NSIndicators.dll, BraveLor.dll, NorriVo.dll,
 ''' \Plugins\*.nsl*) and takes typed commands:
 '''   list                                   the libraries and their plottables with parameters
-'''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]
+'''   run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short] [strategy=file.ots]
 '''                                          runs a system, indicator, stop or pattern on the bars
 '''   show Namespace.Class [Strategy [Block]] opens that form, or that control on a plain form (the
 '''                                          strategy engine's on a strategy: modScreens)
@@ -200,7 +200,7 @@ Public Module modStart
             Case "list"
                 List(oOut)
             Case "run"
-                If asArgs.Length < 3 Then Throw New ArgumentException("usage: run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short]")
+                If asArgs.Length < 3 Then Throw New ArgumentException("usage: run Namespace.Class bars.csv [p1 p2 ...] [entry=N] [short] [strategy=file.ots]")
                 Run(asArgs(1), asArgs(2), asArgs.Skip(3).ToArray(), oOut)
             Case "show"
                 If asArgs.Length < 2 Then Throw New ArgumentException("usage: show Namespace.Class [Strategy [Block]]")
@@ -318,12 +318,16 @@ Public Module modStart
         If oPlottable Is Nothing Then Throw New ArgumentException("'" & sProgID & "' is not a plottable")
         Dim nEntry As Integer = 0
         Dim bLong As Boolean = True
+        Dim oVoteLine As CVoteLineBase = Nothing
         Dim nParam As Integer = 0
         For Each sParam As String In asParams
             If sParam.StartsWith("entry=", StringComparison.OrdinalIgnoreCase) Then
                 nEntry = CInt(sParam.Substring(6))
             ElseIf String.Equals(sParam, "short", StringComparison.OrdinalIgnoreCase) Then
                 bLong = False
+            ElseIf sParam.StartsWith("strategy=", StringComparison.OrdinalIgnoreCase) Then
+                ' The voted signals of a strategy, run on the same bars as `strategy` runs it (a vote line's indicator draws them)
+                oVoteLine = modStrategies.Strategy({sParam.Substring(9)}, sBarFile, TextWriter.Null)
             Else
                 Dim fValue As Single
                 If Not Single.TryParse(sParam, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, fValue) Then Throw New ArgumentException("parameter '" & sParam & "' is not a number")
@@ -352,7 +356,7 @@ Public Module modStart
                 oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), SignalName(oSignals.ArrSignals(n)))
             Next
         ElseIf TypeOf oPlottable Is CIndicatorBase Then
-            CType(oPlottable, CIndicatorBase).Plot(oDP, oIndicators, oPlot, Nothing)
+            CType(oPlottable, CIndicatorBase).Plot(oDP, oIndicators, oPlot, oVoteLine)
             PrintPlot(oPlot, oDP, oOut)
         ElseIf TypeOf oPlottable Is CStopBase Then
             Dim oStop As CStopBase = CType(oPlottable, CStopBase)

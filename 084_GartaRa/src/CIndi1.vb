@@ -416,8 +416,8 @@ Public NotInheritable Class CVotedSignalsInd
 
         'Get the Arrays
         With CType(oDP, CNSDPBase)
-            ' The loop below reads alSignal, alOTDate, afLow and afHigh at the signal's
-            ' position lIdx. Every one of them must hold at least lNumVotedSignals entries.
+            ' The loop below reads alSignal and alOTDate at the signal's position lIdx, and
+            ' afLow and afHigh at its bar, alOTDate(lIdx).
             afLow = .ArrLow
             afHigh = .ArrHigh()
         End With
@@ -427,9 +427,9 @@ Public NotInheritable Class CVotedSignalsInd
             ' Buy arrows anchor at the bar low and sell arrows at the bar high. Any other
             ' signal value adds nothing.
             If eSignal = enuSignals.Buy Then
-                oPlotSignals.AddSignalToPlot(enuSignals.Buy, alOTDate(lIdx), afLow(lIdx), enuPCDChartZone.PCD_PRIMARY_CHART_ZONE)
+                oPlotSignals.AddSignalToPlot(enuSignals.Buy, alOTDate(lIdx), afLow(alOTDate(lIdx)), enuPCDChartZone.PCD_PRIMARY_CHART_ZONE)
             ElseIf eSignal = enuSignals.Sell Then
-                oPlotSignals.AddSignalToPlot(enuSignals.Sell, alOTDate(lIdx), afHigh(lIdx), enuPCDChartZone.PCD_PRIMARY_CHART_ZONE)
+                oPlotSignals.AddSignalToPlot(enuSignals.Sell, alOTDate(lIdx), afHigh(alOTDate(lIdx)), enuPCDChartZone.PCD_PRIMARY_CHART_ZONE)
             End If
         Next lIdx
 

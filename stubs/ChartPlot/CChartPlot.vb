@@ -333,8 +333,13 @@ Public Class CChartPlot
         End Set
     End Property
 
+    ' Each signal handed: its bar, date, signal (by the first of its names) and the price it is drawn at
     Public Overrides Sub PlotPriceSignals(ByVal oSignals As CSignalsExBase)
-        AddMark("PlotPriceSignals", 0, "signals")
+        For n As Integer = 0 To oSignals.NumberOfSignals - 1
+            Dim nSignal As enuSignals = oSignals.ArrSignals(n)
+            Dim oField As Reflection.FieldInfo = GetType(enuSignals).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).FirstOrDefault(Function(f) CType(f.GetValue(Nothing), enuSignals) = nSignal)
+            AddMark("PlotPriceSignals", oSignals.ArrRecordNumbers(n), "{0:yyyy-MM-dd} {1} at {2}", DP.Date(oSignals.ArrRecordNumbers(n)), If(oField Is Nothing, nSignal.ToString(), oField.Name.Replace("enuSignals", "")), oSignals.ArrPlotAtValues(n))
+        Next
     End Sub
 
     Public Overrides Property Selected() As Boolean

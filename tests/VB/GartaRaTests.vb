@@ -444,4 +444,20 @@ Public Class GartaRaTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub VotedSignalsAreDrawnAtTheLowOfEachLongBarAndTheHighOfEachShortBar()
+        ' A strategy voting MV2-C on swinging closes (High = Close + 1, Low = Close - 1): run with
+        ' strategy= hands the indicator the signals that the strategy command prints, each at its own bar
+        Dim afClose() As Single = StrategiesTests.Swings(120)
+        Dim sStrategy As String = StrategiesTests.NewStrategy(StrategiesTests.Setting("Systems1", StrategiesTests.Setting("MV2-C", StrategiesTests.Setting("Enabled", True, "Optimize", False))), "NSVotingEngine.CBlockStops", "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")
+        Try
+            Dim asSignals()() As String = StrategiesTests.RunStrategies(afClose, sStrategy).Select(Function(s) s.Split(" "c)).Where(Function(a) a.Length = 3 AndAlso (a(2) = "LONG" OrElse a(2) = "SHORT")).ToArray()
+            Assert.Contains(asSignals, Function(a) a(2) = "SHORT")
+            Assert.Equal(asSignals.Select(Function(a) String.Format("{0} PlotPriceSignals {1} {2} at {3}", a(0), a(1), If(a(2) = "LONG", "Long", "Short"), afClose(CInt(a(0))) + If(a(2) = "LONG", -1, 1))),
+                         StartTests.RunOn("GartaRa.CVotedSignalsInd", afClose, "strategy=" & sStrategy))
+        Finally
+            PelviLix.modUtilityMain.goVote = Nothing
+        End Try
+    End Sub
+
 End Class
