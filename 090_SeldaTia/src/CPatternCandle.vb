@@ -152,7 +152,7 @@ Public Class CPatternCandle
 
             ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
+            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngBdyPct, sng1stPrvBody, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
             FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
@@ -223,7 +223,7 @@ Public Class CPatternCandle
 
             ThreeBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
-            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngMidPt, sngBdyPct, sngRUSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
+            ThreeBarBearishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngBdyClsePct, sngBodyMidPt, sngDayRng, sngBdyOpnPct, sngBdyPct, sng1stPrvBody, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 
             FiveBarBullishPatterns(lPeriodCounter, oDP, aDir, sngBody, sngDayRng, sngBdyPct, sngROFB, sngROSB, msName, NumMeasurements, enuCandleType.All, atPattern, atResult, nResultCount, CPRM3)
 

@@ -165,7 +165,7 @@ Public Class CPatternCandleTSC
                 ' running count, so ThreeWhiteSoldiers entries for a bar come before
                 ' ThreeBlackCrows entries.
                 Call ThreeBarBullishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fUpperTail, fHigh, fBodyMidLine, msName, NumMeasurements, enuCandleType.ThreeWhiteSoldiers, atPatterns, atPatternResults, nNumResults, False)
-                Call ThreeBarBearishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fUpperTail, fHigh, fBodyMidLine, msName, NumMeasurements, enuCandleType.ThreeBlackCrows, atPatterns, atPatternResults, nNumResults, False)
+                Call ThreeBarBearishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fBodySize, fHigh, fSEMA, msName, NumMeasurements, enuCandleType.ThreeBlackCrows, atPatterns, atPatternResults, nNumResults, False)
             End If
         Next nIndex
 
@@ -219,7 +219,7 @@ NoSignalsFound:
             If (CType(oDP, CallaRo.COTDPBase).ArrTBO(nIndex) - CType(oDP, CallaRo.COTDPBase).ArrTBO(nIndex - 5)) <= 5 Then
                 Call CandleMeasurements(oDP.ArrOpen(), oDP.ArrClose(), oDP.ArrHigh(), oDP.ArrLow(), fOpen, fClose, fHigh, fLow, fBodyTop, fBodyBottom, fUpperTail, fBodyMidLine, fLowerTail, fBodySize, fSEMA, nIndex)
                 Call ThreeBarBullishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fUpperTail, fHigh, fBodyMidLine, msName, NumMeasurements, enuCandleType.ThreeWhiteSoldiers, atPatterns, atPatternResults, nNumResults, False)
-                Call ThreeBarBearishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fUpperTail, fHigh, fBodyMidLine, msName, NumMeasurements, enuCandleType.ThreeBlackCrows, atPatterns, atPatternResults, nNumResults, False)
+                Call ThreeBarBearishPatterns(nIndex, oDP, anBuySellVec, fOpen, fLowerTail, fBodyBottom, fClose, fBodySize, fHigh, fSEMA, msName, NumMeasurements, enuCandleType.ThreeBlackCrows, atPatterns, atPatternResults, nNumResults, False)
             End If
         Next nIndex
 

@@ -213,4 +213,12 @@ Public Class SeldaTiaTests
                      RunOnBars("SeldaTia.CPatternSaucer", Wave("0:140,20:120,40:140,60:100,64:104,68:97,72:101,76:96,80:100,84:98,88:102,92:101,96:105,104:112")))
     End Sub
 
+    <Fact>
+    Public Sub ThreeBlackCrowsReadTheLowerShadowsOfTheSecondAndThirdBars()
+        ' Crows whose middle bar has a lower shadow of 0.6 (over a third of its body: none), two rising
+        ' bars, then crows whose middle bar has an upper shadow of 0.6 and a lower one of 0.05 (crows)
+        Assert.Equal({"25 2024-02-05 27 2024-02-07 3S3-101010-222 TermMedium Short PatternFormed"}, RunOnBars("SeldaTia.CPatternCandleTSC",
+            AfterTrend(False, 20, 0.5, "101,101.1,99.9,100", "100.5,100.6,98.9,99.5", "100,100.1,98.9,99", "99,100.1,98.9,100", "100,101.1,99.9,101", "101,101.1,99.9,100", "100.5,101.1,99.45,99.5", "100,100.1,98.9,99")))
+    End Sub
+
 End Class
