@@ -134,6 +134,8 @@ Public Module modStrategies
         PelviLix.modUtilityMain.goGlobals.gdbProfile = New PelviLix.CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & PelviLix.modUtilityMain.goProfile.ProfileDatabase)
         For Each sBarFile As String In asBarFiles
             oSignals = Strategy({sFile}, sBarFile, TextWriter.Null)
+            ' The strategy's orders of earlier runs (other symbols' too) cleared before this run's are saved
+            If sBarFile Is asBarFiles(0) Then PelviLix.modUtilityMain.goVote.DeleteStrategyOrders(PelviLix.modUtilityMain.goProfile.Name, oSignals.UniqueId)
             oDP = LoadBars(sBarFile)
             oSignals.SaveOrders(oDP, PelviLix.modUtilityMain.goProfile.Name, oDP.Periodicity, oDP.Compression, AnalyzeSettings(oDP))
         Next

@@ -596,6 +596,7 @@ Partial Public Class CEquity
                                   ByVal oSignalWatch As IOTSignalWatch, ByRef aoStats() As CEquityStatistics) As CEquityRunDetails()
         Dim listOrders As New List(Of CEquityOrder), dOptimalF As Double, dsEquityData As DataSet = Nothing
         mcolMethods = colMethods
+        moDPManager = oDPManager
         SetTestBoundaries(oSignalWatch, oDPManager, Nothing, oParameters)
         mdMinDate = oParameters.dStartDate : mdMinDateLoadOrders = mdMinDate : mdMaxDate = oParameters.dEndDate : mdMaxDateLoadOrders = mdMaxDate
         For Each sStrategy As String In TradedStrategies(colMethods)

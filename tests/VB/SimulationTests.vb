@@ -188,4 +188,47 @@ Public Class SimulationTests
         Next
     End Sub
 
+    ' A run trades the strategy's orders on the bar files named: after a run on AAA and BBB, a run on
+    ' AAA alone (BBB's bars beside it) trades AAA's orders only, the strategy's earlier ones cleared
+    <Fact>
+    Public Sub ARunTradesTheOrdersOfItsBarFilesOnly()
+        Dim aasOrders()() As String = Nothing, sFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")), oOut As New StringWriter
+        PortSim("NSVotingEngine.CSimulationFixedTradeSize", aasOrders)
+        Directory.CreateDirectory(sFolder)
+        StartTests.WriteBars(Path.Combine(sFolder, "AAA.csv"), StrategiesTests.Swings(120))
+        StartTests.WriteBars(Path.Combine(sFolder, "BBB.csv"), StrategiesTests.Swings(120).Select(Function(f) f / 2).ToArray())
+        Start.modStart.RunCommand({"portsim", "NSVotingEngine.CSimulationFixedTradeSize", msStrategy, Path.Combine(sFolder, "AAA.csv")}, oOut)
+        Directory.Delete(sFolder, True)
+        Dim asTrades() As String = oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Where(Function(s) s.Contains(" at ")).ToArray()
+        Assert.Equal(2 * (aasOrders(0).Length - 1), asTrades.Length)
+        Assert.All(asTrades, Sub(s) Assert.Contains(" AAA ", s))
+    End Sub
+
+    ' An ITS method trading two strategies, run on CCC's bars in a folder of its own: the other
+    ' strategy's orders (an earlier run's, on AAA and BBB) are on symbols without bars there, which
+    ' the run asks of the data manager it is handed (none found), and it ends with its equity
+    <Fact>
+    Public Sub OrdersOnSymbolsWithoutBarsDoNotEndTheRun()
+        StartTests.FindPlugins()
+        Dim aasOrders()() As String = Nothing, sFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")), oOut As New StringWriter
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8), sOther As String = StrategiesTests.NewStrategy(MV2C, "NSVotingEngine.CBlockClassicOTVoting", "NSVotingEngine.CBlockSystemTesting")
+        PortSim("NSVotingEngine.CSimulationFixedTradeSize", aasOrders)
+        Dim oMethod As New NSVotingEngine.CITSMethod(sName, NSVotingEngine.CITSMethod.enuITSMethodType.enuITS)
+        Dim oState As New NSVotingEngine.CITSMarketState("Default", oMethod, NSVotingEngine.CITSManager.Instance.AllocationMethods.First(Function(o) o.GetType().Name = "CSimulationFixedTradeSize").Clone(True))
+        oState.StrategiesMethod = NSVotingEngine.CITSMarketState.enuITSStrategiesMethod.enuUserSelection
+        oState.Strategies.Add(New NSVotingEngine.CITSMarketState.CStrategyRecord("Orders1", True, True))
+        oState.Strategies.Add(New NSVotingEngine.CITSMarketState.CStrategyRecord(StrategiesTests.RunStrategies(StrategiesTests.Swings(120), sOther)(0), True, True))
+        oMethod.AddMarketState(oState)
+        NSVotingEngine.CITSManager.Instance.AddMethod(oMethod)
+        Directory.CreateDirectory(sFolder)
+        StartTests.WriteBars(Path.Combine(sFolder, "CCC.csv"), StrategiesTests.Swings(120))
+        Try
+            Start.modStart.RunCommand({"portsim", sName, sOther, Path.Combine(sFolder, "CCC.csv")}, oOut)
+            Assert.StartsWith("equity ", oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Last())
+        Finally
+            NSVotingEngine.CITSManager.Instance.RemoveMethod(sName)
+            Directory.Delete(sFolder, True)
+        End Try
+    End Sub
+
 End Class
