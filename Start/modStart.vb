@@ -355,7 +355,7 @@ Public Module modStart
             CType(oPlottable, IOTSystem).CreateSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators)
             For n As Integer = 0 To oSignals.NumberOfSignals - 1
                 Dim nRec As Integer = oSignals.ArrRecordNumbers(n)
-                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), SignalName(oSignals.ArrSignals(n)))
+                oOut.WriteLine("{0} {1:yyyy-MM-dd} {2}", nRec, oDP.Date(nRec), ChartPlot.CChartPlot.SignalName(oSignals.ArrSignals(n)))
             Next
         ElseIf TypeOf oPlottable Is CIndicatorBase Then
             CType(oPlottable, CIndicatorBase).Plot(oDP, oIndicators, oPlot, oVoteLine)
@@ -403,14 +403,6 @@ Public Module modStart
             Throw New ArgumentException("'" & sProgID & "' is a " & Kind(oPlottable) & ": run takes systems, indicators, stops and patterns")
         End If
     End Sub
-
-    ' The signal's own name (its first member; the later ones are other names for the same value)
-    Private Function SignalName(ByVal nSignal As enuSignals) As String
-        For Each oField As Reflection.FieldInfo In GetType(enuSignals).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
-            If CType(oField.GetValue(Nothing), enuSignals) = nSignal Then Return oField.Name.Replace("enuSignals", "")
-        Next
-        Return nSignal.ToString()
-    End Function
 
     ' An enum value by the first of its names, without "enu"
     Private Function FirstName(ByVal oValue As [Enum]) As String

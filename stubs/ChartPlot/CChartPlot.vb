@@ -333,14 +333,20 @@ Public Class CChartPlot
         End Set
     End Property
 
-    ' Each signal handed: its bar, date, signal (by the first of its names) and the price it is drawn at
+    ' Each signal handed: its bar, date, signal (SignalName) and the price it is drawn at
     Public Overrides Sub PlotPriceSignals(ByVal oSignals As CSignalsExBase)
         For n As Integer = 0 To oSignals.NumberOfSignals - 1
-            Dim nSignal As enuSignals = oSignals.ArrSignals(n)
-            Dim oField As Reflection.FieldInfo = GetType(enuSignals).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).FirstOrDefault(Function(f) CType(f.GetValue(Nothing), enuSignals) = nSignal)
-            AddMark("PlotPriceSignals", oSignals.ArrRecordNumbers(n), "{0:yyyy-MM-dd} {1} at {2}", DP.Date(oSignals.ArrRecordNumbers(n)), If(oField Is Nothing, nSignal.ToString(), oField.Name.Replace("enuSignals", "")), oSignals.ArrPlotAtValues(n))
+            AddMark("PlotPriceSignals", oSignals.ArrRecordNumbers(n), "{0:yyyy-MM-dd} {1} at {2}", DP.Date(oSignals.ArrRecordNumbers(n)), SignalName(oSignals.ArrSignals(n)), oSignals.ArrPlotAtValues(n))
         Next
     End Sub
+
+    ' The signal's own name (its first member; the later ones are other names for the same value), as the start prints a system's
+    Public Shared Function SignalName(ByVal nSignal As enuSignals) As String
+        For Each oField As Reflection.FieldInfo In GetType(enuSignals).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If CType(oField.GetValue(Nothing), enuSignals) = nSignal Then Return oField.Name.Replace("enuSignals", "")
+        Next
+        Return nSignal.ToString()
+    End Function
 
     Public Overrides Property Selected() As Boolean
         Get
