@@ -98,7 +98,7 @@ Public NotInheritable Class CBeta
             Return False
         End If
 
-        If MyBase.ParameterValue(1).ToString() = "" Then
+        If MyBase.ParameterValueString(1) = "" Then
             sErrorDescription = "Please enter a valid reference symbol from the focus list to compare."
             Return False
         End If

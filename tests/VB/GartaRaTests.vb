@@ -467,6 +467,12 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub BetaRefusesAnEmptyReferenceSymbol()
+        Assert.Equal("Please enter a valid reference symbol from the focus list to compare.",
+                     Assert.Throws(Of ArgumentException)(Function() StartTests.RunOn("GartaRa.CBeta", {8, 16, 8, 16, 8, 16}, "2", "")).Message)
+    End Sub
+
+    <Fact>
     Public Sub VotedSignalsAreDrawnAtTheLowOfEachLongBarAndTheHighOfEachShortBar()
         ' A strategy voting MV2-C on swinging closes (High = Close + 1, Low = Close - 1): run with
         ' strategy= hands the indicator the signals that the strategy command prints, each at its own bar
