@@ -37,7 +37,7 @@ namespace NSPairTrader
 		{
 			Calculate(oDP, oIndicators, null, ref afLongIndicator, ref afShortIndicator);
 			bSeperateArrays = true;
-			return true;
+			return afLongIndicator != null && afShortIndicator != null;
 		}
 
 		public override void Plot(CallaRo.CNSDPBase oDP, CallaRo.CIndicatorLibBase oIndicators, CallaRo.CSystemPlotExBase oPlot, CallaRo.CVoteLineBase oSignals)
