@@ -123,14 +123,14 @@ namespace NSPairTrader
 				{
 					// Each signal is added twice: at the bar's price on the price chart and at the
 					// band value in this system's zone.
-					oSignals.AddSignalToPlot(enuSignals.BUY, i, h[i], enuPCDChartZone.PriceChart);
-					oSignals.AddSignalToPlot(enuSignals.BUY, i, UBand[i], enuPCDChartZone.ChartZone);
+					oSignals.AddSignalToPlot(enuSignals.SELL, i, h[i], enuPCDChartZone.PriceChart);
+					oSignals.AddSignalToPlot(enuSignals.SELL, i, UBand[i], enuPCDChartZone.ChartZone);
 					//Crossover below
 				}
 				else if (c[i - 1] <= LBand[i - 1] && c[i] > LBand[i])
 				{
-					oSignals.AddSignalToPlot(enuSignals.SELL, i, l[i], enuPCDChartZone.PriceChart);
-					oSignals.AddSignalToPlot(enuSignals.SELL, i, LBand[i], enuPCDChartZone.ChartZone);
+					oSignals.AddSignalToPlot(enuSignals.BUY, i, l[i], enuPCDChartZone.PriceChart);
+					oSignals.AddSignalToPlot(enuSignals.BUY, i, LBand[i], enuPCDChartZone.ChartZone);
 				}
 			}
 

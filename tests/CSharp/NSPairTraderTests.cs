@@ -67,10 +67,10 @@ namespace CSharpTests
         public void BollingerBandsOnCloseCrossings()
         {
             // Bands of 3 bars, 1 deviation wide (on flat closes both at the close): the close drops
-            // under the upper band from on it (bar 5: Long), rises over the lower band from under
-            // it (bar 6: Short), drops back under the upper one after 11 (bar 9); each signal is
+            // under the upper band from on it (bar 5: Short), rises over the lower band from under
+            // it (bar 6: Long), drops back under the upper one after 11 (bar 9); each signal is
             // added for the price chart and the system's zone
-            Assert.Equal(new[] { "5 2024-01-06 Long", "5 2024-01-06 Long", "6 2024-01-07 Short", "6 2024-01-07 Short", "9 2024-01-10 Long", "9 2024-01-10 Long" },
+            Assert.Equal(new[] { "5 2024-01-06 Short", "5 2024-01-06 Short", "6 2024-01-07 Long", "6 2024-01-07 Long", "9 2024-01-10 Short", "9 2024-01-10 Short" },
                 RunOn("NSPairTrader.CSystemBOLOnClose", new float[] { 10, 10, 10, 10, 10, 9, 10, 10, 11, 10 }, "3", "1"));
         }
     }
