@@ -71,6 +71,9 @@ namespace CSharpTests
 			Assert.Equal(5, tExit.nExitBar);
 			Assert.Equal(0f, tExit.fCurrentLossLevel);
 			Assert.True(tExit.bActive);
+			// An option position whose contract is not set is passed over: the call at 120 sets the target
+			CPositionInfo oNoContract = new CPositionInfo(null, false) { SymbolType = enuSymbolType.stOption };
+			Assert.Equal(4, Exit("NSOptionSupportFive.CStops_MaxStrikeProfit", true, oNoContract, Option(true, 120, mdLater)).nExitBar);
 		}
 	}
 }
