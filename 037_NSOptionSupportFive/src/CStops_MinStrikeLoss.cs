@@ -172,10 +172,9 @@ namespace NSOptionSupportFive
 			// Positions given so check for positions that expire before end of Data
 			for (int i = 0; i <= colPositions.Count - 1; i++)
 			{
-				if (colPositions[i].SymbolType == enuSymbolType.stOption)
+				if (colPositions[i].SymbolType == enuSymbolType.stOption && colPositions[i].Contract != null)
 				{
-					// Only SymbolType is checked here, so an option position with a null Contract
-					// would throw at this point, before MinStrike is reached.
+					// Option positions without a Contract are skipped, as in MinStrike.
 					if (DateTime.Compare(colPositions[i].Contract.ExpirationDate, expire) < 0)
 						expire = colPositions[i].Contract.ExpirationDate;
 				}
@@ -379,7 +378,7 @@ namespace NSOptionSupportFive
 				modPlotting.PlotPolyLine(argnEntryBar, argnExitBar, arrStopLevels, 0, ref afX, ref afY, ref anNumPoints, ref anStyleIndex, ref argnRange);
 				
 				// Get next trade
-				blnMoreToGo = oSignals.GetNextTrade(argnTradeIndex, ref argnEntryBar, ref argnExitBar, ref argnTradeIndex, ref argnTradeNumber, ref argfTrade, ref argbLongTrade);
+				blnMoreToGo = oSignals.GetNextTrade(argnTradeIndex, ref argnEntryBar, ref argnExitBar, ref argnTradeIndex, ref argnTradeNumber, ref argfTrade, ref argbLongTrade, ref aoPositions);
 					
 			}
 			

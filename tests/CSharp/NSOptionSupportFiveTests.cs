@@ -74,6 +74,7 @@ namespace CSharpTests
 			// An option position whose contract is not set is passed over: the call at 120 sets the target
 			CPositionInfo oNoContract = new CPositionInfo(null, false) { SymbolType = enuSymbolType.stOption };
 			Assert.Equal(4, Exit("NSOptionSupportFive.CStops_MaxStrikeProfit", true, oNoContract, Option(true, 120, mdLater)).nExitBar);
+			Assert.Equal(2, Exit("NSOptionSupportFive.CStops_MinStrikeLoss", false, oNoContract, Option(true, 110, mdLater)).nExitBar);
 		}
 	}
 }
