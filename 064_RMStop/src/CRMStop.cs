@@ -259,7 +259,7 @@ namespace RMStop
             // parameter unchanged.
             if (mnUnit == enuPriceUnit.ATR)
             {
-                float fATR = oDP.get_ATREx(lEntryRec - 1, (int)Math.Round((double)mafParamValue[2]));
+                float fATR = oDP.get_ATREx(lEndRec - 1, (int)Math.Round((double)mafParamValue[2]));
                 if (fATR > -1e38f && fATR < 1e38f && fATR > 0f) mafParamValue[1] = fDistance / fATR;
             }
             else if (mnUnit == enuPriceUnit.Percent)

@@ -87,5 +87,17 @@ namespace CSharpTests
             Assert.False(FirstLevel(MakeStop(enuPriceUnit.enuPriceUnitPoints, 7, 0, 14), oDP, 0).bActive);
             Assert.False(FirstLevel(MakeStop(enuPriceUnit.enuPriceUnitATR, 7, 1, 0), oDP, 19).bActive);
         }
+
+        [Fact]
+        public void CushionInATRsIsSolvedWithTheATRAtTheLevelsBar()
+        {
+            // A jump to 110 after entry on bar 19 widens the ATR; the level on bar 25 lies 3 of its
+            // ATRs under the lows of 109 before it
+            CDP oDP = LoadBars(Walk(16, 4).Concat(Enumerable.Repeat(110f, 6)).ToArray());
+            CStopBase oStop = MakeStop(enuPriceUnit.enuPriceUnitATR, 3, 0, 14);
+            float fLevel = 109 - 3 * oDP.get_ATREx(24, 14);
+            oStop.CalculateParam(oDP.get_Close(19), ref fLevel, oDP, new GartaRa.CIndicatorLib(), 19, 25, true);
+            Assert.Equal(3f, oStop.get_ParameterValue(1), 1);
+        }
     }
 }
