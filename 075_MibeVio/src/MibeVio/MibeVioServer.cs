@@ -497,11 +497,11 @@ namespace MibeVio
                     }
                     else
                     {
-                        clientId = ++m_lastClientId;
+                        clientId = Interlocked.Increment(ref m_lastClientId);
                     }
 
                     ClientData result;
-                    if (!m_clientDataLock.TryEnterReadLock(MibeVioServer.LOCK_TIMEOUT))
+                    if (!m_clientDataLock.TryEnterWriteLock(MibeVioServer.LOCK_TIMEOUT))
                         throw new Exception("Connect: Can't get a lock on the client data.");
                     try
                     {
@@ -514,7 +514,7 @@ namespace MibeVio
                     }
                     finally
                     {
-                        m_clientDataLock.ExitReadLock();
+                        m_clientDataLock.ExitWriteLock();
                     }
 
                     return clientId;
@@ -532,7 +532,7 @@ namespace MibeVio
 
                 try
                 {
-                    if (!m_clientDataLock.TryEnterReadLock(MibeVioServer.LOCK_TIMEOUT))
+                    if (!m_clientDataLock.TryEnterWriteLock(MibeVioServer.LOCK_TIMEOUT))
                         throw new Exception("Disconnect: Can't get a lock on the client data.");
                     try
                     {
@@ -551,7 +551,7 @@ namespace MibeVio
                     }
                     finally
                     {
-                        m_clientDataLock.ExitReadLock();
+                        m_clientDataLock.ExitWriteLock();
                     }
                 }
                 catch (Exception e)
@@ -564,7 +564,7 @@ namespace MibeVio
             {
                 try
                 {
-                    if (!m_clientDataLock.TryEnterReadLock(MibeVioServer.LOCK_TIMEOUT))
+                    if (!m_clientDataLock.TryEnterWriteLock(MibeVioServer.LOCK_TIMEOUT))
                         throw new Exception("DisconnectAllClients: Can't get a lock on the client data.");
                     try
                     {
@@ -588,7 +588,7 @@ namespace MibeVio
                     }
                     finally
                     {
-                        m_clientDataLock.ExitReadLock();
+                        m_clientDataLock.ExitWriteLock();
                     }
                 }
                 catch (Exception e)
