@@ -38,6 +38,7 @@ namespace MibeVio
 			if (this.txtProfileSuffix.Text.Trim() == string.Empty)
 			{
 				MessageBox.Show("Please Enter a Valid Name", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+				this.DialogResult = DialogResult.None;
 				return;
 			}
 			string wrongFileName = string.Empty;
@@ -46,6 +47,7 @@ namespace MibeVio
 			if (!PelviLix.modAppUtils.ValidFileName(this.txtProfileSuffix.Text.Trim(), PelviLix.modAppUtils.UserAppPath + "\\Profiles", ref wrongFileName))
 			{
 				MessageBox.Show(wrongFileName, string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+				this.DialogResult = DialogResult.None;
 				return;
 			}
 			base.Close();
