@@ -106,7 +106,7 @@ namespace MibeVio
         /// </summary>
         [OperationContract]
         [WebInvoke(Method = "POST",
-            BodyStyle = WebMessageBodyStyle.WrappedRequest,
+            BodyStyle = WebMessageBodyStyle.Bare,
             ResponseFormat = WebMessageFormat.Json,
             UriTemplate = "Signals/{clientId}/{symbol}/{profile}/{strategy}/{periodicity}/{compression}/{firstIndex}/{lastIndex}/{forceRefresh}")]
         string GetSignalsWeb(string clientId, string symbol, string profile, string strategy, string periodicity, string compression, string firstIndex, string lastIndex, 
@@ -121,7 +121,7 @@ namespace MibeVio
 
         [OperationContract]
         [WebInvoke(Method = "POST",
-            BodyStyle = WebMessageBodyStyle.WrappedRequest,
+            BodyStyle = WebMessageBodyStyle.Bare,
             ResponseFormat = WebMessageFormat.Json,
             UriTemplate = "UsingSymbol/{clientId}/{symbol}/{profile}/{strategy}/{periodicity}/{compression}/{firstIndex}/{lastIndex}/{useForTraining}")]
         void UsingSymbolWeb(string clientId, string symbol, string profile, string strategy, string periodicity, string compression, string firstIndex, string lastIndex,
@@ -129,7 +129,7 @@ namespace MibeVio
 
         [OperationContract]
         [WebInvoke(Method = "POST",
-            BodyStyle = WebMessageBodyStyle.WrappedRequest,
+            BodyStyle = WebMessageBodyStyle.Bare,
             ResponseFormat = WebMessageFormat.Json,
             UriTemplate = "TrainData/{clientId}/{symbol}/{profile}/{strategy}/{periodicity}/{compression}/{firstIndex}/{lastIndex}")]
         void TrainDataWeb(string clientId, string symbol, string profile, string strategy, string periodicity, string compression, string firstIndex, string lastIndex,
