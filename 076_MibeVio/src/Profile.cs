@@ -240,7 +240,7 @@ namespace MibeVio
 
                     result |= res;
                     samplesCollected |= samplesCollected1;
-                    if (res && samplesCollected1)
+                    if (setReRun && res && samplesCollected1)
                     {
                         block.SetRerunFlag(true);
                     }
