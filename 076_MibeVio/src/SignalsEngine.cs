@@ -91,9 +91,9 @@ namespace MibeVio
             if (progressForm != null)
                 progressForm.UpdateProgress(progress++);
 
-            // To use the SecureSocketsLayer and Transport Layer Security protocols when (making web requests)
+            // To use the Transport Layer Security protocols when (making web requests)
             // ServicePointManager class defines the policies that will be used for all web connections from this client
-            ServicePointManager.SecurityProtocol = (SecurityProtocolType.Ssl3 | SecurityProtocolType.Tls | SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12);
+            ServicePointManager.SecurityProtocol = (SecurityProtocolType.Tls | SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12);
 
             NSLicenseManager.LicenseManager licenseManager;
             string productKey = string.Empty;
@@ -308,7 +308,7 @@ namespace MibeVio
         }
         public INSTradePeriodPC TradePeriod(enuPeriodicity periodicity, Int16 compression)
         {
-            if (periodicity == enuPeriodicity.day)
+            if (periodicity == enuPeriodicity.day && compression == 1)
                 return m_dailyTP;
             else
                 return modUtilityMain.goTradePeriodMgr[periodicity, compression];

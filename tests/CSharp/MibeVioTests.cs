@@ -63,5 +63,15 @@ namespace CSharpTests
                 if (Directory.Exists(sFolder)) Directory.Delete(sFolder, true);
             }
         }
+
+        // Bars of two days take the two-day trade period, as the engine's data profiles are made for them
+        [Fact]
+        public void TradePeriodOfDailyBarsKeepsTheirCompression()
+        {
+            Start.CBarFileDPMgr.TradePeriodMgr();
+            INSTradePeriodPC oTP = SignalsEngine.Instance.TradePeriod(enuPeriodicity.Daily, 2);
+            Assert.Equal(enuPeriodicity.Daily, oTP.Periodicity);
+            Assert.Equal(2, oTP.Compression);
+        }
     }
 }
