@@ -131,7 +131,7 @@ namespace MibeVio
             {
                 if (nCompileType == enuVBACompileProject.VBA_Indicators)
                 {
-                    string dummyPath = appPath + @"\VBA";
+                    string dummyPath = modAppUtils.UserAppPath + @"\VBA";
 
                     if (!System.IO.Directory.Exists(dummyPath))
                         System.IO.Directory.CreateDirectory(dummyPath);
