@@ -25,10 +25,10 @@ namespace MibeVio
         private CIDE m_IDE;
 
         /// <summary>
-        /// This lock belongs to one instance. Two users share the IDE but not this lock, so it does
-        /// not serialise them against each other or against VBAIDEManager.
+        /// This lock is shared by all instances, so users of the shared IDE are serialised against
+        /// each other. It does not serialise them against VBAIDEManager.
         /// </summary>
-        private ReaderWriterLockSlim m_ideLock;
+        private static ReaderWriterLockSlim m_ideLock = new ReaderWriterLockSlim();
         private const int LOCK_TIMEOUT = 30000; // in milliseconds
         
 
@@ -44,7 +44,6 @@ namespace MibeVio
         /// </summary>
         public VBAIDEUserData()
         {
-            m_ideLock = new ReaderWriterLockSlim();
             // Local time of creation. It can be used to age out cached entries.
             m_dateCreated = DateTime.Now;
         }
