@@ -364,7 +364,7 @@ Public Class CStops_PositionFixedProfit
             CalculateExitEx(bLong, oDP, oIndicators, lEntryBar, fPrice, False, anLongAdvisor, anShortAdvisor, colPositions, tExitInfo, afStopLevels)
             'calculate our stops and the arrays which may be used to plot the stops
             PlotPolyLine(lEntryBar, lExitBar, afStopLevels, 0, afPlotX, afPlotY, pXType, pYType, lNumSeries)
-            bFound = oSignals.GetNextTrade(lTradeNumber, lEntryBar, lExitBar, lTradeNumber, lTradeLength, fPrice, bLong)
+            bFound = oSignals.GetNextTrade(lTradeNumber, lEntryBar, lExitBar, lTradeNumber, lTradeLength, fPrice, bLong, aoPositions)
         End While
 
         'call the plot function of our plotting object
