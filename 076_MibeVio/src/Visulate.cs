@@ -342,7 +342,16 @@ namespace MibeVio
                     // Dictionary.Add throws on an id that is already present. That exception lands
                     // in the catch below, and Connect returns 0 even though the server connection
                     // was made.
-                    m_clientData.Add(clientId, new ClientData(clientId, productId, productVersion));
+                    if (!m_clientDataLock.TryEnterWriteLock(LOCK_TIMEOUT))
+                        throw new Exception("Connect: Failed to enter client data lock");
+                    try
+                    {
+                        m_clientData.Add(clientId, new ClientData(clientId, productId, productVersion));
+                    }
+                    finally
+                    {
+                        m_clientDataLock.ExitWriteLock();
+                    }
 
                     // need to initialize Cust# if it wasn't set already during the Initialize call
                     if (m_custNum == 0)
