@@ -165,10 +165,9 @@ namespace NSPairTrader
 				if (afIndicator.Length < oDP.NumRec)
 				{
 					afIndicator = (float[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray((Array)afIndicator, new float[oDP.NumRec - 1 + 1]);
-					var _ForEndTemp1 = oDP.NumRec - 1;
 					// With nStartRec at 0 and lNRec equal to NumRec, this loop starts at NumRec
 					// and never runs; only the resized tail would be touched.
-					for (int i = nStartRec + lNRec; i <= _ForEndTemp1; i++)
+					for (int i = nStartRec + lNRec; i <= oDP.NumRec - 1; i++)
 					{
 						afIndicator[i] = float.MinValue;
 
@@ -183,8 +182,7 @@ namespace NSPairTrader
 					//Plotting Area
 					float[] pafMinArray = new float[oDP.NumRec - 1 + 1];
 					float[] pafMaxArray = new float[oDP.NumRec - 1 + 1];
-					var _ForEndTemp2 = oDP.NumRec - 1;
-					for (int i = 0; i <= _ForEndTemp2; i++)
+					for (int i = 0; i <= oDP.NumRec - 1; i++)
 					{
 						pafMinArray[i] = -1;
 						pafMaxArray[i] = 1;

@@ -117,8 +117,7 @@ namespace NSPairTrader
 			if (pafRatio != null)
 				if (bIntraday)
 				{
-					var _ForEndTemp = lTimeShift - 1;
-					for (int i = 0; i <= _ForEndTemp; i++)
+					for (int i = 0; i <= lTimeShift - 1; i++)
 					{
 						// Intraday data is compared by calendar date only, since the range ends
 						// were moved to a shared time of day.
@@ -133,8 +132,7 @@ namespace NSPairTrader
 				}
 				else
 				{
-					var _ForEndTemp1 = lTimeShift - 1;
-					for (int i = 0; i <= _ForEndTemp1; i++)
+					for (int i = 0; i <= lTimeShift - 1; i++)
 					{
 						if (!(DateTime.Compare(oDataProvider.PairDP2.get_Date(i), CreationSt) < 0 | DateTime.Compare(oDataProvider.PairDP2.get_Date(i), CreationEnd) > 0))
 						{

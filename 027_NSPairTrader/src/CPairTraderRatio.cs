@@ -65,8 +65,7 @@ namespace NSPairTrader
 			float[] pafMin = new float[afRatio.Length - 1 + 1];
 			float[] pafMax = new float[afRatio.Length - 1 + 1];
 
-			var _ForEndTemp = afRatio.Length - 1;
-			for (int i = 0; i <= _ForEndTemp; i++)
+			for (int i = 0; i <= afRatio.Length - 1; i++)
 			{
 				pafMax[i] = (float)(afRatio[i] * 1.00001);
 				pafMin[i] = (float)(afRatio[i] * 0.99999);

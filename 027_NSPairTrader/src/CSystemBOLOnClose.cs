@@ -114,9 +114,8 @@ namespace NSPairTrader
 				oPlot.PlotFullIndicator(nStartRec, nEndRec, ref LBand, manLineColor[1], manLineStyle[1], manLineWidth[1], ref LBand, ref UBand);
 			}
 
-			var _ForEndTemp = nEndRec;
 			// Each step reads the bar before, so it starts at 1 or later.
-			for (i = Math.Max(1, nStartRec); i <= _ForEndTemp; i++)
+			for (i = Math.Max(1, nStartRec); i <= nEndRec; i++)
 			{
 				//Crossover above
 				if (c[i - 1] >= UBand[i - 1] && c[i] < UBand[i])
