@@ -36,13 +36,13 @@ namespace NSSnapAnalyzer
                 return;
             // Sized to the stock's bar count. GetEntryFilterData replaces SGS with its own array,
             // so this allocation only satisfies the ref call.
-            var SGS = new float[oDP.NumRec - 1 + 1];
-            var SGSr = new float[oDP.NumRec - 1 + 1];
+            var SGS = new float[oDP.NumRec];
+            var SGSr = new float[oDP.NumRec];
             bool bSeperateArrays = default(bool);
             if (!GetEntryFilterData(oDP, oIndicators, ref SGS, ref SGSr, ref bSeperateArrays))
                 return;
-            var afLines1 = new float[oDP.NumRec - 1 + 1];
-            var afLines2 = new float[oDP.NumRec - 1 + 1];
+            var afLines1 = new float[oDP.NumRec];
+            var afLines2 = new float[oDP.NumRec];
             int I;
             var loopTo = oDP.NumRec - 1;
             // Fixed 0 and 100 bands passed as the plot's lower and upper bound lines.
@@ -80,7 +80,7 @@ namespace NSSnapAnalyzer
 
             // Allocated before the group lookup. Bars with no matching group date stay 0 instead
             // of being skipped.
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            afLongIndicator = new float[oDP.NumRec];
             modUtilityMain.goGlobals.goLSNSData.GetSymbolInfo("", oDP.Symbol, ref type);
             string Group = type.sGroup;
             if ((Group == null) || Group.Length == 0)
@@ -92,7 +92,7 @@ namespace NSSnapAnalyzer
                 return false;
             // TI30EMA is indexed by the group's records, not the stock's. FindRecordByDate maps
             // between the two.
-            var TI30EMA = new float[DP.NumRec - 1 + 1];
+            var TI30EMA = new float[DP.NumRec];
             var afClose = DP.ArrClose();
             if (!oIndicators.indTrendIntensityIndex(0, DP.NumRec, ref afClose, 30, 15, ref TI30EMA))
                 return false;

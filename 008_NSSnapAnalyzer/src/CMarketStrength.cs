@@ -57,12 +57,12 @@ namespace NSSnapAnalyzer
                 return;
             // GetEntryFilterData replaces afLongIndicator, so this allocation only satisfies the
             // ref call.
-            var afLongIndicator = new float[oDP.NumRec - 1 + 1];
-            var afShortIndicator = new float[oDP.NumRec - 1 + 1];
+            var afLongIndicator = new float[oDP.NumRec];
+            var afShortIndicator = new float[oDP.NumRec];
             if (!GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref bSeperateArrays))
                 return;
-            var afLines1 = new float[oDP.NumRec - 1 + 1];
-            var afLines2 = new float[oDP.NumRec - 1 + 1];
+            var afLines1 = new float[oDP.NumRec];
+            var afLines2 = new float[oDP.NumRec];
             int I;
             var loopTo = oDP.NumRec - 1;
             for (I = 0; I <= loopTo; I++)
@@ -89,7 +89,7 @@ namespace NSSnapAnalyzer
                 return false;
             // Allocated before the early exits, so the caller's ref array is replaced even when
             // false is returned.
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            afLongIndicator = new float[oDP.NumRec];
             if (oDP.Periodicity == CallaRo.enuPeriodicity.mxdPeriodicityIntraday)
                 return false;
             if (modUtilityMain.goProfile.IsRTProfile)
@@ -105,7 +105,7 @@ namespace NSSnapAnalyzer
             DP = oDP.GetDPEx(sSymbol, oDP.Country, "", CallaRo.enuSymbolType.mxdSymbolTypeIndex, oDP.Periodicity, oDP.Compression);
             if (DP == null)
                 return false;
-            var TI30EMA = new float[DP.NumRec - 1 + 1];
+            var TI30EMA = new float[DP.NumRec];
             var afClose = DP.ArrClose();
             // The index series has its own record count. Values are taken per date below, not by
             // position.

@@ -32,12 +32,12 @@ namespace NSSnapAnalyzer
             bool bSeperateArrays = default(bool);
             // Unlike the strength indicators, this does not check for a null oDP, intraday data,
             // or a real-time profile.
-            var afLongIndicator = new float[oDP.NumRec - 1 + 1];
-            var afShortIndicator = new float[oDP.NumRec - 1 + 1];
+            var afLongIndicator = new float[oDP.NumRec];
+            var afShortIndicator = new float[oDP.NumRec];
             if (!GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref bSeperateArrays))
                 return;
-            var afLines1 = new float[oDP.NumRec - 1 + 1];
-            var afLines2 = new float[oDP.NumRec - 1 + 1];
+            var afLines1 = new float[oDP.NumRec];
+            var afLines2 = new float[oDP.NumRec];
             int I;
             var loopTo = oDP.NumRec - 1;
             for (I = 0; I <= loopTo; I++)
@@ -61,9 +61,9 @@ namespace NSSnapAnalyzer
         public override bool GetEntryFilterData(CallaRo.CNSDPBase oDP, CIndicatorLibBase oIndicators, ref float[] afLongIndicator, ref float[] afShortIndicator, ref bool bSeperateArrays)
         {
             int I;
-            var R2VRatio = new float[oDP.NumRec - 1 + 1];
-            var GapCounter = new float[oDP.NumRec - 1 + 1];
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            var R2VRatio = new float[oDP.NumRec];
+            var GapCounter = new float[oDP.NumRec];
+            afLongIndicator = new float[oDP.NumRec];
             var afOpen = oDP.ArrOpen();
             var afHigh = oDP.ArrHigh();
             var afLow = oDP.ArrLow();

@@ -30,12 +30,12 @@ namespace NSSnapAnalyzer
         public override void Plot(CallaRo.CNSDPBase oDP, CIndicatorLibBase oIndicators, CSystemPlotExBase oPlot, CallaRo.CVoteLineBase oSignals)
         {
             bool bSeperateArrays = default(bool);
-            var afLongIndicator = new float[oDP.NumRec - 1 + 1];
-            var afShortIndicator = new float[oDP.NumRec - 1 + 1];
+            var afLongIndicator = new float[oDP.NumRec];
+            var afShortIndicator = new float[oDP.NumRec];
             if (!GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref bSeperateArrays))
                 return;
-            var afLines1 = new float[oDP.NumRec - 1 + 1];
-            var afLines2 = new float[oDP.NumRec - 1 + 1];
+            var afLines1 = new float[oDP.NumRec];
+            var afLines2 = new float[oDP.NumRec];
             int I;
             var loopTo = oDP.NumRec - 1;
             for (I = 0; I <= loopTo; I++)
@@ -60,14 +60,14 @@ namespace NSSnapAnalyzer
         public override bool GetEntryFilterData(CallaRo.CNSDPBase oDP, CIndicatorLibBase oIndicators, ref float[] afLongIndicator, ref float[] afShortIndicator, ref bool bSeperateArrays)
         {
             int I;
-            var CCI = new float[oDP.NumRec - 1 + 1];
+            var CCI = new float[oDP.NumRec];
             var afHigh = oDP.ArrHigh();
             var afLow = oDP.ArrLow();
             var afClose = oDP.ArrClose();
             // A 5-period CCI over high, low and close.
             if (!oIndicators.indCCI(0, oDP.NumRec, ref afHigh, ref afLow, ref afClose, 5, ref CCI))
                 return false;
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            afLongIndicator = new float[oDP.NumRec];
             var loopTo = oDP.NumRec - 1;
             // Starts at 5 so the first five bars, which have no full CCI window, stay 0.
             for (I = 5; I <= loopTo; I++)

@@ -30,12 +30,12 @@ namespace NSSnapAnalyzer
         public override void Plot(CallaRo.CNSDPBase oDP, CIndicatorLibBase oIndicators, CSystemPlotExBase oPlot, CallaRo.CVoteLineBase oSignals)
         {
             bool bSeperateArrays = default(bool);
-            var afLongIndicator = new float[oDP.NumRec - 1 + 1];
-            var afShortIndicator = new float[oDP.NumRec - 1 + 1];
+            var afLongIndicator = new float[oDP.NumRec];
+            var afShortIndicator = new float[oDP.NumRec];
             if (!GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref bSeperateArrays))
                 return;
-            var afLines1 = new float[oDP.NumRec - 1 + 1];
-            var afLines2 = new float[oDP.NumRec - 1 + 1];
+            var afLines1 = new float[oDP.NumRec];
+            var afLines2 = new float[oDP.NumRec];
             int I;
             var loopTo = oDP.NumRec - 1;
             for (I = 0; I <= loopTo; I++)
@@ -59,7 +59,7 @@ namespace NSSnapAnalyzer
         public override bool GetEntryFilterData(CallaRo.CNSDPBase oDP, CIndicatorLibBase oIndicators, ref float[] afLongIndicator, ref float[] afShortIndicator, ref bool bSeperateArrays)
         {
             int I;
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            afLongIndicator = new float[oDP.NumRec];
             var afClose = oDP.ArrClose();
             // Written straight into the output array, with no date alignment because it is the
             // same series.

@@ -38,8 +38,8 @@ namespace NSMVX15
 
         public override void Plot(CallaRo.CNSDPBase oDP, CallaRo.CIndicatorLibBase oIndicators, CallaRo.CSystemPlotExBase oPlot, CallaRo.CVoteLineBase oSignals)
         {
-            float[] afLongIndicator = new float[oDP.NumRec - 1 + 1];
-            float[] afShortIndicator = new float[oDP.NumRec - 1 + 1];
+            float[] afLongIndicator = new float[oDP.NumRec];
+            float[] afShortIndicator = new float[oDP.NumRec];
             bool bSeparateArrays = false;
             // Nothing is drawn when the filter data cannot be built.
             if (GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref bSeparateArrays))

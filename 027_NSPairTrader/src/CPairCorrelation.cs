@@ -164,7 +164,7 @@ namespace NSPairTrader
 				//Fill Out Array
 				if (afIndicator.Length < oDP.NumRec)
 				{
-					afIndicator = (float[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray((Array)afIndicator, new float[oDP.NumRec - 1 + 1]);
+					afIndicator = (float[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray((Array)afIndicator, new float[oDP.NumRec]);
 					// With nStartRec at 0 and lNRec equal to NumRec, this loop starts at NumRec
 					// and never runs; only the resized tail would be touched.
 					for (int i = nStartRec + lNRec; i <= oDP.NumRec - 1; i++)
@@ -180,8 +180,8 @@ namespace NSPairTrader
 				if (bShouldPlot & oPlot != null)
 				{
 					//Plotting Area
-					float[] pafMinArray = new float[oDP.NumRec - 1 + 1];
-					float[] pafMaxArray = new float[oDP.NumRec - 1 + 1];
+					float[] pafMinArray = new float[oDP.NumRec];
+					float[] pafMaxArray = new float[oDP.NumRec];
 					for (int i = 0; i <= oDP.NumRec - 1; i++)
 					{
 						pafMinArray[i] = -1;

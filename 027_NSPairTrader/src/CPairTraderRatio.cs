@@ -62,8 +62,8 @@ namespace NSPairTrader
 
 			// The scale bounds sit 0.001% either side of each value; a ratio of 2.0 gives 1.99998
 			// to 2.00002, keeping a flat ratio from giving a zero-height scale.
-			float[] pafMin = new float[afRatio.Length - 1 + 1];
-			float[] pafMax = new float[afRatio.Length - 1 + 1];
+			float[] pafMin = new float[afRatio.Length];
+			float[] pafMax = new float[afRatio.Length];
 
 			for (int i = 0; i <= afRatio.Length - 1; i++)
 			{

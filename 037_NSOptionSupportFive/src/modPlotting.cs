@@ -43,15 +43,15 @@ namespace NSOptionSupportFive
 					// The stores grow eight lines at a time, and Utils.CopyArray keeps the lines
 					// already stored.
 					lArraySize = lArraySize + 8;
-					afX = (float[][]) Utils.CopyArray(afX, new float[lArraySize - 1 + 1][]);
-					afY = (float[][]) Utils.CopyArray(afY, new float[lArraySize - 1 + 1][]);
-					anNumPoints = (int[]) Utils.CopyArray(anNumPoints, new int[lArraySize - 1 + 1]);
-					anStyleIndex = (short[]) Utils.CopyArray(anStyleIndex, new short[lArraySize - 1 + 1]);
+					afX = (float[][]) Utils.CopyArray(afX, new float[lArraySize][]);
+					afY = (float[][]) Utils.CopyArray(afY, new float[lArraySize][]);
+					anNumPoints = (int[]) Utils.CopyArray(anNumPoints, new int[lArraySize]);
+					anStyleIndex = (short[]) Utils.CopyArray(anStyleIndex, new short[lArraySize]);
 				}
 				
 				
-				afX[nNumLines] = (float[]) Utils.CopyArray(afX[nNumLines], new float[lRecsToPlot - 1 + 1]);
-				afY[nNumLines] = (float[]) Utils.CopyArray(afY[nNumLines], new float[lRecsToPlot - 1 + 1]);
+				afX[nNumLines] = (float[]) Utils.CopyArray(afX[nNumLines], new float[lRecsToPlot]);
+				afY[nNumLines] = (float[]) Utils.CopyArray(afY[nNumLines], new float[lRecsToPlot]);
 				
 				for (int y = 0; y <= lRecsToPlot - 1; y++)
 				{
@@ -117,9 +117,9 @@ namespace NSOptionSupportFive
 
 				// anRealNumPoints ends up all zeros, while the true point counts go in
 				// anNumPoints, trimmed to nNumLines entries.
-				anRealNumPoints = (int[]) Utils.CopyArray(anRealNumPoints, new int[nNumLines - 1 + 1]);
-				anNumPoints = (int[]) Utils.CopyArray(anNumPoints, new int[nNumLines - 1 + 1]);
-				anStyleIndex = (short[]) Utils.CopyArray(anStyleIndex, new short[nNumLines - 1 + 1]);
+				anRealNumPoints = (int[]) Utils.CopyArray(anRealNumPoints, new int[nNumLines]);
+				anNumPoints = (int[]) Utils.CopyArray(anNumPoints, new int[nNumLines]);
+				anStyleIndex = (short[]) Utils.CopyArray(anStyleIndex, new short[nNumLines]);
 				
 				oPlot.PlotPriceMultiPolyLine(ref afRealX, ref afRealValues, ref anRealNumPoints, ref anNumPoints, ref anStyleIndex, nNumLines, ref anLineColor, ref anLineStyle, ref anLineWidth);            
 			}

@@ -71,14 +71,14 @@ namespace NSTradeScope
 			float[] afNull;
 			int iBar;
 			bool b0 = false;
-			afLongIndicator = new float[oDP.NumRec - 1 + 1];
-			afShortIndicator = new float[oDP.NumRec - 1 + 1];
+			afLongIndicator = new float[oDP.NumRec];
+			afShortIndicator = new float[oDP.NumRec];
 			// Both lines come from the entry filter path, so the chart and the filter use the same
 			// values. If the model is untrained or has no results, nothing is drawn.
 			if (!(GetEntryFilterData(oDP, oIndicators, ref afLongIndicator, ref afShortIndicator, ref b0))) return;
 			
-			afNaN = new float[oDP.NumRec - 1 + 1];
-			afNull = new float[oDP.NumRec - 1 + 1];
+			afNaN = new float[oDP.NumRec];
+			afNull = new float[oDP.NumRec];
 			for (iBar = 0; iBar <= oDP.NumRec - 1; iBar ++)
 			{
 				// Range arrays fix every bar to 0..100 for the plot and for the auto scale.
@@ -106,8 +106,8 @@ namespace NSTradeScope
 			if (!(oTradeScope.Trained(false))) return false;
 			oTradeScope.InitializeIndicator();
 			
-			afLongIndicator = new float[oDP.NumRec - 1 + 1];
-			afShortIndicator = new float[oDP.NumRec - 1 + 1];
+			afLongIndicator = new float[oDP.NumRec];
+			afShortIndicator = new float[oDP.NumRec];
 			// Parameter 0 is passed as a flag: any nonzero value means true.
 			if (!(oTradeScope.GetResultsHistorical((COTDPBase)(object)oDP, !(mafParamValue[0] == System.Convert.ToSingle(0)), ref aoResults))) return false;
 			
@@ -220,7 +220,7 @@ namespace NSTradeScope
 		{
 			float[] afSignalLine;
 			bool b0 = false;
-			afSignalLine = new float[oDP.NumRec - 1 + 1];
+			afSignalLine = new float[oDP.NumRec];
 			// The same array is passed for both outputs because the bias fills a single shared
 			// line.
 			if (!(GetEntryFilterData(oDP, oIndicators, ref afSignalLine, ref afSignalLine, ref b0))) return;
@@ -252,7 +252,7 @@ namespace NSTradeScope
 			if (!(oTradeScope.Trained(false))) return false;
 			oTradeScope.InitializeIndicator();
 			
-			afSignalLine = new float[oDP.NumRec - 1 + 1];
+			afSignalLine = new float[oDP.NumRec];
 			if (!(oTradeScope.GetResultsHistorical((COTDPBase)(object)oDP, !(mafParamValue[0] == System.Convert.ToSingle(0)), ref aoResults))) return false;
 			
 			for (iBar = 2; iBar <= oDP.NumRec - 1; iBar ++)

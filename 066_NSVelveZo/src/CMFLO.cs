@@ -82,8 +82,7 @@ namespace NSVelveZo
             if (!oIndicators.indExpMovAvg(0, oDP.NumRec, ref afSource, (int)System.Math.Round((double)mafParamValue[0]), ref afB))
                 return false;
             
-            // Size NumRec - 1 + 1 is just NumRec, one slot per record.
-            afLongIndicator = new float[oDP.NumRec - 1 + 1];
+            afLongIndicator = new float[oDP.NumRec];
             for (int i = 0; i <= oDP.NumRec - 1; i++)
                 afLongIndicator[i] = afA[i] == float.MinValue ? float.MinValue : afA[i] * afB[i];   // unset until the averages are
             // Long and short point to the same array, so writing to one changes the other.

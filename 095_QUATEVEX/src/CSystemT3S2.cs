@@ -180,7 +180,7 @@ namespace QUATEVEX
                 return false;
             }
 
-            afStdRSI = new float[nStartRec + nNumRec - 1 + 1];
+            afStdRSI = new float[nStartRec + nNumRec];
             
             int nRec;
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)

@@ -204,8 +204,8 @@ namespace QUATEVEX
                 return false;
             }
 
-            afRSI = new float[nStartRec + nNumRec - 1 + 1];
-            afCumRSI = new float[nStartRec + nNumRec - 1 + 1];
+            afRSI = new float[nStartRec + nNumRec];
+            afCumRSI = new float[nStartRec + nNumRec];
 
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)
             {
