@@ -118,7 +118,7 @@ namespace QUATEVEX
                 {
                     if (afClose[lRec] > afMovAvg[lRec])
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }
@@ -131,7 +131,7 @@ namespace QUATEVEX
                 {
                     if (afClose[lRec] < afMovAvg[lRec])
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }

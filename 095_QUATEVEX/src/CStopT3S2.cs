@@ -170,7 +170,7 @@ namespace QUATEVEX
                     // once RSI rises above 70.
                     if (afRSI[lRec] > 100.0f - fRSILevel)
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }
@@ -185,7 +185,7 @@ namespace QUATEVEX
                     // default.
                     if (afRSI[lRec] < fRSILevel)
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }

@@ -123,7 +123,7 @@ namespace QUATEVEX
                     // Long positions close on the first bar whose RSI is above 65.
                     if (afRSI[lRec] > 65.0f)
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }
@@ -138,7 +138,7 @@ namespace QUATEVEX
                     // the long level.
                     if (afRSI[lRec] < 35.0f)
                     {
-                        tExitInfo.nExitBar = (int)lRec;
+                        tExitInfo.nExitBar = lRec;
                         tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
                         break;
                     }

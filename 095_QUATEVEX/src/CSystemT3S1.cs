@@ -124,10 +124,10 @@ namespace QUATEVEX
             // the first bar tested is 5.
             for (lRec = lStartRec + mnPeriods; lRec <= lEndRec; lRec++)
             {
-                if (afRSI[(int)lRec] < 10.0f)
+                if (afRSI[lRec] < 10.0f)
                 {
                     // Draw opportunity signal
-                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, (int)lRec, afClose[(int)lRec],
+                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, lRec, afClose[lRec],
                         enuPCDChartZone.TOP);
                 }
             }

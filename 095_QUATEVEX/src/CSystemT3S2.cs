@@ -122,16 +122,16 @@ namespace QUATEVEX
                 // Example: RSI 55, 40, 20, 8 on four bars passes, since each value falls, the
                 // first is under 60, and the last crosses from at least 10 to under 10.
                 if (
-                    afRSI[(int)lRec] < afRSI[(int)(lRec - 1L)]
-                    && afRSI[(int)(lRec - 1L)] < afRSI[(int)(lRec - 2L)]
-                    && afRSI[(int)(lRec - 2L)] < afRSI[(int)(lRec - 3L)]
-                    && afRSI[(int)(lRec - 3L)] < 60.0f
-                    && afRSI[(int)lRec] < 10.0f
-                    && afRSI[(int)(lRec - 1L)] >= 10.0f
+                    afRSI[lRec] < afRSI[lRec - 1]
+                    && afRSI[lRec - 1] < afRSI[lRec - 2]
+                    && afRSI[lRec - 2] < afRSI[lRec - 3]
+                    && afRSI[lRec - 3] < 60.0f
+                    && afRSI[lRec] < 10.0f
+                    && afRSI[lRec - 1] >= 10.0f
                 )
                 {
                     // Plot opportunity signal
-                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, (int)lRec, afClose[(int)lRec],
+                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, lRec, afClose[lRec],
                         enuPCDChartZone.TOP);
                 }
             }
@@ -185,7 +185,7 @@ namespace QUATEVEX
             int nRec;
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)
             {
-                fDiff = afClose[nRec] - afClose[(int)(nRec - 1L)];
+                fDiff = afClose[nRec] - afClose[nRec - 1];
                 fPriceUp = (float)Interaction.IIf(fDiff > 0.0f, fDiff, 0.0f);
                 fPriceDwn = (float)Interaction.IIf(fDiff < 0.0f, -fDiff, 0.0f);
                 // Smoothing with weight 1/n: for n=2, up-average 1 and a new gain of 3 give

@@ -151,11 +151,11 @@ namespace QUATEVEX
             for (lRec = lStartRec + nWarmup - 1; lRec <= lEndRec; lRec++)
             {
                 // Non-short-circuit AND: both array reads happen on every bar.
-                if (afCumRSI[(int)lRec] < 15.0f & afClose[(int)lRec] < afEMA[(int)lRec])
+                if (afCumRSI[lRec] < 15.0f & afClose[lRec] < afEMA[lRec])
                 {
                     // Draw opportunity signal
-                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, (int)lRec,
-                        afClose[(int)lRec], enuPCDChartZone.TOP);
+                    oSignals.AddSignalToPlot(enuSignals.LONG_SIGNAL, lRec,
+                        afClose[lRec], enuPCDChartZone.TOP);
                 }
             }
 
@@ -209,7 +209,7 @@ namespace QUATEVEX
 
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)
             {
-                fDiff = afClose[nRec] - afClose[(int)(nRec - 1)];
+                fDiff = afClose[nRec] - afClose[nRec - 1];
                 fPriceUp = (float)Interaction.IIf(fDiff > 0.0f, fDiff, 0.0f);
                 fPriceDwn = (float)Interaction.IIf(fDiff < 0.0f, -fDiff, 0.0f);
                 fAverageUp = (fAverageUp * (nPeriods - 1) + fPriceUp) / nPeriods;
