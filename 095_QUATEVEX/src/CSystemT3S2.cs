@@ -1,4 +1,3 @@
-using Microsoft.VisualBasic;
 using CallaRo;
 using System;
 using System.Drawing;
@@ -186,8 +185,8 @@ namespace QUATEVEX
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)
             {
                 fDiff = afClose[nRec] - afClose[nRec - 1];
-                fPriceUp = (float)Interaction.IIf(fDiff > 0.0f, fDiff, 0.0f);
-                fPriceDwn = (float)Interaction.IIf(fDiff < 0.0f, -fDiff, 0.0f);
+                fPriceUp = fDiff > 0.0f ? fDiff : 0.0f;
+                fPriceDwn = fDiff < 0.0f ? -fDiff : 0.0f;
                 // Smoothing with weight 1/n: for n=2, up-average 1 and a new gain of 3 give
                 // (1*1+3)/2 = 2.
                 fAverageUp = (fAverageUp * (nPeriods - 1) + fPriceUp) / nPeriods;

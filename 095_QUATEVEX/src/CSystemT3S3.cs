@@ -1,4 +1,3 @@
-using Microsoft.VisualBasic;
 using CallaRo;
 using System.Drawing;
 
@@ -210,8 +209,8 @@ namespace QUATEVEX
             for (nRec = 1; nRec <= nStartRec + nNumRec - 1; nRec++)
             {
                 fDiff = afClose[nRec] - afClose[nRec - 1];
-                fPriceUp = (float)Interaction.IIf(fDiff > 0.0f, fDiff, 0.0f);
-                fPriceDwn = (float)Interaction.IIf(fDiff < 0.0f, -fDiff, 0.0f);
+                fPriceUp = fDiff > 0.0f ? fDiff : 0.0f;
+                fPriceDwn = fDiff < 0.0f ? -fDiff : 0.0f;
                 fAverageUp = (fAverageUp * (nPeriods - 1) + fPriceUp) / nPeriods;
                 fAverageDwn = (fAverageDwn * (nPeriods - 1) + fPriceDwn) / nPeriods;
 
