@@ -17,7 +17,7 @@ Public Class CVendorDB
     Private moConn As CADOConnection
     Private mcolMonths As SortedList(Of String, String)
     Private mdtCountrySymbols As DataTable
-    Private mdtVendorsList As DataTable        ' GALVEVAN-1456
+    Private mdtVendorsList As DataTable
 
 #End Region
 
@@ -68,9 +68,7 @@ Public Class CVendorDB
         sSQL = "SELECT CountrySpecificSymbols.*, vendorslist.vendorname " & _
                " FROM CountrySpecificSymbols left join  vendorslist on CountrySpecificSymbols.vendorid = vendorslist.vendorid"
         mdtCountrySymbols = moConn.GetDataTable(sSQL, "CountryTable")
-        ' GALVEVAN-1456 ************************
         mdtVendorsList = moConn.GetDataTable("SELECT * FROM VendorsList", "VendorsList")
-        ' GALVEVAN-1456 end ************************
 
     End Sub
 
@@ -78,7 +76,7 @@ Public Class CVendorDB
     ''' The old table is disposed before reloading. If the connection is not open this returns False
     ''' and mdtTranslation stays Nothing.
     ''' </summary>
-    Public Function ReOpenSymbolTranslationTable() As Boolean 'Code added for defect#3979
+    Public Function ReOpenSymbolTranslationTable() As Boolean
         mdtTranslation.Dispose()
         mdtTranslation = Nothing
         If (moConn.State = ConnectionState.Open) Then
@@ -112,7 +110,7 @@ Public Class CVendorDB
         If mdtTranslation IsNot Nothing Then mdtTranslation.Dispose() : mdtTranslation = Nothing
         If mdtIndexes IsNot Nothing Then mdtIndexes.Dispose() : mdtIndexes = Nothing
         If mdtCountrySymbols IsNot Nothing Then mdtCountrySymbols.Dispose() : mdtCountrySymbols = Nothing
-        If mdtVendorsList IsNot Nothing Then mdtVendorsList.Dispose() : mdtVendorsList = Nothing   ' GALVEVAN-1456
+        If mdtVendorsList IsNot Nothing Then mdtVendorsList.Dispose() : mdtVendorsList = Nothing
 
         If moConn IsNot Nothing Then moConn.Close() : moConn.Dispose() : moConn = Nothing
     End Sub
@@ -292,16 +290,16 @@ Public Class CVendorDB
         Dim sVendorSymbol As String = ""
         Dim sFormat As String
 
-        Dim bIsContFuture As Boolean = False        'Code added for JIRA GALVEVAN-692
+        Dim bIsContFuture As Boolean = False
 
         ' Requires more than two characters, so ".." on its own is not a continuous future.
-        If sOTSymbol.Length > 2 AndAlso sOTSymbol.EndsWith("..") Then bIsContFuture = True        'Code added for JIRA GALVEVAN-692
+        If sOTSymbol.Length > 2 AndAlso sOTSymbol.EndsWith("..") Then bIsContFuture = True
 
         Dim dataRows As DataRow() = oTable.Select("index = " & nVendorID)
         If dataRows Is Nothing OrElse dataRows.Length = 0 Then Return sOTSymbol
 
-        If bIsContFuture = True Then        'Code added for JIRA GALVEVAN-692
-            sFormat = dataRows(0)("ContFormat").ToString().Trim()        'Code added for JIRA GALVEVAN-692
+        If bIsContFuture = True Then
+            sFormat = dataRows(0)("ContFormat").ToString().Trim()
         Else
             sFormat = dataRows(0)("FutureFormat").ToString().Trim()
         End If
@@ -316,11 +314,10 @@ Public Class CVendorDB
         End While
         ' At least three characters must come before the year's end (a base, a month and a year
         ' digit), or the symbol is returned unchanged. Continuous futures skip this check.
-        If (nIndex < 3 OrElse Not Char.IsDigit(sOTSymbol(nIndex - 1))) AndAlso bIsContFuture = False Then    'Code added for JIRA GALVEVAN-692, changed this 'if condition' GALVEVAN-714
+        If (nIndex < 3 OrElse Not Char.IsDigit(sOTSymbol(nIndex - 1))) AndAlso bIsContFuture = False Then
             Return sOTSymbol
         End If
 
-        '------ CODE ADDED for JIRA GALVEVAN-692 START--------
         If bIsContFuture = False Then
             ' Drops the month and year, so "ESZ5" gives "ES".
             sVendorBase = sOTSymbol.Substring(0, nIndex - 2).Trim
@@ -346,8 +343,6 @@ Public Class CVendorDB
                 sVendorSymbol = sOTSymbol
             End If
         End If
-
-        '------ CODE ADDED for JIRA GALVEVAN-692 END--------
 
         Return sVendorSymbol
     End Function
@@ -467,7 +462,7 @@ Public Class CVendorDB
             Case enuSymbolType.enuForex  'for forex
                 sGalvevanSymbol = GalvevanSymbol_Forex(nVendorID, sVendorID, sVendorSymbol, "", "")
 
-            Case enuSymbolType.enuEqty  'BRT-3009 to add for Stocks symbol
+            Case enuSymbolType.enuEqty  'for Stocks symbol
                 sGalvevanSymbol = GalvevanSymbol_Stock(nVendorID, sVendorID, sVendorSymbol)
 
             Case Else    'for others symbol type stocks,option,
@@ -621,7 +616,6 @@ Public Class CVendorDB
         If dataRows Is Nothing OrElse dataRows.Length = 0 Then Return sGalvevanSymbol
         sCurrBase = dataRows(0)("ForexFormat").ToString().Trim()
 
-        'code added for 4.0 Rel 1 Jira GALVEVAN-1113
         If (nVendorID = IQFEED_VENDOR_ID) Then
             ' Counts only the leading run of letters. For this vendor, seven or more letters
             ' starting with B or T mean a one-letter contributor in front of the currency pair.
@@ -640,7 +634,6 @@ Public Class CVendorDB
                 End If
             End If
         End If
-        'code addition ends
 
         sCurrencySeparator = dataRows(0)("CurrencySeparator").ToString().Trim()
         sContributorSeparator = dataRows(0)("ContributorSeparator").ToString().Trim()
@@ -650,7 +643,6 @@ Public Class CVendorDB
             Return sGalvevanSymbol
         End If
 
-        '------ CODE ADDED for JIRA GALVEVAN-1603 START--------
         If sVendorID.ToUpper() = "DTN" Then
             'convert BC to B & TN to T
             Select Case sVendorContributor.ToUpper()
@@ -662,7 +654,6 @@ Public Class CVendorDB
                     sVendorContributor = "T"
             End Select
         End If
-        '------ CODE ADDED for JIRA GALVEVAN-1603 ENDED--------
 
         If sDefaultContributor IsNot Nothing AndAlso sDefaultContributor.Length <> 0 Then
             ' A default contributor passed in by the caller overrides the vendor's default from
@@ -671,18 +662,18 @@ Public Class CVendorDB
         End If
         ' The comparison ignores case. sDefaultContributor is cleared as well, so the build step
         ' cannot put the dropped default back.
-        If StrComp(sVendorContributor, sDefaultVendorContributor, CompareMethod.Text) = 0 Then        ' BRT-3009
+        If StrComp(sVendorContributor, sDefaultVendorContributor, CompareMethod.Text) = 0 Then
             sVendorContributor = ""
             sDefaultContributor = ""
         End If
         ' When the caller gives a default contract and the symbol has no rate code, the default
         ' becomes the rate code. Otherwise "A0" is the default, and a rate code equal to it is
         ' dropped.
-        If sSpotForwardRate.Length = 0 AndAlso sDefaultContract.Length > 0 Then        ' BRT-3009
+        If sSpotForwardRate.Length = 0 AndAlso sDefaultContract.Length > 0 Then
             sSpotForwardRate = sSpotForwardRate & sDefaultContract
         Else
             If sDefaultContract.Length = 0 Then sDefaultContract = "A0"
-            If StrComp(sSpotForwardRate, sDefaultContract, CompareMethod.Text) = 0 Then        'code modified for REL 4.0 JIRA 1162
+            If StrComp(sSpotForwardRate, sDefaultContract, CompareMethod.Text) = 0 Then
                 sSpotForwardRate = ""
             End If
         End If
@@ -757,9 +748,8 @@ Public Class CVendorDB
         If sOTSymbol.Length < 3 Then Return True
         If sOTSymbol.EndsWith("..") Then Return True
 
-        If sVendorBase.Trim.Length = 0 Then Return True        'Code added for JIRA GALVEVAN-692 / GALVEVAN-714
+        If sVendorBase.Trim.Length = 0 Then Return True
 
-        'Code opted for JIRA GALVEVAN-692
         If sOTSymbol.IndexOf("=") <> -1 Then
             sOTFutSuffix = sOTSymbol.Substring(sOTSymbol.IndexOf("="))
             nIndex = sOTSymbol.IndexOf("=")
@@ -780,7 +770,6 @@ Public Class CVendorDB
         ' replaces the parsed base.
         If sVendorBase.Length > 0 Then sOTFutBase = sVendorBase
 
-        'Code opted for JIRA GALVEVAN-692
         If Not BuildVendorFutureSymbol(sDelMonth, sDelYear, sOTFutBase, sOTFutSuffix, sVendorformat, sVendorSymbol) Then
             Return False
         Else
@@ -806,7 +795,7 @@ Public Class CVendorDB
 
         sVendorSymbol = sVendorPrefix & sVendorBase & sVendorSuffix
 
-        Return True 'BRT-3009
+        Return True
     End Function
 
     ''' --------------------------------------------------------------------------------------
@@ -947,7 +936,6 @@ Public Class CVendorDB
             End If
         End If
 
-        '------ CODE ADDED for JIRA GALVEVAN-1603 START--------
         sOTKey = sFirstCurr & sSecondCurr
         ' The translation key is the two currencies with no separator. When no row is found, the
         ' vendor's currency separator is inserted between them.
@@ -1705,7 +1693,7 @@ Public Class CVendorDB
             If sOTSymbol.IndexOf(sSuffix) > -1 Then
                 bNeedCalculation = bNeedCalculation And False
                 sPrefSuffSymbol = sPrefSuffSymbol.Substring(0, sPrefSuffSymbol.IndexOf(sSuffix))
-            Else        'This code have also handel the PRE-1402
+            Else
                 If nVendorID = REUTERSXENIT_ID Then
                     If String.Compare(sExchange, "NYSE", ignorecase:=True) = 0 Then
                         If (sOTSymbol.Length > 3) Then

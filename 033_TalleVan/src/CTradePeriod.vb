@@ -856,7 +856,6 @@ Friend Class CTradePeriod
                 ' the time, open will nearly always be a minute, close will always be a
                 ' minute and this loop will execute at least twice
 
-                ' 4/28/03 Coverty #4277
                 Do While dStart.Ticks - dClose.Ticks < -DATE_EPSILON.Ticks
                     dStart = FixDate(dStart.AddMinutes(nCompression))
                 Loop
@@ -1064,7 +1063,7 @@ Friend Class CTradePeriod
             If madSessionOpen(nSess).CompareTo(madSessionClose(nSess)) > 0 Then
                 ' The open is after the close, 04/13/2004 this happens in the 
                 ' canadian markets x/p/t/z/s/a, which stak in trades with messed up
-                ' stop hour logic (see bug 729)
+                ' stop hour logic
                 Return 1 ' trade period overlap, exit
             End If
 

@@ -904,7 +904,6 @@ PCError:
                         'If most of the times it is possible to fix this
                         'failure by update the field ExchangeInfo.NumberOfSessions
                         'with the actual value, so we'll do that here and log the action.
-                        'This solves the cases like bug #00.08.190
                         Dim nActualSession As Integer
                         bFound = True
                         sSQL = _

@@ -757,7 +757,6 @@ Public MustInherit Class CPlottableBase
             'evtl Problem mit String-Parames in einem Strategie entsteht dadurch,
             'dass dann die Size der Arrays nicht für alle Parameter ausreicht
 
-            'Korrektur für Bug 24573
             'neu 31.12.2008
             If mafMinDisplayValue.Length <> mnNumParameters Then
                 ' This is the same resizing as above, for when both sets exist. Ranges a study

@@ -32,7 +32,7 @@ Partial Public Class CBatchDownload
 
         Dim nRet As Boolean
         Dim oGateway As New CGatewayConn
-        ' BUG FIX 2135: Updated as part of fix need to reset commdatafeed in dist and FeedData list in indicators unless there is an exception 
+        ' Need to reset commdatafeed in dist and FeedData list in indicators unless there is an exception 
         Dim oDist As New CDistributionConn
         Dim adProratedProgressMinutes() As Double
         Dim adHistoryProgressMinutes() As Double

@@ -310,7 +310,7 @@ Public Class COptionable
 
     Private Function GetContractsByInTheMoneyEx(ByVal fAmount As Single, ByVal bITM As Boolean, ByVal nMoneyOffsetUnit As IOptionable.enuMoneyOffset, ByVal nOffsetToCurrentExpDate As Integer, ByVal nMonthIncrement As Integer, ByVal bCall As Boolean,
                                                ByVal fStockPrice As Single, ByVal dDate As Date, ByVal sUnderlyerSymbol As String, ByVal bUseWeeklyOptions As Boolean, ByVal bRightEdge As Boolean, ByVal bForceModeledData As Boolean) As CallaRo.IOptionContract
-        '2016.07.28 API-161 Added consideration for classic sorting to oChain
+        'Added consideration for classic sorting to oChain
         Dim oContract As CallaRo.IOptionContract, oChain() As CallaRo.IOptionContract
         Dim bExactMatch As Boolean, nChange As Integer
         Dim colOrderedContractsByExp As New List(Of CallaRo.IOptionContract)
@@ -329,7 +329,7 @@ Public Class COptionable
             fStockPrice += TIIf(bCall, -1, 1) * CInt(TIIf(bITM, fAmount, -(fAmount)))
             nChange = TIIf(bITM, 1, -1)
         End If
-        '2012-04-20 - use most recent data if today and RT 2012-04-10 TTP-2581 Deal with Sat Sun
+        'use most recent data if today and RT; deal with Sat Sun
         If bForceModeledData OrElse (dDate.Date < Now.Date OrElse goGlobals.Mode = CallaRo.enuMode.cHistorical OrElse goGlobals.Mode = CallaRo.enuMode.cTimeShift) Then
             'use historical model
             '=====historical=====

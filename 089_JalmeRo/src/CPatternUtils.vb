@@ -8,7 +8,6 @@ Public Class CPatternUtils
     ''' </summary>
     Public Shared Function WithinTerm(ByVal nLength As Integer, ByVal nTerm As CPatternPlotManager.enuPatternTerm) As Boolean
 
-        'Moved from PatternPlotManagerPattern: BUG-000065
         If (nLength <= 16) Then
             WithinTerm = ((nTerm And CPatternPlotManager.enuPatternTerm.enuPatternTermShort) = CPatternPlotManager.enuPatternTerm.enuPatternTermShort)
         ElseIf (nLength >= 33) Then

@@ -152,7 +152,7 @@ Public Class CPatternCandleSSS
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 
@@ -322,7 +322,7 @@ Public Class CPatternCandleSSS
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 

@@ -149,7 +149,7 @@ Public Class CPatternCandleTAS
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 
@@ -319,7 +319,7 @@ Public Class CPatternCandleTAS
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 

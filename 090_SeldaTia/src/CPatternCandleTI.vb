@@ -150,7 +150,7 @@ Public Class CPatternCandleTI
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 
@@ -320,7 +320,7 @@ Public Class CPatternCandleTI
         Dim fBodyLength As Single
 
         '***********************
-        '** new code per bug #238.  Replace OTD with PNF data
+        '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
 

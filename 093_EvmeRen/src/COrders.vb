@@ -702,7 +702,7 @@ Public Class COrders
         Return aoOrderDataBuffer
     End Function
 
-    ' Begin Life of Strategy Bug 20130703 UniqueFunctions
+    ' Begin Life of Strategy UniqueFunctions
     Public Function FilterOrderData(ByVal dMinDate As Date, _
      ByVal dMaxDate As Date, _
      ByVal nOrderType As enuTradeTypes, _
@@ -731,7 +731,7 @@ Public Class COrders
         ' Return value.
         Return aoOrderDataBuffer
     End Function
-    ' End Life of Strategy Bug 20130703 UniqueFunctions
+    ' End Life of Strategy UniqueFunctions
 
     Public Property BTFilterDisabled() As Boolean
         Get
@@ -895,7 +895,6 @@ Public Class COrders
 
     ' Counterpart of the VB6 subroutine "ProcessResults" in frmOptimization.
     ' Makes sure, the current pOrders object (= maoOrderData) only contains orders of correct entry dates.
-    ' WO Bug#4110
 
     Private Sub FilterDynamicScansOrdersInternal(ByVal rsDynamicSymbols As dao.Recordset, _
                            ByVal sScanId As String, _

@@ -1411,7 +1411,6 @@ Public Class frmTradeManager
         moTradePlan.Clean()
         RaiseEvent OnValidateTradePlan(moTradePlan, moOrderSupport, nError, sError)
         If nError = CallaRo.ITradePlan.enuValidationError.enuNoError Then
-            '##TPMANFORCE # ISSUE002 - Graphics cursor is still busy
             If moTradePlan.HasOrdersToSubmit Then
                 oIni = New CIni(BrokerageDBPath(), INITableName())
                 bUseTradeConfirm = oIni.LoadData("Brokerage Options", "Use Trade Confirmation", True)

@@ -513,7 +513,7 @@ Public Class CSymbol
                 ' name.
                 sFieldSig = UCase$(CPeriod.FieldPrefix(nPeriodicity, nCompression)) & "SIG"
                 Dim nSig As Integer = CInt(GetFieldInteger(sFieldSig))
-                '06/2016 VFC-6902 check if previous signal exists and was explicitly disabled (-10). manually reenable signal if so
+                'check if previous signal exists and was explicitly disabled (-10). manually reenable signal if so
                 If nSig = -10 And CBool(vValue) = True Then
                     ' Only -1 and 1 re-enable the signal, as -8 and -7. Any other non-zero value
                     ' leaves -10 and writes it back unchanged.
@@ -830,7 +830,7 @@ Public Class CSymbol
             ' refreshed only after its own update.
             If mrsFocusList.EditMode <> dao.EditModeEnum.dbEditNone Then
                 mrsFocusList.Update(dao.UpdateCriteriaEnum.dbUpdateRegular)
-                'VFC-6661 and VFC-8001 Update visible row in Focus List when there was a change to data to this symbol
+                'Update visible row in Focus List when there was a change to data to this symbol
                 goOTProcessCallback.frmFocusListRefreshRow(msSymbol, msCountry, msExchange, mnSymbolType)
             End If
 
@@ -1790,7 +1790,6 @@ Public Class CSymbol
                         vValue = ConvertNull(mrsDatabase, sField, nFieldType)
 
                         If StrComp(sField, "Commodity", CompareMethod.Text) = 0 Then
-                            'FDTV-891
                             'value of Commodity and Commodities table should be Chars, but in fact they are VarChar().
                             'This additional check to get rid of the excess spaces
                             vValue = Trim(vValue)
