@@ -50,7 +50,6 @@ Module modTradePeriodUtils
 	Public Const TIME_ZONE_ID_INVALID As Integer = &HFFFFFFFF 'Invalid Time Zone id (i.e. API proc failed)
 	
 	Public Const MAX_PATH As Short = 260
-	'UPGRADE_NOTE: SYSTEMTIME structure was upgraded. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
 	Public Structure SYSTEMTIME
 		Dim wYear As Short
 		Dim wMonth As Short
@@ -87,7 +86,6 @@ Module modTradePeriodUtils
 			wMilliseconds = oReader.ReadInt16
 		End Sub
 	End Structure
-	'UPGRADE_NOTE: TIME_ZONE_INFORMATION structure was upgraded. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
 	Public Structure TIME_ZONE_INFORMATION
 		Dim Bias As Integer
 		<VBFixedArray(31), MarshalAs(UnmanagedType.ByValArray, SizeConst:=32)> Public StandardName() As Short
@@ -102,9 +100,7 @@ Module modTradePeriodUtils
 		''' attributes declare. A new instance leaves them Nothing until this runs.
 		''' </summary>
 		Public Sub Initialize()
-			'UPGRADE_WARNING: Dimension of array StandardName has changed to 0 To 31. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE9-D2E9-404D-9B4C-2F1FB9C9CEB4"'
 			ReDim StandardName(31)
-			'UPGRADE_WARNING: Dimension of array DaylightName has changed to 0 To 31. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE9-D2E9-404D-9B4C-2F1FB9C9CEB4"'
 			ReDim DaylightName(31)
 		End Sub
 	End Structure
@@ -121,12 +117,10 @@ Module modTradePeriodUtils
 	''' Each handle returned by FindFirstFile has to be closed here.
 	''' </summary>
 	Public Declare Function FindClose Lib "kernel32" (ByVal hFindFile As Integer) As Integer
-	'UPGRADE_NOTE: FILETIME structure was upgraded. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
 	Public Structure FILETIME
 		Dim dwLowDateTime As Integer
 		Dim dwHighDateTime As Integer
 	End Structure
-	'UPGRADE_NOTE: WIN32_FIND_DATA structure was upgraded. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
 	Public Structure WIN32_FIND_DATA
 		Dim dwFileAttributes As Integer
 		Dim ftCreationTime As FILETIME
@@ -136,9 +130,7 @@ Module modTradePeriodUtils
 		Dim nFileSizeLow As Integer
 		Dim dwReserved0 As Integer
 		Dim dwReserved1 As Integer
-		'UPGRADE_WARNING: Fixed-length string size must fit in the buffer. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="3C1E4426-0B80-443E-B943-0627CD55D48B"'
 		<VBFixedString(MAX_PATH), MarshalAs(UnmanagedType.ByValTStr, SizeConst:=MAX_PATH)> Public cFileName As String
-		'UPGRADE_WARNING: Fixed-length string size must fit in the buffer. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="3C1E4426-0B80-443E-B943-0627CD55D48B"'
 		<VBFixedString(14), MarshalAs(UnmanagedType.ByValTStr, SizeConst:=14)> Public cAlternate As String
 	End Structure
 	

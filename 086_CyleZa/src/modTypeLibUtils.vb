@@ -21,7 +21,6 @@ Public Module modTypeLibUtils
 
         With Registry.ClassesRoot
 
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             oReg = .OpenSubKey(sProgID & "\Clsid", False)
             If oReg Is Nothing Then
                 oReg = .OpenSubKey(sProgID & "\CLSID", False)
@@ -32,7 +31,6 @@ Public Module modTypeLibUtils
                 Exit Function
             End If
 
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             vTest = oReg.GetValue("", "")
             If vTest Is Nothing Then
                 GetCLSID = False
@@ -46,7 +44,6 @@ Public Module modTypeLibUtils
                 GetCLSID = False
                 Exit Function
             Else
-                'UPGRADE_WARNING: Couldn't resolve default property of object tGUID. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 tGUID = New System.Guid(sGUID)
                 GetCLSID = True
             End If
@@ -54,13 +51,11 @@ Public Module modTypeLibUtils
     End Function
 
     Public Function GetProgId(ByRef tGUID As System.Guid, ByRef sProgID As String) As Boolean
-        'UPGRADE_WARNING: Couldn't resolve default property of object oReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         Dim oReg As RegistryKey
         Dim sTmp As String
 
         With Registry.ClassesRoot
 
-            'UPGRADE_WARNING: Couldn't resolve default property of object tGUID. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             sTmp = tGUID.ToString
 
             ' Guid.ToString gives the unbraced form, so braces are added to match the registry key
@@ -69,7 +64,6 @@ Public Module modTypeLibUtils
             If oReg Is Nothing Then
                 Return False
             End If
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg.GetValue(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             sProgID = oReg.GetValue("", "")
             If sProgID.Length = 0 Then
                 'log and exit
@@ -172,11 +166,7 @@ Public Module modTypeLibUtils
         ' The file's type library counts as valid only when the same GUID, version and LCID are
         ' also registered. The registry lookup throws otherwise.
         Try
-            'UPGRADE_ISSUE: Declaring a parameter 'As Any' is not supported. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="FAE78A8D-8978-4FD4-8208-5B7324A8F795"'
             loTLInfo = loApp.TypeLibInfoFromFile(sTypeLibFile)
-            'UPGRADE_WARNING: Couldn't resolve default property of object loTLInfo.MinorVersion. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-            'UPGRADE_WARNING: Couldn't resolve default property of object loTLInfo.MajorVersion. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-            'UPGRADE_WARNING: Couldn't resolve default property of object loTLInfo.LCID. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             loApp.TypeLibInfoFromRegistry(loTLInfo.GUID, loTLInfo.MajorVersion, loTLInfo.MinorVersion, loTLInfo.LCID)
             Return True
         Catch ex As Exception
@@ -214,7 +204,6 @@ Public Module modTypeLibUtils
         With Registry.ClassesRoot
 
             'CLSID GUID
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             oReg = .OpenSubKey(sProgID & "\CLSID")
 
             If oReg Is Nothing Then
@@ -224,7 +213,6 @@ Public Module modTypeLibUtils
                 Return False
             End If
 
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg.GetValue(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             sGUID = oReg.GetValue("")
 
             ' The stored CLSID keeps its braces and is used as-is to build the
@@ -236,7 +224,6 @@ Public Module modTypeLibUtils
             End If
 
             'Path to dll
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             oReg = .OpenSubKey("CLSID\" & sGUID & "\InprocServer32")
             If oReg Is Nothing Then
                 'log and exit
@@ -245,7 +232,6 @@ Public Module modTypeLibUtils
                 Return False
             End If
 
-            'UPGRADE_WARNING: Couldn't resolve default property of object oReg.GetValue(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             sTmp = System.IO.Path.GetFileName(oReg.GetValue(""))
         End With
 
@@ -258,10 +244,8 @@ Public Module modTypeLibUtils
             Return True
         End If
 
-        'UPGRADE_WARNING: Couldn't resolve default property of object tGUIDReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         tGUIDReg = New System.Guid(sGUID)
 
-        'UPGRADE_WARNING: Couldn't resolve default property of object tGUIDReg. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         If Not tGUID.Equals(tGUIDReg) Then
             'log and exit
             modOTError.Log("CheckRegistryProgId: Not equals GUIDs. " & sProgID + vbCrLf + vbTab +
@@ -298,7 +282,6 @@ Public Module modTypeLibUtils
         ' callers must read just nCount entries.
         nCount = 0
 
-        'UPGRADE_WARNING: Couldn't resolve default property of object atyInterfaceId(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         ReDim atyInterfaceId(asInterfaceGUID.Length - 1)
         ReDim abFound(asInterfaceGUID.Length - 1)
 
@@ -308,13 +291,10 @@ Public Module modTypeLibUtils
             atyInterfaceId(liAll) = New System.Guid(asInterfaceGUID(liAll))
         Next liAll
 
-        'UPGRADE_ISSUE: Declaring a parameter 'As Any' is not supported. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="FAE78A8D-8978-4FD4-8208-5B7324A8F795"'
         loTLInfo = loApp.TypeLibInfoFromFile(sObjectsFile)
 
         With loTLInfo
-            'UPGRADE_WARNING: Couldn't resolve default property of object loApp.TypeLibInfoFromRegistry(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             loTLInfoReg = loApp.TypeLibInfoFromRegistry(loTLInfo.GUID, loTLInfo.MajorVersion, loTLInfo.MinorVersion, loTLInfo.LCID)
-            'UPGRADE_WARNING: Couldn't resolve default property of object loTLInfoReg.ContainingFile. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             If StrComp(loTLInfo.ContainingFile, loTLInfoReg.ContainingFile, Microsoft.VisualBasic.CompareMethod.Text) <> 0 Then
                 ' A registration pointing at a .vbp or .vbg file is treated as a VB IDE session
                 ' and is only logged. The extension check is case-sensitive.
@@ -362,7 +342,6 @@ Public Module modTypeLibUtils
                                 If Not GetProgId(tGUID, sProgID) Then Exit For
                                 If CheckRegistryProgId(sProgID, tGUID) Then
                                     'Add the current progid to the collection
-                                    'UPGRADE_WARNING: Couldn't resolve default property of object asProgIDs(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                                     ReDim Preserve asProgIDs(nCount)
                                     'prefix the progid with the devel name
                                     asProgIDs(nCount) = sCOMPrefix & sProgID
@@ -588,7 +567,6 @@ Public Module modTypeLibUtils
                         sProgId = GetProgIdNET(tyObj)
                         If CheckRegistryProgId(sProgId, tyObj.GUID) Then
                             'Add progid to collection of classes
-                            'UPGRADE_WARNING: Couldn't resolve default property of object asProgIDs(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                             ReDim Preserve asProgIDs(nCount)
                             asProgIDs(nCount) = sProgId
                             nCount = nCount + 1S
@@ -602,7 +580,6 @@ Public Module modTypeLibUtils
                         ' type names, not ProgIDs, and skip the registry check.
                         If tyObj.BaseType Is oBaseType And Not oBaseType Is Nothing Then
                             'Add progid to collection of classes
-                            'UPGRADE_WARNING: Couldn't resolve default property of object asProgIDs(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                             ReDim Preserve asProgIDs(nCount)
                             asProgIDs(nCount) = tyObj.Namespace & "." & tyObj.Name
                             nCount = nCount + 1S
@@ -641,7 +618,6 @@ Public Module modTypeLibUtils
                 For Each tyObject In tyObj.GetInterfaces()
                     If oInterface Is tyObject Then
                         'Add progid to collection of classes
-                        'UPGRADE_WARNING: Couldn't resolve default property of object asObjects(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                         ReDim Preserve asObjects(nCount)
                         asObjects(nCount) = tyObj.Namespace & "." & tyObj.Name
                         nCount = nCount + 1S
@@ -756,7 +732,6 @@ Public Module modTypeLibUtils
                 If bIsTypeFound Then
                     If Not tyObj.IsAbstract Then
                         'Add progid to collection of classes
-                        'UPGRADE_WARNING: Couldn't resolve default property of object asProgIDs(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                         ReDim Preserve asProgIDs(nCount)
                         asProgIDs(nCount) = tyObj.Namespace & "." & tyObj.Name
                         nCount = nCount + 1S

@@ -156,7 +156,6 @@ Public Class COrders
      ByVal tSettings As TypeAnalyzeSettings, _
      ByVal bSaveUpToRightEdge As Boolean)
         Dim tOrderData As New COrderData()
-        'UPGRADE_WARNING: Couldn't resolve default property of object tOrderData. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         tOrderData = ConvertOrders(oDP, aoOrders, tStats, tSettings, bSaveUpToRightEdge)
         ' The converted data goes to the row of the symbol currently selected in the symbol
         ' manager.
@@ -462,7 +461,6 @@ Public Class COrders
                 ' The primary key allows at most one row per symbol, so the first row is the whole
                 ' result. With no row, the buffer stays erased and the statistics below return 0.
                 ReDim maoOrderData(0)
-                'UPGRADE_WARNING: Couldn't resolve default property of object GetOrderData(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 maoOrderData(0) = GetOrderData(oRS.Fields("OrderData"))
             End If
         Finally
@@ -479,7 +477,6 @@ Public Class COrders
         End If
 
         ' Add data.
-        'UPGRADE_WARNING: Couldn't resolve default property of object tOrderData. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         maoOrderData(maoOrderData.Length - 1) = tOrderData
     End Sub
 
@@ -2714,7 +2711,6 @@ Public Class COrders
         nLen = CType(oDataField, dao._Field).FieldSize
         abData = CType(oDataField, dao._Field).GetChunk(0, nLen)
 
-        'UPGRADE_WARNING: Couldn't resolve default property of object oDataField.Value. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         oStream = New System.IO.MemoryStream(CType(abData, Byte()))
         oReader = New System.IO.BinaryReader(oStream)
         ' This decoding is paired with ToBinary in SaveOrderDataToBinary. Both receive the

@@ -95,9 +95,7 @@ Public Module modProfit
     ''' </summary>
     <System.Runtime.InteropServices.Guid("9A3F69F6-7992-4598-A9CB-F4934AF749AD")> _
     Public Structure TypeProfit
-        'UPGRADE_WARNING: Downsizing of type Single to Double might cause rounding and overflow errors between versions. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="FAE78A8D-8978-4FD4-8208-5B7324A8F795"'
         Public fGross As Double                       'point gain or loss prior to commisions
-        'UPGRADE_WARNING: Downsizing of type Single to Double might cause rounding and overflow errors between versions. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="FAE78A8D-8978-4FD4-8208-5B7324A8F795"'
         Public fNet As Double                         'Point gain or loss after commisions
         Public fPctGross As Single                  'Percent gain or loss prior to commissions
         Public fPctNet As Single                    'Percent gain or loss after commissions
@@ -216,16 +214,11 @@ Public Module modProfit
                 fNet = fGross - fCommissions
                 fPctNet = CSng(Math.Round(fNet / fDenominator * 100.0#, 2))
 
-                'UPGRADE_WARNING: Couldn't resolve default property of object nNumBarsPerYear. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 If nBarsInTrade > 0 Then
-                    'UPGRADE_WARNING: Couldn't resolve default property of object nNumBarsPerYear(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                     fAPRNet = CSng(Math.Round(CDbl(fPctNet * nNumBarsPerYear / CSng(nBarsInTrade)), 2))
-                    'UPGRADE_WARNING: Couldn't resolve default property of object nNumBarsPerYear(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                     fAPRGross = CSng(Math.Round(CDbl(fPctGross * nNumBarsPerYear / CSng(nBarsInTrade)), 2))
                 ElseIf nBarsInTrade = 0 Then
-                    'UPGRADE_WARNING: Couldn't resolve default property of object nNumBarsPerYear(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                     fAPRNet = CSng(Math.Round(CDbl(fPctNet * nNumBarsPerYear / CSng(1)), 2))
-                    'UPGRADE_WARNING: Couldn't resolve default property of object nNumBarsPerYear(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                     fAPRGross = CSng(Math.Round(CDbl(fPctGross * nNumBarsPerYear / CSng(1)), 2))
                 Else
                     fAPRNet = 0
@@ -612,7 +605,6 @@ Public Module modProfit
                 Exit Sub
             End If
 
-            'UPGRADE_WARNING: Lower bound of array anSig was changed from 1 to 0. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0F1C9BE1-AD3E-4FE3-AFAF-510001BD89B8"'
             For nRec = nRecStart To anSig.Length - 1
                 ' quit after we get to nRangeEnd - 1
                 If nRec >= nRecStart + nNumRec Then Exit For
@@ -805,9 +797,7 @@ Public Module modProfit
 
             ' make sure no overflow in the data
             '   we should dimension as double for the result and days since numbers can grow large fast
-            'UPGRADE_WARNING: Couldn't resolve default property of object tProfit.fPctNet. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             Dim fPctNet As Single = tProfit.fPctNet
-            'UPGRADE_WARNING: Couldn't resolve default property of object tProfit.fAPRNet. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             Dim fAPRNet As Single = tProfit.fAPRNet
 
             ' check for "no signal"

@@ -146,7 +146,6 @@ Public Module modSDK
 		
 		If Not System.IO.Directory.Exists(sDir) Then Exit Sub
 		
-		'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 		sPath = Dir(sDir & sFile)
 		bExcludeMZ1 = ExcludeMZ1(sDir, sPath, colPaths, True, False)
 		Do While Len(sPath) > 0
@@ -169,7 +168,6 @@ Public Module modSDK
 					End If
 				End If
 			End If
-			'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 			sPath = Dir()
 			bExcludeMZ1 = ExcludeMZ1(sDir, sPath, colPaths, True, False)
 		Loop 
@@ -281,7 +279,6 @@ Public Module modSDK
 		
 		If Not System.IO.Directory.Exists(sDir) Then Exit Sub
 		
-		'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 		sPath = Dir(sDir & sFile)
 		Do While Len(sPath) > 0
 			bAdd = True
@@ -302,7 +299,6 @@ Public Module modSDK
 					End If
 				End If
 			End If
-			'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 			sPath = Dir()
 		Loop 
 	End Sub
@@ -375,7 +371,6 @@ Public Module modSDK
 		
 		If Not System.IO.Directory.Exists(sDir) Then Exit Sub
 		
-		'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 		sPath = Dir(sDir & sFile)
 		Do While Len(sPath) > 0
 			bAdd = True
@@ -396,7 +391,6 @@ Public Module modSDK
 					End If
 				End If
 			End If
-			'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 			sPath = Dir()
 		Loop 
 	End Sub
@@ -426,7 +420,6 @@ Public Module modSDK
 		'Only add SDK indicators/systems, for authorized customers.
 		Dim handle As Runtime.Remoting.ObjectHandle
 		Dim authorizer As CallaRo.ISDKAuthorize
-		'UPGRADE_WARNING: Couldn't resolve default property of object handle. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 		Try
 			handle = System.Activator.CreateInstanceFrom(sDir & sPath, sPath.Substring(0, sPath.IndexOf(".")) & ".CAuthorize")
 			authorizer = handle.Unwrap
@@ -535,7 +528,6 @@ Public Module modSDK
 		GetObjectsByBaseTypeNET(sPath, t, sNames, nCount)
 		If nCount > 0 Then
 			objAct = System.Activator.CreateInstanceFrom(sPath, sNames(0))
-			'UPGRADE_WARNING: Couldn't resolve default property of object objAct.Unwrap. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 			oLib = objAct.Unwrap
 			oLib.AppPath = sAppPath
 			oLib.InitError(sAppPath, msLogFileName)
@@ -617,7 +609,6 @@ Public Module modSDK
 		
 		If Not System.IO.Directory.Exists(sDir) Then Exit Sub
 		
-		'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 		sPath = Dir(sDir & sFile)
 		
 		Do While Len(sPath) > 0
@@ -634,7 +625,6 @@ Public Module modSDK
 					System.IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
 				End If
 			End If
-			'UPGRADE_WARNING: Dir has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEC3D8445"'
 			sPath = Dir()
 		Loop 
 	End Sub
