@@ -486,8 +486,8 @@ Partial Public Class CStrategyManager
                 ' Names over 34 characters, or with leading or trailing spaces, are logged and
                 ' skipped; hidden XPS strategies are skipped silently. The 34 limit also bounds
                 ' the ordering loop below.
-                If Len(sName) > 34 Then
-                    Log(TL("Strategy name is too long. Limit to %1 characters. Ignoring strategy %2", 34, sName))
+                If Len(sName) > MAX_STRATEGY_LEN Then
+                    Log(TL("Strategy name is too long. Limit to %1 characters. Ignoring strategy %2", MAX_STRATEGY_LEN, sName))
                     ' Next file
                 ElseIf Not Len(sName) = Len(Trim(sName)) Then
                     Log(TL("Strategy name contains superseding or trailing spaces. Ignoring strategy %1", sName))
@@ -513,7 +513,7 @@ Partial Public Class CStrategyManager
         ' Orders paths by name length, shortest first, keeping Dir order among equal lengths. For
         ' example, "AB" and "A" come back as "A", "AB". A file named only ".ots" has length 0 and
         ' is never copied.
-        For lLen = 1 To 34
+        For lLen = 1 To MAX_STRATEGY_LEN
             For lIdx = 0 To lAllCtr - 1
                 If Path.GetFileNameWithoutExtension(asAllPaths(lIdx)).Length = lLen Then
                     asPaths(lCtr) = asAllPaths(lIdx)

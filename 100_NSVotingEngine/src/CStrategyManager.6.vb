@@ -433,8 +433,8 @@ Partial Public Class CStrategyManager
         ' a False return, so callers must check the result before using them.
         If Len(sStrategy) = 0 Then Exit Function
         ' The limit applies to the trimmed name: 35 characters is refused, 34 is accepted.
-        If Len(sStrategy) > 34 Then
-            MsgBox(TL("'%1' is too long! maximum strategy name length is %2", sStrategy, 34), MsgBoxStyle.Exclamation, TL("Name too long"))
+        If Len(sStrategy) > MAX_STRATEGY_LEN Then
+            MsgBox(TL("'%1' is too long! maximum strategy name length is %2", sStrategy, MAX_STRATEGY_LEN), MsgBoxStyle.Exclamation, TL("Name too long"))
             Exit Function
         End If
 
