@@ -104,7 +104,7 @@ namespace NSSnapAnalyzer
                 // A negative R means the group has no bar on that date, so the value stays 0.
                 R = DP.FindRecordByDate(oDP.get_Date(I));
                 if (R >= 0)
-                    afLongIndicator[I] = (int)Math.Round((double)TI30EMA[R]);
+                    afLongIndicator[I] = (int)Math.Round(TI30EMA[R]);
             }
 
             // Long and short outputs are identical copies, so bSeperateArrays is false.

@@ -119,7 +119,7 @@ namespace NSSnapAnalyzer
                 // Dates missing from the index series leave 0 in the output.
                 R = DP.FindRecordByDate(oDP.get_Date(I));
                 if (R >= 0)
-                    afLongIndicator[I] = (int)Math.Round((double)TI30EMA[R]);
+                    afLongIndicator[I] = (int)Math.Round(TI30EMA[R]);
             }
 
             // Short output is a copy of long. Both sides carry the same value.

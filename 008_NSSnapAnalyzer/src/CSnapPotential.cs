@@ -71,7 +71,7 @@ namespace NSSnapAnalyzer
             var loopTo = oDP.NumRec - 1;
             // Starts at 5 so the first five bars, which have no full CCI window, stay 0.
             for (I = 5; I <= loopTo; I++)
-                afLongIndicator[I] = (int)Math.Round((double)(-1f * (float)Math.Min(100.0, Math.Max(-100.0, CCI[I] / 1.5))));
+                afLongIndicator[I] = (int)Math.Round(-1f * (float)Math.Min(100.0, Math.Max(-100.0, CCI[I] / 1.5)));
             afShortIndicator = (float[])afLongIndicator.Clone();
             bSeperateArrays = false;
             return true;

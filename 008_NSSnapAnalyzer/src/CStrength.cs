@@ -69,7 +69,7 @@ namespace NSSnapAnalyzer
             // rule, while 50.5 also becomes 50.
             var loopTo = afLongIndicator.Length - 1;
             for (I = 0; I <= loopTo; I++)
-                afLongIndicator[I] = (int)Math.Round((double)afLongIndicator[I]);
+                afLongIndicator[I] = (int)Math.Round(afLongIndicator[I]);
             // Long and short are the same copy.
             afShortIndicator = (float[])afLongIndicator.Clone();
             bSeperateArrays = false;

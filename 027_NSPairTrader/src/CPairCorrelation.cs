@@ -132,7 +132,7 @@ namespace NSPairTrader
 			if (oDP.NumRec <= 0)
 				return false;
 
-			int lPeriod = (int)Math.Round((double)get_ParameterValue(0));
+			int lPeriod = (int)Math.Round(get_ParameterValue(0));
 			// The period must be at least 2 and smaller than the record count, so one full window
 			// fits; otherwise nothing is computed.
 			if (lPeriod >= oDP.NumRec | lPeriod < 2)

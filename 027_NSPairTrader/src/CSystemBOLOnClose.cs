@@ -58,7 +58,7 @@ namespace NSPairTrader
 		public override int WarmupPeriod(ref float[] afMaxParm)
 		{
 			// The warmup equals the period, the bars needed before the first band value.
-			int WarmupPeriod = Convert.ToInt32(Math.Round((double) get_ParameterValue(0)));
+			int WarmupPeriod = Convert.ToInt32(Math.Round(get_ParameterValue(0)));
 
 			return WarmupPeriod;
 		}
@@ -80,9 +80,9 @@ namespace NSPairTrader
 			int i;
 			float[] UBand = default;
 			float[] LBand = default;
-			int Period = (int) Math.Round((double) get_ParameterValue(0));
+			int Period = (int) Math.Round(get_ParameterValue(0));
 			// The bandwidth is rounded to a whole number, so a setting of 2.5 acts as 2 or 3.
-			float Bandwidth = (int) Math.Round((double) get_ParameterValue(1));
+			float Bandwidth = (int) Math.Round(get_ParameterValue(1));
 
 			int nN = nEndRec - nStartRec + 1;
 

@@ -259,7 +259,7 @@ namespace RMStop
             // parameter unchanged.
             if (mnUnit == enuPriceUnit.ATR)
             {
-                float fATR = oDP.get_ATREx(lEndRec - 1, (int)Math.Round((double)mafParamValue[2]));
+                float fATR = oDP.get_ATREx(lEndRec - 1, (int)Math.Round(mafParamValue[2]));
                 if (fATR > -1e38f && fATR < 1e38f && fATR > 0f) mafParamValue[1] = fDistance / fATR;
             }
             else if (mnUnit == enuPriceUnit.Percent)
@@ -272,7 +272,7 @@ namespace RMStop
 
         private float GetStop(INSDP oDP, INSIndicatorLib oIndicators, bool bLong, int lEntryRec, float fEntryValue, ref float fCushion)
         {
-            int nPeriods = (int)Math.Round((double)mafParamValue[0]);
+            int nPeriods = (int)Math.Round(mafParamValue[0]);
             float[] afLow = null, afHigh = null;
             float fLowest = 0f, fHighest = 0f, fExtreme, fATR;
             int lPrevRec = lEntryRec - 1;
@@ -316,7 +316,7 @@ namespace RMStop
             {
                 // ATR is read at the bar before lEntryRec and the period count is rounded from a
                 // float parameter, so 13.6 becomes 14.
-                fATR = oDP.get_ATREx(lEntryRec - 1, (int)Math.Round((double)mafParamValue[2]));
+                fATR = oDP.get_ATREx(lEntryRec - 1, (int)Math.Round(mafParamValue[2]));
                 if (fATR > -1e38f && fATR < 1e38f && fATR > 0f)
                     fCushion = mafParamValue[1] * fATR;
                 else

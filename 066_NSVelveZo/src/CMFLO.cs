@@ -74,12 +74,12 @@ namespace NSVelveZo
             float[] afA = null, afB = null;
             float[] afSource = oDP.ArrClose();
             // Both averages use the rounded Periods value, so 14.4 gives 14 and 14.6 gives 15.
-            if (!oIndicators.indExpMovAvg(0, oDP.NumRec, ref afSource, (int)System.Math.Round((double)mafParamValue[0]), ref afA))
+            if (!oIndicators.indExpMovAvg(0, oDP.NumRec, ref afSource, (int)System.Math.Round(mafParamValue[0]), ref afA))
                 return false;
             afSource = oDP.ArrVolume();
             // Either average failing makes the whole call return false, and no output array is
             // assigned.
-            if (!oIndicators.indExpMovAvg(0, oDP.NumRec, ref afSource, (int)System.Math.Round((double)mafParamValue[0]), ref afB))
+            if (!oIndicators.indExpMovAvg(0, oDP.NumRec, ref afSource, (int)System.Math.Round(mafParamValue[0]), ref afB))
                 return false;
             
             afLongIndicator = new float[oDP.NumRec];
