@@ -57,7 +57,7 @@ namespace NSVelveZo
         {
             bool argValidParameters = false;
             // Index 1 - 1 is the first and only parameter, Periods.
-            if (this.mafParamValue[1 - 1] < 1f)
+            if (this.mafParamValue[0] < 1f)
             {
                 sErrorDescription = "Periods cannot be less than one (1).";
             }

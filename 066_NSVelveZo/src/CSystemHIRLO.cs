@@ -43,7 +43,7 @@ namespace NSVelveZo
         public override int WarmupPeriod(ref float[] afMaxParm)
         {
             // The first parameter, Periods, sets the warm-up, rounded to a whole bar count.
-            return (int)System.Math.Round(afMaxParm[1 - 1]);
+            return (int)System.Math.Round(afMaxParm[0]);
         }
 
         public override bool ValidParameters(ref string sErrorDescription)
