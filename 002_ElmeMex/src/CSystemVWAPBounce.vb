@@ -372,9 +372,9 @@ Public Class CSystemVWAPBounce
         If nLineIndex = 0 Then
             ReDim afX(nNumLevels - 1, 1), afY(nNumLevels - 1, 1), anBox(nNumLevels - 1), anNumPoints(nNumLevels - 1), anStyleIndex(nNumLevels - 1), anLineColor(nNumLevels - 1), anLineStyle(nNumLevels - 1), anLineWidth(nNumLevels - 1)
         End If
-        ' From index nNumLevels - 1 on, the coordinates shift down one slot, dropping the oldest
-        ' line, and the new line is written into the last slot.
-        If nLineIndex >= nNumLevels - 1 Then
+        ' Once all nNumLevels slots are filled, the coordinates shift down one slot, dropping the
+        ' oldest line, and the new line is written into the last slot.
+        If nLineIndex >= nNumLevels Then
             nFromIndex = nNumLevels - 1
             For nIndex = 1 To nFromIndex
                 afX(nIndex - 1, 0) = afX(nIndex, 0)
