@@ -128,13 +128,13 @@ Public Class CVWAPProfitStop
         'Get the first position entry and first position exit.  After that, the exit becomes the
         'next enty so we need to get the exit from the last position entry/exit.
         bActive = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lExitTradeRec, nTradeAction, fEntryValue, bLong)
-        ' A trade with entry record 0 ends the walk, matching the guard in CalculateExit. The exit
+        ' A trade with entry record 0 is skipped, matching the guard in CalculateExit. The exit
         ' info passed for each trade is a discarded default, so only the drawn line remains.
-        While bActive And lEntryRec > 0
+        While bActive
 
             'Exit stop after the entry bar--set to false to avoid problems with optimizer (BarTrac cannot
             'handle a NSStop exit on the same bar it was entered).
-            Call CalcExitInternal(bLong, oDP, oIndicators, oPlot, lEntryRec, lExitRec, fEntryValue, False, anLongAdvisor, anShortAdvisor, afBands, anRecsForPlot, afValsForPlot, Nothing)
+            If lEntryRec > 0 Then Call CalcExitInternal(bLong, oDP, oIndicators, oPlot, lEntryRec, lExitRec, fEntryValue, False, anLongAdvisor, anShortAdvisor, afBands, anRecsForPlot, afValsForPlot, Nothing)
             bActive = oSignals.GetNextTrade(lExitTradeRec, lEntryRec, lExitRec, lExitTradeRec, nTradeAction, fEntryValue, bLong)
         End While
 
