@@ -50,9 +50,9 @@ Public Class CVWAPBandsIndicator
    ' Determine the warmup period for the indicator.
    '**************************************************************************
    Public Overloads Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-      ' The warmup is the deviation period, the same value that indVWAPBands requires to be
+      ' The warmup is the largest deviation period, the value that indVWAPBands requires to be
       ' positive.
-      WarmupPeriod = CInt(mafParamValue(3))
+      WarmupPeriod = CInt(afMaxParam(3))
    End Function
 
    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
@@ -467,9 +467,9 @@ Public Class CVWAPIndicator
       Next
 
       'Plot each boundary range, except the last
-      nStartRec = 1
-      ' Segments start at record 1, so record 0 is never drawn, and the leading zero group forms
-      ' the first segment. After the loop lRec equals nNumRec, so the final segment ends at
+      If nStartRec < 0 Then nStartRec = 1
+      ' Segments start at the first full group when one was found, so the leading zero group is
+      ' not drawn. After the loop lRec equals nNumRec, so the final segment ends at
       ' nNumRec - 1. With nNumRec = 1 nothing is drawn.
       For lRec = 1 To nNumRec - 1
          If lRec - 1 < nStartRec OrElse anBoundary(lRec) = anBoundary(lRec - 1) Then Continue For
