@@ -29,12 +29,12 @@ Public Class CValidTrendLine
   Public Sub SetTrendLineParameters(ByVal nMinBars As Short, ByVal nMaxBars As Short, _
                                     ByVal fCorrel As Single)
 
-    ' An nMinBars outside 3 to mlBARSMAX is ignored and the previous value kept. nMaxBars is not
-    ' checked here, but CalcTrendline does nothing when it is below mlMinBars.
+    ' An nMinBars outside 3 to mlBARSMAX is ignored and the previous value kept. nMaxBars is capped
+    ' at mlBARSMAX here, and CalcTrendline does nothing when it is below mlMinBars.
     If nMinBars >= 3 And nMinBars <= mlBARSMAX Then
       mlMinBars = nMinBars
     End If
-    mlMaxBars = nMaxBars
+    mlMaxBars = CInt(IIf(nMaxBars > mlBARSMAX, mlBARSMAX, nMaxBars))
     moTrendFor.RSquared = fCorrel
     moTrendRev.RSquared = fCorrel
 
