@@ -240,6 +240,7 @@ Friend Class CResult
         rdQueryDef.Parameters("parCompression").Value = nCompression
         rdQueryDef.Parameters("parDate").Value = dDate
         rdQueryDef.Parameters("parItem").Value = sItem
+        rdQueryDef.Execute(dao.RecordsetOptionEnum.dbFailOnError)
         ' This removes the entry under the same key the Save methods used, so a later Load
         ' returns False or Nothing.
         moResultsMgr.Cache.RemoveItem(MakeKey(sItem, nPeriodicity, nCompression, dDate))
