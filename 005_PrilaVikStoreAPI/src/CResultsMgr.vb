@@ -159,13 +159,15 @@ Public Class CResultsMgr
 
         oDBResults = goDBEngine.OpenDatabase(sResultsPath)
 
-        If DAOTableExists(oDBResults, sTableName) Then
+        Try
+            If DAOTableExists(oDBResults, sTableName) Then
 
-            oDBResults.Execute("DROP TABLE [" & sTableName & "]")
+                oDBResults.Execute("DROP TABLE [" & sTableName & "]")
 
-        End If
-
-        oDBResults.Close()
+            End If
+        Finally
+            oDBResults.Close()
+        End Try
 
     End Sub
 
@@ -414,7 +416,7 @@ PROC_ERR:
 
         Log("CResultsMgr SetUpQueryDefs" & lStep)
         Log("CResultsMgr SetUpQueryDefs sTableName" & sTableName)
-        Log("CResultsMgr SetUpQueryDefs QueryDef Name" & moDBResults.QueryDefs(i).Name)
+        If i < moDBResults.QueryDefs.Count Then Log("CResultsMgr SetUpQueryDefs QueryDef Name" & moDBResults.QueryDefs(i).Name)
         Log("CResultsMgr SetUpQueryDefs " & moDBResults.Name)
         Log("CResultsMgr SetUpQueryDefs " & i)
 
