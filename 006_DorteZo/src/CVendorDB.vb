@@ -1725,7 +1725,7 @@ Public Class CVendorDB
             ' Replacement must be "old|new". It is applied after the prefix and suffix step.
             sCountrySymbol = sCountrySymbol.Replace(sArray(0), sArray(1))
         End If
-        Return False
+        Return True
     End Function
 
     ''' -------------------------------------------------------------------------------------------------------------
