@@ -381,6 +381,10 @@ Public Class CVendorsUtils
     End Function
 
     Public Function InsertRecordsIntoSymbolsTranslation(ByVal sSQL As String) As Boolean
+        If Not InitDBInternal() Then
+            Return False
+        End If
+
         Return moVendorDB.InsertRecordIntoSymbolsTranslationTable(sSQL)
     End Function
 
@@ -391,13 +395,18 @@ Public Class CVendorsUtils
                                                   ) As Boolean
         'ParIs!58409 Comtrade Symbol contains '/' at the beginning, which is a Dalriza Symbol convention and should be removed
         If nVendorID = 14 Then
-            If Not sVendorSymbolBase.IndexOf("/") < 0 Then
+            If sVendorSymbolBase.StartsWith("/") Then
                 sVendorSymbolBase = sVendorSymbolBase.Substring(1)
             End If
         End If
 
         ' Set by the database call; when False the output array is cleared below.
         Dim bFound As Boolean
+        If Not InitDBInternal() Then
+            asNirvSymbols = Nothing
+            Return False
+        End If
+
         moVendorDB.GetDalrizaSpecificSymbolFromTranslation(nVendorID, sVendorSymbolBase, nSymbolType, asNirvSymbols, bFound)
 
         If bFound Then
