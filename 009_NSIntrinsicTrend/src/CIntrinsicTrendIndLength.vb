@@ -95,7 +95,7 @@ Public Class CIntrinsicTrendIndLength
         Dim anColor(oDP.NumRec - 1) As Integer
         Dim afUpperBand(oDP.NumRec - 1) As Single
         Dim afLowerBand(oDP.NumRec - 1) As Single
-        ' Starts at 0, so the upper band is the largest value in anPivotBar and is never negative.
+        ' Starts at 0, so the upper band is the largest value in afLength and is never negative.
         Dim nMaxLength As Integer
 
         Dim nPivotSense As Single = ParameterValue(0)
@@ -113,7 +113,7 @@ Public Class CIntrinsicTrendIndLength
         'Plot length
         'Plot upper and lower bands
         For nID = 0 To oDP.NumRec - 1
-            If (anPivotBar(nID) > nMaxLength) Then nMaxLength = anPivotBar(nID)
+            If (afLength(nID) > nMaxLength) Then nMaxLength = CInt(afLength(nID))
         Next nID
 
         For nID = 0 To oDP.NumRec - 1
@@ -133,7 +133,9 @@ Public Class CIntrinsicTrendIndLength
             If (abLong(nID) <> abLong(nID - 1)) Then
                 oPlot.PlotFullIndicatorWithColors(nStart, nID - 1, afLength, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
                 nStart = nID
-            ElseIf (nID = oDP.NumRec - 1) Then
+            End If
+
+            If (nID = oDP.NumRec - 1) Then
                 oPlot.PlotFullIndicatorWithColors(nStart, nID, afLength, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
             End If
         Next nID
