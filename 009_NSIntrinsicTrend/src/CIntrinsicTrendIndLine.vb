@@ -84,15 +84,15 @@ Inherits CIndicatorBase
 		For i = 1 To oDP.NumRec - 1
 			
 			anLineColors(i) = CInt(IIf(abLong(i), manLineColor(0), manLineColor(1)))
-			aiLineStyles(i) = CType(IIf(abLong(i), manLineStyle(1), manLineStyle(0)), enuLineStyle)
-			aiLineWidths(i) = CType(IIf(abLong(i), manLineWidth(1), manLineWidth(0)), Short)	
+			aiLineStyles(i) = CType(IIf(abLong(i), manLineStyle(0), manLineStyle(1)), enuLineStyle)
+			aiLineWidths(i) = CType(IIf(abLong(i), manLineWidth(0), manLineWidth(1)), Short)	
 			anBandColors(i) = manLineColor(2)
 	
 			If msSymbol Is Nothing OrElse msSymbol.Length = 0 Then
 				' A direction change at bar i closes the segment iStart..i-1 and opens a new one
 				' at i, so each trend run is drawn by its own calls.
 				If abLong(i) <> abLong(i-1) Then
-					oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afCenter, anLineColors, aiLineStyles(i), aiLineWidths(i))
+					oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afCenter, anLineColors, aiLineStyles(i - 1), aiLineWidths(i - 1))
 					If ParameterValue(2) <> 0 Then
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afLower, anBandColors, manLineStyle(2), manLineWidth(2))
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afUpper, anBandColors, manLineStyle(2), manLineWidth(2))
@@ -115,7 +115,7 @@ Inherits CIndicatorBase
 		
 		' With a symbol set, the loop draws nothing and iStart is still 0. The whole series goes
 		' out in one call, coloured per bar, using the last bar's style and width.
-		If msSymbol.Length Then
+		If msSymbol IsNot Nothing AndAlso msSymbol.Length > 0 Then
 			oPlot.PlotPriceIndicatorWithColors(iStart, (oDP.NumRec - 1), afCenter, anLineColors, aiLineStyles(oDP.NumRec - 1), aiLineWidths(oDP.NumRec - 1))
 			
 			If ParameterValue(2) <> 0 Then
