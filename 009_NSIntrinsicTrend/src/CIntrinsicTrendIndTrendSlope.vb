@@ -127,8 +127,8 @@ Public Class CIntrinsicTrendIndTrendSlope
 
         ' The band is 10 times the mean absolute slope over bars 1 onward, since bar 0 is always
         ' 0. Example: 101 bars whose absolute slopes sum to 50 give a mean of 0.5 and bands at +5
-        ' and -5. With a single bar the divisor is 0.
-        nMax = 10 * nAveSlope / (oDP.NumRec - 1)
+        ' and -5. With a single bar the divisor is held at 1.
+        nMax = 10 * nAveSlope / Math.Max(1, oDP.NumRec - 1)
         ' The bands are symmetric so that zero sits in the middle of the panel.
         nMin = -nMax
 
@@ -147,7 +147,9 @@ Public Class CIntrinsicTrendIndTrendSlope
             If (abLong(nID) <> abLong(nID - 1)) Then
                 oPlot.PlotFullIndicatorWithColors(nStart, nID - 1, afSlope, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
                 nStart = nID
-            ElseIf (nID = oDP.NumRec - 1) Then
+            End If
+
+            If (nID = oDP.NumRec - 1) Then
                 oPlot.PlotFullIndicatorWithColors(nStart, nID, afSlope, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
             End If
         Next nID
