@@ -19,6 +19,7 @@ Friend Class CPivots
     Public PivotCount As Integer
     Private TargetValue As Single
     Private fSense As Single
+    Private nPivots As Single
 
     ''' <summary>
     ''' Reads bars nStart and nStart+1, so each price array needs at least nStart+2 entries.
@@ -55,6 +56,7 @@ Friend Class CPivots
             nNewPivotBar = nStart + 1
         End If
         bSignalOk = False
+        nPivots = 0.0
     End Sub
 
     ''' <summary>
@@ -69,14 +71,12 @@ Friend Class CPivots
         Dim fHi As Single
         Dim fLow As Single
         Dim fClose As Single
-        Dim nPivots As Single
 
         l = afLowPivot.Length
         ntmp = 0
         fHi = afHigh(nRec)
         fLow = afLow(nRec)
         fClose = afClose(nRec)
-        nPivots = 0.0
         If nPivotType > 0 Then
             ' A new extreme moves the pending pivot and does not confirm it.
             If fHi > fNewPivot Then
