@@ -120,7 +120,7 @@ Inherits CSystemBase
 		
 		' With a symbol set, iStart is still 0, so the whole series is drawn in one call coloured
 		' per bar.
-		If msSymbol.Length > 0 Then
+		If bPlot AndAlso msSymbol IsNot Nothing AndAlso msSymbol.Length > 0 Then
 			oPlot.PlotPriceIndicatorWithColors(iStart, (oDP.NumRec - 1), afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
 		End If
 
@@ -243,16 +243,16 @@ Inherits CSystemBase
                         ' The open segment is closed at nEndRec rather than at the last record.
                         ' CreatePlot passes the last record, so the two agree there.
                         If i = nEndRec Then
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(2), manLineWidth(2))
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(2), manLineWidth(2))
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(2), manLineWidth(2))
+							oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
+							oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(1), manLineWidth(1))
+							oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(1), manLineWidth(1))
 						End If
 					End If
 				End If
 			End If
 		Next
 
-		If msSymbol.Length > 0 Then
+		If bPlot AndAlso msSymbol IsNot Nothing AndAlso msSymbol.Length > 0 Then
 			oPlot.PlotPriceIndicatorWithColors(iStart, (oDP.NumRec - 1), afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
 			oPlot.PlotPriceIndicatorWithColors(iStart, (oDP.NumRec - 1), afUpper, anBandColors, manLineStyle(1), manLineWidth(1))
 			oPlot.PlotPriceIndicatorWithColors(iStart, (oDP.NumRec - 1), afLower, anBandColors, manLineStyle(1), manLineWidth(1))
