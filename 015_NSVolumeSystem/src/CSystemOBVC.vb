@@ -79,10 +79,9 @@ Public Class CSystemOBVC
 
         If (lEndRec < 0) Or (lStartRec < 0) Then Exit Sub
         If lEndRec < lStartRec Then Exit Sub
-        ' The first tradable record is the average period, raised to lStartRec if that is later.
-        ' With period 35 and start 0, it is 35.
-        lStartTrade = CInt(mafParamValue(0))
-        If lStartTrade < lStartRec Then lStartTrade = lStartRec
+        ' The first tradable record is the average period past lStartRec, where the average is
+        ' built from. With period 35 and start 0, it is 35.
+        lStartTrade = lStartRec + CInt(mafParamValue(0))
         If lStartTrade > lEndRec Then Exit Sub
         lRecCnt = (lEndRec - lStartRec) + 1
         ' OBV is a running total, so it is built from record 0 through lEndRec. Every value then
@@ -95,7 +94,7 @@ Public Class CSystemOBVC
         If Not (oIndicators.indSimpleMovAvg(lStartRec, lRecCnt, afIndData, CInt(mafParamValue(0)), afIndData1)) Then Exit Sub
 
         ' In the plot path, lStartRec is 0, so with the default period signals begin at record 35.
-        Call CrossoverSignalsWithBounds(lStartRec + lStartTrade, _
+        Call CrossoverSignalsWithBounds(lStartTrade, _
                                         lEndRec, _
                                         mafParamValue(1), _
                                         afIndData, _
