@@ -146,8 +146,8 @@ Public Class CSystemVPTP
 
         If bPlot Then
             'Calculate Min-Max values
-            aafMin = oIndicators.indMinArray(lStartPlot, lEndRec - lStartPlot, afVPT, afPRV_LBound)
-            aafMax = oIndicators.indMaxArray(lStartPlot, lEndRec - lStartPlot, afVPT, afPRV_UBound)
+            aafMin = oIndicators.indMinArray(lStartPlot, lEndRec - lStartPlot + 1, afVPT, afPRV_LBound)
+            aafMax = oIndicators.indMaxArray(lStartPlot, lEndRec - lStartPlot + 1, afVPT, afPRV_UBound)
 
             ' Drawn before the pivot and peak lines so those lie on top, on the same aafMin/aafMax
             ' scale.
