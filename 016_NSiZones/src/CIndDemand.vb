@@ -76,7 +76,7 @@ Public Overrides Sub Plot(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, oP
 	For H = 1 To oDP.NumRec - 1
 			If aDB(H) > 0 Then
 				'find end bar
-				IDX1 = H : fLo = aDB(H) : fHi = aDT(H)
+				IDX1 = H : lEndIDX = H : fLo = aDB(H) : fHi = aDT(H)
 				H = H + 1
 				' The run continues only while both prices stay exactly equal to the previous
 				' bar's.
@@ -86,6 +86,7 @@ Public Overrides Sub Plot(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, oP
 					fHi = aDT(H)
 					H += 1
 				Loop
+				H -= 1
 				' A line is drawn only when the zone ends after both start bars. For example,
 				' starts at 12 and 15 with an end at 30 give two lines ending at bar 30.
 				If lEndIDX > aLo(IDX1) AndAlso lEndIDX > aHi(IDX1) Then
