@@ -75,6 +75,7 @@ Public Overrides Sub Plot(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, oP
         If aLo(H) > 0 Then
             'find end bar
             IDX1 = H : fLo = aLo(H) : fHi = aHi(H)
+            lEndIDX = IDX1
             H = H + 1
             ' The zone extends while both bounds exactly equal the previous bar's values. The last
             ' such bar becomes lEndIDX.
@@ -84,6 +85,7 @@ Public Overrides Sub Plot(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, oP
                 fHi = aHi(H)
                 H += 1
             Loop
+            H -= 1
             ' aSB and aST hold the bars where the lower and upper lines begin. For example, a zone
             ' at bars 40 to 55 with aSB(40) = 32 and aST(40) = 35 draws lines from 32 and 35 to
             ' 55.
