@@ -191,9 +191,9 @@ Public Shared Function indFVEOscillator(ByVal lStartRec As Integer, ByVal lNumRe
 			  fVol = 0
 		   End If
 		   afADOsc(lIndex) = fVol
-		   ' The test uses the absolute index, so the first value appears at index lPeriods +
-		   ' 1.
-		   If lIndex > lPeriods Then
+		   ' The test is relative to lStartRec, so the first value appears at index lStartRec +
+		   ' lPeriods + 1.
+		   If lIndex > lStartRec + lPeriods Then
 			  If Not (bFirstPass) Then
  ' Get first values 
 				 bFirstPass = True
