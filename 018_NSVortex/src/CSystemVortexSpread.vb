@@ -115,10 +115,10 @@ Public Class CSystemVortexSpread : Inherits CSystemBase
       afVortexSpread(iTod) = afLongVtx(iTod) - afShortVtx(iTod)
       ' A move from -0.6 to -0.4 with LongLevel -0.5 gives a bullish signal; touching the level
       ' exactly does not.
-      If afVortexSpread(iTod - 1) < fLevelLong AndAlso afVortexSpread(iTod) > fLevelLong Then
+      If iTod > 0 AndAlso afVortexSpread(iTod - 1) < fLevelLong AndAlso afVortexSpread(iTod) > fLevelLong Then
         ' Bullish Crossover above levelLong
         oSignals.AddSignalToPlot(enuSignals.Bullish_Crossover, iTod, fLevelLong, (enuPCDChartZone.LastBarOfDay + 1) * -1)
-      ElseIf afVortexSpread(iTod - 1) > fLevelShort AndAlso afVortexSpread(iTod) < fLevelShort Then
+      ElseIf iTod > 0 AndAlso afVortexSpread(iTod - 1) > fLevelShort AndAlso afVortexSpread(iTod) < fLevelShort Then
         ' Bearish Crossover below levelShort
         oSignals.AddSignalToPlot(enuSignals.Bearish_Crossover, iTod, fLevelShort, (enuPCDChartZone.LastBarOfDay + 1) * -1)
       End If
