@@ -132,7 +132,7 @@ Public Class CSystemRSM_C
 
             ' Starts at lStartCross, the first record handed to the outer average.
             oPlot.PlotFullIndicator(nStartRec + lPeriodsRSI + lPeriodsMov, nEndRec, afRSI, manLineColor(0), manLineStyle(0), manLineWidth(0), afLoSub, afHiSub)
-            oPlot.PlotFullIndicator(nStartRec + lPeriodsRSI + lPeriodsMov * 2, nEndRec, afMovAvg, manLineColor(1), manLineStyle(1), manLineWidth(1), afLoSub, afHiSub)
+            oPlot.PlotFullIndicator(nStartRec + lPeriodsRSI + lPeriodsMov + lPeriodsCross, nEndRec, afMovAvg, manLineColor(1), manLineStyle(1), manLineWidth(1), afLoSub, afHiSub)
             oPlot.PlotFullSignals(oSignals, afLoSub, afHiSub)
 
       End If
