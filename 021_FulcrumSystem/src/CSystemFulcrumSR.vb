@@ -48,7 +48,7 @@ Public Class CSystemFulcrumSR
     End Sub
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 
-        Return CInt(afMaxParam(1))
+        Return CInt(afMaxParam(2))
 
     End Function
 
