@@ -45,7 +45,7 @@ Public Class CVolumeFlowOscillator
         Dim abWFEnabled(1) As Boolean                     'no walk forward on this parameter
 
         'The indicator type
-        InitializeIndicator(enuIndicatorType.IndicatorOnPrice)
+        InitializeIndicator(enuIndicatorType.Oscillator)
 
         'Set the description of the indicator
         InitializeDescription(sFAMILY, "VFO", sFAMILY)
