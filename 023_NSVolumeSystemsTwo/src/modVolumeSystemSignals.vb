@@ -394,7 +394,7 @@ Module modVolumeSystemSignals
                                                     afMin, afMax)
                                 End If
 
-                                Call oPlot.PlotPriceLine(lLastPeak, afHigh(lLastPeak), lThisPeak, afHigh(lThisPeak), anLineColor(1), anLineStyle(1), CShort(1))
+                                Call oPlot.PlotPriceLine(lLastPeak, afHigh(lLastPeak), lThisPeak, afHigh(lThisPeak), anLineColor(1), anLineStyle(1), anLineWidth(1))
                             End If
                         End If
                     End If
