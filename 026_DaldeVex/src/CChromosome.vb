@@ -193,7 +193,7 @@ Public Class CChromosome
         Dim sobjGenes As New SortedList(Of Integer, String)
         Dim oTypeInput As TypeInput
         Dim sRule As String = ""
-        Dim nGeneNum As Integer = 1
+        Dim nGeneNum As Integer = 0
 
 
         ' Inputs with nSignal 2 are skipped for a long rule and inputs with nSignal 1 for a short
