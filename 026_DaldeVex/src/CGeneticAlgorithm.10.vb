@@ -195,10 +195,9 @@ Partial Public Class CGeneticAlgorithm: Implements ISerializable
                         End If
                     End If
 
-                    ' The hit and hit-rate tests use the recalculated values, while the per-bar
-                    ' test still reads the stored rule's hit count.
+                    ' The hit, hit-rate and per-bar tests all use the recalculated values.
                     If Not oRule Is Nothing AndAlso oRule.Hits >= 200 AndAlso oRule.HitRate >= 80 AndAlso ( _
-                                matGoodRules(x).Hits >= oDataSetAll.adDates.Length / 400) Then
+                                oRule.Hits >= oDataSetAll.adDates.Length / 400) Then
 
                         ' The Catch sits outside the loop, so an exception on one rule ends
                         ' uploading for all later rules.
