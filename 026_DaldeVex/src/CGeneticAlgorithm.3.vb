@@ -162,8 +162,6 @@ Partial Public Class CGeneticAlgorithm
                     bChanged = True
                 ElseIf matPopulation(nIndex).ConstraintsOK Then
                     oUnique.Add(sGenesID, sGenesID)
-                    matPopulation(nIndex) = CreateRandomChromosome(nGenes, bLong, abRequired, anFrequencyDomain)
-                    bChanged = True
                 Else
                     CheckFrequencyDomain(matPopulation(nIndex), nGenes, anFrequencyDomain)
                     ' With mbDontCare, the active-gene count must also meet the minimum and, when
@@ -349,6 +347,10 @@ Partial Public Class CGeneticAlgorithm
                     sClause &= " WHERE [" & sRulesTable & "].[Date] >= #" & DateFormatToUS(dDate.Date) & "# AND [" & sRulesTable & "].[Date] < #" & DateFormatToUS(dDate.Date.AddDays(1)) & "# "
                     bWhere = True
                 End If
+                If sAccuracyClause.Length > 0 Then
+                    sClause &= If(bWhere, " AND ", " WHERE ") & sAccuracyClause
+                    bWhere = True
+                End If
 
                 sSQL &= sClause
             Else
@@ -384,32 +386,48 @@ Partial Public Class CGeneticAlgorithm
                 End If
             End If
 
-            oStatsRS = oDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
-            Do While oStatsRS.EOF = False
-                nha = CInt(oStatsRS.Fields("Hits").Value)
-                nTotalHits += nha
-                fAvgFitness += CSng(oStatsRS.Fields("Fitness").Value)
-                fAvgStDev += CSng(oStatsRS.Fields("StDeviation").Value)
-                fAvgPPT += CSng(oStatsRS.Fields("Profit").Value)
-                fAvgHitRate += CSng(oStatsRS.Fields("HitRate").Value)
-                fAvgAPR += CSng(oStatsRS.Fields("APR").Value)
-                fAvgSNR += CSng(oStatsRS.Fields("SNR").Value)
-                fAvgWildersRisk += CSng(oStatsRS.Fields("WildersRisk").Value)
-                fAvgExcursion += CSng(oStatsRS.Fields("Excursion").Value)
-                fAvgBarsInTrade += CSng(oStatsRS.Fields("AvgBarsInTrade").Value)
-                fAvgUniqueness += CSng(oStatsRS.Fields("Uniqueness").Value)
+            oStatsRS = Nothing
+            Try
+                oStatsRS = oDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+                Do While oStatsRS.EOF = False
+                    nha = CInt(oStatsRS.Fields("Hits").Value)
+                    nTotalHits += nha
+                    fAvgFitness += CSng(oStatsRS.Fields("Fitness").Value)
+                    fAvgStDev += CSng(oStatsRS.Fields("StDeviation").Value)
+                    fAvgPPT += CSng(oStatsRS.Fields("Profit").Value)
+                    fAvgHitRate += CSng(oStatsRS.Fields("HitRate").Value)
+                    fAvgAPR += CSng(oStatsRS.Fields("APR").Value)
+                    fAvgSNR += CSng(oStatsRS.Fields("SNR").Value)
+                    fAvgWildersRisk += CSng(oStatsRS.Fields("WildersRisk").Value)
+                    fAvgExcursion += CSng(oStatsRS.Fields("Excursion").Value)
+                    fAvgBarsInTrade += CSng(oStatsRS.Fields("AvgBarsInTrade").Value)
+                    fAvgUniqueness += CSng(oStatsRS.Fields("Uniqueness").Value)
 
-                oStatsRS.MoveNext()
-            Loop
-            oStatsRS.Close()
-            oDB.Close()
-            oDB = Nothing
+                    oStatsRS.MoveNext()
+                Loop
+            Finally
+                If oStatsRS IsNot Nothing Then oStatsRS.Close()
+                oDB.Close()
+                oDB = Nothing
+                oConn.Close()
+                oConn.Dispose()
+            End Try
+        Else
+            oConn.Close()
+            oConn.Dispose()
         End If
-        oConn.Close()
-        oConn.Dispose()
 
         'Now, let's get the count of rules
-        If bRemaining Then
+        If bRequired AndAlso anGeneList IsNot Nothing AndAlso anGeneList.Length > 0 Then
+            Dim anWithRequired(anGeneList.Length) As Integer
+            anGeneList.CopyTo(anWithRequired, 0)
+            anWithRequired(anGeneList.Length) = nRequiredGene
+            If bRemaining Then
+                nCount = CountRules(atGenes, bLong, dDate, sAccuracyClause, anGeneList) - CountRules(atGenes, bLong, dDate, sAccuracyClause, anWithRequired)
+            Else
+                nCount = CountRules(atGenes, bLong, dDate, sAccuracyClause, New Integer() {nRequiredGene}) - CountRules(atGenes, bLong, dDate, sAccuracyClause, anWithRequired)
+            End If
+        ElseIf bRemaining Then
             nCount = CountRules(atGenes, bLong, dDate, sAccuracyClause, anGeneList)
         Else
             ' Without bRemaining, the count is all rules minus those with every listed gene
