@@ -228,7 +228,7 @@ Partial Public Class CGeneticAlgorithm
                         fMaxFitness = fOLScalingRisk
                     Case enuFitnessType.enuEquityCurve
                         .Fitness = .EC
-                        fMaxFitness = CSng(.Fitness)
+                        fMaxFitness = 0.0F
                 End Select
                 If bCalculateAllStats Or mbPenaltyFunction Then
                     .StandardDeviation = 0#
