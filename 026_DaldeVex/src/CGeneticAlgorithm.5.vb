@@ -428,6 +428,7 @@ NextGene:
 
         'Reload the grid of statistics from the database.
         db.Open()
+        Try
         rcGrid = db.GetDataTable(sSQL, sTable)
         If Not rcGrid Is Nothing Then
             For u = 0 To rcGrid.Rows.Count - 1
@@ -455,8 +456,10 @@ NextGene:
             rcGrid.Dispose()
             rcGrid = Nothing
         End If
-        db.Close()
-        db.Dispose()
+        Finally
+            db.Close()
+            db.Dispose()
+        End Try
         db = Nothing
     End Sub
 
