@@ -131,7 +131,7 @@ Partial Public Class CGeneticAlgorithm
 
 		' Dynamic runs keep only samples whose target date falls before the end date and whose
 		' date is on or after the start date. Jet date literals go in US format between # signs.
-		If Me.mbDynamic Then
+		If bDynamic Then
 			sFilters = sFilters & " And TargetDate" & sGeneType & " < #" & DateFormatToUS(dEndDate) & "#"
 			sFilters = sFilters & " And Date >= #" & DateFormatToUS(dStartDate) & "#"
 		End If
@@ -294,9 +294,9 @@ Partial Public Class CGeneticAlgorithm
 				nIter += 1
 			Loop
 
-			' Only the first sample's symbol is registered. With nNumSamples = 0, a single sample,
+			' Only the first sample's symbol is registered. With nNumSamples = -1, no samples,
 			' no symbol or group is added.
-			If nNumSamples > 0 Then
+			If nNumSamples >= 0 Then
 				sSymbol = asInfo(0, 0)
 				If Not mlistSymbols.ContainsKey(sSymbol) Then
 					' The new ID is the count before adding, so IDs run 0, 1, 2 in insertion order
