@@ -344,6 +344,7 @@ Partial Public Class CGeneticAlgorithm
         ' absolute mnConstraintMinHits and mnConstraintMaxHits counts.
         mbConstraintMinHitsAsPercentage = False
         mnConstraintMinHits = CInt(oData.GetValue("mnConstraintMinHits", GetType(Integer)))
+        mnConstraintMaxHits = CInt(oData.GetValue("mnConstraintMaxHits", GetType(Integer)))
         mfConstraintMinHitRate = CSng(oData.GetValue("mfConstraintMinHitRate", GetType(Single)))
         mfConstraintMaxExcursion = CSng(oData.GetValue("mfConstraintMaxExcursion", GetType(Single)))
         mnConstraintMinNumActiveGenes = CInt(oData.GetValue("mnConstraintMinNumActiveGenes", GetType(Integer)))
