@@ -242,14 +242,14 @@ Public Class CInputTracking
 
             msInputHash = CalculateInputHash(tGene.sFormula, tGene.sSymbol, tGene.sCondition, tGene.nType, bLong)
             sSQL = "UPDATE [" & modDBUtils.SQLFixup(sName & CInputTracking.INPUT_TRACKING_TABLE) & "] SET " &
-                        "[DeltaFitness]=" & CStr(If(bLong, tGene.dDeltaFitnessLong, tGene.dDeltaFitnessLong)) & ",     " &
-                        "[StdDevDeltaFitness]=" & CStr(If(bLong, tGene.dDFStDevLong, tGene.dDFStDevLong)) & ",     " &
-                        "[DeltaFitnessPPT]=" & CStr(If(bLong, tGene.dDeltaPPTLong, tGene.dDeltaPPTLong)) & ",     " &
-                        "[StdDevDeltaFitnessPPT]=" & CStr(If(bLong, tGene.dStDevPPTLong, tGene.dStDevPPTLong)) & ",     " &
-                        "[DeltaFitnessHR]=" & CStr(If(bLong, tGene.dDeltaHRLong, tGene.dDeltaHRLong)) & ",     " &
-                        "[StdDevDeltaFitnessHR]=" & CStr(If(bLong, tGene.dStDevHRLong, tGene.dStDevHRLong)) & ",     " &
-                        "[DeltaFitnessEC]=" & CStr(If(bLong, tGene.dDeltaECLong, tGene.dDeltaECLong)) & ",     " &
-                        "[StdDevDeltaFitnessEC]=" & CStr(If(bLong, tGene.dStDevECLong, tGene.dStDevECLong)) & " " &
+                        "[DeltaFitness]=" & CStr(If(bLong, tGene.dDeltaFitnessLong, tGene.dDeltaFitnessShort)) & ",     " &
+                        "[StdDevDeltaFitness]=" & CStr(If(bLong, tGene.dDFStDevLong, tGene.dDFStDevShort)) & ",     " &
+                        "[DeltaFitnessPPT]=" & CStr(If(bLong, tGene.dDeltaPPTLong, tGene.dDeltaPPTShort)) & ",     " &
+                        "[StdDevDeltaFitnessPPT]=" & CStr(If(bLong, tGene.dStDevPPTLong, tGene.dStDevPPTShort)) & ",     " &
+                        "[DeltaFitnessHR]=" & CStr(If(bLong, tGene.dDeltaHRLong, tGene.dDeltaHRShort)) & ",     " &
+                        "[StdDevDeltaFitnessHR]=" & CStr(If(bLong, tGene.dStDevHRLong, tGene.dStDevHRShort)) & ",     " &
+                        "[DeltaFitnessEC]=" & CStr(If(bLong, tGene.dDeltaECLong, tGene.dDeltaECShort)) & ",     " &
+                        "[StdDevDeltaFitnessEC]=" & CStr(If(bLong, tGene.dStDevECLong, tGene.dStDevECShort)) & " " &
                          "WHERE [InputHash]='" & modDBUtils.SQLFixup(msInputHash) & "'"
             ' An UPDATE only: a gene with no tracking row changes nothing and nNum is 0.
             nNum = cnTracking.ExecuteNonQuery(sSQL)
