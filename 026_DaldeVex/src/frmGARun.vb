@@ -330,6 +330,7 @@ Private manNumRulesLong() As Integer
             Case CGeneticAlgorithm.enuFitnessType.enuExcursion : sTitle = TL("Profit vs. Excursion")
             Case CGeneticAlgorithm.enuFitnessType.enuWildersRisk : sTitle = TL("Signal vs. Wilders Risk")
             Case CGeneticAlgorithm.enuFitnessType.enuOmniLanguageFormula : sTitle = TL("OmniLanguage Formula")
+            Case CGeneticAlgorithm.enuFitnessType.enuEquityCurve : sTitle = TL("Equity Curve")
             Case Else : sTitle = "?"
         End Select
         ctlCurvePlot1.Initialize(sTitle, TL("Rules Found"), TL("Iterations"), 0, False, nLongIterations, Nothing, afNumRulesLong, mafAvgFittestLong, nShortIterations, afNumRulesShort, afAvgFittestShort, False)
