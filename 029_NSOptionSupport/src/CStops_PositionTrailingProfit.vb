@@ -117,7 +117,7 @@ Public Class CStops_PositionTrailingProfit
       ' CalculateExitEx treats nExitBar as the last bar to scan, so it must be set before the
       ' call.
       tExitInfo.nExitBar = lExit
-      Dim colPositions As List(Of CPositionInfo)
+      Dim colPositions As List(Of CPositionInfo) = Nothing
       If Not aoPositions Is Nothing Then
         colPositions = New List(Of CPositionInfo)
         For Each oPosition In aoPositions
@@ -346,7 +346,11 @@ Public Class CStops_PositionTrailingProfit
     Next
     Dim dPositionValueAtExit As Double = CTradeStats.PositionValue(colPositions, oDP, oDP.Date(lEndRec), oDP.Date(lEndRec), fStopLevel)
     Dim fOffset As Single = CSng(CTradeStats.PositionValueAtEntry(colPositions) - dPositionValueAtExit)
+    ' The helper falls back to index 0, so index 0 holds the cushion while it runs.
+    Dim fSavedThreshold As Single = mafParamValue(0)
+    mafParamValue(0) = mafParamValue(1)
     mafParamValue(1) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffset)
+    mafParamValue(0) = fSavedThreshold
   End Sub
 
   Private Function CalculateOffset(colPositions As List(Of CPositionInfo), oDP As CNSDPBase,
