@@ -114,7 +114,7 @@ Public Class CStops_SimplePositionTrailingProfit
       ' CalculateExitEx treats nExitBar as the last bar to scan, so it must be set before the
       ' call.
       tExitInfo.nExitBar = lExit
-      Dim colPositions As List(Of CPositionInfo)
+      Dim colPositions As List(Of CPositionInfo) = Nothing
       If Not aoPositions Is Nothing Then
         colPositions = New List(Of CPositionInfo)
         For Each oPosition In aoPositions
