@@ -76,9 +76,9 @@ Public Class CSystemOpenGap
 
             ' Short a down bar on a day that opened above the prior close, and buy an up bar
             ' on a day that opened below it. PrevClose and DailyOpen return 0 when no record
-            ' is found, so a missing prior close makes any positive open count as above it.
+            ' is found, so a bar with no prior close gives no short signal.
             ' And does not short-circuit, so both daily lookups run on every bar.
-            If afClose(i) < afOpen(i) And DailyOpen(oDP, i) > PrevClose(oDP, i) And afAfterOpen(i) = 0.0F Then
+            If afClose(i) < afOpen(i) And DailyOpen(oDP, i) > PrevClose(oDP, i) And PrevClose(oDP, i) <> 0 And afAfterOpen(i) = 0.0F Then
                 oSignals.AddSignal(enuSignals.SellShortOpen, i)
             ElseIf afClose(i) > afOpen(i) And DailyOpen(oDP, i) < PrevClose(oDP, i) And afAfterOpen(i) = 0.0F Then
                 oSignals.AddSignal(enuSignals.BuyOpen, i)
@@ -470,9 +470,9 @@ Public Class CIndicatorGapDistance
 
         'Calculate GapDistance
         For i = nStartRec + 1 To nStartRec + nNumRec - 1
-            ' Prior close 100 and close 103 give 3. There is no zero check, so where PrevClose
-            ' returns 0 the value equals the close.
-            afGapDist(i) = afClose(i) - PrevClose(oDP, i)
+            ' Prior close 100 and close 103 give 3. Where PrevClose returns 0 the bar is
+            ' left at 0.
+            If PrevClose(oDP, i) <> 0 Then afGapDist(i) = afClose(i) - PrevClose(oDP, i)
         Next
 
         Return True
