@@ -68,10 +68,10 @@ Public Class CRTAdjustedVolume
         Dim nLag As Integer
 
         If oDP.Periodicity = enuPeriodicity.Minute Then
-            ' Bars per session is 390 over the bar compression, so 5-minute bars give 78. VB
-            ' "/" divides in floating point and the Integer assignment rounds to even:
-            ' 60-minute bars give 6 (6.5 rounds down).
-            nLag = 390 / oDP.Compression
+            ' Bars per session is 390 over the bar compression, so 5-minute bars give 78. A
+            ' partial last bar still counts, so the quotient is rounded up:
+            ' 60-minute bars give 7 (6.5 rounds up).
+            nLag = CInt(Ceiling(390 / oDP.Compression))
         Else
             ' Only minute data is adjusted; any other periodicity leaves the chart empty.
             Exit Sub
@@ -89,7 +89,7 @@ Public Class CRTAdjustedVolume
         Dim nLag As Integer
 
         If oDP.Periodicity = enuPeriodicity.Minute Then
-            nLag = 390 / oDP.Compression
+            nLag = CInt(Ceiling(390 / oDP.Compression))
         Else
             Return False
         End If
@@ -248,7 +248,7 @@ Public Class CRTAdjustedVolume
             Else
                 ' Otherwise walk to the last bar of this date, then step to the first bar of
                 ' the next.
-                Do While (adDate(i).ToShortDateString = adDate(i + 1).ToShortDateString And i < j)
+                Do While (i < j AndAlso adDate(i).ToShortDateString = adDate(i + 1).ToShortDateString)
                     i = i + 1
                     abFullBar(i) = False
                 Loop
