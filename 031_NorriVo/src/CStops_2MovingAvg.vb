@@ -372,7 +372,7 @@ Public Class CStops_2MovingAvg
 
       Call GetMovingAvg(oDP, afMovAvgLong, afMovAvgShort)
 
-      If afMovAvgShort Is Nothing Then Exit Sub
+      If afMovAvgShort Is Nothing Or afMovAvgLong Is Nothing Then Exit Sub
 
       ' Fills unset short MA bars with closes over the whole range, including the bar before
       ' entry, since GetCushion reads lEntry - 1.
@@ -537,7 +537,10 @@ Public Class CStops_2MovingAvg
          lEndMark = -1
 
          If mafParamValue(2) > 0 Then
-            If lExitDate > lEntryDate + mafParamValue(2) Then Exit While
+            If lExitDate > lEntryDate + mafParamValue(2) Then
+               bRetVal = oSignals.GetNextTrade(lPrev, lEntryDate, lExitDate, lPrev, lReturn, fEntryValue, bLong)
+               Continue While
+            End If
          End If
 
          ' Trades exiting before both MA periods have elapsed are skipped, since their averages
