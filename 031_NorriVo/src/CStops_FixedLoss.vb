@@ -273,7 +273,7 @@ Public Class CStops_FixedLoss
             bLong = True
         End If
         Do While (bGotTrade And lEntryRec > 0)
-            If Me.mafParamValue(2) > 0.0 AndAlso lExitRec > (lEntryRec + Me.mafParamValue(2)) Then Exit Do
+            If Me.mafParamValue(2) > 0.0 AndAlso lExitRec > (lEntryRec + Me.mafParamValue(2)) Then lExitRec = lEntryRec + CInt(Me.mafParamValue(2))
 
             '	Adjust entry value for optimal entry
             Select Case Me.mnEntryCalcOption
