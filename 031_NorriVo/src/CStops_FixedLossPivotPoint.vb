@@ -78,8 +78,6 @@ Public Class CStops_FixedLossPivotPoint
         ' exit.
         If lEntryRec <= 0 Then
             Exit Sub
-        ElseIf mafParamValue(1) <= 0 Then
-            Exit Sub
         ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = CallaRo.enuPriceUnit.ATR Then
             Exit Sub
         End If
@@ -253,7 +251,7 @@ Public Class CStops_FixedLossPivotPoint
             ' Example: a cushion of 2 on an entry of 100 gives 2 percent.
             mafParamValue(0) = CType(Math.Round(100 * fPivotPointDistance / fEntryValue, 2), Single)
         ElseIf mnUnit = CallaRo.enuPriceUnit.PIP AndAlso oDP.SymbolType = CallaRo.enuSymbolType.Currency Then
-            mafParamValue(0) = CType(Math.Round(fPivotPointDistance, 2), Single) / CType(oDP.ProfitData.Pip, Single)
+            mafParamValue(0) = CType(Math.Round(fPivotPointDistance / CType(oDP.ProfitData.Pip, Single), 2), Single)
         Else
             mafParamValue(0) = CType(Math.Round(fPivotPointDistance, 2), Single)
         End If
@@ -353,11 +351,10 @@ Public Class CStops_FixedLossPivotPoint
 
         Do While bOK = True And nEntryRec > 0
 #Region "Plot This Trade"
-            ' Exit Do stops plotting this trade and every later one, not just the trade past the
-            ' limit.
+            ' A trade that lasts past the time limit has its line cut at the limit.
             If mafParamValue(2) > 0 Then
                 If nStartRecord > (nEntryRec + mafParamValue(2)) Then
-                    Exit Do
+                    nStartRecord = nEntryRec + CInt(mafParamValue(2))
                 End If
             End If
 
