@@ -272,10 +272,10 @@ Public Class CStops_FixedProfit
 #Region "Loop through thru trade and plot stops"
         Do While bOK = True And nEntryRec > 0
 #Region "Get Entry Value"
-            ' Exit Do stops building lines for this trade and every later one.
+            ' With a time limit, the line ends no later than entry plus the limit.
             If mafParamValue(2) > 0 Then
                 If nStartRecord > (nEntryRec + mafParamValue(2)) Then
-                    Exit Do
+                    nStartRecord = nEntryRec + CInt(mafParamValue(2))
                 End If
             End If
             Select Case mnEntryCalcOption
