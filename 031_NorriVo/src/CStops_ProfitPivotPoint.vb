@@ -398,6 +398,7 @@ Public Class CStops_ProfitPivotPoint
         Dim anStartType() As Integer
         Dim anEndType() As Short
         Dim nBound As Integer
+        Dim nPlotExitRec As Integer
 
         If oDP.NumRec <= 0 Then Exit Sub
         If (MyBase.mafParamValue(1) <= 0 And MyBase.mnUnit = enuPriceUnit.ATR) Then Exit Sub
@@ -414,10 +415,10 @@ Public Class CStops_ProfitPivotPoint
             bLong)
 
         Do While bFound And nEntryRec > 0
+            nPlotExitRec = nExitRec
             If MyBase.mafParamValue(2) > 0 Then
-                ' The first trade whose exit lies beyond the time limit ends the loop, so no
-                ' later trades are drawn.
-                If nExitRec > nEntryRec + MyBase.mafParamValue(2) Then Exit Do
+                ' A trade whose exit lies beyond the time limit is drawn only up to the limit.
+                If nExitRec > nEntryRec + MyBase.mafParamValue(2) Then nPlotExitRec = nEntryRec + CInt(MyBase.mafParamValue(2))
             End If
 
             Select Case MyBase.mnEntryCalcOption
@@ -441,11 +442,11 @@ Public Class CStops_ProfitPivotPoint
             If bOK Then
                 ' The segments run from the pivot price up or down to the projection at the
                 ' pivot bar, then to the stop at the entry bar, then hold the stop until the
-                ' exit bar. The segments are drawn only when a pivot was found.
+                ' exit bar or the time limit. The segments are drawn only when a pivot was found.
                 modStops.PlotLine(nPP, fPP, nPP, _
                     fPPAvgMove, 1, afStart, afEnd, anStartType, anEndType, nBound)
                 modStops.PlotLine(nPP, fPPAvgMove, nEntryRec, fStopLevel, 1, afStart, afEnd, anStartType, anEndType, nBound)
-                modStops.PlotLine(nEntryRec, fStopLevel, nExitRec, fStopLevel, 0, afStart, afEnd, anStartType, anEndType, nBound)
+                modStops.PlotLine(nEntryRec, fStopLevel, nPlotExitRec, fStopLevel, 0, afStart, afEnd, anStartType, anEndType, nBound)
             End If
 
             ' The next search starts at the previous exit record, so trades are visited in
@@ -466,11 +467,11 @@ Public Class CStops_ProfitPivotPoint
     End Sub
 
     ''' <summary>
-    ''' Only parameter 1, the ATR period count, reports as adjustable.
+    ''' Only parameter 0, the cushion, reports as adjustable.
     ''' </summary>
     Default Public Overloads Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
         Get
-            ParamAdjustable = nParamIndex = 1
+            ParamAdjustable = nParamIndex = 0
         End Get
     End Property
 
