@@ -523,7 +523,7 @@ Public Class CStops_SimpleTrailingProfit
 
       If mafParamValue(2) > 0 Then
         If lEnd > lCurrent + mafParamValue(2) Then
-          Exit While
+          lEnd = lCurrent + CInt(mafParamValue(2))
         End If
       End If
 
