@@ -85,6 +85,7 @@ Public Class CStops_TimeBoundary
         Dim dClose As Date
         Dim dTLClose As Date
         Dim nTLRec As Integer
+        Dim nLastRec As Integer
 
         ' Non-intraday series or empty series leave the exit inactive.
         If oDP.Periodicity <> enuPeriodicity.Intraday Then Exit Sub
@@ -97,7 +98,9 @@ Public Class CStops_TimeBoundary
 
         ' Each bar from entry gets its own session close, so a trade spanning sessions meets
         ' the first boundary after entry.
-        For nRec = lEntryRec To tExitInfo.nExitBar
+        nLastRec = tExitInfo.nExitBar
+        If nLastRec < lEntryRec Then nLastRec = oDP.NumRec - 1
+        For nRec = lEntryRec To nLastRec
             dClose = oTradePeriod.MakeCloseDate(adDate(nRec))
             If CSng(MyBase.mafParamValue(0)) <> 0 Then
                 ' Example: a close at 16:00 with 15 minutes gives a boundary of 15:45.
@@ -109,7 +112,7 @@ Public Class CStops_TimeBoundary
             nTLRec = oDP.FindRecordByDate(dTLClose)
 
             ' A boundary past the current exit leaves that exit in place.
-            If nTLRec > tExitInfo.nExitBar Then Exit Sub
+            If nTLRec > nLastRec Then Exit Sub
 
             ' The boundary record must lie after the bar being examined, and record 0 is
             ' excluded. Otherwise the next bar's session is tried.
@@ -213,7 +216,7 @@ Public Class CStops_TimeBoundary
         For lParam = 0 To mafParamValue.Length - 1
             If (mafParamValue(lParam) < 0 Or _
                     mafParamValue(lParam) > 2147483648.0F Or _
-                    Math.Abs(mafParamValue(lParam) - CInt(mafParamValue(lParam))) > 0) Then
+                    Math.Abs(mafParamValue(lParam) - Math.Round(CDbl(mafParamValue(lParam)))) > 0) Then
                 bValid = False
             End If
         Next lParam
