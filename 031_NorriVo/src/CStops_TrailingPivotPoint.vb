@@ -238,7 +238,7 @@ Public Class CStops_TrailingPivotPoint
                 If alZigZag(l) > alZigZag(lEntryRec) Then
                     ' Short exit mirrors the long one: a high (or close) at or above the level
                     ' exits.
-                    If afAdverseDP(l) >= tExitInfo.fCurrentLossLevel Then
+                    If tExitInfo.fCurrentLossLevel > 0 AndAlso afAdverseDP(l) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = l
                         tExitInfo.nSigExit = enuStops.TrailingPivotPoint
                         Exit For
@@ -247,7 +247,7 @@ Public Class CStops_TrailingPivotPoint
                         fNewLevel = GetPrice(oDP, alZigZag(l), False) + fStopUnit
 
                         ' A short stop may only move down; an equal level is accepted.
-                        If fNewLevel <= tExitInfo.fCurrentLossLevel Then
+                        If fNewLevel <= tExitInfo.fCurrentLossLevel OrElse tExitInfo.fCurrentLossLevel = 0 Then
                             'New level lower than last level
                             'Set next stop level
                             tExitInfo.fNextLossLevel = RoundLevel(fNewLevel, oDP.TickSize)
@@ -256,7 +256,7 @@ Public Class CStops_TrailingPivotPoint
                         End If
                     End If
                 Else
-                    If afAdverseDP(l) >= tExitInfo.fCurrentLossLevel Then
+                    If tExitInfo.fCurrentLossLevel > 0 AndAlso afAdverseDP(l) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = l
                         tExitInfo.nSigExit = enuStops.TrailingPivotPoint
                         Exit For
