@@ -56,7 +56,7 @@ Public Class CStops_TrailingProfit
                            " ATR, and a stop of " & mafParamValue(1).ToString & " ATR."
                 Case enuPriceUnit.Pips
                     Return "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & _
-                           " ATR, and a stop of " & mafParamValue(1).ToString & " PIPs."
+                           " PIPs, and a stop of " & mafParamValue(1).ToString & " PIPs."
                 Case Else
                     Debug.Assert(False, "")
                     Return "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & _
@@ -404,10 +404,10 @@ Public Class CStops_TrailingProfit
             lActiveBar = 0
 
             If mafParamValue(3) > 0 Then
-                ' Exit Do stops drawing this trade and every later one, not just the trade
-                ' over the limit.
+                ' A trade over the limit is drawn only up to the limit, as CalculateExit
+                ' scans no further.
                 If lTrendRec > (lEntryRec + mafParamValue(3)) Then
-                    Exit Do
+                    lTrendRec = lEntryRec + CInt(mafParamValue(3))
                 End If
             End If
 
