@@ -922,7 +922,7 @@ Public Class CStops_MovingAvg
 
             If mafParamValue(1) > 0 Then    'the trade is timed out.
                 If lExit > lEntry + mafParamValue(1) Then   'this trade is timed out before the entry of the next trade
-                    Exit Do
+                    lExit = lEntry + CInt(mafParamValue(1))
                 End If
             End If
 
