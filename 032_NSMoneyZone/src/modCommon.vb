@@ -210,9 +210,9 @@ Friend Module modCommon
             ReDim anLineWidth(0 To nNumLevels - 1)
 
         End If
-        ' Once the counter reaches nNumLevels - 1, coordinates shift down one slot, dropping slot
+        ' Once the counter reaches nNumLevels, coordinates shift down one slot, dropping slot
         ' 0, and the new line goes in the last slot.
-        If nLineIndex >= nNumLevels - 1 Then
+        If nLineIndex >= nNumLevels Then
             nLimit = nNumLevels - 1
             For i = 1 To nLimit
                 afX(i - 1, 0) = afX(i, 0)
@@ -454,12 +454,12 @@ Friend Module modCommon
                             afTrigger(nSignalIndex) = fTrigger
                             afCushionValue(nSignalIndex) = fCushionValue
                             nSignalIndex = nSignalIndex + 1
-                            ' After 10 signals the arrays grow to 21 slots.
-                            If nSignalIndex = 10 Then
-                                ReDim Preserve anARMRec(20)
-                                ReDim Preserve anSignalRec(20)
-                                ReDim Preserve afTrigger(20)
-                                ReDim Preserve afCushionValue(20)
+                            ' When the arrays are full they grow to twice the signal count plus one.
+                            If nSignalIndex = anARMRec.Length Then
+                                ReDim Preserve anARMRec(2 * nSignalIndex)
+                                ReDim Preserve anSignalRec(2 * nSignalIndex)
+                                ReDim Preserve afTrigger(2 * nSignalIndex)
+                                ReDim Preserve afCushionValue(2 * nSignalIndex)
                             End If
                             ' Setting the loop variable to the signal bar makes Next resume at the
                             ' bar after it. A new ARM crossing is therefore needed before another
@@ -473,9 +473,9 @@ Friend Module modCommon
         If nSignalIndex = 0 Then
             Return False
         End If
-        ' With fewer than 10 signals the arrays are trimmed to the signal count, which callers use
+        ' Unless already full, the arrays are trimmed to the signal count, which callers use
         ' as their loop bound.
-        If nSignalIndex < 10 Then
+        If nSignalIndex < anARMRec.Length Then
             ReDim Preserve anARMRec(0 To nSignalIndex - 1)
             ReDim Preserve anSignalRec(0 To nSignalIndex - 1)
             ReDim Preserve afTrigger(0 To nSignalIndex - 1)
@@ -910,8 +910,8 @@ Friend Module modCommon
                         AddPlotLine(nPrevBoundSeparatorRec, i - 1, fMoneyZoneLevel, afVolumeAtPriceX, afVolumeAtPriceY, anBoxIndex, _
                         anVolumeAtPriceNumPoints, anVolumeAtPriceStyleIndex, anVolumeAtPriceLineColor, anVolumeAtPriceLineStyle, anVolumeAtPriceLineWidth, _
                          nLineIndex, alLineColor(0), anLineStyle(0), anLineWidth(0), 1000)
-                        nPrevBoundSeparatorRec = i - 1
                     End If
+                    nPrevBoundSeparatorRec = i - 1
 
                     If oIndicators.indMoneyZoneScale(oDP, nBoundsStart, nBoundsEnd, fMoneyZone, nMZUnit, afMZLevels) Then
                         If oIndicators.indMoneyZoneVolumeData(oDP, nBoundsStart, nBoundsEnd, afMZLevels, afVolumeAtLevel, fMoneyZoneLevel, nEndPriceRec, fTotalVolume) Then
