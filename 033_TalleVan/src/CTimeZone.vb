@@ -366,6 +366,7 @@ Friend Class CTimeZone
 
             'get the TZI "binary" data
             abInf = oKey.GetValue("TZI")
+            oKey.Close()
             ' A value too short for the whole structure is rejected before parsing, so the reader
             ' never runs past the end.
             If abInf Is Nothing OrElse abInf.Length < TIME_ZONE_INFORMATION_REG.Size Then
@@ -439,6 +440,8 @@ Friend Class CTimeZone
             mtDaylightDate = tDate
             mtStandardDate = tDate
         End If
+
+        LoadFromRecordset = True
 
     End Function
 
