@@ -92,17 +92,19 @@ Friend Class CTimeZonesManager
                 .SelectedIndex = -1
 
                 nLast = 0
-                ' Slot 0 is not listed. nLast is the list position, always i - 1.
+                ' Slot 0 is not listed. nLast is the list position; unloaded slots are skipped.
                 For i = 1 To 74
 
                     'get the zone
                     oTZ = maoTimeZones(i)
 
                     'and display it
+                    If oTZ IsNot Nothing Then
                     .Items.Add(New PelviLix.modAppUtils.ListItem(oTZ.Id, oTZ.DisplayName))
                     ' If no zone matches eTZSelect, the selection stays at -1.
                     If oTZ.Id = eTZSelect Then .SelectedIndex = nLast
                     nLast = nLast + 1
+                    End If
 
                 Next i
 
@@ -123,9 +125,11 @@ Friend Class CTimeZonesManager
                     oTZ = maoTimeZones(i)
 
                     'and display it
+                    If oTZ IsNot Nothing Then
                     .Items.Add(New PelviLix.modAppUtils.ListItem(oTZ.Id, oTZ.DisplayName))
                     If oTZ.Id = eTZSelect Then .SelectedIndex = nLast
                     nLast = nLast + 1
+                    End If
 
                 Next i
 
@@ -291,7 +295,7 @@ Friend Class CTimeZonesManager
             ' The lowest-indexed zone whose standard name matches slot 0's, ignoring case, becomes
             ' the system zone. Entries whose Id is 0 are skipped.
             For i = LBound(maoTimeZones) To UBound(maoTimeZones)
-                If CType(maoTimeZones(i).Id, Integer) <> 0 Then
+                If maoTimeZones(i) IsNot Nothing AndAlso CType(maoTimeZones(i).Id, Integer) <> 0 Then
                     If StrComp(maoTimeZones(i).StandardName, maoTimeZones(0).StandardName, CompareMethod.Text) = 0 Then
                         mnSystemTimeZone = maoTimeZones(i).Id
                         Exit For
@@ -308,7 +312,7 @@ Friend Class CTimeZonesManager
 
             'try to get the last modification date
             lResult = FindFirstFile(sTimeZoneDb, fFindData)
-            If lResult <> 0 Then
+            If lResult <> -1 Then
                 FindClose(lResult)
                 FileTimeToLocalFileTime(fFindData.ftLastWriteTime, ftUpdate)
                 FileTimeToSystemTime(ftUpdate, tUpdateLocal)
