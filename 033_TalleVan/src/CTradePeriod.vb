@@ -174,11 +174,11 @@ Friend Class CTradePeriod
 
     Public Sub SetSessions(nNumSessions As Integer, adOpen() As Date, adClose() As Date)
         ReDim madSessionOpen(nNumSessions - 1)
-        ' Array.Copy throws when nNumSessions exceeds either source length, or when a source
-        ' array is Nothing, even for a count of 0.
-        Array.Copy(adOpen, 0, madSessionOpen, 0, nNumSessions)
+        ' Array.Copy throws when nNumSessions exceeds either source length. Guarding the
+        ' copies lets Nothing arrays be passed when the count is 0.
+        If nNumSessions > 0 Then Array.Copy(adOpen, 0, madSessionOpen, 0, nNumSessions)
         ReDim madSessionClose(nNumSessions - 1)
-        Array.Copy(adClose, 0, madSessionClose, 0, nNumSessions)
+        If nNumSessions > 0 Then Array.Copy(adClose, 0, madSessionClose, 0, nNumSessions)
         mnNumSessions = nNumSessions
     End Sub
 
