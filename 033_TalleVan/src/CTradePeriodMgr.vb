@@ -256,9 +256,11 @@ Partial Public Class CTradePeriodMgr
                 dbInstall = ws.OpenDatabase(sInstallDb)
                 bExchangeInfoDbConverted = GetContentNumber(dbInstall) > GetContentNumber(db)
                 dbInstall.Close()
+                dbInstall = Nothing
             End If
 
             db.Close()
+            db = Nothing
             goProcess.ProcessMajor = ""
 
             CheckDatabaseVersion = bExchangeInfoDbConverted
@@ -272,6 +274,8 @@ Partial Public Class CTradePeriodMgr
                 System.Windows.Forms.Application.Exit()
             End If
             LogError(e, Err.Number, Err.Description, False)
+            If dbInstall IsNot Nothing Then dbInstall.Close()
+            If db IsNot Nothing Then db.Close()
         End Try
     End Function
 
@@ -440,20 +444,20 @@ PCError:
                                 ByVal oNotify As PelviLix.ITradePeriodNotify) Implements PelviLix.ITradePeriodMgr.FreeReference
         Dim sKeyPC As String
         Dim oTPPC As CTradePeriodPCBase
+        Dim nIndex As Integer
 
         oTPPC = oTradePeriodPC
         oTPPC.FreeReference(oNotify)
         ' The entry leaves the cache and is destroyed only when its last reference is freed.
         ' Remove on a key that is not present does nothing.
         If oTPPC.ReferenceCount < 1 Then
-            ' The key is rebuilt from the object's own properties, so it must come out equal
-            ' to the one GetReferenceEx stored it under. KeyPC's inputs and these properties
-            ' have to stay in step.
-            sKeyPC = KeyPC(oTradePeriodPC.Symbol, oTradePeriodPC.Country, oTradePeriodPC.Exchange, _
-                           oTradePeriodPC.Periodicity, oTradePeriodPC.Compression, _
-                           oTradePeriodPC.BasePeriodicity, oTradePeriodPC.BaseCompression, _
-                           oTPPC.CalculatedTimeZone, oTradePeriodPC.Offset, oTPPC.OffsetPeriodicity, oTPPC.IgnoreHolidays)
-            mcolTradePeriodsPC.Remove(sKeyPC)
+            ' The key is taken from the cache entry that holds this object, since the
+            ' object's own properties need not match the key it was stored under.
+            nIndex = mcolTradePeriodsPC.IndexOfValue(oTPPC)
+            If nIndex >= 0 Then
+                sKeyPC = mcolTradePeriodsPC.Keys(nIndex)
+                mcolTradePeriodsPC.Remove(sKeyPC)
+            End If
             oTPPC.Destroy()
         End If
     End Sub
@@ -658,7 +662,7 @@ PCError:
         If sSymbol Is Nothing OrElse sSymbol.Trim.Length = 0 OrElse CPeriod.IsTimeBased(nPeriodicity) Then
             KeyPC = sCountry & ";" & sExchange & ";" & nPeriodicity & ";" & nCompression & ";" & nTimeZone & ";" & nOffset & ";" & nOffsetPeriodicity & ";" & TIIf(bIgnoreHolidays, 1, 0)
         Else
-            KeyPC = sSymbol & ";" & sCountry & ";" & sExchange & ";" & nPeriodicity & ";" & nCompression & ";" & nBasePeriodicity & ";" & nBaseCompression & ";" & nTimeZone & ";" & nOffset & nOffsetPeriodicity & ";" & TIIf(bIgnoreHolidays, 1, 0)
+            KeyPC = sSymbol & ";" & sCountry & ";" & sExchange & ";" & nPeriodicity & ";" & nCompression & ";" & nBasePeriodicity & ";" & nBaseCompression & ";" & nTimeZone & ";" & nOffset & ";" & nOffsetPeriodicity & ";" & TIIf(bIgnoreHolidays, 1, 0)
         End If
     End Function
 
@@ -897,6 +901,7 @@ PCError:
                         'The number of sessions of the trade period does not match the imported
                         'value.
                         nError = oTP.Validate
+                        bErrorShow = bErrorShow Or (nError <> 0)
                         If nError = 0 Then
                             nError = 3
                         End If
@@ -1019,6 +1024,7 @@ PCError:
                 rsT.Close()
             Else
                 msDefCountry = rsT.GetString(rsT.GetOrdinal("Country"))
+                rsT.Close()
             End If
 
             If mcolTradePeriods.Contains(Key(msDefCountry, msDefExchange)) = False Then
@@ -1460,7 +1466,7 @@ PCError:
                 oEx = New CADOConnection
                 oEx.Open(CADOConnection.FormatDSNJET(goGlobals.SymbolDir & "\ExchangeInfo.otd"))
                 Try
-                    sSQL = "SELECT DISTINCT [Country] FROM [ExchangeInfo] ORDER BY [IndexOfTradeSession] ASC"
+                    sSQL = "SELECT [Country] FROM [ExchangeInfo] ORDER BY [IndexOfTradeSession] ASC"
                     rsE = oEx.GetDataReaderEx(sSQL)
                     Try
                         Do While rsE.Read()
