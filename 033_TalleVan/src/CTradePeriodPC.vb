@@ -311,6 +311,7 @@ Partial Friend Class CTradePeriodPC
 
 	Friend Overrides Sub Refresh(ByVal oTradePeriod As CTradePeriod)
 		moTradePeriod = oTradePeriod
+		mbTBOInitialized = False
 		Call Initialize(moTradePeriod, mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression)
 	End Sub
 
@@ -760,8 +761,10 @@ Partial Friend Class CTradePeriodPC
 		' Date within bounds?
 		If dDate < mdMinDate Or dDate > mdMaxDate Then Return False
 
-		' Can we get a TBO from the date?
-		If CreateOffsetFromDate(dDate) < 0 Then Return False
+		If Not mbTBOInitialized Then
+			If Not CalculateTBOInitial() Then Return False
+			mbTBOInitialized = True
+		End If
 
 		' Simple tests are always valid
 		If dDate > madDate(mlCount - 1) Then
@@ -784,6 +787,9 @@ Partial Friend Class CTradePeriodPC
 		If Math.Abs(lTempTBO) >= MaxTBOSize(mnPeriodicity, mnCompression) Then
 			Return False
 		End If
+
+		' Can we get a TBO from the date?
+		If CreateOffsetFromDate(dDate) < 0 Then Return False
 
 		Return True
 
@@ -1443,7 +1449,7 @@ Partial Friend Class CTradePeriodPC
 			Case enuPeriodicity.enuQuarterly
 				dDate = dDate.AddMonths(mnOffset * 3)
 			Case enuPeriodicity.enuAnnual
-				dDate = dDate.AddYears(mnOffset * 3)
+				dDate = dDate.AddYears(mnOffset)
 			Case Else
 				' Offset periodicities not listed here raise an error whenever mnOffset is
 				' non-zero.
