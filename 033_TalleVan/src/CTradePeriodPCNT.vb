@@ -404,14 +404,22 @@ Public Class CTradePeriodPCNT
 
     Public Function NextTradeDate(dDate As Date) As Date Implements CallaRo.INSTradePeriodPC.NextTradeDate
 
-        ' With no data loaded, the result is the current trade date and does not depend on dDate.
-        NextTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) + 1)
+        ' With no data loaded, the base calculator answers.
+        If moDP Is Nothing Then
+            NextTradeDate = moBasePC.NextTradeDate(dDate)
+        Else
+            NextTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) + 1)
+        End If
 
     End Function
 
     Public Function PrevTradeDate(dDate As Date) As Date Implements CallaRo.INSTradePeriodPC.PrevTradeDate
 
-        PrevTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) - 1)
+        If moDP Is Nothing Then
+            PrevTradeDate = moBasePC.PrevTradeDate(dDate)
+        Else
+            PrevTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) - 1)
+        End If
 
     End Function
 
