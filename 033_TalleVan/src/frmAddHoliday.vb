@@ -53,15 +53,15 @@ Friend Class frmAddHoliday
                     ' A time-only entry converts to a fraction of a day, for example 09:30 gives
                     ' 0.3958, which is added to the bare date.
                     dHolidayStart = DateTime.FromOADate(dHolidayStart.ToOADate() + CDate(txtStartTime.Text).ToOADate())
-                    dHolidayEnd = DateTime.FromOADate(CDate(txtStartDate.Text).ToOADate() + CDate(txtEndTime.Text).ToOADate())
+                    dHolidayEnd = DateTime.FromOADate(dHolidayStart.Date.ToOADate() + CDate(txtEndTime.Text).ToOADate())
                     bPartial = True
 				Else
                 MsgBox("A valid time must be entered for a partial holiday to be saved.", MsgBoxStyle.Critical, "Invalid Date")
+                Exit Sub
 				End If
 			End If
 			
-			' This also runs after the invalid-time message, saving the whole-day span with
-			' bPartial False.
+			' This does not run after the invalid-time message; nothing is saved in that case.
 			moParent.SaveHoliday(msCountry, msExchange, dHolidayStart, dHolidayEnd, bPartial)
 		Else
             MsgBox("A valid date must be entered for a holiday to be saved.", MsgBoxStyle.Critical, "Invalid Date")
