@@ -62,14 +62,20 @@ Friend Class frmEditExchange
         'sessions are deleted.
 		Dim iPos As Integer = tdbSessions.SelectedRows(0)
 
-		' Rows are removed from the last selected back to the first, so when the selection is in
-		' ascending order each removal leaves the earlier selected positions unchanged.
+		Dim lSessions As New List(Of Integer)
+
+		' Session indexes are gathered before anything is removed and deleted from the highest
+		' down, so no removal shifts one still to be deleted; LoadData then rebuilds the view.
 		For lIndex = tdbSessions.SelectedRows.Count - 1 To 0 Step - 1
 			' Column 0 holds the 1-based session number, not the grid position, because the view
 			' is sorted by day and time. A row showing 3 deletes session index 2.
-			moExchange.DeleteSession(CInt((tdbSessions(tdbSessions.SelectedRows(lIndex), 0))) - 1)
-			mdvSessions.Delete(tdbSessions.SelectedRows(lIndex))
+			lSessions.Add(CInt((tdbSessions(tdbSessions.SelectedRows(lIndex), 0))) - 1)
 		Next lIndex
+		lSessions.Sort()
+		For lIndex = lSessions.Count - 1 To 0 Step - 1
+			moExchange.DeleteSession(lSessions(lIndex))
+		Next lIndex
+		LoadData()
 
         '   Add selection for next available row after deleting a row.
         'If the cached index is not the last row, select the row with the cached index.
@@ -92,6 +98,7 @@ Friend Class frmEditExchange
 		' delete handler.
 		oDialog.Initialize(moExchange, Integer.Parse(tdbSessions.Columns(0).Text) - 1, False)
         oDialog.ShowDialog(Me)
+        oDialog.Dispose()
         LoadData()
 
 	End Sub
