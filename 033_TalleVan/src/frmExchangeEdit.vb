@@ -33,7 +33,7 @@ Friend Class frmExchangeEdit
         ' The filter is used only for this lookup and is cleared again below; leaving it set would
         ' show just the default exchange in the grid. It matches the exchange name only, so a name
         ' listed under two countries gives Count 2 and the N/A branch.
-        mdvExchanges.RowFilter = "Exchange='" & moTPMgr.DefaultExchange & "'"
+        mdvExchanges.RowFilter = "Exchange='" & Replace(moTPMgr.DefaultExchange, "'", "''") & "'"
         If mdvExchanges.Count = 1 Then
             lblCountry.Text = mdvExchanges(0)("Country")
             lblExchangeName.Text = moTPMgr.DefaultExchange
@@ -167,9 +167,14 @@ Friend Class frmExchangeEdit
             End If
 
             'Delete all rows from grid and table
-            For iRow = tdbExchanges.SelectedRows.Count - 1 To 0 Step -1
-                sCountry = tdbExchanges.Columns("Country").CellValue(tdbExchanges.SelectedRows(iRow))
-                sExchange = tdbExchanges.Columns("Exchange").CellValue(tdbExchanges.SelectedRows(iRow))
+            Dim aiRows(tdbExchanges.SelectedRows.Count - 1) As Integer
+            For iRow = 0 To aiRows.Length - 1
+                aiRows(iRow) = tdbExchanges.SelectedRows(iRow)
+            Next
+            Array.Sort(aiRows)
+            For iRow = aiRows.Length - 1 To 0 Step -1
+                sCountry = tdbExchanges.Columns("Country").CellValue(aiRows(iRow))
+                sExchange = tdbExchanges.Columns("Exchange").CellValue(aiRows(iRow))
                 ' The comparison ignores case. A kept default exchange becomes the row to
                 ' reselect.
                 If String.Compare(sCountry, moTPMgr.DefaultCountry, True) = 0 And String.Compare(sExchange, moTPMgr.DefaultExchange, True) = 0 Then
@@ -191,7 +196,7 @@ Friend Class frmExchangeEdit
                     gdbExchanges.ExecuteNonQuery(sDeleteSQL)
                     ' Deleting by view position also removes the row from mdtExchanges. Only the
                     ' grid and the database change, not moTPMgr.
-                    mdvExchanges.Delete(tdbExchanges.SelectedRows(iRow))
+                    mdvExchanges.Delete(aiRows(iRow))
                 End If
             Next
 
@@ -225,6 +230,7 @@ Friend Class frmExchangeEdit
             SelectRow(frm.Exchange.Country, frm.Exchange.Name, True)
             mbDirty = True
         End If
+        frm.Dispose()
 
     End Sub
 
@@ -233,7 +239,7 @@ Friend Class frmExchangeEdit
     '*******************************************************************
     Private Sub cmdEdit_Click(eventSender As Object, eventArgs As EventArgs) Handles cmdEdit.Click
 
-        Dim frm As New frmEditExchange
+        Dim frm As frmEditExchange
         Dim sCountry As String
         Dim sExchange As String
         Dim iFirstRow As Integer
@@ -256,6 +262,7 @@ Friend Class frmExchangeEdit
                 SelectRow(sCountry, sExchange, False)
                 mbDirty = True
             End If
+            frm.Dispose()
 
         End If
 
@@ -356,6 +363,7 @@ Friend Class frmExchangeEdit
 
         sSQL = "SELECT * FROM [ExchangeInfo] ORDER BY [IndexOfTradeSession] DESC"
         dr = gdbExchanges.GetDataReaderEx(sSQL)
+        Try
 
         ' Clear removes only the rows; the columns and the primary key stay.
         mdtExchanges.Clear()
@@ -364,8 +372,8 @@ Friend Class frmExchangeEdit
         ' be added again.
         drNew = mdtExchanges.NewRow
         Do While dr.Read = True
-            ' GetString and GetInt16 throw if a field is DBNull. The reader is closed only when
-            ' the loop ends normally.
+            ' GetString and GetInt16 throw if a field is DBNull. The reader is closed in the
+            ' Finally block either way.
             drNew("Country") = dr.GetString(dr.GetOrdinal("Country"))
             drNew("Exchange") = dr.GetString(dr.GetOrdinal("Name"))
             drNew("Description") = dr.GetString(dr.GetOrdinal("Description"))
@@ -377,7 +385,9 @@ Friend Class frmExchangeEdit
             drNew = mdtExchanges.NewRow
         Loop
 
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 
