@@ -365,7 +365,7 @@ Friend Class frmExchangeHolidayEdit
         If (sExchange = ALL_EXCHANGES) Then
             sExchange = "*"
         End If
-        sQuery = "SELECT [TimeZoneID] FROM [ExchangeInfo] WHERE [Country] = '" & SQLFixup(msCountry) & _
+        sQuery = "SELECT [TimeZoneID] FROM [ExchangeInfo] WHERE [Country] = '" & SQLFixup(sCountry) & _
             "' AND [Name]='" & SQLFixup(sExchange) & "' ORDER BY [Time Zone] DESC"
         oRS = gdbExchanges.GetDataReader(sQuery)
         Try
