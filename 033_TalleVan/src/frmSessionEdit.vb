@@ -51,6 +51,7 @@ Friend Class frmSessionEdit
         Else
             If nSession < 0 Or nSession >= oExchange.SessionCount Then
                 Me.Close()
+                Exit Function
             End If
 
             With oExchange
@@ -93,6 +94,7 @@ Friend Class frmSessionEdit
             With moExchange
                 ' Only hour and minute are passed, so any seconds in the times are dropped.
                 .AddSession(mnStartWDay, Hour(mdStartTime), Minute(mdStartTime), mnEndWDay, Hour(mdEndTime), Minute(mdEndTime))
+                .SetSessionName(.SessionCount - 1, msName)
                 mbDirty = False
             End With
         End If
