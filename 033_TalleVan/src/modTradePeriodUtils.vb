@@ -288,7 +288,7 @@ Module modTradePeriodUtils
 			StringFromWChar = sName
 		Catch ex As Exception
 			sName = ""
-			For nCtr = 0 To nLen - 1
+			For nCtr = 0 To System.Math.Min(nLen - 1, UBound(awString))
 				sName = sName & Format(awString(nCtr), "") & ","
 			Next 
 			
