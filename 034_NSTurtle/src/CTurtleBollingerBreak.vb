@@ -86,6 +86,9 @@ Public Class CTurtleBollingerBreak
         If Not (oIndicators.indStdDev(nStartRec, nNumRec, oDP.ArrClose, nPeriods, afStdDev)) Then Exit Sub
         If Not (oIndicators.indSimpleMovAvg(nStartRec, nNumRec, oDP.ArrClose, nPeriods, afMA)) Then Exit Sub
 
+        ' The bar before the first tested bar needs its bands for the previous-bar test.
+        afUpperBand(nStartDataRec - 1) = afMA(nStartDataRec - 1) + (fBandWidth * afStdDev(nStartDataRec - 1))
+        afLowerBand(nStartDataRec - 1) = afMA(nStartDataRec - 1) - (fBandWidth * afStdDev(nStartDataRec - 1))
         For nRec = nStartDataRec To nEndRec
             ' Example: average 100, standard deviation 4, bandwidth 2.5 gives an upper band of 110
             ' and a lower band of 90.
