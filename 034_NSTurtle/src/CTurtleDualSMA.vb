@@ -53,8 +53,8 @@ Public Class CTurtleDualSMA
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 
-        ' Returns the largest value of the first parameter, Fast Periods.
-        Return afMaxParam(0)
+        ' Returns the largest value of either parameter, Fast Periods or Slow Periods.
+        Return Math.Max(afMaxParam(0), afMaxParam(1))
 
     End Function
 
