@@ -47,8 +47,9 @@ Public Class CSystemSmoothD
 	''' Warmup period
 	''' </summary>
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-		' The larger of the first two periods plus Trigger Periods, e.g. 10, 30 and 5 give 35.
-		Return CInt(Math.Max(mafParamValue(0), mafParamValue(1)) + mafParamValue(2))
+		' The larger of the first two maximum periods plus the maximum Trigger Periods, e.g. 10,
+		' 30 and 5 give 35.
+		Return CInt(Math.Max(afMaxParm(0), afMaxParm(1)) + afMaxParm(2))
 	End Function
 
 	''' <summary>
