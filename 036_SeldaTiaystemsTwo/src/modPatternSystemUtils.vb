@@ -67,7 +67,7 @@ Friend Module modPatternSystemUtils
                             ' signal stays Sell. Either way the stored result is the original
                             ' entry i.
                             j = i + 1
-                            While j < UBound(atPatternDirection) AndAlso _
+                            While j <= UBound(atPatternDirection) AndAlso _
                                     oDP.FindRecordByDate(atPatternDirection(j).dEndDate) = nPatternEndRec
                                 nStartRec = oDP.FindRecordByDate(atPatternDirection(j).dStartDate)
                                 nPatternStrength = atPatternDirection(j).nStrength
@@ -76,8 +76,8 @@ Friend Module modPatternSystemUtils
                                     Exit While
                                 End If
                                 j += 1
-                                nStartRec = oDP.FindRecordByDate(atPatternDirection(j).dStartDate)
-                                nPatternStrength = atPatternDirection(j).nStrength
+                                nStartRec = oDP.FindRecordByDate(atPatternDirection(i).dStartDate)
+                                nPatternStrength = atPatternDirection(i).nStrength
                                 bFlag = False
                             End While
 
@@ -144,7 +144,7 @@ Friend Module modPatternSystemUtils
             For i = 0 To UBound(atPatternDirection)
                 nSignal = IIf(atPatternDirection(i).nDirection = CallaRo.CPatternBase.enuSignalSign.Up, CallaRo.enuSignals.Buy, CallaRo.enuSignals.Sell)
                 nEndPatternRec = oDP.FindRecordByDate(atPatternDirection(i).dEndDate)
-                If nEndPatternRec <= nEndRec + 1 Then
+                If nEndPatternRec >= 0 AndAlso nEndPatternRec <= nEndRec + 1 Then
                     afResults(nEndPatternRec) = atPatternDirection(i).afMeasurements(nIndex)
                 End If
             Next
