@@ -241,6 +241,7 @@ ShortExit:
                     If lfLow(lnRec) <= lf And lbCBLEntered Then
                         nCurExitRec = lnRec
                         lafExitLine(lnRec) = lf
+                        Exit For
                     End If
 
                     ' The fast EMA is above the slow EMA, which is above the loss level:
@@ -274,6 +275,7 @@ ShortExit:
                     If lfHigh(lnRec) >= lf And lbCBLEntered Then
                         nCurExitRec = lnRec
                         lafExitLine(lnRec) = lf
+                        Exit For
                     End If
 
                     ' The fast EMA is below the slow EMA, which is below the loss level:
