@@ -91,7 +91,7 @@ Module modPatternSystemUtils
                             ' Scans the following results that end on the same bar. A bullish one
                             ' that also passes IsSignal turns this short into a long.
                             j = lArrayPos + 1
-                            Do While j < UBound(atResults) AndAlso oDP.FindRecordByDate(atResults(j).dEndDate) = lEndSignal
+                            Do While j <= UBound(atResults) AndAlso oDP.FindRecordByDate(atResults(j).dEndDate) = lEndSignal
                                 nStartRec = oDP.FindRecordByDate(atResults(j).dStartDate)
                                 nCurrPower = atResults(j).nStrength
                                 If atResults(j).nDirection = enuSignalSign.am_Up And _
@@ -100,19 +100,24 @@ Module modPatternSystemUtils
                                     Exit Do
                                 End If
                                 j = j + 1
-                                ' After j moves on, the next result's start and strength are read
-                                ' before the While test runs again.
-                                nStartRec = oDP.FindRecordByDate(atResults(j).dStartDate)
-                                nCurrPower = atResults(j).nStrength
+                                ' After j moves on, the next result's start and strength are read,
+                                ' when one remains, before the While test runs again.
+                                If j <= UBound(atResults) Then
+                                    nStartRec = oDP.FindRecordByDate(atResults(j).dStartDate)
+                                    nCurrPower = atResults(j).nStrength
+                                End If
                                 bStrongerPatternPresent = False
                             Loop
                             If bStrongerPatternPresent = True Then
                                 ' bStrongerPatternPresent is only True after Exit Do, so j still
                                 ' points at the bullish result.
                                 nNewSignal = IIf(atResults(j).nDirection = enuSignalSign.am_Up, enuSignals.am_Long, enuSignals.am_Short)
+                            Else
+                                nStartRec = oDP.FindRecordByDate(atResults(lArrayPos).dStartDate)
+                                nCurrPower = atResults(lArrayPos).nStrength
                             End If
-                            ' nStartRec and nCurrPower hold the values of the last result scanned,
-                            ' which may be a later pattern than lArrayPos.
+                            ' nStartRec and nCurrPower hold the bullish result's values when the
+                            ' signal was switched to long, otherwise those of lArrayPos.
                             oSignals.AddSignalToPlot(nNewSignal, lEndSignal, New TypePatternSystemInfo(oPattern.Name, nStartRec, nCurrPower), oDP.Close(lEndSignal), enuPCDChartZone.am_PriceZone)
                             '- Create the array to be used for plotting
                             ReDim Preserve atResultsPlot(lArraySize)
