@@ -728,9 +728,6 @@ Public Class ctlNNSettings
 
         If Not IsNumeric(txtOutlierStDev.Text) OrElse CSng(txtOutlierStDev.Text) < 0 Then
             If bThrowWarnings Then MsgBox(TL("The 'Outlier Standard Deviation' value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-            ' Clearing mbInitialized stops DirtyEvent and the side switch from saving until
-            ' Initialize runs again.
-            mbInitialized = False
             Exit Function
         End If
 
@@ -762,9 +759,6 @@ Public Class ctlNNSettings
 
         If Not IsNumeric(txtMaxSamples.Text) OrElse CInt(txtMaxSamples.Text) < 1 Then
             If bThrowWarnings Then MsgBox(TL("The 'Max Samples' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-            ' Same effect as in ValidateInput: clearing mbInitialized stops later edits from being
-            ' saved until Initialize runs again.
-            mbInitialized = False
             Exit Function
         End If
 
@@ -774,31 +768,26 @@ Public Class ctlNNSettings
 
             If Not IsNumeric(txtHiddenNeurons.Text) OrElse CInt(txtHiddenNeurons.Text) < 1 Then
                 If bThrowWarnings Then MsgBox(TL("The 'Hidden Neurons' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
 
             If Not IsNumeric(txtHiddenNeuronsEL.Text) OrElse CInt(txtHiddenNeuronsEL.Text) < 0 Then
                 If bThrowWarnings Then MsgBox(TL("The 'Extra Layer Hidden Neurons' value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
 
             If Not IsNumeric(txtLearningRate.Text) OrElse CSng(txtLearningRate.Text) <= 0 Then
                 If bThrowWarnings Then MsgBox(TL("The 'Learning Rate' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
 
             If Not IsNumeric(txtMomentum.Text) OrElse CSng(txtMomentum.Text) < 0 OrElse CSng(txtMomentum.Text) > 1 Then
                 If bThrowWarnings Then MsgBox(TL("The 'Momentum' value needs to be a numeric value between 0 and 1!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
 
             If Not IsNumeric(txtMaxError.Text) OrElse CSng(txtMaxError.Text) < 0 Then
                 If bThrowWarnings Then MsgBox(TL("The 'Max Error' value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
-                mbInitialized = False
                 Exit Function
             End If
 
@@ -1010,7 +999,7 @@ Public Class ctlNNSettings
             End If
             mbDirty = True
         Else
-            If lstExtraLayer.SelectedIndex = 0 Then
+            If lstShowSettings.SelectedIndex = 0 Then
                 lstExtraLayer.SelectedIndex = IIf(moLongNN.ExtraLayer, 0, 1)
             Else
                 lstExtraLayer.SelectedIndex = IIf(moShortNN.ExtraLayer, 0, 1)
@@ -1035,7 +1024,7 @@ Public Class ctlNNSettings
     End Sub
     Private Sub lstDynamicStep_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstDynamicStep.MouseUp
         If mdelAddParam Is Nothing Then Exit Sub
-        Call mdelAddParam.Invoke(New String() {Nothing, Nothing, "Dynamic Step"}, enuFieldType.enuTextBox, False, 0, 4, 1)
+        Call mdelAddParam.Invoke(New String() {Nothing, Nothing, "Dynamic Step"}, enuFieldType.enuTextBox, False, 0, 5, 1)
     End Sub
     Private Sub optCluster_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles optCluster.MouseUp, optIndividual.MouseUp
         If mdelAddParam Is Nothing Then Exit Sub
