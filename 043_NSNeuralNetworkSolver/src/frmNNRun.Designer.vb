@@ -8,9 +8,9 @@ Partial Class frmNNRun
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            sbMainStatus.Dispose()
         End If
         MyBase.Dispose(disposing)
-        sbMainStatus.Dispose()
     End Sub
     Public WithEvents cmdReset As System.Windows.Forms.Button
     Public WithEvents fraCertaintyResults As System.Windows.Forms.GroupBox
