@@ -79,7 +79,7 @@ Public Class frmNNRun
         Dim sMsg As String
         sMsg = TL("The training process is not over.  Do you want to stop and save the current network?")
 
-        If MsgBox(sMsg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, TL("Stop Training")) = _
+        If MsgBox(sMsg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, TL("Stop Training")) = _
             MsgBoxResult.Ok Then
             sbMainStatus.Panels(0).Text = TL("Wait please...")
             sbMainStatus.Panels(1).Text = TL("")
@@ -136,6 +136,7 @@ Public Class frmNNRun
             ' field. Example: start 10:59:58.500, now 11:00:01.000 gives 60 - 59 - 57/60 -
             ' 500/60000 = 0.0417 minutes, which is 2.5 seconds.
             fMinutesPerEpoch = ((Now.Hour - nStartHour) * 60) + (Now.Minute - nStartMinute) + ((Now.Second - nStartSecond) / 60) + ((Now.Millisecond - nStartMillisecond) / 60000)
+            If fMinutesPerEpoch < 0 Then fMinutesPerEpoch += 24 * 60
         End If
 
         ' The curve and remaining time need at least two epochs.
