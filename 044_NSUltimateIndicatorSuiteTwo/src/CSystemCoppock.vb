@@ -112,7 +112,7 @@ Public Class CSystemCoppock
         End If
 
         ' Create Signals
-        For lCurrent = CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2))) To lEndRec
+        For lCurrent = Math.Max(lStartRec, CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2)))) To lEndRec
 
             ' If Coppock Crosses Zero Line Then 
             ' The bar before must have a value: Single.MinValue marks the average's warm-up.
