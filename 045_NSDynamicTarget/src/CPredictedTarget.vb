@@ -265,13 +265,13 @@ PlotExit:
       Select Case ParameterValue(4)
         Case 1
           tRatioLoss = 0.26 + (ParameterValue(5) * 0.12)
-          sSummary = "Target stop set at the  " & Format(tRatioLoss) & "" & "% Fibonacci Level."
+          sSummary = "Target stop set at the  " & Format(100 * tRatioLoss) & "" & "% Fibonacci Level."
         Case 2
           tRatioLoss = 0.16 + (ParameterValue(5) * 0.17)
-          sSummary = "Target stop set at the  " & Format(tRatioLoss) & "" & "% Tirone Level."
+          sSummary = "Target stop set at the  " & Format(100 * tRatioLoss) & "" & "% Tirone Level."
         Case 3
           tRatioLoss = IIf(ParameterValue(5) = 1, 1, 1.14 + (ParameterValue(5) * 0.12))
-          sSummary = "Target stop set at the  " & Format(tRatioLoss) & "" & "% Fibonacci Extension Level."
+          sSummary = "Target stop set at the  " & Format(100 * tRatioLoss) & "" & "% Fibonacci Extension Level."
       End Select
 
       Summary = sSummary
