@@ -191,11 +191,11 @@ Friend MustInherit Class CExprBase
     Implements IComparer(Of CExprBase).Compare
 
         ' Nodes of different types are ordered by type name, and nodes of the same type by
-        ' generated code, ignoring case.
+        ' generated code, respecting case.
         If Not oExpr1.GetType.Equals(oExpr2.GetType) Then
             Return (oExpr1.GetType.ToString.CompareTo(oExpr2.GetType.ToString))
         Else
-            Return StrComp(oExpr1.GenerateCode, oExpr2.GenerateCode, CompareMethod.Text)
+            Return StrComp(oExpr1.GenerateCode, oExpr2.GenerateCode, CompareMethod.Binary)
         End If
 
     End Function
