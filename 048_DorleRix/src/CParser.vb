@@ -357,7 +357,7 @@ Public Class CParser
                     If oBaronPlot.NumParameters >= 1 Then
                         sParam = oBaronPlot.TopExpressions(0).TopExpressions(0).GenerateCode
                     Else
-                        sParam = "Line " + CStr(asLines.Length)
+                        sParam = """Line " + CStr(asLines.Length) + """"
                     End If
                     bNew = True
                     For j As Integer = 0 To asLines.Length - 1
