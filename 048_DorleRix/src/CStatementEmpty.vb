@@ -8,7 +8,7 @@ Friend Class CStatementEmpty
     End Sub
 
     ''' <summary>
-    ''' Emits only the comment, with no indentation or line break, yet still reports one line-number
+    ''' Emits only the comment, with no indentation, followed by a line break, and reports one line-number
     ''' entry.
     ''' </summary>
     Public Overrides Function GenerateCode( _
@@ -18,7 +18,7 @@ Friend Class CStatementEmpty
         ReDim anSourceLineNumbers(0)
         anSourceLineNumbers(0) = SourceLineNumber
 
-        Return Comment
+        Return Comment & vbCrLf
 
     End Function
 
