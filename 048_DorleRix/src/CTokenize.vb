@@ -114,6 +114,7 @@ Public Class CTokenize
         'Initialize:
         oInfo.oStatus.bOK = True
         ' Every call, nested ones included, starts with an OK status.
+        ' GetIfExpressions checks the status after a single-line If's Then part, before its Else part is tokenized.
         oInfo.oStatus.nLineNumber = -1
         oInfo.oStatus.sErrorMsg = Nothing
 
@@ -318,7 +319,7 @@ Public Class CTokenize
                 End Select
 
                 'Process line separator ':':
-                ProcessLineSeparator(asWords, sComment, i, i, asLines, anLineNumbers, nStatements)
+                ProcessLineSeparator(asWords, sComment, i, anLineNumbers(i), asLines, anLineNumbers, nStatements)
             Else
                 'Empty line:
                 If sComment.Length > 0 Then
@@ -545,6 +546,7 @@ Public Class CTokenize
                         Return True
                     Else
                         nPrevStatement = enuVBStatements.enuUnknown
+                        bCaseElseExists = False
                     End If
                 Case enuVBStatements.enuIfElse
                     If nPrevStatement <> enuVBStatements.enuIfThen Then
@@ -638,21 +640,25 @@ Public Class CTokenize
     End Function
     ''' <summary>
     ''' Counting is per merged line, so brackets cannot span lines except through a "_"
-    ''' continuation. Counting stops at the first apostrophe. A count below zero fails at once, so
+    ''' continuation. Brackets inside string literals are skipped, and counting stops at the first
+    ''' apostrophe outside them. A count below zero fails at once, so
     ''' ")(" is rejected even though it balances.
     ''' </summary>
     Private Shared Function ValidParenthesis(ByVal asLines() As String, ByVal anLineNumber() As Integer, _
                                              ByVal oInfo As CParseInfo) As Boolean
         Dim i, nCount As Integer
+        Dim bInsideQuotes As Boolean
         Dim acLine() As Char
         For i = 0 To asLines.Length - 1
             If asLines(i).Contains("(") Or asLines(i).Contains(")") Then
                 nCount = 0
+                bInsideQuotes = False
                 acLine = asLines(i).Trim.ToCharArray
                 For j As Integer = 0 To acLine.Length - 1
-                    If acLine(j) = "("c Then nCount += 1
-                    If acLine(j) = ")"c Then nCount -= 1
-                    If acLine(j) = "'" Then Exit For
+                    If acLine(j) = """"c Then bInsideQuotes = Not bInsideQuotes
+                    If acLine(j) = "("c AndAlso Not bInsideQuotes Then nCount += 1
+                    If acLine(j) = ")"c AndAlso Not bInsideQuotes Then nCount -= 1
+                    If acLine(j) = "'" AndAlso Not bInsideQuotes Then Exit For
                     If nCount < 0 Then
                         'Error: not enough opening Parenthesis '(':
                         SetStatus(oInfo, anLineNumber(i), "Too many closing parenthesis ')'.")
@@ -1058,13 +1064,18 @@ Public Class CTokenize
         'Detect pragams:
         Select Case asWords(1)
             Case "Indicator", "System", "Stop", "NamedFormula", "Float", "Boolean", "Filter", "ColorCharts", _
-                    "TradePlans", "TechnicalFormula", "Measurement", "TorbeTo", "NamedFormulaTradeRanking"
+                    "TradePlans", "TechnicalFormula", "Measurement", "TorbeTo", "NamedFormulaTradeRanking", _
+                    "NamedFormulaMarketState", "NamedFormulaTradeFiltering"
                 Return New CStatementPragma(CStatementPragma.enuPragmaType.enuOther, sLine)
 
             ' This also matches the "PARAM" accepted during classification, since comparisons
             ' ignore case.
             Case "Param"
                 'Get parameter name (enclosed in double quotes):
+                If asWords.Length < 3 Then
+                    SetStatus(oInfo, anLineNumbers(nLineIndex), "Parameter name expected.")
+                    Return New CStatementInvalidSyntax(sLine)
+                End If
                 sParamName = asWords(2).Trim
                 ' Quotes are stripped from a quoted name. A name with a quote on one side only, or
                 ' an empty quoted name, is rejected. A name without quotes is used as it stands.
@@ -1322,7 +1333,7 @@ Public Class CTokenize
         osIf = New CStatementIf(New CExprBase() {oCondExpr}, New CStatementBase() {oThenStatement}, _
                                    oElseStatement)
         osIf.SetUnassignedLineNumbers(anLineNumbers(nLineIndex))
-        osIf.EndIfLineNumber = nLineIndex
+        osIf.EndIfLineNumber = anLineNumbers(nLineIndex)
         Return osIf
     End Function
     Private Shared Function TokenizeIfThenElse(ByVal asLines() As String, ByVal anStatements() As enuVBStatements, _
@@ -1487,6 +1498,7 @@ Public Class CTokenize
             If nElse >= 0 Then
                 sStatementThen = String.Join(" ", asWords, nThen + 1, nElse - nThen - 1)
                 oThenStatement = Tokenize(sStatementThen, nLineNumber, colVars, oInfo)
+                If Not oInfo.oStatus.bOK Then Return False
                 sStatementElse = String.Join(" ", asWords, nElse + 1, asWords.Length - nElse - 1)
                 oElseStatement = Tokenize(sStatementElse, nLineNumber, colVars, oInfo)
             Else
@@ -1599,13 +1611,13 @@ Public Class CTokenize
                         ' argument list; the name is then blanked. Example: "Case 1, 3 To 5" gives
                         ' a call with the arguments 1 and (3 To 5).
                         oExpr = CType(TokenizeExpression("func ( " & sCaseExpr & " )", colVars, oInfo, anLineNumbers(i)), CExprFunctionCall)
-                        oExpr.FunctionName = ""
-                        oExprs(nCmdGroup) = oExpr
                         'Error in parsing expression?
-                        If oSelectVar Is Nothing Then
+                        If oExpr Is Nothing Then
                             SetStatus(oInfo, anLineNumbers(i), "Expression expected.")
                             Return New CStatementInvalidSyntax(asLines(i))
                         End If
+                        oExpr.FunctionName = ""
+                        oExprs(nCmdGroup) = oExpr
                     End If
 
                 Case enuVBStatements.enuCaseElse
@@ -2202,12 +2214,12 @@ Public Class CTokenize
                         'Copy expression part from input:
                         j = i - oRPNFunction.nNumArguments
                         ' Collects the timeframe sub-expression backwards. Each collected token
-                        ' widens the span by its own argument count, so a function token with two
+                        ' widens the span by its own operand count, so a function token with two
                         ' arguments pulls in the two tokens before it.
                         nStartIndex = j
                         Do
                             osExprRPN.Add(oRPN(j))
-                            nStartIndex -= oRPN(j).nNumArguments
+                            nStartIndex -= NumOperands(oRPN(j))
                             j -= 1
                         Loop Until j < nStartIndex
 
@@ -2224,12 +2236,12 @@ Public Class CTokenize
                         sTFExpression = """" & sTFExpression.Replace("""", """""") & """"
                         oTFToken = New CTokenize.TypeRPN(sTFExpression, enuTokenType.enuStringLiteral, 0%)
                         ' After this token is added, i is moved past the copied arguments and the
-                        ' timeframe tokens, using the sub-expression count of the converted tree.
+                        ' timeframe tokens, using the number of timeframe tokens collected.
                         ' The For step then moves one more.
                         oRet.Add(oTFToken)
 
                         'Set next token to look at to get function name:
-                        i -= (oRPNFunction.nNumArguments - 1) + (oExpr.Expressions.Length + 1)
+                        i -= (oRPNFunction.nNumArguments - 1) + osExprRPN.Count
                     End If
                 End If
             Else
@@ -2241,6 +2253,13 @@ Public Class CTokenize
         ' Restores the front-to-back RPN order.
         oRet.Reverse()
         Return oRet
+    End Function
+
+    'Number of preceding RPN tokens that a token takes as its operands:
+    Private Shared Function NumOperands(ByVal oToken As TypeRPN) As Integer
+        If oToken.nType <> enuTokenType.enuOperator Then Return oToken.nNumArguments
+        If oToken.sToken = "Not" Then Return 1
+        Return 2
     End Function
 
     'Convert the sub into an array of tokens in reverse polish notation order:
@@ -2621,7 +2640,7 @@ Public Class CTokenize
                 sToken = sLine.Substring(nEnd, 1)
 
                 'Don't add space between "&" and "H"/"O" to get the full hex/octal number:
-                If sToken <> "&" OrElse (StrComp(sLine.Substring(nEnd, 2), "&H", CompareMethod.Text) <> 0 AndAlso _
+                If sToken <> "&" OrElse nEnd + 1 >= sLine.Length OrElse (StrComp(sLine.Substring(nEnd, 2), "&H", CompareMethod.Text) <> 0 AndAlso _
                         StrComp(sLine.Substring(nEnd, 2), "&O", CompareMethod.Text) <> 0) Then
                     'Break line but keep operator which is added as a break point:
                     sLine = sLine.Substring(0, nEnd) & " " & sToken & " " & sLine.Substring(nEnd + 1)
