@@ -867,6 +867,7 @@ Friend Class CStatements
         ' A non-blank comment on the list is written on its own line before the statements.
         If Comment.Trim.Length > 0 Then
             sCode = GetIndentation(nIndent) + Comment + vbCrLf
+            AddLineNumber(anSourceLineNumbers, SourceLineNumber)
         End If
         For nIf As Integer = 0 To maoStatements.Count - 1
             sStmtCode = maoStatements(nIf).GenerateCode(nIndent, anTmpLineNumbers)
