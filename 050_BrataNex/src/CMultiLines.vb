@@ -32,6 +32,7 @@ Public Class CMultiLines
         manBox = Nothing
         manNumPoints = Nothing
         manStyleIndex = Nothing
+        mnNumLines = 0
         Return Nothing
     End Function
 
@@ -301,7 +302,7 @@ Public Class CMultiLines
 
         'Line
         nI = nStart
-        If ((oDYObj Is Nothing) Or (oDYObj.Length < 1)) Then
+        If ((oDYObj Is Nothing) OrElse (oDYObj.Length < 1)) Then
             bError = True
         Else
             nNumLines = CInt(oDYObj(nI))
@@ -560,6 +561,8 @@ Public Class CMultiLines
                 mnNumStrings = nNumStrings
             End If
         Catch oEX As Exception
+            mnNumLines = 0
+            mnNumStrings = 0
             Throw oEX
         Finally
             oBR.Close()
