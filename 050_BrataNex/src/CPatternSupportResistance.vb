@@ -390,7 +390,7 @@ Public Class CPatternSupportResistance
                     End If
                 Next
 
-                If ProcessLine(i, oTLData, tPattern, slPatternData, slFormingData) Or bContinuing = False Then
+                If bContinuing = False OrElse ProcessLine(i, oTLData, tPattern, slPatternData, slFormingData) Then
                     slFormingData.RemoveAt(j)
                     oBlob = DirectCast(tPattern.oBlob, CBlob)
                     ' If the removed line held the side's earliest start, recompute it from the
