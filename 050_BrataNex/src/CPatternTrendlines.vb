@@ -377,7 +377,7 @@ Public Class CPatternTrendlines
                                                                     oDP, False
                                                                     )
       oBlob = CBlob.DecodeBlob(tResult.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-      If oBlob.bHasError Then
+      If oBlob Is Nothing OrElse oBlob.bHasError Then
          Exit Sub
       End If
 
@@ -1138,7 +1138,7 @@ Public Class CPatternTrendlines
                bOK Then
 
                'From Patterns
-               Call AddNewPattern(nTerm, sType, sSlope, sNumPivots,
+               Call AddNewPattern(nTerm, sName, sSlope, sNumPivots,
                                   sKey, Me.PatternDescription(sKey),
                                   Me.msName, tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec,
                                   enuPatternType.enuExpired, 0, oBlob,
