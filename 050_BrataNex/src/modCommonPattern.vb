@@ -381,12 +381,12 @@ Public Module modCommonPattern
         ReDim anXLo(nLength)
         ReDim afYLo(nLength)
         For n = 0 To nLength
-            ' CShort throws OverflowException for record numbers above 32767.
-            anXHi(n) = CShort(nCurr)
+            ' Record numbers are stored as Integer, with no 16-bit limit.
+            anXHi(n) = nCurr
             ' The band is the fitted line's value at each record, shifted by that record's ATR
             ' times fMultiplier.
             afYHi(n) = CLeastSquares.Value(fCoefA, fCoefB, nCurr) + oData.afATR(nCurr) * fMultiplier
-            anXLo(n) = CShort(nCurr)
+            anXLo(n) = nCurr
             afYLo(n) = CLeastSquares.Value(fCoefA, fCoefB, nCurr) - oData.afATR(nCurr) * fMultiplier
             nCurr += 1
         Next n
