@@ -48,6 +48,7 @@ Public Class ARM2_PivotPoint
 
         anType(enuTerm, 0) = 999
         anPoint(enuTerm, 0) = nToday
+        anFound(enuTerm) = 0
 
         ' Find the most recent peak and valley.
 
