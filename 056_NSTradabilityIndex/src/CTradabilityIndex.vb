@@ -65,6 +65,7 @@ Public Class CTradabilityIndex
         If (oDP.NumRec < mafParamValue(1)) Then Return
         If (oDP.NumRec < mafParamValue(2)) Then Return
         If (oDP.NumRec < mafParamValue(0)) Then Return
+        If (mafParamValue(0) <= 0) Then Return
 
         lEndRec = oDP.NumRec - 1
         lStartRec = 0
