@@ -62,10 +62,10 @@ Module modPatternSystemUtils
 							'use that.
 							bFound = False
 							' The scan looks only at following results that end on the same bar,
-							' and stops before the last array element.
+							' and runs through the last array element.
 							lCtrB = lCtrA + 1
                             'Find first bullish signal...
-                            While lCtrB < UBound(atResults) AndAlso (oDP.FindRecordByDate(atResults(lCtrB).dEndDate) = lExitRecord)
+                            While lCtrB <= UBound(atResults) AndAlso (oDP.FindRecordByDate(atResults(lCtrB).dEndDate) = lExitRecord)
                                 nStartRec = oDP.FindRecordByDate(atResults(lCtrB).dStartDate)
                                 nPatternPowerLoc = atResults(lCtrB).nStrength
 
@@ -76,8 +76,8 @@ Module modPatternSystemUtils
                                     Exit While
                                 End If
                                 lCtrB = lCtrB + 1
-                                nStartRec = oDP.FindRecordByDate(atResults(lCtrB).dStartDate)
-                                nPatternPowerLoc = atResults(lCtrB).nStrength
+                                nStartRec = oDP.FindRecordByDate(atResults(lCtrA).dStartDate)
+                                nPatternPowerLoc = atResults(lCtrA).nStrength
                                 bFound = False
                             End While
                             ' bFound is set only for a bullish result, so this always turns the
@@ -140,7 +140,7 @@ Module modPatternSystemUtils
 
 				lExitRecord = oDP.FindRecordByDate(atResults(lCtrA).dEndDate)
 				' When several patterns end on one bar, the last one read sets the value.
-				If lExitRecord <= nEndRec + 1 Then _
+				If lExitRecord >= 0 AndAlso lExitRecord <= nEndRec + 1 Then _
 				afSignals(lExitRecord) = atResults(lCtrA).afMeasurements(nIndex)
 			Next
 		End If
