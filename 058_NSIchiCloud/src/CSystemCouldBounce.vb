@@ -113,7 +113,7 @@ Public Class CSystemCouldBounce
         ' A positive highest afTop means at least one bar in the look-back had its low above the
         ' band.
         If oIndicators.indHighestHigh(0, oDP.NumRec, afTop, CInt(ParameterValue(5)), afUpperCloudLimit) = False Then Exit Sub
-        If oIndicators.indLowestLow(0, oDP.NumRec, afBot, CInt(ParameterValue(5)), afLowerCloudLimit) = False Then Exit Sub
+        If oIndicators.indHighestHigh(0, oDP.NumRec, afBot, CInt(ParameterValue(5)), afLowerCloudLimit) = False Then Exit Sub
 
         For lCnt = Math.Max(1, lStartRec) To lEndRec
             fATR = oDP.ATR(lCnt) * ParameterValue(4)
@@ -130,8 +130,8 @@ Public Class CSystemCouldBounce
                 End If
             ElseIf afSpanA(lCnt) < afSpanB(lCnt) Then 'in downtrend
                 ' Mirror of the buy test for the lower band.
-                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) >= (afSpanB(lCnt - 1) - fATR)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt))) OrElse
-                    (aHigh(lCnt - 1) < (afSpanB(lCnt - 1) - fATR)) AndAlso (aHigh(lCnt) >= afLowLimit(lCnt)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt)) Then
+                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) >= (afSpanA(lCnt - 1) - fATR)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt))) OrElse
+                    (aHigh(lCnt - 1) < (afSpanA(lCnt - 1) - fATR)) AndAlso (aHigh(lCnt) >= afLowLimit(lCnt)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt)) Then
                     oSignals.AddSignalToPlot(enuSignals.InsSell, lCnt, afSpanA(lCnt), enuPCDChartZone.PriceZone)
                 End If
             End If
