@@ -118,14 +118,14 @@ Public Class CSystemRedCouldBounce
             If afSpanA(lCnt) < afSpanB(lCnt) Then
                 ' AndAlso binds tighter than OrElse, so the leading group in parentheses is one
                 ' alternative and the trailing three conditions together are the other.
-                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) <= (afSpanB(lCnt - 1) + fATR)) AndAlso (afMovAvg(lCnt) > afHighLimit(lCnt))) OrElse
+                If ((afUpperCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) <= (afSpanB(lCnt - 1) + fATR)) AndAlso (afMovAvg(lCnt) > afHighLimit(lCnt))) OrElse
                     (aLow(lCnt - 1) > (afSpanB(lCnt - 1) + fATR)) AndAlso (aLow(lCnt) <= afHighLimit(lCnt)) AndAlso (afMovAvg(lCnt) > afHighLimit(lCnt)) Then
                     ' The buy mark is placed at span B.
                     oSignals.AddSignalToPlot(enuSignals.InsBuy, lCnt, afSpanB(lCnt), enuPCDChartZone.PriceZone)
                 End If
             ElseIf afSpanA(lCnt) > afSpanB(lCnt) Then
-                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) >= (afSpanA(lCnt - 1) - fATR)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt))) OrElse
-                    (aHigh(lCnt - 1) < (afSpanA(lCnt - 1) - fATR)) AndAlso (aHigh(lCnt) >= afLowLimit(lCnt)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt)) Then
+                If ((afLowerCloudLimit(lCnt) > 0) AndAlso (afMovAvg(lCnt - 1) >= (afSpanB(lCnt - 1) - fATR)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt))) OrElse
+                    (aHigh(lCnt - 1) < (afSpanB(lCnt - 1) - fATR)) AndAlso (aHigh(lCnt) >= afLowLimit(lCnt)) AndAlso (afMovAvg(lCnt) < afLowLimit(lCnt)) Then
                     ' The sell mark is placed at span A.
                     oSignals.AddSignalToPlot(enuSignals.InsSell, lCnt, afSpanA(lCnt), enuPCDChartZone.PriceZone)
                 End If
