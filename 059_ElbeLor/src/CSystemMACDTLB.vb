@@ -143,7 +143,7 @@ Public Class CSystemMACDTLB
         Dim bPlotCross As Boolean = True
 
         'calculate all data
-        If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrHigh, nIndShortParam, nIndLongParam, afData) Then
+        If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrClose, nIndShortParam, nIndLongParam, afData) Then
 
             aoPatterns = RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, moTrendlines, moInd, afData)
 
@@ -179,18 +179,18 @@ Public Class CSystemMACDTLB
 
         If oDP.NumRec > 0 Then
             'calculate all data
-            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrHigh, nIndShortParam, nIndLongParam, afMACD) Then
+            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrClose, nIndShortParam, nIndLongParam, afMACD) Then
 
                 Dim pMovAvg() As Single
 
                 aoPatterns = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moTrendlines, moInd, afMACD)
 
-                ' Signals are filtered and recorded from the high-based MACD before afMACD is
+                ' Signals are filtered and recorded from the close-based MACD before afMACD is
                 ' overwritten below.
                 aoPatterns = FilterSignals(0, oDP.NumRec - 1, fShortEnterTrigger, fLongEnterTrigger, 0, bPlotCross, oDP, afMACD, aoPatterns)
                 Call RecordSignals(aoPatterns, oDP, oSignals, afMACD)
-                ' Recomputes MACD from closes into the same array for display. From here on,
-                ' afMACD no longer holds the series the signals came from.
+                ' Recomputes MACD from closes into the same array for display, the same series
+                ' the signals came from.
                 If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrClose, nIndShortParam, nIndLongParam, afMACD) Then
                     ' Adds a 9-bar EMA of the close-based MACD with a fixed length, not taken from
                     ' any parameter.
