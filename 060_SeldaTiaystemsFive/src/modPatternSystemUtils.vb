@@ -109,10 +109,10 @@ Friend Module modPatternSystemUtils
                                     Exit For
                                 End If
 
-                                ' These values are overwritten on each pass. The info passed below
-                                ' describes the last pattern examined, not always tPatterns(i).
-                                nPatternStartRec = oDP.FindRecordByDate(tPatterns(j).dStartDate)
-                                nPatternStrength = tPatterns(j).nStrength
+                                ' These values are reset on each pass. The info passed below
+                                ' describes tPatterns(i) unless a double was found.
+                                nPatternStartRec = oDP.FindRecordByDate(tPatterns(i).dStartDate)
+                                nPatternStrength = tPatterns(i).nStrength
 
                                 bHasDouble = False
                             Next j
@@ -209,7 +209,7 @@ Friend Module modPatternSystemUtils
 
                 nSignal = CInt(IIf(tPatterns(i).nDirection = CPatternBase.enuSignalSign.Bull, enuSignals.BUY, enuSignals.SELL))
                 nDestinationIndex = oDP.FindRecordByDate(tPatterns(i).dEndDate)
-                If nDestinationIndex <= nEndRec + 1 Then
+                If nDestinationIndex >= 0 AndAlso nDestinationIndex <= nEndRec + 1 Then
                     afMeasurement(nDestinationIndex) = tPatterns(i).afMeasurements(nIndex)
                 End If
 
