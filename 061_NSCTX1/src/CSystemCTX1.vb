@@ -300,8 +300,8 @@ Public Class CSystemCTX1
                             ' below the high. For example, a high of 50 with volatility 4 needs a
                             ' close under 49.
                             If afClose(lRR) < (afHigh(lRR) - afWVShort(lRR) * 0.25) Then
-                                ' The marker is placed at the bar's CCI value.
-                                Call oSignals.AddSignalToPlot(enuSignals.BuyAtMarket, lRR, afDest(lRR), enuPCDChartZone.Primary)
+                                ' The marker is placed at the bar's low.
+                                Call oSignals.AddSignalToPlot(enuSignals.BuyAtMarket, lRR, afLow(lRR), enuPCDChartZone.Primary)
                             End If
                         End If
                     End If
