@@ -165,9 +165,9 @@ Public Class CSystemSwing13 : Inherits CSystemBase
 		bRule1 = False
 		bRule2 = False
 
-		' Marks records lStartRec through lPeriods - 1 as unset by writing Single.MinValue into
+		' Marks records lStartRec through lStartRec + lPeriods - 1 as unset by writing Single.MinValue into
 		' the indicator array itself. GetStartIndex later skips these values when plotting.
-		For lRec = lStartRec To lPeriods - 1
+		For lRec = lStartRec To lStartRec + lPeriods - 1
 
 			afDest(lRec) = Single.MinValue
 
