@@ -330,7 +330,7 @@ Imports EvmeRen
 			dtData = oConn.GetDataTable(sSQL, sTable)
 			If dtData Is Nothing OrElse dtData.Rows.Count = 0 Then
 				ResetMatrix()
-				dtData.Dispose()
+				If dtData IsNot Nothing Then dtData.Dispose()
 				dtData = Nothing
 				oConn.Close()
 				oConn.Dispose()
@@ -375,6 +375,10 @@ Imports EvmeRen
 			dtData.Dispose()
 			dtData = Nothing
 		Catch
+			ResetMatrix()
+			oConn.Close()
+			oConn.Dispose()
+			Return False
 		End Try
 
 		oConn.Close()
@@ -527,6 +531,8 @@ Imports EvmeRen
 				dtData = Nothing
 			End If
 		Catch
+			bData = False
+			ResetMatrix()
 		End Try
 
 		oConn.Close()
@@ -830,7 +836,7 @@ Imports EvmeRen
 		dtData = oConn.GetDataTable(sSQL, sTable)
 
 		If dtData Is Nothing OrElse dtData.Rows.Count = 0 Then
-			dtData.Dispose()
+			If dtData IsNot Nothing Then dtData.Dispose()
 			dtData = Nothing
 			Return False
 		End If
@@ -1059,7 +1065,7 @@ Imports EvmeRen
 				sSQL = NumericToUS(nBin) & ", " & AddNecessaryFields(sSymbol)
 
 				sStatement = "INSERT INTO [" & sTable
-				sStatement &= "] VALUES(" & sSQL & mafOutputGrid(nBin) & ")"
+				sStatement &= "] VALUES(" & sSQL & NumericToUS(mafOutputGrid(nBin)) & ")"
 
 				oConn.ExecuteNonQuery(sStatement)
 			Next nBin
@@ -1091,7 +1097,7 @@ Imports EvmeRen
 				' gives one row per symbol.
 				sSQL = NumericToUS(nBin + 1) & ", " & AddNecessaryFields(sSymbol)
 				With matVariableStats(nInput)
-					sSQL &= .afAvg(nBin) & ", " & .afMax(nBin) & ", " & .afMin(nBin) & ", " & .afMedian(nBin) & ", " & .afQuartileDown(nBin) & ", " & .afQuartileUp(nBin) & ", " & .afStDev(nBin) & ", " & .anSamples(nBin)
+					sSQL &= NumericToUS(.afAvg(nBin)) & ", " & NumericToUS(.afMax(nBin)) & ", " & NumericToUS(.afMin(nBin)) & ", " & NumericToUS(.afMedian(nBin)) & ", " & NumericToUS(.afQuartileDown(nBin)) & ", " & NumericToUS(.afQuartileUp(nBin)) & ", " & NumericToUS(.afStDev(nBin)) & ", " & NumericToUS(.anSamples(nBin))
 				End With
 
 				sSQL = "INSERT INTO [" & sTable & "] VALUES(" & sSQL & ")"
@@ -1265,6 +1271,8 @@ Imports EvmeRen
 
 		oConn.Open()
 		If Not oConn.TableExists(sTable) Then
+			oConn.Close()
+			oConn.Dispose()
 			Return ""
 		End If
 		oConn.Close()
@@ -1435,6 +1443,8 @@ Imports EvmeRen
 		dtData = oConn.GetDataTable(sSQL, sTable)
 
 		If dtData Is Nothing Then
+			oConn.Close()
+			oConn.Dispose()
 			Exit Sub
 		End If
 
@@ -1512,7 +1522,11 @@ Imports EvmeRen
 			sSQL &= AddWhereStatement(sSymbol)
 			sSQL &= " ORDER BY Epoch ASC"
 			dtInfo = oConn.GetDataTable(sSQL, sTable)
-			If dtInfo Is Nothing Then Return 0
+			If dtInfo Is Nothing Then
+				oConn.Close()
+				oConn.Dispose()
+				Return 0
+			End If
 			' Rows are ascending, so the last row gives the highest epoch.
 			For nIndex = 0 To dtInfo.Rows.Count - 1
 				nCount = dtInfo.Rows(nIndex).Item("Epoch")
@@ -1549,7 +1563,11 @@ Imports EvmeRen
 		sSQL &= AddWhereStatement(sSymbol)
 		sSQL &= " ORDER BY Epoch ASC"
 		dtInfo = oConn.GetDataTable(sSQL, sTable)
-		If dtInfo Is Nothing Then Exit Sub
+		If dtInfo Is Nothing Then
+			oConn.Close()
+			oConn.Dispose()
+			Exit Sub
+		End If
 		For i = 0 To dtInfo.Rows.Count - 1
 			afError(i + 1) = dtInfo.Rows(i).Item("Certainty")
 		Next i
@@ -1971,8 +1989,14 @@ TryAgain:
 			Return nNumSamples
 
 		Catch eOutOfMemory As System.OutOfMemoryException
+			oConn.Close()
+			oConn.Dispose()
 			MsgBox(TL("Try collecting fewer data samples (use a smaller data collection period and/or symbol list)."), vbExclamation, TL("Insufficient memory"))
 			Throw New CException(Err.Number, Err.Description, eOutOfMemory)
+		Catch eOther As System.Exception
+			oConn.Close()
+			oConn.Dispose()
+			Throw
 
 		End Try
 
@@ -2413,13 +2437,13 @@ TryAgain:
 		' Categorical bins have equal low and high and are matched exactly. Other bins use (low,
 		' high], leaving out an infinite end.
 		If fBinLow = fBinHigh Then
-			sSQL &= " AND Input" & nVariable & " = " & fBinHigh
+			sSQL &= " AND Input" & nVariable & " = " & NumericToUS(fBinHigh)
 		Else
 			If Not Single.IsNegativeInfinity(fBinLow) Then
-				sSQL &= " AND Input" & nVariable & " > " & fBinLow
+				sSQL &= " AND Input" & nVariable & " > " & NumericToUS(fBinLow)
 			End If
 			If Not Single.IsPositiveInfinity(fBinHigh) Then
-				sSQL &= " AND Input" & nVariable & " <= " & fBinHigh
+				sSQL &= " AND Input" & nVariable & " <= " & NumericToUS(fBinHigh)
 			End If
 		End If
 		sSQL &= " AND Condition" & nVariable & " = True"
