@@ -300,7 +300,7 @@ Public Class ctlMatrixSettings
     ''' These fields affect only the search, so they mark the control dirty without requiring new
     ''' samples or mining.
     ''' </summary>
-    Private Sub DirtyEvent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtIterations.TextChanged, txtSurvivors.TextChanged, txtPopulation.TextChanged, txtConvergence.TextChanged, txtWarmup.TextChanged
+    Private Sub DirtyEvent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtIterations.TextChanged, txtSurvivors.TextChanged, txtPopulation.TextChanged, txtConvergence.TextChanged, txtWarmup.TextChanged, txtMutation.TextChanged
         mbDirty = True
     End Sub
     ''' <summary>
@@ -334,8 +334,8 @@ Public Class ctlMatrixSettings
     ''' are disabled.
     ''' </summary>
     Private Sub chkDataMining_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDataMining.CheckedChanged
-        fraSearchSettings.Enabled = Not chkDataMining.Checked
-        fraConvergenceSettings.Enabled = Not chkDataMining.Checked
+        fraSearchSettings.Enabled = mbEditable AndAlso Not chkDataMining.Checked
+        fraConvergenceSettings.Enabled = mbEditable AndAlso Not chkDataMining.Checked
         mbDirty = True
     End Sub
 
