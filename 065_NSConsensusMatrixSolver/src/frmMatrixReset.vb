@@ -44,7 +44,7 @@ Public Class frmMatrixReset
             Message &= TL("data samples")
         End If
         ' Answering No keeps the dialog open so the choices can be changed.
-        If MsgBox(TL("You are about to delete the " & Message & TL(". Are you sure?")), MsgBoxStyle.YesNo, TL("Reset")) = MsgBoxResult.Yes Then
+        If MsgBox(TL("You are about to delete the ") & Message & TL(". Are you sure?"), MsgBoxStyle.YesNo, TL("Reset")) = MsgBoxResult.Yes Then
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
         End If
