@@ -9,9 +9,9 @@ Partial Class frmMatrixRun
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            sbMainStatus.Dispose()
         End If
         MyBase.Dispose(disposing)
-        sbMainStatus.Dispose()
     End Sub
 
     'Required by the Windows Form Designer
