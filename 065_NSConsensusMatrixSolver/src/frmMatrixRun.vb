@@ -55,7 +55,7 @@ Public Class frmMatrixRun
         Dim sMsg As String
 
         sMsg = TL("The training process is not over.  Do you want to stop and save the current matrix?")
-        If MsgBox(sMsg, MsgBoxStyle.Question Or MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical, TL("Stop Training")) = MsgBoxResult.Ok Then
+        If MsgBox(sMsg, MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, TL("Stop Training")) = MsgBoxResult.Ok Then
             sbMainStatus.Panels(0).Text = TL("Wait please...")
             sbMainStatus.Panels(1).Text = TL("")
             moMatrix.Quit(True)
@@ -103,6 +103,8 @@ Public Class frmMatrixRun
             ' Minutes between iterations 1 and 2, built from clock parts. For example,
             ' 10:59:30.500 to 11:00:15.000 gives 60 - 59 - 15/60 - 500/60000 = about 0.74 minutes.
             mfMinuteIter = ((Now.Hour - mnHour0) * 60) + (Now.Minute - mnMinute0) + (Now.Second - mnSecond0) / 60 + (Now.Millisecond - mnMilliSecond0) / 60000
+            ' An interval that spans midnight comes out negative, so a full day is added back.
+            If mfMinuteIter < 0 Then mfMinuteIter += 1440
         End If
 
         If lCurrentRecord > 1 Then
@@ -157,7 +159,7 @@ Public Class frmMatrixRun
         Dim argafTarget3() As Single
 
         ' In data-mining mode the certainty frame is hidden and the form shrinks by its height.
-        If oLongMatrix.DataMining Then
+        If oLongMatrix IsNot Nothing AndAlso oLongMatrix.DataMining Then
             fraCertaintyResults.Visible = False
             Height = Height - fraCertaintyResults.Height
         End If
