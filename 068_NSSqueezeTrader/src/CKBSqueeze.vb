@@ -178,12 +178,14 @@ Public Class CKBSqueeze
 		ReDim aiColorsHist(oDP.NumRec - 1)
 		ReDim afHistUp(oDP.NumRec - 1)
 		ReDim afHistDown(oDP.NumRec - 1)
-		' Starts at the KC period, so i - 1 stays valid while that period is at least 1. Bars
-		' before it are neither shifted nor coloured.
-		For i = lKCPeriods To oDP.NumRec - 1
-			' Momentum is treated as centred on 100 (the stop also compares with 100), so 102.5
-			' becomes 2.5.
+		' Momentum is treated as centred on 100 (the stop also compares with 100), so 102.5
+		' becomes 2.5. Bars before the average's first full window are left as they are.
+		For i = lMomentumMomPeriod + lMomentumMomSMAPeriod - 1 To oDP.NumRec - 1
 			afMomentumSMA(i) = afMomentumSMA(i) - 100
+		Next i
+		' Starts at the KC period, so i - 1 stays valid while that period is at least 1. Bars
+		' before it are not coloured.
+		For i = lKCPeriods To oDP.NumRec - 1
 
 			'colors for dots
 			If afBolUp(i) < afKCUp(i) OrElse afBolDown(i) > afKCDown(i) Then
