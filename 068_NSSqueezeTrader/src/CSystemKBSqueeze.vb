@@ -90,8 +90,12 @@ Public Class CSystemKBSqueeze
 
 		afClose = oDP.ArrClose()
 
-		' The loop never starts before the warmup. bHadSqueeze starts False, so if the first bar
+		' The loop never starts before the warmup. bHadSqueeze is taken from the bar before the
+		' range when that bar is past the warmup; otherwise it starts False, so if the first bar
 		' is already released it signals at once.
+		If lStartRec > WarmupPeriod(Nothing) Then
+			bHadSqueeze = (afBolUp(lStartRec - 1) >= afKCUp(lStartRec - 1) AndAlso afBolDown(lStartRec - 1) <= afKCDown(lStartRec - 1))
+		End If
 		For i = Math.Max(WarmupPeriod(Nothing), lStartRec) To lEndRec
 
 			'has squeeze
