@@ -518,7 +518,7 @@ Public Class CNSP33LongMFilterSystem
             If (adStD(nRec).Month <> adStD(nRec - 1).Month) Then
                 ' The divisions below are made only when the averaged ranges at these offsets are
                 ' nonzero.
-                If ((afVector(nRec) <> 0) And (afVector(nRec - 60) <> 0) And (afVector(nRec - 120) <> 0) And (afVector(nRec - 240) <> 0) And (afVector(nRec - 360) <> 0)) Then
+                If ((afVector(nRec) <> 0) And (afVector(nRec - 60) <> 0) And (afVector(nRec - 120) <> 0) And (afVector(nRec - 180) <> 0) And (afVector(nRec - 240) <> 0) And (afVector(nRec - 360) <> 0)) Then
 
                     ' Width of the 60-bar channel over the 60-bar average range must exceed 7 now,
                     ' and 60 and 120 bars back. Example: high 80, low 52 and average range 3.5
