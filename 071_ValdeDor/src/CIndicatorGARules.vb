@@ -306,7 +306,7 @@ Public Class CIndicatorGARules
             Dim dtLastLoaded As Date = System.IO.File.GetLastWriteTime(sFile)
             Dim oGA As CallaRo.CStrategyBlockBase = goGlobals.Utility.GASignals(sGAName, sStrategy, dtLastWritten)
             If oGA Is Nothing OrElse dtLastLoaded <> dtLastWritten Then
-                If moGABlock IsNot Nothing Then moGABlock.Dispose()
+                ' The previous block may still be shared through the cache, so it is not disposed here.
                 moGABlock = New NSVotingEngine.CBlockGASignals
                 moGABlock.UniqueID = sGAName
                 moGABlock.LoadSettings(sFile, "", "", "")
