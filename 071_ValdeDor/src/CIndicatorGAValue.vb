@@ -55,12 +55,16 @@ Public Class CIndicatorGAValue
             "Jet OLEDB:System database=;" & _
             "Extended Properties=;Mode=Share Deny None;Persist Security Info=False;" & _
             "Data Source=" & sFile)
-        oCon.Open()
-        ' Either the long or the short rules table shows that the block was trained.
-        Dim bFound As Boolean = oCon.TableExists(oGA.UniqueID & "_Rules-L") OrElse _
-            oCon.TableExists(oGA.UniqueID & "_Rules-S")
-        oCon.Close()
-        oCon.Dispose()
+        Dim bFound As Boolean
+        Try
+            oCon.Open()
+            ' Either the long or the short rules table shows that the block was trained.
+            bFound = oCon.TableExists(oGA.UniqueID & "_Rules-L") OrElse _
+                oCon.TableExists(oGA.UniqueID & "_Rules-S")
+            oCon.Close()
+        Finally
+            oCon.Dispose()
+        End Try
 
         If Not bFound Then
             sErrorDescription = "GA Signals block not trained."
