@@ -25,7 +25,7 @@ Public Class CR2VRatio
 		Dim gfParamMax() As Single = {250}
 		Dim gfOptimizeIncrement() As Single = {1}
 		Dim gfOptimizeMax() As Single = {250}
-		Dim gfOptimizeMin() As Single = {1}
+		Dim gfOptimizeMin() As Single = {2}
 		Dim gbParamOptimize() As Boolean = {False}
 		Dim gbParamDisplay() As Boolean = {False}
 
@@ -37,7 +37,7 @@ Public Class CR2VRatio
 		InitializeDisplaySettings(gsPlotType.Length, gsPlotType, gaPlotColor, enuLineStyle, gnLineWeight)
 		InitializeParameters(gsParamName.Length, gsParamName, genuParamType, gfDefaultParamValue)
 		InitializeParameterDisplaySettings(gfParamIncrement, gfParamMax, gbParamDisplay)
-		InitializeOptimization(gfOptimizeIncrement, gfOptimizeMax, gfOptimizeMin, gbParamOptimize)
+		InitializeOptimization(gfOptimizeMin, gfOptimizeMax, gfOptimizeIncrement, gbParamOptimize)
 
 	End Sub
 
