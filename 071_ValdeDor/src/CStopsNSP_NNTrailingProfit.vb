@@ -228,7 +228,7 @@ Public Class CStopsNSP_NNTrailingProfit
 		ElseIf mnUnit = enuPriceUnit.Percent Then
 			mafParamValue(1) = (100 * fStopAmt) / fEntryValue
 		ElseIf mnUnit = enuPriceUnit.PIP AndAlso oDP.SymbolType = enuSymbolType.CURRENCIES Then
-			mafParamValue(0) = fStopAmt / CSng(oDP.ProfitData.Pip)
+			mafParamValue(1) = fStopAmt / CSng(oDP.ProfitData.Pip)
 		Else
 			mafParamValue(1) = fStopAmt
 		End If
@@ -348,10 +348,9 @@ Public Class CStopsNSP_NNTrailingProfit
 
 			lStartRec = 0
 
-			' A trade that outlasts the time limit ends the loop, so neither it nor any later
-			' trade is plotted.
+			' A trade that outlasts the time limit is plotted only up to the limit.
 			If (mafParamValue(3) > 0) AndAlso (lExitRec > (lEntryRec + mafParamValue(3))) Then
-				Exit Do
+				lExitRec = lEntryRec + CInt(mafParamValue(3))
 			End If
 
 			If bLong Then
@@ -433,11 +432,11 @@ Public Class CStopsNSP_NNTrailingProfit
 	End Sub
 
 	''' <summary>
-	''' Only the threshold is reported as adjustable.
+	''' Only the mid cushion is reported as adjustable.
 	''' </summary>
 	Public Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
 		Get
-			Return (nParamIndex = 0)
+			Return (nParamIndex = 1)
 		End Get
 	End Property
 
