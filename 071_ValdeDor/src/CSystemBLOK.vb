@@ -68,11 +68,15 @@ Public Class CSystemBLOK
 		ReDim afBod(oDP.NumRec - 1)
 		ReDim afSMA(oDP.NumRec - 1)
 
+		For n = 0 To nStartRec - 1
+			afBod(n) = Math.Abs(afClose(n) - afOpen(n))
+		Next
+
 		' afBod fills one bar per pass, so when the average runs at bar n, entries past n are
 		' still zero.
 		For n = nStartRec To nEndRec
 			afBod(n) = Math.Abs(afClose(n) - afOpen(n))
-			If oIndicators.indSimpleMovAvg(nStartRec, oDP.NumRec, afBod, nPeriod, afSMA) Then
+			If oIndicators.indSimpleMovAvg(0, oDP.NumRec, afBod, nPeriod, afSMA) Then
 				' The body must be at least fBodySize of the bar's range and also exceed the
 				' average body. Example: range 10, size 0.75: a body of 8 passes, a body of 7
 				' fails.
