@@ -5,7 +5,7 @@ Public Class CSystemMarketTiming : Inherits CSystemBase
 
     ''' <summary>
     ''' RunSignals starts its loop no earlier than this record, so arrClose(i - 1) always has a
-    ''' prior bar. WarmupPeriod returns it whatever the Periods value is.
+    ''' prior bar. WarmupPeriod returns it, or the largest Periods value if that is greater.
     ''' </summary>
     Private Const MINPERIOD As Integer = 28
 
@@ -45,7 +45,7 @@ Public Class CSystemMarketTiming : Inherits CSystemBase
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
-        Return MINPERIOD
+        Return Math.Max(MINPERIOD, CInt(afMaxParm(0)))
 
     End Function
 
@@ -118,7 +118,7 @@ Public Class CSystemMarketTiming : Inherits CSystemBase
 
         ' The bands sit W standard deviations from the average. With an average of 50, a deviation
         ' of 2 and W of 1.5, the bands are 53 and 47.
-        For i = Math.Max(nStartRec, MINPERIOD) To nEndRec
+        For i = Math.Max(nStartRec, Math.Max(MINPERIOD, T)) To nEndRec
             arrMTU(i) = arrMA(i) + arrStdDev(i) * W
             arrMTL(i) = arrMA(i) - arrStdDev(i) * W
             ' A short needs the previous close above the band and a lower close now, so price is
