@@ -70,7 +70,7 @@ Public Class CSystemWIKS : Inherits CSystemBase
         For lCtr = nStartRec To nEndRec
             If (arrClose(lCtr) > arrOpen(lCtr) And arrOpen(lCtr) - arrLow(lCtr) >= ((arrClose(lCtr) - arrOpen(lCtr)) * fWick) And arrHigh(lCtr) - arrClose(lCtr) <= ((arrHigh(lCtr) - arrLow(lCtr)) * fbody)) Or _
                 (arrClose(lCtr) < arrOpen(lCtr) And arrClose(lCtr) - arrLow(lCtr) >= ((arrOpen(lCtr) - arrClose(lCtr)) * fWick) And arrHigh(lCtr) - arrClose(lCtr) <= ((arrHigh(lCtr) - arrLow(lCtr)) * fbody)) Or _
-                (arrClose(lCtr) = arrOpen(lCtr) And arrClose(lCtr) <> arrHigh(lCtr) And arrHigh(lCtr) - arrLow(lCtr) >= ((arrHigh(lCtr) - arrClose(lCtr)) * fWick) And arrHigh(lCtr) - arrClose(lCtr) <= ((arrHigh(lCtr) - arrLow(lCtr)) * fbody)) Then
+                (arrClose(lCtr) = arrOpen(lCtr) And arrClose(lCtr) <> arrHigh(lCtr) And arrClose(lCtr) - arrLow(lCtr) >= ((arrHigh(lCtr) - arrClose(lCtr)) * fWick) And arrHigh(lCtr) - arrClose(lCtr) <= ((arrHigh(lCtr) - arrLow(lCtr)) * fbody)) Then
                 ' The buy test runs first, so a bar matching both tests gets only BUY.
                 Call oSignals.AddSignal(enuSignals.BUY, lCtr)
             ElseIf (arrClose(lCtr) < arrOpen(lCtr) And arrHigh(lCtr) - arrOpen(lCtr) >= ((arrOpen(lCtr) - arrClose(lCtr)) * fWick) And arrClose(lCtr) - arrLow(lCtr) <= ((arrHigh(lCtr) - arrLow(lCtr)) * fbody)) Or _
