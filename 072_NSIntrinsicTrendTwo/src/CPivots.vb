@@ -74,14 +74,13 @@ Friend Class CPivots
         Dim fLastLow As Single
         Dim fLastClose As Single
         Dim nNewPivoOccurred As Integer
-        Dim nPivValue As Integer
+        Static nPivValue As Integer
 
         lSize = afLowPivot.Length
         nNewPivoOccurred = 0
         fLastHigh = afHigh(nRec)
         fLastLow = afLow(nRec)
         fLastClose = afClose(nRec)
-        nPivValue = 0
 
         If nPivotType > 0 Then
             If fLastHigh > fNewPivot Then
