@@ -63,8 +63,8 @@ Public Class frmStatus
     End Sub
 
     Private Sub mnuShow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuShow.Click
-        ' A minimized window counts as hidden for this toggle.
-        If Me.WindowState = FormWindowState.Minimized Then
+        ' A minimized or hidden window is shown; a shown one is minimized.
+        If Me.WindowState = FormWindowState.Minimized OrElse Not Me.Visible Then
             Me.WindowState = FormWindowState.Normal
             Me.Activate()
             Me.CenterToScreen()
