@@ -211,10 +211,10 @@ Public Class CSysFibTouch
     If oInd.indLowestLow(0, oDP.NumRec, afLow, 2, afLL) = False Then Return
     Dim ohPivots As New CPivots(afHigh, afLow, afClose, 0, fSense)
     With ohPivots
-      anSignal(0) = .bCalculatePivots(afHigh, afLow, afClose, afATR, 0)
-      ' Pivot state builds up bar by bar from bar 0, so the loop always runs over the whole
-      ' series.
-      For i = 1 To oDP.NumRec - 1
+      anSignal(0) = 0
+      ' Pivot state is seeded from bars 0 and 1 and builds up bar by bar from bar 2, so the loop
+      ' always runs over the whole series.
+      For i = 2 To oDP.NumRec - 1
 
         anSignal(i) = .bCalculatePivots(afHigh, afLow, afClose, afATR, i)
 
@@ -236,7 +236,7 @@ Public Class CSysFibTouch
           ' clears it by fConfirmSize ATRs. At 107.64 with ATR 2 and a size of 0.5, the high must
           ' be above 108.64.
           If afLL(i) <= CalculationLevel And afHH(i) > CalculationLevel + fConfirmSize * afATR(i) Then
-            oSignals.AddSignal(enuSignals.BuySignal, i)
+            If i >= nStartRec And i <= nEndRec Then oSignals.AddSignal(enuSignals.BuySignal, i)
 
             If bPlot = True Then
               ' The first line runs from the last peak to the forming low, and the second spans
@@ -254,7 +254,7 @@ Public Class CSysFibTouch
           ' Mirror of the buy test with a high forming: a touch from below, then a low
           ' fConfirmSize ATRs under the level.
           If afLL(i) < CalculationLevel - fConfirmSize * afATR(i) And afHH(i) >= CalculationLevel Then
-            oSignals.AddSignal(enuSignals.SellSignal, i)
+            If i >= nStartRec And i <= nEndRec Then oSignals.AddSignal(enuSignals.SellSignal, i)
 
             If bPlot = True Then
               oPlot.PlotPriceLine(.anLowBar(0), .afLowPivot(0) _
