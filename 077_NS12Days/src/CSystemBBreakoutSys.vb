@@ -188,7 +188,7 @@ Public Class CSystemBBreakoutSys
 
                     ' The depth test needs the lowest basing value over lLenBase records to be
                     ' below -Depth. With Depth 10, a low of -12 signals and -8 does not.
-                    If afSave(lRec) < -mafParamValue(3) Then
+                    If afSave(lRec - 1) < -mafParamValue(3) Then
                         ' The long marker is drawn at the bar's low.
                         oSignals.AddSignalToPlot(enuSignals.Long, lRec, afLow(lRec), enuPCDChartZone.Price)
                     End If
