@@ -36,7 +36,7 @@ Public MustInherit Class CIndicatorBase
     ''' it is not blank. For example, text "X" with parameters 14 and 3 and no symbol hashes the
     ''' string "X143".
     ''' </summary>
-    Public Overridable Function GetHashCode() As Integer
+    Public Overrides Function GetHashCode() As Integer
         Dim sHash As String, nIndex As Integer
         sHash = ToString()
         For nIndex = 0 To NumParameters - 1
