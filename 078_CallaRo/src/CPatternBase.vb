@@ -545,7 +545,7 @@ Public MustInherit Class CPatternBase
                             + sDescription.Length _
                             + Len(New Int16) + Len(New Int16) + Len(New Int16) + Len(New Double) + Len(New Double) + Len(New Double) _
                             + Len(New Integer) _
-                            + Len(New Boolean) + Len(New Boolean) + Len(New Int16) + Len(New Double) + Len(New Integer) + Len(New Double) + Len(New Double) _
+                            + Len(New Byte) + Len(New Byte) + Len(New Int16) + Len(New Double) + Len(New Integer) + Len(New Double) + Len(New Double) _
                             + anBlobData.Length
         End Function
 
