@@ -349,19 +349,18 @@ Public MustInherit Class CPlottableBase
                 End If
             Next
 
-            ' These differences return -1 whichever side holds the larger value, so Compare(a, b)
-            ' and Compare(b, a) both give -1 here. They only tell the two studies apart; any
-            ' ordering comes from the other keys.
+            ' These differences order the study whose flag is set, or whose value is larger,
+            ' after the other one.
             If oLayerX.Heatmap <> oLayerY.Heatmap Then
-                Return -1
+                Return If(oLayerX.Heatmap, 1, -1)
             ElseIf oLayerX.MarketVision <> oLayerY.MarketVision Then
-                Return -1
+                Return If(oLayerX.MarketVision, 1, -1)
             ElseIf String.Compare(oLayerX.Symbol, oLayerY.Symbol) <> 0 Then
                 Return String.Compare(oLayerX.Symbol, oLayerY.Symbol)
             ElseIf oLayerX.Timeframe <> oLayerY.Timeframe Then
-                Return -1
+                Return If(oLayerX.Timeframe > oLayerY.Timeframe, 1, -1)
             ElseIf oLayerX.TimeframeMethod <> oLayerY.TimeframeMethod Then
-                Return -1
+                Return CInt(oLayerX.TimeframeMethod - oLayerY.TimeframeMethod)
             Else
                 ' The heatmap and market-vision flags are equal at this point, so Y is a heatmap
                 ' or market-vision study exactly when X is.
@@ -1170,6 +1169,9 @@ Public MustInherit Class CPlottableBase
             mbSymbolResolved = True
             ' mbSymbolResolved is already True, so if this reference fails, later calls skip
             ' resolution and go straight to the comparison.
+            If Not moDataReference Is Nothing Then
+                goIDataServer.FreeDataReference(moDataReference, Nothing, Nothing)
+            End If
             moDataReference = goIDataServer.GetDataReference(msSymbol, msCountry, msExchange, mnSymbolType, Nothing, Nothing)
             If moDataReference Is Nothing Then Return False
         End If
@@ -1580,7 +1582,7 @@ Public MustInherit Class CPlottableBase
 
             For i As Integer = 0 To manEnumCount(nIndex) - 1
                 If masEnumNames(nIndex)(i) = sValue Then
-                    mafParamValue(nIndex) = i
+                    mafParamValue(nIndex) = manEnumValues(nIndex)(i)
                     Exit For
                 End If
             Next
