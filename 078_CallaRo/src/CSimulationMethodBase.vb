@@ -100,10 +100,10 @@ Public MustInherit Class CSimulationMethodBase
         ' long or short is determined by dblShares 
         If nSymbolType = enuSymbolType.enuSymbolTypeStock Then
 
-            ' Stocks ignore entry price, price factor and margin, so this is plain market value. A
-            ' negative dShares gives a negative value, e.g. -100 shares at 20 gives -2000. Every
-            ' symbol type other than stock takes the future formula below.
-            Return dShares * dCurrentPrice ' calculate investment for a long
+            ' Stocks ignore the price factor. The value is the margin share of the entry value plus
+            ' open profit, so a short is positive, e.g. -100 shares entered at 20, now 20, margin 1
+            ' gives 2000. Every symbol type other than stock takes the future formula below.
+            Return Math.Abs(dShares) * dMargin * dEntryPrice + (dCurrentPrice - dEntryPrice) * dShares ' calculate investment for a long or short
         Else ' some other instrument type, assume symbol type future as there are currently only 2 supported 
 
             ' Here dMargin is multiplied by the unit count, so it acts as a per-contract amount,
