@@ -24,7 +24,7 @@ Public Class CUpdateOptionableAsyncResult
     ' Fields set when operation completes
     Private mbCompleted As Boolean
     Private mbCompletedSynchronous As Boolean
-    Private moWaitHandle As AutoResetEvent
+    Private moWaitHandle As ManualResetEvent
     Private moException As Exception
 
     Private moSyncLock As ReaderWriterLockSlim
@@ -39,9 +39,9 @@ Public Class CUpdateOptionableAsyncResult
         ' With NoRecursion a thread already holding the lock cannot enter it again, so no member
         ' here calls another while holding it.
         moSyncLock = New ReaderWriterLockSlim(LockRecursionPolicy.NoRecursion)
-        ' An AutoResetEvent releases one waiter per Set and then resets, so one completion wakes
-        ' only one thread waiting on AsyncWaitHandle.
-        moWaitHandle = New AutoResetEvent(False)
+        ' A ManualResetEvent stays signalled after Set, so one completion releases every thread
+        ' waiting on AsyncWaitHandle, now or later.
+        moWaitHandle = New ManualResetEvent(False)
         mbCompleted = False
     End Sub
 
