@@ -108,4 +108,50 @@ Public Class CEntryDetails
         CurrentBP = oBin.ReadDouble
         OpenPositions = oBin.ReadInt32
     End Sub
+    ''' <summary>
+    ''' Writes the layout that FromBinary reads; a string that is Nothing is written empty.
+    ''' </summary>
+    Public Sub ToBinary(ByVal oBin As BinaryWriter)
+        oBin.Write(If(MarketState, String.Empty))
+        oBin.Write(nTradeID)
+        oBin.Write(CurDate.ToOADate)
+        oBin.Write(SigDate.ToOADate)
+        oBin.Write(TransDate.ToOADate)
+        oBin.Write(DisplayDate.ToOADate)
+
+        oBin.Write(If(Symbol, String.Empty))
+        oBin.Write(If(Country, String.Empty))
+        oBin.Write(If(Exchange, String.Empty))
+        oBin.Write(CInt(SymbolType))
+        oBin.Write(If(BaseSymbol, String.Empty))
+        oBin.Write(CInt(BaseSymbolType))
+        CSymbolX.WriteBinary(oBin, oTradeOnSymbolX)
+        oBin.Write(If(sStrategy, String.Empty))
+
+        oBin.Write(If(Action, String.Empty))
+        oBin.Write(CInt(OrderType))
+        oBin.Write(CInt(OrderEvent))
+        oBin.Write(IsLong)
+        oBin.Write(UsedForProtection)
+
+        oBin.Write(Shares)
+        oBin.Write(TransPrice)
+        oBin.Write(LastPrice)
+        oBin.Write(LastStockPrice)
+        oBin.Write(ExchangeRate)
+        oBin.Write(PriceFactor)
+        oBin.Write(Margin)
+        oBin.Write(Investment)
+        oBin.Write(PercOfBP)
+        oBin.Write(TransAmount)
+        oBin.Write(Commissions)
+        oBin.Write(Profit)
+        oBin.Write(NetProfit)
+        oBin.Write(CurrentValue)
+
+        oBin.Write(CurrentCash)
+        oBin.Write(CurrentEquity)
+        oBin.Write(CurrentBP)
+        oBin.Write(OpenPositions)
+    End Sub
 End Class

@@ -713,13 +713,16 @@ Public Class CEquityRunDetails
         End If
         oBin.Write(nNumPorLen)
 
-        If Not (aoEntryDetails Is Nothing) AndAlso aoEntryDetails.Length > 0 Then
-            nNumEntryDetailsLen = aoEntryDetails.Length
+        ' A run's log is pre-sized and trimmed only at its end, so slots left Nothing are
+        ' neither counted nor written.
+        If Not (aoEntryDetails Is Nothing) Then
+            For n = 0 To aoEntryDetails.Length - 1
+                If Not (aoEntryDetails(n) Is Nothing) Then nNumEntryDetailsLen += 1
+            Next
         End If
-        ' The reader takes an entry-detail count from this slot right after the date count, so
-        ' an Int32 has to be written here. Any CEntryDetails records must follow the date
-        ' block and come before the parameters.
-        oBin.Write(0)
+        ' The entry-detail count comes right after the date count; its CEntryDetails records
+        ' follow the date block and come before the parameters.
+        oBin.Write(nNumEntryDetailsLen)
 
         ' Each date is written together with its equity, percent-invested and option-hedge
         ' values, 20 bytes per date. For example, 250 dates take 5000 bytes. afEquity,
@@ -731,6 +734,12 @@ Public Class CEquityRunDetails
             oBin.Write(afPercentInvested(n))
             oBin.Write(afOptionHedge(n))
         Next
+
+        If nNumEntryDetailsLen > 0 Then
+            For n = 0 To aoEntryDetails.Length - 1
+                If Not (aoEntryDetails(n) Is Nothing) Then aoEntryDetails(n).ToBinary(oBin)
+            Next
+        End If
 
         ' Written last, so the reader can take it only after the date and entry-detail blocks.
         tOptimizedParams.ToBinary(oBin)
