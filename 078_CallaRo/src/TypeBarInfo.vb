@@ -45,7 +45,7 @@ Public Structure TypeBarInfo
     End Function
 
     ''' <summary>
-    ''' Dates are compared to the whole second. Quotes are then compared exactly, field by field.
+    ''' Dates are compared to the whole second. When bQuotes is set, quotes are then compared exactly, field by field.
     ''' </summary>
     Public Function CompareTo(ByVal tBar As TypeBarInfo, ByVal bQuotes As Boolean) As Integer
         Dim nresult As Integer
@@ -54,6 +54,8 @@ Public Structure TypeBarInfo
             CompareTo = nresult
             Exit Function
         End If
+
+        If Not bQuotes Then Return 0
 
         Return Me.tQuote.CompareTo(tBar.tQuote)
 
