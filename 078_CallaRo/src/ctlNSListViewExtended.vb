@@ -84,7 +84,7 @@ Imports System.Runtime.InteropServices
 
     ''' <summary>
     ''' The base list view handles each message first, so events fire after native processing. Any
-    ''' exception from it is swallowed and that message raises no event.
+    ''' exception from it is passed on to the caller and that message raises no event.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef oMessage As System.Windows.Forms.Message)
 
@@ -92,7 +92,7 @@ Imports System.Runtime.InteropServices
             MyBase.WndProc(oMessage)
         Catch
             Debug.Assert(False)
-            Exit Sub
+            Throw
         End Try
 
         Select Case oMessage.Msg
@@ -171,7 +171,7 @@ Imports System.Runtime.InteropServices
     ''' </summary>
     Private Structure NMHEADER
         Dim hwndFrom As IntPtr
-        Dim idFrom As Integer
+        Dim idFrom As IntPtr
         Dim code As Integer
         Dim iItem As Integer
         Dim iButton As Integer
@@ -186,7 +186,7 @@ Imports System.Runtime.InteropServices
     End Structure
     Private Structure NMHDR
         Dim hwndFrom As IntPtr
-        Dim idFrom As Integer
+        Dim idFrom As IntPtr
         Dim code As Integer
         Shared Function GetNotificationHeader(ByVal m As Message) As NMHDR
             If OCM_NOTIFY = m.Msg OrElse WM_NOTIFY = m.Msg Then
