@@ -165,6 +165,12 @@ Imports System.Security.Permissions
             ' Inset 3 px per side: a 75 x 23 button gets (3, 3, 69, 17).
             tRect = New Rectangle(3, 3, oCtl.Width - 6, oCtl.Height - 6)
             Return True
+        ElseIf TypeOf oCtl Is CheckBox Then
+            GetFocusRect(CType(oCtl, CheckBox), oGraph, tRect)
+            Return True
+        ElseIf TypeOf oCtl Is RadioButton Then
+            GetFocusRect(CType(oCtl, RadioButton), oGraph, tRect)
+            Return True
         Else
             Return False
         End If
@@ -246,9 +252,9 @@ Imports System.Security.Permissions
                     Return MyBase.ProcessKeyEventArgs(msg)
             End If
 
-            ' The virtual key code carries no modifier bits, so Shift+Tab is passed on as plain
-            ' Tab.
-            key = CType(msg.WParam.ToInt32, Keys)
+            ' The virtual key code carries no modifier bits, so the current modifier keys are
+            ' added to it.
+            key = CType(msg.WParam.ToInt32, Keys) Or Control.ModifierKeys
 
             'allow base processing to process this keystroke
             If MyBase.ProcessDialogKey(key) Then Return True
