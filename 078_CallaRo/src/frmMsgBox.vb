@@ -33,6 +33,7 @@ Public Class frmMsgBox
         Try
             If goExistingErrorMsg IsNot Nothing Then
                 If String.Compare(goExistingErrorMsg.Text, sTitle, True) = 0 AndAlso String.Compare(goExistingErrorMsg.lblMessage.Text, sCaption, True) = 0 Then
+                    MyBase.Dispose()
                     Exit Sub
                 End If
             End If
@@ -56,6 +57,7 @@ Public Class frmMsgBox
 
             Else
                 With (goExistingErrorMsg)
+                    .mnTimeoutNumSec = nTimeout
                     .moStopWatch.Restart()
 
                     .Text = sTitle
