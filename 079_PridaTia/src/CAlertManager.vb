@@ -367,8 +367,10 @@ Public Class CAlertManager
         eResult = oEditAlert.ShowDialog()
 
         If eResult = DialogResult.OK Then
+            RemoveAlertFromCache(nAlertID)
             oEditAlert.GetValues(oAlert)
             moAlertData.UpdateAlert(oAlert)
+            AddAlertToCache(oAlert)
             moAlertsViewer.UpdateAlert(oAlert)
 
             oAlert.Compile()
@@ -464,6 +466,7 @@ Public Class CAlertManager
         Dim sSQL As String
 
         oDBEngine = goDBEngine.OpenDatabase(sPortfolioDBPath)
+        Try
         sSQL = "Select * From [Alerts]"
         oAlertList = oDBEngine.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenForwardOnly)
 
@@ -525,10 +528,12 @@ Public Class CAlertManager
             oAlertList.MoveNext()
         End While
 
-        oAlertList.Close()
-        oDBEngine.Close()
-        oAlertList = Nothing
-        oDBEngine = Nothing
+        Finally
+            If oAlertList IsNot Nothing Then oAlertList.Close()
+            oDBEngine.Close()
+            oAlertList = Nothing
+            oDBEngine = Nothing
+        End Try
 
     End Sub
 
@@ -744,7 +749,7 @@ Public Class CAlertManager
         End If
 
         If mcolIndicatorAlert.ContainsKey(sSignalKey) Then
-            sIndicatorAlertKey = sDate.TimeOfDay.ToString
+            sIndicatorAlertKey = sDate.ToString
             bNewInd = mcolIndicatorAlert(sSignalKey) <> sIndicatorAlertKey
         End If
 
@@ -788,7 +793,7 @@ Public Class CAlertManager
                 Call ProcessAlerts(oRTData, False, False, Nothing, Nothing, Nothing, "", False)
             End If
 
-            ' Indicator alerts are deduped separately, by time of day only, so a new trade period
+            ' Indicator alerts are deduped separately, by trade date and time, so a new trade period
             ' re-checks them even when the signal is unchanged.
             If bNewInd Then
                 If oRTData Is Nothing = False Then
@@ -797,9 +802,9 @@ Public Class CAlertManager
                 End If
                 'store the most recent notified Ind
                 If mcolIndicatorAlert.ContainsKey(sSignalKey) Then
-                    mcolIndicatorAlert.Item(sSignalKey) = sDate.TimeOfDay.ToString
+                    mcolIndicatorAlert.Item(sSignalKey) = sDate.ToString
                 Else
-                    mcolIndicatorAlert.Add(sSignalKey, sDate.TimeOfDay.ToString)
+                    mcolIndicatorAlert.Add(sSignalKey, sDate.ToString)
                 End If
             End If
 
@@ -995,7 +1000,7 @@ Public Class CAlertManager
 
         For nIndex = 0 To nAlertsCount - 1
             ' Values are cast to CVTAlert, so every cached alert must be a CVTAlert.
-            oAlert = CType(mcolAlerts.Values(nIndex), CVTAlert)
+            oAlert = CType(mcolAlerts.GetByIndex(nIndex), CVTAlert)
             If oAlert.Status = IAlertManager.enuAlertStatus.Active AndAlso Not oAlert.Trendline _
                 AndAlso (oAlert.RTField = IAlertManager.enuAlertType.PatternsIndividual _
                 OrElse oAlert.RTField = IAlertManager.enuAlertType.PatternsAll _
@@ -1191,7 +1196,7 @@ Public Class CAlertManager
                 Call ShowAlert(oAlert, bNewSignal, nAlertPeriodicity, nAlertCompression, nSignal, fValue, sAlertSymbol, bNewPattern, sPatternName, bIndCondition, sndCondition)
             End If
 
-            If oAlert.ShowChart Then
+            If oAlert.ShowChart AndAlso oData IsNot Nothing Then
                 moOTUtility.ReplaceChart(oData.Symbol, oData.Country, oData.Exchange, _
                                          oData.SymbolType, oAlert.Periodicity, oAlert.Compression, False)
             End If
