@@ -31,6 +31,12 @@ Public Class CBrokerManager
         ' auto-trade email.
         mbDisposing = True
 
+        ' The SDK brokers' trade plan managers unadvise their clients' events, so they go while the
+        ' notification manager still stands.
+        For Each oSDKBrokerData As CSDKBrokerData In mcolSDKBrokersData.Values
+            TryCast(oSDKBrokerData.TradePlanManager, CTradePlanManager)?.Dispose()
+        Next
+
         If moGameControl IsNot Nothing Then moGameControl.Dispose()
         If moLabControl IsNot Nothing Then moLabControl.Dispose()
 
@@ -379,6 +385,7 @@ Public Class CBrokerManager
 
 		' A Nothing name fails here; an empty name goes on to the settings lookup.
 		If sName Is Nothing Then
+			oBrokerSettings.Dispose()
 			sError = TL("A broker connection name must be given to switch brokers.")
 			Return False
 		Else
@@ -820,7 +827,7 @@ Public Class CBrokerManager
     Private Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
         ' The flag is set before rebuilding, so UpdateEliteConnection takes the elite path.
         mbTradingIntoElite = True
-        UpdateEliteConnection(True)
+        Return UpdateEliteConnection(True)
     End Function
 
     'Sends the given order and position to omnivest.  Raises an error as it is not supported.
@@ -1312,7 +1319,7 @@ Public Class CBrokerManager
 		If mbTradingIntoElite Then
 			'User is not allowed to trade into elite unless they select a broker that is in the active call group for paper based brokers.
 			oBroker = DefaultBroker
-			If oBroker IsNot Nothing AndAlso oBroker.Connected Then
+			If oBroker IsNot Nothing Then
 				If Not oBroker.Connected Then
 					If bUIEvent Then
 						MsgBox(TL("You cannot connect to the Elite Trader Server as the current selected broker '%1' is not connected.", oBroker.Name), MsgBoxStyle.Information, TL("Elite Trader"))
@@ -1486,11 +1493,11 @@ Public Class CBrokerManager
 		Dim sConnectError As String
 		Dim bReconnectFlag As Boolean
 		Dim oSDKBrokerData As CSDKBrokerData
+		' A call made while another connection attempt is still running leaves without
+		' connecting and returns False.
+		If mbConnecting Then Return False
 		Try
 			If oClient Is Nothing Then Return False
-			' A call made while another connection attempt is still running leaves without
-			' connecting and returns False, the function's default value.
-			If mbConnecting Then Exit Try
 			mbConnecting = True
 
 			Log("Brokerage connection attempt to: {0}", oClient.Broker)
@@ -1512,6 +1519,7 @@ Public Class CBrokerManager
 					' Every successful connect builds a new trade plan manager for this connection
 					' name and replaces any earlier one. CurrentTradePlanManager prefers it over
 					' the client's own manager.
+					TryCast(oSDKBrokerData.TradePlanManager, CTradePlanManager)?.Dispose()
 					oSDKBrokerData.TradePlanManager = New CTradePlanManager(oClient, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
 				End If
 
