@@ -121,6 +121,7 @@ Imports QuariRex
       End If
 
       oINI.Dispose()
+      oDialog.Dispose()
 
       Return True
    End Function
@@ -266,6 +267,7 @@ Imports QuariRex
 
       sSql = "Select * From [Brokers] Where [Name] = '" & SQLFixup(sName) & "'"
       dtRead = moBrokerageDB.GetDataReaderEx(sSql)
+      Try
 
       If dtRead.HasRows Then
          dtRead.Read()
@@ -304,7 +306,9 @@ Imports QuariRex
             End If
          End If
       End If
-      dtRead.Close()
+      Finally
+         dtRead.Close()
+      End Try
 
       'Don't allow a timeout of zero or less.
       If nTimeout <= 0 Then nTimeout = 60
@@ -348,14 +352,16 @@ Imports QuariRex
 
       BrokerageDB.Open(moBrokerageDB.Connection.ConnectionString)
 
-      Dim sSql As String = "Delete From [Brokers]"
-      BrokerageDB.ExecuteNonQuery(sSql)
+      Try
+         Dim sSql As String = "Delete From [Brokers]"
+         BrokerageDB.ExecuteNonQuery(sSql)
 
-      sSql = "Select * From [Brokers]"
-      BrokerageDB.Update(CADOConnection.CopyAdd(dtBrokers), sSql)
-
-      BrokerageDB.Close()
-      BrokerageDB.Dispose()
+         sSql = "Select * From [Brokers]"
+         BrokerageDB.Update(CADOConnection.CopyAdd(dtBrokers), sSql)
+      Finally
+         BrokerageDB.Close()
+         BrokerageDB.Dispose()
+      End Try
    End Sub
 
 End Class
