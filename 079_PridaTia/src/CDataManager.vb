@@ -415,8 +415,10 @@ Public Class CDataManager
         ' Stock field interest is added only on the first fetch.
         If Not mcolDataObjects.ContainsKey(sKey) Then
             oRTData = moSignalWatch.GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, Me, Me)
-            oRTData.AddFieldInterest(enuField.Book)
-            oRTData.AddFieldInterest(enuField.Stock)
+            If oRTData IsNot Nothing Then
+                oRTData.AddFieldInterest(enuField.Book)
+                oRTData.AddFieldInterest(enuField.Stock)
+            End If
             mcolDataObjects.Add(sKey, oRTData)
         End If
     End Sub
@@ -520,7 +522,7 @@ Public Class CDataManager
         Dim oNotifyTicks As CNotifyTicks
         Dim sKey As String = Key(oRTData.Symbol, oRTData.Country, oRTData.Exchange, oRTData.SymbolType)
 
-        For Each oNotifyTicks In mcolNotifeesTicks.Values
+        For Each oNotifyTicks In mcolNotifeesTicks.Values.ToList
             If oNotifyTicks.Contains(sKey) Then
                 oNotifyTicks.DataNotify.NotifyTrades(oRTData, afTicks, adTimes)
             End If
@@ -714,7 +716,7 @@ Public Class CDataManager
         End Sub
 
         Friend Function Contains(ByVal sKey As String) As Boolean
-            Return mcolSymbols.ContainsKey(sKey)
+            Return mcolSymbols IsNot Nothing AndAlso mcolSymbols.ContainsKey(sKey)
         End Function
 
         Friend ReadOnly Property Keys() As Generic.List(Of String)
