@@ -56,6 +56,7 @@ Friend Class CEliteAccountManager
             Dim rBrokerList As SortedList(Of String, EliteAccount) = mcolSend.Item(sBroker)
             If Not rBrokerList.ContainsKey(sAccountName) Then
                 oIni = New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+                Try
                 rEliteAcct = Nothing
                 ' Defaults when nothing is stored: not sending, empty account name, ID -1.
                 rEliteAcct.bSendTrades = oIni.LoadData("TradeProcessor_" & sBroker, sAccountName, False)
@@ -65,7 +66,9 @@ Friend Class CEliteAccountManager
                 ' loaded first.
                 rEliteAcct.bTradeView = oIni.LoadData("TradeProcessor_" & sBroker, sAccountName & "_TradeView", rEliteAcct.sEliteAccount.StartsWith("TradeView_"))
                 rBrokerList.Add(sAccountName, rEliteAcct)
+                Finally
                 oIni.Dispose()
+                End Try
             End If
             Return rBrokerList.Item(sAccountName)
         End Get
@@ -75,11 +78,14 @@ Friend Class CEliteAccountManager
             ' The store is written before the cache is updated, so later reads return the new
             ' value.
             oIni = New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+            Try
             oIni.SaveData("TradeProcessor_" & sBroker, sAccountName & "_TradeView", value.bTradeView)
             oIni.SaveData("TradeProcessor_" & sBroker, sAccountName, value.bSendTrades)
             oIni.SaveData("TradeProcessor_" & sBroker, sAccountName & "_EliteAccount", value.sEliteAccount)
             oIni.SaveData("TradeProcessor_" & sBroker, sAccountName & "_EliteAccountID", value.nAccountID)
+            Finally
             oIni.Dispose()
+            End Try
             If Not mcolSend.ContainsKey(sBroker) Then
                 mcolSend.Add(sBroker, New SortedList(Of String, EliteAccount)(StringComparer.CurrentCultureIgnoreCase))
             End If
