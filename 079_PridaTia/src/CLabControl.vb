@@ -89,7 +89,7 @@ Friend Class CLabControl
         oCommissions.CommissionTypeFunds = enuCalculationMethod.kFlat
         'FUTURES
         oCommissions.CommissionFutures = 2
-        oCommissions.CommissionTypeFunds = enuCalculationMethod.kFlat
+        oCommissions.CommissionTypeFutures = enuCalculationMethod.kFlat
         oCommissions.CommissionReferenceFutures = enuCommissionReference.kBothCrossing
         'OPTIONS
         oCommissions.CommissionOptionsPerContract = 0.05  '$10 per trade for 200 shares is nearly zero
