@@ -355,7 +355,6 @@ Partial Public Class COTUtility
     Else
       oSymbol = moSignalWatch.GetSymbol(sSymbol, sCountry)
       If Not oSymbol Is Nothing Then
-        oSymbol.Dispose()
         mcolSymbolObjects.Add(sKey, oSymbol)
       End If
     End If
