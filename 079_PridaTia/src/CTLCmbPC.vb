@@ -47,6 +47,7 @@ Option Explicit On
     End Sub
 
     Protected Overrides Sub OnDropDownStyleChanged(ByVal e As System.EventArgs)
+        MyBase.OnDropDownStyleChanged(e)
         Select Case DropDownStyle
             Case ComboBoxStyle.DropDown
                 Editable = True
@@ -63,6 +64,7 @@ Option Explicit On
     End Sub
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        MyBase.OnKeyPress(e)
         ' A read-only control swallows every typed character.
         If Not mbEditable Then
             e.Handled = True
@@ -261,8 +263,9 @@ Option Explicit On
     '=======================================================================
     Public Overloads Sub Add(ByVal oPeriod As PelviLix.CPeriod, ByVal bAnalyze As Boolean)
         ' Analyze is set on the caller's object itself, which is then stored as both key and
-        ' value.
+        ' value. A period already stored has the flag set on its stored instance.
         oPeriod.Analyze = bAnalyze
+        If PeriodExists(oPeriod) Then CType(mcolPeriods(oPeriod), PelviLix.CPeriod).Analyze = bAnalyze
         Add(oPeriod)
     End Sub
 
@@ -604,8 +607,10 @@ Option Explicit On
             ' prevent delete key, backspace code and shift delete/insert keys (NOTE: VK_TAB key is captured by Form_KeyPress event!)
             If KeyCode = System.Windows.Forms.Keys.Delete Or KeyCode = System.Windows.Forms.Keys.Back Then
                 KeyCode = 0
+                e.Handled = True
             End If
         End If
+        MyBase.OnKeyDown(e)
     End Sub
 
     Public Sub SetControlSize(ByVal oControl As System.Windows.Forms.Control)
