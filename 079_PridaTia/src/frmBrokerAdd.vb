@@ -106,15 +106,15 @@ Friend Class frmBrokerAdd
         ' of the two is shown, depending on whether TradeKing is selected.
         fraForexTranslation.Visible = bIsTradeKing = False
         txtUserID.Enabled = bSeperateHost = False
-        lblUserID.Enabled = txtUserID.Visible
+        lblUserID.Enabled = txtUserID.Enabled
         txtPassword.Enabled = bSeperateHost = False
-        lblPassword.Enabled = txtPassword.Visible
+        lblPassword.Enabled = txtPassword.Enabled
         txtHost.Enabled = bSeperateHost
-        lblHost.Enabled = txtHost.Visible
+        lblHost.Enabled = txtHost.Enabled
         txtPort.Enabled = bSeperateHost
-        lblPort.Enabled = txtPort.Visible
+        lblPort.Enabled = txtPort.Enabled
         txtClientID.Enabled = bSeperateHost
-        lblClientID.Enabled = txtClientID.Visible
+        lblClientID.Enabled = txtClientID.Enabled
 
         ' For TradeKing, the four API credential fields take the slots of Host, Port, Client ID
         ' and Timeout. Initialize places each pair at the same position, so exactly one of each
@@ -308,7 +308,7 @@ Friend Class frmBrokerAdd
             If txtTimeout.Text.Length = 0 Then
                 MsgBox(TL("You must enter a '%1' setting for this broker before continuing.", "Timeout"), MsgBoxStyle.Information, TL("Missing %1", "Timeout"))
                 Exit Function
-            ElseIf IsNumeric(txtTimeout.Text) = False Then
+            ElseIf IsNumeric(txtTimeout.Text) = False OrElse CDbl(txtTimeout.Text) > Integer.MaxValue Then
                 MsgBox(TL("You must enter a valid '%1' setting for this broker before continuing.", "Timeout"), MsgBoxStyle.Information, TL("Invalid %1", "Timeout"))
                 Exit Function
             End If
