@@ -42,15 +42,15 @@ Friend Class frmBrokerUpdate
     Private Sub frmBrokerAdd_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
         'enable/disable controls as appopriate:
         txtUserID.Enabled = Not mbSeperateHost
-        lblUserID.Enabled = txtUserID.Visible
+        lblUserID.Enabled = txtUserID.Enabled
         txtPassword.Enabled = Not mbSeperateHost
-        lblPassword.Enabled = txtPassword.Visible
+        lblPassword.Enabled = txtPassword.Enabled
         txtHost.Enabled = mbSeperateHost
-        lblHost.Enabled = txtHost.Visible
+        lblHost.Enabled = txtHost.Enabled
         txtPort.Enabled = mbSeperateHost
-        lblPort.Enabled = txtPort.Visible
+        lblPort.Enabled = txtPort.Enabled
         txtClientID.Enabled = mbSeperateHost
-        lblClientID.Enabled = txtClientID.Visible
+        lblClientID.Enabled = txtClientID.Enabled
 
         fraForexTranslation.Enabled = mbForexTranslation
     End Sub
