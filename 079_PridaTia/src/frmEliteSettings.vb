@@ -156,13 +156,13 @@ Friend Class frmEliteSettings
             sAccount = CType(dr("Account"), String)
             sStrategyName = CType(dr("ET Strategy"), String)
             bSendTrades = CType(dr("Send"), Boolean)
-            ' Rows are matched by position against the snapshot from load, so this relies on the
-            ' view listing rows in the order they were added to the table.
-            If CType(mdtDataCopy.Rows(nRowNo)("Send"), Boolean) Then
+            ' Rows are matched against the snapshot from load by their position in the table, so
+            ' sorting the view does not change which snapshot row is used.
+            If CType(mdtDataCopy.Rows(dv.Table.Rows.IndexOf(dr.Row))("Send"), Boolean) Then
                 ' Only accounts that were already sending can trigger the warning, and only if
                 ' sending is turned off or the strategy name changes. The name comparison ignores
                 ' case.
-                If Not bSendTrades OrElse String.Compare(sStrategyName, CType(mdtDataCopy.Rows(nRowNo)("ET Strategy"), String), True) <> 0 Then
+                If Not bSendTrades OrElse String.Compare(sStrategyName, CType(mdtDataCopy.Rows(dv.Table.Rows.IndexOf(dr.Row))("ET Strategy"), String), True) <> 0 Then
                     'changing the strategy with open positions will cause them to be closed on the ET server when we reconnect
                     'see if we have open positions. if we do ask to disconnect
                     Dim oBrokerClient = goBrokerManager.BrokerClients.Client(sBroker)
