@@ -84,6 +84,7 @@ Partial Module modDBUpdates
                          "       [SymbolType] = " & CType(nSymbolType, Integer) & " AND" & _
                          "       [Periodicity] = " & CType(nPeriodicity, Integer) & " AND" & _
                          "       [Compression] = " & CType(nCompression, Integer) & " AND" & _
+                         "       [AccountName] = '" & SQLFixup(sAccount) & "' AND" & _
                          "       [StartDate] <> #" & DateFormatToUS(dDate) & "#"
 
                 oDatabase.Execute(sQuery)
@@ -105,9 +106,14 @@ Partial Module modDBUpdates
 
         ' Every index is dropped, including any on StartDate. Jet refuses to drop a column that an
         ' index still uses, and a table can hold only one primary key.
+        Dim vIndexNames As New Specialized.StringCollection
         For Each oIndex In oTable.Indexes
+            vIndexNames.Add(oIndex.Name)
+        Next
 
-            sQuery = "Drop Index [" & oIndex.Name & "] On [TradePlans]"
+        For Each sIndexName As String In vIndexNames
+
+            sQuery = "Drop Index [" & sIndexName & "] On [TradePlans]"
             oDatabase.Execute(sQuery)
 
             ' Get a fresh index collection
