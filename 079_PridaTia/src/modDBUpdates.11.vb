@@ -270,7 +270,11 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate())
         oWriter.Write(oTradeStep.CompletedDate.ToOADate())
-        oWriter.Write(oTradeStep.Conditions.Count)
+        Dim nNumConditions As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> CallaRo.ITradeCondition.enuConditionType.TradeConditionInvalid Then nNumConditions += 1
+        Next oTradeCondition
+        oWriter.Write(nNumConditions)
 
         For Each oTradeCondition In oTradeStep.Conditions
 
