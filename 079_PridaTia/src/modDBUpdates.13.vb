@@ -485,8 +485,14 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
         oWriter.Write(oTradeStep.UnderlyerClose)
 
-        oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ITradeCondition
+        Dim iWritten As Integer = 0
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> 0 Then
+                iWritten += 1
+            End If
+        Next
+        oWriter.Write(iWritten)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> 0 Then
                 TradeConditionToBinary2016PR3D(oCondition, oWriter)
