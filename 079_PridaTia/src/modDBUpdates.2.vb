@@ -389,7 +389,7 @@ Partial Module modDBUpdates
 
             asTemplateNames(nTableCounter) = SafeTableName(asTemplateNames(nTableCounter))
 
-            TradePlanToFile3G(oTemplate, (asTemplateNames(nTableCounter)))
+            If Not oTemplate Is Nothing Then TradePlanToFile3G(oTemplate, (asTemplateNames(nTableCounter)))
         Next
 
         ' The table is dropped only after every template file has been written. If any write
@@ -529,7 +529,11 @@ Partial Module modDBUpdates
         ' Date.FromOADate.
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.Conditions.Count)
+        Dim nConditionCount As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If Not oTradeCondition.ConditionType = CallaRo.ITradeCondition.enuConditionType.NoCondition Then nConditionCount = nConditionCount + 1
+        Next
+        oWriter.Write(nConditionCount)
 
         For Each oTradeCondition In oTradeStep.Conditions
             'removeno stops for 2006PR3G
