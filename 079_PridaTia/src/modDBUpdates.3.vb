@@ -181,7 +181,7 @@ Partial Module modDBUpdates
         nOldStyleBothCommission = CType(oReader.ReadInt16(), CallaRo.enuCalculationMethod)
 
         'the accounts commission is created in the commission object and set
-        Dim oComm As CallaRo.ICommissions
+        Dim oComm As CallaRo.ICommissions = New PelviLix.CCommissions
         oComm.CommissionTypeStocks = nOldStyleBothCommission
         oAccount.DefaultAccount = oReader.ReadBoolean()
 
@@ -389,7 +389,7 @@ Partial Module modDBUpdates
             ' The flag is True here because these records are still in the layout that has the two
             ' leading strings.
             oAccount = AccountFromBinary4A(sAccountNumber, oReader, True)
-            colAccounts.AddAccount(oAccount.AccountName, oAccount)
+            colAccounts.AddAccount(oAccount.AccountNumber, oAccount)
             oReader.Close()
             rs.MoveNext()
         Loop
@@ -461,7 +461,7 @@ Partial Module modDBUpdates
         nOldStyleBothCommission = CType(oReader.ReadInt16(), CallaRo.enuCalculationMethod)
 
         'the accounts commission is created in the commission object and set
-        Dim oComm As CallaRo.ICommissions
+        Dim oComm As CallaRo.ICommissions = New PelviLix.CCommissions
         oComm.CommissionTypeStocks = nOldStyleBothCommission
         oAccount.DefaultAccount = oReader.ReadBoolean()
 
