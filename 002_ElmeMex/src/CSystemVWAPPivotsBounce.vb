@@ -580,7 +580,7 @@ Partial Public Class CSystemVWAPPivotsBounce
         ' Once the buffer is full, the oldest line is dropped and the rest shift down one slot, so
         ' at most nNumLevels lines are kept. Only X and Y are shifted. The attribute arrays are
         ' rewritten per slot below.
-        If nLineIndex >= nNumLevels - 1 Then
+        If nLineIndex >= nNumLevels Then
             ' Shift array to make room for a new line
             nIndex = nNumLevels - 1
             For nShift = 1 To nIndex
