@@ -210,9 +210,9 @@ Public Class CVWAPFixedLossStop
       bNextTrade = oSignals.GetNextTrade(0, nEntryRec, nExitRec, nLongDC, nShortDC, _
                                                 fLossLevel, bLongPosition)
 
-      ' The loop stops at the first trade with entry record 0, since CalcStop needs the record
-      ' before entry.
-      Do While bNextTrade And nEntryRec > 0
+      ' A trade with entry record 0 is skipped, since CalcStop needs the record before entry.
+      Do While bNextTrade
+         If nEntryRec <= 0 Then GoTo NextTrade
 
          'Determine the VWAP bands used for entry and stop
          If Not GetVWAPBands(bLongPosition, nEntryRec, oDP, afBands, afEntryBand, afStopBand) Then
