@@ -48,7 +48,7 @@ Public Class CSystemVWAPBounce
     ''' this many bars.
     ''' </summary>
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Return Math.Max(CInt(mafParamValue(4)), CInt(mafParamValue(11)))
+        Return Math.Max(CInt(afMaxParm(4)), CInt(afMaxParm(11)))
     End Function
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)

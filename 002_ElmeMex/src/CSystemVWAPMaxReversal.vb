@@ -39,7 +39,7 @@ Public Class CSystemVWAPMaxReversal
     End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Return CInt(mafParamValue(3))
+        Return CInt(afMaxParm(3))
     End Function
 
     Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)

@@ -44,7 +44,7 @@ Partial Public Class CSystemVWAPPivotsBounce
     ''' The warm-up covers the longer of the indicator length and the ATR period.
     ''' </summary>
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Return Math.Max(CInt(mafParamValue(4)), CInt(mafParamValue(11)))
+        Return Math.Max(CInt(afMaxParm(4)), CInt(afMaxParm(11)))
     End Function
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)

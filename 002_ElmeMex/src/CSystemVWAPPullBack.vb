@@ -38,7 +38,7 @@ Public Class CSystemVWAPPullBack
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' Warm-up adds the band length and the summation length because the two are computed one
         ' after the other.
-        Return CInt(mafParamValue(3) + mafParamValue(4))
+        Return CInt(afMaxParm(3) + afMaxParm(4))
     End Function
 
     Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)

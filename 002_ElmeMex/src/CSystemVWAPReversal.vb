@@ -50,7 +50,7 @@ Public Class CSystemVWAPReversal
    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
       ' indVWAPBands returns False unless this deviation period is positive and no larger than the
       ' records up to the end of the range.
-      WarmupPeriod = CInt(mafParamValue(4))
+      WarmupPeriod = CInt(afMaxParm(4))
    End Function
 
    '''******************************************************************************
