@@ -98,6 +98,9 @@ Public Class PrilaVikStoreAPITests
 
         oMgr.GetResult("U1", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock).DeleteAll()
         Assert.Equal({"U1:IBM", "U2:MSFT"}, Symbols(oDB))
+        ' and one item, by its own delete
+        oMgr.GetResult("U2", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock).DeleteItem(enuPeriodicity.Daily, 1, mdDay, "RSI")
+        Assert.Equal({"U1:IBM"}, Symbols(oDB))
         oDB.Close()
     End Sub
 
