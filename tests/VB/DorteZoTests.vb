@@ -182,6 +182,13 @@ Public Class DorteZoTests
             Assert.Equal("@NQ#", oVendors.VendorSymbol(1, "", "NQ..", "US", "CME", enuSymbolType.enuFuture))
             Assert.True(oVendors.ReOpenSymbolTranslationTable())
             Assert.Equal("@ENQ#", oVendors.VendorSymbol(1, "", "NQ..", "US", "CME", enuSymbolType.enuFuture))
+            ' Vendor 14 drops a leading slash only; once released, the lookup opens the database again
+            Assert.True(oVendors.InsertRecordsIntoSymbolsTranslation("INSERT INTO SymbolTranslation VALUES ('BRK.A', 14, 1, 'BRK/A')"))
+            oVendors.ReOpenSymbolTranslationTable()
+            oVendors.Dispose()
+            Dim asSymbols() As String = Nothing
+            Assert.True(oVendors.GetDalrizaSymbolFromTranslation(14, "BRK/A", enuSymbolType.enuEqty, asSymbols))
+            Assert.Equal({"BRK.A"}, asSymbols)
         Finally
             oVendors.Dispose()
         End Try
