@@ -98,15 +98,13 @@ Inherits CIndicatorBase
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afUpper, anBandColors, manLineStyle(2), manLineWidth(2))
 					End If
 					iStart = i
-				Else
-					' No change on the final bar, so the segment that is still open is drawn
-					' through the last bar.
-					If i = oDP.NumRec - 1 Then
-						oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, aiLineStyles(i), aiLineWidths(i))
-						If ParameterValue(2) <> 0 Then
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(2), manLineWidth(2))
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(2), manLineWidth(2))
-						End If
+				End If
+				' On the final bar, the segment that is still open is drawn through it.
+				If i = oDP.NumRec - 1 Then
+					oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, aiLineStyles(i), aiLineWidths(i))
+					If ParameterValue(2) <> 0 Then
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(2), manLineWidth(2))
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(2), manLineWidth(2))
 					End If
 				End If
 			

@@ -128,7 +128,9 @@ Public Class CIntrinsicTrendIndSmoothness
             If (abLong(nID) <> abLong(nID - 1)) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID - 1, 0, afSmoothness, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
                 nStart = nID
-            ElseIf (nID = oDP.NumRec - 1) Then
+            End If
+
+            If (nID = oDP.NumRec - 1) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID, 0, afSmoothness, anColor, manLineStyle(0), manLineWidth(0), afLowerBand, afUpperBand)
             End If
         Next nID

@@ -139,7 +139,9 @@ Public Class CIntrinsicTrendIndStrength
             If (abLong(nID) <> abLong(nID - 1)) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID - 1, 50, afStrength, anColor, manLineStyle(0), manLineWidth(0), afUpperBand, afLowerBand)
                 nStart = nID
-            ElseIf (nID = oDP.NumRec - 1) Then
+            End If
+
+            If (nID = oDP.NumRec - 1) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID, 50, afStrength, anColor, manLineStyle(0), manLineWidth(0), afUpperBand, afLowerBand)
             End If
         Next nID

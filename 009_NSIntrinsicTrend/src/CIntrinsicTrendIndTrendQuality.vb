@@ -145,7 +145,9 @@ Public Class CIntrinsicTrendIndTrendQuality
             If (abLong(nID) <> abLong(nID - 1)) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID - 1, 50, afQuality, anColor, manLineStyle(0), manLineWidth(0), afUpperBand, afLowerBand)
                 nStart = nID
-            ElseIf (nID = oDP.NumRec - 1) Then
+            End If
+
+            If (nID = oDP.NumRec - 1) Then
                 oPlot.PlotFullHistogramWithColors(nStart, nID, 50, afQuality, anColor, manLineStyle(0), manLineWidth(0), afUpperBand, afLowerBand)
             End If
         Next nID

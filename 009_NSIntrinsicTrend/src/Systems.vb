@@ -109,10 +109,9 @@ Inherits CSystemBase
 					If abLong(i) <> abLong(i-1) Then
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
 						iStart = i
-					Else
-						If i = oDP.NumRec - 1 Then
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
-						End If
+					End If
+					If i = oDP.NumRec - 1 Then
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
 					End If
 				End If
 			End If
@@ -239,14 +238,13 @@ Inherits CSystemBase
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afUpper, anBandColors, manLineStyle(1), manLineWidth(1))
 						oPlot.PlotPriceIndicatorWithColors(iStart, i - 1, afLower, anBandColors, manLineStyle(1), manLineWidth(1))
 						iStart = i
-					Else
-                        ' The open segment is closed at nEndRec rather than at the last record.
-                        ' CreatePlot passes the last record, so the two agree there.
-                        If i = nEndRec Then
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(1), manLineWidth(1))
-							oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(1), manLineWidth(1))
-						End If
+					End If
+                    ' The open segment is closed at nEndRec rather than at the last record.
+                    ' CreatePlot passes the last record, so the two agree there.
+                    If i = nEndRec Then
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afCenter, anLineColors, manLineStyle(0), manLineWidth(0))
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afUpper, anBandColors, manLineStyle(1), manLineWidth(1))
+						oPlot.PlotPriceIndicatorWithColors(iStart, i, afLower, anBandColors, manLineStyle(1), manLineWidth(1))
 					End If
 				End If
 			End If
