@@ -7,15 +7,16 @@ Public Class NSiZonesTests
 
     <Fact>
     Public Sub DemandZoneIsDrawnFromItsPivotToItsLastBar()
-        ' Low pivot of bar 6: bottom 98 (its low), top 100 (the open of that bearish bar), from bar 7 to bar 13
-        Assert.Equal({"6 PlotPriceLine 6=98 to 13=98", "6 PlotPriceLine 6=100 to 13=100"},
+        ' Low pivot of bar 6: bottom 98 (its low), top 100 (the open of that bearish bar), from bar 7 to bar 13;
+        ' the next zone (97 to 100.5, pivot of bar 13) starts on bar 14, right after it
+        Assert.Equal({"6 PlotPriceLine 6=98 to 13=98", "6 PlotPriceLine 6=100 to 13=100", "13 PlotPriceLine 13=97 to 15=97", "13 PlotPriceLine 13=100.5 to 15=100.5"},
                      NSZ3Tests.RunBars("NSiZones.CIndDemand", NSZ3Tests.mafDemandBars, "0.5", "2", "3", "12", "3"))
     End Sub
 
     <Fact>
     Public Sub SupplyZoneIsDrawnFromItsPivotToItsLastBar()
-        ' High pivot of bar 6: top 102 (its high), bottom 100 (the open of that bullish bar)
-        Assert.Equal({"6 PlotPriceLine 6=102 to 13=102", "6 PlotPriceLine 6=100 to 13=100"},
+        ' High pivot of bar 6: top 102 (its high), bottom 100 (the open of that bullish bar); then 103 and 99.5 from bar 14
+        Assert.Equal({"6 PlotPriceLine 6=102 to 13=102", "6 PlotPriceLine 6=100 to 13=100", "13 PlotPriceLine 13=103 to 15=103", "13 PlotPriceLine 13=99.5 to 15=99.5"},
                      NSZ3Tests.RunBars("NSiZones.CIndSupply", NSZ3Tests.SupplyBars(), "0.5", "2", "3", "12", "3"))
     End Sub
 
