@@ -58,6 +58,8 @@ Public Class NSVortexTests
     Public Sub SpreadSystemSignalsWhereTheSpreadCrossesItsLevels()
         ' The spread falls from 1 through 0.5 on bar 3 and rises from -1/3 through -0.2 on bar 6
         Assert.Equal({"3 2024-01-04 Short", "6 2024-01-07 Long"}, StartTests.RunOn("NSVortex.CSystemVortexSpread", mafZigZag, "3", "-0.2", "0.5"))
+        ' Periods 1, its minimum: the spread of each bar alone (1 up, -1 down), from bar 0
+        Assert.Equal({"3 2024-01-04 Short", "5 2024-01-06 Long"}, StartTests.RunOn("NSVortex.CSystemVortexSpread", mafZigZag, "1", "-0.2", "0.5"))
     End Sub
 
 End Class
