@@ -352,7 +352,7 @@ Public Class CStops_PositionFixedProfit
             ' loop.
             tExitInfo = Nothing
             tExitInfo.nExitBar = lExitBar
-            Dim colPositions As List(Of CPositionInfo)
+            Dim colPositions As List(Of CPositionInfo) = Nothing
             If Not aoPositions Is Nothing Then
                 colPositions = New List(Of CPositionInfo)
                 For Each pInfoIn As CPositionInfo In aoPositions
