@@ -273,6 +273,11 @@ Public Class CStopGapFillTarget
             Exit Sub ' tExitInfo.fCurrentProfitLevel will be "0", i.e. no stop
         End If
 
+        ' PrevClose returns 0 where no prior session close is found: no gap, so no target.
+        If PrevClose(oDP, lEntryRec) = 0 Then
+            Exit Sub
+        End If
+
         Select Case mnEntryCalcOption
             Case INorriVo.enuEntryCalcOptions.EntryPrice
             Case INorriVo.enuEntryCalcOptions.EntryOpen
