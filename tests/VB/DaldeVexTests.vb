@@ -141,6 +141,24 @@ Public Class DaldeVexTests
         Next
     End Sub
 
+    ' The next generation keeps, in their places, the survivors that meet the constraints (20 distinct rules)
+    <Fact>
+    Public Sub EvolutionKeepsTheSurvivorsThatMeetTheConstraints()
+        Dim colGenes As Collection = Nothing
+        Dim oGA As CGeneticAlgorithm = MakeGA(0, colGenes)
+        Dim abRequired() As Boolean = {False, False, False}
+        Dim oPopulation As Reflection.FieldInfo = GetType(CGeneticAlgorithm).GetField("matPopulation", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+        oGA.InitializePopulation(True, 3, True, abRequired, {1, 2, 3}, {1, 1, 1}, True)
+        Dim atPopulation() As CChromosome = CType(oPopulation.GetValue(oGA), CChromosome())
+        For n As Integer = 0 To 19
+            atPopulation(n) = New CChromosome(True) With {.Genes = {n Mod 5, n \ 5, -1}, .Fitness = n, .NumActiveGenes = 2, .ConstraintsOK = True}
+        Next
+        oGA.Evolve(True, 3, abRequired, {1, 2, 3}, 1, New Integer(1) {}, 0)
+        atPopulation = CType(oPopulation.GetValue(oGA), CChromosome())
+        Assert.Equal(Enumerable.Range(0, 20).Select(Function(n) String.Format("{0},{1},-1", n Mod 5, n \ 5)), atPopulation.Take(20).Select(Function(o) String.Join(",", o.Genes)))
+    End Sub
+
     ' The automatic adjustment finds the PPT threshold that leaves the desired signals per 1000 bars:
     ' rules of PPT 1, 2, 3 and 4 with 10 hits each over 1000 bars give 20 signals from 2.5 up; more than
     ' all the rules give, the lowest PPT
