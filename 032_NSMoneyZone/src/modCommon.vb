@@ -1000,8 +1000,8 @@ Friend Module modCommon
                     If bPlot Then
                         AddPlotLine(nPrevBoundSeparatorRec, i - 1, fLongIndicator, afValueLineX, afValueLineY, anBoxIndex, anValueLineNumPoints, _
                                     anValueLineStyleIndex, anValueLineLineColor, anValueLineLineStyle, anValueLineLineWidth, nLineIndex1, alLineColorParam(0), anLineStyleParam(0), anLineWidthParam(0), nMaxNumMZLevels)
-                        nPrevBoundSeparatorRec = i - 1
                     End If
+                    nPrevBoundSeparatorRec = i - 1
                     If oIndicators.indMoneyZoneScale(oDP, nBoundsStart, nBoundsEnd, fMoneyZone, nMZUnit, afMZLevels) Then
                         If oIndicators.indMoneyZoneData(oDP, nBoundsStart, nBoundsEnd, afMZLevels, afTPOAtLevel, fShortIndicator, _
                             fLongIndicator, fMoneyZoneLevel, nPeriodicity, nNumMZLevels, nMZLevels) Then
@@ -1141,8 +1141,8 @@ Friend Module modCommon
                                 End If
                             End With
                         Next
-                        nPrevBoundSeparatorRec = i - 1
                     End If
+                    nPrevBoundSeparatorRec = i - 1
 
                     If oIndicators.indMoneyZoneScale(oDP, nBoundsStart, nBoundsEnd, fMoneyZone, nMZUnit, afMZLevels) Then
                         If oIndicators.indMoneyZoneVolumeData(oDP, nBoundsStart, nBoundsEnd, afMZLevels, afVolumeAtLevel, fMoneyZoneLevel, nEndPriceRec, fTotalVolume) Then
@@ -1331,8 +1331,8 @@ Friend Module modCommon
                                 End If
                             End With
                         Next
-                        nPrevBoundSeparatorRec = i - 1
                     End If
+                    nPrevBoundSeparatorRec = i - 1
 
                     If oIndicators.indMoneyZoneScale(oDP, nBoundsStart, nBoundsEnd, fMoneyZone, nMZUnit, afMZLevels) Then
                         If oIndicators.indMoneyZoneData(oDP, nBoundsStart, nBoundsEnd, afMZLevels, afTPOAtLevel, fShortIndicator, _
