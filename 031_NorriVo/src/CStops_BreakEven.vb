@@ -356,12 +356,12 @@ Public Class CStops_BreakEven
         bTradeExists = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lNextRec, lNextExitRec, _
            fEntryValue, bLong)
 
-        ' A trade held longer than the time limit ends the loop, so no later trade is drawn
-        ' either.
+        ' A trade held longer than the time limit is drawn up to the limit, where CalculateExit
+        ' stops.
         Do While bTradeExists = True And lEntryRec > 0
             If mafParamValue(3) > 0 Then
                 If lExitRec > lEntryRec + mafParamValue(3) Then
-                    Exit Do
+                    lExitRec = lEntryRec + CInt(mafParamValue(3))
                 End If
             End If
             Select Case mnEntryCalcOption

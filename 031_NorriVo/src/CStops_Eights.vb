@@ -363,9 +363,9 @@ Public Class CStops_Eights
         Do While (bGotTrade And lEntryRec > 0)
             bPlotted = False
 
-            ' The first trade whose exit lies past the time limit ends the walk, so no later trade
-            ' is drawn either.
-            If Me.mafParamValue(2) > 0.0 AndAlso lExitRec > (lEntryRec + Me.mafParamValue(2)) Then Exit Do
+            ' A trade whose exit lies past the time limit is drawn up to the limit, where
+            ' CalculateExit stops.
+            If Me.mafParamValue(2) > 0.0 AndAlso lExitRec > (lEntryRec + Me.mafParamValue(2)) Then lExitRec = lEntryRec + CInt(Me.mafParamValue(2))
 
             '	Adjust entry value for optimal entry
             Select Case Me.mnEntryCalcOption

@@ -381,7 +381,7 @@ Public Class CStopsNSP_BreakEven : Inherits CStopBase
         Do While bValidTrade And lEntry > 0
             If mafParamValue(3) > 0 Then
                 If lEnd > lEntry + mafParamValue(3) Then
-                    Exit Do
+                    lEnd = lEntry + CInt(mafParamValue(3))
                 End If
             End If
             'Determine entry value based on option

@@ -478,8 +478,8 @@ Public Class CStopsNSP_TrailingProfit
 
       lMetThresholdBar = 0
 
-      'Stop once a trade runs past the time limit
-      If mafParamValue(3) > 0 AndAlso lExitTradeBar > lEnterTradeBar + mafParamValue(3) Then Exit Do
+      'A trade that runs past the time limit is drawn up to the limit
+      If mafParamValue(3) > 0 AndAlso lExitTradeBar > lEnterTradeBar + mafParamValue(3) Then lExitTradeBar = lEnterTradeBar + CInt(mafParamValue(3))
 
       'Calculate entry value as necessary
       Select Case mnEntryCalcOption
