@@ -8,6 +8,9 @@ Public Class NSTurtleTests
         ' Periods 3, bandwidth 1: 110 after 100s closes over the upper band (about 108), 90 after 110s under the lower (about 94)
         Assert.Equal({"5 2024-01-06 Long", "8 2024-01-09 Short"},
                      StartTests.RunOn("NSTurtle.CTurtleBollingerBreak", New Single() {100, 100, 100, 100, 100, 110, 110, 110, 90, 90}, "3", "1"))
+        ' 12 on bar 3 already lies under the lower band (about 13.6), so 5 under it on bar 4, the
+        ' first bar tested, is no new break
+        Assert.Empty(StartTests.RunOn("NSTurtle.CTurtleBollingerBreak", New Single() {20, 20, 20, 12, 5, 5}, "3", "1"))
     End Sub
 
     <Fact>
