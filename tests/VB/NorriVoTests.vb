@@ -87,6 +87,8 @@ Public Class NorriVoTests
         ' bar 64), until the fall reaches 104 on bar 75
         Assert.Equal({"30 100", "46 102", "64 104", "75 104 exit"}, Steps(Run("CStops_TrailingPivotPoint", mafRise, "0.5", "entry=30")))
         Assert.Equal({"30 100", "46 98", "64 96", "75 96 exit"}, Steps(Run("CStops_TrailingPivotPoint", mafFall, "0.5", "entry=30", "short")))
+        ' A short entered before any peak is known has no level (0), and no exit, until the first
+        Assert.Equal({"5 0", "28 100", "46 98", "64 96", "75 96 exit"}, Steps(Run("CStops_TrailingPivotPoint", mafFall, "0.5", "entry=5", "short")))
         ' Profit: the last peak plus the average swing (10) less 3 ATRs: 115, reached on bar 46
         Assert.Equal({"30 115", "46 115 exit"}, Steps(Run("CStops_ProfitPivotPoint", mafRise, "3", "entry=30")))
         Assert.Equal({"30 85", "46 85 exit"}, Steps(Run("CStops_ProfitPivotPoint", mafFall, "3", "entry=30", "short")))
