@@ -69,6 +69,7 @@ Friend Class frmExchangeHolidayEdit
         GetExchangeSessionTimeInfo(msCountry, msExchange, dStartTime, dEndTime)
         fAddHoliday.Initialize(Me, msCountry, msExchange, dStartTime, dEndTime)
         fAddHoliday.ShowDialog(Me)
+        fAddHoliday.Dispose()
 	End Sub
 	
 	Private Sub cmdClose_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdClose.Click
