@@ -41,12 +41,20 @@ Public Class TalleVanTests
         StartTests.FindPlugins()
         Dim oBars As INSTradePeriodPC = New Start.CBarFileDPMgr(Path.GetTempPath()).GetTradePeriod("T", "US", "BARS", enuPeriodicity.Daily, 1)
         Assert.Equal(#5/1/2023#, oBars.NextTradeDate(#4/30/2023 11:59:59 PM#))
+        ' A tick series with no bars yet takes its dates from its daily base: Friday, then Monday
+        Dim oTicks As INSTradePeriodPC = Start.CBarFileDPMgr.TradePeriodMgr().GetReferenceEx("T", "US", "BARS", enuPeriodicity.rigT, 1, enuPeriodicity.Daily, 1, enuNSTimeZone.cnsTZSystemTime, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+        Assert.Equal(#1/15/2024#, oTicks.NextTradeDate(#1/12/2024#))
+        Assert.Equal(#1/12/2024#, oTicks.PrevTradeDate(#1/15/2024#))
         ' With Monday 2024-01-15 a holiday, Friday's next trade date is Tuesday, and Tuesday's previous is Friday
         Dim oDaily As INSTradePeriodPC = ManagerWith("INSERT INTO [Holidays] ([Country], [Exchange], [Start Time], [End Time], [Fenvelio]) VALUES ('US', 'BARS', #2024-01-15 00:00#, #2024-01-15 23:59#, 0)").
             GetReference("T", "US", "BARS", enuPeriodicity.Daily, 1, enuNSTimeZone.cnsTZSystemTime, Nothing)
         Assert.Equal(#1/16/2024#, oDaily.NextTradeDate(#1/12/2024#))
         Assert.Equal(#1/12/2024#, oDaily.PrevTradeDate(#1/16/2024#))
         Assert.False(oDaily.InSession(#1/15/2024 10:00:00 AM#))
+        ' An exchange known by its prefix ("BARS-X" trades as BARS), freed and asked for again
+        Dim oMgr As ITradePeriodMgr = ManagerWith()
+        oMgr.FreeReference(oMgr.GetReference("T", "US", "BARS-X", enuPeriodicity.Daily, 1, enuNSTimeZone.cnsTZSystemTime, Nothing), Nothing)
+        Assert.Equal(#1/15/2024#, oMgr.GetReference("T", "US", "BARS-X", enuPeriodicity.Daily, 1, enuNSTimeZone.cnsTZSystemTime, Nothing).NextTradeDate(#1/12/2024#))
     End Sub
 
     <Fact>
