@@ -108,9 +108,9 @@ Public Class CSystemRedCouldBounce
 
 
         ' A positive highest afTop means at least one look-back bar had its low above the band; a
-        ' positive lowest afBot is tested the same way.
+        ' positive highest afBot, that at least one had its high below it.
         If oIndicators.indHighestHigh(0, oDP.NumRec, afTop, CInt(ParameterValue(5)), afUpperCloudLimit) = False Then Exit Sub
-        If oIndicators.indLowestLow(0, oDP.NumRec, afBot, CInt(ParameterValue(5)), afLowerCloudLimit) = False Then Exit Sub
+        If oIndicators.indHighestHigh(0, oDP.NumRec, afBot, CInt(ParameterValue(5)), afLowerCloudLimit) = False Then Exit Sub
 
         ' Starts at 1 because each bar is compared with the previous one.
         For lCnt = Math.Max(1, lStartRec) To lEndRec
