@@ -131,8 +131,8 @@ Public Class BollingerTrendRotationSystem
         Dim fOB As Single = 0.8!     'Overbought level for %b
         ' Starts at the first trend intensity value (lStartRec + 60 + 30; before it the index reads 0).
         For i = System.Math.Max(2, lStartRec + 60 + 30) To lEndRec
-            ' This %b is measured to the middle band, not the upper one. It is 0 at the lower band
-            ' and 1 at the average, e.g. close 98, lower 96 and average 100 give 0.5.
+            ' afMA holds indBollingerBands' first output, the upper band, so this %b is 0 at the
+            ' lower band and 1 at the upper, e.g. close 98, lower 96 and upper 104 give 0.25.
             fPctB1 = (afClose(i) - afLowerBB(i)) / (afMA(i) - afLowerBB(i))
             fPctB2 = (afClose(i - 1) - afLowerBB(i - 1)) / (afMA(i - 1) - afLowerBB(i - 1))
             fPctB3 = (afClose(i - 2) - afLowerBB(i - 2)) / (afMA(i - 2) - afLowerBB(i - 2))
