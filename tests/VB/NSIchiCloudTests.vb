@@ -52,9 +52,10 @@ Public Class NSIchiCloudTests
 
     <Fact>
     Public Sub BounceOffSpanB()
-        ' After a fall span A lies under span B (bar 10: 20.5 under 22); bar 9's low 27 lay above
-        ' span B (23), bar 10's low 21.5 touches it and its close 22.5 stays above
-        Assert.Equal({"10 2024-01-11 Long"},
+        ' After a fall span A lies under span B (bar 10: 20.5 under 22); bar 9's close 28 rises
+        ' through span B (23) from bar 8's 22 under it, with its low 27 above it; bar 10's low 21.5
+        ' touches it and its close 22.5 stays above
+        Assert.Equal({"9 2024-01-10 Long", "10 2024-01-11 Long"},
                      StartTests.RunOn("NSIchiCloud.CSystemRedCouldBounce", {30, 28, 26, 24, 22, 20, 18, 16, 22, 28, 22.5}, "1", "2", "8", "2", "0", "3"))
     End Sub
 
