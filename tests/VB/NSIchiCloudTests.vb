@@ -48,6 +48,10 @@ Public Class NSIchiCloudTests
         Dim afClose() As Single = {60, 10, 12, 14, 16, 18, 20, 22, 24, 26, 28, 26}
         Assert.Equal({"11 2024-01-12 Long"}, StartTests.RunOn("NSIchiCloud.CSystemCouldBounce", afClose, "1", "2", "4", "2", "0", "3"))
         Assert.Empty(StartTests.RunOn("NSIchiCloud.CSystemCouldBounce", afClose, "1", "2", "12", "2", "0", "3"))
+        ' A fall puts span A under span B; bar 10's high 21 lay under span A (24.5), and bar 11's
+        ' close 24, over span A (22.5) but under span B (25), falls on bar 12 to 19, under span A
+        ' (20.5): a sell
+        Assert.Equal({"12 2024-01-13 Short"}, StartTests.RunOn("NSIchiCloud.CSystemCouldBounce", {40, 38, 36, 34, 32, 30, 28, 26, 24, 22, 20, 24, 19}, "1", "2", "4", "2", "0", "3"))
     End Sub
 
     <Fact>
