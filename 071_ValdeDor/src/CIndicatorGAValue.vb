@@ -224,7 +224,7 @@ Public Class CIndicatorGAValue
             ' The block is reloaded when the cache has nothing under this name and strategy, or
             ' when its recorded write time differs from the file's.
             If oTmp Is Nothing OrElse dtLastLoaded <> dtLastWritten Then
-                If moGABlock IsNot Nothing Then moGABlock.Dispose()
+                ' The previous block may still be shared through the cache, so it is not disposed here.
                 moGABlock = New NSVotingEngine.CBlockGASignals
                 moGABlock.UniqueID = sGAName
                 moGABlock.LoadSettings(sFile, "", "", "")

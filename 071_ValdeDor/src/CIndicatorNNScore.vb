@@ -311,7 +311,7 @@ Public Class CIndicatorNNScore
             ' matches the file's current write time.
             oTmp = goGlobals.Utility.GASignals(sGAName, sStrategy, dtLastWritten)
             If oTmp Is Nothing OrElse dtLastLoaded <> dtLastWritten Then
-                If moNNBlock IsNot Nothing Then moNNBlock.Dispose()
+                ' The previous block may still be shared through the cache, so it is not disposed here.
                 moNNBlock = New NSVotingEngine.CBlockScoring
                 moNNBlock.UniqueID = sGAName
                 moNNBlock.LoadSettings(sFile, "", "", "")
