@@ -33,7 +33,7 @@ Friend Class CPivots
     Dim HighPrice As Single = afHigh(nRec)
     Dim LowPrice As Single = afLow(nRec)
     Dim ClosePrice As Single = afClose(nRec)
-    Dim nPivs As Single = 0
+    Static nPivs As Single
 
     If (nPivotType > 0) Then
       ' A new high extends the forming peak. Otherwise the peak is confirmed once the bar's high
