@@ -147,7 +147,7 @@ Public Class CSysHarmonicPatterns
               Dim fAC As enuFib = FindFibLevel(.afHighPivot(1), .afLowPivot(0), .afHighPivot(0))
               Dim fBD As enuFib = FindFibLevel(.afLowPivot(0), .afHighPivot(0), .fNewPivot)
               If CheckPattern(fXD, fXB, fAC, fBD, message) Then
-                oSignals.AddSignal(enuSignals.BuySignal, i)
+                If i >= nStartRec And i <= nEndRec Then oSignals.AddSignal(enuSignals.BuySignal, i)
                 If bPlot = True Then
                   ' Draws C-D, C-B, A-B and A-X, and puts the pattern name one ATR below B.
                   oPlot.PlotPriceLine(.anHighBar(0), .afHighPivot(0), .nNewPivotBar, .fNewPivot, manLineColor(0), manLineStyle(0), manLineWidth(0))
@@ -175,7 +175,7 @@ Public Class CSysHarmonicPatterns
               Dim fAC As enuFib = FindFibLevel(.afLowPivot(1), .afHighPivot(0), .afLowPivot(0))
               Dim fBD As enuFib = FindFibLevel(.afHighPivot(0), .afLowPivot(0), .fNewPivot)
               If CheckPattern(fXD, fXB, fAC, fBD, message) Then
-                oSignals.AddSignal(enuSignals.SellSignal, i)
+                If i >= nStartRec And i <= nEndRec Then oSignals.AddSignal(enuSignals.SellSignal, i)
                 bHighSignal = False
                 If bPlot = True Then
                   oPlot.PlotPriceLine(.nNewPivotBar, .fNewPivot, .anLowBar(0), .afLowPivot(0), manLineColor(1), manLineStyle(1), manLineWidth(1))
