@@ -748,10 +748,10 @@ Imports EvmeRen
 		For i = 0 To afValues.Length - 1
 			fValue = GetCoefficient(i, afValues(i), fLow, fHigh, nBin)
 			If fLow > Single.NegativeInfinity Then
-				sSQL &= "(Input" & (i + 1).ToString & " > " & fLow.ToString & ") AND "
+				sSQL &= "(Input" & (i + 1).ToString & " > " & NumericToUS(fLow) & ") AND "
 			End If
 			If fHigh < Single.PositiveInfinity Then
-				sSQL &= "(Input" & (i + 1).ToString & " <= " & fHigh.ToString & ") AND "
+				sSQL &= "(Input" & (i + 1).ToString & " <= " & NumericToUS(fHigh) & ") AND "
 			End If
 			sSQL &= "(Condition" & (i + 1).ToString & " = " & IIf(abValues(i), -1, 0) & ") AND "
 		Next i
@@ -804,12 +804,12 @@ Imports EvmeRen
 
 		sSQL = "SELECT Symbol, [Date], TargetDate, Target FROM [" & sTable & "] WHERE "
 		If fLow > Single.NegativeInfinity Then
-			sSQL &= "Input" & (nInputIndex + 1).ToString & " > " & fLow.ToString & " And "
+			sSQL &= "Input" & (nInputIndex + 1).ToString & " > " & NumericToUS(fLow) & " And "
 		End If
 		' The upper bound is left out when the bin's bounds collapse (high <= low), as FindBin
 		' treats such a bin as open above.
 		If fHigh < Single.PositiveInfinity AndAlso fHigh > fLow Then
-			sSQL &= "Input" & (nInputIndex + 1).ToString & " <= " & fHigh.ToString & " And "
+			sSQL &= "Input" & (nInputIndex + 1).ToString & " <= " & NumericToUS(fHigh) & " And "
 		End If
 		' Only samples whose condition for this input was True are listed.
 		sSQL &= "Condition" & (nInputIndex + 1).ToString & " = -1"
