@@ -47,6 +47,13 @@ Public Class NSSqueezeTraderTests
         ' The Bollinger bands (5, 2) leave the Keltner channel (5, ATR 3, 1) on bar 13 with the
         ' momentum at 4: Long; they are back inside on bar 14 and leave again on bar 15 at -7.69: Short
         Assert.Equal({"13 2024-01-14 Long", "15 2024-01-16 Short"}, StartTests.RunOn("NSSqueezeTrader.CSystemKBSqueeze", mafFlatThenBreak, "5", "2", "5", "3", "1", "2", "1"))
+        ' Asked from any later bar on, during a rise that keeps the bands outside the channel, it
+        ' gives what the whole run gives from there: no release on the first bar asked for
+        Dim oDP As CDP = StartTests.LoadBars({100, 100, 100, 100, 100, 100, 100, 100, 100, 100, 100, 100, 103, 106, 109, 112, 115})
+        Dim asAll() As String = ValdeDorTests.SignalsIn("NSSqueezeTrader.CSystemKBSqueeze", oDP, 0, 16, 5, 2, 5, 3, 1, 2, 1)
+        For n As Integer = 6 To 16
+            Assert.Equal(asAll.Where(Function(s) CInt(s.Split(" "c)(0)) >= n), ValdeDorTests.SignalsIn("NSSqueezeTrader.CSystemKBSqueeze", oDP, n, 16, 5, 2, 5, 3, 1, 2, 1))
+        Next
     End Sub
 
     <Fact>
