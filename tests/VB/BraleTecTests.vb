@@ -45,6 +45,8 @@ Public Class BraleTecTests
         Assert.Equal({"15 2024-01-16 Long", "16 2024-01-17 Long"}, StartTests.RunOn("BraleTec.CSysFibTouch", mafZigZag, "1", "3", "0.5", "0.25"))
         ' Upside down: Short
         Assert.Equal({"15 2024-01-16 Short", "16 2024-01-17 Short"}, StartTests.RunOn("BraleTec.CSysFibTouch", mafZigZag.Select(Function(f) 220 - f).ToArray(), "1", "3", "0.5", "0.25"))
+        ' Asked for bars 0 to 15 only
+        Assert.Equal({"15 Long"}, ValdeDorTests.SignalsIn("BraleTec.CSysFibTouch", StartTests.LoadBars(mafZigZag), 0, 15, 1, 3, 0.5, 0.25))
     End Sub
 
     <Fact>
@@ -52,6 +54,8 @@ Public Class BraleTecTests
         ' Sensitivity 1, ATR 3, 0.5 ATR: bar 17 closes 112.5, under D (115.72) less 0.5 ATR, before
         ' D is confirmed: Short
         Assert.Equal({"17 2024-01-18 Short"}, StartTests.RunOn("BraleTec.CSysHarmonicPatterns", mafGartley, "1", "3", "0.5"))
+        ' Asked for bars 0 to 16 only: none
+        Assert.Empty(ValdeDorTests.SignalsIn("BraleTec.CSysHarmonicPatterns", StartTests.LoadBars(mafGartley), 0, 16, 1, 3, 0.5))
         ' Upside down (a bullish Gartley): Long
         Assert.Equal({"17 2024-01-18 Long"}, StartTests.RunOn("BraleTec.CSysHarmonicPatterns", mafGartley.Select(Function(f) 220 - f).ToArray(), "1", "3", "0.5"))
         ' With the Gartley switched off no other pattern fits
