@@ -31,6 +31,8 @@ Public Class NS12DaysTests
         Dim asBars As IEnumerable(Of String) = Daily(Flat(5).Concat({"14,15,13,14", "14,15,13,14", "14,15,13,14", "22,23,21,22"}).ToArray())
         Assert.Equal({"8 2024-01-09 Long"}, RunOnBars("NS12Days.CSystemBBreakoutSys", asBars, "4", "2", "1", "10"))
         Assert.Empty(RunOnBars("NS12Days.CSystemBBreakoutSys", asBars, "4", "2", "1", "20"))
+        ' A run whose deepest bar is its first (bar 5 at -17.6 %, bars 6 and 7 at -2.9 %): Long too
+        Assert.Equal({"8 2024-01-09 Long"}, RunOnBars("NS12Days.CSystemBBreakoutSys", Daily(Flat(5).Concat({"14,15,13,14", "16.5,17,16,16.5", "16.5,17,16,16.5", "22,23,21,22"}).ToArray()), "4", "2", "1", "10"))
     End Sub
 
     <Fact>
