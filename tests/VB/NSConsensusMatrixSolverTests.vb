@@ -176,8 +176,15 @@ Public Class NSConsensusMatrixSolverTests
         Dim afIBM() As Single = mafPoints.Select(Function(p) Score(oIBM, p(0), p(1))).ToArray()
         Assert.True(afMSFT(2) > 60 AndAlso afMSFT(1) < 40 AndAlso afIBM(1) > 60 AndAlso afIBM(2) < 40)
 
-        oMSFT.SaveMatrix(True, ID, "MSFT", True)
-        oIBM.SaveMatrix(True, ID, "IBM", True)
+        ' Saved under a locale that writes a decimal comma
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            oMSFT.SaveMatrix(True, ID, "MSFT", True)
+            oIBM.SaveMatrix(True, ID, "IBM", True)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
 
         Dim oConn As PelviLix.CADOConnection = Connection()
         Dim oMatrix As CMatrix = Matrix(False, CMatrix.enuTrainFor.enuLong)
