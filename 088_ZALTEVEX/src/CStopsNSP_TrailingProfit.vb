@@ -550,7 +550,7 @@ Public Class CStopsNSP_TrailingProfit
   Public Overloads Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
     Get
       Select Case nParamIndex
-        Case 0
+        Case 1
           Return True
         Case Else
           Return False
