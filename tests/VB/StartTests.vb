@@ -118,14 +118,15 @@ Public Class StartTests
 
     <Fact>
     Public Sub IntradayBarsRunAsMinutes()
-        ' 60-minute bars, six a day: each day's volumes over the mean of the two days before are the
-        ' seasonal factors (the first day is skipped), so from the fourth day each bar adjusts to 200
-        Dim anVolume() As Integer = {300, 100, 200, 200, 100, 300}
+        ' 60-minute bars, seven a day (9:30 to 15:30): each day's volumes over the mean of the two
+        ' days before are the seasonal factors (the first day is skipped), so from the fourth day
+        ' each bar adjusts to 200
+        Dim anVolume() As Integer = {300, 100, 200, 200, 100, 300, 200}
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "M" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllLines(sFile, Enumerable.Range(0, 30).Select(Function(n) String.Format("{0:yyyy-MM-dd HH:mm},100,101,99,100,{1}", #1/2/2024 10:00:00 AM#.AddDays(n \ 6).AddHours(n Mod 6), anVolume(n Mod 6))))
+        File.WriteAllLines(sFile, Enumerable.Range(0, 35).Select(Function(n) String.Format("{0:yyyy-MM-dd HH:mm},100,101,99,100,{1}", #1/2/2024 9:30:00 AM#.AddDays(n \ 7).AddHours(n Mod 7), anVolume(n Mod 7))))
         Dim asLines() As String = RunFile("NSGapTrader.CRTAdjustedVolume", sFile, "2")
-        Assert.Contains("17 2024-01-04 0", asLines)
-        Assert.Equal(Enumerable.Range(18, 6).Select(Function(n) n & " 2024-01-05 200"), asLines.Skip(19).Take(6))
+        Assert.Contains("20 2024-01-04 0", asLines)
+        Assert.Equal(Enumerable.Range(21, 7).Select(Function(n) n & " 2024-01-05 200"), asLines.Skip(22).Take(7))
     End Sub
 
 End Class
