@@ -787,7 +787,7 @@ Public Class CPatternTrendlines3
                 If (Not oBlob.bHasError) And (nMinSpacing >= ParameterValue(enuPARMS.enuParmMinDistPnts)) And
                     (nMaxSpacing <= ParameterValue(enuPARMS.enuParmMaxDistPnts)) And bResult2 Then
 
-                    AddNewPattern(nTerm, sPattern, sSlope, sPivots, sKey, PatternDescription(sKey), msName,
+                    AddNewPattern(nTerm, sCode, sSlope, sPivots, sKey, PatternDescription(sKey), msName,
                                   tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec, enuPatternType.Expired,
                                   enuSignalSign.UndefinedDirection, oBlob, anData, slPatternData, oTLData.oDP, afRes,
                                   mnPatternsToReturn, nMinSpacing, nMaxSpacing)
