@@ -280,6 +280,7 @@ Public Class CGuppyTrailingCBLStop
                         nCurExitRec = lnRec
                         lafStopLevel(lnRec) = lfCurrentLevel
                         oPlot.PlotPriceLine(lnLineStartRec, laCBLLong(lnLineStartRec), lnRec, laCBLLong(lnLineStartRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
+                        Exit For
                     ElseIf lnRec = nCurExitRec OrElse lnRec = oDP.NumRec - 1 Then
                         oPlot.PlotPriceLine(lnLineStartRec, laCBLLong(lnLineStartRec), lnRec, laCBLLong(lnLineStartRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
                     End If
@@ -314,6 +315,7 @@ Public Class CGuppyTrailingCBLStop
                         nCurExitRec = lnRec
                         lafStopLevel(lnRec) = lfCurrentLevel
                         oPlot.PlotPriceLine(lnLineStartRec, laCBLShort(lnLineStartRec), lnRec, laCBLShort(lnLineStartRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
+                        Exit For
                     ElseIf lnRec = nCurExitRec OrElse lnRec = oDP.NumRec - 1 Then
                         oPlot.PlotPriceLine(lnLineStartRec, laCBLShort(lnLineStartRec), lnRec, laCBLShort(lnLineStartRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
                     End If
