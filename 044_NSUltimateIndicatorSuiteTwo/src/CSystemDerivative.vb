@@ -114,7 +114,7 @@ Public Class CSystemDerivative
         End If
 
         ' Create Signals
-        For lCurrent = CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Math.Max(Me.mafParamValue(2), Me.mafParamValue(3)))) To lEndRec
+        For lCurrent = Math.Max(lStartRec, CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Math.Max(Me.mafParamValue(2), Me.mafParamValue(3))))) To lEndRec
 
             ' If Derivative Crosses Zero Line Then 
             If ((afLongIndicator(lCurrent) > 0) AndAlso (afLongIndicator(lCurrent - 1) < 0)) Then

@@ -110,7 +110,7 @@ Public Class CSystemLinearRegressionForecast
             End If
 
             ' Create Arrows
-            For lCurrent = CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2))) To lEndRec
+            For lCurrent = Math.Max(lStartRec, CInt(Math.Max(Math.Max(Me.mafParamValue(0), Me.mafParamValue(1)), Me.mafParamValue(2)))) To lEndRec
 
                 ' Find Next Short Or Long
                 If (afHigh(lCurrent) > afLongIndicator(lCurrent) AndAlso afHigh(lCurrent - 1) < afLongIndicator(lCurrent)) Then
