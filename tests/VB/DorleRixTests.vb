@@ -93,7 +93,11 @@ Public Class DorleRixTests
             ({"x = Close +", "Line: 3; Syntax error, missing operand."}),
             ({"Close[1] = 2", "Line: 3; Syntax error. Left hand side of an assignment cannot use the bar-offset operator."}),
             ({"x = SMA(Close)", "Line: 3; Invalid number of arguments to 'SMA()'."}),
-            ({"x = Close +_", "Line: 3; Space or tab is required before '_' character!"})}
+            ({"x = Close +_", "Line: 3; Space or tab is required before '_' character!"}),
+            ({"Select Case x" & vbCrLf & "Case 1 +" & vbCrLf & "End Select", "Line: 4; Syntax error, missing operand."}),
+            ({"#Param", "Line: 3; Parameter name expected."}),
+            ({"If x > 1 Then x = Close 1 Else x = 0", "Line: 3; Syntax error: invalid expression."}),
+            ({"x = Close &", "Line: 3; Syntax error, missing operand."})}
             Dim oStatus As New CParseStatus
             Parse("#Indicator" & vbCrLf & "Dim x As Single" & vbCrLf & asCase(0) & vbCrLf & "Return x", True, oStatus)
             Assert.Equal(asCase(1) & vbCrLf, oStatus.sErrorMsg)
