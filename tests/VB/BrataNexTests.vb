@@ -16,10 +16,10 @@ Public Class BrataNexTests
         ' Find Reversals 0 (stop at the break): the line from the first pivot (bar 21), and from the
         ' second, breaks at 107, each with its expired copy the bar before
         Assert.Equal({"21 2024-01-30 101 2024-05-21 EXP-P8-5+ TermShort None PatternExpired",
-                      "21 2024-01-30 106 2024-05-28 TLB-P8-5+ TermShort None PatternExpired",
+                      "21 2024-01-30 106 2024-05-28 EXP-P8-5+ TermShort None PatternExpired",
                       "21 2024-01-30 107 2024-05-29 TLB-P8-5+ TermShort Short PatternFormed",
                       "21 2024-01-30 108 2024-05-30 TLB-P8-5+ TermShort Short PatternFormed",
-                      "41 2024-02-27 107 2024-05-29 TLB-P8-5+ TermShort None PatternExpired",
+                      "41 2024-02-27 107 2024-05-29 EXP-P8-5+ TermShort None PatternExpired",
                       "41 2024-02-27 108 2024-05-30 TLB-P8-5+ TermShort Short PatternFormed"},
                      RunOnBars("SeldaTia.CPatternTrendlines", SeldaTiaTests.Wave(TRENDLINE), "7", "0"))
     End Sub
