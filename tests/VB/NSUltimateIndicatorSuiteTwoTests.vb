@@ -68,6 +68,22 @@ Public Class NSUltimateIndicatorSuiteTwoTests
     End Sub
 
     <Fact>
+    Public Sub SystemsAskedForRecentBarsSignalOnlyThere()
+        ' Signals from bar 40 on: the last crossing of each system above, not the earlier ones again
+        Dim oDP As CallaRo.CDP = StartTests.LoadBars(mafWave)
+        For Each oCase As Tuple(Of CallaRo.CSystemBase, Single(), Integer) In {
+                Tuple.Create(Of CallaRo.CSystemBase, Single(), Integer)(New NSUltimateIndicatorSuiteTwo.CSystemCoppock, {4, 3, 3}, 50),
+                Tuple.Create(Of CallaRo.CSystemBase, Single(), Integer)(New NSUltimateIndicatorSuiteTwo.CSystemDerivative, {4, 3, 2, 3}, 48)}
+            For n As Integer = 0 To oCase.Item2.Length - 1
+                oCase.Item1.ParameterValue(CShort(n)) = oCase.Item2(n)
+            Next
+            Dim oSignals As New PelviLix.CSignals
+            oCase.Item1.CreateSignals(40, oDP.NumRec - 1, oDP, oSignals, New GartaRa.CIndicatorLib)
+            Assert.Equal({oCase.Item3}, oSignals.ArrRecordNumbers.Take(oSignals.NumberOfSignals))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ForecastSystemSellsAboveTheUpperBandAndBuysBelowTheLower()
         ' The line, a jump to 117 on bar 12 (high above the upper band), back to 113 on bar 13 (low
         ' below the lower band), up again, and a drop to 108 on bar 19
