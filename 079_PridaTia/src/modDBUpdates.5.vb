@@ -752,7 +752,11 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
         ' Conditions
-        oWriter.Write(oTradeStep.Conditions.Count)
+        Dim nNumConditions As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> enuConditionType.None Then nNumConditions += 1
+        Next oTradeCondition
+        oWriter.Write(nNumConditions)
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> enuConditionType.None Then
                 TradeConditionToBinary5A(oTradeCondition, oWriter)
