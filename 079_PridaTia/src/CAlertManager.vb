@@ -744,7 +744,7 @@ Public Class CAlertManager
         'find last alerted signals
         If mcolSignalAlert.ContainsKey(sSignalKey) Then
             'if it's the same signal id and the same day then don't repeat it, as we could already have alerted it
-            sSignalAlertKey = CStr(nCurrentSignalEnum) + "_" + sDate.TimeOfDay().ToString
+            sSignalAlertKey = CStr(nCurrentSignalEnum) + "_" + sDate.ToString
             bNewSignal = mcolSignalAlert(sSignalKey) <> sSignalAlertKey
         End If
 
@@ -779,9 +779,9 @@ Public Class CAlertManager
 
                 'store the most recent notified signal
                 If mcolSignalAlert.ContainsKey(sSignalKey) Then
-                    mcolSignalAlert.Item(sSignalKey) = CStr(nCurrentSignalEnum) + "_" + sDate.TimeOfDay().ToString
+                    mcolSignalAlert.Item(sSignalKey) = CStr(nCurrentSignalEnum) + "_" + sDate.ToString
                 Else
-                    mcolSignalAlert.Add(sSignalKey, CStr(nCurrentSignalEnum) + "_" + sDate.TimeOfDay().ToString)
+                    mcolSignalAlert.Add(sSignalKey, CStr(nCurrentSignalEnum) + "_" + sDate.ToString)
                 End If
             End If
 
