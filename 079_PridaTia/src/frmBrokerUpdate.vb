@@ -224,7 +224,7 @@ Friend Class frmBrokerUpdate
             If txtTimeout.Text.Length = 0 Then
                 MsgBox(TL("You must enter a '%1' setting for this broker before continuing.", "Timeout"), MsgBoxStyle.Information, TL("Missing %1", "Timeout"))
                 Return False
-            ElseIf Not IsNumeric(txtTimeout.Text) Then
+            ElseIf Not IsNumeric(txtTimeout.Text) OrElse CDbl(txtTimeout.Text) > Integer.MaxValue Then
                 MsgBox(TL("You must enter a valid '%1' setting for this broker before continuing.", "Timeout"), MsgBoxStyle.Information, TL("Invalid %1", "Timeout"))
                 Return False
             End If
