@@ -644,7 +644,7 @@ Public Class CDataManager
         End Sub
 
         Friend Function Contains(ByVal sKey As String) As Boolean
-            Return mcolSymbols.ContainsKey(sKey)
+            Return mcolSymbols IsNot Nothing AndAlso mcolSymbols.ContainsKey(sKey)
         End Function
 
         Friend ReadOnly Property Keys() As Generic.List(Of String)
