@@ -433,4 +433,43 @@ Public Class PridaTiaTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATradesListenerThatUnregistersListenersInItsCallbackLeavesTheOthersTheirTrades()
+        Dim oManager As IDataManager = Manager().DataManager
+        Dim oA As New CTradesListener("A"), oB As New CTradesListener("B"), oC As New CTradesListener("C")
+        For Each oListener As CTradesListener In {oA, oB, oC}
+            oManager.AddNotifyTicks(oListener)
+            oManager.NotifyTicks("TRD", "US", "", enuSymbolType.enuStock, oListener)
+        Next
+        ' A one-shot listener: A leaves on its first trades, and takes C with it
+        oA.OnTrades = Sub()
+                          oManager.RemoveNotifyTicks(oA)
+                          oManager.RemoveNotifyTicks(oC)
+                      End Sub
+        Dim afTicks() As Single = {12.5F}, adTimes() As Date = {#3/4/2024 10:00:00 AM#}
+
+        CType(oManager, IOTDataNotifyTicks).NotifyTrades(oManager.GetDataObject("TRD", "US", "", enuSymbolType.enuStock), afTicks, adTimes)
+
+        Assert.Equal({1, 1, 0}, {oA.Trades, oB.Trades, oC.Trades})
+    End Sub
+
+    Private Class CTradesListener
+        Implements IOTDataNotifyTicks
+        Public Trades As Integer
+        Public OnTrades As Action
+        Private ReadOnly msName As String
+        Public Sub New(ByVal sName As String)
+            msName = sName
+        End Sub
+        Public Sub NotifyTrades(ByVal oRTData As IOTRTData, ByRef afTicks() As Single, ByRef adTimes() As Date) Implements IOTDataNotifyTicks.NotifyTrades
+            Trades += 1
+            If OnTrades IsNot Nothing Then OnTrades()
+        End Sub
+        Public ReadOnly Property Name As String Implements IOTDataNotifyTicks.Name
+            Get
+                Return msName
+            End Get
+        End Property
+    End Class
+
 End Class
