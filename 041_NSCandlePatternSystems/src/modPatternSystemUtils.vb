@@ -204,7 +204,7 @@ Module modPatternSystemUtils
                 lEndSignal = oDP.FindRecordByDate(atResults(lArrayPos).dEndDate)
 
                 '- Lets see if this is a fresh signal or if the pattern commenced on a previous day
-                If lEndSignal <= nEndRec + 1 Then
+                If lEndSignal >= 0 AndAlso lEndSignal <= nEndRec + 1 Then
                     ' A later result ending on the same bar overwrites the earlier value.
                     afMeasure(lEndSignal) = atResults(lArrayPos).afMeasurements(nIndex)
                 End If
