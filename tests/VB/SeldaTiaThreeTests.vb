@@ -29,7 +29,7 @@ Public Class SeldaTiaThreeTests
     <Fact>
     Public Sub ARisingTrendlineBrokenDownIsAShortBreakThatEndsTheLine()
         ' The line as it stood before the break bar, expired, and the break confirmed the bar after
-        Assert.Equal({"11 2024-01-16 66 2024-04-02 TLB-P4-4 TermLong None PatternExpired", "11 2024-01-16 67 2024-04-03 TLB-P4-4 TermLong Short PatternFormed"},
+        Assert.Equal({"11 2024-01-16 66 2024-04-02 EXP-P4-4 TermLong None PatternExpired", "11 2024-01-16 67 2024-04-03 TLB-P4-4 TermLong Short PatternFormed"},
                      RunOnBars("SeldaTiaThree.CPatternTrendlines3", SeldaTiaTests.Wave(TRENDLINE)))
         ' Reversals only: no break
         Assert.Empty(RunOnBars("SeldaTiaThree.CPatternTrendlines3", SeldaTiaTests.Wave(TRENDLINE), "7", "3", "2"))
