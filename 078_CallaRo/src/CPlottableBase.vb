@@ -385,15 +385,15 @@ Public MustInherit Class CPlottableBase
                         End If
                     ElseIf oLayerX.MarketVision Then
                         If oLayerX.MTVBinMethod <> oLayerY.MTVBinMethod Then
-                            Return -1
+                            Return If(oLayerX.MTVBinMethod > oLayerY.MTVBinMethod, 1, -1)
                         ElseIf oLayerX.MTVBinMinimum <> oLayerY.MTVBinMinimum Then
-                            Return -1
+                            Return If(oLayerX.MTVBinMinimum > oLayerY.MTVBinMinimum, 1, -1)
                         ElseIf oLayerX.MTVBinMaximum <> oLayerY.MTVBinMaximum Then
-                            Return -1
+                            Return If(oLayerX.MTVBinMaximum > oLayerY.MTVBinMaximum, 1, -1)
                         ElseIf oLayerX.MTVBinNumbers <> oLayerY.MTVBinNumbers Then
-                            Return -1
+                            Return If(oLayerX.MTVBinNumbers > oLayerY.MTVBinNumbers, 1, -1)
                         ElseIf oLayerX.msMTVBinCustom <> oLayerY.msMTVBinCustom Then
-                            Return -1
+                            Return If(oLayerX.msMTVBinCustom > oLayerY.msMTVBinCustom, 1, -1)
                         End If
                     End If
 
