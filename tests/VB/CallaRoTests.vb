@@ -125,4 +125,32 @@ Public Class CallaRoTests
         Assert.Equal(1, oSystem.nCalls)
     End Sub
 
+    <Fact>
+    Public Sub RunDetailsKeepTheirEntryDetailsOnARoundTrip()
+        ' A log pre-sized to 3 slots with 2 entries: the empty slot is not written
+        Dim oRun As New CEquityRunDetails With {.aoEntryDetails = New CEntryDetails(2) {}}
+        oRun.aoEntryDetails(0) = New CEntryDetails With {.Symbol = "AAA", .Shares = 100, .TransPrice = 20, .IsLong = True}
+        oRun.aoEntryDetails(1) = New CEntryDetails With {.Symbol = "BBB", .Shares = -50, .TransPrice = 10}
+        Dim oStream As New MemoryStream()
+        oRun.ToBinary(New BinaryWriter(oStream))
+        oStream.Position = 0
+        Dim oBack As New CEquityRunDetails
+        oBack.FromBinary(New BinaryReader(oStream))
+        Assert.Equal(2, oBack.aoEntryDetails.Length)
+        Assert.Equal("AAA", oBack.aoEntryDetails(0).Symbol)
+        Assert.True(oBack.aoEntryDetails(0).IsLong)
+        Assert.Equal(-50.0, oBack.aoEntryDetails(1).Shares)
+        Assert.Equal(10.0F, oBack.aoEntryDetails(1).TransPrice)
+        Assert.Equal(oStream.Length, oStream.Position)
+    End Sub
+
+    <Fact>
+    Public Sub EnumParameterSetByNameKeepsItsValue()
+        ' The level list runs 6, 0, -1, 1, 2, 3, 4, 5, -2, -3, -4, -5: "Support2" is -3, at position 9
+        Dim oIndicator As New GartaRa.CFloorPivotDaily
+        oIndicator.ParameterValueEnum(0) = "Support2"
+        Assert.Equal(-3.0F, oIndicator.ParameterValue(0))
+        Assert.Equal("Support2", oIndicator.ParameterValueEnum(0))
+    End Sub
+
 End Class
