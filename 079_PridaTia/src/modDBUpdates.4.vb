@@ -86,6 +86,8 @@ Partial Friend Module modDBUpdates
       Dim sQuery As String
       Dim colHistPos As List(Of IPosition)
       Dim colPositions As List(Of IPosition)
+      Dim colPosAcct As List(Of String)
+      Dim nIdx As Integer
       Dim oAcct As IAccount
       Dim colAccounts As IAccountCollection
       Dim sTableName As String
@@ -103,6 +105,7 @@ Partial Friend Module modDBUpdates
       colAccounts = New CAccountCollection
       colHistPos = New List(Of IPosition)
       colPositions = New List(Of IPosition)
+      colPosAcct = New List(Of String)
 
       Call LoadAccountData4A(colAccounts, oDatabase, sBroker, False)
 
@@ -121,6 +124,7 @@ Partial Friend Module modDBUpdates
             nPeriodicity = oRS.Fields("Periodicity").Value
             nCompression = oRS.Fields("Compression").Value
             oReader = CDBUtils.ReadBinaryData(oRS.Fields("PositionData"))
+            colPosAcct.Add(oRS.Fields("AccountNumber").Value)
 
             If bHistorical Then
                colHistPos.Add(PositionFromBinary4A(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oReader))
@@ -135,17 +139,23 @@ Partial Friend Module modDBUpdates
          oRS = Nothing
 
          If bHistorical Then
-            For Each oPos In colHistPos
-               ' Each position is offered to every account. The update query filters on
-               ' AccountNumber, so only the row belonging to that account is rewritten.
+            For nIdx = 0 To colHistPos.Count - 1
+               oPos = colHistPos(nIdx)
+               ' Each position is offered only to the account its row belongs to. The update query
+               ' filters on AccountNumber, so only the row belonging to that account is rewritten.
                For Each oAcct In colAccounts.Accounts
-                  Call UpdateHistoricalPosition4A(oPos, oAcct, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                  If StrComp(oAcct.AccountNumber, colPosAcct(nIdx), CompareMethod.Text) = 0 Then
+                     Call UpdateHistoricalPosition4A(oPos, oAcct, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                  End If
                Next
             Next
          Else
-            For Each oPos In colPositions
+            For nIdx = 0 To colPositions.Count - 1
+               oPos = colPositions(nIdx)
                For Each oAcct In colAccounts.Accounts
-                  Call UpdateOpenPosition4A(oPos, oAcct, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                  If StrComp(oAcct.AccountNumber, colPosAcct(nIdx), CompareMethod.Text) = 0 Then
+                     Call UpdateOpenPosition4A(oPos, oAcct, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                  End If
                Next
             Next
          End If
@@ -506,10 +516,9 @@ Partial Friend Module modDBUpdates
 
       sVersion = "2006 PR4G"
 
-      ' From here on, any step that raises an error is skipped and the next one still runs,
-      ' including the version update at the end, so a partly failed upgrade is still stamped with
-      ' the new version.
-      On Error Resume Next
+      ' From here on, any step that raises an error stops the upgrade before the version update at
+      ' the end, so a partly failed upgrade is not stamped with the new version.
+      On Error GoTo 0
 
       ' The three collections filled here are used by every later step. UpdateAccounts4G assigns
       ' its collection before reading, so after an error it holds whatever accounts were loaded up
