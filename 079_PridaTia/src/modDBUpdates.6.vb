@@ -737,6 +737,9 @@ Partial Module modDBUpdates
             oRS.MoveNext()
         Loop
 
+        oRS.Close()
+        oRS = Nothing
+
     End Sub
 
 End Module
