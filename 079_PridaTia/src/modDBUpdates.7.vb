@@ -690,9 +690,9 @@ Partial Module modDBUpdates
         ' The read order must match the layout TradePlanToBinary2007PR2C writes: a string, three
         ' Booleans, two dates, two Int32 values, a Single and the step count.
         oTradePlan.TradePlanBase = oReader.ReadString()
-        oReader.ReadBoolean()
         oTradePlan.Started = oReader.ReadBoolean()
-        oTradePlan.Completed = oReader.ReadBoolean()
+        oReader.ReadBoolean()   'Active
+        oReader.ReadBoolean()   'Selected
         oTradePlan.StartDate = DateTime.FromOADate(oReader.ReadDouble())
         oTradePlan.CompletedDate = DateTime.FromOADate(oReader.ReadDouble())
         oTradePlan.CurrentStep = oReader.ReadInt32()
