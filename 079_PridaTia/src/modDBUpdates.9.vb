@@ -400,7 +400,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Rewrites every row of TradePlans by reading its TradePlanData with the PR3K reader and
+    ''' Rewrites every row of TradePlans by reading its TradePlanData with the PR3I reader and
     ''' writing it back with the PR3K writer. On the way, conditions whose stop cannot be created
     ''' are downgraded or dropped, and the legacy route name is replaced. The plan's account and
     ''' symbol fields come from the row, not the blob.
@@ -439,7 +439,7 @@ Partial Module modDBUpdates
             If Not oBin Is Nothing Then
 
                 oTradePlan = New CTradePlan
-                TradePlanFromBinary2007PR3K(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oOTUtility, oBin, oTradePlan)
+                TradePlanFromBinary2007PR3I(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oOTUtility, oBin, oTradePlan)
                 oBin.Close()
 
                 ' Edit must come before the field is rewritten and Update after it, or the new
