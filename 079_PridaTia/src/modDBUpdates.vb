@@ -326,6 +326,15 @@ Partial Friend Module modDBUpdates
                         .UseClosePrice = oReader.ReadBoolean
                         .Unit = CType(oReader.ReadInt16, enuPriceUnit)
                     End With
+                Else
+                    ' The stop data is still read so the stream stays aligned.
+                    For nIndex As Integer = 0 To nCount - 1
+                        nLen = oReader.ReadByte
+                        oReader.ReadChars(nLen)
+                        oReader.ReadSingle()
+                    Next
+                    oReader.ReadBoolean()
+                    oReader.ReadInt16()
                 End If
             End If
         End If
