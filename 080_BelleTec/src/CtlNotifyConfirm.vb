@@ -796,7 +796,7 @@ Friend Class ctlNotifyConfirm
 		' Every key column of the notification table is tested here with an equality, so at
 		' most one row can match. Strings pass through SQLFixup, and enums and the Boolean go
 		' in as plain literals, as in RemoveConfirmation.
-		dvRemove.RowFilter = "[AccountName] = '" & modDBUtils.SQLFixup(oNotification.AccountName) & "' AND " & "[Symbol] = '" & modDBUtils.SQLFixup(oNotification.Symbol) & "' AND " & "[Country] = '" & modDBUtils.SQLFixup(oNotification.Country) & "' AND " & "[Exchange] = '" & modDBUtils.SQLFixup(oNotification.Exchange) & "' AND " & "[SymbolType] = " & CStr(oNotification.SymbolType) & " AND " & "[Periodicity] = " & CStr(oNotification.Periodicity) & " AND " & "[Compression] = " & CStr(oNotification.Compression) & " AND " & "[Date] = '" & CStr(oNotification.Date) & "' AND " & "[Open] = " & CStr(bOpen)
+		dvRemove.RowFilter = "[AccountName] = '" & modDBUtils.SQLFixup(oNotification.AccountName) & "' AND " & "[Symbol] = '" & modDBUtils.SQLFixup(oNotification.Symbol) & "' AND " & "[Country] = '" & modDBUtils.SQLFixup(oNotification.Country) & "' AND " & "[Exchange] = '" & modDBUtils.SQLFixup(oNotification.Exchange) & "' AND " & "[SymbolType] = " & CStr(oNotification.SymbolType) & " AND " & "[Periodicity] = " & CStr(oNotification.Periodicity) & " AND " & "[Compression] = " & CStr(oNotification.Compression) & " AND " & "[Date] = '" & String.Format(mdtNotifications.Locale, "{0:o}", oNotification.Date) & "' AND " & "[Open] = " & CStr(bOpen)
 		' Always delete index 0. Each deleted row drops out of the view at once, so Count
 		' shrinks by one per pass, and a forward index would skip every second row.
 		While dvRemove.Count > 0
