@@ -82,7 +82,7 @@ Partial Friend Class ctlEquityCurve
         lblNoOfTradesValue.Text = oAccount.NumberOfTrades.ToString()
         lblHitRateValue.Text = Format(oAccount.HitRate, "0.00%")
         lblPPTValue.Text = Format(oAccount.ProfitPerTrade, "0.00%")
-        ttMain.SetToolTip(c1cOutput2D, "Equity Curve")
+        ttMain.SetToolTip(c1cOutput2D, TL("Equity Curve"))
     End Sub
 
 End Class
