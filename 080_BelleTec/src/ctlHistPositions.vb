@@ -861,7 +861,7 @@ Partial Friend Class ctlHistPositions
         Dim oPositionRow As DataRowView
         Dim bChildGridVisible As Boolean
 
-        ' No ManagerID clause here, so dvPosition(0) is the first match in view order. Entry Date
+        ' The filter includes ManagerID, so dvPosition(0) is this manager's row. Entry Date
         ' and Exit Date are written back with the same values they were matched on.
         dvPosition.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & _
             "' AND [Symbol] = '" & SQLFixup(oPosition.Symbol) & _
@@ -869,7 +869,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
             " AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & _
-            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'"
+            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & _
+            "' AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         If dvPosition.Count > 0 Then
 
@@ -914,7 +915,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
             " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & "' ", "").ToString() & _
-            IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString
+            IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString & _
+            " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         dvTransactions.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & _
         "' AND [Symbol] = '" & SQLFixup(oPosition.Symbol) & _
@@ -922,7 +924,8 @@ Partial Friend Class ctlHistPositions
         "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
         "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
         " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & "' ", "").ToString() & _
-        IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString
+        IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString & _
+        " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         'turn off child grid
         If tdbHistPositions.ChildGrid.Visible = True Then
@@ -1044,8 +1047,8 @@ Partial Friend Class ctlHistPositions
         Dim oTransactionRow As DataRow
         Dim oTransaction As IPosition.TypePositionTransaction
 
-        ' This filter has no ManagerID clause, so it matches transactions of every manager that
-        ' share the symbol and dates. All of them are deleted before this position's transactions
+        ' This filter includes ManagerID, so it matches only this manager's transactions for the
+        ' symbol and dates. All of them are deleted before this position's transactions
         ' are re-inserted.
         dvTransactions.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & _
             "' AND [Symbol] = '" & SQLFixup(oPosition.Symbol) & _
@@ -1053,7 +1056,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
             " AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & _
-            "' AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'"
+            "' AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & _
+            "' AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         ' Transactions are replaced rather than merged, because the transactions table has no
         ' primary key and would otherwise keep duplicates.
