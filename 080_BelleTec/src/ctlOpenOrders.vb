@@ -86,6 +86,9 @@ Friend Class ctlOpenOrders
     Private Sub cmdEditOrder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOrdersEdit.Click, cmdEditOrder.Click
         If tdbOpenOrders.SelectedRows.Count > 0 Then
             Dim nRow As Integer = tdbOpenOrders.SelectedRows(0)
+            If nRow < 0 Or nRow >= mdvOpenOrders.Count Then
+                Exit Sub
+            End If
 
             'cancel/replace elite trades are the only live trades that can be edited
             Dim sOrderNumber As String = mdvOpenOrders(nRow)("Order Number")
@@ -114,6 +117,9 @@ Friend Class ctlOpenOrders
     Private Sub mnuCopyOrderNumber_Click(sender As Object, e As System.EventArgs) Handles mnuCopyOrderNumber.Click
         If tdbOpenOrders.SelectedRows.Count > 0 Then
             Dim nRow As Integer = tdbOpenOrders.SelectedRows(0)
+            If nRow < 0 Or nRow >= mdvOpenOrders.Count Then
+                Exit Sub
+            End If
             Dim sOrderNumber As String = mdvOpenOrders(nRow)("Order Number")
 
             ' Places the order number on the clipboard as plain text in place of whatever was
@@ -330,11 +336,11 @@ Friend Class ctlOpenOrders
         InitializeGrid(oINI)
 
         ' Runs before any row can be selected. Whether the button is visible therefore follows the
-        ' selection count at this moment, and later selection changes only enable or disable it.
-        cmdEditOrder.Visible = ((tdbOpenOrders.SelectedRows.Count <> 0) And (mbLiveBroker = False))
+        ' broker type only, and later selection changes only enable or disable it.
+        cmdEditOrder.Visible = (mbLiveBroker = False)
 
         ' move cancel order button where edit order button was when edit order button is hidden.
-        If Not cmdEditOrder.Visible Then
+        If mbLiveBroker Then
             cmdCancelOrder.Location = cmdEditOrder.Location
         End If
 
@@ -429,7 +435,7 @@ Friend Class ctlOpenOrders
         PelviLix.CGrid.LoadGrid(oINI, tdbOpenOrdersLegs, anLegWidths)
 
         moGridOpenOrders = New PelviLix.CGrid(tdbOpenOrders, PelviLix.CGrid.enuMultiSelect.None, True)
-        moGridOrderLegs = New PelviLix.CGrid(tdbOpenOrders, PelviLix.CGrid.enuMultiSelect.None, True)
+        moGridOrderLegs = New PelviLix.CGrid(tdbOpenOrdersLegs, PelviLix.CGrid.enuMultiSelect.None, True)
 
         moGridOpenOrders.PageOneRow = True
         moGridOrderLegs.PageOneRow = True
@@ -629,7 +635,7 @@ Friend Class ctlOpenOrders
         Dim dvOrderLegs As New DataView(mdtOrderLegs)
 
         dvOpenOrder.RowFilter = "[Order Token] = '" & SQLFixup(oOrder.Token) & "'"
-        dvOrderLegs.RowFilter = dvOpenOrder.RowFilter
+        dvOrderLegs.RowFilter = "[Account Name] = '" & SQLFixup(oOrder.AccountName) & "' AND [Order Token] = '" & SQLFixup(oOrder.Token) & "'"
 
         If tdbOpenOrders.ChildGrid.Visible Then
             'collapse legs grid if showing the legs displayed belong to this order.
