@@ -61,7 +61,8 @@ Public Class frmAlert
 
         ' DateAndTime.Timer is seconds since midnight, so this is the seconds since ShowAlert
         ' stored mfTimer.
-        Dim nElapsedTime As Double = System.Math.Abs(DateAndTime.Timer - mfTimer)
+        Dim nElapsedTime As Double = DateAndTime.Timer - mfTimer
+        If nElapsedTime < 0 Then nElapsedTime += 86400
 
         If nElapsedTime > mnTimeoutNumSec Then
             Me.Close()
@@ -110,6 +111,9 @@ Public Class frmAlert
             Me.lblElapsed.Text = mnTimeoutNumSec.ToString
             Me.lblElapsed.Visible = True
             Me.tmrElapsed.Enabled = True
+        Else
+            Me.tmrElapsed.Enabled = False
+            Me.lblElapsed.Visible = False
         End If
 
     End Sub
