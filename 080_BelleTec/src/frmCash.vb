@@ -123,7 +123,7 @@ Public Class frmCash
         End Select
 
         tTransaction.dTransDate = CDate(txtDate.Text)
-        tTransaction.sMemo = TL(txtMemo.Text)
+        tTransaction.sMemo = txtMemo.Text
     End Sub
 
     Private Function ValidateInput() As Boolean
