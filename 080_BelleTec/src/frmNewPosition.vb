@@ -153,6 +153,7 @@ Public Class frmNewPosition
             Array.Sort(moPosition.Transactions, New CTransactionSorter())
             AddTransactions(moPosition)
         End If
+        oForm.Dispose()
     End Sub
 
     Private Sub cmdEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEdit.Click
@@ -189,6 +190,7 @@ Public Class frmNewPosition
         Else
             MsgBox(CallaRo.modLocalize.TL("Select a transaction to edit."), MsgBoxStyle.Information, CallaRo.modLocalize.TL("Edit Transaction"))
         End If
+        oForm.Dispose()
     End Sub
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
@@ -245,6 +247,9 @@ Public Class frmNewPosition
                 Me.moPosition.SymbolType = oInfo.SymbolType
                 Me.moPosition.PriceFactor = oInfo.PriceFactor
                 Me.moPosition.Margin = oInfo.Margin
+                If Me.moPosition.SymbolType = CallaRo.enuSymbolType.Currency Then
+                    Me.tdbHPTransactions.Splits(0).DisplayColumns("Price").DataColumn.NumberFormat = "0.00000"
+                End If
                 If oInfo.SymbolType = CallaRo.enuSymbolType.Option Then
                     'Obtain the option structure in order to populate the core option contract.
                     Me.moPosition.OptionContract = New CallaRo.COption()
