@@ -112,7 +112,7 @@ Friend Class frmNewTransaction
             oTransaction.dTransDate = DirectCast(txtDate.Tag, Date)
         End If
 
-        oTransaction.nOrderAction = manOrderActions(cmbOrder.SelectedIndex)
+        oTransaction.nOrderAction = Array.Find(manOrderActions, Function(nAction As enuOrderAction) OrderActionToString(nAction) = CStr(cmbOrder.SelectedItem))
         oTransaction.nOrderType = manOrderTypes(cmbType.SelectedIndex)
 
         Select Case oTransaction.nOrderAction
