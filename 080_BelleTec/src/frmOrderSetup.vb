@@ -243,6 +243,11 @@ Public Class frmOrderSetup
             End If
         End If
 
+        If cmbOrderRoutes.SelectedIndex < 0 Then
+            MsgBox(TL("You must select an order route.  Please re-select."), MsgBoxStyle.Information, TL("Invalid Order Route"))
+            Return False
+        End If
+
         nOrderType = manOrderTypes(cmbType.SelectedIndex)
         If COrderUtils.IsStopOrder(nOrderType) Then
             If txtStopPrice.Text.Length = 0 OrElse txtStopPrice.Text.Trim(sSpace).Length = 0 Then
