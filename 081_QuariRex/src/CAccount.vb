@@ -128,7 +128,8 @@ Public Class CAccount
             nBuffer = oAccountIn.Commissions.CommissionFutures.CompareTo(Me.moCommissions.CommissionFutures)
             If nBuffer <> 0 Then Return nBuffer
             nBuffer = oAccountIn.Commissions.CommissionOptionsPerContract.CompareTo(Me.moCommissions.CommissionOptionsPerContract)
-            nBuffer = nBuffer + oAccountIn.Commissions.CommissionOptionsPerTrade.CompareTo(Me.moCommissions.CommissionOptionsPerTrade)
+            If nBuffer <> 0 Then Return nBuffer
+            nBuffer = oAccountIn.Commissions.CommissionOptionsPerTrade.CompareTo(Me.moCommissions.CommissionOptionsPerTrade)
             If nBuffer <> 0 Then Return nBuffer
             nBuffer = oAccountIn.Commissions.CommissionStocks.CompareTo(Me.moCommissions.CommissionStocks)
             If nBuffer <> 0 Then Return nBuffer
@@ -384,8 +385,10 @@ Public Class CAccount
         ' The transaction count is a 32-bit integer, followed by that many records of date, type
         ' as Int16, amount and memo string.
         nNumTransactions = oReader.ReadInt32()
-        ' When the count is zero or negative, the existing transactions are left as they were. A
-        ' positive count replaces them, because ReDim without Preserve discards the old entries.
+        ' When the count is zero or negative, the existing transactions are cleared and the ledger
+        ' stays empty. A positive count replaces them, because ReDim without Preserve discards the
+        ' old entries.
+        Me.matTransactions = New TypeAccountTransaction() {}
         If nNumTransactions > 0 Then
             ReDim Me.matTransactions(nNumTransactions - 1)
             For nPosition = 0 To nNumTransactions - 1
