@@ -145,7 +145,7 @@ Public Class CAccountCollection
     ''' changes nothing and returns False.
     ''' </summary>
     Private Function SetDefaultAccount(ByVal sAccountName As String) As Boolean Implements CallaRo.IAccountCollection.SetDefaultAccount
-		moAccountsLock.EnterReadLock()
+		moAccountsLock.EnterWriteLock()
 		Try
 			If mcolAccounts.ContainsKey(sAccountName) = True Then
 				Dim oAccount As CallaRo.IAccount
@@ -159,7 +159,7 @@ Public Class CAccountCollection
 				Return True
 			End If
 		Finally
-			moAccountsLock.ExitReadLock()
+			moAccountsLock.ExitWriteLock()
 		End Try
 	End Function
 
