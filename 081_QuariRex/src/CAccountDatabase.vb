@@ -87,6 +87,8 @@ Public Class CAccountDatabase
             'Move to the next record
             oRSTemp.MoveNext()
         End While
+
+        oRSTemp.Close()
     End Sub
 
     Public Sub Add(ByVal oAccount As CallaRo.IAccount)
@@ -120,6 +122,7 @@ Public Class CAccountDatabase
         oRS("AccountName").Value = oAccount.AccountName
         CDBUtils.AppendBinaryData(oMemStream, oRS("AccountData"))
         oRS.Update()
+        oRS.Close()
     End Sub
 
     Public Sub Update(ByVal oAccount As CallaRo.IAccount)
