@@ -35,6 +35,7 @@ Public Class CBrokerClientCollection
 	Protected Overrides Sub OnSet(ByVal oKey As Object, ByVal oOldValue As Object, ByVal oNewValue As Object)
 		Dim oBrokerClient As CallaRo.IBrokerClient
 
+		If oOldValue Is oNewValue Then Exit Sub
 		oBrokerClient = CType(oOldValue, CallaRo.IBrokerClient)
 		oBrokerClient.Dispose()
 		oBrokerClient = Nothing
