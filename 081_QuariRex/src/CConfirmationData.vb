@@ -584,12 +584,11 @@ Public Class CConfirmationData
 						"      [Country] = '" & SQLFixup(oOrder.Country) & "' AND " &
 						"      [Exchange] = '" & SQLFixup(oOrder.Exchange) & "' AND " &
 						"      [SymbolType] = " & oOrder.SymbolType & " AND " &
-						 "      [Date] = #" & DateFormatToUS(oOrder.OrderDate) & "# AND " &
-						 "      [Event] = " & oOrder.OrderEvent
+						 "      [Date] = #" & DateFormatToUS(oOrder.OrderDate) & "#"
 
 		oRS = moBrokerageDB.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
-		' Only the blob is rewritten; the key columns stay as they were. The row must also match
-		' on Event, so if no row has this event, nothing changes.
+		' Only the blob is rewritten; the key columns stay as they were. The table has no Event
+		' column; the event is kept in the blob, as InsertHistorical and RemoveHistorical take it.
 		If oRS.EOF = False Then
 			'set up the blob writer
 			oBlobStream = New IO.MemoryStream
