@@ -120,7 +120,7 @@ Public Class CCustomSort
         If sSort Is Nothing Then Exit Sub
         If sSort.Length = 0 Then Exit Sub
 
-        If InStr(sSort.ToUpper(), "DESC") > 0 Then
+        If sSort.TrimEnd().ToUpper().EndsWith(" DESC") Then
             nSortDir = SortDirEnum.Descending
             sColName = Replace(sSort, " Desc", "")
         Else
