@@ -90,7 +90,7 @@ Public Class CMultiLeg
         mfQuantity = oMultiLegSource.Quantity
 
         If mnSymbolType = CallaRo.enuSymbolType.Option Then
-            If moOption Is Nothing Then
+            If moOption Is Nothing OrElse moOption Is oMultiLegSource.OptionContract Then
                 moOption = New COption
             End If
             moOption.CopyProperties(oMultiLegSource.OptionContract)
