@@ -37,7 +37,7 @@ Public Class COrder
       ' argument, so a positive result means the other order's value is the greater one. The first
       ' field that differs decides the result, and the fields are checked in the order listed
       ' here.
-      nCompare = oOrder2.AccountName.CompareTo(msAccountName)
+      nCompare = String.Compare(oOrder2.AccountName, msAccountName)
       If (nCompare <> 0) Then
          Return nCompare
       End If
@@ -222,17 +222,17 @@ Public Class COrder
          Return nCompare
       End If
 
-      nCompare = oOrder2.UnderlyerCountry.CompareTo(msUnderlyerCountry)
+      nCompare = String.Compare(oOrder2.UnderlyerCountry, msUnderlyerCountry)
       If (nCompare <> 0) Then
          Return nCompare
       End If
 
-      nCompare = oOrder2.UnderlyerExchange.CompareTo(msUnderlyerExchange)
+      nCompare = String.Compare(oOrder2.UnderlyerExchange, msUnderlyerExchange)
       If (nCompare <> 0) Then
          Return nCompare
       End If
 
-      nCompare = oOrder2.UnderlyerSymbol.CompareTo(msUnderlyerSymbol)
+      nCompare = String.Compare(oOrder2.UnderlyerSymbol, msUnderlyerSymbol)
       If (nCompare <> 0) Then
          Return nCompare
       End If
@@ -251,10 +251,12 @@ Public Class COrder
          End If
       End If
 
-      ' If only one side has a contract, the result is -1 whichever side it is, so the two orders
-      ' never compare as equal.
-      If (oOrder2.OptionContract IsNot Nothing AndAlso moOption Is Nothing) OrElse _
-         (moOption IsNot Nothing AndAlso oOrder2.OptionContract Is Nothing) Then
+      ' If only one side has a contract, the side with the contract counts as the greater one, so
+      ' the two orders never compare as equal.
+      If (oOrder2.OptionContract IsNot Nothing AndAlso moOption Is Nothing) Then
+         Return 1
+      End If
+      If (moOption IsNot Nothing AndAlso oOrder2.OptionContract Is Nothing) Then
          Return -1
       End If
 
@@ -344,10 +346,11 @@ Public Class COrder
       oOrder.LimitPrice = mdLimitPrice
       oOrder.StopPrice = mdStopPrice
       oOrder.TimeInForce = mnTimeInForce
+      oOrder.TimeLimit = mnTimeLimit
       oOrder.Submitted = mbSubmitted
       oOrder.StopLossType = mbStopLossType
 
-      If (mnSymbolType = enuSymbolType.Option) Then
+      If (mnSymbolType = enuSymbolType.Option) AndAlso moOption IsNot Nothing Then
          oOrder.OptionContract = moOption.Clone()
       End If
 
@@ -389,7 +392,11 @@ Public Class COrder
       mdMargin = oOrderSource.Margin
       mnPeriodicity = oOrderSource.Periodicity
       mnCompression = oOrderSource.Compression
-      moOption = oOrderSource.OptionContract
+      If (mnSymbolType = enuSymbolType.Option) Then
+         moOption = Nothing
+      Else
+         moOption = oOrderSource.OptionContract
+      End If
       mbAcknowledged = oOrderSource.Acknowledged
       mdBarExecutedDate = oOrderSource.BarExecutedDate
       mdBarSubmittedDate = oOrderSource.BarSubmittedDate
@@ -422,6 +429,8 @@ Public Class COrder
       mnTimeInForce = oOrderSource.TimeInForce
       msToken = oOrderSource.Token
       mbSubmitted = oOrderSource.Submitted
+      mdCommission = oOrderSource.Commission
+      mbStopLossType = oOrderSource.StopLossType
 
       ' For option orders a contract object is created if there is none, so CopyProperties has an
       ' object to copy into.
@@ -438,11 +447,11 @@ Public Class COrder
       If (mbMultiLeg) Then
          ' The loop count comes from the source's NumMultiLegs and reads the source's MultiLegs
          ' list by index. That list must therefore hold at least that many entries.
+         mlistMultiLegs.Clear()
          For nLegIndex As Integer = 0 To mnNumMultiLegs - 1
             Dim oMultiLeg As IMultiLeg = New CMultiLeg
             oMultiLeg.CopyProperties(oOrderSource.MultiLegs.Item(nLegIndex))
-            ' Copied legs are added to the end of the existing list. Legs already in the list are
-            ' kept.
+            ' Copied legs are added to the end of the list, which was emptied above.
             mlistMultiLegs.Add(oMultiLeg)
          Next
          ' The description is copied only when the source is multi-leg.
