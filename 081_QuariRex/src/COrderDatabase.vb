@@ -413,7 +413,7 @@ Public Class COrderDatabase
         Dim oOrderStream As MemoryStream
         Dim oOrderWriter As BinaryWriter
 
-        sSQL = "Select [OrderData] From [HistoricalOrders]" & _
+        sSQL = "Select * From [HistoricalOrders]" & _
                " Where [Brokerage] = '" & SQLFixup(msBroker) & "' AND " & _
                "      [OrderNumber] = '" & SQLFixup(oOrder.OrderNumber) & "'"
 
