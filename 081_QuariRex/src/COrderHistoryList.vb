@@ -43,6 +43,7 @@ Public Class COrderHistoryList
         moOrdersLock.EnterWriteLock()
         Try
             mlistOrders.Add(oHistOrder)
+            Return mlistOrders.Count - 1
         Finally
             moOrdersLock.ExitWriteLock()
         End Try
@@ -76,6 +77,7 @@ Public Class COrderHistoryList
         moOrdersLock.EnterReadLock()
         Try
             If mlistOrders.Count > 0 Then Return mlistOrders.IndexOf(oOrderHist)
+            Return -1
         Finally
             moOrdersLock.ExitReadLock()
         End Try
