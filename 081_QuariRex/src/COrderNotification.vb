@@ -36,7 +36,7 @@ Public Class COrderNotification
         ' Each key compares the other object against this one, so the sign is reversed. With this
         ' Symbol "B" and the other's "A", "A".CompareTo("B") is -1, and sorting with this method
         ' runs in descending order.
-        n = oNotification.AccountName.CompareTo(msAccountName)
+        n = String.Compare(oNotification.AccountName, msAccountName)
         If n <> 0 Then Return n
         ' For Boolean, False compares below True.
         n = oNotification.Acknowledged.CompareTo(mbAcknowledged)
