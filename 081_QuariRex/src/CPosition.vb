@@ -98,7 +98,7 @@ Public Class CPosition
         ' other.
         nResult = oPosition.ManagerID.CompareTo(msManagerID)
         If nResult <> 0 Then Return nResult
-        nResult = oPosition.AccountName.CompareTo(msAccountName)
+        nResult = String.Compare(oPosition.AccountName, msAccountName)
         If nResult <> 0 Then Return nResult
         nResult = oPosition.AggregateQuantity.CompareTo(mfAggregateQuantity)
         If nResult <> 0 Then Return nResult
@@ -170,9 +170,10 @@ Public Class CPosition
             If nResult <> 0 Then Return nResult
         End If
 
-        ' When only one side has an option contract the result is -1 regardless of which side it
-        ' is, so the ordering is not symmetric in that case.
-        If (Not oPosition.OptionContract Is Nothing AndAlso moOption Is Nothing) OrElse (Not moOption Is Nothing AndAlso oPosition.OptionContract Is Nothing) Then Return -1
+        ' When only one side has an option contract the result depends on which side it is, so the
+        ' ordering stays symmetric in that case.
+        If Not oPosition.OptionContract Is Nothing AndAlso moOption Is Nothing Then Return 1
+        If Not moOption Is Nothing AndAlso oPosition.OptionContract Is Nothing Then Return -1
 
         Return nResult
 
@@ -474,7 +475,7 @@ Public Class CPosition
     ''' <summary>
     ''' The index refers to the current sorted order, and the re-sort afterwards can move the edited
     ''' entry, so indexes held by callers may no longer point to the same transaction. The multi-leg
-    ''' flag and fees are not taken as arguments; the replaced entry gets False and 0 for them.
+    ''' flag and fees are not taken as arguments; the replaced entry keeps its existing values for them.
     ''' Unlike AddTransaction, no one-second shift is applied to equal dates.
     ''' </summary>
     Private Sub EditTransaction(nTransNumber As Integer, sOrderNumber As String, dTransDate As DateTime, nOrderAction As IOrder.enuOrderAction, nOrderType As IOrder.enuOrderType, fQuantity As Single, dPrice As Double, dCommission As Double, dAmount As Double) Implements IPosition.EditTransaction
@@ -494,6 +495,8 @@ Public Class CPosition
         oTrans.dPrice = dPrice
         oTrans.dCommission = dCommission
         oTrans.dAmount = dAmount
+        oTrans.bMultiLeg = matTransactions(nTransNumber).bMultiLeg
+        oTrans.dFees = matTransactions(nTransNumber).dFees
         matTransactions(nTransNumber) = oTrans
 
         Array.Sort(matTransactions, AddressOf SortByDateAsc)
