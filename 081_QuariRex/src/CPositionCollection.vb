@@ -71,7 +71,7 @@ Public Class CPositionCollection
 
         moPositionsLock.EnterReadLock()
         Try
-            positions = From IPositionManager In mcolPositions.Values Where StrComp(IPositionManager.ID, sID, vbTextCompare) = 0
+            positions = (From IPositionManager In mcolPositions.Values Where StrComp(IPositionManager.ID, sID, vbTextCompare) = 0).ToList()
         Finally
             moPositionsLock.ExitReadLock()
         End Try
@@ -224,7 +224,7 @@ Public Class CPositionCollection
 
             moPositionsLock.EnterReadLock()
             Try
-                positions = From IPositionManager In mcolPositions.Values Where StrComp(IPositionManager.ID, sID, vbTextCompare) = 0
+                positions = (From IPositionManager In mcolPositions.Values Where StrComp(IPositionManager.ID, sID, vbTextCompare) = 0).ToList()
             Finally
                 moPositionsLock.ExitReadLock()
             End Try
