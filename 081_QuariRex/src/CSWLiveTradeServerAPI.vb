@@ -137,12 +137,14 @@ Public Class CSWLiveTradeServerAPI
       Log("Error occurred while connecting to Elite trade server:")
       LogException(ex)
       ' A failed login or a connect timeout while no connection thread exists tears everything
-      ' down. Once that thread exists, the failure is left to it, and it retries after a 60-second
-      ' sleep.
+      ' down. Otherwise only the channel is released, and once the connection thread exists, it
+      ' retries after a 60-second sleep.
       If moConnectionThread Is Nothing AndAlso TypeOf ex Is CSWLiveException Then
         'We'll only disconnect if the connection thread isn't even started up.
         'If we reach here then we had a application error, not a connection error.
         Disconnect()
+      Else
+        DisconnectInternal(False, False)
       End If
       Return False
     Finally
@@ -353,25 +355,23 @@ Public Class CSWLiveTradeServerAPI
                                      .atVirtuals(nVIndex).bActive, True, False)
           End If
         Next
-        ' Trail orders produce no condition here. For other orders a positive limit level wins
+        ' Trail orders use the stop level. For other orders a positive limit level wins
         ' over the stop level.
         For nOIndex As Integer = 0 To .nNumOrders - 1
           'In llBase, trailing orders are created with both limitlevel and stoplevel set to the price,
           ' but in order traders, they are only created with the stoplevel set.  We just always assign 
           ' to stoplevel, and the other funcitonality takes care of the rest.
           Dim dLevel As Single
-          If Not .atOrders(nOIndex).nOrderType = IOrder.enuOrderType.Trail Then
-            If .atOrders(nOIndex).fLimitLevel > 0 Then
-              dLevel = .atOrders(nOIndex).fLimitLevel 'Limit orders.
-            Else
-              dLevel = .atOrders(nOIndex).fStopLevel 'Stop orders.
-            End If
-            oTradePlanData.AddCondition(.atOrders(nOIndex).sAbbreviation,
-                                        dLevel,
-                                        .atOrders(nOIndex).bPriceBased,
-                                        COrderUtils.IsLimitOrder(.atOrders(nOIndex).nOrderType),
-                                        .atOrders(nOIndex).bSubmitted, False, False)
+          If Not .atOrders(nOIndex).nOrderType = IOrder.enuOrderType.Trail AndAlso .atOrders(nOIndex).fLimitLevel > 0 Then
+            dLevel = .atOrders(nOIndex).fLimitLevel 'Limit orders.
+          Else
+            dLevel = .atOrders(nOIndex).fStopLevel 'Stop and trailing orders.
           End If
+          oTradePlanData.AddCondition(.atOrders(nOIndex).sAbbreviation,
+                                      dLevel,
+                                      .atOrders(nOIndex).bPriceBased,
+                                      COrderUtils.IsLimitOrder(.atOrders(nOIndex).nOrderType),
+                                      .atOrders(nOIndex).bSubmitted, False, False)
         Next
       End With
     End If
@@ -389,13 +389,14 @@ Public Class CSWLiveTradeServerAPI
     End If
 
     Dim bReturn As Boolean = TransmitTradeDataInternal(oTradePlanData, oTransmitArgs.Add, oTransmitArgs.TradeID)
-    ' The cache is written whether or not the send succeeded. After an add, TradeID has been
-    ' updated through the ByRef parameter, so the entry is keyed by the server-assigned ID. A
-    ' failed add keeps the ID it came in with.
-    If mcolSentData.ContainsKey(oTransmitArgs.TradeID) Then
-      mcolSentData(oTransmitArgs.TradeID) = oTradePlanData
-    Else
-      mcolSentData.Add(oTransmitArgs.TradeID, oTradePlanData)
+    ' The cache is written only when the send succeeded. After an add, TradeID has been
+    ' updated through the ByRef parameter, so the entry is keyed by the server-assigned ID.
+    If bReturn Then
+      If mcolSentData.ContainsKey(oTransmitArgs.TradeID) Then
+        mcolSentData(oTransmitArgs.TradeID) = oTradePlanData
+      Else
+        mcolSentData.Add(oTransmitArgs.TradeID, oTradePlanData)
+      End If
     End If
     Return bReturn
   End Function
