@@ -82,8 +82,7 @@ Public Module modBrokerageUtility
     Friend Function GetConnectionHandle() As Integer
         ' Interlocked keeps concurrent increments from being lost; past 2147483647 the counter
         ' wraps to negative values.
-        Interlocked.Increment(mnConnectionHandle)
-        Return mnConnectionHandle
+        Return Interlocked.Increment(mnConnectionHandle)
     End Function
 #End Region
 
