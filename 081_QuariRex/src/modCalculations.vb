@@ -53,8 +53,8 @@ Public Module modCalculations
             oPosition.Ask = oContract.Ask
             oPosition.Volume = oContract.Volume
             oPosition.Contract = oOption
-            ' The quantity is fixed here and does not depend on fQuantity.
-            oPosition.Quantity = 100
+            ' fQuantity counts contracts, each of 100 shares (as CPosition.TotalValue takes them).
+            oPosition.Quantity = fQuantity * 100
 
             If dPrice <> 0 Then
                 Dim oPositionList As New List(Of CPositionInfo)
