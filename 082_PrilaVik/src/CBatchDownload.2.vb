@@ -57,6 +57,7 @@ Partial Public Class CBatchDownload
         Dim asSymbolList() As StringCollection
 
         Dim bAnyDataGathered As Boolean = False
+        Dim bGatewayConnected As Boolean = False
 
         modOTError.Log("DownloadBatch: Beginning Download")
         If String.Compare(GlobalCountry(), "US", True) <> 0 Then
@@ -193,6 +194,7 @@ Partial Public Class CBatchDownload
 
             DownloadStatusNotify(enuDownloadStatus.enuMessage, TL("Connecting to the gateway server..."))
             oGateway.Connect(enuDataMode.enuEODBatch, sUserID, sPassWord, TimeSpan.FromSeconds(nTime), True, oLoginResult)
+            bGatewayConnected = True
             goDBCD.InitializeStatus(AddressOf OnFileStatus, AddressOf OnFileProgress, AddressOf ProcessIsCancelled)
 
             If oLoginResult.MustDisplayMsg = True Then
@@ -355,6 +357,7 @@ Partial Public Class CBatchDownload
             'checking. The distribution server plays no further role in downloading data.
             TraceInfo("Disconnecting from the gateway server...")
             oGateway.Disconnect()
+            bGatewayConnected = False
             TraceInfo("Disconnect from the gateway server completed.")
 
             ' Iterate through the symbol types... but this time we perform the management operations. we also
@@ -474,6 +477,9 @@ Partial Public Class CBatchDownload
         Finally
             If oMutex IsNot Nothing Then
                 oMutex.ReleaseMutex()
+            End If
+            If bGatewayConnected Then
+                oGateway.Disconnect()
             End If
         End Try
         DownloadBatch = nRet
