@@ -93,6 +93,7 @@ Partial Public Class CBatchDownload
         Dim moConverter As ICyleZa
 
         Dim frmBatch As New frmBatchDownload
+        Try
 
         ' The progress form is parented to the caller's window so it stays with it and centres
         ' over it.
@@ -155,7 +156,9 @@ Partial Public Class CBatchDownload
             Application.DoEvents()
         Next
 
-        frmBatch.Dispose()
+        Finally
+            frmBatch.Dispose()
+        End Try
 
     End Sub
 #End Region
@@ -524,6 +527,11 @@ CancelExit:
 
             ' Reached only for a user abort or a ThreadAbortException. The runtime rethrows the
             ' latter once this block ends.
+            If Not moFrm Is Nothing Then
+                moFrm.Terminate()
+                moFrm = Nothing
+            End If
+        Finally
             If Not moFrm Is Nothing Then
                 moFrm.Terminate()
                 moFrm = Nothing
