@@ -542,17 +542,17 @@ NoCacheFile:
         Dim asHeader() As String
         Dim sCommand As String
 
-        sCommand = tsStream.ReadLine()
-        If sCommand Is Nothing Then
-            Throw New ApplicationException(TL("Empty SQL commands file."))
-        End If
-
-        asHeader = sCommand.Split("=".ToCharArray)
-        If (New Version(asHeader(1))).CompareTo(moVersionFCM) > 0 Then
-            Throw New ApplicationException(TL("Invalid version. SQL commands file not processed."))
-        End If
-
         Try
+            sCommand = tsStream.ReadLine()
+            If sCommand Is Nothing Then
+                Throw New ApplicationException(TL("Empty SQL commands file."))
+            End If
+
+            asHeader = sCommand.Split("=".ToCharArray)
+            If (New Version(asHeader(1))).CompareTo(moVersionFCM) > 0 Then
+                Throw New ApplicationException(TL("Invalid version. SQL commands file not processed."))
+            End If
+
             Do
                 sCommand = tsStream.ReadLine()
                 If sCommand Is Nothing Then
