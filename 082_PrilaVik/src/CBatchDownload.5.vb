@@ -357,7 +357,7 @@ Partial Public Class CBatchDownload
                 For nRenRec = 0 To nNumRenRecs - 1
                     CheckHistUpdateCanceled()
                     CallaRo.modOTError.TraceInfo("{0}: Processing symbol change: {1} => {2}...", sSymbolType, atRenRecs(nRenRec).tOldSym.sSymbol, atRenRecs(nRenRec).tNewSym.sSymbol)
-                    atRenRecs(nRenRec).dRenameDate.AddDays(-1)
+                    atRenRecs(nRenRec).dRenameDate = atRenRecs(nRenRec).dRenameDate.AddDays(-1)
                     RenameSymbol(atRenRecs(nRenRec).tOldSym, atRenRecs(nRenRec).tNewSym)
 
                     If gbOmniScanEntitled AndAlso Not goDBCD.IsDatabaseSetForPartialBatchDownload("US", nSymbolType) Then
