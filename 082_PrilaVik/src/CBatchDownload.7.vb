@@ -307,6 +307,7 @@ lExit:
 
         'Never install if marked to not ask
         frmDownload = New frmDownloadInstallDataV2()
+        Try
 
         bDoNotAskToDownloadOptions2 = CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False)
         bDoNotAskToDowloadFutures = CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False)
@@ -384,12 +385,16 @@ lExit:
             bInstallFunds = (nSymbolType = enuSymbolType.enuMutualFunds)
             bInstallOptionalbesV2 = (nSymbolType = enuSymbolType.enuOptionsV2)
         End If
+        If bInstallFunds Then bInstallStocks = True
 
         'Download and install the packages
         InstallHistory(sCountry, nSymbolType, bOutdated, bInstallStocks, bInstallFunds, False)
         If bInstallOptionalbesV2 Then InstallHistory(sCountry, nSymbolType, bOutdated, False, False, bInstallOptionalbesV2)
 
         Return True
+        Finally
+            frmDownload.Dispose()
+        End Try
     End Function
 
     Public Sub SetFLSymbolsOnly() Implements IOmniDataBatchDownload.SetFLSymbolsOnly
