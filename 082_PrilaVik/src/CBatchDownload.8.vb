@@ -40,6 +40,7 @@ Partial Public Class CBatchDownload
                 If goDBCD IsNot Nothing Then
                     oSymbolsDB = goDBCD.GetSymbolsDatabase(sCountry, anST(nSymTypeIndex))
                 Else
+                    If oFileDB IsNot Nothing Then oFileDB.Terminate()
                     oFileDB = New CFileDatabase(anST(nSymTypeIndex))
                     oFileDB.Initialize(gsRootPath, sCountry, True, False, False, False, False)
                     oSymbolsDB = oFileDB.GetSymbolsDatabase(sCountry, anST(nSymTypeIndex))
@@ -113,8 +114,8 @@ Partial Public Class CBatchDownload
             End If
             oInet.Dispose()
         End Try
-        ' False only when the user aborted. A download that ended on its own returns True.
-        Return Not mbUserAbort
+        ' False when the user aborted or the download failed or was canceled.
+        Return Not mbUserAbort AndAlso Not oDownloadStatus.Canceled
 
     End Function
     '*************************************************************************************************
@@ -136,9 +137,9 @@ Partial Public Class CBatchDownload
         Dim oDownloadStatus As CDownloadStatus
         oDownloadStatus = CType(e.UserState, CDownloadStatus)
         ' Complete is set on success, error and cancellation alike, so the polling loop always
-        ' ends. Canceled tells the cases apart.
+        ' ends. Canceled marks an error or a cancellation.
         oDownloadStatus.Complete = True
-        oDownloadStatus.Canceled = e.Cancelled
+        oDownloadStatus.Canceled = e.Cancelled OrElse e.Error IsNot Nothing
     End Sub
     Partial Private Class CDownloadStatus
     End Class
