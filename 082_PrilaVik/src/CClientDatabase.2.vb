@@ -353,13 +353,15 @@ Partial Public Class CClientDatabase
         Next
 
         oDB = oDBE.OpenDatabase(Me.msDbPath, False)
-        If (bResetPrevValues) Then
-            ResetFieldValues(oDB, sTableName, sFieldNames, 2, sFieldNames.Length - 2)
-        End If
-        oRS = oDB.OpenRecordset("Symbols", RecordsetTypeEnum.dbOpenTable)
-        oRS.Index = "PrimaryKey"
+        oRS = Nothing
 
         Try
+            If (bResetPrevValues) Then
+                ResetFieldValues(oDB, sTableName, sFieldNames, 2, sFieldNames.Length - 2)
+            End If
+            oRS = oDB.OpenRecordset(sTableName, RecordsetTypeEnum.dbOpenTable)
+            oRS.Index = "PrimaryKey"
+
             For i = 2 To sLines.Length - 1
                 If ((Not mdelIsCancelled Is Nothing) AndAlso mdelIsCancelled()) Then Exit Sub
                 sBuffer = sLines(i)
@@ -384,7 +386,7 @@ Partial Public Class CClientDatabase
                             NSTraceInfo("UpdateFundamentalInfo", "{0}: Update operation with a non-existing symbol. Symbol not updated.", sSymbol)
                         Else
                             oRS.Edit()
-                            For k = 2 To sFields.Length - 1
+                            For k = 2 To Math.Min(sFields.Length, sLine.Length) - 1
                                 sFieldVal = String.Empty
                                 If (sLine(k).Length > 0) Then
                                     'Logic for setting a field: Against known types
@@ -440,7 +442,7 @@ Partial Public Class CClientDatabase
                 End If 'sLine.Length
             Next
         Finally
-            oRS.Close()
+            If (oRS IsNot Nothing) Then oRS.Close()
             oRS = Nothing
             oDB.Close()
             oDB = Nothing
