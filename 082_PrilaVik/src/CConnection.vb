@@ -208,7 +208,7 @@ Public Class CConnection
 
             moSockLock.AcquireReaderLock()
             Try
-                If mnInBufLen < 2 Then Return False
+                If mnInBufLen < 4 Then Return False
                 ' The first 4 bytes of a frame hold its length as an Int32 in machine byte order.
                 ' The frame is complete once that many bytes are buffered; a zero or negative
                 ' length never counts as complete.
@@ -461,6 +461,8 @@ Public Class CConnection
                 ' The OS socket is closed only when its handle is positive.
                 If moSocket.Handle.ToInt32 > 0 Then moSocket.Close()
                 mbConnected = False
+            ElseIf moSocket IsNot Nothing Then
+                moSocket.Close()
             End If
         Catch e As Exception
             LogException(e)
@@ -604,7 +606,7 @@ Public Class CConnection
         Catch ex As ThreadAbortException
             Throw ex
         Catch e As Exception
-            moSockLock.ReleaseWriterLock()
+            If bLocked Then moSockLock.ReleaseReaderLock()
             bLocked = False
             LogException(e)
             Disconnect()
@@ -638,7 +640,7 @@ Public Class CConnection
 
         ' Do this outside of the lock since it uses GetWriteLock
         If bConsume Then
-            Consume(mnInBufLen)
+            Consume(nNumBytes)
         End If
     End Sub
 
@@ -923,7 +925,7 @@ Public Class CConnection
         Dim nSize As Integer
 
         Try
-            oFile = New FileStream(sFileName, FileMode.Open)
+            oFile = New FileStream(sFileName, FileMode.Open, FileAccess.Read)
             ' The socket's blocking mode is saved here and restored in Finally, so callers see the
             ' earlier mode after the transfer.
             If bBlock Then
@@ -1188,6 +1190,10 @@ Public Class CConnection
                 End If
             End If
 
+            If Not bLocked Then
+                moSockLock.AcquireWriterLock()
+                bLocked = True
+            End If
             ResetInput()
             ResetOutput()
         Finally
@@ -1317,6 +1323,7 @@ Public Class CConnection
     Private Sub CreateSocket()
         ' Create new socket
         ' If connecting to server - use this one
+        If moSocket IsNot Nothing Then moSocket.Close()
         moSocket = New Socket(moEndPoint.Address.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
         SetRemoteHost()
         SetSocketOptions()
