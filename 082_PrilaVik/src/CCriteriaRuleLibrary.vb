@@ -188,7 +188,7 @@ Public Class CCriteriaRuleLibrary
                     SQLFixup(sOldName))
             If goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, IOmniScansList.enuListType.enuCriteriaRule) = False Then
                 ' By this point the in-memory rule already holds the new values.
-                oExistingCriteria.Name = ""
+                oExistingCriteria.Name = sOldName
                 Return False
             End If
 
@@ -558,9 +558,9 @@ Public Class CCriteriaRuleLibrary
         Else
             ' Strips every character outside A-Z, a-z and 0-9, so "P/E Low" becomes "PELow".
             sNewName = Regex.Replace(sCurrentName, "[^A-Za-z0-9]", "")
-            If moNamedFormulaMgr.IsValidName(sCurrentName) = True Then
+            If moNamedFormulaMgr.IsValidName(sNewName) = False Then
                 sNewName = FindNewRuleName("NewCriteria", False)
-                Return False
+                Return True
             Else
                 Return True
             End If
