@@ -31,6 +31,7 @@ Public Class CCustomGroup
     '---------------------------------------------------------------------------
     Public Sub Initialize(ByVal sFileName As String)
         msFileName = sFileName
+        msPath = Path.GetDirectoryName(sFileName)
         ' Symbol and name are recovered from the file name, the reverse of ToFileName.
         ParseFileName(sFileName, msSymbol, msName)
     End Sub
