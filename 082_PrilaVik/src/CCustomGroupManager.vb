@@ -112,6 +112,7 @@ Public Class CCustomGroupManager
 
         ' Every group file is rewritten, then the total of the in-memory counts goes to the ini
         ' file.
+        LoadOnDemand()
         For Each oGroup In mcolGroups.Values
             oGroup.Save()
             lCount += oGroup.Count
@@ -121,6 +122,7 @@ Public Class CCustomGroupManager
     '---------------------------------------------------------------------------
     Public Sub Unload()
         mcolGroups.Clear()
+        mbLoaded = False
     End Sub
     '---------------------------------------------------------------------------
     Public Sub Refresh()
