@@ -749,7 +749,7 @@ Public Class CDistributionConn
          If eError = enuGardaRix.enuInvalidSymbol Or eError = enuGardaRix.enuNoDataAvailable Then
             nIndx = sMsg.IndexOf(":"c)
             If nIndx > 0 Then
-               sMsg.Substring(0, nIndx)
+               sMsg = sMsg.Substring(0, nIndx)
             End If
             Log("{0}: No quote available - {1}", sSymbol, sMsg)
             oQuote.bSuccess = False
@@ -1350,11 +1350,8 @@ Public Class CDistributionConn
    End Function
 
    Private Function GetException(ByVal e As Exception) As System.Exception
-      If TypeOf e Is CPriviNix Then
-         Return New System.Exception(msHost & ": " & e.Message, e)
-      Else
-         Return New CPriviNix(msHost & ": " & e.Message, e)
-      End If
+      ' A CPriviNix inner exception passes its class, category and error code on to the new one.
+      Return New CPriviNix(msHost & ": " & e.Message, e)
    End Function
 
    Public Function VendorSymbol(ByVal sSymbol As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String
