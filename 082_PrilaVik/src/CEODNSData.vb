@@ -598,8 +598,9 @@ Public Class CEODNSData
 		Catch e As Exception
 			modOTError.LogException(e, True)
 			' Cancels the pending distribution operation so the connection object can be reused on
-			' the next login attempt.
+			' the next login attempt. The gateway session opened in the first phase is closed too.
 			moDistrConn.AbortConnect()
+			moGateConn.Disconnect()
 			SetStatusMsg(e.Message)
 			CheckException(e, bDisplayError, mbGenerateRunTimeErrors, TL("OmniData Connect Error"))
 			Return False
@@ -821,10 +822,15 @@ Public Class CEODNSData
 	
 #Region "Misc functions"
 	''' <summary>
-	''' sFormat is a composite format string, so braces in it are read as placeholders.
+	''' When arguments are given, sFormat is a composite format string, so braces in it are read as
+	''' placeholders. Without arguments, sFormat is stored as it is.
 	''' </summary>
 	Private Sub SetStatusMsg(ByVal sFormat As String, ByVal ParamArray aoArg() As Object)
-		msStatusMessage = String.Format(sFormat, aoArg)
+		If aoArg Is Nothing OrElse aoArg.Length = 0 Then
+			msStatusMessage = sFormat
+		Else
+			msStatusMessage = String.Format(sFormat, aoArg)
+		End If
 	End Sub
 	
 	''' <summary>
