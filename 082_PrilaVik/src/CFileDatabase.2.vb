@@ -440,9 +440,10 @@ Partial Public Class CFileDatabase
             RenameFile(sFilenameTemp, sFilename, 3)
         Finally
             fs.Close()
-            ' If the rename did not complete, the leftover temp file is removed so the next save
-            ' starts on a clean name. The lock on the target is released in every case.
-            If File.Exists(sFilenameTemp) Then File.Delete(sFilenameTemp)
+            ' A leftover temp file is removed only while the target still exists, so the new data
+            ' is kept when the target was deleted but the rename did not complete. The lock on the
+            ' target is released in every case.
+            If File.Exists(sFilenameTemp) AndAlso File.Exists(sFilename) Then File.Delete(sFilenameTemp)
             UnlockFile(sFilename)
             ms.Close()
         End Try
@@ -542,7 +543,7 @@ Partial Public Class CFileDatabase
         If Not QuotesExists(sCountry, nType, dDate) Then Return False
 
         Dim sFile As String = GetQuotesFileName(sCountry, nType, dDate)
-        Dim fs As FileStream = New FileStream(sFile, FileMode.Open)
+        Dim fs As FileStream = OpenFile(sFile, FileMode.Open, FileAccess.Read, FileShare.Read, mbFileLocking, LOCK_TIMEOUT)
         Dim br As BinaryReader = New BinaryReader(fs, Encoding.ASCII)
 
         Try
@@ -557,7 +558,7 @@ Partial Public Class CFileDatabase
 
             Return tHeader.bTimeStamps
         Finally
-            fs.Close()
+            CloseFile(fs, mbFileLocking)
             fs = Nothing
             br.Close()
             br = Nothing
@@ -696,7 +697,7 @@ Partial Public Class CFileDatabase
             RenameFile(sFilenameTemp, sFilename, 3)
         Finally
             fs.Close()
-            If File.Exists(sFilenameTemp) Then File.Delete(sFilenameTemp)
+            If File.Exists(sFilenameTemp) AndAlso File.Exists(sFilename) Then File.Delete(sFilenameTemp)
             UnlockFile(sFilename)
             ms.Close()
         End Try
