@@ -94,6 +94,7 @@ Partial Public Class CFileDatabase
         ' file between load and rewrite.
         corrFile = OpenFile(sFileName, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None, mbFileLocking, LOCK_TIMEOUT)
         oExistingCorrections = New SortedList
+        bCorrectionsTimeStamps = False
         If corrFile.Length > 0 Then
           'Read and load existing file in a SortedList
           Dim corrData(CInt(corrFile.Length) - 1) As Byte
@@ -160,7 +161,7 @@ Partial Public Class CFileDatabase
     sFileName = GetCorrectionsFileName(sCountry, nType, bCacheCorr, dDate)
     ' Opened without the lock helper. It fails at once instead of waiting if a writer holds the
     ' file with FileShare.None.
-    corrFile = New FileStream(sFileName, FileMode.Open)
+    corrFile = New FileStream(sFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
     binReader = New BinaryReader(corrFile, System.Text.Encoding.ASCII)
     Try
       tHeader.FromBinary(binReader)
@@ -379,7 +380,7 @@ Partial Public Class CFileDatabase
     End If
 
     sFileName = GetSplitsFileName(sCountry, nType, dDate, bArchive, bDividends)
-    splitsFile = New FileStream(sFileName, FileMode.Open)
+    splitsFile = New FileStream(sFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
     binReader = New BinaryReader(splitsFile, System.Text.Encoding.ASCII)
     Try
       tHeader.FromBinary(binReader)
@@ -644,7 +645,7 @@ Partial Public Class CFileDatabase
              oOldField.GetType.Equals(GetType(Short)), oOldField.GetType.Equals(GetType(Single)), oOldField.GetType.Equals(GetType(Decimal))
           oNewField = 0
         Case Else
-          Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", CStr(oNewField)))
+          Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", oOldField.GetType.ToString))
       End Select
     End If
   End Sub
