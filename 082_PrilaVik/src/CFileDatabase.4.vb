@@ -220,7 +220,7 @@ Partial Public Class CFileDatabase
          SaveFundamentals("US", enuSymbolType.enuMGStockNumber, dUpdateDate, dLastUpdate, dtFunRows, asForcedUpdateColumn, nForceSymbolType)
          dtFunRows.Dispose()
 
-         sFileName = GetFundamentalsFileName("US", enuSymbolType.enuMGStockNumber, dLastUpdate)
+         sFileName = GetFundamentalsFileName("US", enuSymbolType.enuMGStockNumber, dUpdateDate)
          sSQLInserCommand = String.Format("INSERT INTO [FundamentalUpdates] ([LastUpdate],[DatePosted],[FileName]) VALUES ('{0}','{1}','{2}')", _
                                           dLastUpdate, dUpdateDate, sFileName)
          ' A failed insert is only logged. The fundamentals file written above is left in place.
@@ -789,16 +789,16 @@ Partial Public Class CFileDatabase
       ' 9 and all 10 bars.
       nLastBar = Array.BinarySearch(atLBars, dEndDate)
       If nLastBar < 0 Then
-         nLastBar = Not (nLastBar)
+         nLastBar = (Not nLastBar) - 1
          If nLastBar >= nLNumBars Then
             nLastBar = nLNumBars - 1
          End If
       End If
 
       ' A start date after the last bar gives nFirstBar = count and nLastBar = count - 1, so the
-      ' count is 0 and the call returns False.
+      ' count is 0 and the call returns False. A start after the end gives a count below 0.
       nNumBars = nLastBar - nFirstBar + 1
-      If nNumBars = 0 Then
+      If nNumBars <= 0 Then
          Return False
       End If
 
