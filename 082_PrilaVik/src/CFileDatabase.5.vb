@@ -508,6 +508,7 @@ Partial Public Class CFileDatabase
   ''' </summary>
   Public Function SaveBinaryData(ByVal sFileName As String, ByVal abyData() As Byte) As Boolean
     Dim sTmpFileName As String = sFileName & "TMP"
+    Dim bDeleted As Boolean
     Dim oFile As New System.IO.FileStream(sTmpFileName, IO.FileMode.Create, FileAccess.Write)
 
     Try
@@ -516,6 +517,7 @@ Partial Public Class CFileDatabase
       LockFile(sFileName, FileShare.None, LOCK_TIMEOUT)
 
       File.Delete(sFileName)
+      bDeleted = True
 
       ' The temp file must be closed before the rename, since an open handle blocks it.
       oFile.Close()
@@ -523,16 +525,16 @@ Partial Public Class CFileDatabase
       modAppUtils.RenameFile(sTmpFileName, sFileName, 3)
     Finally
       oFile.Close()
-      ' Removes any temp file left by a failed rename. Failures surface as exceptions; the
-      ' method never returns False.
-      If File.Exists(sTmpFileName) Then
+      ' Removes any leftover temp file unless the target is gone, so the new data is kept.
+      ' False is returned when the target is missing after the rename.
+      If File.Exists(sTmpFileName) AndAlso (Not bDeleted OrElse File.Exists(sFileName)) Then
         File.Delete(sTmpFileName)
       End If
 
       UnlockFile(sFileName)
     End Try
 
-    Return True
+    Return File.Exists(sFileName)
   End Function
 
 #End Region
@@ -797,6 +799,7 @@ Partial Public Class CFileDatabase
     Dim nStartLoop As Integer
     Dim bFound As Boolean
     Dim bAdd As Boolean
+    Dim tSkipped As TypeHistoryInfo
     Dim aoSubDirs() As DirectoryInfo
 
     nNumSymbols = 0
@@ -810,8 +813,8 @@ Partial Public Class CFileDatabase
 
     nType = SymbolListToTypeEx(sList)
     aoSubDirs = oRootDirInfo.GetDirectories
-    If sStartSymbol.Length = 0 AndAlso sStartSymbol.Length > 0 Then
-      sStartSymbol = Left(sStartSymbol, 1)
+    If sStartWithLetter.Length = 0 AndAlso sStartSymbol.Length > 0 Then
+      sStartWithLetter = Left(sStartSymbol, 1)
     End If
 
     For Each oDirInfo In aoSubDirs
@@ -847,7 +850,9 @@ Partial Public Class CFileDatabase
             If aoFiles(nLoop).LastWriteTime.AddDays(5) < dCutOffDate Then
               bAdd = False
               If oList IsNot Nothing Then
-                oList.Add(atSymbols(nLoop).tSymbol.sSymbol)
+                If Me.GetSymbolInfoFromFileInternal(aoFiles(nLoop).FullName, nType, tSkipped) Then
+                  oList.Add(tSkipped.tSymbol.sSymbol)
+                End If
               End If
             End If
           End If
@@ -872,7 +877,9 @@ Partial Public Class CFileDatabase
             If aoFiles(nLoop).LastWriteTime.AddDays(5) < dCutOffDate Then
               bAdd = False
               If oList IsNot Nothing Then
-                oList.Add(atSymbols(nLoop).tSymbol.sSymbol)
+                If Me.GetSymbolInfoFromFileInternal(aoFiles(nLoop).FullName, nType, tSkipped) Then
+                  oList.Add(tSkipped.tSymbol.sSymbol)
+                End If
               End If
             End If
           End If
