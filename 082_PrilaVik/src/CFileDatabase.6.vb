@@ -218,6 +218,12 @@ Partial Public Class CFileDatabase
 		If Not Char.IsDigit(sFile.Chars(0)) Then
 			Return Nothing
 		End If
+		If sFile.Length < 8 Then
+			Return Nothing
+		End If
+		For nInd As Integer = 1 To 7
+			If Not Char.IsDigit(sFile.Chars(nInd)) Then Return Nothing
+		Next
 		nYear = Integer.Parse(sFile.Substring(0, 4))
 		nMonth = Integer.Parse(sFile.Substring(4, 2))
 		nDay = Integer.Parse(sFile.Substring(6, 2))
@@ -364,7 +370,7 @@ Partial Public Class CFileDatabase
 		If File.Exists(sFile) Then
 			File.Copy(sFile, sTempFile)
 		End If
-		Dim oWriter As New StreamWriter(sTempFile, False)
+		Dim oWriter As New StreamWriter(sTempFile, True)
 		Try
 			SaveCorporateActionsRecord(oWriter, oRow, sExceptColumns)
 			' The target is locked before it is deleted, and the writer is closed before the
