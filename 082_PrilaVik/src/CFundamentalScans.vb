@@ -260,6 +260,13 @@ Public Class CFundamentalScans
         End If
 
         'Read the industry groups 
+        maIndSectorID.Clear()
+        maIndGroupID.Clear()
+        maIndSubGroupID.Clear()
+        ReDim maIndSectorName(50)
+        ReDim maIndGroupName(100)
+        ReDim maIndSubGroupName(500)
+
         Dim sSQL As String = String.Format("SELECT * FROM {0} ", sTable)
         Dim dtYGroups As DataTable = goSymbolListManager.DBSystemLists.GetDataTable(sSQL, sTable)
         For nIndex = 0 To dtYGroups.Rows.Count - 1
@@ -295,6 +302,13 @@ Public Class CFundamentalScans
         End If
 
         'Read the industry groups
+        maIndSectorIDZacks.Clear()
+        maIndGroupIDZacks.Clear()
+        maIndSubGroupIDZacks.Clear()
+        ReDim maIndSectorNameZacks(50)
+        ReDim maIndGroupNameZacks(300)
+        ReDim maIndSubGroupNameZacks(1000)
+
         Dim sSQL As String = _
             String.Format("SELECT * FROM [Symbols] WHERE [Type]={0} AND Symbol LIKE 'ZG%'", CInt(enuSymbolType.Industry))
         Dim dtZGroups As DataTable = goSymbolListManager.DBSystemLists.GetDataTable(sSQL, "Symbols")
@@ -565,7 +579,7 @@ Public Class CFundamentalScans
             ' The count and the ordered read share this WHERE, so nNumValues matches the rows the
             ' reader returns.
             sWhere = " WHERE ([" & tField.sAbbreviation & "] IS NOT NULL AND [Type]=" & _
-                NumericToUS(enuSymbolType.Equity) & " AND Right(Symbol,2) NOT IN ('.A','.B','C'))"
+                NumericToUS(enuSymbolType.Equity) & " AND Right(Symbol,2) NOT IN ('.A','.B','.C'))"
             sSQL = "SELECT Count([" & tField.sAbbreviation & "]) FROM SYMBOLS " & sWhere
             nNumValues = CType(dbCADO.ExecuteScalar(sSQL), Integer)
             If nNumValues = 0 Then
