@@ -166,8 +166,8 @@ Public Class CGatewayConn
 
 		Try
 			moConnection.QueueOutput(oOutput)
-			' The reply wait here is fixed at 10 seconds.
-			moConnection.ReadInput(TimeSpan.FromSeconds(10), oInput)
+			' The reply wait here uses the given timeout in seconds.
+			moConnection.ReadInput(nTmeOut, oInput)
 			If oInput.Type <> enuObjectType.enuNotification Then
 				Throw New ApplicationException(String.Format("Unexpected notification ({0}).", oInput.Type))
 			End If
@@ -234,6 +234,9 @@ Public Class CGatewayConn
 
 				Dim oEndPoint As New System.Net.IPEndPoint(oIP, nRetry)
 
+				If moConnection IsNot Nothing Then
+					moConnection.Disconnect()
+				End If
 				moConnection = New CConnection("", oEndPoint)
 				moConnection.KeepAlive = True
 				' Whole seconds, for example a 30 s TimeSpan gives 30.
