@@ -310,9 +310,8 @@ Public Class CMarketScansManager
             For Each oFolder In mcolFolders.Values
                 colOldFolders.Add(oFolder.FolderID, oFolder)
                 For Each oList In oFolder.Lists
-                    ' Two lists sharing a ListID make Add throw here, before any swap, and the
-                    ' whole update is retried.
-                    colOldLists.Add(oList.ListID, oList)
+                    ' Two lists sharing a ListID keep only the last one seen for the diff.
+                    colOldLists(oList.ListID) = oList
                 Next
             Next
             ' create new folders dictionary
@@ -321,6 +320,7 @@ Public Class CMarketScansManager
             oMutex = New Mutex(False, "MarketScansAutoSync")
             If Not oMutex.WaitOne(10000) Then
                 Log("MarketScans manager -> update MarketScans lists: mutex wait timeout.")
+                oMutex.Dispose()
                 ' Leaves the sub: the Finally still releases the write lock, mcolFolders is
                 ' unchanged and no events are raised.
                 Return
@@ -332,14 +332,14 @@ Public Class CMarketScansManager
                 mcolFolders = colNewFolders
             Finally
                 oMutex.ReleaseMutex()
+                oMutex.Dispose()
             End Try
             ' create lists dictionary copy
             colNewLists = New Dictionary(Of String, CSymbolList)((colNewFolders.Count + 1) * 50)  ' rough estimate
             For Each oFolder In colNewFolders.Values
                 For Each oList In oFolder.Lists
-                    ' A duplicate ListID throws here after the swap, so the new folders stay in
-                    ' place but no events are raised for this run.
-                    colNewLists.Add(oList.ListID, oList)
+                    ' A duplicate ListID keeps only the last list seen for the diff.
+                    colNewLists(oList.ListID) = oList
                 Next
             Next
         Finally
