@@ -11,7 +11,7 @@ Public Class CNSAsyncResult : Implements IAsyncResult
 	Private moCallback As AsyncCallback
 	Private mbCompleted As Boolean
 	Private mbCompletedSynchronous As Boolean
-	Private moWaitHandle As AutoResetEvent
+	Private moWaitHandle As ManualResetEvent
 	Private moException As Exception
 
 	Private moSyncLock As CNSLock
@@ -24,7 +24,7 @@ Public Class CNSAsyncResult : Implements IAsyncResult
 
 		moSyncLock.AcquireWriterLock()
 		Try
-			moWaitHandle = New AutoResetEvent(False)
+			moWaitHandle = New ManualResetEvent(False)
 			mbCompleted = False
 		Finally
 			moSyncLock.ReleaseWriterLock()
@@ -65,7 +65,7 @@ Public Class CNSAsyncResult : Implements IAsyncResult
 
 	''' <summary>
 	''' The flag is set before the handle under one writer lock, so a waiter woken by the handle
-	''' always sees IsCompleted as True. The AutoResetEvent releases one waiter per Set.
+	''' always sees IsCompleted as True. The ManualResetEvent stays set and releases every waiter.
 	''' </summary>
 	Public Sub SignalCompletion()
 		moSyncLock.AcquireWriterLock()
