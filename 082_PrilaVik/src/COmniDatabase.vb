@@ -345,9 +345,9 @@ Public MustInherit Class COmniDatabase
 			End If
 
 			' This is the number of bars after the header. For example, nSize 64, bar size 32 and
-			' length 160 give (160 - 64) / 32 = 3 bars. The division is floating-point and is
-			' converted to Integer on assignment.
-			Dim nBars As Integer = (oStream.Length - tHdr.nSize) / TypeBar.Size(tHdr.nPriceType)
+			' length 160 give (160 - 64) \ 32 = 3 bars. The division is integral, so a partly
+			' written last bar is not counted.
+			Dim nBars As Integer = (oStream.Length - tHdr.nSize) \ TypeBar.Size(tHdr.nPriceType)
 
 			LoadHistory(oReader, nBars, tHdr.nPriceType, atBars, nNumBars)
 
@@ -492,6 +492,7 @@ Public MustInherit Class COmniDatabase
 		sExceptColumns = sExceptColumns.ToUpper
 
 
+		oWriter.Flush()
 		If (oWriter.BaseStream.Length=0) Then
 			' Create the header (applicable to splits dividends versions 2005.1)
 			oWriter.WriteLine("Version=2005.1")
@@ -560,6 +561,7 @@ Public MustInherit Class COmniDatabase
 	Public Sub SaveCorporateActionsRecord(ByVal oWriter As IO.StreamWriter, ByVal sOldSymbol As String, ByVal sNewSymbol As String, ByVal dRenameDate As Date)
 
 		' A rename record needs existing content in the stream, so it can never be the first line.
+		oWriter.Flush()
 		If (oWriter.BaseStream.Length = 0) Then
 			Throw New System.ApplicationException("SaveCorporateActionsRecord: Unexpected rename operation")
 		End If
@@ -673,6 +675,8 @@ Public MustInherit Class COmniDatabase
 				sDataLine = NumericToUS(CSng(oField))
 			Case oField.GetType().Equals(GetType(System.Decimal))
 				sDataLine = NumericToUS(CDec(oField))
+			Case oField.GetType().Equals(GetType(System.Double))
+				sDataLine = NumericToUS(CDbl(oField))
 			' DBNull gives an empty field. A value of Nothing would throw at GetType, so nulls
 			' must arrive as DBNull.
 			Case oField.GetType.Equals(GetType(System.DBNull))
@@ -714,6 +718,10 @@ Public MustInherit Class COmniDatabase
 					modPrilaVikStorage.StringToBinary(":I:", oBinWriter)
 				Case drRow(oColumn).GetType().Equals(GetType(System.Single))
 					modPrilaVikStorage.StringToBinary(":F:", oBinWriter)
+				Case drRow(oColumn).GetType().Equals(GetType(System.Decimal))
+					modPrilaVikStorage.StringToBinary(":N:", oBinWriter)
+				Case drRow(oColumn).GetType().Equals(GetType(System.Double))
+					modPrilaVikStorage.StringToBinary(":N:", oBinWriter)
 				Case drRow(oColumn).GetType().Equals(GetType(System.DBNull))
 					' For a DBNull value, the code falls back to the SQL type name. Any other name
 					' gives ":X:".
