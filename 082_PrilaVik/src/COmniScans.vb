@@ -84,6 +84,7 @@ Public Class COmniScans
                         goMouse.Done()
                     End Try
                 End If
+                bIsUpdateNeeded = False
                 Using oIniFile As New CIni(AppPath() & "\Database\Stocks.otd", "Ini")
                     dLastUpdated = CDate(oIniFile.LoadData("ZacksRanking", "LastUpdated", #1/1/1900#))
                     If dLastUpdated > osdOSC.SubscriptionLastUpdated("ZacksRanking") Then bIsUpdateNeeded = True
@@ -1055,7 +1056,7 @@ Public Class COmniScans
 
         afValues = oClientDB.GetFundamentalsTypeSingle(sSymbol, enuFundamentalHistoricalField.IndustryRank, sFieldName, adDateArray)
 
-        moFundamentalsCache.AddDataArraySingle(sSymbol, sCountry, "", nSymbolType, sFieldName, adDateArray, 1, afValues, dLastUpdated)
+        moFundamentalsCache.AddDataArraySingle(sSymbol, sCountry, "", nSymbolType, sFieldName, adDateArray, nActiveZacks, afValues, dLastUpdated)
 
         Return afValues(nActiveZacks - 1)
     End Function
