@@ -233,7 +233,7 @@ Public Class COneHistoryFile
     Public Sub Dispose() Implements System.IDisposable.Dispose
 
         Unload()
-        If Not moStatusForm Is Nothing Then moStatusForm.Dispose()
+        CloseStatusForm()
         GC.SuppressFinalize(Me)
 
     End Sub
@@ -561,6 +561,7 @@ Public Class COneHistoryFile
                 TraceTiming(nStartTicks, "Loading the data into memory took ")
 
                 mbFileLoaded = True
+                mbDataLoaded = True
 
             Finally
                 CloseStatusForm()
@@ -1100,10 +1101,10 @@ Public Class COneHistoryFile
         CheckFile()
 
         'Did we find symbols?
-        nNumSymbols = mListData.Count()
+        If mListData Is Nothing Then nNumSymbols = 0 Else nNumSymbols = mListData.Count()
         ReDim atSymbols(nNumSymbols - 1)
 
-        If mListData.Count() > 0 Then
+        If nNumSymbols > 0 Then
 
             Dim oSymbol As COneFileSymbol, i As Integer
             For i = 0 To mListData.Count - 1
@@ -1227,9 +1228,9 @@ Public Class COneHistoryFile
         Try
             Dim i As Integer
             For i = 0 To nNumSymbols - 1
-                ' Each symbol is reloaded from saved history, overwritten wholesale and written
-                ' into its slot.
-                UpdateSymbolData(atSymbols(i), True, True, True, oBinWriter)
+                ' Each symbol is reloaded (from saved history only when bSavedOnly), overwritten
+                ' wholesale and written into its slot.
+                UpdateSymbolData(atSymbols(i), bSavedOnly, True, True, oBinWriter)
             Next i
 
         Finally
@@ -2131,6 +2132,9 @@ Public Class COneHistoryFile
         ' bRet is True when at least one symbol received data.
         mbDBUpdExists = bRet
 
+        'Close the progress window
+        CloseStatusForm()
+
         'Return True
         Return bRet
 
@@ -2796,7 +2800,7 @@ Public Class COneHistoryFile
             ' ending there. Example: with 10 bars, dEndDate matching index 7 and 5 bars requested,
             ' indices 3 to 7 are copied. With 20 requested, the start clamps to 0 and 8 bars are
             ' returned.
-            Dim nEndOffset As Integer = Array.BinarySearch(madDate, dEndDate)
+            Dim nEndOffset As Integer = Array.BinarySearch(madDate, 0, mnNumBars, dEndDate)
 
             If nEndOffset < 0 Then
                 nEndOffset = Not nEndOffset
