@@ -409,7 +409,7 @@ Public Class COptionContract
         With moContract
             ' CalcStats leaves its outputs at 0 when nothing is computed, and those zeros flow
             ' into the greeks calculation.
-            CalcStats(oDp, nRec, fIV, fInt)
+            CalcStats(oDp, nRec, fInt, fIV)
             OptionCalculateDeltaGammaTheta(.Call, oDp.Close(nRec), .StrikePrice, fIV, fInt, oDp.Date(nRec), .ExpirationDate, fHistDelta, fHistGamma, fHistTheta)
         End With
     End Sub
