@@ -15,6 +15,7 @@ Public Class COptionable
     Private matHistory() As CallaRo.TypeOptionableHistoryRecord
     Private mnNumRecords As Integer
     Private mbHistoryLoaded As Boolean
+    Private ReadOnly moHistoryLock As New Object
     Private mtCallParams As TypeIVParamsDouble
     Private mtPutParams As TypeIVParamsDouble
     Private moCallChain As SortedList(Of String, CallaRo.IOptionContract), moPutChain As SortedList(Of String, CallaRo.IOptionContract)
@@ -95,7 +96,7 @@ Public Class COptionable
             End If
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             ReDim anVol(adDates.Length - 1)
             ' With no history every entry is 0. The result always has one entry per requested
             ' date.
@@ -134,7 +135,7 @@ Public Class COptionable
             End If
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             ReDim afOpenInt(adDates.Length - 1)
             If mnNumRecords = 0 Then
                 OpenInterestSum = afOpenInt
@@ -160,7 +161,7 @@ Public Class COptionable
     End Function
     Public ReadOnly Property HistoryStartDate() As Date Implements CallaRo.IOptionable.HistoryStartDate
         Get
-            SyncLock matHistory
+            SyncLock moHistoryLock
                 If mnNumRecords <= 0 Then
                     HistoryStartDate = Date.MinValue
                 Else
@@ -174,14 +175,14 @@ Public Class COptionable
             SortField = mnSortField
         End Get
         Set(ByVal value As IOptionable.enuSortingField)
-            ' Setting the same value again clears a pending resort as well.
-            If mnSortField <> value Then mbResort = True Else mbResort = False
+            ' Setting the same value again keeps any pending resort.
+            If mnSortField <> value Then mbResort = True
             mnSortField = value
         End Set
     End Property
     Public Function GetModeledDataRecord(ByVal dDate As Date, ByRef tModeledData As TypeOptionableHistoryRecord) As Boolean Implements IOptionable.GetModeledDataRecord
         Dim nRecIndex As Integer
-        SyncLock matHistory
+        SyncLock moHistoryLock
             ' Date.MinValue asks for the most recent record.
             If dDate = Date.MinValue Then
                 nRecIndex = Me.mnNumRecords - 1
@@ -708,7 +709,7 @@ Public Class COptionable
 
     Public Function ImpliedVolatilityUnderlier(ByVal dOnDate As Date) As Single Implements CallaRo.IOptionable.ImpliedVolatilityUnderlier
         Dim nIndex As Integer
-        SyncLock matHistory
+        SyncLock moHistoryLock
             If Not mbHistoryLoaded Then COptionsDataManager.LoadOptionableHistory(Me)
 
             nIndex = Array.BinarySearch(matHistory, dOnDate)
@@ -741,7 +742,7 @@ Public Class COptionable
             Return 0
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             nIndex = Array.BinarySearch(Me.matHistory, dOnDate)
             If nIndex < 0 Then
                 nIndex = (Not nIndex) - 1
@@ -772,7 +773,7 @@ Public Class COptionable
             Return 0
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             nIndex = Array.BinarySearch(Me.matHistory, dOnDate)
             If nIndex < 0 Then
                 nIndex = (Not nIndex) - 1
@@ -808,7 +809,7 @@ Public Class COptionable
             Return 0
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             ' Nothing for a Single is 0. The stored underlying price and rate replace the history
             ' lookup only when both are non-zero.
             If mfUnderlyingPrice <> Nothing AndAlso mfInterestRate <> Nothing Then
@@ -857,6 +858,9 @@ Public Class COptionable
 
             End If
 
+            nIndex = Array.BinarySearch(Me.matHistory, dOnDate)
+            If nIndex < 0 Then nIndex = (Not nIndex) - 1
+            If nIndex < 0 Then Return 0 ' No data, so can't calculate value.
             fImpliedVolatility = ImpliedVolatility(bCall, fStrikePrice, nDaysToExpiration, fStockPrice, matHistory(nIndex))
 
             If fImpliedVolatility = 0 Then Return 0 ' No data, so can't calculate value.
@@ -898,7 +902,7 @@ Public Class COptionable
             Return False
         End If
 
-        SyncLock matHistory
+        SyncLock moHistoryLock
             nIndex = Array.BinarySearch(Me.matHistory, dForDate)
             If nIndex < 0 Then
                 nIndex = (Not nIndex) - 1
@@ -978,14 +982,14 @@ Public Class COptionable
 
     Public Property CallParams() As TypeIVParamsDouble
         Get
-            SyncLock matHistory
+            SyncLock moHistoryLock
 
                 CallParams = mtCallParams
 
             End SyncLock
         End Get
         Set(ByVal value As TypeIVParamsDouble)
-            SyncLock matHistory
+            SyncLock moHistoryLock
 
                 mtCallParams = value
 
@@ -995,14 +999,14 @@ Public Class COptionable
 
     Public Property PutParams() As TypeIVParamsDouble
         Get
-            SyncLock matHistory
+            SyncLock moHistoryLock
 
                 PutParams = mtPutParams
 
             End SyncLock
         End Get
         Set(ByVal value As TypeIVParamsDouble)
-            SyncLock matHistory
+            SyncLock moHistoryLock
 
                 mtPutParams = value
 
@@ -1172,7 +1176,7 @@ Public Class COptionable
         End SyncLock
     End Function
     Public Sub BeginAddHistory()
-        SyncLock matHistory
+        SyncLock moHistoryLock
             Me.mnNumRecords = 0
             ' This gives 101 slots. mnNumRecords, not the array length, marks how many are filled
             ' until EndAddHistory trims the array.
@@ -1181,7 +1185,7 @@ Public Class COptionable
     End Sub
 
     Public Sub AddHistoryRecord(ByVal tRecord As TypeOptionableHistoryRecord)
-        SyncLock matHistory
+        SyncLock moHistoryLock
             If Me.mnNumRecords >= matHistory.Length Then
                 ' The array grows by 100 slots at a time. Records must arrive in ascending date
                 ' order for the binary searches.
@@ -1194,7 +1198,7 @@ Public Class COptionable
     End Sub
 
     Public Sub EndAddHistory()
-        SyncLock matHistory
+        SyncLock moHistoryLock
             ' With no records the array becomes empty. Only at this point does the history count
             ' as loaded.
             ReDim Preserve matHistory(Me.mnNumRecords - 1)
@@ -1238,7 +1242,7 @@ Public Class COptionable
 
     Public Sub CopyHistoryTo(ByVal oDestination As COptionable)
         Dim i As Integer
-        SyncLock matHistory
+        SyncLock moHistoryLock
             oDestination.BeginAddHistory()
             For i = 0 To matHistory.Length - 1
                 oDestination.AddHistoryRecord(matHistory(i))
