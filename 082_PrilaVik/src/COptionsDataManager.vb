@@ -79,7 +79,7 @@ Public Class COptionsDataManager
                         End If
                     Else
                         oOptDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.OptionSymbol)
-                        If oOptDB.DatabaseVersion < moDbVersionRequired Then
+                        If oOptDB IsNot Nothing AndAlso oOptDB.DatabaseVersion < moDbVersionRequired Then
                             modOTError.Log("Incorrent version for options database: installed={0}, required={1}", oOptDB.DatabaseVersion.ToString, moDbVersionRequired.ToString)
                         End If
                     End If
@@ -129,12 +129,15 @@ Public Class COptionsDataManager
         End If
 
         ' Look for the optionable in the cache
-        SyncLock maoOptionData
+        moOptionDataLock.EnterWriteLock()
+        Try
             If maoOptionData.TryGetValue(sSymbol, oOptionable) Then
                 oOptionable.RefCount += 1
                 Return oOptionable
             End If
-        End SyncLock
+        Finally
+            moOptionDataLock.ExitWriteLock()
+        End Try
 
         oOptionable = New COptionable(sSymbol, sCountry, sExchange)
         oOptionable.RefCount = 1
@@ -163,11 +166,18 @@ Public Class COptionsDataManager
         End If
 
         ' Add this new data to the cache
-        SyncLock maoOptionData
-            ' Dictionary.Add throws if the symbol is already present, so this relies on no
-            ' other caller having cached it since the lookup above.
+        moOptionDataLock.EnterWriteLock()
+        Try
+            ' If another caller cached the symbol since the lookup above, that entry is used.
+            Dim oCached As COptionable
+            If maoOptionData.TryGetValue(sSymbol, oCached) Then
+                oCached.RefCount += 1
+                Return oCached
+            End If
             maoOptionData.Add(sSymbol, oOptionable)
-        End SyncLock
+        Finally
+            moOptionDataLock.ExitWriteLock()
+        End Try
 
         Return oOptionable
     End Function
@@ -180,19 +190,24 @@ Public Class COptionsDataManager
         Dim oOptData As COptionable
 
         oOptData = CType(oOptionable, COptionable)
-        oOptData.RefCount -= 1
 
-        If oOptData.RefCount > 0 Then
-            Return oOptData.RefCount
-        End If
+        moOptionDataLock.EnterWriteLock()
+        Try
+            oOptData.RefCount -= 1
 
-        ' We've removed the last reference to this data.
-        ' Remove it from the cache
-        SyncLock maoOptionData
-            If maoOptionData.ContainsKey(oOptData.Symbol) Then
+            If oOptData.RefCount > 0 Then
+                Return oOptData.RefCount
+            End If
+
+            ' We've removed the last reference to this data.
+            ' Remove it from the cache
+            Dim oCached As COptionable
+            If maoOptionData.TryGetValue(oOptData.Symbol, oCached) AndAlso oCached Is oOptData Then
                 maoOptionData.Remove(oOptData.Symbol)
             End If
-        End SyncLock
+        Finally
+            moOptionDataLock.ExitWriteLock()
+        End Try
 
         Return 0
     End Function
@@ -569,6 +584,7 @@ Public Class COptionsDataManager
         bHistory = CType(olParams(6), Boolean)
         bForce = CType(olParams(7), Boolean)
 
+        Dim bAcquired As Boolean
         Try
             Try
                 ' This allows one background update at a time and waits 30000 ms, 30 s, for
@@ -578,6 +594,7 @@ Public Class COptionsDataManager
                 If moThreadSemaphore.WaitOne(30000, True) = False Then
                     Throw New ApplicationException(sSymbol & ": failed to update the optionable data: Timeout.")
                 End If
+                bAcquired = True
 
                 If UpdateOptionableInternal(sSymbol, sCountry, sExchange, nSymbolType, bChain, bHistory, bForce) = False Then
                     Throw New ApplicationException(sSymbol & ": failed to update the optionable data. Unknown error.")
@@ -590,7 +607,7 @@ Public Class COptionsDataManager
                     Next
                 End SyncLock
             Finally
-                moThreadSemaphore.Release()
+                If bAcquired Then moThreadSemaphore.Release()
             End Try
 
             ' The key is removed before the results are signalled. A request that arrives
