@@ -348,6 +348,9 @@ Public Class CSymbolCorrection : Implements IComparable
         Return False
       End If
 
+    Else
+      ' Nothing to remove
+      Return False
     End If
 
     ' One less adjustment factor
@@ -454,7 +457,7 @@ Public Class CSymbolCorrection : Implements IComparable
     Dim nShortLen As Integer
 
     nLength = Me.tSymbol.Size()
-    nShortLen = Len(CInt(0))
+    nShortLen = Len(CShort(0))
 
     Return nLength + nShortLen + (Me.nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps))
 
@@ -483,7 +486,7 @@ Public Class CSymbolCorrection : Implements IComparable
 
     ' The destination gets its own array of the structures, and its symbol is left unchanged.
     ReDim oDst.atCorrections(Me.nNumCorrections - 1)
-    Me.atCorrections.CopyTo(oDst.atCorrections, 0)
+    If Me.atCorrections IsNot Nothing Then Me.atCorrections.CopyTo(oDst.atCorrections, 0)
     oDst.nNumCorrections = Me.nNumCorrections
 
   End Sub
@@ -620,6 +623,8 @@ Public Class CSymbolSplit : Implements IComparable
 
   Public Function Contains(ByVal dDate As Date, ByVal fRatio As Single) As Boolean
 
+    If Me.atSplits Is Nothing Then Return False
+
     For Each tSplit As TypeSplit In Me.atSplits
       ' Ratios are compared after rounding to 3 decimals. Example: 0.5 and 0.50004 both round to
       ' 0.5 and count as the same split.
@@ -634,6 +639,8 @@ Public Class CSymbolSplit : Implements IComparable
 
   Public Function Contains(ByVal dDate As Date) As Boolean
 
+    If Me.atSplits Is Nothing Then Return False
+
     For Each tSplit As TypeSplit In Me.atSplits
       If tSplit.dDate.Date = dDate.Date Then
         Return True
@@ -647,6 +654,8 @@ Public Class CSymbolSplit : Implements IComparable
   Public Function TryGetSplit(ByVal dDate As Date, ByRef tSplit As TypeSplit) As Boolean
 
     Dim bFoundIt As Boolean = False
+
+    If Me.atSplits Is Nothing Then Return False
 
     For Each t As TypeSplit In Me.atSplits
       If t.dDate.Date = dDate.Date Then
@@ -748,6 +757,9 @@ Public Class CSymbolSplit : Implements IComparable
         Return False
       End If
 
+    Else
+      ' Nothing to remove
+      Return False
     End If
 
     ' One less adjustment factor
