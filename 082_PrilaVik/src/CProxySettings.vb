@@ -126,5 +126,6 @@ Friend Class CProxySettings
 			frm.GetValues(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
 			Save(oIni, sSection)
 		End If
+		frm.Dispose()
 	End Sub
 End Class
