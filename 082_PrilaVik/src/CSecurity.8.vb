@@ -304,7 +304,7 @@ Public Class CSymbolListCollection
     Public Overloads Function Remove(ByVal sListID As String) As Boolean
         Dim nIndex As Integer
 
-        nIndex = List.IndexOf(sListID)
+        nIndex = IndexOf(sListID)
         If (nIndex >= 0 AndAlso nIndex < List.Count) Then
             List.RemoveAt(nIndex)
             Return True
