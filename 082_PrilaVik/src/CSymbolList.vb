@@ -1575,8 +1575,8 @@ Imports CALMEVIA
                 For Each oList In StartLists
 
                     ' IsStatic is tested before IsQueryBased because static lists are query-based
-                    ' too (see SetDefaultStaticListProperties). Here their symbols are only
-                    ' registered in the symbols database.
+                    ' too (see SetDefaultStaticListProperties). Here their symbols are registered
+                    ' in the symbols database and their filter joins the start filter.
                     If oList.IsStatic Then 'Static Lists
 
                         If oList.GetSymbols(atSymbols, nNumSymbols, False) Then
@@ -1585,6 +1585,7 @@ Imports CALMEVIA
                                 goDBCD.GetSymbolsDatabase(GlobalCountry(), enuSymbolType.nsSymStock).CheckAddSymbol(atSymbols(nSymbolIndex), False, 0)
 
                             Next
+                            sSQLStart = sSQLStart & "(" & oList.SQLText & ") OR "
                         End If
 
                     ElseIf Not oList.IsQueryBased() Then
@@ -1634,7 +1635,7 @@ Imports CALMEVIA
                             ' passing rules 1 and 2, the counts are 400 and 120.
                             sSQLEnd = String.Format("{0} AND ({1})", sSQLEnd, oCriteriaRule.SQLText)
 
-                            sSQL = "SELECT Count(*) FROM [Symbols] WHERE (" & sSQLStart & ")" & sSQLEnd
+                            sSQL = "SELECT Count(*) FROM [Symbols] WHERE " & If(sSQLStart <> String.Empty, "(" & sSQLStart & ")" & sSQLEnd, sSQLEnd.Substring(5))
 
                             oCriteriaRule.SymbolCount = CInt(oClientDB.ExecuteScalar(sSQL))
                         End If
@@ -1648,7 +1649,7 @@ Imports CALMEVIA
                 ElseIf sSQLEnd <> String.Empty Then
                     sSQL = String.Format("INSERT INTO [ScanSymbols] SELECT {0} AS [ScanId]," &
                                    "Symbols.[Symbol],Symbols.[Country],Symbols.[Type] AS [SymbolType] " &
-                                   "FROM [Symbols] WHERE " & sSQLEnd, msListID)
+                                   "FROM [Symbols] WHERE " & sSQLEnd.Substring(5), msListID)
                 End If
 
                 ' Execute returns the number of inserted rows, which becomes the passed count.
