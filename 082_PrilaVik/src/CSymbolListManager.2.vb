@@ -234,12 +234,15 @@ Partial Public Class CSymbolListManager
             If oOldFolder.Lists.Contains(oSymbolList) Then oOldFolder.Lists.Remove(oSymbolList)
             If oNewFolder.Lists.Contains(oSymbolList) = False Then oNewFolder.Lists.AddList(oSymbolList)
         End If
+        ' If the database update fails, the list goes back to its old folder in memory.
 
         ' FolderID changes in memory only after the database update succeeds.
         If UpdateDBWithListInfo(strSQL, oSymbolList.ListType) Then
             oSymbolList.FolderID = sNewFolderID
             Return True
         Else
+            If oNewFolder.Lists.Contains(oSymbolList) Then oNewFolder.Lists.Remove(oSymbolList)
+            If oOldFolder.Lists.Contains(oSymbolList) = False Then oOldFolder.Lists.AddList(oSymbolList)
             Return False
         End If
 
@@ -319,12 +322,16 @@ Partial Public Class CSymbolListManager
             ' Folders with a negative ID are the ones this method clears; the SQL below uses the
             ' same test.
             If CInt(objFolder.FolderID) < 0 Then
+                Dim objRemove As New ArrayList
                 For Each objList In objFolder.Lists
                     If objList.ListType = IOmniScansList.enuListType.SymbolList Then
-                        ' Calls the prompting overload, so the user is asked once for each symbol
-                        ' list.
-                        DeleteList(objList)
+                        objRemove.Add(objList)
                     End If
+                Next
+                For Each objList In objRemove
+                    ' Calls the prompting overload, so the user is asked once for each symbol
+                    ' list.
+                    DeleteList(objList)
                 Next
             End If
         Next
@@ -455,6 +462,7 @@ Partial Public Class CSymbolListManager
         oSymbolList.IsAnalyzed = bIsAnalyzed
 
         UpdateAllAnalyzedList()
+        Return True
     End Function
 
     Public Sub SaveAnalyzedLists()
@@ -633,6 +641,8 @@ Partial Public Class CSymbolListManager
 
     Public Function AddRule(ByVal oSymbolList As CSymbolList, ByRef oCriteriaRule As CCriteriaRule) As Boolean
         oSymbolList.CriteriaRules.Add(oCriteriaRule)
+        Call CreateOmniScript(oSymbolList, True)
+        Return UpdateOmniScript(oSymbolList, False)
     End Function
 
     Public Function DeleteRule(ByVal oSymbolList As CSymbolList, ByVal nIndex As Integer) As Boolean
