@@ -640,9 +640,9 @@ Partial Public Class CSymbolListManager
                 AcquireDatabase(modDataGlobal.GlobalCountry(), enuSymbolType.giCOMMON_DATABASE, False, True, False)
             End Try
         Catch ex As OleDb.OleDbException
-            ' Any OLE DB error other than the locked-table code is rethrown wrapped. On a locked
-            ' table the columns are left in place.
-            If ex.Errors.Count = 0 OrElse ex.Errors(0).NativeError <> TABLE_LOCKED_ERROR Then
+            ' Any OLE DB error other than the locked-table or too-many-fields code is rethrown
+            ' wrapped. On a locked table the columns are left in place.
+            If ex.Errors.Count = 0 OrElse (ex.Errors(0).NativeError <> TABLE_LOCKED_ERROR AndAlso ex.Errors(0).NativeError <> TOO_MANY_FIELDS_ERROR) Then
                 Throw New Exception("AddRemoveFields failed. OleDb Error Code=" & ex.ErrorCode, ex)
             End If
             If ex.Errors.Count > 0 AndAlso ex.Errors(0).NativeError = TOO_MANY_FIELDS_ERROR Then
