@@ -62,7 +62,8 @@ Partial Public Class CSymbolListManager
 			Try
 				docOmniScript.LoadXml(sOmniScript)
 			Catch ex As Exception
-				'do nothing
+				modOTError.Log("{0}: OmniScan script could not be parsed.", ex.Message)
+				Return False
 			End Try
 			If (docOmniScript.InnerXml.Length > 0) Then
 				oSymbolList.StartLists.Clear()
@@ -108,6 +109,7 @@ Partial Public Class CSymbolListManager
 				Next oXmlElement
 				Call LoadOmniScriptCriteriaRules(docOmniScript.SelectSingleNode("OmniScript/CriteriaRules"), oSymbolList, False)
 				Call LoadOmniScriptSortCriteria(docOmniScript.SelectSingleNode("OmniScript/SortCriterias"), oSymbolList, False)
+				Return True
 			End If
 		End If
 
