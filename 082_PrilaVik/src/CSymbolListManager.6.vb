@@ -92,9 +92,9 @@ Partial Public Class CSymbolListManager
 		oFolder = New CSymbolListFolder(FindNewFolderName(Folders, GetXMLValue(oFolderNode, "@folderName")))
 		' Anything other than "0" reads as True, so a missing or empty attribute makes the folder
 		' viewable, editable and deletable. The writer emits "-1" or "0".
-		oFolder.IsViewable = (GetXMLValue(oFolderNode, "isViewable") <> "0")
-		oFolder.IsEditable = (GetXMLValue(oFolderNode, "isEditable") <> "0")
-		oFolder.IsDeletable = (GetXMLValue(oFolderNode, "isDeletable") <> "0")
+		oFolder.IsViewable = (GetXMLValue(oFolderNode, "@isViewable") <> "0")
+		oFolder.IsEditable = (GetXMLValue(oFolderNode, "@isEditable") <> "0")
+		oFolder.IsDeletable = (GetXMLValue(oFolderNode, "@isDeletable") <> "0")
 		
 		CreateFolderFromXML = oFolder
 	End Function
@@ -142,9 +142,9 @@ Partial Public Class CSymbolListManager
 			CreateListFromXML.Compression = CInt(sValue)
 		End If
 		
-		CreateListFromXML.IsViewable = (GetXMLValue(xmlSymbolListNode, "isViewable") <> "0")
-		CreateListFromXML.IsEditable = (GetXMLValue(xmlSymbolListNode, "isEditable") <> "0")
-		CreateListFromXML.IsDeletable = (GetXMLValue(xmlSymbolListNode, "isDeletable") <> "0")
+		CreateListFromXML.IsViewable = (GetXMLValue(xmlSymbolListNode, "@isViewable") <> "0")
+		CreateListFromXML.IsEditable = (GetXMLValue(xmlSymbolListNode, "@isEditable") <> "0")
+		CreateListFromXML.IsDeletable = (GetXMLValue(xmlSymbolListNode, "@isDeletable") <> "0")
 		'isClonable - ignored for now. Every list is clonable. Imported lists are never cloned.
 		CreateListFromXML.IsAnalyzed = Not bForRestore 'New lists must be analyzed. Restored lists flagged for analysis in LoadProfileLists.
 		CreateListFromXML.IsAlwaysAnalyzed = False
@@ -256,10 +256,13 @@ Partial Public Class CSymbolListManager
 			' A new backup of the same kind replaces the old file.
 			sOTLFilePath = GetOmniScanApplicationDataPath & TIIf(bManual, "OmniScanListBackup_Manual.osb", "OmniScanListBackup_Auto.osb")
 			sWriter = New StreamWriter(sOTLFilePath)
-			' backup for first time
-			sWriter.Write(sBackupData_Renamed)
-			sWriter.Flush()
-			sWriter.Close()
+			Try
+				' backup for first time
+				sWriter.Write(sBackupData_Renamed)
+				sWriter.Flush()
+			Finally
+				sWriter.Close()
+			End Try
 			BackupSymbolLists = True
 		Else
 			NSMsgBox("Export path not found. The OmniScan lists failed to export correctly." & vbCrLf & vbCrLf & "OmniScan List backup was not performed.", MsgBoxStyle.Exclamation, "OmniScan Backup")
@@ -307,9 +310,12 @@ Partial Public Class CSymbolListManager
 		If GetSaveFileName(sOTLFilePath_Renamed, GetOmniScanApplicationDataPath, sDefaultFileName) Then
 			Dim sWriter As StreamWriter
 			sWriter = New StreamWriter(sOTLFilePath_Renamed)
-			sWriter.Write(sXMLListDefinition)
-			sWriter.Flush()
-			sWriter.Close()
+			Try
+				sWriter.Write(sXMLListDefinition)
+				sWriter.Flush()
+			Finally
+				sWriter.Close()
+			End Try
 			SaveXMLListDefinition = True
 		End If
 	End Function
@@ -347,7 +353,7 @@ Partial Public Class CSymbolListManager
 			Try
 				Directory.CreateDirectory(sPath)
 			Catch
-				sPath = UserAppPath
+				sPath = UserAppPath & "\"
 			End Try
 		End If
 		
@@ -436,7 +442,11 @@ Partial Public Class CSymbolListManager
 		With oWriter
 			CreateXMLOmniScanNode(oWriter)
 			For Each oFolder In oFolderColl
-				CreateXMLFolderNode(oWriter, oFolder, True, True)
+				If Not CreateXMLFolderNode(oWriter, oFolder, True, True) Then
+					oWriter.Close()
+					CreateXMLListDefinition = False
+					Exit Function
+				End If
 			Next
 			' WriteEndDocument also closes every element still open, including the OmniScan root,
 			' which is never closed explicitly.
@@ -803,9 +813,9 @@ Partial Public Class CSymbolListManager
 		DBSystemLists.ExecuteNonQuery(sSQL)
 		sSQL = "DELETE * FROM [" & msSQLSymbolFolderTable & "]"
 		DBSystemLists.ExecuteNonQuery(sSQL)
-		sSQL = "SELECT * INTO [" & msSQLSymbolListTable & "] FROM [" & msSQLSymbolListTableBackup & "]"
+		sSQL = "INSERT INTO [" & msSQLSymbolListTable & "] SELECT * FROM [" & msSQLSymbolListTableBackup & "]"
 		DBSystemLists.ExecuteNonQuery(sSQL)
-		sSQL = "SELECT * INTO [" & msSQLSymbolFolderTable & "] FROM [" & msSQLSymbolFolderTableBackup & "]"
+		sSQL = "INSERT INTO [" & msSQLSymbolFolderTable & "] SELECT * FROM [" & msSQLSymbolFolderTableBackup & "]"
 		DBSystemLists.ExecuteNonQuery(sSQL)
 		' The copies are removed once they have been put back, so the next backup starts clean.
 		DeleteBackupDBTables()
