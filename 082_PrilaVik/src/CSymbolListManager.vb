@@ -744,8 +744,8 @@ Partial Public Class CSymbolListManager
             Return False
         End If
 
-        If Not gbServerScans AndAlso msUserDatabase.Length = 0 Then
-            If SetProfileListAnalyzed(oSymbolList.ListID, oSymbolList.IsAnalyzed) Then Return False
+        If Not gbServerScans AndAlso msUserDatabase.Length <> 0 Then
+            If Not SetProfileListAnalyzed(oSymbolList.ListID, oSymbolList.IsAnalyzed) Then Return False
         End If
 
         Return True
