@@ -34,11 +34,35 @@ Friend Class CZip
             Dim oEntry As ZipEntry
             Dim oEnum As IEnumerator
             If bAppend Then
-                oEnum = New ICSharpCode.SharpZipLib.Zip.ZipFile(fsZip).GetEnumerator()
-                Do
-                    oEntry = CType(oEnum.Current, ZipEntry)
+                Dim abOld As Byte() = New Byte(CInt(fsZip.Length) - 1) {}
+                fsZip.Read(abOld, 0, abOld.Length)
+                ' The archive is rewritten from the start, with the existing entries copied first.
+                fsZip.SetLength(0)
+                fsZip.Position = 0
+                Dim oOldZip As New ICSharpCode.SharpZipLib.Zip.ZipFile(New MemoryStream(abOld))
+                Dim oOldEntry As ZipEntry
+                Dim sOld As Stream
+                Dim abCopy As Byte() = New Byte(4095) {}
+                Dim nCopy As Integer
+                oEnum = oOldZip.GetEnumerator()
+                While oEnum.MoveNext()
+                    oOldEntry = CType(oEnum.Current, ZipEntry)
+                    oEntry = New ZipEntry(oOldEntry.Name)
+                    oEntry.DateTime = oOldEntry.DateTime
                     zipOut.PutNextEntry(oEntry)
-                Loop While oEnum.MoveNext()
+                    If Not oOldEntry.IsDirectory Then
+                        sOld = oOldZip.GetInputStream(oOldEntry)
+                        Do
+                            nCopy = sOld.Read(abCopy, 0, abCopy.Length)
+                            If nCopy <= 0 Then
+                                Exit Do
+                            End If
+                            zipOut.Write(abCopy, 0, nCopy)
+                        Loop
+                        sOld.Close()
+                    End If
+                End While
+                oOldZip.Close()
             End If
 
             fsIn = New FileStream(sFileToZip, FileMode.Open, FileAccess.Read)
@@ -177,6 +201,12 @@ Friend Class CZip
                 ' extraction.
                 If Not sTarget.StartsWith(sBaseDir, StringComparison.OrdinalIgnoreCase) Then
                     Throw New IOException("The entry " & oEntry.Name & " lies outside the extraction folder. Unzipping aborted.")
+                End If
+                Directory.CreateDirectory(Path.GetDirectoryName(sTarget))
+                If oEntry.IsDirectory Then
+                    Directory.CreateDirectory(sTarget)
+                    oEntry = zipIn.GetNextEntry()
+                    Continue While
                 End If
                 fsOut = New FileStream(sTarget, FileMode.Create, FileAccess.Write)
                 Do
