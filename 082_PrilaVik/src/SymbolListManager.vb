@@ -271,6 +271,7 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
             If Not gbServerScans Then
                 goOneHistoryFile.Terminate()
             End If
+            mbCacheFileInitialized = False
         End If
     End Sub
 #End Region
@@ -299,6 +300,7 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
     Public Sub Terminate()
         If mbInitialized Then
             TerminateCacheFile()
+            mbInitialized = False
         End If
     End Sub
 
@@ -397,8 +399,11 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
             ' enuInvalid and enuNone get no type header line.
             sCode = "Return " & sFormulaText.Replace(vbCrLf, " ")
         End If
-        oFile.Write(sCode)
-        oFile.Close()
+        Try
+            oFile.Write(sCode)
+        Finally
+            oFile.Close()
+        End Try
         Return True
     End Function
 
@@ -425,9 +430,9 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
 
         di = New DirectoryInfo(msVBAPath)
         If di.Exists Then
-            ' GetFiles reads only the top folder, so TXT files in list subfolders are not
-            ' touched.
-            fQueue = di.GetFiles("*.TXT")
+            ' GetFiles reads the top folder and all list subfolders, so every saved TXT file
+            ' is included.
+            fQueue = di.GetFiles("*.TXT", SearchOption.AllDirectories)
             For nPos = 0 To fQueue.Length - 1
                 Try
                     ' Read-only or locked files are skipped; any other error still propagates.
