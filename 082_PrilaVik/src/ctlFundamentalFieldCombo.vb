@@ -48,6 +48,7 @@ Public Class ctlFundamentalFieldCombo
 
     Public Sub Initialize()
         LoadFundamentalFields()
+        RemoveHandler goFundamentalScans.FundamentalFieldsChanged, AddressOf LoadFundamentalFields
         AddHandler goFundamentalScans.FundamentalFieldsChanged, AddressOf LoadFundamentalFields
     End Sub
     Private Sub LoadFundamentalFields()
@@ -60,12 +61,12 @@ Public Class ctlFundamentalFieldCombo
         Dim nPrecision As Integer
 
         ' When no fields are returned, the previous list is left as it was. SelectedIndex = 0
-        ' needs at least one field to pass the filter.
+        ' is set only when at least one field passes the filter.
         If goFundamentalScans.GetFields(udtFields) > 0 Then
             mcolFields.Clear()
             Items.Clear()
             For Each f In udtFields
-                If f.IsNumeric AndAlso f.nDisplayType <> TypeOmniField.enuFieldDisplayType.enuNone Then
+                If f.IsNumeric AndAlso f.nDisplayType <> TypeOmniField.enuFieldDisplayType.enuNone AndAlso Not mcolFields.ContainsKey(f.sName & GetScale(nMultiplier, nPrecision, f.decMin, f.decMax)) Then
                     ' The multiplier and precision computed here are discarded; SetFieldProperties
                     ' recomputes them for the selected field.
                     sScale = GetScale(nMultiplier, nPrecision, f.decMin, f.decMax)
@@ -75,7 +76,7 @@ Public Class ctlFundamentalFieldCombo
                 End If
             Next
 
-            SelectedIndex = 0
+            If Items.Count > 0 Then SelectedIndex = 0
         End If
         mbSuspendFieldChangeEvent = False
     End Sub
@@ -153,6 +154,9 @@ Public Class ctlFundamentalFieldCombo
     End Sub
     Private Sub SetFieldProperties()
         GetScale(mnSelectedFieldMultiplier, mnSelectedFieldPrecision, SelectedField.decMin, SelectedField.decMax)
+    End Sub
+    Private Sub ctlFundamentalFieldCombo_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        If goFundamentalScans IsNot Nothing Then RemoveHandler goFundamentalScans.FundamentalFieldsChanged, AddressOf LoadFundamentalFields
     End Sub
 
 End Class
