@@ -64,7 +64,7 @@ Partial Public Class ctlGroupTraderSettings
             Case Else
                 optMajority.Checked = True
         End Select
-        chkWeightedVoting.Checked = tSettings.bWeightedVoting
+        chkWeightedVoting.Checked = tSettings.bWeightedVoting AndAlso Not (cmbSortField.SelectedIndex > IIf(mbETF, 3, 2))
 
         chkPlotGroupChart.Checked = tSettings.bPlotGroupChart
         chkFastPlotting.Checked = tSettings.bFastPlotting
