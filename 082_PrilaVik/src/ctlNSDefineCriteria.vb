@@ -391,7 +391,7 @@ Public Class ctlNSDefineCriteria
     Private Sub UpdateCriteriaRule()
         Dim oNewCriteriaRule As CCriteriaRule = Nothing
 
-        If Not mbLoadingCriteriaRule Then
+        If Not mbLoadingCriteriaRule AndAlso moSelectedCriteriaRule IsNot Nothing Then
             Try
 
                 Cursor.Current = Cursors.WaitCursor
@@ -636,6 +636,7 @@ Public Class ctlNSDefineCriteria
         Dim nMultiplier As Integer
         Dim nPrecision As Integer
 
+        If cboFundamentalFields.SelectedIndex < 0 Then Return
         oOmniField = CType(matFields.GetByIndex(cboFundamentalFields.SelectedIndex), TypeOmniField)
 
 
@@ -675,8 +676,8 @@ Public Class ctlNSDefineCriteria
 
     Private Sub txtLowerValue_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtLowerValue.KeyPress
 
-        ' Allow only numbers, and commas
-        If Not Char.IsDigit(e.KeyChar) AndAlso e.KeyChar <> "," AndAlso e.KeyChar <> "." AndAlso Not Char.IsControl(e.KeyChar) AndAlso txtUpperValue.Text.Length >= MAX_VALUETEXTLENGTH AndAlso Not Char.IsControl(e.KeyChar) Then
+        ' Allow only numbers, their sign, and commas
+        If (Not Char.IsDigit(e.KeyChar) AndAlso e.KeyChar <> "," AndAlso e.KeyChar <> "." AndAlso e.KeyChar <> "-" AndAlso Not Char.IsControl(e.KeyChar)) OrElse (txtLowerValue.Text.Length >= MAX_VALUETEXTLENGTH AndAlso Not Char.IsControl(e.KeyChar)) Then
             Beep()
             e.Handled = True
         End If
@@ -685,8 +686,8 @@ Public Class ctlNSDefineCriteria
 
     Private Sub txtUpperValue_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtUpperValue.KeyPress
 
-        ' Allow only numbers, and commas
-        If Not Char.IsDigit(e.KeyChar) AndAlso e.KeyChar <> "," AndAlso e.KeyChar <> "." AndAlso Not Char.IsControl(e.KeyChar) AndAlso txtUpperValue.Text.Length >= MAX_VALUETEXTLENGTH AndAlso Not Char.IsControl(e.KeyChar) Then
+        ' Allow only numbers, their sign, and commas
+        If (Not Char.IsDigit(e.KeyChar) AndAlso e.KeyChar <> "," AndAlso e.KeyChar <> "." AndAlso e.KeyChar <> "-" AndAlso Not Char.IsControl(e.KeyChar)) OrElse (txtUpperValue.Text.Length >= MAX_VALUETEXTLENGTH AndAlso Not Char.IsControl(e.KeyChar)) Then
             Beep()
             e.Handled = True
         End If
