@@ -69,7 +69,7 @@ Public Class ctlNSSymbolLookup
         LoadSymbolArrays()
 
         ' LoadSymbolArrays sets the combo index, which fills the list, so this copy holds the
-        ' indexes followed by the stocks.
+        ' indexes and the stocks together.
         ReDim malviAllListViewItems(lvSymbols.Items.Count - 1)
         lvSymbols.Items.CopyTo(malviAllListViewItems, 0)
     End Sub
@@ -288,6 +288,9 @@ Public Class ctlNSSymbolLookup
             Case mnALLSYMBOLS
                 lvSymbols.Items.AddRange(malviIndexListViewItems)
                 lvSymbols.Items.AddRange(malviStockListViewItems)
+                lvSymbols.Sorting = SortOrder.Ascending
+                lvSymbols.Sort()
+                lvSymbols.Sorting = SortOrder.None
 
             Case mnSTOCKSYMBOLS
                 lvSymbols.Items.AddRange(malviStockListViewItems)
