@@ -364,11 +364,11 @@ Public Class ctlNSTreeview
         'Start with the top treenode on display
         oTreeNode = tvTreeView.TopNode
         ' Label 1 sits beside the top node and is always left blank. Label k shows the (k - 1)th
-        ' node after TopNode. TopNode must not be Nothing here, because the loop below reads it.
+        ' node after TopNode. The loop below is skipped when TopNode is Nothing.
         CType(mcolSymbolCountLabels.Item(nSymbolLabelIndex), Label).Text = ""
         'It is the symbol count label array location is 1 less than the node index #
         'because the first node is at index 0 but the first symbol count label is at index 1.
-        While Not oTreeNode.NextVisibleNode Is Nothing
+        While oTreeNode IsNot Nothing AndAlso Not oTreeNode.NextVisibleNode Is Nothing
             nSymbolLabelIndex = nSymbolLabelIndex + 1
             oTreeNode = oTreeNode.NextVisibleNode
 
@@ -423,7 +423,7 @@ Public Class ctlNSTreeview
         oTreeNode = tvTreeView.TopNode
         ' The node n places after TopNode uses label n + 1, the same pairing RefreshSymbolCount
         ' uses.
-        While Not oTreeNode.NextVisibleNode Is Nothing
+        While oTreeNode IsNot Nothing AndAlso Not oTreeNode.NextVisibleNode Is Nothing
             nSymbolLabelIndex = nSymbolLabelIndex + 1
             oTreeNode = oTreeNode.NextVisibleNode
 
@@ -455,7 +455,7 @@ Public Class ctlNSTreeview
             'Note:  Implementation for Folder treenode types has no symbol counts.
         End While
         nSymbolLabelIndex = nSymbolLabelIndex + 1
-        While nSymbolLabelIndex < mcolSymbolCountLabels.Count - 1
+        While nSymbolLabelIndex < mcolSymbolCountLabels.Count
             nSymbolLabelIndex = nSymbolLabelIndex + 1
                 CType(mcolSymbolCountLabels.Item(nSymbolLabelIndex), Label).BackColor = tvTreeView.BackColor
                 CType(mcolSymbolCountLabels.Item(nSymbolLabelIndex), Label).ForeColor = tvTreeView.ForeColor
