@@ -72,9 +72,6 @@ Partial Public Class ctlOmniScans
 
         Next
 
-        ReDim Preserve ochildMenuItems(ochildMenuItems.GetUpperBound(0) + 1)
-        ochildMenuItems(ochildMenuItems.GetUpperBound(0)) = omenuitem
-
         Return ochildMenuItems
 
     End Function
