@@ -35,7 +35,9 @@ Public Class frmAdminMessage
 		Dim s As SizeF
 		
 		' Sized for three digits, so the countdown from 30 fits in the corner.
-		s = CreateGraphics().MeasureString("000", Font)
+		Using g As Graphics = CreateGraphics()
+			s = g.MeasureString("000", Font)
+		End Using
 		lblElapsed.Left = CInt(ClientRectangle.Width - s.Width)
 		lblElapsed.Top = CInt(ClientRectangle.Height - s.Height)
 	End Sub
@@ -44,7 +46,8 @@ Public Class frmAdminMessage
 	Private Sub tmrElapsed_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tmrElapsed.Tick
 		Dim fElapsed As Double
 
-        fElapsed = System.Math.Abs(DateAndTime.Timer - mfTimer)
+        fElapsed = DateAndTime.Timer - mfTimer
+        If fElapsed < 0 Then fElapsed = fElapsed + 86400
 		If fElapsed > mnTimeoutNumSec Then
 			Me.Close()
 		Else
