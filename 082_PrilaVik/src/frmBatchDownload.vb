@@ -231,7 +231,7 @@ Friend Class frmBatchDownload
             Me.Invoke(mdelCancelable, New Object() {bCancelable})
         Else
             mbCancelable = bCancelable
-            Me.ControlBox = bCancelable
+            Me.ControlBox = bCancelable And mbCancelVisible
             ResizeForm()
         End If
     End Sub
@@ -310,7 +310,9 @@ Friend Class frmBatchDownload
     ''' </summary>
     Private Sub frmBatchDownload_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Resize
         Dim sz As SizeF
-        sz = CreateGraphics().MeasureString("000", Me.Font)
+        Using g As Graphics = CreateGraphics()
+            sz = g.MeasureString("000", Me.Font)
+        End Using
         lblElapsed.Left = CInt(Me.ClientRectangle.Width - sz.Width)
         lblElapsed.Top = CInt(Me.ClientRectangle.Height - sz.Height)
     End Sub
@@ -400,6 +402,7 @@ Friend Class frmBatchDownload
             ' This keeps the baseline used by ResizeFormToFitStatusMinor in step with the height
             ' just computed here.
             mnFormInitialHeight = Me.Height
+            If mbProgressFileEnabled Then mnFormInitialHeight -= lblStatusMinor.Height - mnStatusMinorInitialHeight
         End If
 
         ' Pending messages are processed so the new layout paints before returning.
