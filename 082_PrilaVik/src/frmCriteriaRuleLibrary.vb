@@ -222,7 +222,10 @@ Public Class frmCriteriaRuleLibrary
             If (String.Compare(.Description, e.Description) = 0) Then
                 ' Neither formula text nor description changed, so there is nothing to display or
                 ' save and the editor stays open.
-                If bScriptOnly Then Exit Sub
+                If bScriptOnly Then
+                    CallaRo.modMain.goMouse.Done()
+                    Exit Sub
+                End If
             Else
                 .Description = e.Description
             End If
@@ -544,9 +547,10 @@ Public Class frmCriteriaRuleLibrary
         Dim oRule As CCriteriaRule = Me.SelectedRule
         If oRule Is Nothing Then Exit Sub
         If Me.moCriteriaLibrary.CloneRule(sNewName, oRule) Then
+            Dim oNewRule As CCriteriaRule = Me.moCriteriaLibrary.FindRuleByName(sNewName)
             Dim oListItem As ListViewItem = ActiveListView.Items.Add(sNewName)
-            oListItem.SubItems.Add(oRule.RuleDisplayText)
-            oListItem.Tag = oRule
+            oListItem.SubItems.Add(oNewRule.RuleDisplayText)
+            oListItem.Tag = oNewRule
             Me.UnselectAllActiveListViewItems()
             oListItem.Selected = True
         End If
