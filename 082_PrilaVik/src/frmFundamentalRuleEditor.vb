@@ -314,6 +314,7 @@ Public Class frmFundamentalRuleEditor
             mfrmSaveAsDlg.Initialize(oNamedFormulaMgr.GetDefaultName("NewCriteria"), oNamedFormulaMgr.GetAllNames())
             mfrmSaveAsDlg.AddValidationSettings(oNamedFormulaMgr.ValidationPattern, "The new name must consist of one letter followed by alphanumeric characters or underscores.")
             mfrmSaveAsDlg.ShowDialog()
+            mfrmSaveAsDlg.Dispose()
             ' Clearing the WithEvents field also detaches the SaveButtonClick handler from that
             ' dialog instance.
             mfrmSaveAsDlg = Nothing
@@ -395,6 +396,7 @@ Public Class frmFundamentalRuleEditor
         mfrmSaveAsDlg.Initialize(oNamedFormulaMgr.GetDefaultName("NewCriteria"), oNamedFormulaMgr.GetAllNames())
         mfrmSaveAsDlg.AddValidationSettings(oNamedFormulaMgr.ValidationPattern, "The new name must consist of one letter followed by alphanumeric characters or underscores.")
         mfrmSaveAsDlg.ShowDialog()
+        mfrmSaveAsDlg.Dispose()
         mfrmSaveAsDlg = Nothing
     End Sub
 
@@ -440,6 +442,8 @@ Public Class frmFundamentalRuleEditor
                 Else
                     oCriteriaRuleLibrary.UpdateRule(sSelectedName, CurrentCriteriaRule)
                 End If
+            Else
+                oCriteriaRuleLibrary.AddSavedRule(sSelectedName, CurrentCriteriaRule)
             End If
         Else
             oCriteriaRuleLibrary.AddSavedRule(sSelectedName, CurrentCriteriaRule)
