@@ -27,6 +27,7 @@ Public Class frmNSMessageBox
         rRet = frmNSMessageBox.ShowDialog
 
         bDontAskAgain = frmNSMessageBox.chkDontAskAgain.Checked
+        frmNSMessageBox.Dispose()
 
         Return rRet
 
