@@ -87,8 +87,8 @@ Friend Class frmProxySettings
             Exit Function
         End If
 
-        ' Zero passes this check; only negative values are refused.
-        If CInt(txtProxyPort.Text) < 0 Then
+        ' Zero passes this check; negative values and values above 65535 are refused.
+        If CDbl(txtProxyPort.Text) < 0 OrElse CDbl(txtProxyPort.Text) > 65535 Then
             MsgBox(TL("The proxy port needs to be a positive number!"), MsgBoxStyle.Exclamation)
             Exit Function
         End If
