@@ -144,13 +144,17 @@ Public Class frmSaveToLibrary
                 MessageBox.Show(TL(String.Format("The Criteria Rule '{0}' already exists.", sName)) _
                 & vbNewLine & TL("The existing Criteria Rule is protected and cannot be replaced."), TL("OmniScan Criteria Library"), _
                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
             End If
         End If
 
-        If CriteriaLibrary.AddSavedRule(txtSaveAs.Text, oNewCriteriaRule) Then
+        If CriteriaLibrary.AddSavedRule(sName, oNewCriteriaRule) Then
             moCurrentCriteriaRule.Name = sName
         Else
             ' Unable to save the current rule.
+            MessageBox.Show(TL(String.Format("The Criteria Rule '{0}' could not be saved.", sName)), _
+                TL("OmniScan Criteria Library"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
         End If
 
         Me.DialogResult = DialogResult.OK
@@ -193,9 +197,9 @@ Public Class frmSaveToLibrary
     Private Sub txtSaveAs_KeyPress(ByVal sender As Object, _
     ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSaveAs.KeyPress
 
-        ' Once the box holds 60 characters, every typed character is rejected with a beep, even
-        ' over a selection.
-        If txtSaveAs.Text.Length >= RULENAME_MAXLENGTH Then
+        ' Once the box holds 60 characters, every typed character except Backspace is rejected
+        ' with a beep, even over a selection.
+        If txtSaveAs.Text.Length >= RULENAME_MAXLENGTH AndAlso e.KeyChar <> ControlChars.Back Then
             e.Handled = True
             Beep()
             Exit Sub
