@@ -897,6 +897,8 @@ Public Module modDataGlobal
                     AddHandler f.OnReCheck, AddressOf OnReCheckDJIndexesAgreement
                     f.Initialize(False, gdDJCutoffDate)
                     f.ShowDialog()
+                    RemoveHandler f.OnReCheck, AddressOf OnReCheckDJIndexesAgreement
+                    f.Dispose()
                     If Not gbDowJonesAgreementSigned Then
                         Using objWebComm As New VeltaDor.CWebComm
                             gbDowJonesAgreementSigned = objWebComm.DowJonesAgreementSigned(goGlobals.CustNum, goGlobals.DalrizaId, False, gdDJCutoffDate)
@@ -1094,6 +1096,11 @@ Public Module modDataGlobal
         nFileType = SymbolTypeToFileType(tSymbol.nType)
         If Not moListCachedTypes.Contains(nFileType) Then LoadAllDataFiles("US", nFileType)
         oCacheData = moListCachedTypes.Item(nFileType)
+        If oCacheData Is Nothing Then
+            ReDim atBars(-1)
+            nNumBars = 0
+            Return False
+        End If
 
         ReDim atBars(oCacheData.QuoteFiles.Count - 1)
         nNumBars = 0
