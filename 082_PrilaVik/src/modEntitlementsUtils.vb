@@ -207,7 +207,7 @@ Public Module modEntitlementsUtils
 
 		Dim i As Integer
 		Dim asItem() As String
-		Dim atCurrentItems() As TypeEntitlementItem
+		Dim atCurrentItems() As TypeEntitlementItem = New TypeEntitlementItem() {}
 		Dim nNumCurrentItems As Integer
 
 		nNumItems = 0
