@@ -83,6 +83,7 @@ Public Module modGeneral
 			' caller with mnTranslation left at 0.
 			If Len(Dir(sDBVendorsFileName)) > 0 Then
 				moTranslation.InitDatabase(sDBVendorsFileName)
+				mnTranslation = 1
 			Else
 				mnTranslation = 0
                 Throw New IO.FileNotFoundException("Vendors translation database not found(" & sDBVendorsFileName & "). Indexes will not work!!!", sDBVendorsFileName)
@@ -245,6 +246,9 @@ Public Module modGeneral
 			else
 				Log("GetMACAddress error: " & oEx.Message)
 			end if
+		Finally
+			If Not oCollection Is Nothing Then oCollection.Dispose()
+			If Not oSearcher Is Nothing Then oSearcher.Dispose()
 		End Try
 
 		' Reached when no adapter is IP-enabled or the query failed.
@@ -252,8 +256,7 @@ Public Module modGeneral
 	End Function
 
 	Public Function GetConnectionHandle() As Integer
-		System.Threading.Interlocked.Increment(mnConnectionHandle)
-		GetConnectionHandle = mnConnectionHandle
+		GetConnectionHandle = System.Threading.Interlocked.Increment(mnConnectionHandle)
 	End Function
 	
 	Public Function GetOmniScanProductName() As String
