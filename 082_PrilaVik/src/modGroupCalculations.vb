@@ -148,6 +148,7 @@ Public Module modGroupCalculations
 
         Dim nBar As Integer
         Dim adPriorShares() As Double
+        Dim colPriorSymbols As StringCollection = Nothing
         Dim nSymbolsPriorDate As Integer
         Dim atPriorMarketCap() As TypeMarketCap
         Dim atCurrentMarketCap() As TypeMarketCap
@@ -174,7 +175,7 @@ Public Module modGroupCalculations
                                      atActiveQuotes, adActiveShares, colActiveSymbols, nSymbolsActive) Then
                 CalculateMarketCaps(nSymbolsActive, Nothing, adActiveShares, atActiveQuotes, atCurrentMarketCap)
                 If nBar > 0 Then
-                    CalculateCapChange(colActiveSymbols, Nothing, adActiveShares, adPriorShares, atCurrentMarketCap, atPriorMarketCap, tCapChange)
+                    CalculateCapChange(colActiveSymbols, colPriorSymbols, adActiveShares, adPriorShares, atCurrentMarketCap, atPriorMarketCap, tCapChange)
                 Else
                     ' The first bar has no prior day, so only current cap is summed. With dDivisor
                     ' still 0, the divisor is then based on BASE_PRICE.
@@ -209,6 +210,7 @@ Public Module modGroupCalculations
                     ' prior.
                     atPriorMarketCap = atCurrentMarketCap
                     adPriorShares = adActiveShares
+                    colPriorSymbols = colActiveSymbols
                     nSymbolsPriorDate = nSymbolsActive
                     nBar += 1
                 End If
