@@ -119,10 +119,10 @@ Module modSplitUtils
          End If
 
          If bDividends Then
-            atBarData(i).tQuote.fOpen += fSplitRatio
-            atBarData(i).tQuote.fHigh += fSplitRatio
-            atBarData(i).tQuote.fLow += fSplitRatio
-            atBarData(i).tQuote.fClose += fSplitRatio
+            atBarData(i).tQuote.fOpen -= fSplitRatio
+            atBarData(i).tQuote.fHigh -= fSplitRatio
+            atBarData(i).tQuote.fLow -= fSplitRatio
+            atBarData(i).tQuote.fClose -= fSplitRatio
          Else
             atBarData(i).tQuote.fOpen *= fSplitRatio
             atBarData(i).tQuote.fHigh *= fSplitRatio
