@@ -186,6 +186,8 @@ Imports CallaRo
                     mafNetLongCommercial = Nothing
                     mafNetLongNonCommercial = Nothing
                     mafNetLongUnreportable = Nothing
+                    mafMin = Nothing
+                    mafMax = Nothing
                 Else
                     ReDim Preserve mafNetLongCommercial(mnRecs - 1)
                     ReDim Preserve mafNetLongNonCommercial(mnRecs - 1)
