@@ -151,6 +151,7 @@ Public NotInheritable Class CCalc_DPMedian
         Select Case nArrayIndex
             Case 0
                 mafMedian = CopyArray(afData)
+                If mafMedian Is Nothing Then mlNumRec = 0 Else mlNumRec = mafMedian.Length
             Case Else
                 Err.Raise(-2147467263)
         End Select
