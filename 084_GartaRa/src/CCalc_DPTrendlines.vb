@@ -294,6 +294,7 @@ Public NotInheritable Class CCalc_DPTrendLines
         If anPP Is Nothing OrElse anpV Is Nothing Then Exit Sub
         If anPP.Length < oDP.NumRec Then
         End If
+        mlNumRec = oDP.NumRec
 
         ' Each pass overwrites mnNumTrendlines, so after both passes it holds the lower pass's
         ' count.
@@ -615,8 +616,9 @@ Public NotInheritable Class CCalc_DPTrendLines
     End Function
 
     ''' <summary>
-    ''' A hull with nAllocation = 1 accepts no points. When the top reaches the last slot, the stack
-    ''' grows by 32; for example, nSize 32 with nSP 31 becomes 64 slots.
+    ''' A hull with nAllocation = 1 accepts no points. nSP is the next free slot, so the points are
+    ''' anStack(0) to anStack(nSP - 1), as ShiftHull and the caller read them. When the top reaches
+    ''' the last slot, the stack grows by 32; for example, nSize 32 with nSP 31 becomes 64 slots.
     ''' </summary>
     Private Function AddPoint(ByVal nAddeddum As Integer, ByRef tHullLine As tHULL) As Boolean
         ' Routine to add a point to the existing hull.
@@ -631,8 +633,8 @@ Public NotInheritable Class CCalc_DPTrendLines
             ReDim Preserve tHullLine.anStack(tHullLine.nSize + 31)
             tHullLine.nSize += 32
         End If
-        tHullLine.nSP += 1
         tHullLine.anStack(tHullLine.nSP) = nAddeddum
+        tHullLine.nSP += 1
         Return True
     End Function
 
@@ -670,7 +672,7 @@ Public NotInheritable Class CCalc_DPTrendLines
         Dim nStack() As Integer
 
         lPointer = tHullLine.nSP
-        nStack = CType(tHullLine.anStack.Clone, Integer())
+        nStack = tHullLine.anStack
 
         If nType > 0 Then
             nType = 1
