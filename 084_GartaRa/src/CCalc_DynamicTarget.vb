@@ -141,6 +141,8 @@ Public NotInheritable Class CCalc_DynamicTarget
                     ParameterValueDefault = 1
                 Case 4
                     ParameterValueDefault = 0
+                Case 5
+                    ParameterValueDefault = 50
                 Case Else
                     Throw New ArgumentException("Invalid Parameter Index!")
             End Select
