@@ -125,7 +125,13 @@ Public NotInheritable Class CCalc_EquityCurve
 
   Public Overrides ReadOnly Property ArrayNumRec(ByVal nArrayIndex As Short) As Integer
     Get
-      Return mnNumRec
+      Select Case nArrayIndex
+        Case 0 : Return madDateRange.Length
+        Case 1 : Return mafEquity.Length
+        Case 2 : Return mafPercentInvested.Length
+        Case 3 : Return mafOptionHedge.Length
+        Case Else : Return mnNumRec
+      End Select
     End Get
   End Property
 
