@@ -953,7 +953,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves     'Calculates Profit/Loss cu
         Dim lCurveSpan As Integer = -1
         Dim fValues() As Single, fOtherValues() As Single, fTBOs() As Single, fOtherTBOs() As Single
 
-        If oDP.Periodicity <> enuPeriodicity.Daily OrElse oDP.Periodicity <> enuPeriodicity.Intraday Then Exit Sub
+        If oDP.Periodicity <> enuPeriodicity.Daily AndAlso oDP.Periodicity <> enuPeriodicity.Intraday Then Exit Sub
         ' Only pairs of curves from the same target are joined.
         If nNumSeeds <> 2 Then Exit Sub
         fValues = moCurves.Item(nStartCurve)
@@ -975,7 +975,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves     'Calculates Profit/Loss cu
         Dim fAdjFactor As Single, fDiffDiff As Single
         For lLoopIndex As Integer = 0 To fValues.Length - 1
             If fValues(lLoopIndex) = -1.0! OrElse fOtherValues(lLoopIndex) = -1.0! Then
-                If fValues(lLoopIndex) = -1.0! AndAlso fValues(lLoopIndex) = -1.0! AndAlso lLoopIndex > 1 Then
+                If fValues(lLoopIndex) = -1.0! AndAlso fOtherValues(lLoopIndex) = -1.0! AndAlso lLoopIndex > 1 Then
                     lCurveSpan = lLoopIndex
                     fDiffDiff = fOtherValues(lCurveSpan - 1) - fOtherValues(lCurveSpan - 2) - fValues(lCurveSpan - 1) + fValues(lCurveSpan - 2)
                     If fDiffDiff <> 0 Then
