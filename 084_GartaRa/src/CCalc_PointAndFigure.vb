@@ -348,15 +348,16 @@ Public NotInheritable Class CCalc_PointAndFigure
         Dim nNewBox As Integer
         Dim afTypical As Single()
 
-        ' At least two bars from nStartRec are needed because the first direction reads bar
-        ' nStartRec + 1.
-        If oDP.NumRec - nStartRec < 2 Then
-            Return False
-        End If
+        Dim bResume As Boolean = nStartRec > 0 And mnNumBoxes > 0
         ' A positive mnNumBarsToRun limits the run to the last that many bars. The default of -1,
         ' or 0, uses every bar from nStartRec.
         If mnNumBarsToRun > 0 AndAlso (nNumRec - nStartRec) > mnNumBarsToRun Then
             nStartRec = nNumRec - mnNumBarsToRun
+        End If
+        ' At least two bars from nStartRec are needed because the first direction reads bar
+        ' nStartRec + 1.
+        If oDP.NumRec - nStartRec < 2 Then
+            Return False
         End If
 
         'Calculate which datum is going to determine the columns
@@ -377,7 +378,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                 mafData(mnLOW) = oDP.ArrLow
         End Select
 
-        If nStartRec > 0 And mnNumBoxes > 0 Then
+        If bResume Then
             ' Calculate into empty box by initializing with previous box
             nNextBoxIndex = DataIndexToBoxIndex(nStartRec, -1, mnNumBoxes - 1)
             If nNextBoxIndex < 0 Then
