@@ -217,7 +217,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
             End Select
             ' The count runs from the adjusted start to the end of the data, so it shrinks as
             ' nStartRec grows.
-            Call oIndiLib.indSimpleMovAvg(nStartRec, .NumRec - nStartRec, afSrc, mnNumPeriods, mafMovAvg)
+            If oIndiLib.indSimpleMovAvg(nStartRec, .NumRec - nStartRec, afSrc, mnNumPeriods, mafMovAvg) Then mlNumRec = .NumRec
         End With
     End Sub
     ''' <summary>
