@@ -261,7 +261,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' WildersPivot Data
       '-------------------------------------------------------------------------------*
-      If manPivotType Is Nothing OrElse manPivotType(nRec) = 0 Then Return False
+      If manPivotType Is Nothing OrElse nRec < 0 OrElse nRec > manPivotType.Length - 1 OrElse manPivotType(nRec) = 0 Then Return False
       ' Record 0 is never valid. Bars before the first calculated bar return False through the
       ' zero PivotType or Nothing histories.
       If manHighBar Is Nothing OrElse nRec <= 0 OrElse nRec > manHighBar.Length - 1 Then Return False
