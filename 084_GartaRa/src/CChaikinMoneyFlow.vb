@@ -98,6 +98,8 @@ Public NotInheritable Class CChaikinMoneyFlow
 
         End With
 
+        If Not Result Then Return False
+
         ' Each side gets its own copy, so the two arrays can be changed independently.
         afLongIndicator = CType(afIndicator.Clone, Single())
         afShortIndicator = CType(afIndicator.Clone, Single())
