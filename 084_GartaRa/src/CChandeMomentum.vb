@@ -105,8 +105,10 @@ Public Class CChandeMomentum
         End With
 
         ' Separate copies for the long and short sides.
-        afLongIndicator = CType(afIndicator.Clone, Single())
-        afShortIndicator = CType(afIndicator.Clone, Single())
+        If afIndicator IsNot Nothing Then
+            afLongIndicator = CType(afIndicator.Clone, Single())
+            afShortIndicator = CType(afIndicator.Clone, Single())
+        End If
         bSeperateArrays = False
         Return Result
 
