@@ -163,6 +163,7 @@ Public Class CDevPivots
 							Exit For
 						End If
 					Next nRec2
+					If nRec2 < 0 Then Exit For
 				Next nStartRec3
 				' nCount becomes the number of slots now actually held.
 				nCount = nCBArrCount
