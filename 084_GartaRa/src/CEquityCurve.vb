@@ -195,9 +195,9 @@ Public NotInheritable Class CEquityCurve
 				If nOrder < aoOrders.Length Then
 					If aoOrders(nOrder).nExitRec = nRec Then
 						If bOpenPos = True Then
-							' The exit price is the absolute exit value less the exit commission
-							' per share.
-							fEquity = fOldEquity + CInt(IIf(aoOrders(nOrder).bLong, 1, -1)) * Math.Abs(fOpenPos) * (Math.Abs(aoOrders(nOrder).fExitValue) - mafParamValue(2))
+							' The position closes at the absolute exit value, and the exit commission
+							' per share is deducted from equity for long and short trades alike.
+							fEquity = fOldEquity + CInt(IIf(aoOrders(nOrder).bLong, 1, -1)) * Math.Abs(fOpenPos) * Math.Abs(aoOrders(nOrder).fExitValue) - Math.Abs(fOpenPos) * mafParamValue(2)
 						End If
 						fOpenPos = 0
 						fOldEquity = 0
