@@ -31,7 +31,7 @@ Public NotInheritable Class CFundamental
                                            New Integer() {12}, _
                                            New Integer()() {New Integer() {enuFundamentalHistoricalField.enuEPS,
                                                                            enuFundamentalHistoricalField.enuNetIncome,
-                                                                           enuFundamentalHistoricalField.enuCashFlowFromOperatingActivities,
+                                                                           enuFundamentalHistoricalField.enuOperatingIncome,
                                                                            enuFundamentalHistoricalField.enuCash_Equivelants,
                                                                            enuFundamentalHistoricalField.enuFreeCashFlow,
                                                                            enuFundamentalHistoricalField.enuNetCashfromOperatingActivities,
