@@ -291,10 +291,10 @@ Partial Public Class CIndicatorLib
 
         ' Calculate the moving averages of the True Range
         For nI = nLBMax To 1 Step -1
-            ' afMA(k - 1) averages the last k true ranges at indices 0 through nLBMax - 1. With
-            ' nLBMax = 3: afMA(0) = TR(2), afMA(1) = (TR(1) + TR(2)) / 2, and afMA(2) = (TR(0) +
-            ' TR(1) + TR(2)) / 3.
-            For nSub1 = nLBMax - 1 To nLBMax - nI Step -1
+            ' afMA(k - 1) averages the last k true ranges at indices nStartRec through nStartRec +
+            ' nLBMax - 1. With nStartRec = 0 and nLBMax = 3: afMA(0) = TR(2), afMA(1) = (TR(1) +
+            ' TR(2)) / 2, and afMA(2) = (TR(0) + TR(1) + TR(2)) / 3.
+            For nSub1 = nStartRec + nLBMax - 1 To nStartRec + nLBMax - nI Step -1
                 afMA(nI - 1) = afMA(nI - 1) + afTR(nSub1)
             Next nSub1
             afMA(nI - 1) = afMA(nI - 1) / nI
