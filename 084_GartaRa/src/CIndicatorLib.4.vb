@@ -101,7 +101,7 @@ Partial Public Class CIndicatorLib
             Exit Function
         End If
 
-        For nIndex = 0 To nNumRec - 1
+        For nIndex = nStartRec To nStartRec + nNumRec - 1
 
             ' When the high touches the upper band, this record set a new highest high. When
             ' neither band is touched, fDirection keeps its value from the previous record, so a
@@ -120,7 +120,7 @@ Partial Public Class CIndicatorLib
                 fDirection = 0
             End If
 
-            afDirection(nIndex) = fDirection
+            afDirection(nIndex - nStartRec) = fDirection
         Next
 
         indDonchianChannelDirection = True
@@ -211,7 +211,7 @@ Partial Public Class CIndicatorLib
 
         If Not (GetLevels(afHigh, afLow, anPeaks, anValleys, afUpperlevel, afLowerLevel)) Then Exit Function
 
-        For lCount = 0 To lNumRec - 1
+        For lCount = lStartRec To lStartRec + lNumRec - 1
             fSpread = afUpperlevel(lCount) - afLowerLevel(lCount)
             ' The levels sit at 3/8, 4/8 and 5/8 of the span above the lower level. A lower level
             ' of 100 and an upper of 180 give 130, 140 and 150.
@@ -602,17 +602,17 @@ Partial Public Class CIndicatorLib
 
         ' The averages and true range are computed from record 0, so values before lStartRec are
         ' available to the windows.
-        If (indSimpleMovAvg(0, lNumRec, afClose, lPeriods, afMA)) = False Then
+        If (indSimpleMovAvg(0, lEndRec + 1, afClose, lPeriods, afMA)) = False Then
             indKeltnerChannelClassic = False
             Exit Function
         End If
 
-        If (indTrueRange(0, lNumRec, afHigh, afLow, afClose, afTR)) = False Then
+        If (indTrueRange(0, lEndRec + 1, afHigh, afLow, afClose, afTR)) = False Then
             indKeltnerChannelClassic = False
             Exit Function
         End If
 
-        If (indSimpleMovAvg(0, lNumRec, afTR, lATRPeriods, afATR)) = False Then
+        If (indSimpleMovAvg(0, lEndRec + 1, afTR, lATRPeriods, afATR)) = False Then
             indKeltnerChannelClassic = False
             Exit Function
         End If
@@ -935,7 +935,7 @@ Partial Public Class CIndicatorLib
 
         ' The histogram is the MACD minus its EMA signal line. A MACD of 1.2 with a signal of 0.9
         ' gives 0.3.
-        indMACD(lStartRec, lNumRec, afClose, lPeriod1, lPeriod2, afMACD)
+        If Not indMACD(lStartRec, lNumRec, afClose, lPeriod1, lPeriod2, afMACD) Then Exit Function
         bRet = indExpMovAvg(lStartRec, lNumRec, afMACD, lPeriod3, afEMA)
         If bRet = False Then
             Exit Function
@@ -972,7 +972,7 @@ Partial Public Class CIndicatorLib
         indMACrossOverCount = False
 
         ' Calculate moving average input 
-        bCalcStatus = indExpMovAvg(0, nNumRec, afClose, nPeriod, afMovAvg)
+        bCalcStatus = indExpMovAvg(0, nStartRec + nNumRec, afClose, nPeriod, afMovAvg)
         ' Without an average there is nothing to compare the closes with.
         If (afMovAvg Is Nothing) Then Exit Function
         If nPeriod < 2 Then
