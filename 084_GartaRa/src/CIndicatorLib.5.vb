@@ -316,7 +316,7 @@ Partial Public Class CIndicatorLib
             Else
                 ' Evaluated left to right as ((50 * move) / R) * AC / fLimitMove, so AC multiplies
                 ' the result rather than dividing it.
-                afSwingIndex(lIndex) = (50 * (afClose(lIndex - 1) - afClose(lIndex) + (0.5F * (afClose(lIndex - 1) - afOpen(lIndex - 1))) + (0.25F * (afClose(lIndex) - afOpen(lIndex)))) / R * AC) / fLimitMove
+                afSwingIndex(lIndex) = (50 * (afClose(lIndex) - afClose(lIndex - 1) + (0.5F * (afClose(lIndex) - afOpen(lIndex))) + (0.25F * (afClose(lIndex - 1) - afOpen(lIndex - 1)))) / R * AC) / fLimitMove
             End If
 
         Next lIndex
@@ -994,7 +994,7 @@ Partial Public Class CIndicatorLib
         ' Returns:  True for success
         '           False for failure
         '-------------------------------------------------------------------------------
-        If lNumRec <= 0 Or lStartRec > lNumRec Then Exit Function
+        If lNumRec <= 0 Then Exit Function
 
         Dim bCheck As Boolean
         Dim lStopRec As Integer
