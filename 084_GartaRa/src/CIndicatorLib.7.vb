@@ -746,9 +746,9 @@ Partial Public Class CIndicatorLib
         '
 
         For i = nStartBar To nEndBar
-            ' A negative base with an exponent whose remainder mod 1 is positive, such as -8 ^
+            ' A negative base with an exponent whose remainder mod 1 is non-zero, such as -8 ^
             ' 1.5, is written as FLT_FLOOR.
-            If Sign(afData(i)) = -1 And dblPow Mod 1 > 0 Then
+            If Sign(afData(i)) = -1 And dblPow Mod 1 <> 0 Then
                 afResult(i) = FLT_FLOOR
             Else
                 ' The power is computed in Double and then narrowed to Single.
@@ -799,10 +799,9 @@ Partial Public Class CIndicatorLib
         '*****************************************************************
         '
 
-        For i = LBound(afData) To Min(UBound(afData), nEndBar)
+        For i = nStartBar To Min(UBound(afData), nEndBar)
             ' Math.Round rounds halves to even: 2.5 gives 2 and 3.5 gives 4. The loop runs from
-            ' afData's first element, not nStartBar, up to the smaller of afData's last index and
-            ' nEndBar.
+            ' nStartBar up to the smaller of afData's last index and nEndBar.
             afRound(i) = Math.Round(afData(i))
         Next i
 
