@@ -215,8 +215,9 @@ Partial Public Class CIndicatorLib
         ' profile succeeded.
         If CalculateMarketProfile(oDP, nStartRec, nEndRec, afTPOPriceScale, fPointOfControl, afTPOCount, nPOCIndex, nTPOSum) Then
             CalculateValueArea(afTPOPriceScale, afTPOCount, nPOCIndex, nTPOSum, fValueAreaLow, fValueAreaHigh, nValueAreaLowIndex, nValueAreaHighIndex)
+            Return True
         End If
-        Return True
+        Return False
     End Function
 
     ' PURPOSE:      Calculate Market Profile volume data for the given indices, tpo scale, and tpo increment.
@@ -632,6 +633,9 @@ Partial Public Class CIndicatorLib
         afCloses = oDP.ArrClose()
         fMinimum = afPriceScale(0)
         fPriceUnit = afPriceScale(1) - afPriceScale(0)
+        If fPriceUnit <= 0 Then
+            Return False
+        End If
         ' Now it is the case of ranges. A volume could be spread over more than
         '    one range. fMaxVolume, fMaxVolumePrice And nMVPIndex are determined
         '    in the process of defining the volume data.
