@@ -515,7 +515,7 @@ Partial Public Class CIndicatorLib
             ElseIf afReferenceArray(nArrayIndex) = FLT_FLOOR Then
             ElseIf afReferenceArray(nArrayIndex) <> afReferenceArray(nArrayIndex - 1) Then
                 If afReferenceArray(nArrayIndex) <> 0.0# Then
-                    afOutputArray(nArrayIndex) = (afReferenceArray(nArrayIndex) - FindNextMove(afReferenceArray, nArrayIndex)) / afReferenceArray(nArrayIndex)
+                    afOutputArray(nArrayIndex) = (afReferenceArray(nArrayIndex) - afReferenceArray(FindPreviousMoveIndex(afReferenceArray, nArrayIndex))) / afReferenceArray(nArrayIndex)
                 Else
                     afOutputArray(nArrayIndex) = FLT_FLOOR
                 End If
