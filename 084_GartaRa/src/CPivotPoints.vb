@@ -172,7 +172,7 @@ Public NotInheritable Class CPivotPoints
         ' has a value. For example, a first high of 50 gives fpLow 49.
         fpLow = fpHigh - 1
         nNdx = nPeak
-        anX(nNumPoints) = CShort(nNdx)
+        anX(nNumPoints) = nNdx
         afY(nNumPoints) = fpHigh
         nNumPoints = nNumPoints + 1
 
@@ -188,7 +188,7 @@ Public NotInheritable Class CPivotPoints
         fpLow = oDP.Low(nValley)
         fpHigh = fpLow + 1
         nNdx = nValley
-        anX(nNumPoints) = CShort(nNdx)
+        anX(nNumPoints) = nNdx
         afY(nNumPoints) = fpLow
         nNumPoints = nNumPoints + 1
 
@@ -217,7 +217,7 @@ Public NotInheritable Class CPivotPoints
         If fpHigh > fpLow Then
 
           ' Add This Peak High
-          anX(nNumPoints) = CShort(nNdx)
+          anX(nNumPoints) = nNdx
           afY(nNumPoints) = fpHigh
           nNumPoints = nNumPoints + 1
         End If
@@ -237,7 +237,7 @@ Public NotInheritable Class CPivotPoints
         If fpLow < fpHigh Then
 
           ' Add This Valley Low
-          anX(nNumPoints) = CShort(nNdx)
+          anX(nNumPoints) = nNdx
           afY(nNumPoints) = fpLow
           nNumPoints = nNumPoints + 1
         End If
