@@ -87,7 +87,7 @@ Public NotInheritable Class CRelativeStrength : Inherits CallaRo.CIndicatorBase
         Dim bIndicatorExists As Boolean
         Dim afData() As Single
         Dim eUnit As CallaRo.enuUnitType
-        Dim i As Integer
+        Dim i As Integer, lCalcCount As Integer
 
         ' Obtain Parameters to Become Variables
         eUnit = CType(CInt(Me.ParameterValue(mnPARAM_UNIT)), CallaRo.enuUnitType)
@@ -124,8 +124,9 @@ Public NotInheritable Class CRelativeStrength : Inherits CallaRo.CIndicatorBase
 
                 ' redimension the array to include offset and values not calculated
                 If afIndicator.Length < oDP.NumRec Then
+                    lCalcCount = afIndicator.Length
                     ReDim Preserve afIndicator(oDP.NumRec - 1)
-                    For i = lRecUnit + lFormatCount To oDP.NumRec - 1
+                    For i = lCalcCount To oDP.NumRec - 1
                         afIndicator(i) = FLT_FLOOR
                         If (i > 0) Then
                             If (i + 1 = oDP.NumRec) Then
