@@ -72,7 +72,7 @@ Public NotInheritable Class CStandardErrorBands
         sParamName(mnPARAM_SMOOTHING_PERIODS) = "Smoothing Periods"
         anParamType(mnPARAM_SMOOTHING_PERIODS) = enuParamType.AnyValue
         afDefaultValue(mnPARAM_SMOOTHING_PERIODS) = 2
-        afStart(mnPARAM_SMOOTHING_PERIODS) = 1
+        afStart(mnPARAM_SMOOTHING_PERIODS) = 2
         afStop(mnPARAM_SMOOTHING_PERIODS) = 7
         afStep(mnPARAM_SMOOTHING_PERIODS) = 1
         abShouldOptimize(mnPARAM_SMOOTHING_PERIODS) = True
