@@ -32,9 +32,9 @@ Public NotInheritable Class CVolatilityBreakoutBands
             New Single() {3, 40}, _
             New Single() {30, 200}, _
             Nothing, Nothing, Nothing, Nothing)
-        ' Optimization tries Periods 1, 3, 5, 7 and 9 and Range 40 to 140 in steps of 20.
+        ' Optimization tries Periods 3, 5, 7 and 9 and Range 40 to 140 in steps of 20.
         Call MyBase.InitializeOptimization( _
-            New Single() {1, 40}, _
+            New Single() {3, 40}, _
             New Single() {9, 140}, _
             New Single() {2, 20}, _
             New Boolean() {True, True})
@@ -86,7 +86,7 @@ Public NotInheritable Class CVolatilityBreakoutBands
              0, .NumRec, _
              .ArrHigh, .ArrLow, .ArrClose, _
              CInt(mafParamValue(0)), mafParamValue(1), afLongIndicator, afShortIndicator, Nothing)
-            bSeperateArrays = False
+            bSeperateArrays = True
         End With
     End Function
 
