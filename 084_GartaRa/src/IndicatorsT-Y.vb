@@ -273,8 +273,8 @@ Public Class CLinearRegressionSlope
 
 		' Each side gets its own clone here, unlike the classes that share one reference between
 		' long and short.
-		afLongIndicator = CType(afSlope.Clone(), Single())
-		afShortIndicator = CType(afSlope.Clone(), Single())
+		If bSucceeded Then afLongIndicator = CType(afSlope.Clone(), Single())
+		If bSucceeded Then afShortIndicator = CType(afSlope.Clone(), Single())
 		bSeperateArrays = False
 
 		Return bSucceeded
@@ -544,7 +544,7 @@ Public NotInheritable Class CMACD
 
 		With oDP
 			' The long and short filters share this one array. bSeperateArrays is False to match.
-			bSuccessful = (oIndicators.indMACD(0, .NumRec, .ArrHigh(), CInt(mafParamValue(0)), CInt(mafParamValue(1)), afLongIndicator))
+			bSuccessful = (oIndicators.indMACD(0, .NumRec, .ArrClose(), CInt(mafParamValue(0)), CInt(mafParamValue(1)), afLongIndicator))
 		End With
 
 		If (bSuccessful) Then
