@@ -29,6 +29,8 @@ Public Class CSWLevelData
             oRS.Close()
 
             CreateSWLevelData.LoadData(oConn)
+        Else
+            oRS.Close()
         End If
     End Function
 
@@ -170,7 +172,8 @@ Public Class CSWLevels
                 sSymbol = oRS.GetString(oRS.GetOrdinal("Symbol"))
                 Add(sSymbol)
             Loop
-            If Not mbLeaveDBOpen Then
+            oRS.Close()
+            If Not bLeaveOpen Then
                 moSWLevelsConn.Close()
             End If
         End If
