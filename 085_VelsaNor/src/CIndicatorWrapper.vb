@@ -481,7 +481,7 @@ Public Class CIndicatorWrapper
         If oDP.Periodicity <> nCalcBasePeriodicity OrElse oDP.Compression <> nCalcBaseCompression Then
             ' oDP is passed by value, so this rebinding stays local. oBaseDP still holds the
             ' chart data and sizes the outputs.
-            oDP = oDP.GetDP(enuDPConfirmation.Current, nCalcBasePeriodicity, nCalcCompression)
+            oDP = oDP.GetDP(enuDPConfirmation.Current, nCalcBasePeriodicity, nCalcBaseCompression)
             If oDP Is Nothing Then
                 Return False
             End If
@@ -498,7 +498,7 @@ Public Class CIndicatorWrapper
         'Now we will create the child DP to align the lower order values to the base one.
 
         'add a case when the base DP offset is not 0 we will have to get the right bar needed 
-        If oBaseDP.Periodicity <> nCalcBasePeriodicity OrElse oBaseDP.Compression <> nCalcCompression Then
+        If oBaseDP.Periodicity <> nCalcBasePeriodicity OrElse oBaseDP.Compression <> nCalcBaseCompression Then
 
             Dim nCalcBar As Integer
             'fill the data we have until the date of the end of the current data
@@ -530,7 +530,7 @@ Public Class CIndicatorWrapper
             afLongIndicator = afLowerDPLongValues
             afShortIndicator = afLowerDPShortValues
             'to avoid that there are no breaks in the long/short arrlays 
-            For nIdx As Integer = 0 To oDP.NumRec - 1
+            For nIdx As Integer = 0 To oBaseDP.NumRec - 1
                 If afLongIndicator(nIdx) <> 0 Or afShortIndicator(nIdx) <> 0 Then
                     Exit For
                 End If
