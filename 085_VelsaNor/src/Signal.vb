@@ -269,7 +269,7 @@ Public Class Signal
 
             Dim tSignalData As TypeSignalData = PeekSignalData()
 
-            If nRec >= 0 And nRec < tSignalData.tExitLevel.afStopLevel.Length Then
+            If tSignalData.tExitLevel.afStopLevel IsNot Nothing AndAlso nRec >= 0 AndAlso nRec < tSignalData.tExitLevel.afStopLevel.Length Then
                 Return (tSignalData.tExitLevel.afStopLevel(nRec))
             Else
                 Return 0.0
@@ -284,7 +284,7 @@ Public Class Signal
 
             Dim tSignalData As TypeSignalData = PeekSignalData()
 
-            If nRec >= 0 And nRec < tSignalData.tExitLevel.afProfitLevel.Length Then
+            If tSignalData.tExitLevel.afProfitLevel IsNot Nothing AndAlso nRec >= 0 AndAlso nRec < tSignalData.tExitLevel.afProfitLevel.Length Then
                 Return (tSignalData.tExitLevel.afProfitLevel(nRec))
             Else
                 Return 0.0
