@@ -914,6 +914,16 @@ Public Module _modPlot
 				FixInputData(tData.atPlotTrend(i), enuPlotType.PlotTrend)
 			Next
 		End If
+		If Not tData.atPlotStructs Is Nothing Then
+			For i As Int32 = 0 To tData.atPlotStructs.Length - 1
+				FixInputData(tData.atPlotStructs(i), enuPlotType.Plot)
+			Next
+		End If
+		If Not tData.atPlotHist Is Nothing Then
+			For i As Int32 = 0 To tData.atPlotHist.Length - 1
+				FixInputData(tData.atPlotHist(i), enuPlotType.PlotHist)
+			Next
+		End If
 
 		If tData.afMinScales Is Nothing Then
 			nNumRec = SymbolData.NumRec
