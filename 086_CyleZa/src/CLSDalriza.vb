@@ -76,6 +76,7 @@ Partial Public Class CLSDalriza
 
             Return True
         Catch ex As Exception
+            LogError(ex, Err.Number, ex.Message, False)
             Return False
         End Try
     End Function
@@ -266,6 +267,7 @@ Partial Public Class CLSDalriza
                                 adDate(nRecIndex) = goTZMgr.ConvertDate(adDate(nRecIndex), .Fields("TimeZone").Value, enuNSTimeZone.EST, True)
                             Next
 
+                            mbSymDataLock = False
                             ICyleZa_SaveData(sSymbol, sCountry, sExchange, nSymbolType, sSymbol, sPath, nProfileMode, nPeriodicity, nCompression, False, nNumRec, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, nNumRec, dStartDateRequested)
 
                         End If
@@ -818,8 +820,8 @@ Partial Public Class CLSDalriza
             'found it but be careful, there could be TWO days with the same date.
             SearchStartDate = True
             nRecordNumber = nIndex
-        ElseIf nIndex > nLength Then
-            'appending-nRecordNumber will be next number greater than nLength    
+        ElseIf (Not nIndex) < nLength Then
+            'inside the stored range-nRecordNumber will be the first stored date greater than the start date
             SearchStartDate = True
             'return the one's complement of nRecordNumber
             nRecordNumber = Not nIndex
