@@ -89,6 +89,7 @@ Partial Public Class CLSTC2000
 				If Len(Dir(sTemp, FileAttribute.Normal)) > 0 Then
 					moTranslation.InitDatabase(sTemp)
 				Else
+					moTranslation = Nothing
 					Err.Raise(-1, "CLSTC2000.Initialize", "Vendors translation database not found (" & sTemp & "). Indexes will not work!!!")
 				End If
 			End If
@@ -595,6 +596,7 @@ Partial Public Class CLSTC2000
 		lDiff = DateDiff(DateInterval.Day, dMarketDate, ConvertLongVBDate(CInt(varDate.GetValue(1))), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) * 5 / 7
 		If lDiff > 0 Then
 			Call GetPrices(lWordenNumber, varOpen, varHigh, varLow, varClose, varVolume, varDate, lNumRec + lDiff, moStocks)
+			If varDate Is Nothing Then lNumRec = 0 Else lNumRec = UBound(varDate, 1)
 		End If
 
 		ReDim afOpen(lNumRec)
@@ -626,12 +628,13 @@ Partial Public Class CLSTC2000
 		Exit Sub
 errHandler:     '******* ERROR HANDLER *************
 		' Any vendor failure drops both objects and clears mbInitialized, so the next Initialize
-		' call creates them again. The error is logged and cleared, and the caller receives
-		' whatever arrays were filled before the failure.
+		' call creates them again. The error is logged and cleared, and the volume array is
+		' cleared so the caller receives no bars.
 		Log("Error in TC2000 stocks object. Please contact Worden Brothers for an update! Symbol: " & sSymbol & "; IndexNumber " & lWordenNumber & "; Err " & Err.Number & " " & Err.Description)
 		mbInitialized = False
 		moStocks = Nothing
 		moFunds = Nothing
+		alVolume = Nothing
 		Err.Clear()
 	End Sub
 
@@ -661,6 +664,7 @@ errHandler:     '******* ERROR HANDLER *************
 		lDiff = DateDiff(DateInterval.Day, dMarketDate, ConvertLongVBDate(CInt(varDate.GetValue(1))), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) * 5 / 7
 		If lDiff > 0 Then
 			Call GetPrices(lWordenNumber, varOpen, varHigh, varLow, varClose, varVolume, varDate, lNumRec + lDiff, moFunds)
+			If varDate Is Nothing Then lNumRec = 0 Else lNumRec = UBound(varDate, 1)
 		End If
 
 		ReDim afOpen(lNumRec)
