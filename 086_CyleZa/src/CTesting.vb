@@ -121,7 +121,7 @@ Public Class CTesting
         Else
             lNumFailed = lNumFailed + 1
             Log("Error running LoadSaveTests : Can not initialize CLSDalriza.")
-            If (bErrorOnFailure) Then Err.Raise(-1, "Can not initialize CLSDalriza.")
+            If (bErrorOnFailure) Then Err.Raise(-1, "CLSDalriza.Initialize", "Can not initialize CLSDalriza.")
         End If
 
         oNvnm = Nothing
