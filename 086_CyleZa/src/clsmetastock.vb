@@ -1221,7 +1221,7 @@ Public Class CLSMetaStock
         Dim oFolders As String() = System.IO.Directory.GetDirectories(sPath)
         Dim sFolder As String
         For Each sFolder In oFolders
-            FindPathForSymbolRecursive(oMSData, sFolder, sSymbol, sCountry, nSymbolType, sSymbolPath, dFileLastWrite)
+            FindPathForSymbolRecursive(oMSData, sFolder, sSymbol, sCountry, nSymbolType, sSymbolPath, dLastUpdated)
         Next
 
     End Sub
@@ -1346,11 +1346,11 @@ Public Class CLSMetaStock
     End Sub
 
     ''' <summary>
-    ''' Rewrites the master header and every record. An empty table is never written.
+    ''' Rewrites the master header and every record. An empty table writes the header alone.
     ''' </summary>
     Private Sub WriteMasterFile()
 
-        If mtHeader.nNumSymbols <= 0 Then Exit Sub
+        If mtHeader.nNumSymbols < 0 Then Exit Sub
         mtHeader.nNumAllocated = mtHeader.nNumSymbols
 
         ' Create the directory if it does not exist
@@ -1805,6 +1805,8 @@ Public Class CLSMetaStock
         ' A header count of 0 returns no bars.
         If tHead.nNumRec = 0 Then
             LoadDataNumFields7 = 0
+            br.Close()
+            oFileStream.Close()
             Exit Function
         End If
 
@@ -1844,7 +1846,7 @@ Public Class CLSMetaStock
         oFileStream.Close()
 
         ' Get the real number of records if different
-        If i < (nNumRec - 1) Then
+        If i < nNumRec Then
 
             ' With a header of 11 (10 bars) but only 6 bars on disk, the loop stops at i = 6 and
             ' the arrays are cut to 6. After a full pass i equals nNumRec and the arrays keep
@@ -1916,7 +1918,7 @@ Public Class CLSMetaStock
                 ' Found a date in the way
                 If adDate(0) >= tmpDate Then
                     ' Next record
-                    nLastRecPosition = i + TIIf(adDate(0) > tmpDate, 1, 0)
+                    nLastRecPosition = i - TIIf(adDate(0) > tmpDate, 0, 1)
                     Exit For
                 End If
 
@@ -2678,7 +2680,7 @@ Public Class CLSMetaStock
 
         If nNumRec <= 0 OrElse nIndex < 0 Then Return False
 
-        DeleteRecords(nIndex, nNumRec, bXmaster, dEndDate)
+        Return DeleteRecords(nIndex, nNumRec, bXmaster, dEndDate)
 
     End Function
 
@@ -2782,6 +2784,8 @@ Public Class CLSMetaStock
                         ' there again.
                         br.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
@@ -2806,7 +2810,7 @@ Public Class CLSMetaStock
                     If br.BaseStream.Position < br.BaseStream.Length Then
 
                         nRecIndex = nRecIndex + p1
-                        br.ReadBytes(28 * nRecIndex)
+                        br.ReadBytes(24 * nRecIndex)
 
                         ' Break if past EOF
                         If br.BaseStream.Position > br.BaseStream.Length Then
@@ -2851,7 +2855,7 @@ Public Class CLSMetaStock
                     If br.BaseStream.Position < br.BaseStream.Length Then
 
                         nRecIndex = nRecIndex + p1
-                        br.ReadBytes(28 * nRecIndex)
+                        br.ReadBytes(20 * nRecIndex)
 
                         ' Break if past EOF
                         If br.BaseStream.Position > br.BaseStream.Length Then
@@ -3116,7 +3120,11 @@ Public Class CLSMetaStock
 
         Dim nTotalNumRec As Int32
 
-        nTotalNumRec = RecordsCount("", nIndex)
+        If bXMaster Then
+            GetRecordIndexByDate(nIndex, True, dDate, False, nTotalNumRec)
+        Else
+            nTotalNumRec = RecordsCount("", nIndex)
+        End If
 
         If bXMaster Then
 
@@ -3169,7 +3177,7 @@ Public Class CLSMetaStock
     ''' <summary>
     ''' Reads one bar counted back from the newest. nRec is the number of bars after the one
     ''' returned: with 10 bars, nRec 0 gives the 10th and nRec 3 gives the 7th. bAll turns True when
-    ''' nRec exceeds the bar count, and then nothing is read.
+    ''' nRec reaches the bar count, and then nothing is read.
     ''' </summary>
     Public Sub GetRecord(ByVal nIndex As Integer, ByVal bXmaster As Boolean, ByVal nRec As Integer,
                          ByRef dDate As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single,
@@ -3248,7 +3256,7 @@ Public Class CLSMetaStock
 
         ' An nRec of 0 or less reads the newest bar.
         If nRec > 0 Then
-            If nRec > nNumRec Then
+            If nRec >= nNumRec Then
                 bALL = True
                 Return
             Else
@@ -3308,7 +3316,7 @@ Public Class CLSMetaStock
         Dim nNumRec As Int32 = tHead6.nNumRec - 1
 
         If nRec > 0 Then
-            If nRec > nNumRec Then
+            If nRec >= nNumRec Then
                 bALl = True
                 Return
             Else
@@ -3365,7 +3373,7 @@ Public Class CLSMetaStock
         Dim nNumRec As Int32 = tHead5.nNumRec - 1
 
         If nRec > 0 Then
-            If nRec > nNumRec Then
+            If nRec >= nNumRec Then
                 bAll = True
                 Return
             Else
@@ -3542,16 +3550,16 @@ Public Class CLSMetaStock
             Select Case nNumFields
 
                 Case 7, 127
-                    GetRecordField7(oReader, nRecNum, dDate, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt, False)
-                    GetRecordField7(oReader, nRecNum + 1, dPrevDate, fPrevOpen, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, fPrevOpenInt, False)
+                    GetRecordField7(oReader, nNumRec - nRecNum - 1, dDate, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt, False)
+                    GetRecordField7(oReader, nNumRec - nRecNum - 2, dPrevDate, fPrevOpen, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, fPrevOpenInt, False)
 
                 Case 6, 63
-                    GetRecordField6(oReader, nRecNum, dDate, fOpen, fHigh, fLow, fClose, fVolume, False)
-                    GetRecordField6(oReader, nRecNum + 1, dPrevDate, fPrevOpen, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, False)
+                    GetRecordField6(oReader, nNumRec - nRecNum - 1, dDate, fOpen, fHigh, fLow, fClose, fVolume, False)
+                    GetRecordField6(oReader, nNumRec - nRecNum - 2, dPrevDate, fPrevOpen, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, False)
 
                 Case 5, 31
-                    GetRecordField5(oReader, nRecNum, dDate, fHigh, fLow, fClose, fVolume, False)
-                    GetRecordField5(oReader, nRecNum + 1, dPrevDate, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, False)
+                    GetRecordField5(oReader, nNumRec - nRecNum - 1, dDate, fHigh, fLow, fClose, fVolume, False)
+                    GetRecordField5(oReader, nNumRec - nRecNum - 2, dPrevDate, fPrevHigh, fPrevLow, fPrevRecClose, fPrevVolume, False)
 
                 Case Else
                     Log("CLSMetaStock_LoadData: Unknown number of fields: " & nNumFields)
@@ -3654,15 +3662,15 @@ Public Class CLSMetaStock
 
                         Case 7, 127
 
-                            GetRecordField7(br, nIIndex, dDate, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt, False)
+                            GetRecordField7(br, nNumRec - nIIndex - 1, dDate, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt, False)
 
                         Case 6, 63
 
-                            GetRecordField6(br, nIIndex, dDate, fOpen, fHigh, fLow, fClose, fVolume, False)
+                            GetRecordField6(br, nNumRec - nIIndex - 1, dDate, fOpen, fHigh, fLow, fClose, fVolume, False)
 
                         Case 5, 31
 
-                            GetRecordField5(br, nIIndex, dDate, fHigh, fLow, fClose, fVolume, False)
+                            GetRecordField5(br, nNumRec - nIIndex - 1, dDate, fHigh, fLow, fClose, fVolume, False)
 
                         Case Else
                             Log("CLSMetaStock_LoadData: Unknown number of fields: " & nNumFields)
@@ -3672,6 +3680,7 @@ Public Class CLSMetaStock
                     If dDate <= dteSplit And dDate <= dEndDate Then
 
                         ' Save the changes if there is no more split                    
+                        br.BaseStream.Position = 0
                         If nIIndex < GetRecordIndexByDate(br, nNumFields, dteSplit, 0) + 1 Then
                             ' Prices multiply and volume divides: with a ratio of 0.5, an open of
                             ' 100 becomes 50 and a volume of 1000 becomes 2000.
@@ -3702,9 +3711,11 @@ Public Class CLSMetaStock
                     WriteSingleMasterRecord(bw, nIndex)
                 End If
 
-                br.Close()
             End If
         End If
+
+        bw.Close()
+        br.Close()
 
     End Sub
 
