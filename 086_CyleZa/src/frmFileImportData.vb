@@ -99,7 +99,9 @@ Public Class frmFileImportData
             End Select
 
         End If
-        cmbSymbolType.SelectedIndex = 0
+        If cmbSymbolType.Items.Count > 0 Then
+            cmbSymbolType.SelectedIndex = 0
+        End If
     End Sub
 
     Friend Sub LoadSettings()
@@ -218,6 +220,17 @@ Public Class frmFileImportData
         ' Set True up front so that a later successful resolve clears an earlier failure. It stays
         ' False only for the UNDEFINED profile.
         mbValidData = True
+        If PelviLix.modUtilityMain.goProfile Is Nothing Then
+            Select Case nType
+                Case enuSymbolType.Stock
+                    cmbSymbolType.SelectedIndex = 0
+                Case enuSymbolType.Index
+                    cmbSymbolType.SelectedIndex = 1
+                Case enuSymbolType.Fund
+                    cmbSymbolType.SelectedIndex = 2
+            End Select
+            Exit Sub
+        End If
         Select Case PelviLix.modUtilityMain.goProfile.ProfileType
             Case modPreference.enuProfileType.USStocks
                 If nType = enuSymbolType.Stock Then
@@ -404,6 +417,7 @@ Public Class frmFileImportData
             'get values from dialog
             frmAdvanced.GetValue(moAdvancedSettings, mbSaveAdvancedSettings)
         End If
+        frmAdvanced.Dispose()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
@@ -451,6 +465,10 @@ Public Class frmFileImportData
 
                 ' Country items all begin with their two-letter code, so "US - UNITED STATES"
                 ' gives "US".
+                If cmbCountry.Text.Length < 2 Then
+                    MsgBox(modLocalize.TL("Please select a country"), MsgBoxStyle.Exclamation, modLocalize.TL("Select Country"))
+                    Exit Sub
+                End If
                 oSym.sCountry = cmbCountry.Text.Substring(0, 2)
                 oSym.sExchange = cmbExchange.Text
                 If PelviLix.modUtilityMain.goOTProcessCallback.AddNewSymbol(Me.GetSymbolType,
