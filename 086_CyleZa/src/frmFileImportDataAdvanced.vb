@@ -19,6 +19,9 @@ Public Class frmFileImportDataAdvanced
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        ' OK closes the form itself once the settings hold (cmdOK_Click). A DialogResult on the
+        ' button would close the modal form whatever the check found.
+        cmdOK.DialogResult = System.Windows.Forms.DialogResult.None
     End Sub
 
 #End Region
@@ -146,13 +149,16 @@ Public Class frmFileImportDataAdvanced
     End Sub
 
     ''' <summary>
-    ''' The form closes even when validation fails. The flag stays False, so the entered values are
-    ''' discarded.
+    ''' The form stays open when validation fails, so the entered values can be corrected. The flag
+    ''' is set and the form closed with OK only after validation passes.
     ''' </summary>
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         mbSaveSettings = False
-        If ValidateData() Then mbSaveSettings = True
-        Me.Close()
+        If ValidateData() Then
+            mbSaveSettings = True
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+            Me.Close()
+        End If
     End Sub
 
     Private Sub chkAutoDetectDate_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAutoDetectDate.CheckedChanged
