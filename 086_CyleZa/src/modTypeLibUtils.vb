@@ -214,6 +214,7 @@ Public Module modTypeLibUtils
             End If
 
             sGUID = oReg.GetValue("")
+            oReg.Close()
 
             ' The stored CLSID keeps its braces and is used as-is to build the
             ' CLSID\{...}\InprocServer32 path. The Guid constructor below accepts the braced form.
@@ -233,6 +234,7 @@ Public Module modTypeLibUtils
             End If
 
             sTmp = System.IO.Path.GetFileName(oReg.GetValue(""))
+            oReg.Close()
         End With
 
         ' A server registered as the VB6 debug host passes before the GUID comparison. An IDE
@@ -394,8 +396,13 @@ Public Module modTypeLibUtils
         Else
             'lastindexof => 2.1.*.*-2.1.*.*
             iPos = sOldVer.LastIndexOf("-"c)
-            sOldVerBegin = sOldVer.Substring(0, iPos)
-            sOldVerEnd = sOldVer.Substring(iPos + 1, sOldVer.Length - iPos - 1)
+            If iPos < 0 Then
+                sOldVerBegin = sOldVer
+                sOldVerEnd = sOldVer
+            Else
+                sOldVerBegin = sOldVer.Substring(0, iPos)
+                sOldVerEnd = sOldVer.Substring(iPos + 1, sOldVer.Length - iPos - 1)
+            End If
 
             ' System.Version cannot parse "*". So a wildcard in either bound accepts every version
             ' without comparing anything.
@@ -589,6 +596,7 @@ Public Module modTypeLibUtils
             Next tyObjectv
             Return True
         Catch rEx As System.Exception
+            If rEx.Message.StartsWith("Incompatible version") Then Throw
             modOTError.Log("GetObjectsByInterfaceNET(" & sObjectsFile & "). Exception: " & rEx.Message)
             Return False
         End Try
@@ -915,6 +923,7 @@ Public Module modTypeLibUtils
 
             Errloc = 2
             Dim itiClass As System.Runtime.InteropServices.UCOMITypeInfo = CType(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(pITI), System.Runtime.InteropServices.UCOMITypeInfo)
+            System.Runtime.InteropServices.Marshal.Release(pITI)
 
             Errloc = 3
 
@@ -923,51 +932,54 @@ Public Module modTypeLibUtils
             itiClass.GetTypeAttr(pINT)
             Dim tia As System.Runtime.InteropServices.ComTypes.TYPEATTR = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(pINT, GetType(System.Runtime.InteropServices.ComTypes.TYPEATTR)), System.Runtime.InteropServices.ComTypes.TYPEATTR)
 
-            'Make sure .NET type kind is coclass
-            If Not tia.typekind = System.Runtime.InteropServices.ComTypes.TYPEKIND.TKIND_COCLASS Then
-                Return False
-            End If
-
-            Errloc = 4
-
-            'Loop on the implemented interface count to see if the class implements the interface
-            For i = 0 To tia.cImplTypes - 1
-                Dim hRefType As Integer
-                itiClass.GetRefTypeOfImplType(i, hRefType)
-
-                'If a valid reference handle then see if is the interface we are looking for
-                If hRefType <> 0 Then
-                    Errloc = 5
-
-                    'Get the typeinfo for the reference type handle(interface implemented by the class)
-                    Dim itiInterface As System.Runtime.InteropServices.UCOMITypeInfo
-                    itiClass.GetRefTypeInfo(hRefType, itiInterface)
-                    Errloc = 6
-
-                    'Get the TYPEATTR for the interface implemented by the class
-                    Dim tiaInterface As System.Runtime.InteropServices.ComTypes.TYPEATTR
-                    Errloc = 7
-                    Dim pINTInterface As IntPtr
-                    itiInterface.GetTypeAttr(pINTInterface)
-                    tiaInterface = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(pINTInterface, GetType(System.Runtime.InteropServices.ComTypes.TYPEATTR)), System.Runtime.InteropServices.ComTypes.TYPEATTR)
-                    Errloc = 8
-                    ' Matching is by the implemented interface's COM GUID, not by .NET type
-                    ' identity.
-                    bDone = tiaInterface.guid.Equals(tyInterfaceId)
-                    Errloc = 9
-                    'Release the interface type attribute
-                    itiInterface.ReleaseTypeAttr(pINTInterface)
-
-                    Errloc = 10
-                    If bDone Then
-                        Exit For
-                    End If
+            Try
+                'Make sure .NET type kind is coclass
+                If Not tia.typekind = System.Runtime.InteropServices.ComTypes.TYPEKIND.TKIND_COCLASS Then
+                    Return False
                 End If
-            Next i
 
-            Errloc = 11
-            'Release the class type attribute
-            itiClass.ReleaseTypeAttr(pINT)
+                Errloc = 4
+
+                'Loop on the implemented interface count to see if the class implements the interface
+                For i = 0 To tia.cImplTypes - 1
+                    Dim hRefType As Integer
+                    itiClass.GetRefTypeOfImplType(i, hRefType)
+
+                    'If a valid reference handle then see if is the interface we are looking for
+                    If hRefType <> 0 Then
+                        Errloc = 5
+
+                        'Get the typeinfo for the reference type handle(interface implemented by the class)
+                        Dim itiInterface As System.Runtime.InteropServices.UCOMITypeInfo
+                        itiClass.GetRefTypeInfo(hRefType, itiInterface)
+                        Errloc = 6
+
+                        'Get the TYPEATTR for the interface implemented by the class
+                        Dim tiaInterface As System.Runtime.InteropServices.ComTypes.TYPEATTR
+                        Errloc = 7
+                        Dim pINTInterface As IntPtr
+                        itiInterface.GetTypeAttr(pINTInterface)
+                        tiaInterface = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(pINTInterface, GetType(System.Runtime.InteropServices.ComTypes.TYPEATTR)), System.Runtime.InteropServices.ComTypes.TYPEATTR)
+                        Errloc = 8
+                        ' Matching is by the implemented interface's COM GUID, not by .NET type
+                        ' identity.
+                        bDone = tiaInterface.guid.Equals(tyInterfaceId)
+                        Errloc = 9
+                        'Release the interface type attribute
+                        itiInterface.ReleaseTypeAttr(pINTInterface)
+
+                        Errloc = 10
+                        If bDone Then
+                            Exit For
+                        End If
+                    End If
+                Next i
+
+                Errloc = 11
+            Finally
+                'Release the class type attribute
+                itiClass.ReleaseTypeAttr(pINT)
+            End Try
 
             Return bDone
         Catch ex As System.Exception
