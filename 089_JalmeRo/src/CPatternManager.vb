@@ -715,6 +715,7 @@ Public Class CPatternManager
         ' iterates it.
         Call LoadPatternInfo(matPatternInfo)
         'Classifications database too big to copy to memory
+        mbClassificationsLoaded = False
         ThreadPool.QueueUserWorkItem(AddressOf LoadClassificationsDoIt)
 
         'Close and clear the cache for this profile
@@ -1284,10 +1285,16 @@ Public Class CPatternManager
                     .colSubPatterns.Add(oSubPattern.PatternCode, oSubPattern)
                 Next
 
-                .bEnabled = True
+                .bEnabled = oIni.LoadData("Patterns_" & sPatternName, "Enabled", True)
 
                 .nPatternTerm = CType(oIni.LoadData(sPatternIDTag & sPatternID, "Term", CPatternPlotManager.enuPatternTerm.enuPatternTermALL), CPatternPlotManager.enuPatternTerm)
                 .bDisplayInFL = oIni.LoadData(sPatternIDTag & sPatternID, "DisplayInFL", True)
+                ' The settings form shows and sets a pattern that is not CPRM3 through its sub-patterns
+                If Not oCPatternBase.CPRM3 Then
+                    For Each oSubPattern In .colSubPatterns.Values
+                        oSubPattern.Enabled = .bEnabled
+                    Next
+                End If
 
                 .bCPRM3 = oCPatternBase.CPRM3
                 .bCustomStrength = oIni.LoadData(sPatternIDTag & sPatternID, "CustomStrength", False)
