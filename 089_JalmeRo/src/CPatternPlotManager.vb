@@ -228,6 +228,11 @@ Public Class CPatternPlotManager
 		End If
 		
 
+		If moPivotPlot IsNot Nothing Then
+			CType(moPivotPlot, IOTSystemPlotEx).Terminate(False)
+			moPivotPlot = Nothing
+		End If
+		
 		moDP = Nothing
 		moPicture = Nothing
 		moGraphManager = Nothing
@@ -592,7 +597,7 @@ Public Class CPatternPlotManager
 		End If
 		sLineString = sLineString & "Patterns_"
 		
-           oPatternPlot = SetupSystemPlot(oPattern.CustomName, tResult.sPatternKey, tResult.dStartDate, "CAssistantManager", moDP)
+           oPatternPlot = SetupSystemPlot(sPatternName, tResult.sPatternKey, tResult.dStartDate, "CAssistantManager", moDP)
 
            LoadLineStyles(oPattern, mtPlotSettings.oDisplaySettings, sLineString & sPatternName)
 		
@@ -750,6 +755,10 @@ Public Class CPatternPlotManager
 			
 			If nCurrentRec < 0 Then
 				CheckForSelection = False
+				If moActivePattern.Selected Then
+					moActivePattern = New CActivePattern
+					CheckForSelection = True
+				End If
 				Exit Function
 			End If
 			
@@ -824,9 +833,9 @@ Public Class CPatternPlotManager
 							If mtPlotSettings.nAssistantVisibility = enuPatternVisibility.enuPatternVisibilityMostRecent Then
 								bDontCheck = Not MostRecentAssistant(atAssistantInfo(nAssistantCounter), nStartRec, nEndRec)
 							ElseIf mtPlotSettings.nAssistantVisibility = enuPatternVisibility.enuPatternVisibilityRightEdge Then
-                                   ' Under right-edge visibility, bullets that end more than
-                                   ' nRightEdge records before the visible end are skipped.
-                                   bDontCheck = moDP.FindRecordByTBO(atAssistantInfo(nAssistantCounter).nEndTBO) < nEndRec - mtPlotSettings.nRightEdge
+                                   ' Under right-edge visibility, bullets that end nRightEdge
+                                   ' or more records before the visible end are skipped.
+                                   bDontCheck = moDP.FindRecordByTBO(atAssistantInfo(nAssistantCounter).nEndTBO) <= nEndRec - mtPlotSettings.nRightEdge
 							End If
 						End If
 						
@@ -1339,7 +1348,7 @@ Public Class CPatternPlotManager
 		nPivotHighs = oY.ArrayIntegerData(1)
 		
            ' The point arrays are sized to the larger of the two pivot arrays.
-           nUBoundLowStops = CShort(IIf(UBound(nPivotLows) > UBound(nPivotHighs), UBound(nPivotLows), UBound(nPivotHighs)))
+           nUBoundLowStops = CInt(IIf(UBound(nPivotLows) > UBound(nPivotHighs), UBound(nPivotLows), UBound(nPivotHighs)))
             
 		ReDim nRecs(nUBoundLowStops)
 		ReDim fPrices(nUBoundLowStops)
