@@ -296,7 +296,13 @@ Friend Class CPatternResults
             For Each oResult In moCache.CacheData
 
                 ' Seek this record
-                mnSymbolIndex = GetSymbolIndex(oResult.Symbol, oResult.Country, oResult.Exchange, oResult.SymbolType, oResult.Periodicity, oResult.Compression)
+                ' The stored index is looked up in the database, so memory mode is set aside for the lookup
+                mbMemoryDatabase = False
+                Try
+                    mnSymbolIndex = GetSymbolIndex(oResult.Symbol, oResult.Country, oResult.Exchange, oResult.SymbolType, oResult.Periodicity, oResult.Compression)
+                Finally
+                    mbMemoryDatabase = True
+                End Try
                 rsPatterns.Seek("=", mnSymbolIndex)
 
                 ' Does it exist
@@ -523,7 +529,24 @@ Friend Class CPatternResults
             Next tResult
 
             ' Save the results
-            SaveResults(atResults, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
+            If atResults Is Nothing Then
+                If mbMemoryDatabase Then
+                    Dim oResults As CPatternResult
+                    SyncLock moCache
+                        oResults = moCache.GetItem(sKey)
+                        If oResults IsNot Nothing Then oResults.Results = Nothing
+                    End SyncLock
+                Else
+                    ' The symbol's row is sought on its index, as SaveMemoryResults seeks it
+                    Dim rsPatterns As DAO.Recordset = goDBResults.OpenRecordset(PATTERNS_TABLE, dao.RecordsetTypeEnum.dbOpenTable)
+                    rsPatterns.Index = PATTERNS_INDEX
+                    rsPatterns.Seek("=", mnSymbolIndex)
+                    If Not rsPatterns.NoMatch Then rsPatterns.Delete()
+                    rsPatterns.Close()
+                End If
+            Else
+                SaveResults(atResults, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
+            End If
 
         End If
 
