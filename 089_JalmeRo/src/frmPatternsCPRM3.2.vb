@@ -237,7 +237,7 @@ Partial Friend Class frmPatternsCPRM3
 				nPatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge
 		End Select
 
-		nBarsToRun = CInt(txtBarsToRun.Text)
+		If CBool(IsNumeric(txtBarsToRun.Text)) Then nBarsToRun = CInt(txtBarsToRun.Text)
 		If Not (CBool(IsNumeric(txtRightEdge.Text))) Then	' If the box is empty, keep the current value
 		ElseIf CInt(txtRightEdge.Text) < 1 Then	' If the box contains a number below 1, keep the current value
 		Else	' If the box has a number, use it. 
