@@ -13,6 +13,7 @@ Partial Friend Class frmPatternsCPRM3
         Dim lRow As Integer
         Dim lIndex As Integer
         Dim i As Integer
+        Dim sOldName As String
 
         If tdbCustomPatterns.SelectedRows.Count = 1 Then
             ' The selected grid row number is used directly as a position in mdvCustomPatterns, so
@@ -21,6 +22,7 @@ Partial Friend Class frmPatternsCPRM3
             'Edit the existing custom pattern in the custom pattern manager and then the settings
             With matPatterns(CType(mdvCustomPatterns(lRow)("Index"), Integer)).Pattern
                 'the custom name will be invalid if it already exists in the pattern manager's cache
+                sOldName = .CustomName
                 .CustomName = txtCustomName.Text.Trim
 
                 ' A blank name, or one the pattern manager already holds for another custom
@@ -38,8 +40,10 @@ Partial Friend Class frmPatternsCPRM3
                     txtCustomName.Text = .CustomName
                 End If
 
+                ' The manager finds its entry by the old name, and the entry may be this very pattern
+                .CustomName = sOldName
             End With
-            goPatternMgr.EditCustomName(matPatterns(CType(mdvCustomPatterns(lRow)("Index"), Integer)).Pattern.CustomName, txtCustomName.Text.Trim)
+            goPatternMgr.EditCustomName(sOldName, txtCustomName.Text.Trim)
             matPatterns(CType(mdvCustomPatterns(lRow)("Index"), Integer)).Pattern.CustomName = txtCustomName.Text.Trim
             ' Marking the entry custom is what lets EditCustomPattern find it when it scans
             ' matPatterns.
