@@ -96,6 +96,7 @@ Public Class CPatternCandle
         LParameters(3) = mnNumBarsToRun
 
         Dim oCalculations As CCalculationsBase
+        If oDP Is Nothing Then Exit Function
         oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.dpcPnFReversal, enuTerm.Intermediate, LParameters)
         Dim aoPnFColumns() As CPNFColumn
         Dim aoAllPnFBoxes() As CPNFBox
