@@ -255,7 +255,7 @@ Public Class CPatternCandleKCK
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nHighIdx, nLowIdx)
                 ' The rectangle spans the pattern's records and runs from fLow to fHigh, as
                 ' GetExtremes gives them for that range.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(nDisplayIdx), manLineWidth(nDisplayIdx))
             End With
         Next
     End Sub
