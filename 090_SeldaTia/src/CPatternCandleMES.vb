@@ -248,7 +248,7 @@ Public Class CPatternCandleMES
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nHighIdx, nLowIdx)
                 ' The box runs from fLow to fHigh, as found by GetExtremes over the pattern's
                 ' records.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(nDisplayIdx), manLineWidth(nDisplayIdx))
             End With
         Next
     End Sub
