@@ -140,6 +140,7 @@ Public Class CPatternCandlePL
         Dim nBarOpen2 As Single, nBarOpen1 As Single
         Dim nDaysInTrade1 As Single
 
+        If oDP Is Nothing Then Return Nothing
         ' A provider that is not a COTDPBase makes this conversion throw InvalidCastException.
         Dim oDailyDP As CallaRo.COTDPBase = oDP
         oPointFigure = oDailyDP.GetDPCalculation(CallaRo.enuDPCalculationType.OneBoxReversal, CallaRo.enuTerm.Maximum, maf1BoxReversalData)
@@ -245,7 +246,7 @@ Public Class CPatternCandlePL
                 nDisplayIdx = CInt(IIf(.nDirection = enuSignalSign.fPositive, 1, 0))
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nHighIdx, nLowIdx)
                 ' The rectangle spans fLow to fHigh over the pattern's records.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nDisplayIdx), manLineStyle(nDisplayIdx), manLineWidth(nDisplayIdx))
             End With
         Next
     End Sub
