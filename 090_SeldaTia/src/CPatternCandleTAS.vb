@@ -15,7 +15,7 @@ Public Class CPatternCandleTAS
     Public Sub New()
 
         Dim ParamNames() As String = {"Box size", "Reversal boxes"}
-        Dim ParamTypes() As enuParamType = {enuParamType.Reversal, enuParamType.Boxes}
+        Dim ParamTypes() As enuParamType = {enuParamType.Boxes, enuParamType.Reversal}
         ' Defaults are 0.2 for box size and 3 reversal boxes, bounded to 0.01..100 and 1..100
         ' by the next two arrays.
         Dim ParamDefaults() As Single = {0.2, 3}
