@@ -629,6 +629,9 @@ Partial Module modDBUpdates
 
             oRecordset.MoveNext()
         Loop
+
+        oRecordset.Close()
+        oRecordset = Nothing
     End Sub
 
     ''' <summary>
