@@ -140,9 +140,9 @@ Public Class CStopsNSP_BreakEven : Inherits CStopBase
                 fEntryValue = oDP.Close(lEntryRec - 1)
             Case INorriVo.enuEntryCalcOptions.eLastHighLow
                 If bLong Then
-                    fEntryValue = oDP.High(lEntryRec - 1)
-                Else
                     fEntryValue = oDP.Low(lEntryRec - 1)
+                Else
+                    fEntryValue = oDP.High(lEntryRec - 1)
                 End If
         End Select
         'Find the current loss level, and the threshold to activate the stop
@@ -280,7 +280,7 @@ Public Class CStopsNSP_BreakEven : Inherits CStopBase
         ' Derives Threshold, parameter 0, from a chosen price in the same way. An unusable ATR
         ' leaves it unchanged.
         If Me.mnUnit = enuPriceUnit.ATR Then
-            fATR = CSng(oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(2))))
+            fATR = CSng(oDP.ATREx(lEntryRec, CInt(mafParamValue(2))))
             If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then mafParamValue(0) = fOffset / fATR
         ElseIf Me.mnUnit = enuPriceUnit.Percent Then
             mafParamValue(0) = 100 * fOffset / fEntryValue

@@ -364,7 +364,7 @@ Public Class CStopsNSP_TrailingProfit
     fStop = IIf(bLong, fStopLevel - fEntryValue, fEntryValue - fStopLevel)
 
     If mnUnit = enuPriceUnit.ATR Then
-      fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
+      fATR = oDP.ATREx(lEntryRec, mafParamValue(2))
       If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
         mafParamValue(0) = fStop / fATR
       End If
