@@ -240,7 +240,7 @@ Public Class CStops_FixedLossPivotPoint
 
         Dim fATR As Single
         If mnUnit = CallaRo.enuPriceUnit.ATR And (lEntryRec - CInt(mafParamValue(1))) >= 0 Then
-            fATR = oDP.ATREx(lEntryRec, CInt(mafParamValue(1)))
+            fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
             ' Only an ATR strictly between 0 and 1E+38 is used; otherwise parameter 0 keeps its
             ' old value.
             If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
