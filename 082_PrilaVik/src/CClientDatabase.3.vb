@@ -355,8 +355,7 @@ Partial Public Class CClientDatabase
     ''' </summary>
     Public Sub UpdateSymbolInfo(ByVal sInfoFile As String, ByVal dUpdateDate As Date, ByVal bRemoveProcessedCommand As Boolean, ByRef atRenameRecs As TypeRenameRec(), ByRef nNumRenameRecs As Integer)
         Dim asLines() As String = File.ReadAllLines(sInfoFile)
-        nNumRenameRecs = 0
-        ReDim atRenameRecs(asLines.Length)
+        ReDim Preserve atRenameRecs(nNumRenameRecs + asLines.Length)
         For n As Integer = 2 To asLines.Length - 1
             Dim asField() As String = asLines(n).Split(macLineSeps)
             If asField.Length < 2 Then Continue For
