@@ -248,6 +248,11 @@ Public Class frmOrderSetup
             Return False
         End If
 
+        If cmbTime.SelectedIndex < 0 Then
+            MsgBox(TL("You must select a time in force.  Please re-select."), MsgBoxStyle.Information, TL("Invalid Time in Force"))
+            Return False
+        End If
+
         nOrderType = manOrderTypes(cmbType.SelectedIndex)
         If COrderUtils.IsStopOrder(nOrderType) Then
             If txtStopPrice.Text.Length = 0 OrElse txtStopPrice.Text.Trim(sSpace).Length = 0 Then
