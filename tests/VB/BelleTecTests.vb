@@ -135,6 +135,33 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub EditOrderIsOfferedBesideCancelForAPaperBroker()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+        Find(Of TabControl)(oForm, "tabBrokerAreas").SelectedTab = Find(Of TabPage)(oForm, "tpOpenOrderInfo")
+        Application.DoEvents()
+
+        Assert.True(Find(Of Button)(oForm, "cmdEditOrder").Visible)
+        Assert.NotEqual(Find(Of Button)(oForm, "cmdEditOrder").Location, Find(Of Button)(oForm, "cmdCancelOrder").Location)
+    End Sub
+
+    <Fact>
+    Public Sub HistoricalPositionRemovedLeavesAnotherManagersOfTheSameKey()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+        Dim aoPositions(1) As IPosition
+        For nIndex As Integer = 0 To 1
+            aoPositions(nIndex) = New CPosition
+            aoPositions(nIndex).AccountName = "A1" : aoPositions(nIndex).Symbol = "IBM" : aoPositions(nIndex).Country = "US" : aoPositions(nIndex).Exchange = "NYSE"
+            aoPositions(nIndex).SymbolType = enuSymbolType.enuStock : aoPositions(nIndex).EntryDate = #3/1/2024# : aoPositions(nIndex).ExitDate = #3/5/2024#
+            aoPositions(nIndex).ManagerID = "M" & nIndex
+            CType(oForm, IPositionEventsNotify).PositionHistoryAdded(aoPositions(nIndex))
+        Next
+        CType(oForm, IPositionEventsNotify).PositionHistoryRemoved(aoPositions(0))
+
+        Dim oView As Data.DataView = CType(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbHistPositions").DataSource, Data.DataView)
+        Assert.Equal({"M1"}, oView.Cast(Of Data.DataRowView)().Where(Function(o) CStr(o("Symbol")) = "IBM").Select(Function(o) CStr(o("ManagerID"))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub EquityCurveShowsTheAccountsStatistics()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Dim oAccount As IAccount = Start.modBrokerage.Broker().DefaultAccount
@@ -154,6 +181,20 @@ Public Class BelleTecTests
         oGrid.CurrentCell = oGrid.Rows(0).Cells("Acknowledged")
         oGrid.Rows(0).Cells("Acknowledged").Value = True
         Assert.Equal("OnNotificationAcknowledged MSFT" & Environment.NewLine, oOut.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub NotificationRepeatedWithFractionalSecondsReplacesItsRow()
+        Dim oForm As BelleTec.frmNotifyConfirm = Shown(Start.modBrokerage.NotifyConfirm())
+        Dim oNotification As IOrderNotification = New COrderNotification
+        oNotification.AccountName = "A1" : oNotification.Symbol = "MSFT" : oNotification.Country = "US" : oNotification.Exchange = "NASDAQ"
+        oNotification.SymbolType = enuSymbolType.enuStock : oNotification.Periodicity = enuPeriodicity.Daily : oNotification.Compression = 1
+        oNotification.Date = #3/4/2024 4:00:00 PM#.AddMilliseconds(250)
+        oForm.AddNotification(oNotification, True)
+        oForm.AddNotification(oNotification, True)
+
+        ' The stored notification at 16:00:00 and the repeated one at 16:00:00.250, once
+        Assert.Equal(2, CType(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenNotifications").DataSource, Data.DataView).Count)
     End Sub
 
     <Fact>
