@@ -51,13 +51,12 @@ Public Class CMultiLeg
             If nReturn <> 0 Then Return nReturn
         End If
 
-        ' When exactly one leg has an option contract, the result is -1 whichever side has it.
-        ' When neither has one and all earlier fields match, the result is 0.
-        If Not (oMultiLeg.OptionContract Is Nothing) OrElse Not (moOption Is Nothing) Then
-            If oMultiLeg.OptionContract Is Nothing AndAlso Not (moOption Is Nothing) _
-            OrElse Not (oMultiLeg.OptionContract Is Nothing) AndAlso moOption Is Nothing Then
-                nReturn = -1
-            End If
+        ' When exactly one leg has an option contract, the leg with it counts as the greater one,
+        ' whichever side it is. When neither has one and all earlier fields match, the result is 0.
+        If oMultiLeg.OptionContract Is Nothing AndAlso Not (moOption Is Nothing) Then
+            nReturn = -1
+        ElseIf Not (oMultiLeg.OptionContract Is Nothing) AndAlso moOption Is Nothing Then
+            nReturn = 1
         End If
         Return nReturn
     End Function
