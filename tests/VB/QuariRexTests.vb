@@ -218,9 +218,46 @@ Public Class QuariRexTests
         Dim oOption As IOption = New COption With {.Symbol = "MSFT240419C00105000", .UnderlyingSymbol = "MSFT", .Call = True, .StrikePrice = 105, .ExpirationDate = #4/19/2024#}
 
         Assert.Equal(250, modCalculations.CalcOptionsMargin(oOption, oDP, 29, 1, 2.5), 3)
+        ' Two contracts, twice the premium: 2 x 100 x 2.50
+        Assert.Equal(500, modCalculations.CalcOptionsMargin(oOption, oDP, 29, 2, 2.5), 3)
         ' No contract in the data source, no margin
         oDP.OptionData = CType(New COptionDataOfTest(GetType(IOptionable), New Dictionary(Of String, Object)).GetTransparentProxy(), IOptionable)
         Assert.Equal(0, modCalculations.CalcOptionsMargin(oOption, oDP, 29, 1, 2.5))
+    End Sub
+
+    ' A filled order and its confirmation kept in history, their fill price corrected: the update
+    ' rewrites both stored rows
+    <Fact>
+    Public Sub OrderAndConfirmationInHistoryAreUpdated()
+        Dim oOrder As IOrder = NewOrder("3-342024-PAPR", IOrder.enuOrderAction.Buy, 100, 25.5)
+        Fill(oOrder, 25.4, #3/4/2024 10:05:00 AM#)
+        Dim oOrderDB As New COrderDatabase(BROKER, moDB)
+        Dim oConfirmationDB As New CConfirmationData(BROKER, moDB)
+        oOrderDB.Insert(oOrder, True)
+        oConfirmationDB.Insert(oOrder, True)
+
+        oOrder.ExecutionPrice = 25.3
+        oOrderDB.Update(oOrder, True)
+        oConfirmationDB.Update(oOrder, True)
+
+        Dim colHist As IOrderCollection = New COrderCollection
+        oOrderDB.LoadHistOrders(colHist)
+        Assert.Equal(25.3, colHist.Order("3-342024-PAPR").ExecutionPrice)
+        oConfirmationDB.LoadHistConfirmations(colHist)
+        Assert.Equal(25.3, colHist.Order("3-342024-PAPR").ExecutionPrice)
+    End Sub
+
+    ' An order with an option contract and one without, neither given an account: each sorts the
+    ' other the opposite way
+    <Fact>
+    Public Sub OrdersWithAndWithoutAContractCompareBothWays()
+        Dim oStock As IComparable = New COrder
+        Dim oOptionOrder As New COrder
+        CType(oOptionOrder, IOrder).OptionContract = New COption With {.Symbol = "MSFT240419C00105000", .UnderlyingSymbol = "MSFT", .Call = True, .StrikePrice = 105}
+
+        Dim nCompare As Integer = oStock.CompareTo(oOptionOrder)
+        Assert.NotEqual(0, nCompare)
+        Assert.Equal(-nCompare, oOptionOrder.CompareTo(oStock))
     End Sub
 
     ' A two-legged option order written and read back: its legs, their contracts and the order's
