@@ -271,7 +271,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)
@@ -318,7 +318,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)
@@ -360,7 +360,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sOutputFile) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sOutputFile)
@@ -415,7 +415,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)
@@ -543,7 +543,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)
@@ -616,7 +616,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)
@@ -660,7 +660,7 @@ Partial Public Class CFileDatabase
 
       Finally
          If oWriter IsNot Nothing Then oWriter.Close()
-         If System.IO.File.Exists(sTemporaryFilename) Then
+         If System.IO.File.Exists(sTemporaryFilename) AndAlso System.IO.File.Exists(sFileName) Then
             File.Delete(sTemporaryFilename)
          End If
          UnlockFile(sFileName)

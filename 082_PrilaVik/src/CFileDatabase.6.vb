@@ -381,7 +381,7 @@ Partial Public Class CFileDatabase
 			RenameFile(sTempFile, sFile, 3)
 		Finally
 			oWriter.Close()
-			If File.Exists(sTempFile) Then
+			If File.Exists(sTempFile) AndAlso File.Exists(sFile) Then
 				File.Delete(sTempFile)
 			End If
 			UnlockFile(sFile)
