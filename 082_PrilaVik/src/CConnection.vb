@@ -584,7 +584,7 @@ Public Class CConnection
 
         Try
             bLocked = True
-            If mnInBufLen < 2 Then
+            If mnInBufLen < 4 Then
                 Return False
             End If
 
@@ -645,14 +645,16 @@ Public Class CConnection
     End Sub
 
     Public Function GetInput(bConsume As Boolean) As String
+        Dim nNumBytes As Integer
         GetInput = Nothing
         moSockLock.AcquireReaderLock()
         Try
+            nNumBytes = mnInBufLen
             If mnInBufLen > 0 Then
                 GetInput = Encoding.UTF8.GetString(mabyInBuf, mnInBufStart, mnInBufLen)
                 moSockLock.ReleaseReaderLock()
                 If bConsume Then
-                    Consume(mnInBufLen)
+                    Consume(nNumBytes)
                 End If
             Else
                 moSockLock.ReleaseReaderLock()
@@ -673,7 +675,7 @@ Public Class CConnection
                 sData = Encoding.ASCII.GetString(mabyInBuf, mnInBufStart, mnInBufLen)
                 moSockLock.ReleaseReaderLock()
                 If bConsume Then
-                    Consume(mnInBufLen)
+                    Consume(nNumBytes)
                 End If
             Else
                 moSockLock.ReleaseReaderLock()
