@@ -857,7 +857,7 @@ Public Class CSymbolSplit : Implements IComparable
 
     ' The destination gets its own array of the structures, and its symbol is left unchanged.
     ReDim oDst.atSplits(Me.nNumSplits - 1)
-    Me.atSplits.CopyTo(oDst.atSplits, 0)
+    If Me.atSplits IsNot Nothing Then Me.atSplits.CopyTo(oDst.atSplits, 0)
     oDst.nNumSplits = Me.nNumSplits
 
   End Sub
