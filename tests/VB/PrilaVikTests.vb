@@ -504,4 +504,44 @@ Public Class PrilaVikTests
         Assert.Equal({"1 2024-01-02 1", "2 2024-01-03 0", "3 2024-01-04 0", "4 2024-01-05 2"}, oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Skip(2))
     End Sub
 
+    ' Bars of a date range from the local database: an end date between two bars ends the range at
+    ' the bar before it, and a start after the end gives no bars
+    <Fact>
+    Public Sub HistoryOfADateRangeEndsAtTheLastBarOnOrBeforeTheEndDate()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt"), tSymbol As New PrilaVik.TypeSymbol(msSymbol, "US", "", enuSymbolType.STOCK)
+        File.WriteAllLines(sList, {msSymbol})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        Dim oDB As PrilaVik.CFileDatabase = If(PrilaVik.modDataGlobal.goDBCD.HistoryExists(tSymbol), PrilaVik.modDataGlobal.goDBCD, PrilaVik.modDataGlobal.goDBUpdates)
+        Dim atAll() As PrilaVik.TypeBar = Nothing, atBars() As PrilaVik.TypeBar = Nothing, nNumBars As Integer
+        Assert.True(oDB.LoadHistory(tSymbol, atAll, nNumBars))
+        Assert.True(oDB.LoadHistory(tSymbol, atAll(1).dDate, atAll(3).dDate.AddSeconds(-1), atBars, nNumBars))
+        Assert.Equal({11.0F, 12.0F}, atBars.Take(nNumBars).Select(Function(t) t.tQuote.fClose))
+        Assert.False(oDB.LoadHistory(tSymbol, atAll(4).dDate, atAll(1).dDate.AddSeconds(1), atBars, nNumBars))
+    End Sub
+
+    ' A split table whose only split is removed holds none, removes nothing more and copies as an
+    ' empty table; a new correction table removes nothing and copies as an empty one
+    <Fact>
+    Public Sub SplitAndCorrectionTablesWithNoneLeftRemoveNothingAndCopyEmpty()
+        Dim oSplits As New PrilaVik.CSymbolSplit(msSymbol, "US", "", enuSymbolType.STOCK), oSplitCopy As New PrilaVik.CSymbolSplit
+        Assert.True(oSplits.Add(#1/2/2024#, #1/3/2024#, 0.5F))
+        Assert.True(oSplits.Remove(#1/2/2024#, #1/3/2024#, 0.5F))
+        Assert.False(oSplits.Contains(#1/3/2024#))
+        Assert.False(oSplits.Remove(#1/2/2024#, #1/3/2024#, 0.5F))
+        oSplits.CopyTo(oSplitCopy)
+        Dim oCorrections As New PrilaVik.CSymbolCorrection(msSymbol, "US", "", enuSymbolType.STOCK), oCorrectionCopy As New PrilaVik.CSymbolCorrection
+        Assert.False(oCorrections.Remove(#1/2/2024#, #1/3/2024#, 10, 11, 9, 10, 1000))
+        oCorrections.CopyTo(oCorrectionCopy)
+        Assert.Equal({0, 0, 0, 0}, {oSplits.nNumSplits, oSplitCopy.nNumSplits, oCorrections.nNumCorrections, oCorrectionCopy.nNumCorrections})
+    End Sub
+
+    ' The file database reads a date from a file name of eight digits (yyyyMMdd) and none from a
+    ' shorter or undated name, which listings skip
+    <Fact>
+    Public Sub FileNameGivesItsDateOnlyFromEightDigits()
+        Assert.Equal(#1/5/2024#, PrilaVik.CFileDatabase.FileToDate("20240105.qts"))
+        Assert.Equal(Date.MinValue, PrilaVik.CFileDatabase.FileToDate("123.his"))
+        Assert.Equal(Date.MinValue, PrilaVik.CFileDatabase.FileToDate("2024A105.qts"))
+    End Sub
+
 End Class
