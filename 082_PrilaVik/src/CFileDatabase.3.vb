@@ -661,7 +661,7 @@ Partial Public Class CFileDatabase
              oColumn.DataType.Equals(GetType(Short)), oColumn.DataType.Equals(GetType(Single)), oColumn.DataType.Equals(GetType(Decimal))
           oNewField = 0
         Case Else
-          Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", CStr(oNewField)))
+          Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", oColumn.DataType.ToString))
       End Select
     End If
   End Sub

@@ -681,7 +681,7 @@ Public MustInherit Class COmniDatabase
 			' must arrive as DBNull.
 			Case oField.GetType.Equals(GetType(System.DBNull))
 			Case Else
-				Throw New System.ApplicationException(TL("Data type not handled[%1]", CStr(oField)))
+				Throw New System.ApplicationException(TL("Data type not handled[%1]", oField.GetType().ToString()))
 		End Select
 
 		sDataList &= sDataLine & FIELD_SEP
