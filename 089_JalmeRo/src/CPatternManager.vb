@@ -1277,9 +1277,7 @@ Public Class CPatternManager
                     sPatternIDKey = sPatternIDTag & sPatternID & "_" & oSubPattern.PatternCode
                     oSubPattern.Name = oCPatternBase.PatternDescriptionFromCode(sPatternCodes(nPatternCodeIndex))
                     oSubPattern.UniqueID = sPatternID
-                    ' Sub-patterns always start enabled here. Only DisplayInFL and Term come from
-                    ' the file.
-                    oSubPattern.Enabled = True
+                    oSubPattern.Enabled = oIni.LoadData(sPatternIDKey, "Enabled", True)
                     oSubPattern.DisplayInFL = oIni.LoadData(sPatternIDKey, "DisplayInFL", True)
                     oSubPattern.PatternTerm = CType(oIni.LoadData(sPatternIDKey, "Term", CPatternPlotManager.enuPatternTerm.enuPatternTermALL), CPatternPlotManager.enuPatternTerm)
                     .colSubPatterns.Add(oSubPattern.PatternCode, oSubPattern)
@@ -1293,6 +1291,8 @@ Public Class CPatternManager
                 If Not oCPatternBase.CPRM3 Then
                     For Each oSubPattern In .colSubPatterns.Values
                         oSubPattern.Enabled = .bEnabled
+                        oSubPattern.DisplayInFL = .bDisplayInFL
+                        oSubPattern.PatternTerm = .nPatternTerm
                     Next
                 End If
 
