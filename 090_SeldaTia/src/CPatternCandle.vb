@@ -255,9 +255,7 @@ Public Class CPatternCandle
                 ' Off.
                 nCat = IIf(.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
                 GetExtremes(oDP, .nStartRec, .nEndRec, sngHigh, sngLow, nX1, nX2)
-                ' Style and width come from index 0 for every pattern; only the colour follows the
-                ' direction.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, sngLow, sngHigh, manLineColor(nCat), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, sngLow, sngHigh, manLineColor(nCat), manLineStyle(nCat), manLineWidth(nCat))
             End With
         Next
     End Sub

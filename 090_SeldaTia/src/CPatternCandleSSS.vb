@@ -487,8 +487,8 @@ Public Class CPatternCandleSSS
                                                       fLow,
                                                       fHigh,
                                                       manLineColor(nIndex),
-                                                      manLineStyle(0),
-                                                      manLineWidth(0))
+                                                      manLineStyle(nIndex),
+                                                      manLineWidth(nIndex))
                     End With
                 Next
             End If

@@ -483,8 +483,8 @@ Public Class CPatternCandleTAS
                                                       fLow,
                                                       fHigh,
                                                       manLineColor(nIndex),
-                                                      manLineStyle(0),
-                                                      manLineWidth(0))
+                                                      manLineStyle(nIndex),
+                                                      manLineWidth(nIndex))
                     End With
                 Next
             End If

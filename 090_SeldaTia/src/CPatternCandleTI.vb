@@ -484,8 +484,8 @@ Public Class CPatternCandleTI
                                                       fLow,
                                                       fHigh,
                                                       manLineColor(nIndex),
-                                                      manLineStyle(0),
-                                                      manLineWidth(0))
+                                                      manLineStyle(nIndex),
+                                                      manLineWidth(nIndex))
                     End With
                 Next
             End If

@@ -253,7 +253,7 @@ NoSignalsFound:
                 ' Only the high and low are used, so the box spans the price range of the
                 ' pattern's own records.
                 Call GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nRetStartRec, nRetEndRec)
-                Call oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSignalArrIndex), manLineStyle(0), manLineWidth(0))
+                Call oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSignalArrIndex), manLineStyle(nSignalArrIndex), manLineWidth(nSignalArrIndex))
             End With
         Next n
     End Sub

@@ -282,9 +282,7 @@ Public Class CPatternCandleHAM
                 ' to last record.
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nLowOffset, nHighOffset)
 
-                ' Only the color follows the side here; line style and width always come from
-                ' output 0.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(nSide), manLineWidth(nSide))
             End With
         Next
 
@@ -566,8 +564,7 @@ Public Class CPatternCandleHMR
                 nSide = CInt(IIf(.nDirection = enuSignalSign.ePositive, 1, 0))
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nLowOffset, nHighOffset)
 
-                ' Only the color follows the side; style and width come from output 0.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(nSide), manLineWidth(nSide))
             End With
         Next
 
@@ -854,8 +851,7 @@ Public Class CPatternCandleIHM
                 nSide = CInt(IIf(.nDirection = enuSignalSign.ePositive, 1, 0))
                 GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nLowOffset, nHighOffset)
 
-                ' Only the color follows the side; style and width come from output 0.
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nSide), manLineStyle(nSide), manLineWidth(nSide))
             End With
         Next
 
