@@ -17,7 +17,7 @@ Public Class CPatternCandleSSS
     Public Sub New()
 
         Dim ParamNames() As String = {"Box size", "Reversal boxes"}
-        Dim ParamTypes() As enuParamType = {enuParamType.Reversal, enuParamType.Boxes}
+        Dim ParamTypes() As enuParamType = {enuParamType.Boxes, enuParamType.Reversal}
         ' By default the box size is 0.2 and there are 3 reversal boxes. The minimums and
         ' maximums bound them to 0.01..100 and 1..100.
         Dim ParamDefaults() As Single = {0.2, 3}

@@ -16,7 +16,7 @@ Public Class CPatternCandleTI
     Public Sub New()
 
         Dim ParamNames() As String = {"Box size", "Reversal boxes"}
-        Dim ParamTypes() As enuParamType = {enuParamType.Reversal, enuParamType.Boxes}
+        Dim ParamTypes() As enuParamType = {enuParamType.Boxes, enuParamType.Reversal}
         ' The default box size is 0.2 and the default is 3 reversal boxes. The next two arrays
         ' limit them to 0.01..100 and 1..100.
         Dim ParamDefaults() As Single = {0.2, 3}
