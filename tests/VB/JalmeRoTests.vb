@@ -117,6 +117,31 @@ Public Class JalmeRoTests
     End Sub
 
     <Fact>
+    Public Sub APatternDisabledInTheSettingsFormStaysDisabledWhenTheSettingsAreLoadedAgain()
+        Dim oDP As CDP = New Start.CBarFileDPMgr(msFolder).LoadBarFile(BarFile())
+        EditSettings(NewEngine(), oDP, Sub(f)
+                                           GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Find(Of CheckBox)(f, "chkEnabled"), {EventArgs.Empty})
+                                       End Sub)
+
+        Dim oEngine As JalmeRo.CPatternManager = NewEngine()
+        Assert.DoesNotContain(oEngine.GetEnabledPatternInfo(), Function(s) s.Pattern.Name = "Candles")
+        ' and the form shows it unticked
+        Dim bShown As Boolean = True
+        EditSettings(oEngine, oDP, Sub(f) bShown = Find(Of CheckBox)(f, "chkEnabled").Checked)
+        Assert.False(bShown)
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyBarsToAnalyseBoxKeepsTheBarsToAnalyse()
+        Dim oDP As CDP = New Start.CBarFileDPMgr(msFolder).LoadBarFile(BarFile())
+        Dim oEngine As JalmeRo.CPatternManager = NewEngine()
+        Dim nBars As Integer = oEngine.MaxBarsToRun
+        EditSettings(oEngine, oDP, Sub(f) Find(Of TextBox)(f, "txtBarsToRun").Text = "")
+
+        Assert.Equal(nBars, oEngine.MaxBarsToRun)
+    End Sub
+
+    <Fact>
     Public Sub PatternSystemsGetTheirStrengthsFromTheClassificationsByThePatternsDefaults()
         ' The candles' defaults: hits 1, 3, 6, 8, 10 and profits 0, 1, 2, 4, 5 for the levels 1 to 5
         Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(Path.Combine(msFolder, "Database", "Assistants.otd"))
