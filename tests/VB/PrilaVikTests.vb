@@ -181,6 +181,38 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A list backed up as not editable comes back from the backup not editable, and still deletable
+    <Fact>
+    Public Sub RestoredListKeepsItsFlags()
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Try
+            Dim oList As PrilaVik.CSymbolList = NewScanList(oFolder)
+            oList.IsEditable = False
+            Assert.True(oMgr.BackupOmniScan(True))
+            Assert.True(oMgr.RestoreFromBackup(True, True, True, False, True, False))
+            Dim oRestored As PrilaVik.CSymbolList = oMgr.FindListByID(oMgr.Folders, oList.ListID)
+            Assert.Equal({False, True}, {oRestored.IsEditable, oRestored.IsDeletable})
+        Finally
+            oMgr.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
+    ' A list added while a profile is open is marked analyzed in the profile too, so it stays
+    ' analyzed when the flags are read back from the profile
+    <Fact>
+    Public Sub NewListStaysAnalyzedInTheProfile()
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Dim oFolder As PrilaVik.CSymbolListFolder = oMgr.AddFolder(Nothing)
+        Try
+            Dim oList As PrilaVik.CSymbolList = oMgr.AddSymbolList(oFolder, IOmniScansList.enuListType.nsCustList, "")
+            oMgr.SetListsAnalyzedFlag()
+            Assert.True(oList.IsAnalyzed)
+        Finally
+            oMgr.DeleteFolder(oFolder, True)
+        End Try
+    End Sub
+
     ' A fundamental range rule over the symbols database: of all stocks, those whose 36-month beta
     ' lies within 1 to 2 pass
     <Fact>
