@@ -262,7 +262,8 @@ Friend Class frmBatchDownload
         Dim fElapsed As Double
 
         If mfTimer <> 0 Then
-            fElapsed = Math.Abs(DateAndTime.Timer - mfTimer)
+            fElapsed = DateAndTime.Timer - mfTimer
+            If fElapsed < 0 Then fElapsed += 86400
             ' With 30 seconds and 12.7 elapsed, the label shows 18 because Fix truncates. Closing
             ' goes through the Closing handler, so the callback receives True.
             If fElapsed > mnTimeoutNumSec Then
