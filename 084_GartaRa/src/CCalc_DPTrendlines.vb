@@ -593,23 +593,24 @@ Public NotInheritable Class CCalc_DPTrendLines
             matTrendLineLower = tTLA.atStack
         End If
         ' The count includes the leading placeholder entry.
-        mnNumTrendlines = tTLA.nIdx + 1
+        mnNumTrendlines = tTLA.nIdx
         tHullLine.Destroy()
         tTLA.Destroy()
         Return True
     End Function
 
     ''' <summary>
-    ''' Grows the stack by 32 entries when nIdx reaches the last slot, then stores the line at the
-    ''' incremented nIdx. Always returns True.
+    ''' Grows the stack by 32 entries when nIdx reaches the last slot, then stores the line at nIdx,
+    ''' the next free slot, and moves nIdx on, so the newest line is atStack(nIdx - 1) as the caller
+    ''' reads it. Always returns True.
     ''' </summary>
     Private Function addLineTLA(ByRef tTLA As tTEMPLINEARRAY, ByRef tAsstLine As tTrendLine) As Boolean
         If tTLA.nIdx >= tTLA.nMax - 1 Then
             ReDim Preserve tTLA.atStack(tTLA.nMax + 31)
             tTLA.nMax += 32
         End If
-        tTLA.nIdx += 1
         tTLA.atStack(tTLA.nIdx) = tAsstLine
+        tTLA.nIdx += 1
 
         Return True
 
