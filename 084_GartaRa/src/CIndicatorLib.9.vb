@@ -368,6 +368,7 @@ Partial Public Class CIndicatorLib
                             Exit For
                         End If
                     Next
+                    If lCountbackBar < 0 Then Exit For
                 Next
                 lSensiblePeriods = jj
             End If
