@@ -92,6 +92,32 @@ Public Class GartaRaTests
         Assert.Equal({-1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, -1, 8}, anValleys)
     End Sub
 
+    <Fact>
+    Public Sub SwingIndexFollowsTheMoveOfTheClose()
+        ' Bar 1 closes 2 up and 2 above its open: N = 2 + 0.5 x 2 + 0.25 x 0 = 3, R = 2 (high -
+        ' low), K = 2 (high - previous close), so 50 x 3 / 2 x 2 / 3 (limit move) = 50
+        Dim afSI() As Single = Nothing
+        Assert.True(moLib.indSwingIndex(0, 2, New Single() {10, 10}, New Single() {11, 12}, New Single() {9, 10}, New Single() {10, 12}, 3, afSI))
+        AssertValues({0, 50}, afSI)
+    End Sub
+
+    <Fact>
+    Public Sub UpperTrendLineJoinsTheFallingPeaksUntilAHighBreaksIt()
+        ' Short-term peaks at 16 (bar 3), 15 (bar 8) and 14 (bar 13), lows 2 below the highs: the
+        ' line through the first two falls 0.2 a bar, holds at bar 13 (14) and is broken by the
+        ' high of 14 on bar 19, where it stands at 12.8
+        Dim afHigh() As Single = {10, 12, 14, 16, 14, 12, 10, 12, 15, 13, 11, 9, 11, 14, 12, 10, 8, 10, 12, 14, 16, 18}
+        Dim oDP As CDP = CallaRoTests.MakeDP(22)
+        oDP.SetPriceArr(22, afHigh.Select(Function(f) f - 1).ToArray(), afHigh, afHigh.Select(Function(f) f - 2).ToArray(), afHigh.Select(Function(f) f - 1).ToArray(), New Single(21) {}, oDP.ArrDate, Nothing)
+        Dim oCalc As CCalculationsBase = oDP.GetDPCalculation(enuDPCalculationType.PeakValleyLineCalculation, enuTerm.enuTermShort, Nothing)
+        Assert.Equal(22, oCalc.ArrayNumRec(0))
+        Dim tLine As tTrendLine = oCalc.TrendLineDataByRecord(True, 15)
+        Assert.Equal(3, tLine.nStart)
+        Assert.Equal(16, tLine.fSlope * oDP.TBO(3) + tLine.fIntercept, 2)
+        Assert.Equal(15, tLine.fSlope * oDP.TBO(8) + tLine.fIntercept, 2)
+        Assert.Equal(19, tLine.nBroken)
+    End Sub
+
     ' The data manager hands out one breadth series for whatever symbol is asked, and keeps the name
     Private Class CBreadthData
         Implements IOTDPMgr
