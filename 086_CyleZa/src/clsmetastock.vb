@@ -1996,6 +1996,8 @@ Public Class CLSMetaStock
 
         If tHead.nNumRec = 0 Then
             LoadDataNumFields6 = 0
+            br.Close()
+            oFileStream.Close()
             Exit Function
         End If
 
@@ -2036,7 +2038,7 @@ Public Class CLSMetaStock
         oFileStream.Close()
 
         ' Get the real number of records if different
-        If i < (nNumRec - 1) Then
+        If i < nNumRec Then
 
             ReDim Preserve adDate(i - 1)
             ReDim Preserve afOpen(i - 1)
@@ -2175,6 +2177,8 @@ Public Class CLSMetaStock
 
         If tHead.nNumRec = 0 Then
             LoadDataNumFields5 = 0
+            br.Close()
+            oFileStream.Close()
             Exit Function
         End If
 
@@ -2212,7 +2216,7 @@ Public Class CLSMetaStock
         oFileStream.Close()
 
         ' Get the real number of records if different
-        If i < (nNumRec - 1) Then
+        If i < nNumRec Then
 
             ReDim Preserve adDate(i - 1)
             ReDim Preserve afOpen(i - 1)
