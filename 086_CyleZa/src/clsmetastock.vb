@@ -2104,7 +2104,7 @@ Public Class CLSMetaStock
                 ' Found a date in the way
                 If adDate(0) >= tmpDate Then
                     ' Next record
-                    nLastRecPosition = i + CType(IIf(adDate(0) > tmpDate, 1, 0), Short)
+                    nLastRecPosition = i - CType(IIf(adDate(0) > tmpDate, 0, 1), Short)
                     Exit For
                 End If
 
@@ -2281,7 +2281,7 @@ Public Class CLSMetaStock
                 ' Found a date in the way
                 If adDate(0) >= tmpDate Then
                     ' Next record
-                    nLastRecPosition = i + CType(IIf(adDate(0) > tmpDate, 1, 0), Short)
+                    nLastRecPosition = i - CType(IIf(adDate(0) > tmpDate, 0, 1), Short)
                     Exit For
                 End If
 
