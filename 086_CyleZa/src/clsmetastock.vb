@@ -2835,6 +2835,8 @@ Public Class CLSMetaStock
                         nRecIndex = (p2 - p1) \ 2
                         br.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
@@ -2880,6 +2882,8 @@ Public Class CLSMetaStock
                         nRecIndex = (p2 - p1) \ 2
                         br.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
@@ -3011,6 +3015,8 @@ Public Class CLSMetaStock
                         nRecIndex = (p2 - p1) \ 2
                         oReader.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
@@ -3031,7 +3037,7 @@ Public Class CLSMetaStock
                     If oReader.BaseStream.Position < oReader.BaseStream.Length Then
 
                         nRecIndex = nRecIndex + p1
-                        oReader.ReadBytes(28 * nRecIndex)
+                        oReader.ReadBytes(24 * nRecIndex)
 
                         ' Break if past EOF
                         If oReader.BaseStream.Position > oReader.BaseStream.Length Then
@@ -3051,6 +3057,8 @@ Public Class CLSMetaStock
                         nRecIndex = (p2 - p1) \ 2
                         oReader.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
@@ -3071,7 +3079,7 @@ Public Class CLSMetaStock
                     If oReader.BaseStream.Position < oReader.BaseStream.Length Then
 
                         nRecIndex = nRecIndex + p1
-                        oReader.ReadBytes(28 * nRecIndex)
+                        oReader.ReadBytes(20 * nRecIndex)
 
                         ' Break if past EOF
                         If oReader.BaseStream.Position > oReader.BaseStream.Length Then
@@ -3091,6 +3099,8 @@ Public Class CLSMetaStock
                         nRecIndex = (p2 - p1) \ 2
                         oReader.BaseStream.Position = lStart
 
+                    Else
+                        Exit Do
                     End If
 
                 Loop
