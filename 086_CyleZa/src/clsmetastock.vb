@@ -1516,13 +1516,13 @@ Public Class CLSMetaStock
 
     ''' <summary>
     ''' Rewrites the xmaster header and records. Unlike the master, the file must already exist,
-    ''' because FileMode.Open does not create it. An empty table is never written.
+    ''' because FileMode.Open does not create it. An empty table writes the header alone.
     ''' </summary>
     Private Sub WriteXMasterFile()
 
         Dim i As Int32
 
-        If mtXHeader.nNumSymbols <= 0 Then Exit Sub
+        If mtXHeader.nNumSymbols < 0 Then Exit Sub
 
         ' Create the directory if it does not exist
         If Not Directory.Exists(msPath) Then Directory.CreateDirectory(msPath)
@@ -2661,6 +2661,8 @@ Public Class CLSMetaStock
             WriteDataHeader(nIndex, False, 0)
             WriteSingleMasterRecord(nIndex)
         End If
+
+        Return True
 
     End Function
 
