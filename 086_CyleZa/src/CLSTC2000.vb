@@ -698,6 +698,7 @@ errHandler:     '******* ERROR HANDLER *************
 		mbInitialized = False
 		moStocks = Nothing
 		moFunds = Nothing
+		alVolume = Nothing
 		Err.Clear()
 	End Sub
 
