@@ -32,6 +32,7 @@ Public Module modTypeLibUtils
             End If
 
             vTest = oReg.GetValue("", "")
+            oReg.Close()
             If vTest Is Nothing Then
                 GetCLSID = False
                 Exit Function
@@ -65,6 +66,7 @@ Public Module modTypeLibUtils
                 Return False
             End If
             sProgID = oReg.GetValue("", "")
+            oReg.Close()
             If sProgID.Length = 0 Then
                 'log and exit
                 modOTError.Log("GetProgId: CLSID Value not set (empty) in registry." & vbCrLf & vbTab & _
