@@ -637,6 +637,7 @@ Public Module modTypeLibUtils
             Next tyObjectv
             Return True
         Catch rEx As System.Exception
+            If rEx.Message.StartsWith("Incompatible version") Then Throw
             modOTError.Log("GetObjectsByInterfaceNET(" & sObjectsFile & "). Exception: " & rEx.Message)
             Return False
         End Try
