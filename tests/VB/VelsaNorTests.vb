@@ -228,4 +228,39 @@ Public Class VelsaNorTests
         End Try
     End Sub
 
+    ' A script that is no price study has no stop or profit levels: reading one gives 0
+    <Fact>
+    Public Sub AScriptWithoutExitLevelsReadsThemAsZero()
+        Dim oDP As CDP = LoadBars(mafClose)
+        _modMain._PushObjects(enumVBAScriptType.vbastSystem, oDP, Nothing, New PelviLix.CSignals, enuSignals.all, 5, 40, 0.0F, Nothing, Nothing, Nothing)
+        Try
+            Assert.Equal({0.0F, 0.0F}, {Signal._StopLevel(10), Signal._ProfitLevel(10)})
+        Finally
+            _modMain._PopObjects()
+        End Try
+    End Sub
+
+    ' A line a script plots bar by bar (here every other bar) is drawn bridged over the bars it skipped
+    <Fact>
+    Public Sub ALinePlottedBarByBarIsBridgedOverItsGaps()
+        Dim oDP As CDP = LoadBars(mafClose)
+        Dim oPlot As New ChartPlot.CChartPlot
+        oPlot.Initialize(Nothing, oDP, oDP.Periodicity, oDP.Compression, "Script", enuPlotType.enuPlotTypeIndicator, enuPCDChartZone.enuChartZonePricePlot)
+        _modMain._PushObjects(enumVBAScriptType.eScriptType_Indicator, oDP, oPlot, Nothing, enuSignals.eNULL, -1, -1, 0.0F, modMain.gdelCreatePlottable("GartaRa.CBollingerBands"), Nothing, Nothing)
+        Try
+            _modPlot.PushPlotFlag(True)
+            Try
+                For n As Integer = 0 To 58 Step 2
+                    _modPlot._Plot(n, "Even", n)
+                Next
+            Finally
+                _modPlot.PopPlotFlag()
+            End Try
+            _modPlot._PlotMultiple()
+        Finally
+            _modMain._PopObjects()
+        End Try
+        Assert.Equal(Enumerable.Range(0, 59).Select(Function(n) CSng(n)), oPlot.Lines(0).Values.Values)
+    End Sub
+
 End Class
