@@ -347,4 +347,69 @@ Public Class CyleZaTests
         End Try
     End Sub
 
+    ' OK on settings that do not hold (the decimal delimiter also the grouping symbol) is told of and
+    ' keeps the form open, so the settings can be put right and kept
+    <Fact>
+    Public Sub AdvancedSettingsStayOpenUntilTheyHold()
+        Dim asMessages As New List(Of String), sSeparator As String = Nothing
+        StartTests.FindPlugins()
+        WithImportSettings(",", "Windows Format",
+            Sub()
+                WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportDataAdvanced"),
+                          Function(oForm)
+                              If Not TypeOf oForm Is CyleZa.frmFileImportDataAdvanced Then Return False
+                              Find(Of ComboBox)(oForm, "cmbSeparator").SelectedItem = "|"
+                              Find(Of ComboBox)(oForm, "cmbGroupSymbol").SelectedItem = "."
+                              ' Put right a while after the refused OK, while the form is still open
+                              Dim oLater As New Timer With {.Interval = 300}
+                              AddHandler oLater.Tick, Sub()
+                                                          oLater.Dispose()
+                                                          Find(Of ComboBox)(oForm, "cmbGroupSymbol").SelectedItem = ","
+                                                          Find(Of Button)(oForm, "cmdOK").PerformClick()
+                                                      End Sub
+                              oForm.BeginInvoke(New Action(Sub()
+                                                               Find(Of Button)(oForm, "cmdOK").PerformClick()
+                                                               oLater.Start()
+                                                           End Sub))
+                              Return True
+                          End Function, asMessages)
+                Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+                    sSeparator = oIni.LoadData("FileImportAdvanced", "Separator", "")
+                End Using
+            End Sub)
+        Assert.Equal({"Select different delimiter or grouping symbol"}, asMessages)
+        Assert.Equal("|", sSeparator)
+    End Sub
+
+    ' Bars saved from a date between two stored ones replace the stored bars from there on
+    <Fact>
+    Public Sub DalrizaSavesBarsFromADateBetweenStoredOnesInOrder()
+        StartTests.FindPlugins()
+        Dim sFolder As String = NewFolder()
+        File.WriteAllLines(Path.Combine(sFolder, "A.csv"), {"2024-01-02,10,11,9,10.5,100", "2024-01-04,12,13,11,12.5,300"})
+        File.WriteAllLines(Path.Combine(sFolder, "B.csv"), {"2024-01-03,11,12,10,11.5,200", "2024-01-05,13,14,12,13.5,400"})
+        Try
+            Data("CyleZa.CLSDalriza", "", "BTW", "save", Path.Combine(sFolder, "A.csv"))
+            Assert.Equal({"3 bars saved"}, Data("CyleZa.CLSDalriza", "", "BTW", "save", Path.Combine(sFolder, "B.csv")))
+            Assert.Equal({Machine(#1/2/2024#) & " 10 11 9 10.5 100 0", Machine(#1/3/2024#) & " 11 12 10 11.5 200 0", Machine(#1/5/2024#) & " 13 14 12 13.5 400 0"}, Data("CyleZa.CLSDalriza", "", "BTW"))
+        Finally
+            Data("CyleZa.CLSDalriza", "", "BTW", "delete")
+            Directory.Delete(sFolder, True)
+        End Try
+    End Sub
+
+    ' A MetaStock data file whose header counts one bar more than the file holds gives the bars it holds
+    <Fact>
+    Public Sub MetaStockReadsTheBarsAFileHoldsWhenItsHeaderCountsOneMore()
+        Dim sFolder As String = NewFolder()
+        Dim sBars As String = StartTests.BarFile(New Single() {10, 12, 14})
+        Data("CyleZa.CLSMetaStock", sFolder, "TST", "save", sBars)
+        Using oData As New FileStream(Path.Combine(sFolder, "F1.dat"), FileMode.Open)
+            oData.Position = 2
+            oData.Write(BitConverter.GetBytes(5US), 0, 2)
+        End Using
+        Assert.Equal(3, Data("CyleZa.CLSMetaStock", sFolder, "TST").Length)
+        Directory.Delete(sFolder, True)
+    End Sub
+
 End Class
