@@ -30,6 +30,7 @@ Public Module modTypeLibUtils
         End If
         ' The "" default sends a missing value down the empty-value path.
         oClsidKey = tRegKey.GetValue("", "")
+        tRegKey.Close()
         If (oClsidKey Is Nothing) Then
             Return False
         End If
@@ -59,6 +60,7 @@ Public Module modTypeLibUtils
             Return False
         End If
         sProgID = CStr(oClsidKey.GetValue("", ""))
+        oClsidKey.Close()
         If sProgID.Length = 0 Then
             modOTError.Log("GetProgId: CLSID Value not set (empty) in registry." & vbCrLf & vbTab & sProgID & ", GUID={{" & tGUID.ToString.ToUpper & "}}")
             Return False
@@ -205,6 +207,7 @@ Public Module modTypeLibUtils
         End If
         ' Get the Clsid value
         sRegistryCLSID = CStr(tRegKey.GetValue(""))
+        tRegKey.Close()
         If Len(sRegistryCLSID) = 0 Then
             modOTError.Log("CheckRegistryProgId: CLSID value not set (empty) in registry." & vbCrLf & vbTab & sProgID & ", GUID={{" & tGUID.ToString.ToUpper & "}}")
             Return False
@@ -217,6 +220,7 @@ Public Module modTypeLibUtils
             Return False
         End If
         sInprocServer = System.IO.Path.GetFileName(CStr(tRegKey.GetValue("")))
+        tRegKey.Close()
         tRoot = Nothing
         ' Special case for VB5/VB6 "internal DLL running in IDE"
         If StrComp(sInprocServer, "VB6DEBUG.DLL", CompareMethod.Text) = 0 Then
@@ -353,7 +357,7 @@ Public Module modTypeLibUtils
 
     ''' <summary>
     ''' Decides whether a referenced assembly version passes the config's bindingRedirect. sOldVer
-    ''' must hold a range "low-high" split at the last '-'; without a '-' Substring throws. Once
+    ''' holds a range "low-high" split at the last '-', or one version. Once
     ''' past the early returns, all five strings must parse as System.Version or this throws.
     ''' </summary>
     Private Function IsVersionValid(ByVal sCheckVer As String, ByVal sOldVer As String, ByVal sNewVer As String, ByVal sAppVer As String) As Boolean
@@ -371,8 +375,13 @@ Public Module modTypeLibUtils
         End If
 
         nSpaceIndex = sOldVer.LastIndexOf("-"c)
-        sOldVer1 = sOldVer.Substring(0, nSpaceIndex)
-        sOldVer2 = sOldVer.Substring(nSpaceIndex + 1, sOldVer.Length - nSpaceIndex - 1)
+        If nSpaceIndex < 0 Then
+            sOldVer1 = sOldVer
+            sOldVer2 = sOldVer
+        Else
+            sOldVer1 = sOldVer.Substring(0, nSpaceIndex)
+            sOldVer2 = sOldVer.Substring(nSpaceIndex + 1, sOldVer.Length - nSpaceIndex - 1)
+        End If
 
         ' A '*' anywhere in either end of the range accepts every version.
         If sOldVer1.IndexOf("*"c) >= 0 Or sOldVer2.IndexOf("*"c) >= 0 Then
@@ -554,6 +563,7 @@ Public Module modTypeLibUtils
             Return True
             ' Check exception
         Catch excep As System.Exception
+            If excep.Message.StartsWith("Incompatible version") Then Throw
             modOTError.Log("GetObjectsByInterfaceNET(" & sObjectsFile & "). Exception: " & excep.Message)
             Return False
         End Try
@@ -594,6 +604,7 @@ Public Module modTypeLibUtils
             Return True
             ' Check exception
         Catch excep As System.Exception
+            If excep.Message.StartsWith("Incompatible version") Then Throw
             modOTError.Log("GetObjectsByInterfaceNET(" & sObjectsFile & "). Exception: " & excep.Message)
             Return False
         End Try
@@ -783,6 +794,7 @@ Public Module modTypeLibUtils
 
         ' Get ITypeInfo object
         uITI = CType(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(pITI), System.Runtime.InteropServices.UCOMITypeInfo)
+        System.Runtime.InteropServices.Marshal.Release(pITI)
 
         ' Get this type's attributes
         uITI.GetTypeAttr(pTA)
@@ -792,6 +804,7 @@ Public Module modTypeLibUtils
 
         ' Must be a CoClass
         If uTA.typekind <> ComTypes.TYPEKIND.TKIND_COCLASS Then
+            uITI.ReleaseTypeAttr(pTA)
             Return False
         End If
 
@@ -910,6 +923,7 @@ Public Module modTypeLibUtils
             THIS_STEP = 2
             ' Get ITypeInfo object
             uITI = CType(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(pITI), System.Runtime.InteropServices.UCOMITypeInfo)
+            System.Runtime.InteropServices.Marshal.Release(pITI)
             THIS_STEP = 3
             ' Get this type's attributes
             uITI.GetTypeAttr(pTA)
@@ -918,6 +932,7 @@ Public Module modTypeLibUtils
 
             ' Must be a CoClass
             If uTA.typekind <> ComTypes.TYPEKIND.TKIND_COCLASS Then
+                uITI.ReleaseTypeAttr(pTA)
                 Return False
             End If
             THIS_STEP = 4
