@@ -153,6 +153,9 @@ Public Class CPatternCandleTI
         '** Replace OTD with PNF data
         '***************************************************
         Dim oOTD As COTDPBase = CType(oDP, COTDPBase)
+        If oDP Is Nothing Then
+            Return Nothing
+        End If
 
         ' The cast above requires oDP to be a COTDPBase or a type derived from it, otherwise
         ' InvalidCastException is raised. oOTD provides the ArrTBO values read by the gap
