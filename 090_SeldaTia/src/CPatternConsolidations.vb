@@ -747,7 +747,7 @@ Public Class CPatternConsolidations
         Dim fSlope As Single
         Dim nMidLineLowX As Integer = oBlob.nLI
         Dim nMidLineLowY As Single = AvgValue(oUpper, oLower, oBlob.nLI)
-        Dim nMidLineHiX As Integer = Math.Max(oUpper.IndexLastData, oLower.IndexLastData)
+        Dim nMidLineHiX As Integer = nLastSearchRec
         Dim nMidLineHiY As Single = AvgValue(oUpper, oLower, nLastSearchRec)
         Dim fCoefA, fCoefB As Double
 
