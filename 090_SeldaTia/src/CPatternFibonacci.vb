@@ -25,7 +25,7 @@ Public Class CPatternFibonacci
     ''' <summary>
     ''' The parameters in the order the scans read them (in no folder: written for this project from
     ''' their uses below). The box size is set by each of the 23 passes, so it is not editable; the
-    ''' ratio is 50% (ValidParameters takes no 0, All, for any parameter).
+    ''' ratio is 50%.
     ''' </summary>
     Public Sub New()
         Dim asParamNames() As String = {"38% min boxes", "50% min boxes", "62% min boxes", "Confirmation bars", "Min pullback bars", "Box size", "Reversal boxes", "Ratio", "Min Length", "Max Length"}
@@ -77,14 +77,14 @@ Public Class CPatternFibonacci
     End Property
 
     ''' <summary>
-    ''' Parameters 0 to 9 must all be positive. Every comparison is evaluated because And does not
-    ''' short-circuit.
+    ''' Parameters 0 to 9 must all be positive, except parameter 7, which may also be 0 for all
+    ''' ratios. Every comparison is evaluated because And does not short-circuit.
     ''' </summary>
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         If mafParamValue(0) > 0 And mafParamValue(1) > 0 _
                 And mafParamValue(2) > 0 And mafParamValue(3) > 0 _
                 And mafParamValue(4) > 0 And mafParamValue(5) > 0 _
-                And mafParamValue(6) > 0 And mafParamValue(7) > 0 _
+                And mafParamValue(6) > 0 And mafParamValue(7) >= 0 _
                 And mafParamValue(8) > 0 And mafParamValue(9) > 0 Then
             Return True
         Else
@@ -119,7 +119,7 @@ Public Class CPatternFibonacci
 
             oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
             oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
-            If nNumCol = 0 And nNumBox = 0 Then Return Nothing
+            If nNumCol = 0 And nNumBox = 0 Then Continue For
 
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return Nothing
 
@@ -127,9 +127,9 @@ Public Class CPatternFibonacci
 
             For nFirstRec = nFirstBox To atPnFBoxes.Length - 1
                 With atPnFBoxes(nFirstRec)
-                    ' .nColumn - 1 is used as an index into the column array, so the scan stops at
-                    ' the first box whose column is below 1.
-                    If .nColumn < 1 Then Exit For
+                    ' .nColumn - 1 is used as an index into the column array, so boxes whose
+                    ' column is below 1 are skipped.
+                    If .nColumn < 1 Then Continue For
                     nFirstLevelIndex = .nBoxColIndex
                     ' The ratio tests read atPnFBoxes(n - nCurBox). Skipping boxes whose column
                     ' index exceeds their array position keeps that index at zero or above.
@@ -197,7 +197,7 @@ Public Class CPatternFibonacci
             Dim nPatternStartRec As Integer, nPatternDir As enuSignalSign, nFirstBox As Integer
             oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
             oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
-            If nNumCol = 0 And nNumBox = 0 Then Return Nothing
+            If nNumCol = 0 And nNumBox = 0 Then Continue For
 
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return Nothing
 
@@ -207,7 +207,8 @@ Public Class CPatternFibonacci
                 With atPnFBoxes(nFirstRec)
                     ' Breaks that lack mafParamValue(3) bars after them stop the scan, so every
                     ' kept break had a full confirmation window.
-                    If .nPriceIndex + CInt(mafParamValue(3)) > oDP.NumRec - 1 OrElse .nColumn < 1 Then Exit For
+                    If .nPriceIndex + CInt(mafParamValue(3)) > oDP.NumRec - 1 Then Exit For
+                    If .nColumn < 1 Then Continue For
                     nFirstLevelIndex = .nBoxColIndex
                     If nFirstRec < nFirstLevelIndex Then Continue For
 
@@ -565,6 +566,7 @@ Public Class CPatternFibonacci
             ' When two patterns end on the same bar, the later one in the list overwrites the
             ' earlier one's value.
             nEndRec = oDP.FindRecordByDate(aatResults(ii).dEndDate)
+            If nEndRec > UBound(afResult) Then Continue For
             Select Case nIndex
                 Case 0
                     Select Case Mid(aatResults(ii).sPatternKey, 4, 1)
