@@ -162,7 +162,7 @@ Public Class CPatternGap
 
         Dim afHigh() As Single = oDP.ArrHigh
         Dim afLow() As Single = oDP.ArrLow
-        Call MovingAverageGap(nStartRec, nEndRec, afHigh, afLow, afPrevGapUp, afPrevGapDn)
+        Call MovingAverageGap(nStartRec - CInt(mafParamValue(3)) - 1, nEndRec, afHigh, afLow, afPrevGapUp, afPrevGapDn)
 
         Dim fThisTimeGapUp As Single
         Dim fThisTimeGapDn As Single
