@@ -329,11 +329,11 @@ Public Class CPatternSaucer
             With tPositivePatterns(n)
                 GetExtremes(oDP, .nStartRec, .nEndRec, fMax, fMin, nX1, nX2)
                 ReDim anX(2)
-                anX(0) = CShort(.nStartRec)
-                ' CShort and the implicit index conversion below both round half to even, so they
+                anX(0) = CInt(.nStartRec)
+                ' CInt and the implicit index conversion below both round half to even, so they
                 ' pick the same middle bar. Example: 10 and 15 give 12.5, which becomes 12.
-                anX(1) = CShort((.nStartRec + .nEndRec) / 2)
-                anX(2) = CShort(.nEndRec)
+                anX(1) = CInt((.nStartRec + .nEndRec) / 2)
+                anX(2) = CInt(.nEndRec)
 
                 ReDim afY(2)
                 afY(0) = oDP.Low(.nStartRec)
@@ -480,8 +480,9 @@ Public Class CPatternSaucer
                     nV1 = anZZV(n)
                     fV1 = (oDP.Low(nV1) + oDP.High(nV1)) / 2
                     If anZZPLong(n) < nV1 And anZZVLong(n) <> -1 Then
+                        nP1 = anZZPLong(n)
                         Dim nV As Integer = anZZVLong(n)
-                        fP1 = (oDP.High(nV) + oDP.Low(nV)) / 2
+                        fP1 = (oDP.High(nP1) + oDP.Low(nP1)) / 2
                         fVLong = (oDP.Low(Math.Max(nP1, nV)) + oDP.High(Math.Max(nP1, nV))) / 2
                     Else
                         fP1 = 0
