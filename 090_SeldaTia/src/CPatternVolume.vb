@@ -143,19 +143,19 @@ Public Class CPatternVolume
     If nNumColumns = 0 And nNumBoxes = 0 Then Return Nothing
     If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return Nothing
     ' Fills the per-bar trend and box-count arrays that are read below at nPointer.
-    PnFToBar(anTrend, anClx, anBarsSinceRev, atColumn, atBox, nStartRec, nEndRec)
+    PnFToBar(anTrend, anClx, anBarsSinceRev, atColumn, atBox, 0, nEndRec)
 
     'Calculate the trend and clx counts
     ReDim afVol(oDP.NumRec - 1)
     afVol = oDP.ArrVolume
-    MovingAverageVolume(nStartRec, nEndRec, afVol, afMaxVolume, afVolMA)
+    MovingAverageVolume(System.Math.Max(0, nStartRec - CInt(mafParamValue(2)) - 3), nEndRec, afVol, afMaxVolume, afVolMA)
 
     ' Starts where nPointer - 2 equals the MA period, the first index MovingAverageVolume fills.
     ' With the defaults 90 and 1, nRec starts at 94 and nPointer at 92.
     For nRec = System.Math.Max(nStartRec, CInt(mafParamValue(3)) + CInt(mafParamValue(2)) + 3) To nEndRec
       ' nPointer is the spike bar, which lies Confirmation bars + 1 before nRec.
       nPointer = nRec - CInt(mafParamValue(2)) - 1
-      If nRec + CInt(mafParamValue(2)) > oDP.NumRec Then Exit For
+      If nRec + CInt(mafParamValue(2)) > oDP.NumRec - 1 Then Exit For
 
       ' The spike volume must lie between the min and max factor times the average. With an
       ' average of 1000, the defaults 2.5 and 20 allow 2500 to 20000. The two-bar average must
