@@ -25,6 +25,11 @@ Public Class CProfiler
   End Enum
 
 
+  Private Shared Function MakeKey(ByVal sEventName As String, ByVal sParentName As String) As String
+    If sParentName Is Nothing Then Return sEventName
+    Return sEventName & vbNullChar & sParentName
+  End Function
+
   Public Shared Sub ResetResults()
     slResults = New SortedList
     mdProfilerTime = 0
@@ -39,18 +44,18 @@ Public Class CProfiler
 
     ' structProfile is a value type, so the item read here is a copy and must be written back
     ' after it is changed.
-    If slResults.Contains(sEventName & sParentName) Then
-      tProfile = slResults.Item(sEventName & sParentName)
+    If slResults.Contains(MakeKey(sEventName, sParentName)) Then
+      tProfile = slResults.Item(MakeKey(sEventName, sParentName))
       tProfile.nCount += 1
       tProfile.dStartTime = Timer
-      slResults.Item(sEventName & sParentName) = tProfile
+      slResults.Item(MakeKey(sEventName, sParentName)) = tProfile
     Else
       tProfile.nCount = 1
       tProfile.dTotalTime = 0
       tProfile.dStartTime = Timer
       tProfile.sEventName = sEventName
       tProfile.sParentName = sParentName
-      slResults.Add(sEventName & sParentName, tProfile)
+      slResults.Add(MakeKey(sEventName, sParentName), tProfile)
     End If
     mdProfilerTime += Timer - dStartTime
   End Sub
@@ -62,8 +67,8 @@ Public Class CProfiler
     Dim dStartTime As Double = Timer
     Dim tProfile As structProfile
 
-    If slResults.Contains(sEventName & sParentName) Then
-      tProfile = slResults.Item(sEventName & sParentName)
+    If slResults.Contains(MakeKey(sEventName, sParentName)) Then
+      tProfile = slResults.Item(MakeKey(sEventName, sParentName))
 
       ' A start time of 0 marks an event that is not running, because a stop resets it to 0. A
       ' second stop without a new start raises 514.
@@ -73,7 +78,7 @@ Public Class CProfiler
         ' Uses the time taken on entry, so the lookup above is not charged to the event.
         tProfile.dTotalTime += dStartTime - tProfile.dStartTime
         tProfile.dStartTime = 0
-        slResults.Item(sEventName & sParentName) = tProfile
+        slResults.Item(MakeKey(sEventName, sParentName)) = tProfile
       End If
     Else
       Err.Raise(vbObjectError + 515, "ExitEvent", "The " & sEventName & " event was Exited but never Entered.")
@@ -92,32 +97,32 @@ Public Class CProfiler
     Dim dStartTime As Double = Timer
     Dim tProfile As structProfile
 
-    If slResults.Contains(sStopName & sParentName) Then
-      tProfile = slResults.Item(sStopName & sParentName)
+    If slResults.Contains(MakeKey(sStopName, sParentName)) Then
+      tProfile = slResults.Item(MakeKey(sStopName, sParentName))
 
       If tProfile.dStartTime = 0 Then
         Err.Raise(vbObjectError + 514, "ExitEvent", "The exiting " & sEventName & " event does not have a start time.")
       Else
         tProfile.dTotalTime += dStartTime - tProfile.dStartTime
         tProfile.dStartTime = 0
-        slResults.Item(sStopName & sParentName) = tProfile
+        slResults.Item(MakeKey(sStopName, sParentName)) = tProfile
       End If
     Else
       Err.Raise(vbObjectError + 515, "ExitEvent", "The " & sEventName & " event was Exited but never Entered.")
     End If
     ' Same steps as StartProfiler for the event being started.
-    If slResults.Contains(sEventName & sParentName) Then
-      tProfile = slResults.Item(sEventName & sParentName)
+    If slResults.Contains(MakeKey(sEventName, sParentName)) Then
+      tProfile = slResults.Item(MakeKey(sEventName, sParentName))
       tProfile.nCount += 1
       tProfile.dStartTime = Timer
-      slResults.Item(sEventName & sParentName) = tProfile
+      slResults.Item(MakeKey(sEventName, sParentName)) = tProfile
     Else
       tProfile.nCount = 1
       tProfile.dTotalTime = 0
       tProfile.dStartTime = Timer
       tProfile.sEventName = sEventName
       tProfile.sParentName = sParentName
-      slResults.Add(sEventName & sParentName, tProfile)
+      slResults.Add(MakeKey(sEventName, sParentName), tProfile)
     End If
     mdProfilerTime += Timer - dStartTime
   End Sub
@@ -141,7 +146,8 @@ Public Class CProfiler
           PrintSublist(tParent, sParentName, 1)
         End If
       Next
-    ElseIf nShow = enuShow.Sequential OrElse nShow = enuShow.Both Then
+    End If
+    If nShow = enuShow.Sequential OrElse nShow = enuShow.Both Then
       For nIndex = 0 To slResults.Count - 1
         tChild = slResults.GetByIndex(nIndex)
         If Not tChild.sParentName Is Nothing Then
