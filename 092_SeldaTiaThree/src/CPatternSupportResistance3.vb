@@ -226,9 +226,9 @@ Public Class CPatternSupportResistance3
 
         nWindow = ParameterValue(enuPARMS.enuConfirmBars)
 
-        ' Stored end records include the confirmation window, so remove it and end the line at the
-        ' signal bar. Nothing is drawn when no length is left.
-        nEndRec -= (nWindow - 1)
+        ' Stored end records of signals include the confirmation window, so remove it and end the
+        ' line at the signal bar. Forming lines hold no window. Nothing is drawn when no length is left.
+        If nType <> enuPatternType.eForming Then nEndRec -= (nWindow - 1)
         If nEndRec <= nStartRec Then Exit Sub
 
         If nType = enuPatternType.eFormed Then
