@@ -214,7 +214,7 @@ Public Class CPatternTrendlines3
         Dim oData As New CTrendline.structData(oDP.ArrLow, oDP.ArrHigh, oDP.ArrClose, oDP, False)
 
         oBlob = CBlob.DecodeBlob(tResult.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-        If oBlob.bHasError Then
+        If oBlob Is Nothing OrElse oBlob.bHasError Then
             Exit Sub
         End If
         DrawPatternLines(oBlob, nStartRec, nEndRec, tResult.nDirection, tResult.nType, oPlot, oData, oIndicatorLib)
