@@ -255,8 +255,8 @@ Public Class COrders
             If bSaveUpToRightEdge = True Then nFTBegin = nBTBegin + nBTLen : nFTLen = 10000000
 
             ' When saving up to the right edge, the forward window now starts on the bar after the
-            ' back test. Classification below still measures its end with tOrderData.nFTLength,
-            ' which holds the nFTLen passed in.
+            ' back test. Classification below measures its end with the widened nFTLen, while
+            ' tOrderData.nFTLength keeps the nFTLen passed in.
             If tSettings.bDynamicScans Then dicDynamicScanSymbolsByDate = tSettings.colDynamicScansSymbols
 
             ' Save results to output database.
@@ -314,7 +314,7 @@ Public Class COrders
                             ' 50, entries on bars 100-149 are back test. Entries inside the
                             ' forward window are forward test, and anything else is simulation.
                             tOrderData.aoOrders(nValid).nTestPeriod = enuTestPeriod.BACKTEST
-                        ElseIf oOrderCurrent.nEntryRec >= nFTBegin And oOrderCurrent.nEntryRec <= nFTBegin + tOrderData.nFTLength - 1 Then
+                        ElseIf oOrderCurrent.nEntryRec >= nFTBegin And oOrderCurrent.nEntryRec <= nFTBegin + nFTLen - 1 Then
                             tOrderData.aoOrders(nValid).nTestPeriod = enuTestPeriod.FORWARDTEST
                         Else
                             tOrderData.aoOrders(nValid).nTestPeriod = enuTestPeriod.SIMULATION
@@ -610,6 +610,7 @@ Public Class COrders
                         End With
                     End If
                 Next tOrderData
+                swDump.Close()
             End If
         End If
     End Sub
@@ -938,8 +939,15 @@ Public Class COrders
             ' With no order kept, the array becomes zero-length.
             ReDim Preserve tOrders(nCount - 1)
             tData.aoOrders = tOrders
-            SaveOrderData(tData)
-            oProgressForm.UpdateProgress(nCurrentProgress + CInt(dProcessSlice * (nIndex / maoOrderData.Length)))
+            moSymbolMgr.SetSymbolInfo(tData.sSymbol, tData.sCountry, tData.sExchange, tData.nSymbolType, oPeriod.Periodicity, oPeriod.Compression)
+            If nCount = 0 Then
+                Dim oQueryDef As dao.QueryDef = moDBResults.CreateQueryDef("", "PARAMETERS [parSymbolIndex] Long; Delete From [" & SQLFixup(msTableName) & "] Where [SymbolIndex] = [parSymbolIndex]")
+                oQueryDef.Parameters("parSymbolIndex").Value = moSymbolMgr.SymbolIndex
+                oQueryDef.Execute()
+            Else
+                SaveOrderData(tData)
+            End If
+            oProgressForm.UpdateProgress(nCurrentProgress + CInt(100 * dProcessSlice * (nIndex / maoOrderData.Length)))
             System.Windows.Forms.Application.DoEvents()
             If oProgressForm.ProcessCanceled Then Return
         Next
