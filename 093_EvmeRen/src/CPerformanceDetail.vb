@@ -148,10 +148,15 @@ Private Sub GenerateStrategyDetail(bPrint As Boolean)
 End Sub
 
 ''' <summary>
-''' An empty symbol is used for the all-symbols figures, matching the "ALL SYMBOLS" header. Rows are
-''' added without clearing the tables first.
+''' An empty symbol is used for the all-symbols figures, matching the "ALL SYMBOLS" header. The
+''' tables are cleared before the rows are added.
 ''' </summary>
 Private Sub SetupStrategyDetails()
+        Dim oTable As DataTable
+        For Each oTable In moStats.Tables
+            oTable.Rows.Clear()
+        Next
+
         AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), enuTradeTypes.Long, enuTestPeriod.BT, "")
         AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), enuTradeTypes.Short, enuTestPeriod.BT, "")
         AddStatsRow(moStats.Tables("BT_Perf_Detail_Both"), enuTradeTypes.Both, enuTestPeriod.BT, "")
@@ -170,6 +175,7 @@ Private Sub GenerateSymbolDetail()
     
     fsr.Initialize(Me, tSymbols)
     fsr.ShowDialog()
+    fsr.Dispose()
     
 End Sub
 
