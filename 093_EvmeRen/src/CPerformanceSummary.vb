@@ -53,9 +53,9 @@ Public Class CPerformanceSummary
 		
 		msProfileName = sProfileName
 		masStrategyNames = asStrategyNames
-		' An empty best-strategy name falls back to the combined "All Strategies" label used
-		' elsewhere. Nothing would throw here.
-		If sBestStrategy.Length > 0 Then
+		' An empty or missing best-strategy name falls back to the combined "All Strategies" label
+		' used elsewhere.
+		If Not String.IsNullOrEmpty(sBestStrategy) Then
 			msBestStrategy = sBestStrategy
 		Else
 			msBestStrategy = "All Strategies"
@@ -171,6 +171,7 @@ Public Class CPerformanceSummary
 		
 		Call oSymbolReport.Initialize(Me, asSymbols)
 		Call oSymbolReport.ShowDialog()
+		Call oSymbolReport.Dispose()
 		
 	End Sub
 	
