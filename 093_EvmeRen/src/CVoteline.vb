@@ -44,6 +44,7 @@ Public Class CVoteline
       ' msDBPath.
       CCrystalUtils.ApplyConnectionInfo(oReportVoteline, "Admin", "", msDBPath)
       CCrystalUtils.ShowReport(oReportVoteline, enuReportTypes.VOTELINE, TITLE_VOTELINE_REPORT, Nothing, bPrint, True)
+      Return True
 
    End Function
 
@@ -55,6 +56,7 @@ Public Class CVoteline
 
       CCrystalUtils.ApplyConnectionInfo(oReportVoteline, "Admin", "", msDBPath)
       CCrystalUtils.ShowReport(oReportVoteline, enuReportTypes.VOTELINE_SUMMARY, TITLE_VOTELINE_SUMMARY, Nothing, bPrint, True)
+      Return True
 
    End Function
 
