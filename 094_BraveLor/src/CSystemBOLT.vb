@@ -291,6 +291,7 @@ Public Class CSystemBOLT
 
 				' Stop test ADX
 				If Not Test_Flag(nFlags, enuFlag.nIn_trade) Then
+					nFlags = nFlags And Not enuFlag.nLooking
 					nFlags = nFlags And Not enuFlag.nFirst_turn
 					nFlags = nFlags And Not enuFlag.nTouch_ema
 					nFlags = nFlags And Not enuFlag.nTrade_finished
