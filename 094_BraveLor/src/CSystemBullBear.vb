@@ -164,7 +164,7 @@ Public Class CSystemBullBear
 
 		'analyse
 		'find signals
-		For i As Integer = Math.Max(nBullPer, Math.Max(1, nBearPer)) To lEndRec
+		For i As Integer = lStartRec + Math.Max(nBullPer, Math.Max(1, nBearPer)) To lEndRec
 			' Crossings are strict, so a previous value of exactly 0 never counts. Bear -0.2 to
 			' 0.3 with Bull 1.1 gives a long; ElseIf keeps it to one signal per bar.
 			If afBull(i) > 0 AndAlso afBear(i) > 0 AndAlso afBear(i - 1) < 0 Then
