@@ -92,6 +92,7 @@ Public Class CSystemFloorBreakFirst
 
     Dim fCurrRange As Single
     Dim fPrevRange As Single
+    Dim bSeeded As Boolean
 
     Dim fHigh As Single
     Dim fLow As Single
@@ -119,8 +120,9 @@ Public Class CSystemFloorBreakFirst
           fT = fB
           fB = fV1
         End If
-        If fCurrRange = 0 Then
+        If Not bSeeded Then
           fCurrRange = fT - fB
+          bSeeded = True
         Else
           fPrevRange = fCurrRange
           fCurrRange = fT - fB
