@@ -152,7 +152,7 @@ Public Class CSystemFloorBreakFirstDaily
 
                 'Add these lines to the signal database so that optimal exits 
                 'and entries can be calculated:
-                If (nOpenBar < nStartRec) Then nOpenBar = nStartRec
+                If (nOpenBar < nStartRec) Then nOpenBar = nStartRec - 1
                 ' Clamping limits the scan to nStartRec..nEndRec. A clamped end also stops the
                 ' loop, since the next open becomes nEndRec + 1.
                 If (nSessionEnd > nEndRec) Then nSessionEnd = nEndRec
@@ -197,7 +197,7 @@ Public Class CSystemFloorBreakFirstDaily
                 End If
             End If
 NextBar:
-            ' Holds the open after any clamp to nStartRec.
+            ' Holds the open after any clamp to nStartRec - 1.
             mnPrevOpenBarDaily = nOpenBar
             nOpenBar = nSessionEnd + 1
 
@@ -437,12 +437,12 @@ NextBar:
     Public Function FindSessionEndDaily(ByVal oDP As CallaRo.CNSDPBase, ByVal nStartBar As Integer) As Integer
         Dim nEndBar As Integer
 
-        ' Unlike FindSessionEnd, a next open that falls on the last bar is kept as the end rather
-        ' than moved back one bar.
+        ' As in FindSessionEnd, the session ends one bar before the next open. A start past the
+        ' last bar keeps the last bar as the end.
         nEndBar = FindSessionOpen(oDP, nStartBar)
         If (nEndBar = 0) Then
             nEndBar = oDP.NumRec - 1
-        ElseIf (nEndBar <> oDP.NumRec - 1) Then
+        ElseIf (nStartBar < oDP.NumRec) Then
             nEndBar = nEndBar - 1
         End If
 
