@@ -151,9 +151,9 @@ Public Class CSystemFloorBreakSecondDaily
                 End If
 
                 'compare the width between fT and fB with the one of the previous period
-                If fPrevDiff = 0 Then
-                    ' The first month with a range only stores its fT - fB width and gives no
-                    ' signals. The width equals |2*Close - High - Low| / 3. A month whose close
+                If fPrevDiff = 0 AndAlso UsePercent Then
+                    ' With the width filter on, the first month with a range only stores its
+                    ' fT - fB width and gives no signals. The width equals |2*Close - High - Low| / 3. A month whose close
                     ' sits exactly at the middle of its range stores 0, so the next month is
                     ' treated as the first again.
                     fPrevDiff = fT - fB
