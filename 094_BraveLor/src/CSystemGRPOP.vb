@@ -170,8 +170,8 @@ Public Class CSystemGRPOP
         If bPlot = True Then
             ' create the arrays within the plotting program
             j = GetStartIndex(afRefReturn)
-            afPlotLow = oIndicators.indMinArray(lStartRec, lNum, afPlotLow, afRefReturn)
-            afPlotHigh = oIndicators.indMaxArray(lStartRec, lNum, afPlotHigh, afRefReturn)
+            afPlotLow = oIndicators.indMinArray(lStartRec, lNum, afRefEntry, afRefReturn)
+            afPlotHigh = oIndicators.indMaxArray(lStartRec, lNum, afSymEntry, afRefReturn)
 
             oPlot.PlotFullScaleAuto(afPlotLow, afPlotHigh)
             ' created signals
