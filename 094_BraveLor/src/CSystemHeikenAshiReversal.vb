@@ -42,7 +42,7 @@ Public Class CSystemHeikenAshiReversal
     End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Return afMaxParam(0)
+        Return Math.Max(afMaxParam(0), afMaxParam(2))
     End Function
 
     Private Shared Sub RunSignals(
