@@ -161,10 +161,10 @@ Public Class CSystemKBAND
             ' A buy needs an earlier low below the lower band and then a bar whose low is back
             ' above it.
             If bBandExceededSupport And afLow(lRec) > afDest4(lRec) Then
-                oSignals.AddSignalToPlot(CallaRo.enuSignals.BuyAtStop, lRec, afDest2(lRec), CallaRo.enuPCDChartZone.tUpper)
+                oSignals.AddSignalToPlot(CallaRo.enuSignals.BuyAtStop, lRec, afDest4(lRec), CallaRo.enuPCDChartZone.tUpper)
                 bBandExceededSupport = False
             ElseIf bBandExceededResist And afHigh(lRec) < afDest3(lRec) Then
-                oSignals.AddSignalToPlot(CallaRo.enuSignals.SellShortAtStop, lRec, afDest2(lRec), CallaRo.enuPCDChartZone.tUpper)
+                oSignals.AddSignalToPlot(CallaRo.enuSignals.SellShortAtStop, lRec, afDest3(lRec), CallaRo.enuPCDChartZone.tUpper)
                 bBandExceededResist = False
             End If
             lRec = lRec + 1
