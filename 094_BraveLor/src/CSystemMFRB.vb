@@ -94,7 +94,7 @@ Public Class CSystemMFRB
            afMFI) Then Exit Sub
 
         'Generate signals
-        For lRec = lStartRec + nPeriods To lEndRec
+        For lRec = lStartRec + nPeriods + 1 To lEndRec
             ' The previous value must be strictly below 50, so 49, 50, 52 gives a single buy on
             ' the bar at 50.
             If afMFI(lRec - 1) < MFI_MIDPOINT And afMFI(lRec) >= MFI_MIDPOINT Then
