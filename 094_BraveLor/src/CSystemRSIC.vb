@@ -152,7 +152,7 @@ Public Class CSystemRSIC
             oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afRSI, manLineColor(0), manLineStyle(0), manLineWidth(0), afMinArray, afMaxArray)
 
             ' plot signals
-            oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), afRSI, afRSI)
+            oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), afMinArray, afMaxArray)
 
         End If
 
