@@ -228,10 +228,11 @@ Public Class CSystemRWI
         '   Calculate average day range for lookback lengths less than LBMin
         '
         For l = lLBMax To 1 Step -1
-            ' Seeds every length from 1 to lLBMax using records 0 to lLBMax - 1. Example with
+            ' Seeds every length from 1 to lLBMax using records lStartRec to lStartRec + lLBMax
+            ' - 1. Example with lStartRec 0 and
             ' lLBMax 3: afTemp(2) = (TR0 + TR1 + TR2) / 3, afTemp(1) = (TR1 + TR2) / 2, afTemp(0)
             ' = TR2.
-            For m = lLBMax - 1 To lLBMax - l Step -1
+            For m = lStartRec + lLBMax - 1 To lStartRec + lLBMax - l Step -1
                 afTemp(l - 1) = afTemp(l - 1) + afTR(m)
             Next m
             afTemp(l - 1) = afTemp(l - 1) / l
@@ -250,9 +251,9 @@ Public Class CSystemRWI
             '
             '   Calculate current high/low random walk ratio
             '
-            For m = l - lLBMax To (l - (lLBMin + 1) - 1)
-                ' m always equals l - lCurLB, so lookback lengths run from lLBMax down to lLBMin +
-                ' 2; with 7 and 45 that is 45 down to 9. The average range is scaled by the square
+            For m = l - lLBMax To l - lLBMin
+                ' m always equals l - lCurLB, so lookback lengths run from lLBMax down to
+                ' lLBMin; with 7 and 45 that is 45 down to 7. The average range is scaled by the square
                 ' root of the length, the range a random walk is expected to cover over lCurLB
                 ' bars.
                 fADR = (CSng(afTemp(lCurLB - 1)) * CSng(System.Math.Sqrt(System.Math.Abs(lCurLB))))
@@ -331,7 +332,7 @@ Public Class CSystemRWI
         '
         '   Calculate true range for rest of points
         '
-        For i = lStartRec + 1 To lEndRec
+        For i = System.Math.Max(lStartRec, 1) To lEndRec
 
             '
             '   If close of previous trading period is lower than low of today
