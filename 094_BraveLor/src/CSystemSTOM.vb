@@ -150,7 +150,7 @@ Public Class CSystemSTOM
             ' mirrors this against fLevel2.
             If (afDataK(lRec - 1) < fLevel1) AndAlso (afDataK(lRec) >= afDataD(lRec)) AndAlso (afDataK(lRec - 1) < afDataD(lRec - 1)) AndAlso (CalcCrossLevel(afDataK, afDataD, lRec) < fLevel1) Then
                 oSignals.AddSignalToPlot(enuSignals.SIGNAL_LONG_OPEN, lRec, afDataK(lRec), CType(-2, enuPCDChartZone))
-            ElseIf (afDataK(lRec - 1) > flevel2) AndAlso (afDataK(lRec) <= afDataD(lRec)) AndAlso (afDataK(lRec - 1) > afDataD(lRec - 1)) AndAlso (CalcCrossLevel(afDataK, afDataD, lRec) > flevel2) Then
+            ElseIf (afDataK(lRec - 1) > flevel2) AndAlso (afDataK(lRec) <= afDataD(lRec)) AndAlso (afDataD(lRec - 1) <> Single.MinValue) AndAlso (afDataK(lRec - 1) > afDataD(lRec - 1)) AndAlso (CalcCrossLevel(afDataK, afDataD, lRec) > flevel2) Then
                 oSignals.AddSignalToPlot(enuSignals.SIGNAL_SHORT_OPEN, lRec, afDataK(lRec), CType(-2, enuPCDChartZone))
             End If
             lRec = lRec + 1
