@@ -94,9 +94,9 @@ Public Class CSystemSTOP
 
         If Not oIndicators.indStochastic(lStartRec, lDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, lKPeriods, lSlowing, lDPeriods, pafDataK, pafDataD) Then Exit Sub
 
-        ' Signals are searched only from lStartRec + K + D, e.g. 17 records in for 14 and 3, past
-        ' the stochastic's warmup.
-        GenericPeak(lStartRec + lKPeriods + lDPeriods, lEndRec, fLevel1, fLevel2, pafDataK, oSignals)
+        ' Signals are searched only from lStartRec + K + the larger of D and slowing, e.g. 17 records
+        ' in for 14 and 3, past the stochastic's warmup.
+        GenericPeak(lStartRec + lKPeriods + Math.Max(lDPeriods, lSlowing), lEndRec, fLevel1, fLevel2, pafDataK, oSignals)
 
         If bPlot Then
             ' The band starts at 0 to 100 and is passed through the library with %K and then %D,
