@@ -190,9 +190,9 @@ Public Class CSystemVOLT
                     ' and NaN never passes.
                     If ((afVolume(lCurrRec) - afVolume(lCurrRec - 1)) / afAverage(lCurrRec)) > fTol Then
                         lCount += 1
-                        ' The sell fires once lCount reaches lTSB. So a delay of 0 or 1 both sell
-                        ' on the first qualifying bar.
-                        If lCount >= lTSB Then
+                        ' The sell fires once lCount exceeds lTSB. So a delay of 1 needs two
+                        ' qualifying bars.
+                        If lCount > lTSB Then
                             ' The marker is placed at the average volume, in the volume comparison
                             ' zone.
                             oSignals.AddSignalToPlot(CallaRo.enuSignals.SELL, lCurrRec, afAverage(lCurrRec), CallaRo.enuPCDChartZone.VOLUME_COMPARISON)
@@ -219,7 +219,7 @@ Public Class CSystemVOLT
                 If afClose(lCurrRec - 1) < afClose(lCurrRec) Then
                     If ((afVolume(lCurrRec) - afVolume(lCurrRec - 1)) / afAverage(lCurrRec)) > fTol Then
                         lCount += 1
-                        ' The buy needs lCount to exceed lTSB, one bar more than the sell. A delay
+                        ' The buy needs lCount to exceed lTSB, the same as the sell. A delay
                         ' of 1 needs two qualifying bars.
                         If lCount > lTSB Then
                             oSignals.AddSignalToPlot(CallaRo.enuSignals.BUY, lCurrRec, afAverage(lCurrRec), CallaRo.enuPCDChartZone.VOLUME_COMPARISON)
