@@ -134,9 +134,9 @@ Public Class CSystemWLRC
         '** Generate Plot
         If bPlot = True Then
             '** Plot Signals
-            alArray(0) = -80 : astrLabel(0) = "-20"
+            alArray(0) = -80 : astrLabel(0) = "-80"
             ' These reference lines stay at -80 and -20 whatever fUpper and fLower are.
-            alArray(1) = -20 : astrLabel(1) = "-80"
+            alArray(1) = -20 : astrLabel(1) = "-20"
             oPlot.PlotFullScaleCustom(2, alArray, astrLabel, afWR, afWR, False, oPlot.Palette(CallaRo.enuPCDPalette.RESISTANCE_SUPPORT))
             '* Plot Williams' %R
             oPlot.PlotFullIndicator(lStartRec + lPeriods - 1, lEndRec, afWR, manLineColor(0), manLineStyle(0), manLineWidth(0), afWR, afWR)
