@@ -209,9 +209,9 @@ Public Class CSystemMFRD
 		If Not (oIndicators.indMoneyFlowIndex(lStartRec, lRecords, oDP.ArrHigh(), oDP.ArrLow(), oDP.ArrClose(), oDP.ArrVolume(), lPeriods, afMoneyFlowIndex)) Then
 			Exit Sub
 		End If
-		' The zigzag uses MFI for both the high and low series, over bars 0 to lEndRec,
-		' although MFI was computed from lStartRec.
-		If Not (oIndicators.indZigZagOld(0, lEndRec + 1, afMoneyFlowIndex, afMoneyFlowIndex, fMinRetPercent, alPriceSwingIndex, alPriceSwingDir)) Then
+		' The zigzag uses MFI for both the high and low series, over bars lStartRec to
+		' lEndRec, the same range MFI was computed over.
+		If Not (oIndicators.indZigZagOld(lStartRec, lRecords, afMoneyFlowIndex, afMoneyFlowIndex, fMinRetPercent, alPriceSwingIndex, alPriceSwingDir)) Then
 			Exit Sub
 		End If
 
@@ -800,10 +800,10 @@ Public Class CSystemROCC
 		bBearPosition = False
 		bBullPosition = False
 
-		' Writes Single.MinValue into afDest from absolute index lStartRec up to lPeriods - 1,
-		' so those bars fail the search below. On the plot path lStartRec is 0, so this covers
-		' the first lPeriods bars. When lStartRec is at or past lPeriods, nothing is written.
-		For l = lStartRec To lPeriods - 1
+		' Writes Single.MinValue into afDest from absolute index lStartRec up to
+		' lStartRec + lPeriods - 1, so those bars fail the search below. On the plot path
+		' lStartRec is 0, so this covers the first lPeriods bars.
+		For l = lStartRec To lStartRec + lPeriods - 1
 			afDest(l) = Single.MinValue
 		Next
 
