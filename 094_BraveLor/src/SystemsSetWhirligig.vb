@@ -250,7 +250,7 @@ Public Class CSystemDCC
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         ' Long enough to calculate the indicator (assuming our indicators are called to return full arrays)
-        WarmupPeriod = CInt(ParameterValue(1))
+        WarmupPeriod = CInt(ParameterValue(0))
     End Function
 
     Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
@@ -494,18 +494,16 @@ Public Class CSystemDMI
         Dim fLastMinusDIP As Single ' Last -DI value
         Dim lRec As Integer         ' Current record
 
-        ' Initialize values
-        fLastPlusDIP = afPlusDIP(nPeriods - 1)
-        fLastMinusDIP = afMinusDIP(nPeriods - 1)
-
         ' Generate signals
         If nStartRec < nPeriods Then nStartRec = nPeriods
 
-        ' nStartRec is first raised to at least nPeriods and then offset by nPeriods again, so
-        ' the first record tested is at least 2 * nPeriods. With 14 periods and a start of 0
-        ' the loop begins at 28. The first comparison is against record nPeriods - 1 (13
-        ' there), not the record just before the loop.
-        For lRec = nStartRec + nPeriods To nEndRec
+        ' Initialize values
+        fLastPlusDIP = afPlusDIP(nStartRec - 1)
+        fLastMinusDIP = afMinusDIP(nStartRec - 1)
+
+        ' nStartRec is raised to at least nPeriods, and the first comparison is against the
+        ' record just before the loop.
+        For lRec = nStartRec To nEndRec
             ' The buy marker sits on +DI and the sell marker on -DI. In both cases that is the
             ' higher line just after the cross.
             If fLastPlusDIP < fLastMinusDIP Then
@@ -591,7 +589,7 @@ Public Class CSystemFloorBounce
 
 
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
-        Call Me.RunSignals(0, oDP.NumRec, oDP, oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
+        Call Me.RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
     End Sub
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, _
@@ -660,10 +658,9 @@ Public Class CSystemFloorBounce
                 End If
 
                 ' Do not issue signals before the start date specified
-                If lLastOpen < nStartRec Then lLastOpen = nStartRec
                 If lEndSession > nEndRec Then lEndSession = nEndRec
 
-                For lRec = lLastOpen To lEndSession
+                For lRec = System.Math.Max(lLastOpen, nStartRec) To lEndSession
                     ' Resistances are tested first, R1 to R4, then supports S1 to S4. The
                     ' first match wins, so a bar gives at most one signal, and SELL wins when
                     ' both sides would match. A level counts only when this same bar's high
@@ -692,7 +689,7 @@ Public Class CSystemFloorBounce
             ' GetRange uses on the next pass.
             mnPrevOpenBar = lLastOpen
             lLastOpen = lEndSession + 1
-        Loop While lLastOpen < nEndRec
+        Loop While lLastOpen <= nEndRec
 
     End Sub
 
@@ -800,10 +797,10 @@ Public Class CSystemFloorBounce
         nStartBar -= 1
         If nStartBar < 0 Then Return False
 
-        ' On the first session of every run mnPrevOpenBar is still -1, so that session gets no
-        ' levels, no lines and no signals. Pivots need the whole previous session's bars, and
-        ' none are known yet.
-        If mnPrevOpenBar < 0 Then Return False
+        ' On the first session of every run mnPrevOpenBar is still -1, so the open of the
+        ' session holding the bar before this open is looked up. Pivots need the whole
+        ' previous session's bars.
+        If mnPrevOpenBar < 0 Then mnPrevOpenBar = FindLastOpen(oDP, nStartBar)
         fClose = oDP.Close(nStartBar)
 
         ' ReDim takes an upper bound, so each array holds nStartBar - mnPrevOpenBar + 1 bars:
