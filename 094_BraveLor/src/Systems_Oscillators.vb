@@ -103,7 +103,7 @@ Public Class CSystemTRII
 		If Not oIndicators.indTrendIntensityIndex(lStartRec, lLength, oDP.ArrClose(), nLongPeriods, nShortPeriods, fTRII) Then Exit Sub
 
 		'identify warmup record
-		recStart = Math.Max(1, nLongPeriods)
+		recStart = lStartRec + Math.Max(1, nLongPeriods)
 
 		'because the indicator uses data from a previous period in the main
 		'loop, I'll start the loop one period later, then use the indicator's
