@@ -394,6 +394,7 @@ Public Class COptionFinderSettings
 
         Dim oIni As New CIni(sPath, sTableName)
 
+        Try
         oIni.SaveData(SECTION_SETTINGS, "ApplyFilters", mbApplyFilters)
         oIni.SaveData(SECTION_SETTINGS, "RunAllPlans", mbRunAllPlans)
         oIni.SaveData(SECTION_SETTINGS, "RiskFixedLoss", mbRiskFixedLoss)
@@ -443,8 +444,10 @@ Public Class COptionFinderSettings
         oIni.SaveData(SECTION_SETTINGS, "OptionLabelJustify", CInt(mnOptionLabelJustify))
         oIni.SaveData(SECTION_SETTINGS, "LossAmount", mdLossAmount)
 
-        ' If any SaveData call throws, this line is never reached and Dirty stays set.
-        oIni.Dispose()
+        Finally
+            oIni.Dispose()
+        End Try
+        ' If any SaveData call throws, Dirty stays set.
         '$$04R18 avoid unnecessary saves of settings
         mbDirty = False
 
