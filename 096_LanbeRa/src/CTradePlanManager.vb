@@ -139,6 +139,9 @@ Partial Public Class CTradePlanManager
 
                 For Each oTPOrder In oOrdersToSubmit
                     dLastEntryPrice = 0
+                    dLastPrice = 0
+                    oOption = Nothing
+                    osPosition = Nothing
                     dLegStepOpenPrice = 0
                     dLegEntryPrice = 0
                     dLegExitPrice = 0
@@ -448,6 +451,7 @@ Partial Public Class CTradePlanManager
                                 fClose = oDP.Close(nDP1Rec)
                                 fATR = oDP.ATR(nDP1Rec)
                             Else
+                                nDP1Rec = -1
                                 oDP1 = CType(oDP.GetDP(enuDPConfirmation.None, enuPeriodicity.Daily, 1), COTDPBase)
                                 If oDP1 IsNot Nothing Then
                                     nDP1Rec = oDP1.FindRecordByDate(oDP.Date(nCurrentRec))
@@ -545,7 +549,7 @@ Partial Public Class CTradePlanManager
                         oBrokerOrder.SymbolType = oDP.SymbolType
                         oBrokerOrder.OptionContract = oOrderParams.OptionContract
                         oBrokerOrder.Periodicity = oOrderParams.nPeriodicity
-                        oBrokerOrder.Commission = oOrderParams.nCompression
+                        oBrokerOrder.Compression = oOrderParams.nCompression
                         oBrokerOrder.OrderAction = oOrderParams.nOrderAction
                         oBrokerOrder.OrderType = oOrderParams.nOrderType
                         oBrokerOrder.TimeInForce = oOrderParams.nOrderTIF
