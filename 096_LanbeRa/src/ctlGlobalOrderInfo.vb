@@ -100,11 +100,11 @@ Friend Class ctlGlobalOrderInfo
     Private Sub txtInitialQuantity_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtInitialQuantity.Validating
         Dim value As Integer
 
-        ' A failed parse leaves value at 0, which lies inside the range. Text such as "1.5" or ","
-        ' therefore passes validation, and InitialQuantity then reports 0.
-        Integer.TryParse(Me.txtInitialQuantity.Text, value)
+        ' Text that does not parse as a whole number, such as "1.5" or ",", is treated as out of
+        ' range, so InitialQuantity never silently reports 0 for it.
+        Dim bParsed As Boolean = Integer.TryParse(Me.txtInitialQuantity.Text, value)
 
-        If value < MIN_QUANTITY OrElse value > MAX_QUANTITY Then
+        If Not bParsed OrElse value < MIN_QUANTITY OrElse value > MAX_QUANTITY Then
             MsgBox(TL("The entered value is not within the acceptable range.") & ControlChars.NewLine & _
                    TL("The acceptable range for this value is (%1) to (%2).", MIN_QUANTITY, MAX_QUANTITY), _
                    MsgBoxStyle.Information, _
@@ -320,7 +320,7 @@ Friend Class ctlGlobalOrderInfo
         Get
 
             If Me.lstAccounts.Items.Count > 0 Then
-                Return moOrderSupport.GetAccountName(lstAccounts.SelectedIndex)
+                Return CType(lstAccounts.SelectedItem, String)
             Else
                 Return Nothing
             End If
@@ -517,7 +517,11 @@ Friend Class ctlGlobalOrderInfo
         mtTradeSizeParams = moTradeSize.LoadParameters(oIni, "AllocationControl", moDP)
 
         nLastRec = CTradePlanUtils.GetLastRec(moDP)
-        If nLastRec < 0 Then Exit Sub
+        If nLastRec < 0 Then
+            oIni.Dispose()
+            txtInitialQuantity.Text = moTradePlan.InitialQuantity.ToString()
+            Exit Sub
+        End If
 
         ' Get default initial quantity.
         moTradeSize.CurrentTradeSize = moTradeSize.GetDefaultMethodQuantity(moDP, nLastRec, mtTradeSizeParams, oIni, moTradePlan)
