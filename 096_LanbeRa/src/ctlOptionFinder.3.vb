@@ -123,11 +123,12 @@ Partial Public Class ctlOptionFinder
 			If modTradePlanEngine.goSecurity.AuthorizedOptionsModule3 Then
 				InitVolatilityViewer()
 			Else
-				If Me.tabOptionAreas.TabPages.Count > 2 Then
+				Dim nGraphTab As Integer = If(moTradePlan.Started, 1, 2)
+				If Me.tabOptionAreas.TabPages.Count > nGraphTab Then
 
 					' This index counts the pages as they are now. If the first page was removed
-					' above for a started plan, index 2 is a different page than on a fresh plan.
-					Me.tabOptionAreas.TabPages.RemoveAt(2)
+					' above for a started plan, the graph page has moved down to index 1.
+					Me.tabOptionAreas.TabPages.RemoveAt(nGraphTab)
 				End If
 			End If
 
@@ -168,7 +169,7 @@ Partial Public Class ctlOptionFinder
 	''' </summary>
 	Public Sub RefreshChainUpdateTime()
 		lblChainLastUpdated.Text = moDP.OptionData.LastUpdated.ToString
-		lblChainLastChange.Text = moDP.OptionData.MostRecentQuoteTime.ToString
+		lblChainLastChange.Text = TimeZoneInfo.ConvertTime(moDP.OptionData.MostRecentQuoteTime, TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time"), TimeZoneInfo.Local).ToString
 	End Sub
 	Public Sub Terminate(ByVal oIni As PelviLix.CIni)
 		' UI settings are saved before the sort objects are disposed. Either sort may be Nothing
@@ -427,6 +428,7 @@ Partial Public Class ctlOptionFinder
 							oOrder.OptionRoll = 0
 							oOrder.OptionExpiration = nOptionExpiration
 							oOrder.OptionOffsetAmount = nOptionExpirationOffset
+							oOrder.UseWeeklyOptions = bUseWeeklyOptions
 						End If
 
 					Case Else
@@ -492,11 +494,11 @@ Partial Public Class ctlOptionFinder
 					End If
 					oOrder.OptionContract = oPosition.Contract
 				Else
-					' The ratio is truncated before scaling, so only whole multiples survive. For
-					' example, 150 of 100 gives Fix(1.5) * 100 = 100%, and a negative quantity
+					' The ratio is scaled without truncation. For
+					' example, 150 of 100 gives 150%, and a negative quantity
 					' gives a negative percent. Option orders in this branch get no
 					' QuantityPercent at all.
-					oOrder.QuantityPercent = Fix(oPosition.Quantity / oPlan.InitialQuantity) * 100
+					oOrder.QuantityPercent = oPosition.Quantity / oPlan.InitialQuantity * 100
 				End If
 
 				'quantity computed correctly.  We have to compute the stop placement later
