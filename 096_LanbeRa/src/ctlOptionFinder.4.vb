@@ -255,6 +255,7 @@ Partial Public Class ctlOptionFinder
                 fValue(nXIndex, nYIndex) = tParams.IVA * fBaseYExp * fBaseYExp + tParams.IVB * fBaseYExp + tParams.IVC + tParams.IVD * fYExp + tParams.IVE * fBaseYExp * fYExp
                 ' Capped at 1 to stay inside the Z axis range of 0 to 1; there is no floor at 0.
                 fValue(nXIndex, nYIndex) = System.Math.Min(fValue(nXIndex, nYIndex), 1)
+                If fchkPrice <= 0 Then fValue(nXIndex, nYIndex) = -123456
             Next nYIndex
         Next nXIndex
 
@@ -269,7 +270,7 @@ Partial Public Class ctlOptionFinder
     End Sub
 
     Private Sub cmdAnimateVolatility_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If Not ValidateVolatilityViewer() Then Exit Sub
+        If Not mbAnimationPlaying AndAlso Not ValidateVolatilityViewer() Then Exit Sub
         If mbAnimationPlaying Then
             cmdAnimateVolatility.Text = "Animate"
             mbAnimationPlaying = False
@@ -298,7 +299,7 @@ Partial Public Class ctlOptionFinder
     Private Sub FramesPerSec_Scroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
         ' The slider value is frames per second: 1 gives 1000 ms, 4 gives 250 ms, and 10 gives 100
         ' ms.
-        Timer1.Interval = CInt(1000 / sbAnimationSpeed.Value)
+        Timer1.Interval = CInt(1000 / e.NewValue)
     End Sub
 
 
