@@ -142,12 +142,13 @@ Public Class ctlOrder
         If eToU = Windows.Forms.DialogResult.OK Then
 
             frmOrderAdv.GetValues(msOrderRoute, mbAllOrNone, mbTimeTrigger, mdTriggerTime)
-            frmOrderAdv.Dispose()
 
             'Raise the event.
             RaiseEvent OrderDataChanged(mnOrderIndex)
 
         End If
+
+        frmOrderAdv.Dispose()
 
     End Sub
 
@@ -468,7 +469,7 @@ Public Class ctlOrder
         Dim nClass As Integer
         Dim oLastItem As Object = Nothing
 
-        If cmbOrderActions.SelectedIndex >= 0 Then oLastItem = cmbOrderClasses.Items(cmbOrderClasses.SelectedIndex)
+        If cmbOrderClasses.SelectedIndex >= 0 Then oLastItem = cmbOrderClasses.Items(cmbOrderClasses.SelectedIndex)
 
         cmbOrderClasses.Items.Clear()
 
