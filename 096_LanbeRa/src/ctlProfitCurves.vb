@@ -116,10 +116,6 @@ Friend Class ctlProfitCurves
             mdMargin = 1
         End If
 
-        If dOutlayAtEntry = 0 Then
-            dOutlayAtEntry = 1
-        End If
-
         nEntryRec = moDP.FindRecordByDate(mdEntryDate)
         fPriceAtEntry = moDP.Close(nEntryRec)
 
@@ -129,10 +125,10 @@ Friend Class ctlProfitCurves
         mdDate2 = mdEntryDate.AddDays(mdExpDate.Subtract(mdEntryDate).TotalDays / 2)
         mdDate3 = mdEntryDate.AddDays(mdExpDate.Subtract(mdEntryDate).TotalDays * 3 / 4)
         For i = 0 To 100
-            ' Steps divide by 101 but there are 101 points, so index 100 would stop one step short
-            ' of fPriceMax; it is set to fPriceMax explicitly. Example: 75 to 125 gives a step of
-            ' 0.495, so index 99 lands at 124.01.
-            mafPrice(i) = fPriceMin + (fPriceMax - fPriceMin) * (1.0# * i / 101)
+            ' Steps divide by 100 across the 101 points, so index 100 lands on fPriceMax; it is
+            ' also set to fPriceMax explicitly. Example: 75 to 125 gives a step of 0.5, so index
+            ' 99 lands at 124.5.
+            mafPrice(i) = fPriceMin + (fPriceMax - fPriceMin) * (1.0# * i / 100)
             If i = 100 Then mafPrice(i) = fPriceMax
 
             dOutlay = CTradeStats.PositionValueWithIV(mcolPositions, nEntryRec, mfIVMultiplier, mdEntryDate, mdExpDate, mdMultiplierDate, fPriceAtEntry, mafPrice(i), mfCommissionsPerContract)
@@ -445,6 +441,7 @@ Friend Class ctlProfitCurves
         nMaxNumLabels = mtDevScale.fWidth / (fLabelWidth * 1.1)
 
         If nMaxNumLabels < 1 Then
+            sf.Dispose()
             Exit Sub
         End If
 
@@ -470,6 +467,7 @@ Friend Class ctlProfitCurves
                 fPrice = fPrice - fPriceDiff
             Loop
         End If
+        sf.Dispose()
     End Sub
 
     'draw the percent scale (y - axis)
@@ -491,6 +489,8 @@ Friend Class ctlProfitCurves
         nMaxNumLabels = mtDevScale.fHeight / (fLabelHeight * 2)
 
         If nMaxNumLabels < 1 Then
+            sf.Dispose()
+            sf2.Dispose()
             Exit Sub
         End If
 
@@ -523,6 +523,8 @@ Friend Class ctlProfitCurves
                 fPerc = fPerc - fPercDiff
             Loop
         End If
+        sf.Dispose()
+        sf2.Dispose()
     End Sub
 
     ''' <summary>
