@@ -34,9 +34,9 @@ Public Class ctlThrottle
             oG.FillRectangle(moValue3Brush, 0, mnValue3Top, 10, mnValue3Height)
             oG.DrawRectangle(Pens.Black, 0, mnValue3Top, 10, mnValue3Height)
         End If
-        ' The outline starts at y 175 and is MAINHEIGHT minus MeterHeight tall, so MeterHeight 150
-        ' gives a 25-pixel box and the default 175 gives zero height.
-        oG.DrawRectangle(Pens.Black, 0, MAINHEIGHT, 10, MAINHEIGHT - mnMeterHeight)
+        ' The outline ends at y 175 and is MeterHeight tall, so MeterHeight 150 gives a box
+        ' from y 25 and the default 175 covers the whole meter area.
+        oG.DrawRectangle(Pens.Black, 0, MAINHEIGHT - mnMeterHeight, 10, mnMeterHeight)
         If mbLineVisible Then
             ' Three one-pixel lines at ExpectedValue-1, ExpectedValue and ExpectedValue+1 give a
             ' 3-pixel marker centred on that y; it is drawn last so it sits over the bars.
