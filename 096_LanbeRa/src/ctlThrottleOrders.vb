@@ -615,8 +615,8 @@ Partial Friend Class ctlThrottleOrders
             ' The requested percent is reduced by the share of the account already held in
             ' positions. For example, an account value of 200,000 with 50,000 buying power is 75%
             ' in positions, so a request of 100 leaves 25. When positions already exceed the
-            ' request, the result is negative.
-            fPercentBP = CSng(fPercentBP - ((dTotalMoney - dCurrentBP) / dTotalMoney * 100.0#))
+            ' request, the result is 0.
+            fPercentBP = CSng(Math.Max(0.0#, fPercentBP - ((dTotalMoney - dCurrentBP) / dTotalMoney * 100.0#)))
         End If
 
         nNumTrades = NumTrades()
@@ -641,9 +641,9 @@ Partial Friend Class ctlThrottleOrders
                         nQty = CInt(Math.Floor(fPercentBPPerTrade * dTotalMoney / 100.0# / dLast))
                         If bTradeInIncrements AndAlso nIncrements > 0 Then
                             nNewQty = (CInt(nQty / nIncrements)) * nIncrements
-                            ' When odd lots are allowed, the rounded quantity is taken even if it
-                            ' is 0. Otherwise a rounding down to 0 keeps the unrounded quantity.
-                            If bAllowOddLots Then
+                            ' When odd lots are not allowed, the rounded quantity is taken even if
+                            ' it is 0. Otherwise a rounding down to 0 keeps the unrounded quantity.
+                            If Not bAllowOddLots Then
                                 nQty = nNewQty
                             Else
                                 If nNewQty <> 0 Then
