@@ -955,10 +955,10 @@ Public Class ctlTradeOrders
     Private Sub CleanupOrdersTable()
         ' Clean up the orders table.
         For Each ctlChild As Control In tlpOrders.Controls
-            If TypeOf ctlChild Is Label Then
-                RemoveHandler ctlChild.MouseDown, AddressOf lblOrders_MouseDown
-            ElseIf TypeOf ctlChild Is LinkLabel Then
+            If TypeOf ctlChild Is LinkLabel Then
                 RemoveHandler ctlChild.Click, AddressOf lblDeleteOrder_Click
+            ElseIf TypeOf ctlChild Is Label Then
+                RemoveHandler ctlChild.MouseDown, AddressOf lblOrders_MouseDown
             End If
         Next
         RemoveHandler tlpOrders.MouseDown, AddressOf tlpOrders_MouseDown
@@ -1339,11 +1339,11 @@ Public Class ctlTradeOrders
                 If oOptionCode IsNot Nothing Then
                     oContract = oDP.OptionData.GetOptionContract(oOptionCode.Symbol)
                     If oContract IsNot Nothing Then
-                        ' Each leg adds its contract count times a price: a sell takes the bid
-                        ' into the combined bid and the ask into the combined ask, a buy the
+                        ' Each leg adds its contract count times a price: a sell takes the ask
+                        ' into the combined bid and the bid into the combined ask, a buy the
                         ' opposite. 500 with a unit of 100 counts as 5 contracts.
-                        fBid += CInt(fQuantity / oOptionCode.Unit) * CSng(IIf(bSells, oContract.Bid, oContract.Ask))
-                        fAsk += CInt(fQuantity / oOptionCode.Unit) * CSng(IIf(bSells, oContract.Ask, oContract.Bid))
+                        fBid += CInt(fQuantity / oOptionCode.Unit) * CSng(IIf(bSells, oContract.Ask, oContract.Bid))
+                        fAsk += CInt(fQuantity / oOptionCode.Unit) * CSng(IIf(bSells, oContract.Bid, oContract.Ask))
                         fLast += CInt(fQuantity / oOptionCode.Unit) * oContract.Last
                         ' Market orders use the live quote or the historical close. A limit price
                         ' wins over a stop price, and a stop price is used only when there is no
@@ -1768,16 +1768,16 @@ Public Class ctlTradeOrders
                             End If
                         End If
                         'Read back the displayed prices and quantity.
-                        dLast = CDbl(CType(.Controls(String.Format("lblOrderLast{0}", nRow)), Label).Text)
-                        dBid = CDbl(CType(.Controls(String.Format("lblOrderBid{0}", nRow)), Label).Text)
-                        dAsk = CDbl(CType(.Controls(String.Format("lblOrderAsk{0}", nRow)), Label).Text)
+                        dLast = LabelPrice(CType(.Controls(String.Format("lblOrderLast{0}", nRow)), Label).Text)
+                        dBid = LabelPrice(CType(.Controls(String.Format("lblOrderBid{0}", nRow)), Label).Text)
+                        dAsk = LabelPrice(CType(.Controls(String.Format("lblOrderAsk{0}", nRow)), Label).Text)
                         fQuantity = CInt(CType(.Controls(String.Format("lblOrderQuantity{0}", nRow)), Label).Text)
                         'Accumulate the combined bid, ask and last values.
                         dLimitPrice += fQuantity * IIf(fQuantity > 0.0!, dBid, dAsk)
                         dQuote += fQuantity * IIf(fQuantity > 0.0!, dAsk, dBid)
                         dBuy += fQuantity * dLast
                         'Calculate the market value: value of being short/long a position.
-                        If oDP.SymbolType = enuSymbolType.Futures OrElse oDP.SymbolType = enuSymbolType.Forex OrElse oDP.SymbolType = enuSymbolType.Continuous Then
+                        If oDP IsNot Nothing AndAlso (oDP.SymbolType = enuSymbolType.Futures OrElse oDP.SymbolType = enuSymbolType.Forex OrElse oDP.SymbolType = enuSymbolType.Continuous) Then
                             dMtm = modBrokerSDK.CalcMarginBasedInvestment(fQuantity, oDP.ProfitData.Margin)
                         Else
                             dMtm = modBrokerSDK.CalcStocksOpenPL(fQuantity, CSng(IIf(fQuantity > 0.0!, dAsk, dBid)))
@@ -1824,6 +1824,14 @@ Public Class ctlTradeOrders
 
     Private Function Key(oDP As CNSDPBase) As String
         Return oDP.Symbol & "-" & oDP.Country & "-" & oDP.Exchange & "-" & oDP.SymbolType.ToString
+    End Function
+
+    ''' <summary>
+    ''' Reads a displayed price. The "-" placeholder stands for a zero price.
+    ''' </summary>
+    Private Function LabelPrice(sText As String) As Double
+        If IsNumeric(sText) Then Return CDbl(sText)
+        Return 0.0#
     End Function
 
 #End Region
