@@ -127,6 +127,7 @@ Partial Public Class ctlTradePlanEditor
         If result = DialogResult.OK Then
             oForm.GetValues(moTradePlan.OptionSearchSettings)
         End If
+        oForm.Dispose()
     End Sub
 
     '   Handle event to display edit options finder settings form
@@ -339,7 +340,7 @@ Partial Public Class ctlTradePlanEditor
             GetCurrentSelections(lngStepNumber, lngConditionNumber, bLocked)
 
             mnuDeleteStep.Visible = (lngStepNumber > -1) AndAlso (lngConditionNumber = -1) AndAlso Not bLocked
-            If lngStepNumber >= 0 And lngConditionNumber >= 0 Then mnuRemoveCondition.Visible = Not (bLocked) AndAlso Not (moTradePlan.Steps.Item(lngStepNumber).Conditions.Item(lngConditionNumber).SubmittedOrders().Count > 0)
+            If lngStepNumber >= 0 And lngConditionNumber >= 0 Then mnuRemoveCondition.Visible = Not (bLocked) AndAlso Not (moTradePlan.Steps.Item(lngStepNumber).Conditions.Item(lngConditionNumber).SubmittedOrders().Count > 0) Else mnuRemoveCondition.Visible = False
 
             ' The context menu is suppressed while mdelAddParam is set and for locked rows.
             If Not bLocked AndAlso mdelAddParam Is Nothing Then
@@ -554,7 +555,7 @@ Partial Public Class ctlTradePlanEditor
         If oGrid Is Nothing Then Exit Sub
 
         ' With no row selected there is nothing to validate.
-        If oGrid.Bookmark <= 0 AndAlso oGrid.SelectedRows.Count = 0 Then Exit Sub
+        If oGrid.Bookmark < 0 AndAlso oGrid.SelectedRows.Count = 0 Then Exit Sub
 
         ' Stop parameter values must parse as Single. Anything else puts back the previous text.
         If Not ValidateGridData(e, GetType(Single), oGrid.Columns(e.ColIndex).Text) Then
@@ -764,6 +765,8 @@ Partial Public Class ctlTradePlanEditor
         Dim oCondition As ITradeCondition
 
         GetCurrentSelections(lngStepNumber, lngConditionNumber, bLocked)
+
+        If lngStepNumber < 0 Or lngConditionNumber < 0 Then Exit Sub
 
         ' Every document edit stores the trimmed text as the rule of the selected condition.
         oCondition = moTradePlan.Steps.Item(lngStepNumber).Conditions.Item(lngConditionNumber)
