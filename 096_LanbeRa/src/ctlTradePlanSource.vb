@@ -158,7 +158,7 @@ Friend Class ctlTradePlanSource
 
             If cmbTemplates.Items.Contains(msTradePlanBase) Then
                 cmbTemplates.SelectedItem = msTradePlanBase
-            Else
+            ElseIf cmbTemplates.Items.Count > 0 Then
                 ' Needs at least one listed template, since setting index 0 on an empty list
                 ' throws.
                 cmbTemplates.SelectedIndex = 0
