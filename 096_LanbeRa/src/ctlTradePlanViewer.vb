@@ -389,10 +389,9 @@ Partial Friend Class ctlTradePlanViewer
 			oView.RowFilter = "[StepNumber] = " & nStepIndex & " AND [ConditionNumber] = " & nConditionIndex
 			' When no row matches, the getter falls through and returns 0, the same value as End.
 			If oView.Count > 0 Then
-				Return CInt(oView.Item(0)("Next"))
-			Else
-				oView.Dispose()
+				NextStep = CInt(oView.Item(0)("Next"))
 			End If
+			oView.Dispose()
 		End Get
 	End Property
 
