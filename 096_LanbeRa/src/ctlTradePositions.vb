@@ -383,13 +383,13 @@ Public Class ctlTradePositions
                     Dim oLblGain As Label
                     Dim oLblGainPercent As Label
 
-                    oLabel = DirectCast(tlpPositions.Controls.Item(String.Format("lblSymbol{0}", nIdx)), Label)
-                    oLblQuantity = DirectCast(tlpPositions.Controls.Item(String.Format("lblQuantity{0}", nIdx)), Label)
-                    oLblEntryValue = DirectCast(tlpPositions.Controls.Item(String.Format("lblEntryValue{0}", nIdx)), Label)
-                    oLblLastValue = DirectCast(tlpPositions.Controls.Item(String.Format("lblLastValue{0}", nIdx)), Label)
-                    oLblQuantity = DirectCast(tlpPositions.Controls.Item(String.Format("lblQuantity{0}", nIdx)), Label)
-                    oLblGain = DirectCast(tlpPositions.Controls.Item(String.Format("lblGain{0}", nIdx)), Label)
-                    oLblGainPercent = DirectCast(tlpPositions.Controls.Item(String.Format("lblGainPercent{0}", nIdx)), Label)
+                    oLabel = DirectCast(tlpPositions.Controls.Item(String.Format("lblSymbol{0}", oPositionData.Position)), Label)
+                    oLblQuantity = DirectCast(tlpPositions.Controls.Item(String.Format("lblQuantity{0}", oPositionData.Position)), Label)
+                    oLblEntryValue = DirectCast(tlpPositions.Controls.Item(String.Format("lblEntryValue{0}", oPositionData.Position)), Label)
+                    oLblLastValue = DirectCast(tlpPositions.Controls.Item(String.Format("lblLastValue{0}", oPositionData.Position)), Label)
+                    oLblQuantity = DirectCast(tlpPositions.Controls.Item(String.Format("lblQuantity{0}", oPositionData.Position)), Label)
+                    oLblGain = DirectCast(tlpPositions.Controls.Item(String.Format("lblGain{0}", oPositionData.Position)), Label)
+                    oLblGainPercent = DirectCast(tlpPositions.Controls.Item(String.Format("lblGainPercent{0}", oPositionData.Position)), Label)
 
                     Dim gain As Double
                     Dim entryValue As Double
@@ -484,6 +484,12 @@ Public Class ctlTradePositions
                             ' 25 / 500 * 100 = 5%. A zero temp yields Infinity or NaN in Double
                             ' arithmetic, not an exception.
                             gainPercent = oPosition.CurrentPL / temp * 100
+                            If oPosition.OptionContract IsNot Nothing OrElse
+                                oPosition.SymbolType = enuSymbolType.cFutures OrElse
+                                oPosition.SymbolType = enuSymbolType.cForex OrElse
+                                oPosition.SymbolType = enuSymbolType.cCurrency Then
+                                gainPercent = gainPercent / Math.Abs(oPosition.AggregateQuantity)
+                            End If
                             cost = cost + temp
                             oLblGainPercent.Text = String.Format("{0}{1}", CUtility.FormatPrice(Math.Round(gainPercent, 2)), oCIDX.NumberFormat.PercentSymbol)
                         Else
@@ -684,6 +690,8 @@ Public Class ctlTradePositions
 
     Private Sub CleanupPositionsTable()
         Dim oControl As Control
+        Dim aoControls(tlpPositions.Controls.Count - 1) As Control
+        tlpPositions.Controls.CopyTo(aoControls, 0)
         For Each oControl In tlpPositions.Controls
             If TypeOf (oControl) Is Label Then
                 ' Handlers come off before Controls.Clear below removes the labels.
@@ -695,6 +703,9 @@ Public Class ctlTradePositions
 
         tlpPositions.RowStyles.Clear()
         tlpPositions.Controls.Clear()
+        For Each oControl In aoControls
+            oControl.Dispose()
+        Next
         tlpPositions.RowCount = 0
     End Sub
 
