@@ -845,7 +845,7 @@ Public Class ctlTradeSummary
                             oRow.Item("Symbol") = "UKN OPT"
                         End If
                     End If
-                    oRow.Item("ExitDate") = .EntryDate
+                    oRow.Item("ExitDate") = .ExitDate
                     oRow.Item("EntryPrice") = .EntryPrice
                     oRow.Item("ExitPrice") = .ExitPrice
                     oRow.Item("RealizedPL") = COrderUtils.RoundPrice(.RealizedPL, 0.01)
