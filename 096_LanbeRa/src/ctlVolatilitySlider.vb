@@ -137,7 +137,7 @@ Friend Class ctlVolatilitySlider
 
     End Sub
     Private Sub DrawCurves(oGraphics As Graphics)
-        Dim GPath As New Drawing2D.GraphicsPath
+        Dim GPath As Drawing2D.GraphicsPath
         Dim apt() As PointF
         Dim nRec As Integer
         Dim oDate As Date
@@ -217,11 +217,13 @@ Friend Class ctlVolatilitySlider
         ' A triangle 10 wide and 14 tall, 4 px right of the plot, with its tip on the slider
         ' value.
         sglSliderX = mtDevScale.fOriginX + mtDevScale.fWidth + 4
+        GPath = New Drawing2D.GraphicsPath
         GPath.AddLine(sglSliderX, sglFloatX, sglSliderX + SLIDERSIZEX, sglFloatX + SLIDERSIZEY / 2.0F)
         GPath.AddLine(sglSliderX + SLIDERSIZEX, sglFloatX + SLIDERSIZEY / 2.0F, sglSliderX + SLIDERSIZEX, sglFloatX - SLIDERSIZEY / 2.0F)
         GPath.CloseFigure()
         oGraphics.FillPath(Brushes.Beige, GPath)
         oGraphics.DrawPath(Pens.Black, GPath)
+        GPath.Dispose()
 
     End Sub
     Private Sub UpdateProfitCurves()
