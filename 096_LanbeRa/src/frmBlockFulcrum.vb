@@ -200,9 +200,8 @@ Friend Class frmBlockFulcrum
         Dim oTemplate As ITradePlanTemplate
         Me.moTradePlanManager.SetOTUtility(Me.moOTUtility)
         oTemplate = Me.moTradePlanManager.TradePlanTemplate(sTemplate)
-        ' Only the template name and the fulcrum's plan name change here. moTemplate keeps its
-        ' current content, while the editor is given the loaded template.
-        Me.moTemplate.TemplateName = sTemplate
+        ' Only the fulcrum's plan name changes here. moTemplate keeps its current name and
+        ' content, while the editor is given the loaded template.
         Me.moFulcrum.TradePlan = sTemplate
         Dim oStops As SortedList = Me.GetCompiledStops
         Me.moTemplateEditor.EditTemplate(oTemplate, 0, 0, False, Me.mnEntryType, True, True)
@@ -258,6 +257,7 @@ Friend Class frmBlockFulcrum
             End If
 
             If Me.moTradePlanManager.SaveTemplate(Me.moTemplate, sErrMsg) = False Then
+                MsgBox(TL(sErrMsg), MsgBoxStyle.Exclamation, TL("Fulcrum"))
                 Return False
             End If
         End If
