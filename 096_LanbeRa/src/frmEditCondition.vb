@@ -41,9 +41,9 @@ Public Class frmEditCondition
     Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = TryCast(sender, C1.Win.C1TrueDBGrid.C1TrueDBGrid)
     If oGrid Is Nothing Then Return
 
-    ' When the grid's bookmark is at or before the first row and no rows are selected, the edit
+    ' When the grid's bookmark is before the first row and no rows are selected, the edit
     ' skips validation.
-    If oGrid.Bookmark <= 0 AndAlso oGrid.SelectedRows.Count = 0 Then Return
+    If oGrid.Bookmark < 0 AndAlso oGrid.SelectedRows.Count = 0 Then Return
 
     ' The value must parse as a Single, the type of the ParameterValue column. Otherwise the cell
     ' goes back to its old value.
@@ -84,6 +84,10 @@ Public Class frmEditCondition
     ofrmFormulaBuilder.ShowSymbolButton = False
     ' The dialog is modal. OK and Cancel close it and detach the handlers; Apply leaves it open.
     ofrmFormulaBuilder.ShowDialog()
+    RemoveHandler ofrmFormulaBuilder.ApplyButtonClick, AddressOf Me.frmFormulaBuilder_ApplyButtonClicked
+    RemoveHandler ofrmFormulaBuilder.CancelButtonClick, AddressOf Me.frmFormulaBuilder_CancelButtonClicked
+    RemoveHandler ofrmFormulaBuilder.OKButtonClick, AddressOf Me.frmFormulaBuilder_OKButtonClicked
+    ofrmFormulaBuilder.Dispose()
     ofrmFormulaBuilder = Nothing
   End Sub
 
