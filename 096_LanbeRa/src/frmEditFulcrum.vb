@@ -250,6 +250,10 @@ Partial Friend Class frmEditFulcrum
         Dim oTemplate As ITradePlanTemplate = moTradePlanManager.TradePlanTemplate(moFulcrum.TradePlan)
         Dim oTradePlan As ITradePlan
 
+        If oTemplate Is Nothing Then
+            Exit Sub
+        End If
+
         If moFulcrum.TradeCondition = IFulcrum.enuFulcrumTradeCondition.enuBuy Or _
            moFulcrum.TradeCondition = IFulcrum.enuFulcrumTradeCondition.enuSellShort Then
             oTradePlan = oTemplate.LongPlan
