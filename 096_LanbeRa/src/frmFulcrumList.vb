@@ -85,7 +85,7 @@ Friend Class frmFulcrumList
         moActiveFulcrumsSort.SetSort(tdbActiveFulcrums.Splits(0).DisplayColumns, mdvActiveFulcrums.Sort)
     End Sub
 
-    Private Sub tdbExpiredFulcrums_HeadClick(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+    Private Sub tdbExpiredFulcrums_HeadClick(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbExpiredFulcrums.HeadClick
         'Clear selecctions
         moGridExpiredFulcrums.SelectRow(-1)
 
@@ -348,6 +348,8 @@ Friend Class frmFulcrumList
             Dim oIni As New PelviLix.CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
 
             oIni.SaveData("Settings", "Activate", chkActivate.Checked)
+            oIni.SaveData(INI_SECTION_SETTINGS, INI_ITEM_ACTIVE_FULCRUMS_SORT, mdvActiveFulcrums.Sort)
+            oIni.SaveData(INI_SECTION_SETTINGS, INI_ITEM_EXPIRED_FULCRUMS_SORT, mdvExpiredFulcrums.Sort)
 
             'Save Fulcrum Data Grid
             PelviLix.CGrid.SaveGrid(oIni, tdbActiveFulcrums)
