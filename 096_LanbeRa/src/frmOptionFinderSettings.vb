@@ -136,7 +136,7 @@ Friend Class frmOptionFinderSettings
         ' The text box changes only when the builder returns OK and the formula compiles. On a
         ' compile error the box keeps its old text.
         If frmVBA.ShowDialog() = DialogResult.OK Then
-            If ValidateTargetFormula(sName.Substring(3), sButtonDescription, frmVBA.FormulaText, sError) Then
+            If ValidateTargetFormula(sName.Substring(3).Replace("Dbl", "DoubleRange"), sButtonDescription, frmVBA.FormulaText, sError) Then
                 txtBox.Text = frmVBA.FormulaText
             Else
                 'Show error...
@@ -331,7 +331,7 @@ Friend Class frmOptionFinderSettings
         oSettings.VolumeMax = FilterSingle(txtVolumeMax.Text, True)
         oSettings.VolumeMin = FilterSingle(txtVolumeMin.Text, False)
         oSettings.RiskFixedLoss = optRiskFixedLoss.Checked
-        oSettings.MaxPriceAtExpiration = CSng(txtMaxPriceAtExpiration.Text)
+        If txtMaxPriceAtExpiration.Text.Length > 0 Then oSettings.MaxPriceAtExpiration = CSng(txtMaxPriceAtExpiration.Text)
         oSettings.RunAllPlans = optSearchAll.Checked
         oSettings.CurveLabelsPercent = chkCurveLabelsPercent.Checked
         oSettings.CurveLabelsPoints = chkCurveLabelsPoints.Checked
