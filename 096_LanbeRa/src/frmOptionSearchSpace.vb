@@ -18,6 +18,7 @@ Friend Class frmOptionSearchSpace
             mlistEquivalencies.Add(oEq)
             LoadEquivalencies()
         End If
+        oEquivalencyForm.Dispose()
     End Sub
     Private Sub cmdNewDistance_Click(sender As Object, e As EventArgs) Handles cmdNewDistance.Click
         Dim oDistanceForm As New frmOptionDistance
@@ -31,6 +32,7 @@ Friend Class frmOptionSearchSpace
             mlistDistances.Add(oDist)
             LoadDistances()
         End If
+        oDistanceForm.Dispose()
     End Sub
     Private Sub cmdDeleteEquivalency_Click(sender As Object, e As EventArgs) Handles cmdDeleteEquivalency.Click
         ' SelectedIndex is -1 when nothing is selected. Otherwise it is the list index, because
