@@ -555,7 +555,7 @@ Friend Class frmTemplateManager
             For Each drRow In mdtTemplates.Rows
                 ' The Show state is keyed by template name, so a renamed template starts with its
                 ' Show state unset.
-                oIni.SaveData("Trade Plan Templates", "TemplateShow_" & CStr(drRow("Template Name")), CBool(drRow("Show")))
+                If drRow.RowState <> DataRowState.Deleted Then oIni.SaveData("Trade Plan Templates", "TemplateShow_" & CStr(drRow("Template Name")), CBool(drRow("Show")))
             Next
 
             'Save Grid Customization Settings
@@ -584,7 +584,7 @@ Friend Class frmTemplateManager
         'Remove All rows
         With mdtTemplates
             While .Rows.Count > 0
-                .Rows(0).Delete()
+                .Rows.RemoveAt(0)
             End While
         End With
 
