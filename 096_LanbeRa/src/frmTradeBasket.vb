@@ -58,6 +58,10 @@ Public Class frmTradeBasket
         RaiseEvent OnTradeBasketFormClosing(Me)
     End Sub
 
+    Private Sub frmTradeBasket_Disposed(sender As Object, e As EventArgs) Handles MyBase.Disposed
+        If moTradeTimer IsNot Nothing Then moTradeTimer.Dispose()
+    End Sub
+
     ''' <summary>
     ''' All symbol arrays are read in parallel by index and must be at least as long as asSymbol.
     ''' Returns whether any row is actionable: a closeable position when bClose is set, otherwise a
@@ -217,10 +221,10 @@ Public Class frmTradeBasket
     ''' succeeded.
     ''' </summary>
     Private Sub SaveValues()
-        goGlobals.goIni.SaveData("BasketTrading", "PercBPPerBasket", CSng(txtPercentPerBasket.Text))
-        goGlobals.goIni.SaveData("BasketTrading", "DollarPerBasket", CSng(txtDollarPerBasket.Text))
-        goGlobals.goIni.SaveData("BasketTrading", "DollarPerSymbol", CSng(txtDollarPerSymbol.Text))
-        goGlobals.goIni.SaveData("BasketTrading", "PercBPPerSymbol", CSng(txtPercentPerSymbol.Text))
+        If IsNumeric(txtPercentPerBasket.Text) Then goGlobals.goIni.SaveData("BasketTrading", "PercBPPerBasket", CSng(txtPercentPerBasket.Text))
+        If IsNumeric(txtDollarPerBasket.Text) Then goGlobals.goIni.SaveData("BasketTrading", "DollarPerBasket", CSng(txtDollarPerBasket.Text))
+        If IsNumeric(txtDollarPerSymbol.Text) Then goGlobals.goIni.SaveData("BasketTrading", "DollarPerSymbol", CSng(txtDollarPerSymbol.Text))
+        If IsNumeric(txtPercentPerSymbol.Text) Then goGlobals.goIni.SaveData("BasketTrading", "PercBPPerSymbol", CSng(txtPercentPerSymbol.Text))
 
         Dim nInvestmentMethod As ITradePlanManager.enuInvestmentMethod
         Select Case True
@@ -232,7 +236,7 @@ Public Class frmTradeBasket
         goGlobals.goIni.SaveData("BasketTrading", "AllocationMethod", CInt(nInvestmentMethod))
 
         goGlobals.goIni.SaveData("BasketTrading", "UseTradeInIncrements", chkRoundTo.Checked)
-        goGlobals.goIni.SaveData("BasketTrading", "TradeInIncrements", CInt(txtRoundTo.Text))
+        If IsNumeric(txtRoundTo.Text) Then goGlobals.goIni.SaveData("BasketTrading", "TradeInIncrements", CInt(txtRoundTo.Text))
 
         goGlobals.goIni.SaveData("BasketTrading", "TradePlan", cmbTradeplan.Text)
     End Sub
@@ -413,11 +417,11 @@ Public Class frmTradeBasket
     End Sub
 
     Private Sub chkCompact_CheckedChanged(sender As Object, e As EventArgs) Handles chkCompact.CheckedChanged
-        lblTradeplan.Visible = (chkCompact.Checked = False)
-        cmbTradeplan.Visible = chkCompact.Checked = False
-        optShort.Visible = chkCompact.Checked = False
-        optLong.Visible = chkCompact.Checked = False
-        fraAllocationMethod.Visible = chkCompact.Checked = False
+        lblTradeplan.Visible = (chkCompact.Checked = False) AndAlso mbCloseTrades = False
+        cmbTradeplan.Visible = chkCompact.Checked = False AndAlso mbCloseTrades = False
+        optShort.Visible = chkCompact.Checked = False AndAlso mbCloseTrades = False
+        optLong.Visible = chkCompact.Checked = False AndAlso mbCloseTrades = False
+        fraAllocationMethod.Visible = chkCompact.Checked = False AndAlso mbCloseTrades = False
         ' MinimumSize is lowered before the client area shrinks, or the smaller size would be
         ' clamped. The old layout is saved first so unchecking can restore it.
         If chkCompact.Checked Then
