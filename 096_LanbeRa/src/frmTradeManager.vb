@@ -119,11 +119,13 @@ Public Class frmTradeManager
             'Do this on 'property set' so if changeable options are being used on the plan, they will estimate on current price
             ctlTrade.DP = moDP
 
-            ' The loop variable is typed, so every owned form must be a frmAllocation; any other
-            ' owned form type throws InvalidCastException here.
-            For Each oAlloc In OwnedForms()
-                oAlloc.DP = moDP
-            Next oAlloc
+            ' Only owned forms that are a frmAllocation are updated; other owned forms are skipped.
+            For Each oOwned As Form In OwnedForms()
+                If TypeOf oOwned Is frmAllocation Then
+                    oAlloc = CType(oOwned, frmAllocation)
+                    oAlloc.DP = moDP
+                End If
+            Next oOwned
 
         End Set
     End Property
@@ -631,7 +633,7 @@ Public Class frmTradeManager
             Loop
         End If
 
-        SetPlanInControls(moTradePlan, mnTradeArea, moTradePlan.CurrentStep, 0)
+        SetPlanInControls(moTradePlan, mnTradeArea, nCurStep, nCurCondition)
 
         With moDP
             moOTUtility.RefreshChart(.Symbol, .Country, .Exchange, .SymbolType)
@@ -805,12 +807,13 @@ Public Class frmTradeManager
 
         Dim oEditCondition As frmEditCondition
         For Each oForm As Form In OwnedForms
-            ' Every owned form is cast to frmEditCondition, so any other owned form type throws
-            ' InvalidCastException here.
-            oEditCondition = CType(oForm, frmEditCondition)
-            If oEditCondition.Step = nStepIndex AndAlso
-                       oEditCondition.Condition = nConditionIndex Then
-                oEditCondition.RefreshData()
+            ' Only owned forms that are a frmEditCondition are checked; other owned forms are skipped.
+            If TypeOf oForm Is frmEditCondition Then
+                oEditCondition = CType(oForm, frmEditCondition)
+                If oEditCondition.Step = nStepIndex AndAlso
+                           oEditCondition.Condition = nConditionIndex Then
+                    oEditCondition.RefreshData()
+                End If
             End If
         Next oForm
 
@@ -904,7 +907,7 @@ Public Class frmTradeManager
         'the reason for this is because of how expensive options data manager is
         'and the fact that we may be in the middle of a getoptionchain5.aspx call serverside. 
 
-        If Not moUpdatingOptionableComplete Is Nothing AndAlso moUpdatingOptionableComplete.WaitOne(0, True) Then
+        If Not moUpdatingOptionableComplete Is Nothing AndAlso Not moUpdatingOptionableComplete.WaitOne(0, True) Then
             moUpdatingOptionableComplete.WaitOne(30000)
         End If
 
