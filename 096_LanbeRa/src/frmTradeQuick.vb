@@ -165,9 +165,11 @@ Public Class frmTradeQuick
                                 ' Cancelling the confirmation returns without submitting. The
                                 ' do-not-show-again choice is saved only on OK.
                                 If result <> Windows.Forms.DialogResult.OK Then
+                                    Form.Dispose()
                                     Return
                                 Else
                                     Form.GetValues(bDontShowAgain)
+                                    Form.Dispose()
                                     If bDontShowAgain Then
                                         'Save setting for trade confirm
                                         oIni = New CIni(CDBUtils.BrokerageDBPath(), CDBUtils.INITableName())
@@ -264,6 +266,7 @@ Public Class frmTradeQuick
             oIni.SaveData("Brokerage Options", "Default Order TIF", CInt(nTimeInForce))
             oIni.SaveData("Brokerage Options", "Use Trade Confirmation", bUseTradeConfirm)
         End If
+        Form.Dispose()
         oIni.Dispose()
     End Sub
 
@@ -1000,7 +1003,7 @@ Public Class frmTradeQuick
         Dim oFormat As CultureInfo = CultureInfo.GetCultureInfo("en-US")
         Dim sKey As String = Me.Key(oRTData)
 
-        If moOptionOrder IsNot Nothing Then
+        If moOptionOrder IsNot Nothing AndAlso moDP IsNot Nothing Then
             For Each oContract As IOptionContract In moDP.OptionData.Chain(False)
                 If String.Compare(moOptionOrder.Symbol, oContract.Contract.Symbol) = 0 Then
                     dLastPrice = Math.Round(oContract.Last, 2)
