@@ -184,19 +184,28 @@ Public Class CADOConnection
 				nColPos = nLoop * 4 + 4
 				If bSQLDB Then
 					BuildSQLServerTableColumn(asValues, nColPos, sComb)
-				Else
+				ElseIf "ST".Contains(asValues(nColPos + 1).Trim.ToUpper.Substring(0, 1)) Then
 					BuildJETColumnStmt(asValues, nColPos, sComb, Nothing)
+				Else
+					' Non-text columns have no length here, so the modifier follows the type.
+					BuildJETColumnStmt(New String() {asValues(nColPos), asValues(nColPos + 1), asValues(nColPos + 3)}, 0, sComb, Nothing)
 				End If
 				sColumnSpecs = sColumnSpecs & " " & sComb & ","
 				' Every column name is appended, so with "P" the key covers all columns of the
 				' row.
-				sPrimary = sPrimary & "[" & asValues(nColPos).Trim & "],"
+				If sPrimary.Length > 0 Then
+					sPrimary = sPrimary & "[" & asValues(nColPos).Trim & "],"
+				End If
 			Next
 
 			sColumnSpecs = "( " & sColumnSpecs
 			' The second ")" closes the "( " put before the column specs, so both parts belong
 			' together. Example: "CREATE TABLE T (  c1, c2, PRIMARY KEY([A],[B] ))".
-			sPrimary = sPrimary.Substring(0, sPrimary.Length - 1) & " ))"
+			If sPrimary.Length > 0 Then
+				sPrimary = sPrimary.Substring(0, sPrimary.Length - 1) & " ))"
+			Else
+				sColumnSpecs = sColumnSpecs.Substring(0, sColumnSpecs.Length - 1) & " )"
+			End If
 		End If
 
 		sSQL = "CREATE TABLE " & sTable & " " & sColumnSpecs & " " & sPrimary
@@ -236,7 +245,7 @@ Public Class CADOConnection
 			Case "B"
 				sDefault = sDefault & " DEFAULT 0 "
 			Case "D"
-				sDefault = sDefault & " DEFAULT " & #1/1/1900#
+				sDefault = sDefault & " DEFAULT #1/1/1900# "
 			Case "F"
 				sDefault = sDefault & " DEFAULT 0 "
 			Case "M"
@@ -758,7 +767,12 @@ Public Class CADOConnection
 			TraceInfo("CADOConnection.GetDataReader(). ConnectionString=" & HidePassword(moConnection.ConnectionString))
 			dSource.Open()
 
-			Return dCmd.ExecuteReader(CommandBehavior.CloseConnection)
+			Try
+				Return dCmd.ExecuteReader(CommandBehavior.CloseConnection)
+			Catch
+				dSource.Dispose()
+				Throw
+			End Try
 
 		Catch exOleDB As OleDbException
 			DumpException(exOleDB, sSQL)
@@ -1156,6 +1170,7 @@ Public Class CADOConnection
 		TraceInfo("CADOConnection.CopyTable(). ConnectionString=" & HidePassword(moConnection.ConnectionString))
 		oSourceConn.Open()
 
+		Try
 		If oSourceConn.TableExists(sSourceTable) Then
 			If TableExists(sDestinationTable) Then
 				If bSameDB Then
@@ -1174,7 +1189,9 @@ Public Class CADOConnection
 			oSourceConn.ExecuteNonQuery(sSQL)
 		End If
 
-		oSourceConn.Close()
+		Finally
+			oSourceConn.Close()
+		End Try
 
 	End Sub
 
