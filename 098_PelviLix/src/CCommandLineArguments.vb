@@ -81,12 +81,12 @@ Public Class CCommandLineArguments
     sTestNonData = ""
     sInvalid = ""
     ' This is used only in the lookbehind of the unquoted-data alternative. With names readonly
-    ' and path it becomes "\s[\-/](readonly|path)\s".
+    ' and path it becomes "\s[\-/](readonly|path)".
     For nIndex = 0 To masArguments.Length - 1
       sTestNonData &= Regex.Escape(masArguments(nIndex))
       If (nIndex < masArguments.Length - 1) Then sTestNonData &= "|"
     Next
-    sTestNonData = "\s[\-/](" & sTestNonData & ")\s"
+    sTestNonData = "\s[\-/](" & sTestNonData & ")"
     For nIndex = 0 To masArguments.Length - 1
       If mabData(nIndex) Then
         ' In strict mode, \G forces each match to start where the previous one ended. Matching
