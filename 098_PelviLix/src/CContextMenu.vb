@@ -80,6 +80,10 @@ Public Class CContextMenu
       moMenuItem.Dispose()
       moMenuItem = Nothing
     End If
+    If Not moDummyCtl Is Nothing Then
+      moDummyCtl.Dispose()
+      moDummyCtl = Nothing
+    End If
   End Sub
 
   Private Sub Menu_Click(ByVal sParentId As String, ByVal sId As String)
