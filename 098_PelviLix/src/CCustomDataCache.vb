@@ -249,6 +249,7 @@ Public Class CCustomDataCache
     Dim sKeyData As String
     Dim oDP2 As CNSDPBase
     Dim bRefetch As Boolean = False
+    Dim bCacheDisabled As Boolean = mbCacheDisabled
 
     oDP2 = oDP ' Cast to base class to be able to use NumRec()
 
@@ -271,7 +272,7 @@ Public Class CCustomDataCache
 
       ' If no cache in use, do not look at the internal cache
       ' structures and just fetch from the DP.
-      If Not mbCacheDisabled Then
+      If Not bCacheDisabled Then
 
         ' Look for the DP data based on the main DP parameters [symbol,country, exchange, SymbolType],
         ' then within that DP dic for the secundary parameters [symbol2,contry2, exchange2, SymbolType, periodicity and compression)
@@ -396,7 +397,7 @@ Public Class CCustomDataCache
 
       End If
 
-      If Not mbCacheDisabled Then
+      If Not bCacheDisabled Then
         ' With the cache disabled, odataArray was never created, hence the guard. The stored
         ' series stamp is compared on the next timed-out request. If it is equal, the array is
         ' reused without realigning.
