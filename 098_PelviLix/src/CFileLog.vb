@@ -207,7 +207,7 @@ Public Class CFileLog
             sMessage = e.ToString()
         End If
 
-        LogEntry(e.Source, sMessage, EventLogEntryType.Error, enuEventCategory.enuSystem, -1, Nothing)
+        LogEntry(e.Source, "{0}", EventLogEntryType.Error, enuEventCategory.enuSystem, -1, Nothing, sMessage)
     End Sub
 
     Public Shared Sub LogWIN32Exception(e As System.ComponentModel.Win32Exception)
@@ -611,12 +611,16 @@ Public Class CFileLog
         Catch ex As Exception
             ' Writes straight to the file instead of through LogEntry, because the caller of this
             ' routine already holds the log lock.
-            Dim oStreamLog As New StreamWriter(msLogPath & "\" & GetLogFileName() & ".LOG", True)
             Try
-                oStreamLog.WriteLine("{0},{1},{2},{3},{4},{5},{6}", Now.ToString, "ParseErrorMessage", -1, 0, -1, ex.ToString)
-            Finally
-                oStreamLog.Close()
-                oStreamLog.Dispose()
+                Dim oStreamLog As New StreamWriter(msLogPath & "\" & GetLogFileName() & ".LOG", True)
+                Try
+                    oStreamLog.WriteLine("{0},{1},{2},{3},{4},{5},{6}", Now.ToString, "ParseErrorMessage", -1, 0, -1, ex.ToString, -1)
+                Finally
+                    oStreamLog.Close()
+                    oStreamLog.Dispose()
+                End Try
+            Catch exLog As Exception
+                HandleLogException(exLog)
             End Try
         End Try
     End Sub
