@@ -118,6 +118,11 @@ Partial Public Class CGDIPlus
     ''' Graph Manager Destructor
     ''' </summary>
     Public Sub Terminate()
+        Dim nId As Integer
+        For nId = 0 To mnNumTextures - 1
+            matTextures(nId).oImage.Dispose()
+        Next nId
+        mnNumTextures = 0
         If moFont IsNot Nothing Then
             moFont.Dispose()
         End If
@@ -215,6 +220,7 @@ Partial Public Class CGDIPlus
         ' Every graph gets the event; only a dirty legend that handled it triggers Render.
         For Each oGraph In mcolGraphs.Values
             If oGraph.MouseDown(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+                MouseDown = True
                 If oGraph.Type = enuGraphType.eztgtLegend Then
                     bRefresh = bRefresh Or oGraph.Dirty
                 End If
@@ -235,6 +241,7 @@ Partial Public Class CGDIPlus
         End If
         For Each oGraph In mcolGraphs.Values
             If oGraph.MouseMove(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+                MouseMove = True
                 If oGraph.Type = enuGraphType.eztgtLegend Then
                     bRefresh = bRefresh Or oGraph.Dirty
                 End If
@@ -255,6 +262,7 @@ Partial Public Class CGDIPlus
         End If
         For Each oGraph In mcolGraphs.Values
             If oGraph.MouseUp(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+                MouseUp = True
                 If oGraph.Type = enuGraphType.eztgtLegend Then
                     bRefresh = bRefresh Or oGraph.Dirty
                 End If
@@ -414,7 +422,7 @@ Partial Public Class CGDIPlus
                 CScaling.ConvertCoordinates(matScales(.nScale), True, tLine.fX1, tLine.fY1, fXA, fYA)
                 CScaling.ConvertCoordinates(matScales(.nScale), True, tLine.fX2, tLine.fY2, fXB, fYB)
                 If tLine.nFlags <> enuLineFlags.eztlfFilledRectangle Then
-                    If Not tLine.oColor.Equals(oPen.Color) Or tLine.nLineStyle <> oPen.DashStyle Then
+                    If Not tLine.oColor.Equals(oPen.Color) Or tLine.nLineStyle <> oPen.DashStyle Or tLine.nLineWidth <> oPen.Width Then
                         oPen.Dispose()
                         oPen = New System.Drawing.Pen(tLine.oColor)
                         oPen.DashStyle = tLine.nLineStyle
@@ -688,6 +696,8 @@ Partial Public Class CGDIPlus
         ' Right beats Center, Middle beats Bottom, and EllipsisChar beats the other trimming
         ' flags.
         oDrawFormat.FormatFlags = StringFormatFlags.NoWrap
+        oDrawFormat.Trimming = StringTrimming.Character
+        oDrawFormat.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.None
         oDrawFormat.LineAlignment = StringAlignment.Near
         oDrawFormat.Alignment = StringAlignment.Near
         If nFormat And enuTextFormat.eztAlignBottom Then oDrawFormat.LineAlignment = StringAlignment.Far
@@ -814,7 +824,7 @@ Partial Public Class CGDIPlus
                         fY1 = fTemp
                     End If
                     Using oPen As New System.Drawing.Pen(.oLineColor)
-                        oGraphics.DrawArc(oPen, fX1, fY1, fX2 - fX1, fY2 - fY1, 0, 360)
+                        oGraphics.DrawArc(oPen, fX1, fY1, fX2 - fX1, fY2 - fY1, .fStartingAngle, .fEndingAngle)
                     End Using
                 End With
             Next nId
@@ -1102,6 +1112,11 @@ Partial Public Class CGDIPlus
             .nNumEllipses = 0
             ReDim .atEllipses(0)
 
+            .nNumArcs = 0
+            .nDrawStartArc = 0
+            .nDrawNumArcs = 0
+            ReDim .atArcs(0)
+
             For nId = 0 To .nNumText - 1
                 .atClipText(nId).oFont.Dispose()
             Next nId
@@ -1206,7 +1221,13 @@ Partial Public Class CGDIPlus
             matBuffers(nBuffer).nScale = matBuffers(mnActiveBuffer).nScale
             matBuffers(nBuffer).nDrawStartLine = 0
             matBuffers(nBuffer).nDrawNumLines = matBuffers(nBuffer).nNumLines
-            DrawPrimitiveLines(nBuffer, moGraphics)
+            If moGraphics Is Nothing Then
+                Using oGraphics As Graphics = moSurface.CreateGraphics()
+                    DrawPrimitiveLines(nBuffer, oGraphics)
+                End Using
+            Else
+                DrawPrimitiveLines(nBuffer, moGraphics)
+            End If
         End If
     End Sub
 
