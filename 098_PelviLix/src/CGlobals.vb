@@ -903,9 +903,8 @@ Public Class CGlobals
         Dim TSpanStatistics As TimeSpan
         Dim dtNow As Date
 
-        ' Any positive nMinutesFrequency only selects the time-based check. The value itself is
-        ' not used, and the threshold below is a fixed one minute. Zero or a negative value forces
-        ' an immediate reset.
+        ' Any positive nMinutesFrequency selects the time-based check, with that many minutes as
+        ' the threshold. Zero or a negative value forces an immediate reset.
         If nMinutesFrequency > 0 Then
             dtNow = System.DateTime.Now
             TSpanStatistics = dtNow.TimeOfDay
@@ -913,11 +912,11 @@ Public Class CGlobals
             ' the most recently constructed instance, so this is the same field only while that
             ' instance is the one in use.
             TSpanStatistics = TSpanStatistics.Subtract(goGlobals.StatisticsResetTime)
-            ' Only time of day is compared, not full dates. Example: last reset 10:00:00, now
-            ' 10:01:30, span 1.5 min, which is more than 1, so the stats reset. Across midnight
-            ' the span goes negative: reset 23:50, now 00:10 gives -23:40, so no reset happens
-            ' until the clock passes 23:51 again.
-            bTimeToReset = (TSpanStatistics.TotalMinutes > 1)
+            ' Only time of day is compared, not full dates. Example with a frequency of 1: last
+            ' reset 10:00:00, now 10:01:30, span 1.5 min, which is more than 1, so the stats reset.
+            ' Across midnight the span goes negative: reset 23:50, now 00:10 gives -23:40, so no
+            ' reset happens until the clock passes 23:50 plus the frequency again.
+            bTimeToReset = (TSpanStatistics.TotalMinutes > nMinutesFrequency)
         Else
             bTimeToReset = True
         End If
@@ -933,7 +932,7 @@ Public Class CGlobals
             mdTotalTimeAnalysis = 0
             mnNumAnalysis = 0
 
-            ' Stores the time of day of this reset, so the next one-minute check is measured from
+            ' Stores the time of day of this reset, so the next interval check is measured from
             ' now.
             mTStatisticsResetTime = System.DateTime.Now.TimeOfDay
 
