@@ -150,6 +150,7 @@ Public Class CGrid
             End If
         ElseIf nDataType Is GetType(Boolean) Then
             If Not IsBool(sData) Then
+                e.Cancel = True
                 MsgBox(TL("'%1' is not a valid value for '%2'.", sData, e.Column.Name), vbOKOnly, TL("Invalid Data"))
                 Return False
             End If
@@ -281,7 +282,7 @@ Public Class CGrid
 
         ' Handles a single-column sort only: " Asc"/" Desc" and brackets are stripped to get the
         ' column name, e.g. "[Name] DESC" gives "Name".
-        If InStr(dvDataView.Sort.ToUpper, "DESC", vbTextCompare) > 0 Then
+        If dvDataView.Sort.Trim.ToUpper.EndsWith(" DESC") Then
             nDir = C1.Win.C1TrueDBGrid.SortDirEnum.Descending
             sField = Replace(dvDataView.Sort, " Desc", "", , , vbTextCompare)
         Else
@@ -327,6 +328,7 @@ Public Class CGrid
             If moGrid.Splits.Item(0).Rows.Count > nRow And nRow >= 0 Then
                 mcolSelection.Add(nRow)
                 mnLastRow = nRow
+                mnShiftRow = nRow
                 moGrid.Row = nRow
                 moGrid.Bookmark = nRow
             End If
@@ -489,10 +491,10 @@ Public Class CGrid
     Public Sub MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
 
         If moGrid.DataSource Is Nothing Then Exit Sub
-        If RightClickOnSelectedRow(e) Then Exit Sub
         mbScrollEnabled = False
-        UpdateRowSelections(False)
         moGrid.AllowSort = mbAllowSort
+        If RightClickOnSelectedRow(e) Then Exit Sub
+        UpdateRowSelections(False)
 
     End Sub
 
@@ -641,13 +643,13 @@ Public Class CGrid
         SyncLock mcolSelection.SyncRoot
             mcolSelection.Clear()
             If bShift Then
-                ' Without Shift the anchor mnShiftRow is left unchanged; only mnLastRow follows
-                ' nEnd.
+                ' Without Shift the anchor mnShiftRow moves to nEnd along with mnLastRow.
                 For v = mnShiftRow To nEnd Step CType(IIf(nEnd > mnShiftRow, 1, -1), Integer)
                     mcolSelection.Add(v)
                 Next
             Else
                 mcolSelection.Add(nEnd)
+                mnShiftRow = nEnd
             End If
         End SyncLock
         mnLastRow = nEnd
