@@ -244,6 +244,7 @@ Public Class CInet
         Catch e As Exception
             msResponse = ""
             mbErrorsOccurred = True
+            If TypeOf (e) Is WebException AndAlso CType(e, WebException).Response IsNot Nothing Then CType(e, WebException).Response.Close()
             If Not TypeOf (e) Is WebException Then Throw e
         Finally
             If moResetEvent IsNot Nothing Then moResetEvent.Set()
@@ -265,18 +266,14 @@ Public Class CInet
                 oUserState.RequestData.Append(Encoding.ASCII.GetString(oUserState.ReadBuffer, 0, nRead))
                 Dim oAsyncResult As IAsyncResult = oResponseStream.BeginRead(oUserState.ReadBuffer, oUserState.Offset, oUserState.BufferSize, New AsyncCallback(AddressOf ReadResponseCallback), oUserState)
             Else
-                ' Only a body of two or more characters is stored. A shorter body leaves
-                ' msResponse unset, so the wait in PostData then ends only through the timeout
-                ' callback.
-                If (oUserState.RequestData.Length > 1) Then
-                    msResponse = oUserState.RequestData.ToString()
-                End If
+                ' The body is stored whatever its length, which ends the wait in PostData.
+                msResponse = oUserState.RequestData.ToString()
                 oResponseStream.Close()
             End If
         Catch e As Exception
             msResponse = ""
             mbErrorsOccurred = True
-            If Not TypeOf (e) Is WebException Then Throw e
+            If Not TypeOf (e) Is WebException AndAlso Not TypeOf (e) Is IOException Then Throw e
         Finally
             If moResetEvent IsNot Nothing Then moResetEvent.Set()
         End Try
