@@ -537,6 +537,7 @@ TRY_TO_OPEN_AGAIN:
         If mbExternalDatabase = False Then
 
             If Len(Dir(sPath)) = 0 Then
+                If moDB IsNot Nothing Then moDB.Close()
                 moDB = moDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
             End If
 
@@ -1161,8 +1162,8 @@ TRY_TO_OPEN_AGAIN:
 
             sKey = alistKey(lnum)
             sKeyTrim = sKey.TrimStart().ToUpper
-            bExist = sKeyTrim.StartsWith(sSearch.ToUpper)
-            If bExist Then
+            If sKeyTrim.StartsWith(sSearch.ToUpper) Then
+                bExist = True
                 acolData = mcolData.Item(sKey)
                 If Not oList.Contains(sKey) Then
                     oList.Add(sKey, acolData)
@@ -1472,17 +1473,20 @@ TRY_TO_OPEN_AGAIN:
         Dim oIniSource As CIni
         Dim sSQL As String
 
-        oIniSource = New CIni(sSourcePath, "INI")
         If mbDatabase = False Then
             Throw New System.NotSupportedException("CopySection is not supported for non-database Ini objects")
         End If
+        oIniSource = New CIni(sSourcePath, "INI")
 
-        ' LIKE is used here, so wildcards in sSectionDestination remove every matching section.
-        sSQL = "DELETE * FROM " & "[" & msTable & "]" & " WHERE Section LIKE '" & modDBUtils.SQLFixup(sSectionDestination) & "'"
-        moDB.Execute(sSQL)
+        Try
+            ' LIKE is used here, so wildcards in sSectionDestination remove every matching section.
+            sSQL = "DELETE * FROM " & "[" & msTable & "]" & " WHERE Section LIKE '" & modDBUtils.SQLFixup(sSectionDestination) & "'"
+            moDB.Execute(sSQL)
 
-        oIniSource.CopyDBSectionTo(msDatabasePath, msTable, sSectionSource, sSectionDestination)
-        oIniSource.Dispose()
+            oIniSource.CopyDBSectionTo(msDatabasePath, msTable, sSectionSource, sSectionDestination)
+        Finally
+            oIniSource.Dispose()
+        End Try
         oIniSource = Nothing
 
         ' The insert did not touch the cache, so it is disposed and rebuilt from the file.
