@@ -164,6 +164,7 @@ Public Class CLogUtils
         ' One file per day and kind, named MMddyy_TradeThrottle.txt and so on. An unknown kind
         ' gives MMddyy_.txt. Written on the caller's thread, bypassing the queue and the locks.
         sFile = modAppUtils.UserAppPath & ARCHIVE_FOLDER & Format(Now, "MMddyy") & "_" & sPrefixFile & ".txt"
+        IO.Directory.CreateDirectory(modAppUtils.UserAppPath & ARCHIVE_FOLDER)
         IO.File.AppendAllText(sFile, modUtility.TIIf(bEmptyLineFirst, vbNewLine, "") & Format(Now, "MMddyy HH:mm:ss") & ": " & sMsg & vbNewLine)
     End Sub
 
