@@ -335,7 +335,7 @@ Public Class COrderUtils
             Case IOrder.enuOrderType.NSEOrderTypeReserveTTO
                 Return modLocalize.TL("RT")
             Case IOrder.enuOrderType.NSEOrderTypeStopLimit
-                Return modLocalize.TL("LI")
+                Return modLocalize.TL("SL")
             Case IOrder.enuOrderType.NSEOrderTypeStopMarket
                 Return modLocalize.TL("SM")
             Case IOrder.enuOrderType.NSEOrderTypeStopTrailing
