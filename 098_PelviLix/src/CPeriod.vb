@@ -281,16 +281,16 @@ Partial Public Class CPeriod
         ElseIf HasParameters(nPeriodicity) Then
             ' Periodicities that need parameters throw ApplicationException when none are
             ' given. This includes the 3-argument overload, which always passes "".
-            Throw New System.ApplicationException("No parameters passed in for " & nPeriodicity.ToString.Substring("enuPeriod".Length))
+            Throw New System.ApplicationException("No parameters passed in for " & nPeriodicity.ToString)
         Else
             ' NaN is printed only if a periodicity without parameters ever formats the value,
             ' which the cases below do not do.
             nCalcValue = Single.NaN
         End If
 
-        ' The unit text is built once and shared by every format below. UNDEFINED gives
-        ' "P"/"Pt" ("S"/"Shares" for volume); PERCENTAGE gives "%"; any other unit, ABSOLUTE
-        ' included, gives the averaging form with its period count, such as "A(14)" or
+        ' The unit text is built once and shared by every format below. UNDEFINED and
+        ' ABSOLUTE give "P"/"Pt" ("S"/"Shares" for volume); PERCENTAGE gives "%"; any other
+        ' unit gives the averaging form with its period count, such as "A(14)" or
         ' "Atr(14)". A nonzero reversal adds ";R" and the amount, so a range of 2 with ATR 14
         ' and reversal 3 reads "2A(14);R3".
         If HasParameters(nPeriodicity) Then
@@ -301,7 +301,7 @@ Partial Public Class CPeriod
             '' Volume - 3B/1H - desc for standard time bases
 
             '' Calculation quantification
-            If nCalcUnit = enuPriceUnit.UNDEFINED Then
+            If nCalcUnit = enuPriceUnit.UNDEFINED OrElse nCalcUnit = enuPriceUnit.ABSOLUTE Then
                 '' Undefinedn units
                 Select Case nFormat
                     Case enuCPeriodDescription.enuShort, enuCPeriodDescription.enuShortTL, enuCPeriodDescription.enuXShort, enuCPeriodDescription.enuXShortTL
@@ -335,12 +335,12 @@ Partial Public Class CPeriod
             Case enuCPeriodDescription.enuRegular
                 Select Case nPeriodicity
 
-                    ' In this format a three-line-break bar whose base is itself prints just
-                    ' "3LINE BREAK" without decoding the compression; the other formats unpack
-                    ' the base from the compression first.
+                    ' A three-line-break bar whose base is itself unpacks the base from the
+                    ' compression first, as in the other formats.
                     Case enuPeriodicity.rigL3B
                         If nBasePeriodicity = enuPeriodicity.rigL3B Then
-                            Return "3LINE BREAK"
+                            DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
+                            Return "3LINE BREAK - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                         Else
                             ' The base is described through the 3-argument overload, which
                             ' describes it as its own base with no parameters. A calculated
@@ -625,24 +625,24 @@ Partial Public Class CPeriod
                         If nBasePeriodicity = enuPeriodicity.rigS Then
                             Return "VOL - " & Format(nCalcValue) & sUnit.ToUpper
                         Else
-                            ' This format joins the base with a comma; all the other formats,
-                            ' enuShortTL included, use "/", which is the separator
+                            ' This format joins the base with "/", as all the other formats,
+                            ' enuShortTL included, do; it is the separator
                             ' ParseTimeframe looks for.
-                            Return "VOL - " & Format(nCalcValue) & sUnit.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
+                            Return "VOL - " & Format(nCalcValue) & sUnit.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
                         End If
 
                     Case enuPeriodicity.rigR
                         If nBasePeriodicity = enuPeriodicity.rigR Then
                             Return "RN - " & Format(nCalcValue) & sUnit.ToUpper
                         Else
-                            Return "RN - " & Format(nCalcValue) & sUnit.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
+                            Return "RN - " & Format(nCalcValue) & sUnit.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
                         End If
 
                     Case enuPeriodicity.rigRK
                         If nBasePeriodicity = enuPeriodicity.rigRK Then
                             Return "RK - " & Format(nCalcValue) & sUnit.ToUpper
                         Else
-                            Return "RK - " & Format(nCalcValue) & sUnit.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
+                            Return "RK - " & Format(nCalcValue) & sUnit.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
                         End If
 
                     Case enuPeriodicity.rigH
@@ -656,7 +656,7 @@ Partial Public Class CPeriod
                         If nBasePeriodicity = enuPeriodicity.rigF Then
                             Return "P&F - " & Format(nCalcValue) & sUnit.ToUpper
                         Else
-                            Return "P&F - " & Format(nCalcValue) & sUnit.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
+                            Return "P&F - " & Format(nCalcValue) & sUnit.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & bCalcBodyBased
                         End If
 
                     Case enuPeriodicity.rigT
@@ -955,7 +955,9 @@ Partial Public Class CPeriod
                 nBaseCompression = 1
             ' Three-line-break and Heikin-Ashi bars parse their base text recursively and pack
             ' it into the compression with CodeCompression(enuPeriodicity, Short).
-            Case StrComp(GetDescription(enuPeriodicity.rigL3B, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0
+            ' A three-line-break description always carries its base, so only its main part,
+            ' before the "-", is compared.
+            Case StrComp(GetDescription(enuPeriodicity.rigL3B, nCompression, nFormat).Split("-"c)(0).Trim, sMainDescription, CompareMethod.Text) = 0
                 nPeriodicity = enuPeriodicity.rigL3B
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
                 nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
@@ -1359,7 +1361,7 @@ Partial Public Class CPeriod
             nPeriodicity = enuPeriodicity.rigS
         End If
         nPos = InStr(sDescription, "R", CompareMethod.Text)
-        If nPeriodicity = enuPeriodicity.rigNone AndAlso nPos >= 1 AndAlso nPos <= 5 Then
+        If nPeriodicity = enuPeriodicity.rigNone AndAlso nPos >= 1 AndAlso nPos <= 5 AndAlso InStr(sDescription, "RK", CompareMethod.Text) = 0 AndAlso InStr(sDescription, "RENKO", CompareMethod.Text) = 0 Then
             nPeriodicity = enuPeriodicity.rigR
         End If
         ' "3L" must start within the first 3 characters. The later name checks accept any
