@@ -138,6 +138,7 @@ Public Class CPlottableUtil
     Public Shared Sub SavePlottable(ByVal oPlottable As CPlottableBase, ByVal bSaveParameters As Boolean, ByVal bSaveLineStyles As Boolean, ByVal oIni As CIni, ByVal sSection As String)
         ' Unlike LoadLineStyles, this has no Nothing check on the plottable.
         Dim n As Integer
+        Dim sBaseSection As String = sSection
 
         ' The prefix rule must stay identical to the one in LoadPlottable, or saved settings are
         ' not found on load.
@@ -170,9 +171,9 @@ Public Class CPlottableUtil
         ' prefix. Otherwise a flag left there by an earlier save would be picked up by the second
         ' check in LoadPlottable and switch the mode back on.
         oIni.SaveData(sSection, "HeatMap", oPlottable.HeatMap)
-        If oPlottable.HeatMap = False Then oIni.SaveData("Heatmap_" & sSection, "HeatMap", False)
+        If oPlottable.HeatMap = False Then oIni.SaveData("Heatmap_" & sBaseSection, "HeatMap", False)
         oIni.SaveData(sSection, "MarketVision", oPlottable.MarketVision)
-        If oPlottable.MarketVision = False Then oIni.SaveData("MarketVision_" & sSection, "MarketVision", False)
+        If oPlottable.MarketVision = False Then oIni.SaveData("MarketVision_" & sBaseSection, "MarketVision", False)
 
         ' Both modes write the same three color keys; only one set exists per section.
         If oPlottable.HeatMap = True Then
