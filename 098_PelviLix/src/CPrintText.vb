@@ -56,6 +56,7 @@ Public Class CPrintText
 
         oDlg.Document = oPrintDoc 'Print Dialog print it's own control
 
+        Try
         If oDlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
             masLines = Split(sText, ControlChars.CrLf)
             mnPageNumber = 1
@@ -68,8 +69,10 @@ Public Class CPrintText
                 RemoveHandler oPrintDoc.PrintPage, New PrintPageEventHandler(AddressOf PrintPageHandler)
             End Try
         End If
-        oDlg.Dispose()
-        oPrintDoc.Dispose()
+        Finally
+            oDlg.Dispose()
+            oPrintDoc.Dispose()
+        End Try
     End Sub
 
     Private Sub PrintPageHandler(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
@@ -121,13 +124,14 @@ Public Class CPrintText
 
         Dim fSizeOfALine As Single = g.MeasureString("Dummy_pPqQW", oFont).Height 'Get standard height
         Dim fHeight As Single
+        Dim fTop As Single = fY
 
         'Print the body
-        While mnLine < masLines.Length - 1 AndAlso fY + fSizeOfALine < e.MarginBounds.Bottom - (fSizeOfALine * 2)
+        While mnLine < masLines.Length AndAlso fY + fSizeOfALine < e.MarginBounds.Bottom - (fSizeOfALine * 2)
             'Get the line height (the font might change)
             fHeight = g.MeasureString(masLines(mnLine), oFont, oSize).Height
             'Is the line going to fit in the available height?
-            If fY + fHeight <= e.MarginBounds.Bottom - (fSizeOfALine * 2) Then
+            If fY + fHeight <= e.MarginBounds.Bottom - (fSizeOfALine * 2) OrElse fY = fTop Then
                 oRect.X = fX
                 oRect.Y = fY
                 oRect.Width = e.MarginBounds.Width
@@ -144,7 +148,8 @@ Public Class CPrintText
             End If
         End While
 
-        e.HasMorePages = mnLine < masLines.Length - 1
+        e.HasMorePages = mnLine < masLines.Length
+        oFont.Dispose()
     End Sub
 
     Protected Overridable Sub PrintFooter(ByVal fX As Single, ByRef fY As Single, ByVal e As Printing.PrintPageEventArgs)
