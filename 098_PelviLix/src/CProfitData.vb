@@ -425,6 +425,7 @@ Imports CallaRo
             Else
                 sExtraSymbol = "USD" & sCurrency
             End If
+            bDPUSDBase = sExtraSymbol.StartsWith("USD")
 
             oIData = goIDataServer.GetDataReference(sExtraSymbol, oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, Nothing)
             If Not oIData.InvalidSymbol Then
