@@ -54,7 +54,7 @@ Public Class CSWLiveAppComm
         Dim oResult As IAsyncResult
 
         ' This executes SendImage asynchronously returning the oResult
-        oResult = oDelegate.BeginInvoke(abData, Nothing, Nothing)
+        oResult = oDelegate.BeginInvoke(abData, AddressOf EndSendImageAsych, oDelegate)
 
         ' This waits for the SendImage oResult to complete (asyncwise)
         WaitForResult(oResult, TimeSpan.FromSeconds(TIME_OUT))
@@ -64,6 +64,14 @@ Public Class CSWLiveAppComm
             MsgBox(TL("SignalWatch Live application communication is down, please restart SignalWatch Live."), MsgBoxStyle.Information, TL("Connection failed"))
         End If
 
+	End Sub
+
+	Private Sub EndSendImageAsych(ByVal oResult As IAsyncResult)
+		Try
+			CType(oResult.AsyncState, del_SendImageAsych).EndInvoke(oResult)
+		Catch ex As Exception
+			Log(String.Format("Error sending image to '{0}': {1}", SW_PRODUCT_NAME, ex.Message))
+		End Try
 	End Sub
 
 	' Used from main EXE, is one way, requesting a data load
@@ -96,7 +104,7 @@ Public Class CSWLiveAppComm
 
 		moRootKey = Registry.CurrentUser.OpenSubKey("SOFTWARE", True)
 
-		Dim rsubKey As RegistryKey
+		Dim rsubKey As RegistryKey = Nothing
 		Dim strPort As String = ""
 
 		Try
@@ -105,9 +113,11 @@ Public Class CSWLiveAppComm
 			If rsubKey.ValueCount > 0 Then
 				strPort = CStr(rsubKey.GetValue("ControlPort"))
 			End If
-			rsubKey.Close()
 		Catch ex As Exception
 			Log(String.Format("Could not get '{0}' channel's port!", SW_PRODUCT_NAME))
+		Finally
+			If Not rsubKey Is Nothing Then rsubKey.Close()
+			If Not moRootKey Is Nothing Then moRootKey.Close()
 		End Try
 
 		Return strPort
