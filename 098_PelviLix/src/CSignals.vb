@@ -153,14 +153,15 @@ Public Class CSignals
     End Property
 
     ''' <summary>
-    ''' Replaces the zones with a copy sized to anZones, whatever the current signal count. A
+    ''' Replaces the zones with a copy sized to anZones, but never below the allocated slots. A
     ''' Nothing argument throws on Length.
     ''' </summary>
     Public Sub SetPCDChartZone(ByVal anZones() As CallaRo.enuPCDChartZone)
+        Dim nLen As Integer = Math.Max(anZones.Length, mnNumAlloc)
         If manZone Is Nothing Then
-            ReDim manZone(anZones.Length - 1)
+            ReDim manZone(nLen - 1)
         Else
-            If Not manZone.Length = anZones.Length Then ReDim manZone(anZones.Length - 1)
+            If Not manZone.Length = nLen Then ReDim manZone(nLen - 1)
         End If
         Array.Copy(anZones, manZone, anZones.Length)
     End Sub
