@@ -278,7 +278,10 @@ Public Class CStrategyBlockUtils
         ' A start with no counterpart is pulled to the first record rather than failing.
         If nStartRecTo < 0 Then nStartRecTo = 0
 
-        If nNumRec = 0 Then Return True
+        If nNumRec = 0 Then
+            nStartRec = nStartRecTo
+            Return True
+        End If
 
         nEndRec = nStartRec + nNumRec - 1
 
@@ -653,6 +656,7 @@ Public Class CStrategyBlockUtils
 
             oWriter.WriteLine(sLine)
         Next
+        oWriter.Close()
 
     End Sub
 
@@ -943,7 +947,7 @@ Public Class CStrategyBlockUtils
         If oAlignPeriod.BasePeriodicity = CallaRo.enuPeriodicity.T_UNDEF Then
             ' Use trade period for selected period
             oTradePeriodNew = modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, _
-                  oDP.Exchange, CallaRo.enuPeriodicity.T_INTRADAY_MINUTE, 1, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
+                  oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, CallaRo.enuPeriodicity.T_INTRADAY_MINUTE, 1, CallaRo.enuNSTimeZone.NST_EXCHANGE, _
                   nPriceKey, oDP.Periodicity, True, Nothing)
         Else
             ' Use trade period for comressed period - for Synthetic period - use Base instead of period
