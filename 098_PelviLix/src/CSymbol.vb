@@ -190,6 +190,7 @@ Public Class CSymbol
             If bSymbolsDBOnly Then
                 mrsDatabase = Nothing
                 msTable = CSymbol.GetSymTable(sSymbol, manSymbolTypes(nIndex))
+                msSymbol = sSymbol
                 SetInDatabaseFlag()
             Else
                 SetSymbolInternal(sSymbol, "CSymbol.LookupDBSymbol", False)
@@ -957,7 +958,7 @@ Public Class CSymbol
             Case enuFieldType.knFieldTypeLong
                 CheckFieldType = (fld.Type = dao.DataTypeEnum.dbByte Or fld.Type = dao.DataTypeEnum.dbBigInt Or fld.Type = dao.DataTypeEnum.dbLong Or fld.Type = dao.DataTypeEnum.dbInteger)
             Case enuFieldType.knFieldTypeDouble
-                CheckFieldType = (fld.Type = dao.DataTypeEnum.dbSingle)
+                CheckFieldType = (fld.Type = dao.DataTypeEnum.dbDouble)
             Case enuFieldType.knFieldTypeSingleDouble
                 CheckFieldType = (fld.Type = dao.DataTypeEnum.dbSingle Or fld.Type = dao.DataTypeEnum.dbDouble Or fld.Type = dao.DataTypeEnum.dbCurrency)
             Case enuFieldType.knFieldTypeBinary
@@ -1026,6 +1027,8 @@ Public Class CSymbol
         mfTypicalPrice = 0
         mdPip = Nothing
         mdSpread = Nothing
+        mdTickSize = 0
+        mnCurrencyIndicator = enuGlobalCurrencyIndicator.knCurrencyIndicatorNotGlobal
         mdCurrencyRate = 1
         mdLeverage = 1
         ' Non-futures keep 1/1/1970. For futures, Expires replaces it, and a NULL Expires reads as
@@ -1331,14 +1334,14 @@ Public Class CSymbol
         symSource.Initialize(tDPTarget.sSymbol, tDPTarget.sCountry, tDPTarget.sExchange, tDPTarget.nSymbolType, sClient)
 
         ' This closes this instance's recordsets; symTarget keeps its own.
-        CloseRecordsetsObjects()
+        CloseRecordsets(True)
         ' A target already in the confirm or focus list is returned. Otherwise it is returned only
         ' when bAdd is set.
         If symTarget.InConfirmList Or symTarget.InFocusList Then Return symSource
 
-        If bAdd = False Then Return Nothing
+        If bAdd = False Then symTarget.Dispose() : Return Nothing
         symSource.Initialize(tDPTarget.sSymbol, tDPTarget.sCountry, tDPTarget.sExchange, tDPTarget.nSymbolType, sClient)
-        CloseRecordsetsObjects()
+        CloseRecordsets(True)
         Return symSource
 
     End Function
