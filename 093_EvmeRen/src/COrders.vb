@@ -3107,10 +3107,8 @@ Public Class COrders
         If aoOrderTradePlan(0).fQuantity = 0.0F Then Return 0.0F
 
         ' Compute the percentage based on the ratio of Profit/Loss:Total Invested.
-        fTotalTrans /= Math.Abs(aoOrderTradePlan(0).fQuantity)
-        ' The margin is divided by the first entry's absolute quantity before it is used as the
-        ' divisor. A margin of 1000 with a first quantity of 100 gives 10, and a profit of 200
-        ' then gives 20. A zero margin or zero first quantity returns 0.
+        ' The margin counts every share, so profit over margin is the fraction gained: a profit
+        ' of 200 on a margin of 1000 gives 0.2. A zero margin or zero first quantity returns 0.
         fPct = CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, True) 'weighted by investmemt
         Return fPct / fTotalTrans
     End Function
@@ -3170,7 +3168,6 @@ Public Class COrders
 
         ' Compute the percentage based on the ratio of Profit/Loss:Total Invested.
         ' Calculates unweighted.
-        fTotalTrans /= Math.Abs(aoOrderTradePlan(0).fQuantity)
         fPct = CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, False)
         Return fPct / fTotalTrans
     End Function

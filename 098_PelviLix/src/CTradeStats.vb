@@ -189,8 +189,8 @@ Public Class CTradeStats
         If colPositionsSrc.Count >= 2 Then
             For i As Integer = 0 To colPositionsSrc.Count - 1
                 ' Flattening happens only when some option leg's size differs from the smallest
-                ' leg. Pair and group rules need matching sizes: MarginEx2 needs equal absolute
-                ' quantities, MarginEx3 and MarginEx4 need equal signed ones. For example, legs of
+                ' leg. Pair and group rules need matching sizes: MarginEx2, MarginEx3 and MarginEx4
+                ' need equal absolute quantities. For example, legs of
                 ' 100 and -300 become 100, -100, -100, -100, so a pairing can match.
                 bSomeOptionsHedged = bSomeOptionsHedged OrElse (Not colPositionsSrc(i).Contract Is Nothing AndAlso Math.Abs(colPositionsSrc(i).Quantity) <> fMinQuantity)
             Next
@@ -329,7 +329,7 @@ Public Class CTradeStats
                     fMarginPerShare = positioninfo.EntryPrice + Math.Max(iTmp1, iTmp2)
                 End If
             Case Else
-                fMarginPerShare = Math.Abs(positioninfo.Quantity) * positioninfo.EntryPrice
+                fMarginPerShare = positioninfo.EntryPrice
         End Select
 
         dMargin = Math.Abs(positioninfo.Quantity) * fMarginPerShare
@@ -493,7 +493,7 @@ Public Class CTradeStats
             Return False
         End If
 
-        If positioninfoContract2.Contract.ExpirationDate <> positioninfoContract2.Contract.ExpirationDate Then
+        If positioninfoContract2.Contract.ExpirationDate <> positioninfoContract3.Contract.ExpirationDate Then
             Return False
         End If
 
@@ -501,7 +501,7 @@ Public Class CTradeStats
             Return False
         End If
 
-        If positioninfoContract1.Quantity <> positioninfoContract2.Quantity OrElse positioninfoContract1.Quantity <> positioninfoContract3.Quantity Then
+        If Math.Abs(positioninfoContract1.Quantity) <> Math.Abs(positioninfoContract2.Quantity) OrElse Math.Abs(positioninfoContract1.Quantity) <> Math.Abs(positioninfoContract3.Quantity) Then
             Return False
         End If
 
@@ -529,7 +529,7 @@ Public Class CTradeStats
         End If
     End Function
     ''' <summary>
-    ''' Four options on the same underlying with the same expiry and the same quantity.
+    ''' Four options on the same underlying with the same expiry and the same absolute quantity.
     ''' Positive-quantity legs fill the first two slots and negative ones fill the last two.
     ''' </summary>
     Private Shared Function MarginEx4(ByVal colPositions As List(Of CPositionInfo), ByVal fStockLeverage As Single, ByRef dMargin As Double) As Boolean
@@ -552,7 +552,7 @@ Public Class CTradeStats
             Return False
         End If
 
-        If colPositions(0).Quantity <> colPositions(1).Quantity OrElse colPositions(0).Quantity <> colPositions(2).Quantity OrElse colPositions(0).Quantity <> colPositions(3).Quantity Then
+        If Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(1).Quantity) OrElse Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(2).Quantity) OrElse Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(3).Quantity) Then
             Return False
         End If
 
@@ -664,7 +664,7 @@ Public Class CTradeStats
             fQuantityLeft = Math.Abs(colPositionsSrc(i).Quantity)
             While fQuantityLeft >= fMinQuantity * 0.05F
                 positioninfo = colPositionsSrc(i).Clone()
-                positioninfo.Quantity = TIIf(fQuantityLeft > fMinQuantity * 0.95F, TIIf(fQuantity > 0, fMinQuantity, -fMinQuantity), fQuantity)
+                positioninfo.Quantity = TIIf(fQuantityLeft > fMinQuantity * 0.95F, TIIf(fQuantity > 0, fMinQuantity, -fMinQuantity), TIIf(fQuantity > 0, fQuantityLeft, -fQuantityLeft))
                 colPositions.Add(positioninfo)
                 fQuantityLeft = fQuantityLeft - fMinQuantity
                 ' More than 10 lots would make the combination search too costly. When that limit
