@@ -63,6 +63,7 @@ Public Class CWebRequest
         Dim itemNode As XmlNode
         Dim nIndex As Integer
         Dim moUri As Uri
+        Dim moIconUri As Uri
         Dim bDownloadData As Boolean
         Dim sPath As String
         Dim sIconPath As String
@@ -115,7 +116,7 @@ Public Class CWebRequest
                     End If
                     'Get Link
                     itemNode = nodeList.Item(nIndex).SelectSingleNode("link")
-                    If (Not itemNode Is Nothing) AndAlso Not bDownloadData Then
+                    If (Not itemNode Is Nothing) Then
                         masLink(nIndex) = FixUTF8Encoding(itemNode.InnerText)
                         'Get HOST
                         Dim asLink() As String = masLink(nIndex).Split("*"c)
@@ -125,8 +126,8 @@ Public Class CWebRequest
                             moUri = New Uri(masLink(nIndex))
                         End If
                         masHost(nIndex) = moUri.Host
-                        If DownloadNewsIcon(masHost(nIndex), sPath) Then
-                            moUri = New Uri("http://" + moUri.Authority + "/favicon.ico")
+                        If Not bDownloadData AndAlso DownloadNewsIcon(masHost(nIndex), sPath) Then
+                            moIconUri = New Uri("http://" + moUri.Authority + "/favicon.ico")
                             bDownloadData = True
                             sIconPath = sPath
                         End If
@@ -154,7 +155,7 @@ Public Class CWebRequest
                 CreateHTMLString()
                 If bDownloadData Then
                     moIconClient = New System.Net.WebClient()
-                    moIconClient.DownloadFileAsync(moUri, sIconPath)
+                    moIconClient.DownloadFileAsync(moIconUri, sIconPath, sIconPath)
                 End If
 
             End If
@@ -166,8 +167,8 @@ Public Class CWebRequest
     ' Fix some MS UTF Code.
     '*******************************************************************************
     Private Function FixUTF8Encoding(ByVal sValue As String) As String
-        Dim asOldData() As String = {"â€œ", "â€", "â€˜", "â€™", "â€¦", "â€""", "â€"""}
-        Dim asNewData() As String = {"""", """", "'", "'", "...", "-", "-"}
+        Dim asOldData() As String = {"â€œ", "â€˜", "â€™", "â€¦", "â€""", "â€""", "â€"}
+        Dim asNewData() As String = {"""", "'", "'", "...", "-", "-", """"}
         Dim nLoop As Integer
 
         For nLoop = 0 To asOldData.Length - 1
@@ -181,9 +182,9 @@ Public Class CWebRequest
         Dim sHTMLData As String
         Dim sPath As String
         sHTMLData = GetHeader()
-        If masLink.Length < 2 Then Exit Sub
-        sHTMLData += "<table "
-        For nIndex = 0 To masLink.Length - 2
+        If masLink.Length < 1 Then Exit Sub
+        sHTMLData += "<table>"
+        For nIndex = 0 To masLink.Length - 1
             If DownloadNewsIcon(masHost(nIndex), sPath) OrElse
                New FileInfo(sPath).Length = 0 Then
                 sHTMLData += "<tr><td rowspan=2> </td>" +
@@ -193,7 +194,7 @@ Public Class CWebRequest
                 " <td class='rsstitle'><a href='" + WebUtility.HtmlEncode(masLink(nIndex)) + "'><b>" + WebUtility.HtmlEncode(masTitle(nIndex)) + "</b></a></td>"
             End If
             sHTMLData += "<td class='date'>" + GetRelativeDateValue(madDate(nIndex)) + "</td></tr>"
-            sHTMLData += "<tr><td class='desc' colspan=2> " + masDescription(nIndex) + "</td></tr>"
+            sHTMLData += "<tr><td class='desc' colspan=2> " + WebUtility.HtmlEncode(masDescription(nIndex)) + "</td></tr>"
             sHTMLData += "<tr><td colspan=3><hr></td></tr>"
         Next
         sPath = modAppUtils.UserAppPath + "\bitmaps\News\PoweredbyYahoo.png"
@@ -291,6 +292,9 @@ Public Class CWebRequest
     Private Sub moIconClient_DownloadFileCompleted(sender As Object, e As AsyncCompletedEventArgs) Handles moIconClient.DownloadFileCompleted
         Try
             If masLink Is Nothing Then Exit Sub
+            If e.Error IsNot Nothing AndAlso Not File.Exists(CStr(e.UserState)) Then
+                File.Create(CStr(e.UserState)).Close()
+            End If
 
             Dim nLen As Integer
             nLen = masHost.Length
@@ -301,7 +305,7 @@ Public Class CWebRequest
             Dim bDownloadData As Boolean
             For nIndex = 0 To nLen - 1
                 If masHost(nIndex).Length > 0 Then
-                    Dim moUri As New Uri(masLink(nIndex).Split("*"c)(1))
+                    Dim moUri As New Uri(If(masLink(nIndex).Contains("*"), masLink(nIndex).Split("*"c)(1), masLink(nIndex)))
                     If DownloadNewsIcon(moUri.Host, sIconPath) Then
                         moIconURL = New Uri("http://" + moUri.Authority + "/favicon.ico")
                         bDownloadData = True
@@ -312,7 +316,7 @@ Public Class CWebRequest
             CreateHTMLString()
             If bDownloadData Then
                 moIconClient = New System.Net.WebClient()
-                moIconClient.DownloadFileAsync(moIconURL, sIconPath)
+                moIconClient.DownloadFileAsync(moIconURL, sIconPath, sIconPath)
             End If
         Catch ex As Exception
 
