@@ -186,7 +186,7 @@ Public Class CWindowsOSInfo
             Case enuOSVersion.enuOSVersionWin2003Server
                 sName = "Windows 2003 Server"
             Case enuOSVersion.enuOSVersionWinXP
-                sName = "Windows XP " + IIf(nSuiteMask = VER_SUITE_PERSONAL, "Home", "Professional")
+                sName = "Windows XP " + IIf((nSuiteMask And VER_SUITE_PERSONAL) <> 0, "Home", "Professional")
             Case enuOSVersion.enuOSVersionWinXP64
                 sName = "Windows XP Professional x64-bit"
             Case enuOSVersion.enuOSVersionWinLonghorn
@@ -309,6 +309,9 @@ Public Class CWindowsOSInfo
                                 Else
                                     nOSVersion = enuOSVersion.enuOSVersionWinLonghorn
                                 End If
+                            Case Else
+                                ' unknown
+                                nOSVersion = enuOSVersion.enuOSVersionWinNTx
                         End Select
                     Case Else
                         ' unknown
