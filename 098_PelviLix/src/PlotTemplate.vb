@@ -179,9 +179,10 @@ Public Class CPlotTemplate
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub Reset(ByVal nType As enuPlotType)
-        ' ProgName is not cleared, so it may still hold the name derived before the reset.
+        ' ProgName is cleared so it is derived again from the new ProgID.
         mnType = nType
         msProgID = ""
+        msProgName = Nothing
         moPlottable = Nothing
         mnPlotArea = -1
         mnSubProgId = 0
