@@ -358,6 +358,8 @@ Partial Public Class ctlCmbPC
 
         Dim oPeriod As CPeriod
 
+        MyBase.OnKeyPress(e)
+
         ' With editing off, every typed character is swallowed.
         If Not mbEditable Then
             e.Handled = True
@@ -397,6 +399,7 @@ Partial Public Class ctlCmbPC
     ''' unchanged and stops.
     ''' </summary>
     Protected Overrides Sub OnDropDownStyleChanged(ByVal e As System.EventArgs)
+        MyBase.OnDropDownStyleChanged(e)
         Select Case MyBase.DropDownStyle
             Case System.Windows.Forms.ComboBoxStyle.DropDown
                 Editable = True
@@ -413,8 +416,9 @@ Partial Public Class ctlCmbPC
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
         Dim KeyCode As Short = e.KeyCode
         If Not mbEditable Then
-            If KeyCode = 46 Or KeyCode = 8 Then KeyCode = 0 'Backspace and Delete
+            If KeyCode = 46 Or KeyCode = 8 Then e.Handled = True 'Backspace and Delete
         End If
+        MyBase.OnKeyDown(e)
     End Sub
 
     Private Sub ctlCmbPC_Resize(eventSender As System.Object, eventArgs As System.EventArgs) Handles MyBase.Resize
