@@ -55,9 +55,10 @@ Partial Public Class ctlHistogramPlot
         ' Paint draws nothing while this flag is set.
         mbInitializing = True
 
-        ' Only the two-axis overload sets mfMinScale, mafValues2, mbRange, mbRegression and
-        ' mbPercent2. Here they keep whatever an earlier call left.
+        ' Only the two-axis overload sets mfMinScale, mafValues2, mbRegression and
+        ' mbPercent2. Here they keep whatever an earlier call left, and range mode is off.
         mbTwoYAxes = False
+        mbRange = False
 
         msYAxisCaption = sYCaption
 
@@ -194,13 +195,14 @@ Partial Public Class ctlHistogramPlot
         oGraphics.Clear(Color.White)
 
         ' Clear leaves an empty white control.
-        If mbClear = True Then Exit Sub ' clear
+        If mbClear = True Then oPen.Dispose() : oBrush.Dispose() : oFont.Dispose() : oFormat.Dispose() : Exit Sub ' clear
 
         fMax = DetermineScale(mafValues, False)
+        If mbRange = True Then fMax = Math.Max(fMax, DetermineScale(mafValues2, False))
 
         ' A rounded scale of exactly zero leaves the plot blank, for example when mfMaxScale and
         ' all values are 0.
-        If fMax = 0 Then Exit Sub
+        If fMax = 0 Then oPen.Dispose() : oBrush.Dispose() : oFont.Dispose() : oFormat.Dispose() : Exit Sub
 
         If mbTwoYAxes = True Then
 
@@ -216,9 +218,9 @@ Partial Public Class ctlHistogramPlot
             XAxisLabels(oGraphics, New Point(50 - 8, nYOords), New Point(nXOords - 8, nYOords), 0, mnNumX, mnNumX + 1)
 
             ' The maximum is passed first so labels descend from the top. The labels use the
-            ' stored scale, not fMax.
+            ' stored scale, or fMax when the stored maximum is 0.
             YAxisLabels(oGraphics, New Point(18, 4), New Point(18, nYOords - 6),
-               mfMaxScale, mfMinScale, mnGridY, False)
+               If(mfMaxScale = 0, fMax, mfMaxScale), mfMinScale, mnGridY, False)
 
             ' In range mode both arrays share the first scale, so no second-axis labels or caption
             ' are drawn.
@@ -248,6 +250,7 @@ Partial Public Class ctlHistogramPlot
                 oGraphics.DrawString(msYAxisCaption2, oFont, oBrush, nXOords + 35,
                    (100 - (oSizeF.Width / 2)), oFormat)
 
+                oFont.Dispose()
                 oFont = New Font("Arial", 12)
                 ' Both dash strips are placed from the same measured string, so they sit at the
                 ' same height on both sides. The coloured strip on the left marks the first-axis
@@ -258,6 +261,7 @@ Partial Public Class ctlHistogramPlot
                     (100 - (oSizeF.Width / 2)), oFormat)
 
 
+                oBrush.Dispose()
                 oBrush = New SolidBrush(IIf(mbShowlong, Color.Green, Color.Red))
 
                 oSizeF = oGraphics.MeasureString(s + msYAxisCaption, oFont)
@@ -315,7 +319,7 @@ Partial Public Class ctlHistogramPlot
 
         ' The clamp writes the field, so later drawing in this paint, and in later paints, uses
         ' the reduced count.
-        If afData.Length < mnNumX Then mnNumX = afData.Length ' for smooth, we return 1 fewer points
+        If afData.Length <= mnNumX Then mnNumX = afData.Length - 1 ' for smooth, we return 1 fewer points
 
         If mnNumX < 1 Then Exit Sub
 
@@ -403,8 +407,8 @@ Partial Public Class ctlHistogramPlot
             Exit Sub
         End If
 
-        If afData.Length < nNumSamples Then
-            nNumSamples = afData.Length
+        If afData.Length <= nNumSamples Then
+            nNumSamples = afData.Length - 1
         End If
 
         If nNumSamples <= 1 Then
@@ -421,10 +425,10 @@ Partial Public Class ctlHistogramPlot
         dUnitWidthX = CDbl(Me.Width - 50 - 50) / CDbl(mnNumX - 0)
         dUnitHeightY = (Me.Height - mnYBottom - mnYTop) / (fAbsMax - fMin)
 
-        ReDim aoPoints(mnNumX - 1)
+        ReDim aoPoints(nNumSamples - 1)
 
-        ' The loop runs to mnNumX, not nNumSamples; nNumSamples only decides the early exit.
-        For i = 1 To mnNumX
+        ' The loop runs to nNumSamples, which is limited to the indices present in afData.
+        For i = 1 To nNumSamples
 
             fValue = afData(i)
 
@@ -457,16 +461,16 @@ Partial Public Class ctlHistogramPlot
 
         If afDataMax Is Nothing Then Exit Sub
 
-        If afDataMin.Length < mnNumX Then mnNumX = afDataMin.Length ' for smooth, we return 1 fewer points
+        If afDataMin.Length <= mnNumX Then mnNumX = afDataMin.Length - 1 ' for smooth, we return 1 fewer points
 
-        If afDataMax.Length < mnNumX Then mnNumX = afDataMax.Length ' for smooth, we return 1 fewer points
+        If afDataMax.Length <= mnNumX Then mnNumX = afDataMax.Length - 1 ' for smooth, we return 1 fewer points
 
         If mnNumX < 1 Then Exit Sub
 
         dUnitWidthX = CDbl(Me.Width - 50 - 50) / CDbl(mnNumX - 0)
 
         ' The scale runs from zero at the baseline, with fScale taken from DetermineScale over the
-        ' min array. Each bar spans from its max value down to its min value.
+        ' min and max arrays. Each bar spans from its max value down to its min value.
         dUnitHeightY = (Me.Height - mnYBottom - mnYTop) / (fScale - 0)
 
         fHistWidth = dUnitWidthX / 3
