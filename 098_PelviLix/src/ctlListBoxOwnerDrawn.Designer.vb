@@ -4,8 +4,8 @@ Partial Class ctlListBoxOwnerDrawn
     'Form overrides dispose to clean up the component list.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
+            Clear()
             If Not (components Is Nothing) Then
-                Clear()
                 components.Dispose()
             End If
         End If
