@@ -371,7 +371,7 @@ Public Class ctlPlottableSettings
                         ReDim Preserve maoValueBoolean(maoValueBoolean.Length)
                         maoValueBoolean(maoValueBoolean.Length - 1) = New CheckBox
                         With maoValueBoolean(maoValueBoolean.Length - 1)
-                            .Tag = nParam
+                            .Tag = nParamIndex
                             .Parent = Me.fraParameters
                             AddHandler .CheckedChanged, AddressOf ParamValue_Changed
                         End With 'oValueBoolean
@@ -422,7 +422,7 @@ Public Class ctlPlottableSettings
                         ReDim Preserve maoValueString(maoValueString.Length)
                         maoValueString(maoValueString.Length - 1) = New TextBox
                         With maoValueString(maoValueString.Length - 1)
-                            .Tag = nParam
+                            .Tag = nParamIndex
                             .Parent = Me.fraParameters
                             AddHandler .Leave, AddressOf ParamValue_Changed
                         End With 'oValueString
@@ -440,7 +440,7 @@ Public Class ctlPlottableSettings
                                 oEnumItem = New TypeListItem(asEnumStrings.GetValue(nItem), aoEnumIndexes.GetValue(nItem))
                                 .Items.Add(oEnumItem)
                             Next nItem
-                            .Tag = nParam
+                            .Tag = nParamIndex
                             .Parent = Me.fraParameters
                             AddHandler .SelectedIndexChanged, AddressOf ParamValue_Changed
                         End With 'oValueEnum
@@ -509,8 +509,10 @@ Public Class ctlPlottableSettings
 
             ' Here the index is set before the handlers are attached, so nothing fires.
             ' ReSetLinePropertyControls is called directly to apply the first line's locks.
-            cmbLineName.SelectedIndex = 0
-            ReSetLinePropertyControls(0)
+            If oPlottable.NumLines > 0 Then
+                cmbLineName.SelectedIndex = 0
+                ReSetLinePropertyControls(0)
+            End If
 
             AddHandler cmbLineName.SelectedIndexChanged, AddressOf cmbLineName_SelectedIndexChanged
             AddHandler cmbLineStyle.SelectedIndexChanged, AddressOf cmbLineStyle_SelectedIndexChanged
@@ -687,8 +689,8 @@ Public Class ctlPlottableSettings
                 ' editable parameters follow.
                 If nParamIndex Mod mnTOP = 0 Then
                     Dim bEndParameter As Boolean = True
-                    For nNextParam As Integer = nParamIndex To oPlottable.NumParameters - 1
-                        If Not TypeOf oPlottable Is CallaRo.CPatternBase OrElse DirectCast(oPlottable, CallaRo.CPatternBase).ParameterEditable(nParam) Then
+                    For nNextParam As Integer = nParam + 1 To oPlottable.NumParameters - 1
+                        If Not TypeOf oPlottable Is CallaRo.CPatternBase OrElse DirectCast(oPlottable, CallaRo.CPatternBase).ParameterEditable(nNextParam) Then
                             bEndParameter = False
                             Exit For
                         End If
@@ -1005,16 +1007,17 @@ Public Class ctlPlottableSettings
             AddHandler txtMTVCustomBoundaries.Leave, AddressOf ParamValue_Changed
 
 
+            RemoveHandler cmbLineName.SelectedIndexChanged, AddressOf cmbLineName_SelectedIndexChanged
             lblPickedColor.BackColor = moPlottable.HeatmapLowColor
             AddHandler cmbLineName.SelectedIndexChanged, AddressOf cmbLineName_SelectedIndexChanged
-        ElseIf mbQuick OrElse oPlottable.NumLines > 0 Then
+        ElseIf (mbQuick OrElse oPlottable.NumLines > 0) AndAlso cmbLineName.SelectedIndex >= 0 Then
             RemoveHandler cmbLineName.SelectedIndexChanged, AddressOf cmbLineName_SelectedIndexChanged
             RemoveHandler cmbLineStyle.SelectedIndexChanged, AddressOf cmbLineStyle_SelectedIndexChanged
             RemoveHandler udLineWidth.ValueChanged, AddressOf udLineWidth_ValueChanged
 
             ' Uses the selected line, which InitializeControls set to 0.
             lblPickedColor.BackColor = moPlottable.LineColor(cmbLineName.SelectedIndex)
-            udLineWidth.Value = moPlottable.LineWidth(cmbLineName.SelectedIndex)
+            udLineWidth.Value = Math.Max(udLineWidth.Minimum, Math.Min(udLineWidth.Maximum, CDec(moPlottable.LineWidth(cmbLineName.SelectedIndex))))
             cmbLineStyle.SelectedIndex = moPlottable.LineStyle(cmbLineName.SelectedIndex)
 
             AddHandler cmbLineName.SelectedIndexChanged, AddressOf cmbLineName_SelectedIndexChanged
@@ -1208,6 +1211,7 @@ Public Class ctlPlottableSettings
                 maoRangeEdit(nParamIndex).Text = Format(nChange, "0")
             End If
             maoRangeEdit(nParamIndex).Refresh()
+            nParamIndex = manRangeParam(nParamIndex)
 
         ElseIf TypeOf sender Is System.Windows.Forms.CheckBox Then
             nParamIndex = DirectCast(sender, CheckBox).Tag
@@ -1327,7 +1331,7 @@ Public Class ctlPlottableSettings
 
         If TypeOf sender Is System.Windows.Forms.TextBox Then
             nParamIndex = DirectCast(sender, TextBox).Tag
-            nParam = manRangeParam(nParamIndex)
+            nParam = ParameterIndex(manRangeParam(nParamIndex))
             sNewValue = DirectCast(sender, TextBox).Text
         Else
             Throw New NotImplementedException("Parameter type not implemeneted.")
@@ -1341,7 +1345,7 @@ Public Class ctlPlottableSettings
                     fraMessage.ForeColor = Drawing.Color.Red
                     lblMessage.Text = "Please enter a valid number for " & moPlottable.ParameterName(nParam) & "."
                     lblMessage.ForeColor = Control.DefaultForeColor
-                    maoName(nParam).ForeColor = Drawing.Color.Red
+                    maoName(manRangeParam(nParamIndex)).ForeColor = Drawing.Color.Red
                     mbHasErrors = True
                     Exit Sub
                 Else
@@ -1361,7 +1365,7 @@ Public Class ctlPlottableSettings
             fraMessage.ForeColor = Drawing.Color.Red
             lblMessage.Text = sMessage
             lblMessage.ForeColor = Control.DefaultForeColor
-            maoName(nParam).ForeColor = Drawing.Color.Red
+            maoName(manRangeParam(nParamIndex)).ForeColor = Drawing.Color.Red
             mbHasErrors = True
         Else
             ' The scroll bar handler is detached so that moving the bar here does not run
@@ -1369,7 +1373,7 @@ Public Class ctlPlottableSettings
             ' For a pmtRANGE of 0.5 to 2.5, typing 1.234 gives bar position 37, which would read
             ' back as 1.24.
             RemoveHandler maoValueRange(nParamIndex).ValueChanged, AddressOf ParamValue_Changed
-            If moPlottable.ParameterType(nParamIndex) = CallaRo.enuParamType.pmtRANGE Then
+            If moPlottable.ParameterType(nParam) = CallaRo.enuParamType.pmtRANGE Then
                 nScrollValue = TranslateToScrollValue(moPlottable.ParameterDisplayMin(nParam), moPlottable.ParameterDisplayMax(nParam), fNewValue, maoValueRange(nParamIndex).Maximum)
             Else
                 nScrollValue = fNewValue
