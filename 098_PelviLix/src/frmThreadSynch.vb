@@ -31,10 +31,8 @@ Public Class frmThreadSynch
         If (oWaitHandle.WaitOne(nTimeOutMilliSec)) Then
 
             oRet = Me.EndInvoke(oIAsyncResult)
+            oWaitHandle.Close()
         End If
-
-
-        oWaitHandle.Close()
 
         Return oRet
 
