@@ -447,6 +447,7 @@ Public Module modAppUtils
                 End If
             Loop
         Finally
+            If pAsmEnum IsNot Nothing Then Marshal.ReleaseComObject(pAsmEnum)
         End Try
 
         Return False
@@ -925,6 +926,7 @@ Public Module modAppUtils
 		If oKey Is Nothing Then Return ""
 
 		sPath = oKey.GetValue("Path", "")
+		oKey.Close()
 		If sPath.Length <= 0 Then Return ""
 
 		' Note: starting with FMB 5.0, the registry entry is not the actual path of the product, but the parent folder
