@@ -36,6 +36,7 @@ Public Class CBusy
     Private mbLocked As Boolean
     Private mcolCBObjects As SortedList(Of String, CallaRo.INSMouseCB)
     Private msGameSymbol As String = ""
+    Private moDragCursor As Cursor
 
     ''' <summary>
     ''' When this is Nothing, every status call does nothing and every getter returns "", 0 or
@@ -83,6 +84,13 @@ Public Class CBusy
                 CB_Object.UpdatePointer(maMouse(mnIndex).nMousePointer)
             Next
         End With
+    End Sub
+
+    Private Sub ReleaseDragCursor()
+        If (moDragCursor Is Nothing) = False AndAlso (moDragCursor Is maMouse(mnIndex).icMouseIcon) = False Then
+            moDragCursor.Dispose()
+            moDragCursor = Nothing
+        End If
     End Sub
 
     ''' <Summary>Default mouse pointer for Busy/Done nesting.
@@ -214,7 +222,8 @@ Public Class CBusy
                         ' The cursor is built from the embedded resource bytes; the stream is
                         ' disposed once the Cursor has been constructed from it.
                         Dim oBinSymbol As New MemoryStream(My.Resources.FL_DragSymbolCursor)
-                        MouseIcon = New Cursor(oBinSymbol)
+                        moDragCursor = New Cursor(oBinSymbol)
+                        MouseIcon = moDragCursor
                         oBinSymbol.Dispose()
                     Else
                         Pointer = enuMousePointers.nsNoDrop '12
@@ -222,6 +231,7 @@ Public Class CBusy
                 Else
                     ' Pops the entry pushed when the drag started.
                     done()
+                    ReleaseDragCursor()
                 End If
                 mbDragging = bDragging
             End If
@@ -242,9 +252,11 @@ Public Class CBusy
             ' when the next drag starts.
             If mbDragging = True And mbDropSupported <> bDropSupported Then
                 done()
+                ReleaseDragCursor()
                 If bDropSupported Then
                     Dim oBinSymbol As New MemoryStream(My.Resources.FL_DragSymbolCursor)
-                    MouseIcon = New Cursor(oBinSymbol)
+                    moDragCursor = New Cursor(oBinSymbol)
+                    MouseIcon = moDragCursor
                     oBinSymbol.Dispose()
                 Else
                     Pointer = enuMousePointers.nsNoDrop
