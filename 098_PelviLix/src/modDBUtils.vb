@@ -74,6 +74,7 @@ Public Module modDBUtils
 					'(need to open the INI file again bacause of DBCompact)
 					oIni = New CIni(sDBPath, sINITable)
 					UpdateCompactedStatistics(oIni, INI_SECT_COMPACT, sDBPath)
+					oIni.Dispose()
 				End If
 			Else
 				oIni.Dispose()
@@ -831,7 +832,7 @@ Public Module modDBUtils
 			Dim s As String
 			' Text longer than the destination's Size is cut to fit.
 			If rsSource.Fields(sSourceField).Size > rsDest.Fields(sDestField).Size Then
-				s = ScreenForNull(Left(rsSource.Fields.Item(sSourceField).Value, rsDest.Fields(sDestField).Size), "")
+				s = Left(ScreenForNull(rsSource.Fields.Item(sSourceField).Value, ""), rsDest.Fields(sDestField).Size)
 			Else
 				s = ScreenForNull(rsSource.Fields.Item(sSourceField).Value, "")
 			End If
