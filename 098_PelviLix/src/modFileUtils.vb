@@ -80,10 +80,9 @@ Public Module modFileUtils
                 If Directory.Exists(sEntry) Then
                     ' this entry is a subdirectory; recursively copy that subdirectory
                     If bRecursive Then
-                        ' The six-argument overload passes an empty extension, so inside
-                        ' subdirectories every file is copied whatever sExtension was.
+                        ' The same sExtension is passed on, so subdirectories are filtered alike.
                         CopyDirectory(sEntry, bErrorIfSrcNotFound, sDst & System.IO.Path.GetFileName(sEntry), _
-                           bErrorIfDstFound, bRecursive, nOverwriteMode)
+                           bErrorIfDstFound, bRecursive, nOverwriteMode, sExtension)
                     End If
                 Else
                     ' this entry is a file; copy if this is not an exception
@@ -144,6 +143,7 @@ Public Module modFileUtils
         For Each sEntry In asDirs
             ' Children go first so that the non-recursive Directory.Delete below finds this
             ' directory empty.
+            File.SetAttributes(sEntry, File.GetAttributes(sEntry) And Not FileAttributes.ReadOnly)
             DeleteDirectory(sEntry)
         Next
         ' finally delete this directory
