@@ -107,6 +107,7 @@ Public Module modFuturesUtils
         ' With an empty sMonths or no matching letter, the start month's own letter is used.
         If Not bFound Then
             nMonth = dStartDate.Month
+            nYear = dStartDate.Year
             sMonth = ALL_MONTHS(nMonth - 1)
         End If
         If nDay > Date.DaysInMonth(nYear, nMonth) Then
@@ -251,7 +252,6 @@ Public Module modFuturesUtils
             ' When the month holds fewer than n such weekdays, the loop runs into the next month
             ' and the last match found is returned.
             Do While dTmpDate.Month = nMonth
-                dTmpDate = dTmpDate.AddDays(1)
                 If (dTmpDate.DayOfWeek = eDayOfWeek) Then
                     dRes = dTmpDate
                     nCnt += 1
@@ -260,6 +260,7 @@ Public Module modFuturesUtils
                         Exit Do
                     End If
                 End If
+                dTmpDate = dTmpDate.AddDays(1)
             Loop
             If (fStop AndAlso dRes <> dTmpDate) Then
                 Return dRes
@@ -382,7 +383,6 @@ Public Module modFuturesUtils
             dRes = dTmpDate
             Dim fStop = True
             Do While dTmpDate.Month = nMonth
-                dTmpDate = dTmpDate.AddDays(1)
                 If (dTmpDate.DayOfWeek = eDayOfWeek) Then
                     dRes = dTmpDate
                     nCnt = nCnt + 1
@@ -391,12 +391,12 @@ Public Module modFuturesUtils
                         Exit Do
                     End If
                 End If
+                dTmpDate = dTmpDate.AddDays(1)
             Loop
             If (fStop AndAlso dRes <> dTmpDate) Then
-                Return dRes
-            Else
-                eTheseDays = enuDayType.enuCalendar
+                dTmpDate = dRes
             End If
+            eTheseDays = enuDayType.enuCalendar
         End If
         Select Case eTheseDays
             Case enuDayType.enuCalendar : dbAnchor = dTmpDate.Date.AddMinutes(1439)
