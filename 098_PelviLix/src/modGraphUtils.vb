@@ -75,6 +75,11 @@ Public Module modGraphUtils
 		fRadiusX = Math.Abs(fCenterX - xLeft)
 		fRadiusY = Math.Abs(fCenterY - yTOp)
 
+		' A point straight above or below the centre is compared with the top and bottom points.
+		If x = fCenterX Then
+			Return Math.Abs(Math.Abs(y - fCenterY) - fRadiusY) <= fTolerance
+		End If
+
 		' The slope of the line from the centre through the point picks which point of the
 		' ellipse to compare against.
 		fSlope = (fCenterY - y) / (fCenterX - x)
@@ -244,7 +249,7 @@ Public Module modGraphUtils
 	End Function
 
 	Public Function DisTypePoints(ByRef p1 As TypePoint, ByRef p2 As TypePoint) As Single
-		DisTypePoints = System.Math.Sqrt(System.Math.Abs(((p2.dX - p1.dX) ^ 2) - (p2.dY - p1.dY) ^ 2))
+		DisTypePoints = System.Math.Sqrt(System.Math.Abs(((p2.dX - p1.dX) ^ 2) + (p2.dY - p1.dY) ^ 2))
 	End Function
 
 	Public Function IntersectLineLine(ByRef tyA1 As TypePoint, ByRef tyA2 As TypePoint, ByRef tyB1 As TypePoint, _
@@ -389,7 +394,7 @@ Public Module modGraphUtils
 
 			For nIdx = 0 To 3
 				If (abIntersect(nIdx)) Then
-					dDist = DisTypePoints(tyP1, atyCompRect(nIdx))
+					dDist = DisTypePoints(tyP1, atyPointInt(nIdx))
 
 					If (dDist < dMinDist) Then
 						dMinDist = dDist
@@ -412,7 +417,7 @@ Public Module modGraphUtils
 
 			For nIdx = 0 To 3
 				If (abIntersect(nIdx) And (nNumInt = 1 Or Not (nIdx = nInitOnRect))) Then
-					dDist = DisTypePoints(tyP2, atyCompRect(nIdx))
+					dDist = DisTypePoints(tyP2, atyPointInt(nIdx))
 
 					If (dDist < dMinDist) Then
 						dMinDist = dDist
