@@ -133,7 +133,7 @@ Public Module modMathUtils
 
 		' Capped at 8 decimals, so values that never become whole in binary still stop. For
 		' example, 12.25 gives 2.
-		While (nNumDec < 8 And Math.Abs(fNumber - CSng(Math.Floor(fNumber))) > fMaxDec)
+		While (nNumDec < 8 And Math.Abs(fNumber - Math.Floor(fNumber)) > fMaxDec)
 			fNumber = fNumber * 10
 			nNumDec = nNumDec + 1
 		End While
