@@ -237,11 +237,15 @@ Public Module modOptionsUtils
 
     sUnderlyingSymbol = match.Groups("Underlying").Value
     Dim sExpDate As String = match.Groups("Expiration").Value
-    Dim nExpDate As Integer = Integer.Parse(sExpDate)
+    Dim nExpDate As Integer
+    If Not Integer.TryParse(sExpDate, nExpDate) Then
+      Return False
+    End If
 
     ' The number of expiration digits selects the layout. Up to 2 digits is a month only. Up to
     ' 4 is MMYY, up to 6 is MMDDYY, and more is MMDDYYYY. Numeric division means a dropped
     ' leading zero still works: a 3-digit value splits as M and YY.
+    Try
     If sExpDate.Length <= 2 Then
       nMonth = nExpDate
       ' A month earlier than the current month rolls into next year. The current month stays in
@@ -263,10 +267,15 @@ Public Module modOptionsUtils
       nYear = nExpDate - ((nExpDate \ 10000) * 10000)
       dExpirationDate = New Date(nYear, nMonth, nDay)
     End If
+    Catch ex As ArgumentOutOfRangeException
+      Return False
+    End Try
 
     bCall = Char.ToUpper(match.Groups("CallPut").Value.Chars(0)) = "C"c
 
-    fStrikePrice = Single.Parse(match.Groups("Strike").Value)
+    If Not Single.TryParse(match.Groups("Strike").Value, fStrikePrice) Then
+      Return False
+    End If
     Return True
   End Function
 
@@ -371,7 +380,7 @@ Public Module modOptionsUtils
   End Function
 
   ''' <summary>
-  ''' The first Friday plus 15 days is the third Saturday. Only a date equal to that day, at
+  ''' The first Friday plus 14 days is the third Friday. Only a date equal to that day, at
   ''' midnight, counts as not weekly.
   ''' </summary>
   Public Function IsWeeklyOptionFromExpirationDate(ByVal dExpDate As Date) As Boolean
@@ -383,7 +392,7 @@ Public Module modOptionsUtils
       dTemp = dTemp.AddDays(1)
     End While
 
-    dTemp = dTemp.AddDays(15)
+    dTemp = dTemp.AddDays(14)
     dMonthlyDate = dTemp
 
     Return (Not Date.Compare(dExpDate, dMonthlyDate) = 0)
@@ -558,7 +567,7 @@ Public Module modOptionsUtils
     Dim fTargetIncrement As Single
     Dim nIncIndex As Integer = 0
     Dim i As Integer
-    Dim fDifference As Single = 99
+    Dim fDifference As Single = Single.MaxValue
 
     If fStock <= 0.0! Then
       fBaseStrike = 0.0!
@@ -791,7 +800,7 @@ Public Module modOptionsUtils
                                                     oDP1.Date(nDailyRec), dTargetDate, dMultiplierDate, fPriceUnderlier, 2 * fPZero, fCommissions)
         ' The 0.1% tolerance is relative to the target. For example, a target of 500 accepts
         ' values from 499.5 to 500.5.
-        If fTargetPositionValue <> 0 AndAlso Math.Abs(fPosValue - fTargetPositionValue) / fTargetPositionValue < 0.001 Then
+        If fTargetPositionValue <> 0 AndAlso Math.Abs(fPosValue - fTargetPositionValue) / Math.Abs(fTargetPositionValue) < 0.001 Then
           fPrice = 2 * fPZero
           bDirection = fPosValue > fTPlusZeroLow
           ' is true for calls, false for puts
@@ -801,7 +810,7 @@ Public Module modOptionsUtils
         ' Check downside limit
         fPosValue2 = CTradeStats.PositionValueWithIV(colPositions, nDailyRec, fIVMultiplier,
                                                      oDP1.Date(nDailyRec), dTargetDate, dMultiplierDate, fPriceUnderlier, 0, fCommissions)
-        If fTargetPositionValue <> 0 AndAlso Math.Abs(fPosValue2 - fTargetPositionValue) / fTargetPositionValue < 0.001 Then
+        If fTargetPositionValue <> 0 AndAlso Math.Abs(fPosValue2 - fTargetPositionValue) / Math.Abs(fTargetPositionValue) < 0.001 Then
           fPrice = 0
           bDirection = fPosValue2 < fTPlusZeroHigh
           ' is true for calls, false for puts
@@ -826,8 +835,12 @@ Public Module modOptionsUtils
     Do
       nums += 1
       fPriceNWay = ((fPriceHigh2 - fPriceLow2) / 2) + fPriceLow2
-      fPosValue2 = CTradeStats.PositionValueWithIV(colPositions, nDailyRec, fIVMultiplier,
-                                                  oDP1.Date(nDailyRec), dTargetDate, dMultiplierDate, fPriceUnderlier, fPriceNWay, fCommissions)
+      If bHistorical Then
+        fPosValue2 = CTradeStats.PositionValue(colPositions, oDP1, oDP1.Date(nDailyRec), dTargetDate, fPriceNWay)
+      Else
+        fPosValue2 = CTradeStats.PositionValueWithIV(colPositions, nDailyRec, fIVMultiplier,
+                                                    oDP1.Date(nDailyRec), dTargetDate, dMultiplierDate, fPriceUnderlier, fPriceNWay, fCommissions)
+      End If
 
       ' Midpoints valued at or below the target replace the low-value end, and the rest replace
       ' the high-value end. This keeps the target bracketed whichever of the two prices is
@@ -1448,7 +1461,7 @@ Public Module modOptionsUtils
       ' Strikes must match exactly as Single values.
       If oContracts(nIndex).Contract.StrikePrice = oOption.StrikePrice Then
         With oOption
-          If .IsFromRealChain AndAlso oDP.OptionData IsNot Nothing AndAlso oDP.OptionData.GetSortedChainGroupedByDate(.Call, oDP.Date(nRec)) IsNot Nothing Then
+          If .IsFromRealChain AndAlso Not bRealChain Then
             nNumMonthOut = oDP.OptionData.GetSortedChainGroupedByDate(.Call, oDP.Date(nRec)).IndexOfKey(.ExpirationDate)
           Else
             ' The months-out count is relative to this month's expiry. IndexOfKey gives −1 when
