@@ -914,10 +914,10 @@ Public Module modProfit
                 nbtm = nProfitTrades
             End If
 
-            ' The product runs from nTotalTrades down to nbtm - 1. It is then divided by
+            ' The product runs from nTotalTrades down to nbtm + 1. It is then divided by
             ' Factorial(nTotalTrades - nbtm) and by 2 to the power nTotalTrades to give the first
             ' term.
-            For k = nTotalTrades To nbtm - 1 Step -1
+            For k = nTotalTrades To nbtm + 1 Step -1
                 dblDenominator = dblDenominator * k
             Next k
             dblExpected = modMathUtils.Factorial((nTotalTrades - nbtm))
