@@ -620,7 +620,7 @@ Public Module modSignals
     If (lSig And SIG_ORDER_ENTER_LONG) = SIG_ORDER_ENTER_LONG Then
       sSig = sSig & "OL "
     End If
-    If (lSig And SIG_CLOAKED_LONG) = SIG_CLOAKED_LONG Then
+    If (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_LONG Then
       sSig &= "CLOAKED-LONG "
     End If
 
