@@ -1135,9 +1135,9 @@ Public Module modUtility
     Public Function GetTimeframe(ByVal sTimeframe As String) As Integer
         Dim nTimeframe As Integer
 
-        ' Zero is recognised only from the word CURRENT, in any letter case, not from a translated
-        ' form of it.
-        If sTimeframe.ToUpper = "CURRENT" Then
+        ' Zero is recognised from the word CURRENT or from its translated form, in any letter
+        ' case.
+        If sTimeframe.ToUpper = "CURRENT" OrElse String.Compare(sTimeframe, TL("Current"), True) = 0 Then
             nTimeframe = 0
         Else
             ' Only the last character is parsed, so an offset must be a single digit from -9 to 9.
