@@ -634,7 +634,8 @@ Public Class CFormulaBuildingBlocksMgr
 
     ''' <summary>
     ''' Reached only for names in masSpecialsClassNames. The Select is case-insensitive through
-    ''' ToUpper. afParams needs one value, or two for CLinearRegressionMA; CVolumeMA with 20
+    ''' ToUpper. afParams needs one value, or two for CLinearRegressionMA and
+    ''' CIndMovingAverageOfRSIIndicator; CVolumeMA with 20
     ''' gives "SMA(V, 20)". A class not matched here returns an empty string with bFullName left
     ''' True.
     ''' </summary>
@@ -654,6 +655,9 @@ Public Class CFormulaBuildingBlocksMgr
 
             Case "CVOLUMEROC"
                 Return "ROC(V, " & afParams(0) & ")"
+
+            Case "CIndMovingAverageOfRSIIndicator".ToUpper
+                Return "SMA(RSI(" & afParams(0) & "), " & afParams(1) & ")"
 
             Case "CGapCounter".ToUpper
                 bFullName = False
