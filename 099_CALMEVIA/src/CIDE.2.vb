@@ -1230,7 +1230,7 @@ Partial Public Class CIDE
         ' count as unchanged.
         Dim bFoundFunction As Boolean = False
         Dim sScriptContent As String
-        For Each sPath As String In GetScriptFilesForProject(nProject, sProjectName)
+        For Each sPath As String In asPaths
           sScriptContent = File.ReadAllText(sPath)
           For Each sGlobalFunction As String In globalFunctionsChanged
             If sScriptContent.IndexOf(sGlobalFunction, StringComparison.OrdinalIgnoreCase) >= 0 Then
