@@ -1226,13 +1226,13 @@ Partial Public Class CIDE
     End If
 
     If Not bNotifySubscribers Then
-      Return False
+      Return True
     End If
 
     sVBAExportName = GetVBAProgID(sFileName, nType)
 
     If sVBAExportName = String.Empty Then
-      Return False
+      Return True
     End If
 
     For nPriority As enumNotifyPriority = enumNotifyPriority.Highest To enumNotifyPriority.Lowest Step -1
@@ -1242,6 +1242,8 @@ Partial Public Class CIDE
         End If
       Next
     Next
+
+    Return True
   End Function
 
   ' Delete the script project in the VBA directory
