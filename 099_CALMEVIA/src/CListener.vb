@@ -30,10 +30,12 @@ Class CListener
     Public Overrides Sub WriteLine(sMessage As String)
         If NeedIndent Then WriteIndent()
         moFrm.ShowDebugMessage(sMessage & vbCrLf, True)
+        NeedIndent = True
     End Sub
     Public Overrides Sub WriteLine(oObj As Object)
         If NeedIndent Then WriteIndent()
         moFrm.ShowDebugMessage(oObj.ToString & vbCrLf, True)
+        NeedIndent = True
     End Sub
     Protected Overrides Sub WriteIndent()
         ' Level 2 with size 4 gives 8 spaces.
