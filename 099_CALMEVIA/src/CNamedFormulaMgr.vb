@@ -303,7 +303,7 @@ Public Class CNamedFormulaMgr
                     ' A failed lookup by index leaves oFormula as Nothing, so the search goes on
                     ' with the next collection.
                     Try
-                        oFormula = colNamedFormulaColl.GetByIndex(IndexOf(sFormulaName))
+                        oFormula = colNamedFormulaColl.GetByIndex(IndexOfKey(colNamedFormulaColl, sFormulaName))
                     Catch
                     End Try
                 End If
@@ -406,6 +406,22 @@ Public Class CNamedFormulaMgr
         Return -1
     End Function
 
+    'Case-insensitive position of a key within one collection, or -1 when absent
+    Private Function IndexOfKey(ByVal colList As SortedList, ByVal sFormulaName As String) As Integer
+        For lIdx As Integer = 0 To colList.Count - 1
+            If String.Compare(Convert.ToString(colList.GetKey(lIdx)), sFormulaName, True) = 0 Then Return lIdx
+        Next
+        Return -1
+    End Function
+
+    'Collection that holds the given Named Formula object (main collection if none does)
+    Private Function GetOwningCollection(ByVal oNamedFormula As CNamedFormula) As SortedList
+        For Each colList As SortedList In New SortedList() {mcolNamedFormulaColl, mcolNamedFormulaMarketStateColl, mcolNamedFormulaTradeFilteringColl, mcolNamedFormulaTradeRankingColl}
+            If colList.ContainsValue(oNamedFormula) Then Return colList
+        Next
+        Return mcolNamedFormulaColl
+    End Function
+
     'Function to Validate a NamedFormula name
     Public Function IsValidName(ByVal sFormulaName As String) As Boolean
         Return Regex.IsMatch(sFormulaName, ValidationPattern, RegexOptions.IgnoreCase)
@@ -423,7 +439,7 @@ Public Class CNamedFormulaMgr
         Dim sCloneName As String
         Dim lCnt As Integer = 1
         Dim bCloneNameExists As Boolean
-        Dim sFilePathFormat As String = "\VBA" & CIDE.GetScriptDirectory(nVBAScriptType, "") & "\{0}.txt"
+        Dim sFilePathFormat As String = UserAppPath & "\VBA" & CIDE.GetScriptDirectory(nVBAScriptType, "") & "\{0}.txt"
 
         Do
             ' Numbering starts at 2, so "RSI" is tried as "RSI2", "RSI3" and so on. Both the names
@@ -566,9 +582,8 @@ Public Class CNamedFormulaMgr
             End If
         End If
 
-        ' Only the main collection is changed here, even though the lookup above searches all
-        ' four.
-        mcolNamedFormulaColl.Remove(oNamedFormula.FormulaName)
+        ' The formula is removed from whichever of the four collections holds it.
+        GetOwningCollection(oNamedFormula).Remove(oNamedFormula.FormulaName)
         RaiseEvent NamedFormulaDeleted(Me, New NamedFormulaEventArgs(oNamedFormula))
 
         Return True
@@ -602,16 +617,17 @@ Public Class CNamedFormulaMgr
         End If
 
         ' A SortedList key cannot be changed in place, so the entry is removed under the old key
-        ' and added again under the new one. Only the main collection is updated.
+        ' and added again under the new one, in the collection that holds the formula.
+        Dim colOwner As SortedList = GetOwningCollection(oNamedFormula)
         oNamedFormula.FormulaName = sNewFormulaName
         oNamedFormula.FilePath = sNewFilePath
 
         'Remove the Named Formula from the Collection before updating the hash table key with new key
-        mcolNamedFormulaColl.Remove(sOldFormulaName)
+        colOwner.Remove(sOldFormulaName)
 
         'Change the key of the Named Formula in the Hash table (this triggers the collection to recalculate the sort,
         'which propagates the renaming to GetNamedFormula() )
-        mcolNamedFormulaColl.Add(oNamedFormula.FormulaName, oNamedFormula)
+        colOwner.Add(oNamedFormula.FormulaName, oNamedFormula)
 
         RaiseEvent NamedFormulaRenamed(Me, New NamedFormulaEventArgs(oNamedFormula, sOldFormulaName))
 
