@@ -46,7 +46,7 @@ Public NotInheritable Class CVBAFilter
     Private mdelBooleanFunction As DelegateBooleanFunction
 
     'utility function used by idebase to extract the function delegate/param info
-    Friend Shared Sub GetProcInfo(ByVal sFileName As String, ByRef sDelegateDeclaration As String, ByRef sParamID As String, ByRef bProcIsFunction As Boolean, ByVal sPlotFlag As String) 'utility function for plotting only params and strings returned, rest initialized here
+    Friend Shared Sub GetProcInfo(ByVal sFileName As String, ByRef sDelegateDeclaration As String, ByRef sParamID As String, ByRef bProcIsFunction As Boolean, ByRef sPlotFlag As String) 'utility function for plotting only params and strings returned, rest initialized here
         ' The placeholder name is replaced by the file name. Example: file "Breakout" gives
         ' "Public Function Breakout(ByVal afParam() As Single, ByVal _bPlotFlag As Boolean) As
         ' Boolean()".
@@ -478,10 +478,9 @@ Public NotInheritable Class CVBAFuncBool
             Try
                 abData = mdelBooleanFunction.Invoke(afParams, False)
                 If afParams IsNot Nothing Then
-                    ' The buffer is allocated only on first use and reused after that. A later
-                    ' afParams longer than the buffer makes Array.Copy throw, which the Catch
-                    ' below reports as a runtime error and returns False.
-                    If mafParamValue Is Nothing Then ReDim mafParamValue(afParams.Length - 1)
+                    ' The buffer is reallocated whenever its length differs from afParams, so
+                    ' later GetBooleanData and Plot calls reuse exactly these values.
+                    If mafParamValue Is Nothing OrElse mafParamValue.Length <> afParams.Length Then ReDim mafParamValue(afParams.Length - 1)
                     Array.Copy(afParams, mafParamValue, afParams.Length)
                 End If
             Catch ex As Exception
