@@ -222,6 +222,7 @@ Public NotInheritable Class CVBAIndicator
         ' The default plot happens only when the script drew nothing itself and returned data.
         ' Price and oscillator types share PlotPrice, volume uses PlotVolume, and anything else
         ' uses Plot, all under the line name "Default".
+        Try
         If (VelsaNor._modPlot._Plotted = False) AndAlso (afData IsNot Nothing) AndAlso (afData.Length > 0) Then
             ' Try/Finally restores the plot flag even if plotting throws.
             VelsaNor._modPlot.PushPlotFlag(True)
@@ -239,7 +240,9 @@ Public NotInheritable Class CVBAIndicator
         End If
         ' Runs whether or not the default plot was drawn.
         VelsaNor._modPlot._PlotMultiple()
-        VelsaNor._modMain._PopObjects()
+        Finally
+            VelsaNor._modMain._PopObjects()
+        End Try
     End Sub
     ''' <summary>
     ''' Always accepts the parameters; no checks are made here.
