@@ -86,8 +86,10 @@ Public NotInheritable Class CVBAStop
     ''' </summary>
     Private Sub UpdateDelegate(ByVal nCompileType As enuVBACompileProject) Implements ICompileNotification.UpdateDelegate
         Select Case nCompileType
-            Case enuVBACompileProject.eVBApcGlobal, enuVBACompileProject.eVBApcAllIndicators, enuVBACompileProject.eVBApcAllStops, _
-                enuVBACompileProject.eVBApcAllMeasurements, enuVBACompileProject.eVBApcTheAnalyzer, enuVBACompileProject.eVBApcVBAEditor
+            ' eVBApcAllIndicators and eVBApcAllMeasurements are 078's other names for eVBApcAllStops,
+            ' so listing them would skip the all-stops compile as well.
+            Case enuVBACompileProject.eVBApcGlobal, _
+                enuVBACompileProject.eVBApcTheAnalyzer, enuVBACompileProject.eVBApcVBAEditor
                 Exit Sub
         End Select
 
