@@ -119,7 +119,8 @@ Public Class CVBATechnicalFormula
       Return bResult And Not bVBAErrors
     Catch ex As Exception
       goIDE.AddRuntimeError(oDP.Symbol, msUniqueId, ex)
-      ' On an exception bVBAErrors is not assigned, so it keeps the caller's value.
+      ' On an exception bVBAErrors is set, so the caller sees the failure.
+      bVBAErrors = True
       Return False
     Finally
       _PopObjects()
