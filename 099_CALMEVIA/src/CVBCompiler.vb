@@ -370,7 +370,7 @@ Public Class CVBCompiler
     End If
 
     If bObject And (oInvokedObject Is Nothing) Then
-      oInvokedObject = oAssembly.CreateInstance(sModuleName)
+      oInvokedObject = oAssembly.CreateInstance(oType.FullName)
     End If
 
     Try
