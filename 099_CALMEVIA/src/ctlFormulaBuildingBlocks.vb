@@ -270,6 +270,13 @@ Partial Public Class ctlFormulaBuildingBlocks
                 End If
             End If
 
+            ' Restores the unstretched widths first, as lvBlocks_Resize does, so SetColumnSizes
+            ' records the user's own widths rather than the stretched ones.
+            If Not Me.mbLoadingControl Then
+                Me.mbSuspendColumnResizeEvent = True
+                Me.colLongName.Width = Me.mnLongNameWidth
+                Me.colName.Width = Me.mnNameWidth
+            End If
             Me.SetColumnSizes(bSingleColumn)
         End With
     End Sub
