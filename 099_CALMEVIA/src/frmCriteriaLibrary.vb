@@ -625,6 +625,7 @@ Public Class frmCriteriaLibrary
                         '1. We need to delete the newly created "technical" rule from the namedFormulaColl and add it to the proper collection
                         '2. We need to move the item from the "fundamental" listview control to the technical list view control.
                         moNamedFormulaMgr.DeleteNamedFormula(sSelectedName)
+                        If moNamedFormulaMgr.AddNamedFormula(sSelectedName, oNamedFormulaSave.FormulaText, oNamedFormulaSave.Description, oNamedFormulaSave.Symbol, mnVBAScriptType) Then
                         ' The old fundamental item is removed, and the new item goes into the
                         ' active list with only its text column.
                         For Each oListItem In Me.lvFundamental.Items
@@ -640,6 +641,7 @@ Public Class frmCriteriaLibrary
                         oListItem.Tag = moNamedFormulaSaveCandidate
                         oListItem.Selected = True
                         oListItem.EnsureVisible()
+                        End If
                     End If
                 End If
             Else
@@ -719,11 +721,11 @@ Public Class frmCriteriaLibrary
     End Sub
 
     ''' <summary>
-    ''' Only a nonempty selection is checked here. The technical path reads SelectedRule, which
+    ''' Only a single selection is accepted here. Both paths read SelectedRule, which
     ''' needs exactly one item.
     ''' </summary>
     Private Sub OnEditCriteriaRule()
-        If Not ActiveListView.SelectedItems.Count > 0 Then Exit Sub
+        If ActiveListView.SelectedItems.Count <> 1 Then Exit Sub
 
         Select Case tabMain.SelectedIndex
             Case TECHNICAL_TAB
