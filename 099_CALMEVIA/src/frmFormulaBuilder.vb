@@ -624,6 +624,7 @@ Public Class frmFormulaBuilder
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        Dim sAppliedBefore As String = msAppliedFormulaText
 
         Try
 
@@ -632,14 +633,15 @@ Public Class frmFormulaBuilder
             ' swallowed.
             Enabled = False
 
-            ' The baseline is updated before the event is raised, so even if a handler throws,
-            ' the closing prompt treats this text as applied.
+            ' The baseline is updated before the event is raised, as the callers' handlers close
+            ' this form without the apply prompt; if a handler throws, it is put back.
             msAppliedFormulaText = FormulaText
 
             RaiseEvent OKButtonClick(Me, New FormulaBuilderEventArgs(FormulaText, Description, IsDirty, Symbol, Timeframe, UseCurrentSessionOnly, TradingSession))
 
         Catch ex As Exception
             'Ignore any exceptions.
+            msAppliedFormulaText = sAppliedBefore
         Finally
             Enabled = True
         End Try
@@ -708,9 +710,9 @@ Public Class frmFormulaBuilder
         End If
 
         ' The choice rests on the caption after translation: only an exact, case-sensitive
-        ' "Save" raises SaveButtonClick, and any other caption raises SaveAsButtonClick with
-        ' the dirty flag forced to True.
-        If String.Compare(cmdSaveAs.Text, "Save") <> 0 Then
+        ' match of the translated "Save" raises SaveButtonClick, and any other caption raises
+        ' SaveAsButtonClick with the dirty flag forced to True.
+        If String.Compare(cmdSaveAs.Text, TL("Save")) <> 0 Then
             RaiseEvent SaveAsButtonClick(Me, New FormulaBuilderEventArgs(FormulaText, Description, True, Symbol, Timeframe, UseCurrentSessionOnly, TradingSession))
         Else
             RaiseEvent SaveButtonClick(Me, New FormulaBuilderEventArgs(FormulaText, Description, IsDirty, Symbol, Timeframe, UseCurrentSessionOnly, TradingSession))
@@ -749,10 +751,9 @@ Public Class frmFormulaBuilder
 
         'If the user clicks OK, set the symbol.
         If Form.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            ' The flag becomes whether the symbol changed, so choosing the same symbol sets it
-            ' back to False even after formula edits. VB treats Nothing as "" here, so Nothing
-            ' and "" count as equal.
-            IsDirty = (Symbol <> Form.Symbol)
+            ' A changed symbol sets the flag; choosing the same symbol leaves it as it was.
+            ' VB treats Nothing as "" here, so Nothing and "" count as equal.
+            IsDirty = IsDirty OrElse (Symbol <> Form.Symbol)
             Symbol = Form.Symbol
         End If
 
