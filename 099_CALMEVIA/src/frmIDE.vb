@@ -288,6 +288,8 @@ Public Class frmIDE
             moTextEditorControl.Text = sText
             SaveCode(True)
             mbDirty = True
+        Else
+            moTextEditorControl.Text = sText
         End If
 
     End Sub
@@ -594,6 +596,7 @@ Public Class frmIDE
 
         ' The selected node is a project or a file under one; either way the project is the root
         ' text.
+        If TreeView1.SelectedNode Is Nothing Then Exit Sub
         If TreeView1.SelectedNode.Parent Is Nothing Then
             sSelectedProject = TreeView1.SelectedNode.Text
         Else
@@ -601,19 +604,22 @@ Public Class frmIDE
         End If
 
         goMouse.Busy()
+        Try
 
-        SaveCode(False)
+            SaveCode(False)
 
 
-        ' A global folder is compiled as the global folder with no project name. Both branches
-        ' force the compile.
-        If CIDE.IsGlobalDirectory(UserAppPath & "\VBA\" & sSelectedProject) Then
-            RaiseEvent Compile(Me, enuVBACompileProject.CompileGlobalFolder, "", True, sErrors)
-        Else
-            RaiseEvent Compile(Me, enuVBACompileProject.CompileSelectedFolder, sSelectedProject, True, sErrors)
-        End If
+            ' A global folder is compiled as the global folder with no project name. Both branches
+            ' force the compile.
+            If CIDE.IsGlobalDirectory(UserAppPath & "\VBA\" & sSelectedProject) Then
+                RaiseEvent Compile(Me, enuVBACompileProject.CompileGlobalFolder, "", True, sErrors)
+            Else
+                RaiseEvent Compile(Me, enuVBACompileProject.CompileSelectedFolder, sSelectedProject, True, sErrors)
+            End If
 
-        goMouse.Done()
+        Finally
+            goMouse.Done()
+        End Try
 
     End Sub
     ''' <summary>
@@ -1589,6 +1595,7 @@ Public Class frmIDE
 
         ' set the directory for the file
         nodeSel = TreeView1.SelectedNode
+        If nodeSel Is Nothing Then Return False
         If nodeSel.Parent IsNot Nothing Then nodeSel = nodeSel.Parent
         sProject = nodeSel.Text
 
