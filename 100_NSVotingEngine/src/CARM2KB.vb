@@ -112,9 +112,9 @@ Friend Class CARM2KB
 
             Key = oBinaryReader.ReadChars(MAXNUM_ACT_FACTORS)
             For indx = 0 To MAXNUM_ACT_FACTORS - 1
-                ' Only slots before the last slot of the current key are examined. Once a null
+                ' Only slots within the current key are examined. Once a null
                 ' char shortens Key, the later slots fail this test and just consume their Int16.
-                If indx < Key.GetLength(0) - 1 Then
+                If indx < Key.GetLength(0) Then
                     If Key(indx) = ControlChars.NullChar Then
                         ' The first null char ends the key, so Key and nAct both keep only the
                         ' indx entries before it. A null in the first slot leaves both empty, and
@@ -344,6 +344,7 @@ Friend Class CARM2KB
 
         oFile = New System.IO.FileStream(sKBName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
         BinaryReader = New System.IO.BinaryReader(oFile)
+        Try
 
         ' Records are read commodity by commodity, then kind 0 to MAXNUM_KINDS_KB - 1, using the
         ' counts sized above. These counts must match the file exactly, or every later record is
@@ -358,7 +359,9 @@ Friend Class CARM2KB
                 End If
             Next ndxA
         Next ndxCommodity
-        Call oFile.Close()
+        Finally
+            Call oFile.Close()
+        End Try
 
         LoadKBToMemory = True
     End Function
@@ -1079,7 +1082,7 @@ Friend Class CARM2KB
                         oKeyValue.KeyString(indxKeyStr) = CChar("Z")
                         oKeyValue.KeyValue(indxKeyStr) = 0
                     Else
-                        oKeyValue.KeyString(indxKeyStr) = CalcBucket(46, fPeriodVal)
+                        oKeyValue.KeyString(indxKeyStr) = CalcBucket(indxKeyStr, fPeriodVal)
                         oKeyValue.KeyValue(indxKeyStr) = fPeriodVal
                     End If
                 Case enuFactorType.enuFactorTypeRetracement
