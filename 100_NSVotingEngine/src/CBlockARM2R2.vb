@@ -642,12 +642,12 @@ Imports System.Math
 		' string data that adds information to the optimization output file and
 		' can be used for debugging purposes to output internal scores.
 
-		Dim nToday As Short
+		Dim nToday As Integer
 		Dim tPeriod As CPeriod
 
-		' Both values are converted to Short before adding, so records past 32767 overflow. For
+		' Both values are added as Integer to give the last record. For
 		' example, lStartRec 0 and lNumRec 250 give nToday 249.
-		nToday = CShort(CShort(lStartRec) + CShort(lNumRec) - 1)
+		nToday = lStartRec + lNumRec - 1
 		tPeriod = New CPeriod(nPeriodicity, nCompression)
 		DoAnalyze(DirectCast(oDP, COTDPBase), tPeriod, lStartRec, nToday, bOptimize, oSymbol, oSignals, Nothing, -1, tSettings.dBTEndDate)
 		If CStrategyBlockUtils.NeedToOptimize(tSettings, mdSettingsDate, tSettings.bForceFullOptimization) Then tSettings.bOptimized = True
@@ -675,6 +675,7 @@ Imports System.Math
 			Case enuSymbolType.FutureCash, enuSymbolType.FutureContinuation, enuSymbolType.FutureContract
 				' nCommodity must be a valid position in matFutures, which follows the order of
 				' the COMMODITY_n keys.
+				If nCommodity < 0 Or nCommodity >= matFutures.Length Then Return False
 				tCannedSettings = matFutures(nCommodity)
 				oARM2KB = moFuturesKB
 
