@@ -395,7 +395,7 @@ Imports PelviLix
         If tTrack.nNumSignals = 0 Then Exit Sub
 
         ' Inclusive last record. For example, start 100 and count 50 give 149.
-        lLastRec = CShort(lStartRec) + CShort(lNumRec) - 1S
+        lLastRec = lStartRec + lNumRec - 1
 
         nNumSystems = oSignals.NumTracks(oPeriod.Periodicity, oPeriod.Compression)
         ' Sized so that absolute record numbers up to lLastRec can index it directly.
@@ -433,9 +433,9 @@ Imports PelviLix
         Next
 
         ' In normal mode an unsupported symbol type clears the vote line and stops. Probe calls
-        ' (nProbeRec not -1) do not stop here.
-        If Not GetKBAndNetwork(CType(oDP, CNSDPBase).SymbolType, oARM2KB, oSymbol.Commodity) And nProbeRec = -1 Then
-            oSignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, CType(oDP, CNSDPBase).NumRec, 0, CType(Nothing, Integer()), CType(Nothing, Integer()), CType(Nothing, TypePatternSystemInfo()), CType(Nothing, Short()), CType(Nothing, Short()))
+        ' (nProbeRec not -1) stop without touching the vote line.
+        If Not GetKBAndNetwork(CType(oDP, CNSDPBase).SymbolType, oARM2KB, oSymbol.Commodity) Then
+            If nProbeRec = -1 Then oSignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, CType(oDP, CNSDPBase).NumRec, 0, CType(Nothing, Integer()), CType(Nothing, Integer()), CType(Nothing, TypePatternSystemInfo()), CType(Nothing, Short()), CType(Nothing, Short()))
             Exit Sub
         End If
 
@@ -462,6 +462,7 @@ Imports PelviLix
             lRec = tTrack.anRec(i)
             ' Only signals inside lStartRec through lLastRec are scored.
             If (lStartRec <= lRec) And (lRec <= lLastRec) Then
+                kboutput = Nothing
                 AnalyzeDay(CType(oDP, CNSDPBase).Date(lRec), afOpen, afClose, afHigh, afLow, afVolume, lRec, lLastRec, anShortPPivots, anMediumPPivots, anLongPPivots, anShortVPivots, anMediumVPivots, anLongVPivots, bOptimize, oSymbol, oSignals, oARM2KB, tTrack.anSig(i), atTrack, asTracks, atSysStats, nNumUsedTracks, anARMRec, anARMSig, anARMScore, kboutput)
                 ' In probe mode the knowledge-base output for the probed bar is handed back to the
                 ' caller.
@@ -477,7 +478,7 @@ Imports PelviLix
             Else
                 ReDim anTracks(anARMRec.Length - 1)
                 For i = 0 To anARMRec.Length - 1
-                    anTracks(i) = CType(anARMRec(i), Short)
+                    anTracks(i) = anARMRec(i)
                 Next
                 ' The same score array is given for both the long and the short scores.
                 oSignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, CType(oDP, CNSDPBase).NumRec, anARMSig.GetLength(0), anARMSig, anTracks, Nothing, anARMScore, anARMScore)
