@@ -188,10 +188,16 @@ Public Class CBlockBrivaNo
             Return False
         End If
 
-        sProfiles = moWebClient.DownloadString(New Uri(sURL))
-        ' Drops the first and last character of the reply, so "xA|Bx" becomes "A|B". A reply
-        ' shorter than two characters throws here, and there is no Try around this call.
-        sProfiles = sProfiles.Substring(1, sProfiles.Length - 2)
+        Try
+            sProfiles = moWebClient.DownloadString(New Uri(sURL))
+            ' Drops the first and last character of the reply, so "xA|Bx" becomes "A|B". A reply
+            ' shorter than two characters throws here, and the edit then returns False.
+            sProfiles = sProfiles.Substring(1, sProfiles.Length - 2)
+        Catch ex As Exception
+            Call Log(ex.Message)
+            oFrm.Dispose()
+            Return False
+        End Try
         asProfiles = Split(sProfiles, "|")
         If asProfiles Is Nothing Then Return False
 
@@ -255,6 +261,7 @@ Public Class CBlockBrivaNo
                 Call CollectData(oDP)
 
             Case enuNeuralNetworkPass.ResetSettings
+                mbDirty = mbDirty Or mbTrain
                 mbTrain = False
                 ' Turns training off and writes that to the strategy path from the last
                 ' LoadSettings.
@@ -354,7 +361,7 @@ Public Class CBlockBrivaNo
                 End If
 
                 ' CInt(True) is -1 in VB, so the last segment is -1 when training and 0 otherwise.
-                sPushURL = String.Format(sPushURL, mnClientID.ToString, sSymbol, msProfile, "ALL", CInt(oDP.Periodicity), CInt(oDP.Compression), 0, oDP.NumRec - 1, CInt(bForTrain))
+                sPushURL = String.Format(sPushURL, mnClientID.ToString, sSymbol, msProfile, "ALL", CInt(oDP.Periodicity), CInt(oDP.Compression), 0, nRefDP.NumRec - 1, CInt(bForTrain))
                 sData = FormatData(nRefDP)
 
                 moWebClient.UploadString(New Uri(sPushURL), sData)
