@@ -355,6 +355,7 @@ Public Class CBlockClassicARM2R2Voting
         CType(moARM2R2, CBlockARM2R2).SetupVoteProbe(uARM2Probe, oDP, dBTEndDate, oSignals, oSymbol, nRec, nSign)
 
         oProbeForm.ShowDialog()
+        oProbeForm.Dispose()
     End Sub
 
 End Class
