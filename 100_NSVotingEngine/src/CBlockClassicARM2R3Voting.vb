@@ -220,6 +220,7 @@ Public Class CBlockClassicARM2R3Voting
         If bResult Then
             oVoteBlock.GetValuesFromUI(frmUI.ctlBlockVoting1)
             oARM2R3Block.GetValuesFromUI(frmUI.ctlBlockARM2R31)
+            SynchronizeVoteProperties()
         End If
         ' Runs on both OK and Cancel, before the form is disposed.
         frmUI.ctlBlockARM2R31.Terminate()
@@ -368,6 +369,7 @@ Public Class CBlockClassicARM2R3Voting
         CType(moARM2R3, CBlockARM2R3).SetupVoteProbe(uARM2Probe, oSignals, dBTEndDate, oDP, nRec, oSymbol, nSign)
 
         oProbeForm.ShowDialog()
+        oProbeForm.Dispose()
     End Sub
 
 End Class
