@@ -368,7 +368,7 @@ Public Class CBlockClassicConfirmation
 
             oDPEx = oDP.GetDPEx(oSymbolEx.Symbol, oSymbolEx.Country, oSymbolEx.Exchange, _
                 oSymbolEx.SymbolType, nPeriodicity, nCompression)
-            If (oDPEx Is Nothing OrElse oDPEx.NumRec = 0) AndAlso moSystems.HasSystemsEnabled Then
+            If oDPEx Is Nothing OrElse (oDPEx.NumRec = 0 AndAlso moSystems.HasSystemsEnabled) Then
                 ' If there is no DP in lower periodicity, the block cannot generate valid signals
                 oSymbolEx.Dispose()
                 ' An empty vote line is set for this period, so no signals are left for it.
@@ -402,7 +402,7 @@ Public Class CBlockClassicConfirmation
         If moSystems.Timeframe > 0 AndAlso HigherTimeframesMethod = enuHigherTimeframesMethod.IM_Filtering Then
             ' Find aligned signals in the higher timeframe defined for this block
             If Not PrepareAlignedSignals(moSystems.Timeframe, oDPEx, nPeriodicity, nCompression, _
-                    oSignals, bOptimize, tSettingsEx, oSymbolEx, oResultEx) Then
+                    oSignals, bOptimizeEx, tSettingsEx, oSymbolEx, oResultEx) Then
                 oSignals.ClearTracks(nPeriodicity, nCompression)
                 Return
             Else
@@ -498,7 +498,7 @@ Public Class CBlockClassicConfirmation
             ByVal nCompression As Short, _
             ByVal oSignals As CVotingSignalsBase, _
             ByVal bOptimize As Boolean, _
-            ByVal tSettings As TypeAnalyzeSettings, _
+            ByRef tSettings As TypeAnalyzeSettings, _
             ByVal oSymbol As LandeBex, _
             ByVal oResult As CVotingResultBase _
             ) As Boolean
@@ -543,7 +543,7 @@ Public Class CBlockClassicConfirmation
             ByVal dAlignToDate As Date, _
             ByVal oAlignPeriod As CPeriod, _
             ByVal bOptimize As Boolean, _
-            ByVal tSettings As TypeAnalyzeSettings, _
+            ByRef tSettings As TypeAnalyzeSettings, _
             ByVal oSymbol As LandeBex, _
             ByVal oResult As CVotingResultBase _
             )
@@ -626,6 +626,7 @@ Public Class CBlockClassicConfirmation
         ' SetupVoteProbe sets nStartRec. The window opens only when the clicked record is at or
         ' after it.
         If nRec >= nStartRec Then frmProbe.ShowDialog()
+        frmProbe.Dispose()
 
     End Sub
 #End Region
