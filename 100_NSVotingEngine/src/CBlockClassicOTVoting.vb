@@ -286,6 +286,7 @@ Imports System.Data.OleDb
 		oCBlockAdvisorFiltering.SetupVoteProbe(oCtlBlockAdvisorFilteringProbe, oSignals, oResult, oDP, nRec, tSettings)
 
 		oFormClassicOTVotingProbe.ShowDialog()
+		oFormClassicOTVotingProbe.Dispose()
 	End Sub
 
 	Friend Function AdvisorCutOff() As Single
