@@ -74,6 +74,8 @@ Public Class CBlockConfirmation
       ' SaveINISettings writes.
       oIni = oData.GetValue("oIni", GetType(CIni))
 
+      msUniqueID = Me.GetType.ToString
+
       Call ApplySettings(oIni)
 
       moVote = New CBlockVoting
@@ -319,13 +321,15 @@ Public Class CBlockConfirmation
       Dim oConn As New PelviLix.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
 
       oConn.Open()
-      ' A missing table is not an error, and nothing is dropped.
-      If oConn.TableExists(msUniqueID) Then
-         oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-      End If
-
-      oConn.Close()
-      oConn.Dispose()
+      Try
+         ' A missing table is not an error, and nothing is dropped.
+         If oConn.TableExists(msUniqueID) Then
+            oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+         End If
+      Finally
+         oConn.Close()
+         oConn.Dispose()
+      End Try
    End Sub
 
    Public Overrides Sub SetTimeFrames(ByVal nNumPCs As Short, _
