@@ -515,6 +515,7 @@ Imports NSConsensusMatrixSolver.CMatrix
          If msStrategyPath IsNot Nothing AndAlso msStrategyPath.Length > 0 Then
             If mdtCertaintyL Is Nothing AndAlso mdtCertaintyS Is Nothing Then
                'Matrix results are not cached - get them from disc.
+               oConn.Dispose()
                oConn = New PelviLix.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msStrategyPath)
                oConn.Open()
                moLongMatrix.CheckMatrixExistance(oConn, msUniqueID, bLongExist, bShortExist)
@@ -526,6 +527,7 @@ Imports NSConsensusMatrixSolver.CMatrix
          End If
          moLongMatrix.Path = sPath
          moShortMatrix.Path = sPath
+         oConn.Dispose()
 
          oConn = New PelviLix.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
 
@@ -1032,7 +1034,7 @@ Imports NSConsensusMatrixSolver.CMatrix
             PerformDataCollection(oDP, lStartRec, lNumRec, tSettings, oSymbol, oResult, oSignals)
          Case enuNeuralNetworkPass.enuNNDataCollectionComplete
             mbDataCollectionComplete = True
-            CallaRo.modOTError.Log(CallaRo.modLocalize.TL("Data collection complete: %1 sec.", CStr(DateAndTime.Now.Subtract(dStartTime).Seconds)))
+            CallaRo.modOTError.Log(CallaRo.modLocalize.TL("Data collection complete: %1 sec.", CStr(CInt(DateAndTime.Now.Subtract(dStartTime).TotalSeconds))))
          Case enuNeuralNetworkPass.enuNNFinalTrain
             Train()
          Case enuNeuralNetworkPass.enuNNScore
@@ -1215,6 +1217,7 @@ Imports NSConsensusMatrixSolver.CMatrix
       oConn.Open()
       oConn.ExecuteNonQuery(sSQL)
       oConn.Close()
+      oConn.Dispose()
       oConn = Nothing
 
    End Sub
@@ -1625,6 +1628,7 @@ Imports NSConsensusMatrixSolver.CMatrix
             oConn.Close()
          End If
       End If
+      oConn.Dispose()
 
    End Sub
 
@@ -1779,7 +1783,7 @@ NoLoadNet:
       Dim nTrainStart, nTrainNumRec As Integer
       GetTrainingPeriod(moLongMatrix.LastDate, moLongMatrix.BarsPriorTo, moLongMatrix.BackTest, oDP, lStartRec, lNumRec, tSettings, moLongMatrix.WarmUp, nTrainStart, nTrainNumRec)
       If oDP.Date(nTrainStart) < mdTrainDateStart Then mdTrainDateStart = oDP.Date(nTrainStart)
-      If nTrainNumRec > 0 AndAlso oDP.Date(nTrainStart + nTrainNumRec) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nTrainStart + nTrainNumRec)
+      If nTrainNumRec > 0 AndAlso oDP.Date(nTrainStart + nTrainNumRec - 1) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nTrainStart + nTrainNumRec - 1)
 
    End Sub
 
