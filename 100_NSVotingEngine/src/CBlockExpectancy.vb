@@ -51,6 +51,7 @@ Public Class CBlockExpectancy
     ''' </summary>
     Protected Sub New(ByVal oData As Runtime.Serialization.SerializationInfo, ByVal oContext As Runtime.Serialization.StreamingContext)
         Dim oIni As CIni = CType(oData.GetValue("oIni", GetType(CIni)), CIni)
+        msUniqueID = Me.GetType.ToString
         Call ApplySettings(oIni)
 
         mbDirty = True
@@ -169,6 +170,7 @@ Public Class CBlockExpectancy
         If mbDirty Then mdSettingsDate = Now
 
         SaveINISettings(oIni)
+        oIni.SaveData("General", "SettingsDate", mdSettingsDate)
 
         mbDirty = False
 
