@@ -158,7 +158,7 @@ Public Class CPatternGap
             Exit Function
         End If
 
-        Call modPatternUtils.PnFToBar(aDir, anNumBoxes, anBarsSinceRev, oPnFData, aoPnFBoxes, nStartRec, nEndRec)
+        Call modPatternUtils.PnFToBar(aDir, anNumBoxes, anBarsSinceRev, oPnFData, aoPnFBoxes, 0, nEndRec)
 
         Dim afHigh() As Single = oDP.ArrHigh
         Dim afLow() As Single = oDP.ArrLow
