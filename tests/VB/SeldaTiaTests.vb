@@ -192,6 +192,13 @@ Public Class SeldaTiaTests
         Assert.Empty(RunOnBars("SeldaTia.CPatternFibonacci", Wave(sTurns), "3", "4", "5", "3", "1", "0.1", "3", "1"))
     End Sub
 
+    <Fact>
+    Public Sub RatioZeroTakesRetracementsOfEveryRatio()
+        ' Ratio 0, all: the 50% retracements found as with ratio 2, the default
+        Dim sTurns As String = "0:100,5:103,10:101,15:110,35:100,45:105,46:104.8,49:106"
+        Assert.Equal(RunOnBars("SeldaTia.CPatternFibonacci", Wave(sTurns)), RunOnBars("SeldaTia.CPatternFibonacci", Wave(sTurns), "3", "4", "5", "3", "1", "0.1", "3", "0"))
+    End Sub
+
     ' Waves, a fall to 80 at bar 85, a rise to 110 at bar 115, a flag falling between two parallel
     ' lines to bar 143 and a break up through its upper line
     Friend Const FLAG As String = "0:100,20:92,40:100,60:92,85:80,115:110,119:106,123:109.5,127:105.5,131:109,135:105,139:108.5,143:104.5,150:112,155:113"
@@ -211,6 +218,31 @@ Public Class SeldaTiaTests
         ' confirms the last valley, closing above those peaks
         Assert.Equal({"68 2024-04-04 95 2024-05-13 S-13-9 TermMedium Long PatternFormed"},
                      RunOnBars("SeldaTia.CPatternSaucer", Wave("0:140,20:120,40:140,60:100,64:104,68:97,72:101,76:96,80:100,84:98,88:102,92:101,96:105,104:112")))
+    End Sub
+
+    ' FindPatterns from bar nStart to the last bar, as the engine asks for the bars it has not scanned
+    Private Shared Function FindFrom(ByVal sClass As String, ByVal asBars As IEnumerable(Of String), ByVal nStart As Integer) As CallaRo.CPatternBase.TypePatternResult()
+        StartTests.FindPlugins()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "P" & Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllLines(sFile, asBars.Select(Function(s) s & ",1000"))
+        Dim oDP As CallaRo.CDP = New Start.CBarFileDPMgr(IO.Path.GetTempPath()).LoadBarFile(sFile)
+        IO.File.Delete(sFile)
+        Dim oPattern As CallaRo.CPatternBase = CType(Start.modStart.CreateObject("SeldaTia." & sClass), CallaRo.CPatternBase)
+        Return oPattern.FindPatterns(oDP, New GartaRa.CIndicatorLib, Nothing, nStart, oDP.NumRec - 1)
+    End Function
+
+    <Fact>
+    Public Sub AScanFromALaterBarReadsTheAveragesAndTheTrendBeforeIt()
+        ' The volume spike at bar 96 against the average volume before it: the climax ending on bar 98
+        Dim tClimax As CallaRo.CPatternBase.TypePatternResult = Assert.Single(FindFrom("CPatternVolume",
+            AfterTrend(True, 95, 0.3, "100,100.4,99.9,100.3,1500", "100.3,100.7,100.2,100.6,4000", "100.6,100.8,100.5,100.7", "100.7,101,100.6,100.9", "100.9,101,100.7,100.8"), 98))
+        Assert.Equal(#5/16/2024#, tClimax.dEndDate.Date)
+        ' Bars each gapping up by 0.6 over the high before, a smaller share of the price each time:
+        ' no gap is above the average gap before it
+        Dim asGaps As IEnumerable(Of String) = Enumerable.Range(0, 110).Select(Function(n) String.Format(CultureInfo.InvariantCulture, "{0},{1:0.0},{2:0.0},{0}", 100 + n, 100.2 + n, 99.8 + n))
+        Assert.Empty(FindFrom("CPatternGap", WeekDays(asGaps), 100))
+        ' The breakaway gap from its confirmation bar on, read against the rise before it
+        Assert.Equal("M-G-B94-9", Assert.Single(FindFrom("CPatternGap", GapBars(True, "102.4,102.9,102.3,102.8"), 96)).sPatternKey)
     End Sub
 
     <Fact>
