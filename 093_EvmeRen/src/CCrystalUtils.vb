@@ -44,6 +44,7 @@ Friend Module CCrystalUtils
         ofrmReport.Initialize(nReportType, oReport, sReportTitle, colSortFields)
         If bModal Then
             ofrmReport.ShowDialog()
+            ofrmReport.Dispose()
         Else
             ofrmReport.Show()
         End If
