@@ -147,6 +147,15 @@ Public Class EvmeRenTests
     End Sub
 
     <Fact>
+    Public Sub OrdersSavedUpToTheRightEdgeAreForwardTestToTheLastBar()
+        ' The forward test runs on from the back test to the right edge: past its 50 bars, no simulation
+        Dim aoOrders() As COrderStrategy = {Order(True, 10, 15, 100, 10, 12, 13, 9), Order(True, 160, 170, 100, 30, 33, 34, 29), Order(True, 180, 185, 100, 30, 33, 34, 29)}
+        Dim oData As COrderData = New COrders().ConvertOrders(Nothing, "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, New PelviLix.CProfitData With {.PriceFactor = 1}, 0, 100, 100, 50,
+                                                              aoOrders, New TSTATS, mtSettings, True)
+        Assert.Equal({enuTestPeriod.BACKTEST, enuTestPeriod.FORWARDTEST}, oData.aoOrders.Select(Function(o) o.nTestPeriod).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub OrdersAreDeletedBySymbolAndAll()
         SaveOrders("S1")
         Dim oOrders As COrders = LoadOrders("S1")
@@ -258,6 +267,20 @@ Public Class EvmeRenTests
         Dim oRow As DataRow = oReport.DataSource.Tables("BT_Perf_Detail_Both").Rows.Cast(Of DataRow)().Single()
         Assert.Equal({1, 0, 2}, {oRow("NumberofTrades"), oRow("NumProfitableTrades"), oRow("LongestTrade")})
         Assert.Equal({-2.0F, 3.0F}, {oRow("AvgNetProfitTrade"), oRow("WorstDrawDown")})
+        oDetail.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ReportDataAfterASymbolReportIsForAllSymbols()
+        SaveOrders("S1")
+        Dim oDetail As New CPerformanceDetail(moDB)
+        Assert.True(oDetail.Initialize("Start", "S1", enuPeriodicity.Daily, 1, mtSettings))
+        ReportsShown(Sub() oDetail.GenerateReport(False, enuReportTypes.SymbolPerformance))
+
+        ' The four trades of both symbols, not IBM's one
+        Dim oData As New CSFData
+        oDetail.GetReportData(oData)
+        Assert.Equal(4, oData.GetReportData()("BT Both")("NumberofTrades"))
         oDetail.Dispose()
     End Sub
 
