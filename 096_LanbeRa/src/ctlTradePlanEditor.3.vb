@@ -149,6 +149,7 @@ Partial Public Class ctlTradePlanEditor
         If result = DialogResult.OK Then
             oForm.GetValues(moTradePlan.OptionFinderSettings)
         End If
+        oForm.Dispose()
 
     End Sub
 
@@ -782,6 +783,7 @@ Partial Public Class ctlTradePlanEditor
         oForm.Initialize(mdvStopParams, AddressOf tdbStopParams_BeforeColUpdate, AddressOf tdbStopParams_AfterColUpdate, AddressOf tdbStopParams_MouseUp)
 
         oForm.ShowDialog(Me)
+        oForm.Dispose()
     End Sub
 
     Private Sub cmdApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdApply.Click
