@@ -124,7 +124,7 @@ Friend Class ctlTradePlanSource
             msTradePlanBase = Value
             If cmbTemplates.Items.Contains(Value) Then
                 cmbTemplates.SelectedItem = Value
-            Else
+            ElseIf cmbTemplates.Items.Count > 0 Then
                 cmbTemplates.SelectedIndex = 0
             End If
         End Set
