@@ -277,6 +277,15 @@ Public Class LanbeRaTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TradePlanSourceLoadsWithNoTemplatesListed()
+        Dim oType As Type = GetType(CTradePlanManager).Assembly.GetType("LanbeRa.ctlTradePlanSource")
+        Using oSource As Control = CType(Activator.CreateInstance(oType, True), Control)
+            oType.GetMethod("Initialize", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oSource, {New List(Of String), "", False, False})
+            Assert.Equal(-1, CType(oSource.Controls.Find("cmbTemplates", True).Single(), ComboBox).SelectedIndex)
+        End Using
+    End Sub
+
     ''' <summary>An option template whose long plan buys one call fPoints from the money (in it where bITM).</summary>
     Private Shared Function CallTemplate(ByVal sName As String, ByVal fPoints As Single, ByVal bITM As Boolean) As ITradePlanTemplate
         Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
