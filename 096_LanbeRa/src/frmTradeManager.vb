@@ -1032,6 +1032,7 @@ Public Class frmTradeManager
 
         End If
 
+        oForm.Dispose()
         oIni.Dispose()
 
     End Sub
@@ -1428,6 +1429,7 @@ Public Class frmTradeManager
 
                     If nDialogResult = Windows.Forms.DialogResult.OK Then
                         oForm.GetValues(bDontAsk)
+                        oForm.Dispose()
 
                         If bDontAsk Then
                             oIni = New CIni(BrokerageDBPath, INITableName())
@@ -1438,6 +1440,7 @@ Public Class frmTradeManager
                         End If
                     Else
                         'Trade Confirm Cancel
+                        oForm.Dispose()
                         Exit Sub
                     End If
                 End If
