@@ -563,6 +563,9 @@ Partial Public Class ctlTradePlanEditor
         AddHandler oFrm.OKButtonClick, AddressOf frmFormulaBuilder_OKButtonClicked
         AddHandler oFrm.CancelButtonClick, AddressOf frmFormulaBuilder_CancelButtonClicked
         oFrm.ShowDialog(Me)
+        RemoveHandler oFrm.OKButtonClick, AddressOf frmFormulaBuilder_OKButtonClicked
+        RemoveHandler oFrm.CancelButtonClick, AddressOf frmFormulaBuilder_CancelButtonClicked
+        oFrm.Dispose()
     End Sub
 
     Private Sub frmFormulaBuilder_OKButtonClicked(ByVal sender As Object, ByVal e As CALMEVIA.FormulaBuilderEventArgs)
