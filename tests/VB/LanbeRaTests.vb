@@ -286,6 +286,21 @@ Public Class LanbeRaTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TradeLogListsAClosedPositionWithTheDateItWasClosed()
+        ' Bought 10 on 1 March, sold on 4 March
+        Dim oPosition As IPosition = New QuariRex.CPosition
+        oPosition.Symbol = "TST" : oPosition.EntryDate = #3/1/2024# : oPosition.EntryPrice = 100
+        oPosition.ExitDate = #3/4/2024# : oPosition.ExitPrice = 104
+        oPosition.AddTransaction("N1", #3/1/2024#, IOrder.enuOrderAction.Buy, IOrder.enuOrderType.Market, False, 10, 100, 0, 0, 1000)
+        Using oSummary As New ctlTradeSummary, oIni As New PelviLix.CIni(QuariRex.CDBUtils.BrokerageDBPath, QuariRex.CDBUtils.INITableName)
+            oSummary.Initialize(Nothing, Nothing, Nothing, New List(Of IOrder), New List(Of IOrder), New List(Of IPosition) From {oPosition}, oIni)
+            Dim oGrid As DataGridView = CType(oSummary.Controls.Find("tdbSummaryClosedPositions", True).Single(), DataGridView)
+            Dim oExitDate As DataGridViewColumn = oGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.DataPropertyName = "ExitDate")
+            Assert.Equal(#3/4/2024#, oGrid.Rows(0).Cells(oExitDate.Index).Value)
+        End Using
+    End Sub
+
     ''' <summary>An option template whose long plan buys one call fPoints from the money (in it where bITM).</summary>
     Private Shared Function CallTemplate(ByVal sName As String, ByVal fPoints As Single, ByVal bITM As Boolean) As ITradePlanTemplate
         Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
