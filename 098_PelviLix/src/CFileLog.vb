@@ -211,7 +211,7 @@ Public Class CFileLog
     End Sub
 
     Public Shared Sub LogWIN32Exception(e As System.ComponentModel.Win32Exception)
-        LogEntry(e.Source, e.ToString(), EventLogEntryType.Error, enuEventCategory.enuSystem, -1, Nothing)
+        LogEntry(e.Source, "{0}", EventLogEntryType.Error, enuEventCategory.enuSystem, -1, Nothing, e.ToString())
     End Sub
 
     ''' <summary>
