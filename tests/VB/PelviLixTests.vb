@@ -110,6 +110,22 @@ Public Class PelviLixTests
     End Sub
 
     <Fact>
+    Public Sub PeriodOfCalculatedBarsParsesBackFromItsDescriptions()
+        ' A range of 2 points on 5-minute bars
+        Dim sParameters As String = CPeriod.BuildPeriodParamsString(2, enuPriceUnit.ABSOLUTE, 14, 0, True)
+        Dim oRange As New CPeriod(enuPeriodicity.enuPeriodRange, CPeriod.CodeCompression(enuPriceUnit.ABSOLUTE, 2), enuPeriodicity.enuPeriodMinutes, 5, sParameters)
+        Dim oParsed As New CPeriod
+        oParsed.ShortDescription = oRange.ShortDescription
+        Assert.Equal({enuPeriodicity.enuPeriodRange, enuPeriodicity.enuPeriodMinutes}, {oParsed.Periodicity, oParsed.BasePeriodicity})
+        Assert.Equal(sParameters, oParsed.Parameters)
+        oParsed.Description = oRange.Description
+        Assert.Equal(sParameters, oParsed.Parameters)
+        ' Three-line-break bars on daily bars
+        oParsed.Description = New CPeriod(enuPeriodicity.enuPeriodThreeLineBreak, CPeriod.CodeCompression(enuPeriodicity.enuPeriodDaily, 1S), enuPeriodicity.enuPeriodDaily, 1, "").Description
+        Assert.Equal({enuPeriodicity.enuPeriodThreeLineBreak, enuPeriodicity.enuPeriodDaily}, {oParsed.Periodicity, oParsed.BasePeriodicity})
+    End Sub
+
+    <Fact>
     Public Sub PlugInDiscoveryFindsTheSystemsOfAnAssembly()
         Dim asNames() As String = Nothing, nCount As Short
         Assert.True(modTypeLibUtils.GetObjectsByBaseTypeNET(GetType(CTestCrossSystem).Assembly.Location, GetType(CSystemBase), asNames, nCount))
