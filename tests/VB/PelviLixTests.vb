@@ -24,6 +24,21 @@ Public Class CTestCrossSystem
     End Sub
 End Class
 
+' CPrintText's page body, printed onto a bitmap instead of a printer.
+Public Class CTestPrintText
+    Inherits CPrintText
+    Public Function PrintBodyPage(ByVal sText As String, ByRef bMorePages As Boolean) As Integer
+        masLines = Split(sText, vbCrLf)
+        mnLine = 0
+        Using oBitmap As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(oBitmap)
+            Dim e As New Printing.PrintPageEventArgs(g, New Rectangle(10, 10, 180, 180), New Rectangle(0, 0, 200, 200), Nothing)
+            PrintBody(10, 10, e)
+            bMorePages = e.HasMorePages
+        End Using
+        Return mnLine
+    End Function
+End Class
+
 ' 098_PelviLix: signals, ini files and their database, periods, plug-in discovery, options and profit maths, the plottable editor.
 Public Class PelviLixTests
 
@@ -123,6 +138,17 @@ Public Class PelviLixTests
         ' Three-line-break bars on daily bars
         oParsed.Description = New CPeriod(enuPeriodicity.enuPeriodThreeLineBreak, CPeriod.CodeCompression(enuPeriodicity.enuPeriodDaily, 1S), enuPeriodicity.enuPeriodDaily, 1, "").Description
         Assert.Equal({enuPeriodicity.enuPeriodThreeLineBreak, enuPeriodicity.enuPeriodDaily}, {oParsed.Periodicity, oParsed.BasePeriodicity})
+    End Sub
+
+    <Fact>
+    Public Sub PrintedTextKeepsItsLastLineAndGoesPastAnOverlongLine()
+        Dim oPrint As New CTestPrintText, bMorePages As Boolean
+        ' A single line without a line break is printed
+        Assert.Equal(1, oPrint.PrintBodyPage("Sub Main()", bMorePages))
+        Assert.False(bMorePages)
+        ' A line too long for the page is printed clipped, and the next page goes on after it
+        Assert.Equal(1, oPrint.PrintBodyPage(New String("x"c, 5000) & vbCrLf & "End Sub", bMorePages))
+        Assert.True(bMorePages)
     End Sub
 
     <Fact>
