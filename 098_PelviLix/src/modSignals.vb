@@ -639,7 +639,7 @@ Public Module modSignals
     If (lSig And SIG_ORDER_ENTER_SHORT) = SIG_ORDER_ENTER_SHORT Then
       sSig = sSig & "OS "
     End If
-    If (lSig And SIG_CLOAKED_SHORT) = SIG_CLOAKED_SHORT Then
+    If (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_SHORT Then
       sSig &= "CLOAKED-SHORT "
     End If
 
