@@ -204,7 +204,10 @@ Public Module modOptionsUtils
     If Not Integer.TryParse(sSymbol.Substring(10, 2), nDay) Then
       Return False
     End If
-    ' An out-of-range month or day makes the Date constructor throw rather than return False.
+    ' An out-of-range month or day returns False.
+    If nMonth < 1 OrElse nMonth > 12 OrElse nDay < 1 OrElse nDay > Date.DaysInMonth(2000 + nYear, nMonth) Then
+      Return False
+    End If
     dExpirationDate = New Date(2000 + nYear, nMonth, nDay)
 
     ' Any letter other than C at position 12 is read as a put.
