@@ -193,6 +193,18 @@ Public Class PelviLixTests
     End Sub
 
     <Fact>
+    Public Sub SignificanceRatingOfSevenWinnersInTen()
+        Assert.Equal(70.0, modProfit.TypeProfitStats.SignificanceRating(10, 7))
+    End Sub
+
+    <Fact>
+    Public Sub ExpirationRuleCountsTheFirstAndLastWeekdayOfTheMonth()
+        ' 1 Mar 2024 is a Friday
+        Assert.Equal(#3/1/2024#, modFuturesUtils.CalcDateByRule("1 FR C", #3/10/2024#, Nothing))
+        Assert.Equal(#2/23/2024#, modFuturesUtils.CalcDateByRule("LAST FR C", #2/10/2024#, Nothing))
+    End Sub
+
+    <Fact>
     Public Sub PlottableEditorShowsTheParameters()
         Using oForm As New frmPlottable
             oForm.Initialize(New CTestCrossSystem, enuPeriodicity.enuPeriodDaily, 1, True, False, True, Nothing)
