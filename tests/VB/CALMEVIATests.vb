@@ -67,6 +67,22 @@ Public Class CALMEVIATests
     End Sub
 
     <Fact>
+    Public Sub ACompileOfItsScriptProjectRebindsAScriptStop()
+        Dim sScript As String = WriteScript("Under", "#Stop" & vbCrLf & "ExitLevel = Close - 1")
+        Try
+            Assert.Empty(Errors("Under.txt"))
+            Dim oStop As New CALMEVIA.CVBAStop(sScript)
+            Assert.Equal(2.0F, Level(oStop))
+            ' Changed and its project compiled again (the all-stops compile): the same stop gives the new level
+            WriteScript("Under", "#Stop" & vbCrLf & "ExitLevel = Close - 2")
+            CALMEVIA.CIDE.GetInstance().Compile(CallaRo.enuVBACompileProject.enuCustom, PROJECT, False, False, False, True, Nothing, Nothing)
+            Assert.Equal(1.0F, Level(oStop))
+        Finally
+            DeleteProject()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AParseErrorIsReportedWithItsLine()
         WriteScript("Unclosed", "#Indicator" & vbCrLf & "Dim x As Single" & vbCrLf & "If Close > 1 Then" & vbCrLf & "x = 1" & vbCrLf & "Return x")
         Try
@@ -149,6 +165,13 @@ Public Class CALMEVIATests
         Dim afLong() As Single = Nothing, afShort() As Single = Nothing
         Assert.True(oIndicator.GetEntryFilterData(StartTests.LoadBars(New Single() {1, 2, 3}), New GartaRa.CIndicatorLib, afLong, afShort, False))
         Return afLong
+    End Function
+
+    ' The long stop's level at bar 2 of the closes 1, 2, 3, entered at bar 1
+    Private Shared Function Level(ByVal oStop As CallaRo.CStopBase) As Single
+        Dim tExit As New CallaRo.INorriVo.TypeExitInfo With {.nExitBar = 2}
+        oStop.CalculateExit(True, StartTests.LoadBars(New Single() {1, 2, 3}), New GartaRa.CIndicatorLib, 1, 2, False, Nothing, Nothing, tExit)
+        Return tExit.fCurrentLossLevel
     End Function
 
     Private Shared Sub DeleteProject()
