@@ -196,10 +196,10 @@ Public NotInheritable Class CVBAFuncFloat
         Try
             ' The caller's parameters drive this call and are then copied into mafParamValue, so
             ' later GetFloatData calls reuse them. The copy happens only if the script returned
-            ' without an exception, and the array is allocated only when none exists yet.
+            ' without an exception, and the array is allocated again when its length differs.
             afData = mdelFloatFunction(afParams, False)
             If (afParams IsNot Nothing) Then
-                If (mafParamValue Is Nothing) Then ReDim mafParamValue(afParams.Length - 1)
+                If (mafParamValue Is Nothing) OrElse (mafParamValue.Length <> afParams.Length) Then ReDim mafParamValue(afParams.Length - 1)
                 Array.Copy(afParams, mafParamValue, afParams.Length)
             End If
         Catch ex As Exception
