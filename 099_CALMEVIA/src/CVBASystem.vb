@@ -187,8 +187,11 @@ Public NotInheritable Class CVBASystem
       _PopObjects()
       Return
     End Try
-    _PlotMultiple()
-    _PopObjects()
+    Try
+      _PlotMultiple()
+    Finally
+      _PopObjects()
+    End Try
   End Sub 'CreatePlot
 
 #End Region
