@@ -2575,6 +2575,7 @@ NoLoadNet:
       End If
 
       oFrm.ShowDialog()
+      oFrm.Dispose()
 
    End Sub
 

@@ -3067,6 +3067,7 @@ tagErr:
         oPeriodicity = New CPeriod(oDP.Periodicity, oDP.Compression)
         frmProbe = New frmBlockFilterProbe(oSignals, oPeriodicity, nRec, mnFilterMethod, mfFilterPct)
         frmProbe.ShowDialog()
+        frmProbe.Dispose()
     End Sub
 
 #End Region

@@ -597,6 +597,7 @@ Partial Public Class CBlockGASignals
             ' Now, show the probe form!
             frmProbe = New frmBlockGASignalsProbe(mcolGenes, oProbe, moGeneticAlgorithm.FitnessType, msStrategyPath, msUniqueID, moStopNBar, moStopNPP, anVectorTypes, oDP.Symbol, sGroup, anDisabledGenes)
             frmProbe.ShowDialog()
+            frmProbe.Dispose()
 
             Exit For
         Next nDiff

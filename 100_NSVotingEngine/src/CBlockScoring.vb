@@ -3386,6 +3386,7 @@ Public Class CBlockScoring
 
         oFrmProbe = New frmBlockScoringProbe(nSignal, nScore, mcolInputs, sInformation, mnTargetType, moStopNBar, moStopNPP, oProbe, fPrediction, afActualValue(nRec), CInt(afActualScore(nRec)))
         oFrmProbe.ShowDialog()
+        oFrmProbe.Dispose()
     End Sub
 #End Region
 

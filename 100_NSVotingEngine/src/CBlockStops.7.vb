@@ -276,6 +276,7 @@ Partial Public Class CBlockStops
                                                mtReEntryExecution, mdtReEntryParameters)
 
         frmBlockProbe.ShowDialog()
+        frmBlockProbe.Dispose()
 
     End Sub
 

@@ -731,6 +731,7 @@ Public Class CBlockSystemRanking
 
         oProbeFrm = New frmBlockSystemRankingProbe(oSignals, dBTEndDate, oDP, nRec, sHitRate, sAPR, sNumSignals, sMaxSystems)
         Call oProbeFrm.ShowDialog()
+        oProbeFrm.Dispose()
     End Sub
 
     '****

@@ -1533,6 +1533,7 @@ Namespace Global.NSVotingEngine
             Dim frmSystemTestingProbe As New frmBlockSystemTestingProbe(ctlSystemTestingProbe)
             SetupVoteProbe(ctlSystemTestingProbe, oSignals, dBTEndDate, oDP, nRec, 0)
             frmSystemTestingProbe.ShowDialog()
+            frmSystemTestingProbe.Dispose()
         End Sub
 #End Region
         Friend Sub SetupVoteProbe(ByRef oSystemTestingProbe As ctlBlockSystemTestingProbe, ByVal oSignals As CVotingSignalsBase, ByVal dBTEndDate As Date, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal nLookBack As Integer)
