@@ -210,11 +210,11 @@ Public Class CBlockClassicARM2R2Voting
         oARM2R2Block.InitUI(sPath, frmUI.ctlBlockARM2R21)
 
         bResult = (frmUI.ShowDialog = DialogResult.OK)
-        ' Values are copied back only on OK; Cancel leaves both children unchanged. No sync runs
-        ' here.
+        ' Values are copied back only on OK; Cancel leaves both children unchanged and no sync runs.
         If bResult Then
             oVoteBlock.GetValuesFromUI(frmUI.ctlBlockVoting1)
             oARM2R2Block.GetValuesFromUI(frmUI.ctlBlockARM2R21)
+            SynchronizeVoteProperties()
         End If
         frmUI.Dispose()
         Return bResult

@@ -195,6 +195,7 @@ Imports System.Data.OleDb
 		If EditSettingsEx Then
 			oCBlockVoting.GetValuesFromUI(oFormClassicOTVoting.ctlBlockVoting1)
 			oCBlockAdvisorFiltering.GetValuesFromUI(oFormClassicOTVoting.ctlAdvisorFiltering1)
+			SynchronizeVoteProperties()
 		End If
 
 		oFormClassicOTVoting.Dispose()
