@@ -45,6 +45,7 @@ Public Class CBlockBrivaNo
         Dim oIni As CIni
 
         oIni = oData.GetValue("oIni", GetType(CIni))
+        msUniqueID = Me.GetType().ToString
         Call ApplySettings(oIni)
         mbDirty = True
         ' Replaces the stored settings date, so a deserialized copy always counts as changed now.

@@ -66,6 +66,7 @@ Imports PelviLix.modSignals
     End Sub
 
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
+        msUniqueID = Me.GetType().ToString
         ApplySettings(CType(oData.GetValue("oIni", GetType(CIni)), CIni))
         mbDirty = True
         mdSettingsDate = Now

@@ -36,6 +36,7 @@ Namespace Global.NSVotingEngine
     ''' </summary>
     Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As StreamingContext)
       Dim oIniFile As CIni = oData.GetValue("oIni", GetType(CIni))
+      msUniqueID = Me.GetType().ToString
       ApplySettings(oIniFile)
       mbDirty = True
       mdSettingsDate = Now
