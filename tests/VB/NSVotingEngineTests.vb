@@ -21,4 +21,19 @@ Public Class NSVotingEngineTests
         Assert.Contains("  Block NSVotingEngine.CBlockTradeScope ""TradeScope""", oOut.ToString())
     End Sub
 
+    ' "Expectancy" keeps its settings date in the strategy: loaded after a save, it has the date of
+    ' the save, not the time of the load
+    <Fact>
+    Public Sub ExpectancyKeepsTheSettingsDateOfItsSave()
+        StartTests.FindPlugins()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "S" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".ots")
+        Dim oSaved As New NSVotingEngine.CBlockExpectancy With {.UniqueID = "Expectancy1"}
+        oSaved.SaveSettings(sFile, False)
+        Threading.Thread.Sleep(1500)
+        Dim oLoaded As New NSVotingEngine.CBlockExpectancy With {.UniqueID = "Expectancy1"}
+        oLoaded.LoadSettings(sFile, "", "", "")
+        File.Delete(sFile)
+        Assert.InRange((oLoaded.SettingsDate - oSaved.SettingsDate).TotalSeconds, -1.0, 1.0)
+    End Sub
+
 End Class
