@@ -205,6 +205,13 @@ Public Class PelviLixTests
     End Sub
 
     <Fact>
+    Public Sub StockMarginCountsEachShareOnce()
+        Dim oStock As New CPositionInfo(Nothing, True)
+        oStock.SymbolType = enuSymbolType.kStock : oStock.Quantity = 100 : oStock.EntryPrice = 10
+        Assert.Equal(1000.0, CTradeStats.Margin(New List(Of CPositionInfo) From {oStock}, 1))
+    End Sub
+
+    <Fact>
     Public Sub PlottableEditorShowsTheParameters()
         Using oForm As New frmPlottable
             oForm.Initialize(New CTestCrossSystem, enuPeriodicity.enuPeriodDaily, 1, True, False, True, Nothing)
