@@ -100,7 +100,7 @@ Public Class CSystemMFRC
            afMFI) Then Exit Sub
 
         'Generate signals
-        For lRec = lStartRec + nPeriods To lEndRec
+        For lRec = lStartRec + nPeriods + 1 To lEndRec
             ' E.g. with a lower level of 20, a move from 18 to 20 gives a buy. The marker is drawn
             ' 5 below the level.
             If afMFI(lRec - 1) < fLowerLevel And afMFI(lRec) >= fLowerLevel Then
