@@ -82,7 +82,7 @@ Public Class CSystemCCID
 
 		'Zig-zag tops
 
-		If Not oIndicators.indZigZagOld(0, lEndRec + 1, afCCI, afCCI, nZigZagLev, afHILOpen, afHILClose) Then
+		If Not oIndicators.indZigZagOld(lStartRec, nLookbackPeriod, afCCI, afCCI, nZigZagLev, afHILOpen, afHILClose) Then
 			Exit Sub
 		End If
 		' Signals for this system come from this call; this method adds none itself.

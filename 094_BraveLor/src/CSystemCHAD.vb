@@ -115,7 +115,7 @@ Public Class CSystemCHAD
 
 		' The oscillator is passed as both the high and the low series, so pivots follow
 		' oscillator swings only, not price. If either indicator call fails, no signals are added.
-		If Not (oIndicators.indZigZagOld(0, lEndRec + 1, afChaikin, afChaikin, fZigzagPercent, alPivot, abHighPivot)) Then Exit Sub
+		If Not (oIndicators.indZigZagOld(lStartRec, lNumRecs, afChaikin, afChaikin, fZigzagPercent, alPivot, abHighPivot)) Then Exit Sub
 
 		' The argument order matches the parameter order: indicator slope first, then price slope.
 		Call GenericDivergence(lStartRec, lEndRec, lIndSlopeThreshold, lPriceSlopeThreshold, alPivot, abHighPivot, oDP.ArrClose, afChaikin,

@@ -92,9 +92,9 @@ Public Class CSystemMACD
 
         If Not oIndicators.indMACD(lStartRec, nNumRec, oDP.ArrClose, nFastPeriods, nSlowPeriods, afIndic) Then Exit Sub
 
-        ' The zigzag runs from record 0, not lStartRec, so turns before the requested range are
-        ' included. The same array is passed as both input series.
-        If Not oIndicators.indZigZagOld(0, lEndRec + 1, afIndic, afIndic, fBoost, anPeaks, anTroughs) Then Exit Sub
+        ' The zigzag runs over lStartRec to lEndRec, the range the MACD was computed over. The
+        ' same array is passed as both input series.
+        If Not oIndicators.indZigZagOld(lStartRec, nNumRec, afIndic, afIndic, fBoost, anPeaks, anTroughs) Then Exit Sub
 
         ' The signals come from GenericDivergence using the zigzag peaks and troughs. It also gets
         ' the line settings and the plot when bPlot is set.

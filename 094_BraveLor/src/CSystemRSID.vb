@@ -104,9 +104,9 @@ Public Class CSystemRSID
         ' before any indicator call.
         If lCount <= 0 Or lPeriods < 1 Or lCount <= lPeriods Then Exit Sub
         If Not oIndicators.indRelStrengthIndex(lStartRec, lCount, oDP.ArrClose, lPeriods, afRSI) Then Exit Sub
-        ' The zig-zag scans from record 0 through lEndRec whatever lStartRec is. The RSI is passed
-        ' as both series, so peaks and troughs come from the same line.
-        If Not oIndicators.indZigZagOld(0, CInt(lEndRec + 1), afRSI, afRSI, fPeakThresh, alPeakIndex, alTroughIndex) Then Exit Sub
+        ' The zig-zag scans lStartRec through lEndRec, the range the RSI was computed over. The RSI
+        ' is passed as both series, so peaks and troughs come from the same line.
+        If Not oIndicators.indZigZagOld(lStartRec, lCount, afRSI, afRSI, fPeakThresh, alPeakIndex, alTroughIndex) Then Exit Sub
         If bPlot = True Then
             ' The scale arrays exist only when plotting. Otherwise they are still Nothing when
             ' handed to GenericDivergence.

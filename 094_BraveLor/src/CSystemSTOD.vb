@@ -90,9 +90,9 @@ Public Class CSystemSTOD
         If Not oIndicators.indStochastic(lStartRec, nDataLength, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, nSlowKPeriods, nSmoothPeriods, nDPeriods, pafDataK, pafDataD) Then Exit Sub
 
         ' Swings are found on %K itself, passed as both the high and the low series. The search
-        ' covers records 0 to lEndRec regardless of lStartRec, and needs a 25 percent change to
-        ' count.
-        If Not oIndicators.indZigZagOld(0, lEndRec + 1, pafDataK, pafDataK, fPercentChangeMin, pafLo, pafHi) Then Exit Sub
+        ' covers records lStartRec to lEndRec, the range %K was computed over, and needs a 25
+        ' percent change to count.
+        If Not oIndicators.indZigZagOld(lStartRec, nDataLength, pafDataK, pafDataK, fPercentChangeMin, pafLo, pafHi) Then Exit Sub
 
         ' The band starts at 0 to 100 over lStartRec..lEndRec before being passed with %K to the
         ' indicator library.

@@ -231,7 +231,7 @@ Public Class CSystemTRXD
 		If Not oIndicators.indTrix(lStartRec, lLength, oDP.ArrClose(), nDays, fTRIX) Then Exit Sub
 
 		'identify the turning points in the indicator
-		If Not oIndicators.indZigZagOld(0, lEndRec + 1, fTRIX, fTRIX, fTurningDiff, nTurningPoint, nTurningIndex) Then Exit Sub
+		If Not oIndicators.indZigZagOld(lStartRec, lLength, fTRIX, fTRIX, fTurningDiff, nTurningPoint, nTurningIndex) Then Exit Sub
 
 		' All signals for this system come from this call, and nLongPeriods and nShortPeriods are
 		' used only here.
