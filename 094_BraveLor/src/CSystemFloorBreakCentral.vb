@@ -105,10 +105,11 @@ Public Class CSystemFloorBreakCentral
 		Dim fT As Single
 
 
-		' Diff carries the last width across periods; zero means no width has been recorded
-		' yet.
+		' Diff carries the last width across periods; bSeeded tells whether one has been
+		' recorded yet.
 		Dim PrevDiff As Single
 		Dim Diff As Single
+		Dim bSeeded As Boolean
 		Dim temp As Single
 
 
@@ -141,9 +142,10 @@ Public Class CSystemFloorBreakCentral
 				End If
 
 				' The first period with levels only records its width and fires nothing. A
-				' recorded width of exactly zero starts this over.
-				If Diff = 0 Then
+				' recorded width of exactly zero does not start this over.
+				If Not bSeeded Then
 					Diff = fT - fB
+					bSeeded = True
 				Else
 					PrevDiff = Diff
 					Diff = fT - fB

@@ -98,6 +98,7 @@ Public Class CSystemFloorBreakCentralDaily
 
     Dim fCurrRange As Single
     Dim fPrevRange As Single
+    Dim bSeeded As Boolean
 
     Dim fHigh As Single
     Dim fLow As Single
@@ -129,10 +130,11 @@ Public Class CSystemFloorBreakCentralDaily
           fT = fB
           fB = fV1
         End If
-        ' A width of 0 means no band seen yet, so this session only seeds it. A band of zero
-        ' width, with the close exactly at mid-range, seeds again.
-        If fCurrRange = 0 Then
+        ' The first session with a band only seeds its width. A band of zero width, with the
+        ' close exactly at mid-range, does not seed again.
+        If Not bSeeded Then
           fCurrRange = fT - fB
+          bSeeded = True
         Else
           fPrevRange = fCurrRange
           fCurrRange = fT - fB

@@ -111,6 +111,7 @@ Public Class CSystemFloorBreakFirstDaily
         Dim nSessionEnd As Integer
         Dim nBar As Integer
         Dim fPrevRange, fRange As Single
+        Dim bSeeded As Boolean
         Dim nTmp As Single
 
         If oDP.Periodicity = CallaRo.enuPeriodicity.MONTHLY Then Exit Sub
@@ -119,8 +120,7 @@ Public Class CSystemFloorBreakFirstDaily
         ' Reset so an earlier run's state does not carry into this one.
         mnPrevOpenBarDaily = -1
 
-        ' Zero means no band width is recorded yet, so the first session with a range only stores
-        ' its width.
+        ' No band width is recorded yet, so the first session with a range only stores its width.
         fPrevRange = 0
 
         'Get the first open for the specified period:
@@ -165,11 +165,12 @@ Public Class CSystemFloorBreakFirstDaily
                 End If
 
                 'Check for signals:
-                If fPrevRange = 0 Then
-                    ' A zero-width band, where the close sits exactly at the midpoint of high and
-                    ' low, leaves fPrevRange at 0. The next session is then again treated as the
-                    ' first and gives no signals.
+                If Not bSeeded Then
+                    ' Only the first session with a range seeds the width. A zero-width band,
+                    ' where the close sits exactly at the midpoint of high and low, does not seed
+                    ' it again.
                     fPrevRange = nT - nB
+                    bSeeded = True
                     GoTo NextBar
                 Else
                     fRange = fPrevRange

@@ -101,6 +101,7 @@ Public Class CSystemFloorBreakSecond
         Dim nSessionEnd As Integer
         Dim nBar As Integer
         Dim fPrevRange, fRange As Single
+        Dim bSeeded As Boolean
         Dim nTmp As Single
 
         If oDP.Periodicity = CallaRo.enuPeriodicity.MONTHLY Then Exit Sub
@@ -148,8 +149,9 @@ Public Class CSystemFloorBreakSecond
                 End If
 
                 'Check for signals:
-                If fPrevRange = 0 Then
+                If Not bSeeded Then
                     fPrevRange = nT - nB
+                    bSeeded = True
                     GoTo NextBar
                 Else
                     fRange = fPrevRange

@@ -104,6 +104,7 @@ Public Class CSystemFloorBreakSecondDaily
         Dim fPrevClose As Single
         Dim fDiffTmp As Single
         Dim fPrevDiff As Single
+        Dim bSeeded As Boolean
         Dim fTmp As Single
 
 
@@ -151,12 +152,13 @@ Public Class CSystemFloorBreakSecondDaily
                 End If
 
                 'compare the width between fT and fB with the one of the previous period
-                If fPrevDiff = 0 AndAlso UsePercent Then
+                If Not bSeeded AndAlso UsePercent Then
                     ' With the width filter on, the first month with a range only stores its
                     ' fT - fB width and gives no signals. The width equals |2*Close - High - Low| / 3. A month whose close
-                    ' sits exactly at the middle of its range stores 0, so the next month is
-                    ' treated as the first again.
+                    ' sits exactly at the middle of its range stores 0, which does not make the
+                    ' next month the first again.
                     fPrevDiff = fT - fB
+                    bSeeded = True
                 Else
                     fDiffTmp = fPrevDiff
                     fPrevDiff = fT - fB
