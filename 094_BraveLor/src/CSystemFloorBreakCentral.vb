@@ -141,9 +141,9 @@ Public Class CSystemFloorBreakCentral
 					fB = temp
 				End If
 
-				' The first period with levels only records its width and fires nothing. A
-				' recorded width of exactly zero does not start this over.
-				If Not bSeeded Then
+				' With the width filter on, the first period with levels only records its width
+				' and fires nothing. A recorded width of exactly zero does not start this over.
+				If Not bSeeded AndAlso UsePercent Then
 					Diff = fT - fB
 					bSeeded = True
 				Else

@@ -78,8 +78,9 @@ Public Class CSystemFloorBreakCentralDaily
 
 #Region "Support Methods"
   ''' <summary>
-  ''' Walks the chart session by session from the one holding nStartRec. The first session with a
-  ''' usable range only seeds fCurrRange, so signals start from the next one.
+  ''' Walks the chart session by session from the one holding nStartRec. With the width filter
+  ''' on, the first session with a usable range only seeds fCurrRange, so signals start from the
+  ''' next one.
   ''' </summary>
   Private Sub RunSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal Percent As Single, ByVal UsePercent As Boolean, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean, ByVal anColor() As Integer, ByVal anStyle() As enuLineStyle, ByVal anWidth() As Short)
     ' Sessions are found by date, so yearly and non-time-based series produce nothing.
@@ -130,16 +131,16 @@ Public Class CSystemFloorBreakCentralDaily
           fT = fB
           fB = fV1
         End If
-        ' The first session with a band only seeds its width. A band of zero width, with the
-        ' close exactly at mid-range, does not seed again.
-        If Not bSeeded Then
+        ' With the filter on, the first session with a band only seeds its width. A band of zero
+        ' width, with the close exactly at mid-range, does not seed again.
+        If Not bSeeded AndAlso UsePercent Then
           fCurrRange = fT - fB
           bSeeded = True
         Else
           fPrevRange = fCurrRange
           fCurrRange = fT - fB
           ' Example: previous width 5.0 and Percent 2 give 5.0 - 5.0 / 100 * 2 = 4.9, so the band
-          ' must be narrower than 4.9. With the filter off every session after the seed is tested.
+          ' must be narrower than 4.9. With the filter off every session is tested.
           If Not UsePercent OrElse fCurrRange < fPrevRange - fPrevRange / 100 * Percent Then
             For i As Integer = nSess To nSessEnd
               ' A bar that dips below fP yet closes above fT buys; the mirror case sells short.

@@ -72,8 +72,8 @@ Public Class CSystemFloorBreakFirst
 
 #Region "Support Methods"
   ''' <summary>
-  ''' Each session's range is the session before it, so the first two sessions never signal. The
-  ''' first has no previous open and the second only seeds the band width.
+  ''' Each session's range is the session before it, so the first session never signals: it has no
+  ''' previous open. With the width filter on, the second only seeds the band width.
   ''' </summary>
   Private Sub RunSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal Percent As Single, ByVal UsePercent As Boolean, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean, ByVal anColor() As Integer, ByVal anStyle() As enuLineStyle, ByVal anWidth() As Short)
     If oDP.Periodicity = enuPeriodicity.Yearly Then Exit Sub
@@ -120,7 +120,7 @@ Public Class CSystemFloorBreakFirst
           fT = fB
           fB = fV1
         End If
-        If Not bSeeded Then
+        If Not bSeeded AndAlso UsePercent Then
           fCurrRange = fT - fB
           bSeeded = True
         Else

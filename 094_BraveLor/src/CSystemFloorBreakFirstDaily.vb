@@ -165,10 +165,10 @@ Public Class CSystemFloorBreakFirstDaily
                 End If
 
                 'Check for signals:
-                If Not bSeeded Then
-                    ' Only the first session with a range seeds the width. A zero-width band,
-                    ' where the close sits exactly at the midpoint of high and low, does not seed
-                    ' it again.
+                If Not bSeeded AndAlso UsePercent Then
+                    ' With the filter on, only the first session with a range seeds the width. A
+                    ' zero-width band, where the close sits exactly at the midpoint of high and
+                    ' low, does not seed it again.
                     fPrevRange = nT - nB
                     bSeeded = True
                     GoTo NextBar
@@ -178,7 +178,7 @@ Public Class CSystemFloorBreakFirstDaily
                     ' Band width is |2C - H - L| / 3. It must shrink by more than Percent of the
                     ' previous width. For example, a previous width of 2.0 with Percent 2 gives a
                     ' limit of 1.96, so 1.95 passes and 1.96 does not. With UsePercent off, every
-                    ' session after the first is scanned.
+                    ' session is scanned.
                     If (UsePercent = False) OrElse (fPrevRange < fRange - (fRange / 100 * Percent)) Then
                         ' Starting one bar after the open keeps nBar - 1 inside the session. As a
                         ' result, a cross on the open bar itself, measured from the prior

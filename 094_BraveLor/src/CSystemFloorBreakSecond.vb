@@ -93,8 +93,8 @@ Public Class CSystemFloorBreakSecond
                 ByVal anWidth() As Short)
 
         ' Walks the chart session by session. In the first session mnPrevOpenBar is -1, so
-        ' GetRange fails. The second session only records its band width. Breaks of S2 and R2 can
-        ' be signalled from the third session on.
+        ' GetRange fails. With the width filter on, the second session only records its band
+        ' width, and breaks of S2 and R2 can be signalled from the third session on.
         Dim nR1, nR2, nS1, nS2, nP, nB, nT As Single
         Dim nOpenBar As Integer
         Dim fHighestHigh, fLowestLow, fClose As Single
@@ -149,7 +149,7 @@ Public Class CSystemFloorBreakSecond
                 End If
 
                 'Check for signals:
-                If Not bSeeded Then
+                If Not bSeeded AndAlso UsePercent Then
                     fPrevRange = nT - nB
                     bSeeded = True
                     GoTo NextBar
