@@ -408,8 +408,8 @@ Public Class CSystemFloorBounceDaily
 	End Function
 
 	''' <summary>
-	''' Unlike FindSessionEnd, a next open equal to the last record is kept, so the period ends
-	''' on that record.
+	''' As in FindSessionEnd, the period ends one bar before the next open. A start past the last
+	''' record keeps the last record as the end.
 	''' </summary>
 	Public Function FindSessionEndDaily(ByVal oDP As CallaRo.CNSDPBase, _
 	 ByVal nStartBar As Integer) As Integer
@@ -418,7 +418,7 @@ Public Class CSystemFloorBounceDaily
 		nEndDay = FindSessionOpen(oDP, nStartBar)
 		If nEndDay = 0 Then
 			nEndDay = oDP.NumRec - 1
-		ElseIf nEndDay = oDP.NumRec - 1 Then
+		ElseIf nStartBar >= oDP.NumRec Then
 			' do nothing
 		Else
 			nEndDay = nEndDay - 1

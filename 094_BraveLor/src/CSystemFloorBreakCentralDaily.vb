@@ -354,15 +354,15 @@ Public Class CSystemFloorBreakCentralDaily
   End Function
 
   ''' <summary>
-  ''' Unlike FindSessionEnd, when the next open is the final bar that bar is returned, so it joins
-  ''' the current session.
+  ''' As in FindSessionEnd, the session ends one bar before the next open. A start past the last
+  ''' bar keeps the last bar as the end.
   ''' </summary>
   Public Function FindSessionEndDaily(ByVal oDP As CNSDPBase, ByVal nStartBar As Integer) As Integer
     Dim nLastOpenDate As Integer
     nLastOpenDate = FindSessionOpen(oDP, nStartBar)
     If nLastOpenDate = 0 Then
       Return oDP.NumRec - 1
-    ElseIf nLastOpenDate <> oDP.NumRec - 1 Then
+    ElseIf nStartBar < oDP.NumRec Then
       Return nLastOpenDate - 1
     End If
     Return nLastOpenDate

@@ -450,8 +450,8 @@ Public Class CSystemFloorBreakSecondDaily
     End Function
 
     ''' <summary>
-    ''' Unlike FindSessionEnd, an open that is the last record is returned as it is. The loop in
-    ''' RunSignals then ends with that bar inside the final month.
+    ''' As in FindSessionEnd, the month ends one bar before the next open. A start past the last
+    ''' record keeps the last record as the end.
     ''' </summary>
     Public Function FindSessionEndDaily(ByVal oDP As CNSDPBase, ByVal nStartBar As Integer) As Integer
         Dim n As Integer
@@ -459,7 +459,7 @@ Public Class CSystemFloorBreakSecondDaily
         n = Me.FindSessionOpen(oDP, nStartBar)
         If n = 0 Then   ' if the open is record 0 then return the end of the data range
             n = oDP.NumRec - 1
-        ElseIf n <> oDP.NumRec - 1 Then
+        ElseIf nStartBar < oDP.NumRec Then
             n = n - 1   ' return the bar prior to the open (end of the prior day)
         End If
         Return n
