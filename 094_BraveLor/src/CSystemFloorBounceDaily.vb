@@ -61,7 +61,7 @@ Public Class CSystemFloorBounceDaily
 
 	Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
 		' Covers every record and draws the levels.
-		RunSignals(0, oDP.NumRec, oDP, oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
+		RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
 	End Sub
 
 	Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
@@ -166,10 +166,10 @@ Public Class CSystemFloorBounceDaily
 			' Stored after the clamp above.
 			mnPrevOpenBarDaily = nOpenBarDaily
 			' The next period starts on the bar after this one's close; the loop stops once
-			' that reaches nEndRec.
+			' that passes nEndRec.
 			nOpenBarDaily = nCloseBarDaily + 1
 
-		Loop While nOpenBarDaily < nEndRec
+		Loop While nOpenBarDaily <= nEndRec
 
 	End Sub
 

@@ -57,7 +57,7 @@ Public Class CSystemFloorBreakCentral
 
 	Public Overrides Sub CreatePlot(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase, ByVal oPlot As CallaRo.CSystemPlotBase)
 		' Covers every record and draws the levels.
-		RunSignals(0, oDP.NumRec, oDP, MyBase.ParameterValue(0), Convert.ToBoolean(MyBase.ParameterValue(1)), oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
+		RunSignals(0, oDP.NumRec - 1, oDP, MyBase.ParameterValue(0), Convert.ToBoolean(MyBase.ParameterValue(1)), oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
 	End Sub
 
 	Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
@@ -179,7 +179,7 @@ Public Class CSystemFloorBreakCentral
 			' nStartRec.
 			mnPrevOpenBar = nOpenBar
 			nOpenBar = nCloseBar + 1
-		Loop While nOpenBar < nEndRec
+		Loop While nOpenBar <= nEndRec
 
 	End Sub
 

@@ -60,7 +60,7 @@ Public Class CSystemFloorBreakCentralDaily
   End Sub
 
   Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
-    RunSignals(0, oDP.NumRec, oDP, ParameterValue(0), Convert.ToBoolean(ParameterValue(1)), oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
+    RunSignals(0, oDP.NumRec - 1, oDP, ParameterValue(0), Convert.ToBoolean(ParameterValue(1)), oSignals, oIndicators, oPlot, True, manLineColor, manLineStyle, manLineWidth)
   End Sub
 
   Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
@@ -162,7 +162,7 @@ Public Class CSystemFloorBreakCentralDaily
 
       'Next session
       nSess = nSessEnd + 1
-    Loop While nSess < nEndRec
+    Loop While nSess <= nEndRec
   End Sub
 
   ''' <summary>
