@@ -140,8 +140,8 @@ Public Class CSystemFloorBreakSecondDaily
                 End If
 
                 ' The clamp applies only to the signal scan, keeping it inside nStartRec to
-                ' nEndRec.
-                If nOpenBar < nStartRec Then nOpenBar = nStartRec
+                ' nEndRec: the scan starts one bar after nOpenBar.
+                If nOpenBar < nStartRec Then nOpenBar = nStartRec - 1
                 If nEndBar > nEndRec Then nEndBar = nEndRec
 
                 ' put the FT and FB levels in order
