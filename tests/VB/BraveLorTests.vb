@@ -69,6 +69,39 @@ Public Class BraveLorTests
     End Sub
 
     <Fact>
+    Public Sub STOMTakesNoCrossingFromBarsWithoutAPercentD()
+        ' Up 1 a bar to 116, then from 110 up 0.5 a bar: %D (14/3/3) has its first value on bar 17,
+        ' where %K falls from over 80; the short comes on bar 34
+        Dim afClose() As Single = Enumerable.Range(0, 57).Select(Function(n) If(n < 17, CSng(100 + n), 110 + 0.5F * (n - 17))).ToArray()
+        Assert.Equal({"34 2024-02-04 Short"}, StartTests.RunOn("BraveLor.CSystemSTOM", afClose))
+    End Sub
+
+    <Fact>
+    Public Sub MoneyFlowSystemsTakeNoCrossingFromTheWarmup()
+        ' Up 1 a bar: the 13-bar MFI is 100 from its first value (bar 13) on, which crosses nothing
+        Dim afClose() As Single = Enumerable.Range(0, 80).Select(Function(n) CSng(100 + n)).ToArray()
+        Assert.Empty(StartTests.RunOn("BraveLor.CSystemMFRB", afClose))
+        Assert.Empty(StartTests.RunOn("BraveLor.CSystemMFRC", afClose))
+    End Sub
+
+    <Fact>
+    Public Sub RWITestsItsShortestLookbacks()
+        ' Up 1 a bar, lookbacks 44 and 45: every bar from 45 on breaks out upward
+        Dim afClose() As Single = Enumerable.Range(0, 80).Select(Function(n) CSng(100 + n)).ToArray()
+        Assert.Equal(Enumerable.Range(45, 35).Select(Function(n) String.Format("{0} {1:yyyy-MM-dd} Long", n, #1/1/2024#.AddDays(n))), StartTests.RunOn("BraveLor.CSystemRWI", afClose, "44", "45"))
+    End Sub
+
+    <Fact>
+    Public Sub SystemsAskedForLaterBarsSignalAsTheWholeRunPastTheirWarmup()
+        ' 240 bars of a sine wave (40 bars a turn), asked from bar 60 on: Bull/Bear Power (20 bars)
+        ' from bar 80 and RWI (lookbacks 7 to 45) from bar 105 give the signals of the whole run
+        Dim oDP As CallaRo.CDP = StartTests.LoadBars(Enumerable.Range(0, 240).Select(Function(n) CSng(100 + 10 * Math.Sin(n * Math.PI / 20))).ToArray())
+        For Each t As Tuple(Of String, Integer) In {Tuple.Create("BraveLor.CSystemBullBear", 80), Tuple.Create("BraveLor.CSystemRWI", 105)}
+            Assert.Equal(ValdeDorTests.SignalsIn(t.Item1, oDP, 0, oDP.NumRec - 1).Where(Function(s) CInt(s.Split(" "c)(0)) >= t.Item2), ValdeDorTests.SignalsIn(t.Item1, oDP, 60, oDP.NumRec - 1))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub StochasticSystemsSmoothByTheirDPeriodsAndSlowing()
         ' %D Periods 3 and Slowing 1: %K unslowed falls under 80 a bar earlier (bar 34, 19 / 24 of the
         ' 14-bar range) and climbs over 20 on bar 46; %D is its 3-bar average, so %K crosses it
