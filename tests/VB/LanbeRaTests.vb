@@ -301,26 +301,6 @@ Public Class LanbeRaTests
         End Using
     End Sub
 
-    ''' <summary>A stand-in of the interface given: each call is answered by fnCall from its name and arguments.</summary>
-    Private Class CStandIn
-        Inherits Runtime.Remoting.Proxies.RealProxy
-
-        Private ReadOnly mfnCall As Func(Of String, Object(), Object)
-
-        Public Sub New(ByVal oType As Type, ByVal fnCall As Func(Of String, Object(), Object))
-            MyBase.New(oType)
-            mfnCall = fnCall
-        End Sub
-
-        Public Overrides Function Invoke(ByVal oMessage As IMessage) As IMessage
-            Dim oCall As IMethodCallMessage = CType(oMessage, IMethodCallMessage)
-            Dim oValue As Object = mfnCall(oCall.MethodName, oCall.Args)
-            Dim oReturn As Type = CType(oCall.MethodBase, Reflection.MethodInfo).ReturnType
-            If oValue Is Nothing AndAlso oReturn.IsValueType AndAlso oReturn IsNot GetType(Void) Then oValue = Activator.CreateInstance(oReturn)
-            Return New ReturnMessage(oValue, oCall.Args, oCall.ArgCount, oCall.LogicalCallContext, oCall)
-        End Function
-    End Class
-
     <Fact>
     Public Sub PositionsFollowTheQuoteAndKeepTheirGainPercentWhereAClosedPositionIsListedFirst()
         ' The account's positions: OLD, closed; 10 XYZ bought at 100; 2 FUT futures on a margin of 1,000, 200 up
@@ -335,18 +315,11 @@ Public Class LanbeRaTests
             oManager.AddPosition(oPosition)
         Next
         Using oPositions As New ctlTradePositions
-            oPositions.Initialize(CType(New CStandIn(GetType(IDataManager), Function(sName, aoArgs) Nothing).GetTransparentProxy(), IDataManager), "A1", enuPeriodicity.Daily, 1)
+            oPositions.Initialize(CType(New QuariRexTests.COptionDataOfTest(GetType(IDataManager), New Dictionary(Of String, Object)).GetTransparentProxy(), IDataManager), "A1", enuPeriodicity.Daily, 1)
             oPositions.DisplayPositions(oManager)
             ' A quote of XYZ at 105: its row is worth 10 at 105; FUT's gain stays 100 a contract on 1,000
-            Dim oQuote As IOTRTData = CType(New CStandIn(GetType(IOTRTData), Function(sName, aoArgs)
-                                                                                  Select Case sName
-                                                                                      Case "get_Symbol" : Return "XYZ"
-                                                                                      Case "get_Country" : Return "US"
-                                                                                      Case "get_SymbolType" : Return enuSymbolType.enuSymbolTypeStock
-                                                                                      Case "GetRTFieldDouble" : Return 105.0
-                                                                                  End Select
-                                                                                  Return Nothing
-                                                                              End Function).GetTransparentProxy(), IOTRTData)
+            Dim oQuote As IOTRTData = CType(New QuariRexTests.COptionDataOfTest(GetType(IOTRTData), New Dictionary(Of String, Object) From {
+                {"get_Symbol", "XYZ"}, {"get_Country", "US"}, {"get_SymbolType", enuSymbolType.enuSymbolTypeStock}, {"GetRTFieldDouble", 105.0}}).GetTransparentProxy(), IOTRTData)
             oPositions.NotifyTick(oQuote, True, True)
             Assert.Equal({"$1,050.00", "10.00%"}, {"lblLastValue0", "lblGainPercent1"}.Select(Function(s) oPositions.Controls.Find(s, True).Single().Text))
         End Using

@@ -187,9 +187,9 @@ Public Class QuariRexTests
         Assert.Equal({28.5, 23.75}, {oConfirmed.ProfitStopLevel, oConfirmed.LossStopLevel})
     End Sub
 
-    ' An option data source of the test's own: each member named in its table answers that value,
+    ' A data source of the test's own: each member named in its table answers that value,
     ' every other one its type's default
-    Private Class COptionDataOfTest
+    Friend Class COptionDataOfTest
         Inherits Runtime.Remoting.Proxies.RealProxy
         Private ReadOnly mcolAnswers As Dictionary(Of String, Object)
 
