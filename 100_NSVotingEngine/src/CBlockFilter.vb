@@ -145,7 +145,7 @@ Imports CallaRo
 
         If mnTimeframe <> 0 Then
             If Len(msSymbol) > 0 Then sDesc2 = ", "
-            sDesc2 = sDesc2 & CallaRo.modLocalize.TL("Current %1", CStr(IIf(mnTimeframe > 0, " +", " -")) & mnTimeframe.ToString)
+            sDesc2 = sDesc2 & CallaRo.modLocalize.TL("Current %1", CStr(IIf(mnTimeframe > 0, " +", " -")) & Math.Abs(mnTimeframe).ToString)
         End If
         sDesc1 &= vbCrLf & msSymbol & sDesc2
         Description = sDesc1
@@ -244,28 +244,31 @@ Imports CallaRo
         Else
             oConn = New CADOConnection(oADOConn)
         End If
-        If oConn.State = ConnectionState.Closed Then oConn.Open()
-        'Create tables is they do not exist
-        CheckVersion(oIni, oConn, sName)
-        CreateAllTables(oConn, oIni)
+        Try
+            If oConn.State = ConnectionState.Closed Then oConn.Open()
+            'Create tables is they do not exist
+            CheckVersion(oIni, oConn, sName)
+            CreateAllTables(oConn, oIni)
 
-        ' NEW 1.1.33 validate that tables have correct design: expected fields types
-        ValidateTables(oConn)
-        LoadFilters(oConn)
+            ' NEW 1.1.33 validate that tables have correct design: expected fields types
+            ValidateTables(oConn)
+            LoadFilters(oConn)
 
-        ApplySettings(oIni, IO.Path.GetFileNameWithoutExtension(sName))
-        ' A file with no stored settings date gets the default from ApplySettings; it is replaced
-        ' by the current time and saved at once.
-        If mdSettingsDate = #1/1/1970# Then
-            mdSettingsDate = Now()
-            oIni.SaveData("General", "SettingsDate", mdSettingsDate)
-        End If
-        oConn.Close()
-        oConn.Dispose()
-        oConn = Nothing
+            ApplySettings(oIni, IO.Path.GetFileNameWithoutExtension(sName))
+            ' A file with no stored settings date gets the default from ApplySettings; it is replaced
+            ' by the current time and saved at once.
+            If mdSettingsDate = #1/1/1970# Then
+                mdSettingsDate = Now()
+                oIni.SaveData("General", "SettingsDate", mdSettingsDate)
+            End If
+        Finally
+            oConn.Close()
+            oConn.Dispose()
+            oConn = Nothing
+            oIni.Dispose()
+        End Try
 
         mbDirty = False
-        oIni.Dispose()
     End Sub
 
     ''' <summary>
@@ -646,11 +649,11 @@ Imports CallaRo
         oConn.Dispose()
 
         Dim oIni As CIni = New CIni(sPath, msUniqueID, "", Nothing)
-        ApplySettings(oIni, sBaseStrategy)
-        oIni.Dispose()
 
         ' The ID is restored before saving, so SaveSettings writes under this block's own ID.
         msUniqueID = sSavedID
+        ApplySettings(oIni, sBaseStrategy)
+        oIni.Dispose()
 
         If bSaveSettings Then
             sPath = modAppUtils.UserAppPath & "\Strategies\" & sBaseStrategy & ".ots"
@@ -972,7 +975,8 @@ Imports CallaRo
         Dim colExceptFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim nCount As Integer
 
-        CleanPartCollection(NameRoot(msStrategyPath))
+        Dim sRoot As String = NSHIDE.ScriptNameFix(NameRoot(msStrategyPath)).Trim
+        CleanPartCollection(sRoot.Substring(1, sRoot.Length - 2))
 
         For nCount = 1 To mcolFilters.Count
             oFilterInfo = CType(mcolFilters.Item(nCount), TypeFilterInfo)
@@ -1139,7 +1143,7 @@ Imports CallaRo
         For nCount As Integer = 0 To oRows.Length - 1
             oRows(nCount).Item("Name") = sNewName
         Next
-        mdtFilters.Rows.Find(sOldName).Item("Name") = "GA Separation"
+        mdtFilters.Rows.Find(sOldName).Item("Name") = sNewName
     End Sub
 
     ''' <summary>
@@ -1237,7 +1241,7 @@ Imports CallaRo
         For nCount = 0 To anIndex.Length - 1
             oRows = mdtParameters.Select("Name ='" & SQLFixup(sFilterName) &
             "' And ParameterName='" & SQLFixup(asParamName(anIndex(nCount))) & "'")
-            If oRows Is Nothing Then
+            If oRows Is Nothing OrElse oRows.Length = 0 Then
                 Exit Sub
             Else
                 If bRemoveInTable Then
@@ -1276,7 +1280,7 @@ Imports CallaRo
 
     ''' <summary>
     ''' Appends the parameter list to both names. Example: "Period" and " Level " give "Name(Period,
-    ''' Level)". With asNames Nothing, "()" is appended.
+    ''' Level)". With asNames Nothing, "()" is appended unless the name is a price or volume name.
     ''' </summary>
     Private Sub FormFullIndi(ByRef sLongName As String, ByRef sShortName As String, ByVal asNames() As String)
         Dim nCount As Integer
@@ -1284,13 +1288,17 @@ Imports CallaRo
         Dim asPriceVol() As String = {"close", "open", "High", "low", "Volume"}
 
         If asNames Is Nothing Then
+            Dim bPriceVol As Boolean = False
             For nCount = 0 To asPriceVol.Length - 1
-                If StrComp(sLongName, asPriceVol(nCount), CompareMethod.Text) <> 0 Then
-                    sLongName = sLongName & "()"
-                    sShortName = sShortName & "()"
+                If StrComp(sLongName, asPriceVol(nCount), CompareMethod.Text) = 0 Then
+                    bPriceVol = True
                     Exit For
                 End If
             Next
+            If Not bPriceVol Then
+                sLongName = sLongName & "()"
+                sShortName = sShortName & "()"
+            End If
         Else
             For nCount = 0 To asNames.Length - 1
                 sParamNames = sParamNames & asNames(nCount).Trim & ", "
@@ -1964,7 +1972,7 @@ Imports CallaRo
                 ' bIgnoreTimeframeSymbol is True because the data is already on the higher period
                 ' and symbol, so no second shift is applied. Results are still recorded under
                 ' oPeriodVote.
-                RunFilters(oDPAlign, oSymbol, 0, oDPAlign.NumRec, bOptimize, tSettings, oResult, oSignalsAlign, oPeriodVote, mnTimeframe, True)
+                RunFilters(oDPAlign, oSymbolVote, 0, oDPAlign.NumRec, bOptimize, tSettings, oResult, oSignalsAlign, oPeriodVote, mnTimeframe, True)
                 ' Converts filter results from aligned bars to oDP bars. They are then renamed
                 ' with sRef so that sets for different keys stay distinct.
                 oSignalsAlign.ConvertFilters(oDP.Periodicity, oDP.Compression, CType(oDPAlign, CNSDPBase), oDP, True, False)
@@ -2617,8 +2625,9 @@ Imports CallaRo
                                 bSigAllowed = False
                             End If
                         End If
-                        ' The short test reads nSig as it was before the long test, so a bar
+                        ' The short test reads nSig as the long test left it, so a bar
                         ' rejected on both sides goes through both branches.
+                        nSig = anSig(nVoteRec)
                         If Not abShort(nFilterRec) Then
                             If ((nSig And 2) = 2) Then
                                 WipeOutTrade(nVoteRec, anSig)
@@ -2721,6 +2730,7 @@ Imports CallaRo
                             bWipedOut = True
                         End If
                     End If
+                    nSig = anSig(nVoteRec)
                     If Not abShort(nVoteRec) Then
                         If ((nSig And 2) = 2) Then
                             WipeOutTrade(nVoteRec, anSig)
@@ -3524,7 +3534,7 @@ tagErr:
     Private Sub AlterConditionField(ByVal oConn As CADOConnection)
         Dim sStr As String
 
-        sStr = "ALTER TABLE " & msUniqueID & "_Conditions06" & " " & _
+        sStr = "ALTER TABLE [" & msUniqueID & "_Conditions06]" & " " & _
         "ALTER COLUMN Expression MEMO"
 
         oConn.ExecuteNonQuery(sStr)
@@ -3820,8 +3830,8 @@ tagErr:
                 ' New CVBAFilter objects for the renamed paths are created before the old ones are
                 ' disposed. CopyFilter was called without its VBA branch, so it did not touch
                 ' them.
-                oFilterNew.oLongVBAFunc = New CVBAFilter(oFilterNew.sLongPath)
-                oFilterNew.oShortVBAFunc = New CVBAFilter(oFilterNew.sShortPath)
+                If Not String.IsNullOrEmpty(oFilterNew.sLongPath) Then oFilterNew.oLongVBAFunc = New CVBAFilter(oFilterNew.sLongPath)
+                If Not String.IsNullOrEmpty(oFilterNew.sShortPath) Then oFilterNew.oShortVBAFunc = New CVBAFilter(oFilterNew.sShortPath)
                 CleanVBAObjs(oFilterOld)
                 ' The entry is re-keyed under the new name.
                 mcolFilters.Remove(oFilterOld.sName)
