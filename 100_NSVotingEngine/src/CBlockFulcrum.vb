@@ -93,9 +93,14 @@ Public Class CBlockFulcrum
         msPositionLong = CType(oData.GetValue("msPositionLong", GetType(System.String)), System.String)
         msPositionShort = CType(oData.GetValue("msPositionShort", GetType(System.String)), System.String)
 
-        ' Only the entry type and the settings date are taken back from the ini.
+        ' The entry type, the settings date and the fulcrum settings without their own keys
+        ' are taken back from the ini.
         oIni = CType(oData.GetValue("oIni", GetType(CIni)), CIni)
         Call ApplySettings(oIni)
+        moFulcrum.AccountName = oIni.LoadData("Settings", "AccountName", "Default")
+        moFulcrum.InitialQuantity = oIni.LoadData("Settings", "InitialQuantity", 100)
+        moFulcrum.AdjustPosition = oIni.LoadData("Settings", "AdjustPosition", False)
+        moFulcrum.RespectSignalDirection = oIni.LoadData("Settings", "RespectDirection", False)
 
         ' A deserialized block is always marked dirty, and it gets a fresh settings date.
         mbDirty = True
@@ -1281,6 +1286,7 @@ Public Class CBlockFulcrum
 
         oAssistantForm = New FrmSystemAssistant(sTitle, Nothing, sStrategyID, "", "", "", "", False, enuSystemClass.enuMoneyManagementClass)
         Call oAssistantForm.ShowDialog()
+        oAssistantForm.Dispose()
     End Sub
 
     Public Sub DoVoteProbe(oDP As CNSDPBase, oSignals As CVotingSignalsBase, nRec As Integer)
