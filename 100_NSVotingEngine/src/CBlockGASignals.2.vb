@@ -47,6 +47,8 @@ Partial Public Class CBlockGASignals
 
     'Strategy Path
     Private t As Boolean
+    ' The settings as the settings UI opened; the form edits the stops in place before OK.
+    Private moIniUIIni As CIni
 
     Private Function InitializeSettingsUI(ByVal sPath As String, _
                                           ByVal delAddParam As DelegateAddStrategyFinderParameter, _
@@ -57,8 +59,6 @@ Partial Public Class CBlockGASignals
 
         Dim oIniSettings As New CIni
 
-        Dim oIniUIIni As New CIni
-
         'Create new Settings Form
         oFrm = New frmBlockGA
 
@@ -66,6 +66,7 @@ Partial Public Class CBlockGASignals
         oFrm.BlockReadOnly = MyBase.BlockReadOnly
 
         SaveINISettings(oIniSettings)
+        moIniUIIni = oIniSettings
 
         ' The form works on this new CGeneticAlgorithm built from the current genes and strategy
         ' path. moGeneticAlgorithm is only written back through GetValues when settings are saved.
@@ -104,7 +105,6 @@ Partial Public Class CBlockGASignals
                                     ByVal bSaveSettings As Boolean)
         Dim sStrategyName As String
         Dim oIniSettings As New CIni
-        Dim oIniUIIni As New CIni
 
         Dim hsetInputScripts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
@@ -134,8 +134,7 @@ Partial Public Class CBlockGASignals
                 'Check to see if the indicators section has changed
                 SaveINISettings(oIniSettings)
                 'Check to see if the user settings have been changed
-                'At least the name of the signals file will have changed.
-                mbDirty = oIniUIIni.CompareTo(oIniSettings) <> 0
+                mbDirty = moIniUIIni.CompareTo(oIniSettings) <> 0
             End If
 
             ' GetChanges returns Nothing when a table has no pending changes. Once mbDirty is
@@ -213,6 +212,7 @@ Partial Public Class CBlockGASignals
         'Open Our Ado connection
         Dim oAdo As New CADOConnection(JET_OLEDB & sPath)
         oAdo.Open()
+        Try
         'Delete the Blocks Table
         If oAdo.TableExists(msUniqueID & GENES_TABLE) Then
             ' Each table is dropped only if it exists, so a block that never created a table can
@@ -232,9 +232,11 @@ Partial Public Class CBlockGASignals
         ' This also drops the table named by the bare unique ID.
         If oAdo.TableExists(msUniqueID) Then oAdo.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
 
+        Finally
         oAdo.Close()
         oAdo.Dispose()
         oAdo = Nothing
+        End Try
         ' The GA is pointed at this file and block name before DeleteResults runs.
         moGeneticAlgorithm.Path = sPath
         moGeneticAlgorithm.Name = msUniqueID
