@@ -36,7 +36,7 @@ Partial Public Class CBlockGASignals
             ' date, and only then to Today.
             oGA.LastDate = oIni.LoadData("GASettings", "LastDate", modUtilityMain.goProfileIni.LoadData("Time Periods", "FixedEndDate", Today))
         Else
-            oGA.LastDate = Today
+            oGA.LastDate = oIni.LoadData("GASettings", "LastDate", Today)
         End If
         oGA.DontCare = oIni.LoadData("GASettings", "DontCare", True)
         oGA.Discretization = CShort(oIni.LoadData("GASettings", "Discretization", 8))
@@ -337,7 +337,7 @@ Partial Public Class CBlockGASignals
                  oConn.NumFieldCheck(msUniqueID & SYSTEMPARAMS_TABLE, 4)
 
         'Make sure that the Filter table has the correct schema
-        bValid = oConn.FieldTypeCheck(msUniqueID & FILTERS_TABLE, "Number", OleDbType.Integer, , True) _
+        bValid = bValid And oConn.FieldTypeCheck(msUniqueID & FILTERS_TABLE, "Number", OleDbType.Integer, , True) _
                  And oConn.FieldTypeCheck(msUniqueID & FILTERS_TABLE, "Measurement", OleDbType.WChar, 255, True) _
                  And oConn.FieldTypeCheck(msUniqueID & FILTERS_TABLE, "Symbol", OleDbType.WChar, 255, True) _
                  And oConn.FieldTypeCheck(msUniqueID & FILTERS_TABLE, "Timeframe", OleDbType.Integer, , True) _
