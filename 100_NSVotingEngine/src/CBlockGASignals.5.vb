@@ -327,13 +327,13 @@ Partial Public Class CBlockGASignals
 
                 Else
                     'if symbol is a stock, see if the base symbol is in the list
-                    If bStock Then
+                    If bStock AndAlso oSymbol IsNot Nothing Then
                         ' A stock not listed under its own symbol still passes when its trimmed
                         ' base commodity is listed.
                         nBS = Array.BinarySearch(tSymbolFilter.asCommodities, oSymbol.Commodity.Trim)
                         SymbolFilter = nBS >= 0
                     Else
-                        'not a stock...return false
+                        'not a stock, or no symbol object...return false
                         SymbolFilter = False
                     End If
                 End If
@@ -551,7 +551,7 @@ Partial Public Class CBlockGASignals
                     nNumRules = 0
                 Else
                     'which GA run are we on?
-                    If anDynamicIndex(nRec) > nPreviousGA Then
+                    If anDynamicIndex(nRec) > nPreviousGA OrElse (aoGARules Is Nothing AndAlso anDynamicIndex(nRec) >= 0) Then
                         'we are on a new run, so load it
                         nPreviousGA = anDynamicIndex(nRec)
                         If bLong Then
