@@ -370,7 +370,7 @@ Partial Public Class CBlockGASignals
                 For nCol = 0 To nNumInputs
 
                     'clean bad data
-                    If (afData(nCol, nEnd) <= Single.MinValue) OrElse (afData(nCol, nEnd) >= Single.MaxValue) OrElse Single.IsNaN(afData(nCol, nEnd)) Then
+                    If (afData(nCol, nOrigRec) <= Single.MinValue) OrElse (afData(nCol, nOrigRec) >= Single.MaxValue) OrElse Single.IsNaN(afData(nCol, nOrigRec)) Then
                         afData(nCol, nOrigRec) = 0
                     End If
 
