@@ -209,8 +209,8 @@ Partial Public Class CBlockGASignals
         oData.AddValue("mdtGridL", IIf(bLong, mdtGridL, Nothing), GetType(DataTable))
         oData.AddValue("madtRulesL", IIf(bLong, madtRulesL, Nothing), GetType(DataTable))
         oData.AddValue("mdtInfoL", IIf(bLong, mdtInfoL, Nothing), GetType(DataTable))
-        oData.AddValue("mdtStatsL", IIf(bShort, mdtStatsL, Nothing), GetType(DataTable))
-        oData.AddValue("mdtDisabledGenesL", IIf(bShort, mdtDisabledGenesL, Nothing), GetType(DataTable))
+        oData.AddValue("mdtStatsL", IIf(bLong, mdtStatsL, Nothing), GetType(DataTable))
+        oData.AddValue("mdtDisabledGenesL", IIf(bLong, mdtDisabledGenesL, Nothing), GetType(DataTable))
 
         oData.AddValue("mdtGridS", IIf(bShort, mdtGridS, Nothing), GetType(DataTable))
         oData.AddValue("madtRulesS", IIf(bShort, madtRulesS, Nothing), GetType(DataTable))
@@ -218,8 +218,8 @@ Partial Public Class CBlockGASignals
         oData.AddValue("mdtStatsS", IIf(bShort, mdtStatsS, Nothing), GetType(DataTable))
         oData.AddValue("mdtDisabledGenesS", IIf(bShort, mdtDisabledGenesS, Nothing), GetType(DataTable))
 
-        oData.AddValue("mdtSymbols", IIf(bShort, mdtSymbols, Nothing), GetType(DataTable))
-        oData.AddValue("mdtGroups", IIf(bShort, mdtGroups, Nothing), GetType(DataTable))
+        oData.AddValue("mdtSymbols", IIf(bLong Or bShort, mdtSymbols, Nothing), GetType(DataTable))
+        oData.AddValue("mdtGroups", IIf(bLong Or bShort, mdtGroups, Nothing), GetType(DataTable))
 
         ' Store version information in addition to GA stuff
         SaveINISettings(oIni)
@@ -426,6 +426,7 @@ Partial Public Class CBlockGASignals
 
         ' A connection passed in by the caller may already be open, so it is opened only when
         ' closed.
+        Try
         If oADOConnection.State = ConnectionState.Closed Then
             oADOConnection.Open()
         End If
@@ -443,6 +444,12 @@ Partial Public Class CBlockGASignals
         LoadInputs(oADOConnection)
 
         ApplySettings(oIni, True, False)
+        Catch
+            oADOConnection.Close()
+            oADOConnection.Dispose()
+            oIni.Dispose()
+            Throw
+        End Try
         oADOConnection.Close()
         oADOConnection.Dispose()
         oADOConnection = Nothing
