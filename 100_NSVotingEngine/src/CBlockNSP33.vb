@@ -147,6 +147,7 @@ Public Class CBlockNSP33
             ' False. Cancel leaves everything untouched.
             mbDirty = (bNSPFilter = mbNSPFilter) = False
         End If
+        frmTmp.Dispose()
 
     End Function
 
