@@ -89,9 +89,9 @@ Public Class CBlockNSP41
         Dim anAS() As Integer, alAS() As Integer
 
         If goSecurity.AuthorizedNSP41 AndAlso Not mbDisabled Then
-            ' Score arrays are passed as Nothing here. When shorts are allowed, the caller's
-            ' anScoreLong and anScoreShort are therefore left as given.
-            MyBase.Analyze(oDP, nPeriodicity, nCompression, nStartRec, nNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals, Nothing, Nothing)
+            ' The caller's score arrays are passed through to the base, which fills them. When
+            ' shorts are not allowed they are rebuilt below.
+            MyBase.Analyze(oDP, nPeriodicity, nCompression, nStartRec, nNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals, anScoreLong, anScoreShort)
             If Not mbAllowShorts Then
                 ' Arrays cover records 0 through nStartRec+nNumRec-1. For example, nStartRec 100
                 ' and nNumRec 50 give 150 elements.
