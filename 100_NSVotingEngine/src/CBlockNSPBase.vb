@@ -174,7 +174,7 @@ Public MustInherit Class CBlockNSPBase
 
         'Collection will take care of clearing all leftover strategies
         iTmp = moStrategy
-        iTmp.Dispose()
+        If Not iTmp Is Nothing Then iTmp.Dispose()
         ' After this, the guarded Delete, Acquire, Release and Reset forwards do nothing until
         ' LoadSettings recreates the strategy.
         moStrategy = Nothing
