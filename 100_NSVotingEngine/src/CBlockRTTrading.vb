@@ -109,8 +109,8 @@ Public Class CBlockRTTrading
             oToFilter.bOptimize = oFromFilter.bOptimize
 
             If bWithVBADelegate Then
-                If oFromFilter.oLongVBAFunc IsNot Nothing Then oFromFilter.oLongVBAFunc.Dispose()
-                If oFromFilter.oShortVBAFunc IsNot Nothing Then oFromFilter.oShortVBAFunc.Dispose()
+                If oToFilter.oLongVBAFunc IsNot Nothing AndAlso oToFilter.oLongVBAFunc IsNot oFromFilter.oLongVBAFunc Then oToFilter.oLongVBAFunc.Dispose()
+                If oToFilter.oShortVBAFunc IsNot Nothing AndAlso oToFilter.oShortVBAFunc IsNot oFromFilter.oShortVBAFunc Then oToFilter.oShortVBAFunc.Dispose()
                 oToFilter.oLongVBAFunc = oFromFilter.oLongVBAFunc
                 oToFilter.oShortVBAFunc = oFromFilter.oShortVBAFunc
             End If
@@ -783,7 +783,7 @@ Public Class CBlockRTTrading
 
                                 'Pre-Calculation
                                 For i = 0 To oDP.NumRec - 1
-                                    If oDP.Date(i) >= odp_Timeframe.Date(nTFCompression + 1) Then Exit For
+                                    If nTFCompression + 1 < odp_Timeframe.NumRec AndAlso oDP.Date(i) >= odp_Timeframe.Date(nTFCompression + 1) Then Exit For
                                     abLong(i) = False
                                     abBackLong(i) = False
                                     abShort(i) = False
@@ -840,12 +840,13 @@ Public Class CBlockRTTrading
         ' Creates the Vote Methods VoteLine
         If Not anVBars Is Nothing AndAlso anVLongs.Length > 0 Then
             For nRec = 0 To oDP.NumRec - 1
-                ' A bar that passes the long back mask is only tested as a long vote. The
-                ' short test runs only when the long back mask is False, so a bar passing both
-                ' masks never adds a short signal.
+                ' A bar that passes the long back mask is tested as a long vote, and a bar
+                ' that passes the short back mask is tested as a short vote. A bar passing
+                ' both masks is tested on both sides.
                 If abBackLong(nRec) Then
                     If IsVotedRec(nRec, anVBars, anVLongs, True) = True Then AddSignal(nRec, True, anTL, anSL, nNumVotes)
-                ElseIf abBackShort(nRec) Then
+                End If
+                If abBackShort(nRec) Then
                     If IsVotedRec(nRec, anVBars, anVLongs, False) = True Then AddSignal(nRec, False, anTL, anSL, nNumVotes)
                 End If
             Next
