@@ -348,7 +348,7 @@ Public Class CBlockScoring
             Next n
 
             For n As Integer = 1 To mcolInputs.Count
-                sName = msUniqueID & "_Stats" & n & IIf(bExistsL, "-L", "-S")
+                sName = msUniqueID & "_Stats" & n & "-S"
                 If oADOConn.TableExists(sName) Then
                     sSQL = sSQLSelect & sName & sSQLByBin & EditOrderStatement(False)
                     ReDim Preserve madtStatsS(n - 1)
@@ -2146,7 +2146,11 @@ Public Class CBlockScoring
         moLongNN.CheckNetworkExistance(oADOConn, msUniqueID, bSTrainLong, bSTrainShort, bLoadedLong, bLoadedShort, bExtraLayerLData, bExtraLayerSData)
 
         ' When nothing is trained or loadable, the current network set is left as it is.
-        If Not (bSTrainLong Or bSTrainShort Or bLoadedLong Or bLoadedShort) Then Exit Sub
+        If Not (bSTrainLong Or bSTrainShort Or bLoadedLong Or bLoadedShort) Then
+            oADOConn.Close()
+            oADOConn.Dispose()
+            Exit Sub
+        End If
 
         ' Each active mode adds a dimension. An unused dimension keeps a count of 1 and passes an
         ' empty symbol or default date.
@@ -2171,6 +2175,8 @@ Public Class CBlockScoring
         If bSTrainLong Or bLoadedLong Then
             If Not moLongNN.LoadDataTables(oADOConn, True, msUniqueID, _
                     adtWihL, adtWhhL, adtWhoL, adtGridL, adtCertaintyL, atStatsL, adtRegressionL) Then
+                oADOConn.Close()
+                oADOConn.Dispose()
                 Exit Sub
             End If
         End If
@@ -2178,6 +2184,8 @@ Public Class CBlockScoring
         If bSTrainShort Or bLoadedShort Then
             If Not moShortNN.LoadDataTables(oADOConn, False, msUniqueID, _
                     adtWihS, adtWhhS, adtWhoS, adtGridS, adtCertaintyS, atStatsS, adtRegressionS) Then
+                oADOConn.Close()
+                oADOConn.Dispose()
                 Exit Sub
             End If
         End If
@@ -2583,6 +2591,9 @@ Public Class CBlockScoring
         ' Actual targets are needed only for the score log, and are not computed in cluster mode.
         If mbLogScore And Not moLongNN.Cluster Then
             CalculateActualScore(oDP, nStartRec + nNumRec - 1, oSymbol, tSettings, Nothing, bLong, anScore, afActualValue, afActualScore)
+        ElseIf mbLogScore Then
+            ReDim afActualValue(nStartRec + nNumRec - 1)
+            ReDim afActualScore(nStartRec + nNumRec - 1)
         End If
 
         For nRec = nStartRec To nStartRec + nNumRec - 1
@@ -2762,6 +2773,7 @@ Public Class CBlockScoring
         oWriter.AutoFlush = True
         If bNewFile Then oWriter.WriteLine(sHeaderRow)
         oWriter.WriteLine(sDataRow)
+        oWriter.Close()
     End Sub
 
 
