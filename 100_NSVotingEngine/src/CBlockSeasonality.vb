@@ -235,14 +235,16 @@ Public Class CBlockSeasonality
         oDB = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
         oDB.Open()
 
-        If oDB.TableExists(msUniqueID) Then
-            ' The block's settings table, named after the unique ID, is dropped. A missing table
-            ' is not an error.
-            oDB.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-        End If
-
-        oDB.Close()
-        oDB.Dispose()
+        Try
+            If oDB.TableExists(msUniqueID) Then
+                ' The block's settings table, named after the unique ID, is dropped. A missing table
+                ' is not an error.
+                oDB.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+            End If
+        Finally
+            oDB.Close()
+            oDB.Dispose()
+        End Try
     End Sub
 
     Public Overrides Sub SetTimeFrames(ByVal nNumPCs As Short, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Short)
