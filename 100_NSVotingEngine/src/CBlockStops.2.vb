@@ -236,7 +236,7 @@ Partial Public Class CBlockStops
                     If CBool(oStopRow("Optimize")) Then
                         sStopName = CStr(oStopRow("Stop"))
                         For Each oParamRow In mdtParameters.Rows
-                            If String.Compare(sStopName, oParamRow("Stop").ToString) = 0 Then
+                            If oParamRow.RowState <> DataRowState.Deleted AndAlso String.Compare(sStopName, oParamRow("Stop").ToString) = 0 Then
                                 If CBool(oParamRow("Optimize")) Then Exit Function
                             End If
                         Next
