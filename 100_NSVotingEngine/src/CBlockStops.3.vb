@@ -371,6 +371,7 @@ Partial Public Class CBlockStops
                 modDBUtils.NumericToUS(5) & ")"
         oConnection.ExecuteNonQuery(sSQL)
 
+        oStop.Dispose()
     End Sub
 
     Private Sub AddReEntryRulesToTables(ByVal oConnection As CADOConnection)
