@@ -181,8 +181,8 @@ Partial Public Class CBlockStops
                             oOrder.dExitDate = oDaily.Date(nDailyEnd)
                             oOrder.fExitValue = oDaily.Close(nDailyEnd)
                         End If
-                        oOrder.fEntryPairPrice1 = oDaily.PairPrice1(CallaRo.enuPrice.lOpen, oDaily.Date(nDailyEntryRec))
-                        oOrder.fEntryPairPrice2 = oDaily.PairPrice2(CallaRo.enuPrice.lOpen, oDaily.Date(nDailyEntryRec))
+                        oOrder.fEntryPairPrice1 = oDaily.PairPrice1(If(nEntryExecution = enumEntryExecution.enuMarketOnOpen, CallaRo.enuPrice.lOpen, CallaRo.enuPrice.lClose), oDaily.Date(nDailyEntryRec))
+                        oOrder.fEntryPairPrice2 = oDaily.PairPrice2(If(nEntryExecution = enumEntryExecution.enuMarketOnOpen, CallaRo.enuPrice.lOpen, CallaRo.enuPrice.lClose), oDaily.Date(nDailyEntryRec))
                     Else
 
                         ' reverse always in first bar
@@ -932,7 +932,12 @@ Partial Public Class CBlockStops
                       &H80000 Or nOrderType
             End If
             oOrder.nExitMask = anSig(nExitRec)
-            oDaily.ProfitData.SetExchangeRate(nExitRec, oOrder.fExitValue)
+            If oDP.Period.Calculated Then
+                nDailyExitRec = oDaily.FindRecordByDate(oOrder.dExitDate)
+            Else
+                nDailyExitRec = nExitRec
+            End If
+            oDaily.ProfitData.SetExchangeRate(nDailyExitRec, oOrder.fExitValue)
             oOrder.fExitExchangeRate = oDaily.ProfitData.ExchangeRate
         End If
 
