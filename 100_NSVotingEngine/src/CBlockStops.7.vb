@@ -508,7 +508,7 @@ Partial Public Class CBlockStops
 
         If (bBuy = True And fHigh >= fStop) Or (bBuy = False And fLow <= fStop) Then
 
-            Return CheckLimitOrder(bBuy, fLimit, fOpen, fHigh, fLow, fExecutedPrice)
+            Return CheckLimitOrder(bBuy, fLimit, fStop, fHigh, fLow, fExecutedPrice)
 
         End If
 
