@@ -268,6 +268,7 @@ Partial Public Class CBlockStops
 
         msStrategyPassWord = sStrategyPassWord
         oIni = New CIni(msStrategyPath, msUniqueID, sStrategyPassWord, oDB)
+        Try
 
         If oDB Is Nothing Or oADOConn Is Nothing Then
             oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msStrategyPath, msStrategyPassWord)
@@ -304,7 +305,13 @@ Partial Public Class CBlockStops
         End If
 
         mbAIStrategy = goVote.IsAIStrategy(msStrategyDisplayName)
-        oIni.Dispose()
+        Finally
+            If oConn IsNot Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+            End If
+            oIni.Dispose()
+        End Try
         ' Loading leaves the block clean even though the constructor marked it dirty.
         mbDirty = False
     End Sub
@@ -712,15 +719,20 @@ Partial Public Class CBlockStops
         ' settings. It is restored afterwards so any save uses this block's own ID.
         sOldUniqueID = msUniqueID
         msUniqueID = sUniqueID
-        LoadStops(oConn)
-        oConn.Close()
-        oConn.Dispose()
+        Try
+            Try
+                LoadStops(oConn)
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
 
-        oIni = New CIni(sStrategyPath, msUniqueID, "", Nothing)
-        ApplySettings(oIni)
-        oIni.Dispose()
-
-        msUniqueID = sOldUniqueID
+            oIni = New CIni(sStrategyPath, msUniqueID, "", Nothing)
+            ApplySettings(oIni)
+            oIni.Dispose()
+        Finally
+            msUniqueID = sOldUniqueID
+        End Try
 
         If bSaveSettings Then
             sStrategyPath = UserAppPath & "\Strategies\" & sBaseStrategy & ".ots"
