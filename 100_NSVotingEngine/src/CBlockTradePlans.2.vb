@@ -267,6 +267,7 @@ Partial Public Class CBlockTradePlans
         If aoOrders Is Nothing Then Exit Sub
 
         oOTDP = CType(oDP, COTDPBase)
+        tCommissions = tSettings.tCommissions
         For Each oOrder In aoOrders
             ' Only orders with both an executed entry and an executed exit are drawn, and only
             ' when the exit falls within the visible records.
@@ -294,7 +295,7 @@ Partial Public Class CBlockTradePlans
 
                 If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.SpreadSyntheticFuture Then
                     moTradePlanMgr.CreateSpreadPlan(oTP.oTradePlan, False)
-                    oTP.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oTP.nStartRec))
+                    oTP.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oOrder.nSigEntryRec))
                 End If
 
                 ' Plans are drawn for a quantity of one.
@@ -414,6 +415,7 @@ Partial Public Class CBlockTradePlans
         sUniqueID = msUniqueID
         frmAssistant = New FrmSystemAssistant("Assistant for " & msUniqueID, Nothing, sUniqueID, "", "", "", "", False, enuSystemClass.Strategy)
         frmAssistant.ShowDialog()
+        frmAssistant.Dispose()
     End Sub
 
     Public Sub DoVoteProbe(ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CVotingSignalsBase, ByVal nRec As Integer)
