@@ -502,7 +502,7 @@ Partial Public Class CBlockTradePlans
 
                 ' No exit was recorded, so the trade is closed at nEndRec. The default code
                 ' 496 is used when no exit code was set. For calculated periods the exit value
-                ' is the last close of the base-period data, not of oDP.
+                ' is the base-period close matching nEndRec, not the close of oDP.
                 If oData.oStrategyOrder.nExitRec <= 0 Or oData.oStrategyOrder.fExitValue <= 0 Then
 
                     If oData.nFinalExitCode = 0 Then
@@ -521,7 +521,17 @@ Partial Public Class CBlockTradePlans
                             ' computed.
                             Exit Sub
                         End If
-                        oData.oStrategyOrder.fExitValue = oDPForExitData.Close(oDPForExitData.NumRec - 1)
+                        Dim nBaseExitRec As Integer
+                        If oData.nEndRec = oData.oDP.NumRec - 1 Then
+                            nBaseExitRec = oDPForExitData.NumRec - 1
+                        Else
+                            nBaseExitRec = oDPForExitData.FindRecordByDate(oData.oDP.CloseDate(oData.nEndRec))
+                        End If
+                        If nBaseExitRec >= 0 Then
+                            oData.oStrategyOrder.fExitValue = oDPForExitData.Close(nBaseExitRec)
+                        Else
+                            oData.oStrategyOrder.fExitValue = oData.oDP.Close(oData.nEndRec)
+                        End If
                     Else
                         oData.oStrategyOrder.fExitValue = oData.oDP.Close(oData.nEndRec)
                     End If
