@@ -638,9 +638,9 @@ Partial Public Class CBlockTradePlans
                         oTPPosition.fUnderlyerAtEntry = dCurrentPrice
                     End If
                 End If
+                oTPPosition.nNumOrders += 1
             Next oTPOrder
 
-            oTPPosition.nNumOrders += 1
             nExecutedRec = nRec
         End If
     End Sub
@@ -728,12 +728,12 @@ Partial Public Class CBlockTradePlans
         ' Calculate TradeStats
         ' Calculate duration first, because nLastOrderRec will be overwritten
         nOldExitRec = oData.oOTDP.ArrTBO(nRec) - oData.oOTDP.ArrTBO(oPosition.nLastOrderRec)
-        oPosition.nLastOrderRec = nRec
 
         oTPOrder.OrderNumber = oData.oDP.Symbol & "-" & nRec & "-" & dFillPrice
 
         CalculateTradeStats(oPosition, oPosition.nLastOrderRec, nRec, oPosition.fLastOrderPrice, dFillPrice, _
                             oData.oOTDP.ArrTBO, oData.oDP.ProfitData, oData.tCommissions, nOldExitRec, oData.nNumBarsPerYear)
+        oPosition.nLastOrderRec = nRec
 
         oPosition.fPrevOrderPrice = oPosition.fLastOrderPrice    ' Record previous value
         oPosition.fLastOrderPrice = dFillPrice
