@@ -192,6 +192,12 @@ Partial Public Class CBlockTradePlans
 
         colPositions = New List(Of CPositionInfo)
 
+        If oDP.Period.Calculated Then
+            nRec = CStrategyBlockUtils.MoveRecordToLastOfSameDate(oDP, nCurrentRec)
+            If nRec < 0 Then Return False
+            dtCurrDate = oDP.CloseDate(nRec)
+        End If
+
         For Each oOrder In oCondition.Orders
             If oOrder.OrderClass = IOrder.enuOrderClass.Underlyer OrElse oOrder.OrderClass = IOrder.enuOrderClass.Option_Call OrElse oOrder.OrderClass = IOrder.enuOrderClass.Option_Put Then
                 If oDP.Period.Calculated Then
@@ -242,15 +248,18 @@ Partial Public Class CBlockTradePlans
 
             Select Case oOrder.OrderClass
                 Case IOrder.enuOrderClass.Option_Call, IOrder.enuOrderClass.Option_Put
+                    fTmpOpen = oContract.HistOpen(dpCurrent, nCurrentRec)
                     fTmpHigh = oContract.HistHigh(dpCurrent, nCurrentRec)
                     fTmpLow = oContract.HistLow(dpCurrent, nCurrentRec)
                     fTmpClose = oContract.HistClose(dpCurrent, nCurrentRec)
                     ' The prior close reads one record back, so nCurrentRec must be at least 1.
                     fTmpClosePrior = oContract.HistClose(dpCurrent, nCurrentRec - 1)
                 Case IOrder.enuOrderClass.Underlyer
+                    fTmpOpen = dpCurrent.Open(nCurrentRec)
                     fTmpHigh = dpCurrent.High(nCurrentRec)
                     fTmpLow = dpCurrent.Low(nCurrentRec)
                     fTmpClose = dpCurrent.Close(nCurrentRec)
+                    fTmpClosePrior = dpCurrent.Close(nCurrentRec - 1)
             End Select
 
             oPositionInfo.Last = fTmpClose
