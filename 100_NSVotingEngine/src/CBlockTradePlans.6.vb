@@ -508,7 +508,7 @@ Partial Public Class CBlockTradePlans
 
       ' A primary-target plan always counts as full exposure.
       If oPlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.PrimaryTarget Then
-         Return 1.0
+         Return CSng(oPlan.InitialQuantity)
       End If
 
       For Each oStep As ITradeStep In oPlan.Steps
