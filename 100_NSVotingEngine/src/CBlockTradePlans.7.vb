@@ -532,7 +532,7 @@ Partial Public Class CBlockTradePlans
 
                 'Trade plans were saved in there own binary format, which was converted to a template 
                 ' and does not exist in this format in 2007 PR3A.
-                oTradePlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3D")
+                oTradePlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3A")
 
                 oTemplate = moTradePlanMgr.EmptyTemplate
                 oTemplate.TemplateName = sTemplateName
