@@ -307,8 +307,8 @@ Partial Public Class CBlockTradePlans
                    oTemplate.TemplateName = oBinaryReader.ReadString()
                    oTemplate.CopyLong = oBinaryReader.ReadBoolean()
 
-                   oTemplate.LongPlan = moTradePlanMgr.TradePlanFromPriorBinary(oBinaryReader, "2018 PR2D")
-                   oTemplate.ShortPlan = moTradePlanMgr.TradePlanFromPriorBinary(oBinaryReader, "2018 PR2D")
+                   oTemplate.LongPlan = moTradePlanMgr.TradePlanFromPriorBinary(oBinaryReader, "2016 PR3D")
+                   oTemplate.ShortPlan = moTradePlanMgr.TradePlanFromPriorBinary(oBinaryReader, "2016 PR3D")
 
                    SaveTemplateData(oConn, oTemplate, sUniqueID)
                Else
