@@ -244,6 +244,7 @@ Imports System.Security.Permissions
         If oNSADOConn.State = ConnectionState.Closed Then
             oNSADOConn.Open()
         End If
+        Try
 
         ' Runs before the template is read, so the file's version is checked first.
         CheckVersion(oIni, oNSADOConn)
@@ -268,10 +269,12 @@ Imports System.Security.Permissions
 
         moTradePlanMgr.UpdateSDKCollections()
 
-        oIni.Dispose()
-        oNSADOConn.Close()
-        oNSADOConn.Dispose()
-        oNSADOConn = Nothing
+        Finally
+            oIni.Dispose()
+            oNSADOConn.Close()
+            oNSADOConn.Dispose()
+            oNSADOConn = Nothing
+        End Try
 
         ' A freshly loaded block matches its file, so it starts clean.
         mbDirty = False
