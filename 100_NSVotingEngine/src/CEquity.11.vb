@@ -36,6 +36,7 @@ Partial Public Class CEquity
         Dim oMarketState As CITSMarketState
 
         For Each sMarketState In asMarketStatesToAnalyze
+            If goProcess.ProcessIsCanceled Then Exit For
             oCloneMethod = AutomaticATS_CloneMethod(oMethod)
             Try
                 oCloneMethod.AutomaticATS = False
@@ -49,11 +50,11 @@ Partial Public Class CEquity
                 oCloneMethod.SetLastModified(Now())
                 ' Compiled once per market state, after the formula is set; changing the strategy
                 ' below does not recompile.
-                oCloneMethod.Compile(True, sErrorDescription)
+                If Not oCloneMethod.Compile(True, sErrorDescription) Then Continue For
                 For Each sStrategy In asStrategies
                     goProcess.ProcessMajor = TL("Running '%1-%2' for strategy %3...", oMethod.Name, sMarketState, sStrategy)
-                    ' Exit For leaves only the strategy loop. The next market state is still
-                    ' cloned, and the final selection and save still run.
+                    ' Exit For leaves only the strategy loop. The market state loop and the
+                    ' final selection and save check the same flag and stop as well.
                     If goProcess.ProcessIsCanceled Then Exit For
                     AutomaticATS_SetStrategy(oCloneMethod, sStrategy)
                     ' Fresh statistics and a cleared trade list for each run, so nothing from the
@@ -74,6 +75,7 @@ Partial Public Class CEquity
                 oCloneMethod?.Dispose()
             End Try
         Next sMarketState
+        If goProcess.ProcessIsCanceled Then Return False
         colAllScalarInfos = AutomaticATS_SelectFinalCombinations_Dradefen(oScalarFile, colMonthlyScalars)
         AutomaticATS_KeepDefaultMarketStateOnly(oMethod)
         AutomaticATS_SetCombinations(oMethod, colAllScalarInfos)
