@@ -195,6 +195,7 @@ Partial Public Class CEquity
         End If
 
         iNum = 0
+        sPeak = 0.0!
         For iEquityNum = 0 To adSimDates.Length - 1
             If adSimDates(iEquityNum) >= dStartDate AndAlso adSimDates(iEquityNum) <= dEndDate Then
 
@@ -329,6 +330,7 @@ Partial Public Class CEquity
         End If
 
         iNum = 0
+        sPeak = 0.0!
         For iEquityNum = 0 To adSimDates.Length - 1
             If adSimDates(iEquityNum) >= dStartDate AndAlso adSimDates(iEquityNum) <= dEndDate Then
 
