@@ -255,7 +255,7 @@ Partial Public Class CEquity
 			nDays = nDays - (dFirstDate.DayOfWeek + nDays) \ 7 * 2
 			nTotalDays += nDays + 1
 
-			If Not (dInvestment = 0) Then dGainPercent = dTradeProfit / Math.Abs(dInvestment)
+			If Not (dInvestment = 0) Then dGainPercent = dTradeProfit / Math.Abs(dInvestment) Else dGainPercent = 0
 			dSumGainPercent += dGainPercent
 
 			' A zero-profit trade counts as a winner.
@@ -339,7 +339,7 @@ Partial Public Class CEquity
 				dInvestment = oOrder.fInvestment
 				dTradeProfit += oOrder.dProfit
 			Next
-			If Not (dInvestment = 0) Then dSumSquares += (dTradeProfit / dInvestment - oStat.fAvgGainPercent) ^ 2
+			If Not (dInvestment = 0) Then dSumSquares += (dTradeProfit / Math.Abs(dInvestment) - oStat.fAvgGainPercent) ^ 2
 		Next
 
 		If oStat.nNumberOfTrades > 1 Then
@@ -473,6 +473,7 @@ Partial Public Class CEquity
 				If Not bInitialized Then
 					dblMinShares = Math.Abs(oTrade.dblTotalShares)
 					dblMinDollar = Math.Abs(oTrade.dblTotalInvest)
+					bInitialized = True
 				End If
 				dblSumShares += Math.Abs(oTrade.dblTotalShares)
 				dblSumDollar += Math.Abs(oTrade.dblTotalInvest)
