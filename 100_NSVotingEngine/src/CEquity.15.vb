@@ -221,13 +221,14 @@ Partial Public Class CEquity
 
   Private mbLowMemory As Boolean
 
+  Private ReadOnly moRandomGenerator As New System.Random()
+
   ''' <summary>
   ''' Both bounds are inclusive, because Random.Next excludes its upper bound; (1, 6) yields 1 to 6.
-  ''' The seed has only 1000 values, so calls within the same millisecond return the same number.
+  ''' One generator serves every call, so consecutive calls continue the same sequence.
   ''' </summary>
   Private Function RandomNumber(ByVal min As Integer, ByVal max As Integer) As Integer
-    Dim generator As System.Random = New System.Random(DateTime.UtcNow.Millisecond)
-    Return generator.Next(min, max + 1)
+    Return moRandomGenerator.Next(min, max + 1)
   End Function
 
   ''' <summary>
