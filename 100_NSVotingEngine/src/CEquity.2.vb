@@ -254,7 +254,9 @@ Partial Public Class CEquity
         End If
 
         'Disable all non-optimizable market states
+        Dim colWasEnabled As New Dictionary(Of CITSMarketState, Boolean)
         For Each oMS As CITSMarketState In oMethod.MarketStates
+          colWasEnabled(oMS) = oMS.Enabled
           oMS.Enabled = (oMS.Name = oMarketState.Name)
         Next
 
@@ -299,11 +301,11 @@ Partial Public Class CEquity
           End Using
 
         Finally
-          'Re-enable all the market states
+          'Restore the enabled setting of all the market states
           For Each oMS As CITSMarketState In oMethod.MarketStates
-            ' This runs even if an optimizer throws. Every market state ends up enabled, whatever
-            ' its setting was before.
-            oMS.Enabled = True
+            ' This runs even if an optimizer throws. Every market state gets back the setting it
+            ' had before.
+            oMS.Enabled = colWasEnabled(oMS)
           Next
 
           If oLogFile IsNot Nothing Then
