@@ -63,17 +63,18 @@ Partial Public Class CEquity
             If Not delOptimizator.Invoke(oListArgs, afCur) Then
                 Return False
             Else
-                If bOptimize Then
+                If bOptimize AndAlso Not Me.mtsOptimize.TraceVerbose Then
                     For i = 0 To nNumParams - 1
                         sPars = sPars & afCur(i) & ","
                     Next i
                     If nNumParams > 0 Then sPars = sPars.Remove(sPars.Length - 1, 1)
                 End If
+                Dim oPrevBest As CEquityRunDetails = oBestEquity
                 If Not RunMarketStateExhaustive(oDPManager, oSignalWatch, colDPs, oMethod, oMarketState, oParameters, nCurIter, nTotalIterations, adSimDates, atEquityOrders, dOptimalF, bOptimize, bAnyOptimizations, sPars, oResultsFile, oLogFile, Nothing, Nothing, oBestEquity, oBestStats) Then Return False
 
                 For i = 0 To oMarketState.NumParameters - 1
                     ' Save these parameters in the CMethod.
-                    If oMarketState.ParameterOptimize(i) Then oMarketState.ParameterOptimizedValue(i) = oMarketState.ParameterValue(i)
+                    If oMarketState.ParameterOptimize(i) AndAlso oBestEquity IsNot oPrevBest Then oMarketState.ParameterOptimizedValue(i) = oMarketState.ParameterValue(i)
                 Next i
 
                 Return True
@@ -132,7 +133,10 @@ Partial Public Class CEquity
                                            ByRef nNumIterations As Integer)
         Dim f As Single
 
-        If nParNum < 0 Then Exit Sub
+        If nParNum < 0 Then
+            nNumIterations += 1
+            Exit Sub
+        End If
 
         If Not abOptimize(nParNum) Then
             afCur(nParNum) = afDef(nParNum)
@@ -148,11 +152,10 @@ Partial Public Class CEquity
             Do While ((f - afMax(nParNum)) / afMax(nParNum) < 0.0001)
                 afCur(nParNum) = f
                 GetNumIterationsExhaustive(abOptimize, afMin, afMax, afInc, afDef, afCur, afOpt, nNumParams, nParNum - 1, nNumIterations)
-                ' The count grows once for each value at every stepped level, after the levels
-                ' below have added theirs. With 3 values for the outer and 4 for the inner
-                ' parameter the total is 3 × (4 + 1) = 15. Fixed and zero-increment parameters add
+                ' The count grows only at the call below the last level, once for each complete
+                ' vector. With 3 values for the outer and 4 for the inner parameter the total is
+                ' 3 × 4 = 12. Fixed and zero-increment parameters add
                 ' nothing.
-                nNumIterations += 1
                 f += afInc(nParNum)
             Loop
         End If
@@ -207,6 +210,7 @@ Partial Public Class CEquity
                 Do While (bIncPositive AndAlso (fParamValue <= fEndValue)) OrElse (Not bIncPositive AndAlso (fParamValue >= fEndValue))
                     nNumIterationsTotal += 1
                     fParamValue += fIncValue
+                    If fIncValue = 0 Then Exit Do
                 Loop
             End If
         Next i
@@ -310,10 +314,12 @@ Partial Public Class CEquity
                 End Try
 
                 fParamValue += fIncValue
+                If fIncValue = 0 Then Exit Do
             Loop
 
-            ' ParameterValue(i) is left at the last value tried; only ParameterOptimizedValue(i)
-            ' records the best, and later parameters are scanned with that last value in place.
+            ' ParameterValue(i) is set to the best value found, when there is one, so later
+            ' parameters are scanned with that value in place.
+            If oBestRun IsNot Nothing Then oMarketState.ParameterValue(i) = oMarketState.ParameterOptimizedValue(i)
             If goProcess.ProcessIsCanceled Then Exit For
         Next i
 
@@ -451,8 +457,10 @@ Partial Public Class CEquity
                 ' The fixed value equals an extreme, so that extreme's run is reused and no third
                 ' simulation is made.
                 oDefRun = oMinRun
+                sDefSuccess = sMinSuccess
             ElseIf oMarketState.ParameterFixedValue(i) = oMarketState.ParameterMaxValue(i) Then
                 oDefRun = oMaxRun
+                sDefSuccess = sMaxSuccess
             Else
                 ' We only need to run the Default run if its value lies at some distance
                 ' from either extreme.
@@ -651,9 +659,10 @@ Partial Public Class CEquity
         Dim fDelta As Double
 
         ' Stops when the interval is narrower than one increment or empty. For example, fMin 10,
-        ' fMax 14, fInc 5 gives a width of 4 and returns False.
+        ' fMax 14, fInc 5 gives a width of 4 and stops. At the first level, where both runs are
+        ' passed in, this returns False; below it, True keeps the end chosen by the level above.
         If (Math.Abs(fMax - fMin) < fInc) OrElse (fMin >= fMax) Then
-            Return False
+            Return (oEquityRunMin Is Nothing) OrElse (oEquityRunMax Is Nothing)
         End If
 
         ' Each cancel check comes before a simulation and returns False, so the caller keeps no
