@@ -130,6 +130,9 @@ Partial Public Class CEquity
             Finally
                 goProcess.LockProcessMajor = False
             End Try
+        Catch
+            bErrors = False
+            Throw
         Finally
             'Resetting Original Strategies State
             oMarketState.Strategies.Clear()
@@ -328,7 +331,7 @@ Partial Public Class CEquity
 
         For Each oCurrentPosition As IPositionManager In listAllPortfolioPositions
             Dim oTradePlan As ITradePlan = goBrokerManager.DefaultBroker.TradePlanManager.ActiveTradePlan(
-                                        goBrokerManager.DefaultBroker.DefaultAccount.AccountName, oCurrentPosition.Symbol, oCurrentPosition.Country, oCurrentPosition.Exchange,
+                                        sAccountName, oCurrentPosition.Symbol, oCurrentPosition.Country, oCurrentPosition.Exchange,
                                         oCurrentPosition.SymbolType)
 
             Dim bShouldtrackIt As Boolean = False
