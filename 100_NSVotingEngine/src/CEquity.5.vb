@@ -293,7 +293,6 @@ Partial Public Class CEquity
 
          'No position matching found when position does not existing before
          'New position
-         listOpeningOrders.Add(GenericPositionToGenericOrder(oPositionAfter, False))
          'in Dynamic equity we need to understand if the position is in the money or shares, -> for debugging purposes leave for future
          If oPositionAfter.HasOptions Then
             'Is there an option that requires protection??
@@ -309,6 +308,7 @@ Partial Public Class CEquity
                oPositionAfter.PercOfBP = oPositionAfter.PercOfBP * fPercEquityToUse
             End If
          End If
+         listOpeningOrders.Add(GenericPositionToGenericOrder(oPositionAfter, False))
       Next
 
 
@@ -458,7 +458,6 @@ Partial Public Class CEquity
          oLeg.Commissions = oEntry.Commissions
          oLeg.TradeId = oEntry.nTradeID
 
-         oLeg.LastPrice = oEntry.TransPrice
          oPosition.Legs.Add(oLeg)
       Next
 
