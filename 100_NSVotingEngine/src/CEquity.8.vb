@@ -166,7 +166,7 @@ Partial Public Class CEquity
                      nSymbolType,
                      Nothing,
                      nPeriodicity,
-                     1)
+                     CShort(nCompression))
 
       ' Returns 0 when the symbol has no data or no bar for the date.
       If oDP Is Nothing OrElse oDP.NumRec = 0 Then
@@ -727,7 +727,7 @@ Partial Public Class CEquity
                'Sort orders by trade and load them who have not been loaded yet
                ReDim aoEquityOrders(nOrders - 1)
                colTradesByTradeId = New SortedList(Of Integer, CEquityOrder())
-               dOptimalF = 0
+               dOptimalF = dOptimalFSum / colStrategyOrders.Count
                nOrders = 0
                ' Dates come out in ascending order from the SortedList.
                For Each colDateOrders In colMergedOrdersByDate.Values
