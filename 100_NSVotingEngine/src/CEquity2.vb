@@ -343,6 +343,7 @@ Partial Public Class CEquity
                             If oProtectionPositions.TryGetValue(sOptionContract, oClosePosition) Then
                                 If oClosePosition.Shares = nNumContracts Then
                                     'There's no need to close and to reopen, as share number is the same as needed. We don't need to add anything in protection action
+                                    oHashSymbolsToSkipInClosedPositions.Add(sOptionContract)
                                     Continue For
                                 Else
                                     ' The order carries only the change from the held quantity.
@@ -420,6 +421,8 @@ Partial Public Class CEquity
                 'All new opening contracts have been removed because no price has been found, so there's nothing changed, so set all flags accordingly 
                 'and remove closing contracts !!!
                 bRebalance = False
+                listClosingOrders.Clear()
+                bClosingSymbols = False
                 sAdjustmentCode = "E"
                 sClosingComments = "Couldn't get option contract prices in order to adjust protection|"
             End If
