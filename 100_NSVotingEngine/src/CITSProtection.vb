@@ -79,7 +79,7 @@ Public Class CITSPutProtection
         ResumeTrading = String.Compare(PelviLix.GetXMLValue(oNode, "@PutResumePositions"), Boolean.TrueString, True) = 0
         ResumeTradingLevel = PelviLix.StringToDecimalUS(PelviLix.GetXMLValue(oNode, "@PutResumeLevel", "10.00"))
 
-        Dim oNodes As Xml.XmlNodeList = oNode.SelectNodes((If(sRoot = String.Empty, String.Empty, "/")) & "OptionContracts/OptionContract")
+        Dim oNodes As Xml.XmlNodeList = oNode.SelectNodes(sRoot & (If(sRoot = String.Empty, String.Empty, "/")) & "OptionContracts/OptionContract")
         ' The list is rebuilt on every Load, so legs from the constructor or an earlier Load are
         ' dropped.
         OptionContracts = New List(Of CITSProtectionOptionContract)(oNodes.Count)
@@ -115,9 +115,9 @@ Public Class CITSPutProtection
             .WriteAttributeString("ProtectWholeAccount", If(ProtectWholeAccount, Boolean.TrueString, Boolean.FalseString))
             .WriteAttributeString("InverseSymbol", If(InverseSymbol, Boolean.TrueString, Boolean.FalseString))
             .WriteAttributeString("PutSymbol", Symbol)
-            .WriteAttributeString("MinimumMove", PelviLix.NumericToUS(CInt(MinimumMove)))
+            .WriteAttributeString("MinimumMove", PelviLix.NumericToUS(MinimumMove))
             .WriteAttributeString("RecalcLevelAlways", If(RecalcLevelAlways, Boolean.TrueString, Boolean.FalseString))
-            .WriteAttributeString("MinIncreaseInExposure", PelviLix.NumericToUS(CInt(MinIncreaseInExposure)))
+            .WriteAttributeString("MinIncreaseInExposure", PelviLix.NumericToUS(MinIncreaseInExposure))
             .WriteAttributeString("OnlyAdjustWhenIncreasing", If(OnlyAdjustWhenIncreasing, Boolean.TrueString, Boolean.FalseString))
             .WriteAttributeString("PutRollDays", PelviLix.NumericToUS(RollDays))
             .WriteAttributeString("PutClosePositions", If(ClosePositionsWhenViolated, Boolean.TrueString, Boolean.FalseString))
