@@ -197,6 +197,7 @@ Public Class CITSSubRanker
             If InStr(sFormula, "Return", CompareMethod.Text) <> 1 Then
                 sFormula = "Return " & sFormula
             End If
+            sParams = BuildParametersScript()
             sFormula = sParams & sFormula
             sFormula = CALMEVIA.CIDE.GetScriptDirective(enumVBAScriptType.enuITSSubRankCondition) & vbCrLf & sFormula
             msShortsFunctionName = CALMEVIA.CIDE.ScriptNameFix("_" & sMethod & "_" & sMarketState & "_SubRanker_Shorts_" & Name)
