@@ -294,6 +294,7 @@ Class COptimizator
                            'average the value (end with number of symbols)
                            afParam(Cparam) /= listSymbols.Count
                         Next ' For each parameter
+                        listSymbolPer = CType(afParam.Clone(), Single())
 
                         'Add to end of listRsults (change to Single()'s)
                         Dim bIsEnabled As Boolean = False
@@ -369,6 +370,7 @@ Class COptimizator
                                           ' strict comparison keeps the lower grid point.
                                           listSymbolPer(Cparam) = afMinParam(Cparam)
                                           'Cycle every parameter incrementally
+                                          If afIncParam(Cparam) <> 0 Then
                                           For Cx As Single = afMinParam(Cparam) + afIncParam(Cparam) To afMaxParam(Cparam) Step afIncParam(Cparam)
                                              'Is this value closer than the previous best?
                                              If Math.Abs(afParam(Cparam) - Cx) < nBestParam Then
@@ -382,6 +384,7 @@ Class COptimizator
                                                 End If
                                              End If
                                           Next '(cx) cycled through all parameters for THIS parameter
+                                          End If
                                        Else '(CAN this parameter be optimized?)
                                           'Use THIS parameter instead
                                           'Set it to the parameter
@@ -475,6 +478,7 @@ Class COptimizator
       tBestProfit.fAPR = Single.MinValue
       tBestProfit.fTotalNet = Single.MinValue
       tBestProfit.fSignificanceRating = Single.MinValue
+      tBestProfit.fAvgPerTrade = Single.MinValue
 
       If gtsOptimize.TraceVerbose Then
       End If
@@ -850,7 +854,7 @@ Class COptimizator
          tBestProfit.fAvgPerTrade = Single.MinValue
          ' This sentinel means no value of this parameter scored as an improvement.
          fBestParam = Single.MinValue
-         For fParam = afMin(nParam) To afMax(nParam) Step afInc(nParam)
+         For fParam = afMin(nParam) To If(afInc(nParam) = 0, afMin(nParam), afMax(nParam)) Step If(afInc(nParam) = 0, 1, afInc(nParam))
             If bCopySig Then
                Array.Copy(anSig, anSigWork, nNumSig)
             End If
