@@ -130,8 +130,8 @@ Public Class CSimulationKelly
 
 
                     ' Whenever something is already invested, the amount becomes the scaled value
-                    ' minus dABSInvested.
-                    dABSInvestment = dMarginReq - oEquityRunDetails.dABSInvested
+                    ' minus dABSInvested, but never less than zero.
+                    dABSInvestment = Math.Max(0.0, dMarginReq - oEquityRunDetails.dABSInvested)
                     If dMarginReq > dABSInvestment Then
                         dMarginReq = dABSInvestment
                     End If
