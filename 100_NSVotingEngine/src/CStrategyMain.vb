@@ -1212,7 +1212,7 @@ Public Class CStrategyMain
     Public Overrides Sub ClickVote(ByVal nButton As Short, ByVal nShift As Short, ByVal sStrategyID As String, ByVal sBlockID As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As CallaRo.LandeBex, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lRec As Integer, ByVal sStrategyPath As String)
         Dim oStrategy As CStrategyBlockBase
 
-        Dim oFrm As New frmStrategyMain
+        Dim oFrm As frmStrategyMain
 
         If nButton = 1 And nShift = 0 Then
             If sBlockID <> "" Then
@@ -1234,6 +1234,7 @@ Public Class CStrategyMain
 
 
                     oResult = moResultsMgr.GetResult(sStrategyID, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+                    oFrm = New frmStrategyMain
                     oFrm.InitVoteProbeMode(sStrategyPath, msProfilePath, moResultsMgr.ResultsPath, oTree, "", msUniqueID, mcolAllTimeframes, mcolEnabledTimeframes, mbAllTimeFrames, mbDynamicOptimization, TL("Vote Probe: %1", msUniqueID), oDP, oSignals, oSymbol, oResult, lRec, tSettings)
                     oFrm.ShowDialog()
                     oFrm.Dispose()
@@ -1465,9 +1466,9 @@ Public Class CStrategyMain
             While sSymbols.IndexOf("||") >= 0
                 sSymbols = sSymbols.Replace("||", "|")
             End While
-            ' Drops the first character, which is a separator only when the root block has no
-            ' symbol of its own; "|X|Y" then splits into X and Y.
-            sSymbols = sSymbols.Substring(1)
+            ' Drops the leading separator, present only when the root block has no symbol of its
+            ' own; "|X|Y" then splits into X and Y.
+            If sSymbols.StartsWith("|") Then sSymbols = sSymbols.Substring(1)
             asSymbols = sSymbols.Split("|"c)
         End If
 
@@ -3016,7 +3017,7 @@ Public Class CStrategyMain
             End If
             If Me.bSymbolChanged And Not Me.oSymbol Is Nothing Then
                 Me.oSymbol.Dispose()
-                Me.oResult = Nothing
+                Me.oSymbol = Nothing
             End If
             Me.bAnalyze = True
             Me.bSymbolChanged = False
