@@ -78,6 +78,7 @@ Partial Public Class CStrategyManager
                 oStrategyDB.Close()
                 oStrategyDB = Nothing
                 oStrategyIni.Dispose()
+                oStrategyIni = Nothing
                 ' The INI is reopened because the earlier instance was read before SaveSettings
                 ' wrote the info section.
                 oStrategyIni = New CIni(sStrategyPath, "Ini")
@@ -92,6 +93,9 @@ Partial Public Class CStrategyManager
             ' tStrategyInfo may be left partly filled while the caller carries on.
             Log("GetStrategiesInfo failure - Strategy: " & Path.GetFileNameWithoutExtension(sStrategyPath) & ", Error: " & e.Message)
             SetErrorOccurred(True)
+            If Not oTempStratagyADOConn Is Nothing Then oTempStratagyADOConn.Dispose()
+            If Not oStrategyDB Is Nothing Then oStrategyDB.Close()
+            If Not oStrategyIni Is Nothing Then oStrategyIni.Dispose()
         End Try
     End Sub
 
@@ -344,6 +348,7 @@ Partial Public Class CStrategyManager
         End If
 
         Dim sMasterBadSystemNames As String
+        Try
         For Each oStrategy In colStrategies.Values
             sUID = oStrategy.UniqueID
             bOK = ValidateStrategy(sUID, oADOConnection, bSilent)
@@ -365,10 +370,12 @@ Partial Public Class CStrategyManager
         End If
         ' When no block fails, this leaves msBadSystemNames as Nothing.
         msBadSystemNames = sMasterBadSystemNames
-        ' The wrapper is closed and disposed even when it wraps the caller's connection;
-        ' LoadVerifyCompileStrategy still closes its own connection afterwards.
-        oADOConnection.Close()
-        oADOConnection.Dispose()
+        Finally
+            ' The wrapper is closed and disposed even when it wraps the caller's connection;
+            ' LoadVerifyCompileStrategy still closes its own connection afterwards.
+            oADOConnection.Close()
+            oADOConnection.Dispose()
+        End Try
         oADOConnection = Nothing
         colStrategies.Clear()
         colStrategies = Nothing
@@ -456,6 +463,7 @@ Partial Public Class CStrategyManager
             Return bOK
 
         Catch ex As Exception
+            If Not oRecADO Is Nothing Then oRecADO.Close()
             Log("ValidateStrategy failure: sUniqueID = " & sUniqueID & "  Message: " & ex.Message)
             ' The block ID is logged, then the exception is passed on so the whole validation
             ' fails.
@@ -709,7 +717,9 @@ Partial Public Class CStrategyManager
 
         Catch e As Exception
             ' lStep is logged to locate the failing stage; the exception is then rethrown.
-            Log("LoadVerifyCompileStrategy failure. Step=" & lStep & vbNewLine & vbTab & "Strategy=" & sStrategzyName & ", BestStrategy Saved=" & sBestStrategy & ", BestStrategy Current=" & Me.BestStrategy & vbNewLine & vbTab & "oDB-" & oStrategyDB.Name & vbTab & "ADO-" & oTempStratagyADOConn.ConnectionString)
+            Log("LoadVerifyCompileStrategy failure. Step=" & lStep & vbNewLine & vbTab & "Strategy=" & sStrategzyName & ", BestStrategy Saved=" & sBestStrategy & ", BestStrategy Current=" & Me.BestStrategy & vbNewLine & vbTab & "oDB-" & If(oStrategyDB Is Nothing, "", oStrategyDB.Name) & vbTab & "ADO-" & If(oTempStratagyADOConn Is Nothing, "", oTempStratagyADOConn.ConnectionString))
+            If Not oTempStratagyADOConn Is Nothing Then oTempStratagyADOConn.Dispose()
+            If Not oStrategyDB Is Nothing Then oStrategyDB.Close()
             Throw e
         End Try
 
