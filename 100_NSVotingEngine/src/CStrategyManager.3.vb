@@ -68,12 +68,11 @@ Partial Public Class CStrategyManager
             mdChangedBackTest = DateTestPeriod
 
             mStep = 4
-            For nC = 0 To oList.Count - 1
+            For nC = oList.Count - 1 To 0 Step -1
                 sStrategy = CStr(oList(nC))
                 ' Dir returns an empty string when no file matches the stored strategy path.
-                sStrategy = Dir(sStrategy)
-                If sStrategy.Length = 0 Then
-                    oList.Remove(sStrategy)
+                If Dir(sStrategy).Length = 0 Then
+                    oList.RemoveAt(nC)
                 End If
             Next
 
@@ -120,10 +119,9 @@ Partial Public Class CStrategyManager
                     mStep = 11
                     For Each sSymb As String In asSymbols
                         If Len(sSymb) > 0 Then
-                            ' The pipes delimit the placeholder names, and the test is a
-                            ' case-insensitive substring search. A symbol such as "GROUP" or
-                            ' "$INDEX|$SECTOR" is therefore skipped as well.
-                            If InStr("|$INDEX|$SECTOR|$GROUP|$SUBGROUP|", sSymb, CompareMethod.Text) > 0 Then
+                            ' The pipes delimit the placeholder names, and the symbol is wrapped
+                            ' in pipes so only a whole placeholder name matches, case-insensitively.
+                            If InStr("|$INDEX|$SECTOR|$GROUP|$SUBGROUP|", "|" & sSymb & "|", CompareMethod.Text) > 0 Then
                                 Continue For
                             End If
 
@@ -325,8 +323,9 @@ Partial Public Class CStrategyManager
 
     ''' <summary>
     ''' Profile keys are always written. The .ots strategy file is written only when not loading. A
-    ''' key is written only when the new value differs from what the profile reads with a default of
-    ''' False. So a timeframe that is disabled and has no stored key is left unwritten.
+    ''' key is written only when the new value differs from what the profile reads with the defaults
+    ''' the loaders use. So a non-daily timeframe that is disabled and has no stored key is left
+    ''' unwritten.
     ''' </summary>
     Public Sub SaveStrategyTimeFrames(ByVal oStrategy As CStrategyMain)
         Dim oPrdF, oPrd As CPeriod
@@ -346,7 +345,7 @@ Partial Public Class CStrategyManager
 
         'We need to save all timeframes, so we do not lose the ones filtered in the UI
         bDefaultAll = GetTimeFrameEnabled(sStrategy, "ALL", False)
-        If oStrategy.AllTimeframes <> bDefaultAll Then
+        If oStrategy.AllTimeframes <> bDefaultAll OrElse oStrategy.AllTimeframes <> GetTimeFrameEnabled(sStrategy, "ALL", True) Then
             SetTimeFrameEnabledProfile(sStrategy, "ALL", oStrategy.AllTimeframes)
             If Not mbLoadingStrategies Then
                 SetTimeFrameEnabledStrategy(oIni, sStrategy, "ALL", oStrategy.AllTimeframes)
@@ -379,7 +378,7 @@ Partial Public Class CStrategyManager
 
             ' A period that is not enabled is written as False only when it currently reads True.
             If Not bFound Then
-                bDefaultAll = GetTimeFrameEnabled(sStrategy, oPrd.Description, False)
+                bDefaultAll = GetTimeFrameEnabled(sStrategy, oPrd.Description, oPrd.Periodicity = enuPeriodicity.Day)
                 If bDefaultAll Then
                     SetTimeFrameEnabledProfile(sStrategy, oPrd.Description, False)
                     If Not mbLoadingStrategies Then
@@ -504,6 +503,7 @@ Partial Public Class CStrategyManager
             ' The profile project is compiled first so that the MarketState function exists before
             ' CVBAFuncBool binds to it.
             CIDE.GetInstance.Compile(enuVBACompileProject.enuVBAProfile, goProfile.Name, False, False, False, False, Date.MinValue, sError) 'Make sure the class has the SW market state function
+            If moSWMarketState IsNot Nothing Then moSWMarketState.Dispose()
             moSWMarketState = New CVBAFuncBool("MarketState")
         Else
             If moSWMarketState IsNot Nothing Then moSWMarketState.Dispose()
@@ -642,7 +642,9 @@ Partial Public Class CStrategyManager
 
     Public Sub InitializeResultsDB(ByVal sResultsPath As String)
         If moResultsMgr IsNot Nothing Then moResultsMgr.Dispose()
+        moResultsMgr = Nothing
         If moResultsMgrDSS IsNot Nothing Then moResultsMgrDSS.Dispose()
+        moResultsMgrDSS = Nothing
 
         ' Each strategy's results database is initialized below even when goDBResults() is
         ' Nothing.
