@@ -124,7 +124,7 @@ Partial Public Class CStrategyManager
 		loIni = Nothing
 
 		' A database passed in by the caller is left open.
-		If oDB Is Nothing Then
+		If oDB Is Nothing Or oADOConn Is Nothing Then
 			loDB.Close()
 			loDB = Nothing
 		End If
@@ -148,7 +148,7 @@ Partial Public Class CStrategyManager
 	End Sub
 
 	Public Overrides Function EditSettings(ByVal sProfileName As String, ByVal sStrategyPath As String, ByVal delAddBlock As CStrategyBlockBase.DelegateAddStrategyMakerBlock) As Boolean
-		Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, Nothing)
+		Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, delAddBlock)
 	End Function
 	Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sStrategyPath As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal delAddBlock As CStrategyBlockBase.DelegateAddStrategyMakerBlock) As Boolean
 		Dim loStrat As CStrategyMain
@@ -541,12 +541,12 @@ Partial Public Class CStrategyManager
 		For idx = 0 To mcolStrategies.count - 1
 			loStrategy = CType(mcolStrategies.GetByIndex(idx), CStrategyMain)
 
-			' Under acAll a strategy is analyzed only in the passes above. Under acAllUsing it is
-			' always analyzed. Under acSelected it is analyzed only when its UniqueID appears in
+			' Under acAll and under acAllUsing a strategy is always analyzed. Under acSelected it
+			' is analyzed only when its UniqueID appears in
 			' asStrategies, compared without regard to case.
 			Select Case tSettings.nAnalyzedStrategies
 				Case enuAnalyzedStrategies.acAll
-					bDoAnalyze = lbPassZero
+					bDoAnalyze = True
 				Case enuAnalyzedStrategies.acAllUsing
 					bDoAnalyze = True
 				Case enuAnalyzedStrategies.acSelected
