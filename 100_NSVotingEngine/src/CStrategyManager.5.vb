@@ -306,7 +306,7 @@ Partial Public Class CStrategyManager
                             'Only submit orders that have a signal and open (not closed) and that have a signal sign
                             If (CLng(anSignals.GetValue(k)) And 496) <> 0 Then lAdvSignal = CLng(anSignals.GetValue(k))
                             k -= 1
-                        Loop While k > 0 And lAdvSignal = 0
+                        Loop While k >= 0 And lAdvSignal = 0
 
                         Exit For
                     End If
@@ -408,8 +408,8 @@ Partial Public Class CStrategyManager
 
 
         ' bNotFilled from the opening block is still set here, so a not-filled opening at lRec
-        ' hides the closing block as well.
-        If Not bNotFilled AndAlso strClose <> "" AndAlso Not oLastFilledOrder.aoOrderTradePlan Is Nothing AndAlso oLastFilledOrder.aoOrderTradePlan.Length > 0 Then
+        ' hides the closing block only when that same order is the one closing.
+        If (Not bNotFilled OrElse oLastFilledOrder IsNot oOrderFinal) AndAlso strClose <> "" AndAlso Not oLastFilledOrder.aoOrderTradePlan Is Nothing AndAlso oLastFilledOrder.aoOrderTradePlan.Length > 0 Then
             bIsOptionOrderLong = False : bUseEntryExpression = False
             'Is this a synthetic long?
             For j = 0 To oLastFilledOrder.aoOrderTradePlan.Length - 1
