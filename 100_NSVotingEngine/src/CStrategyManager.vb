@@ -534,7 +534,10 @@ Partial Public Class CStrategyManager
         sFile = UserAppPath() & "\Strategies\" & sStrategyName & ".ots"
 
         ' GetStrategy throws rather than returning Nothing when the strategy is not loaded, so an
-        ' enabled but unloaded strategy raises an exception here.
+        ' enabled but unloaded strategy is reported as not AI before it is called.
+        If Not mcolStrategies.Contains(sFile) Then
+            Return False
+        End If
         oStrategyMain = GetStrategy(sFile)
         If oStrategyMain Is Nothing Then
             Return False
