@@ -970,9 +970,6 @@ Partial Public Class CTradeScope
             ' Skips bars whose outlook window would reach the end of the range. For example,
             ' with start 0, 100 records and an outlook of 5, bars 1 to 93 are used.
             If (nBar + mnOutlook + 1 >= nStartRec + nNumRec) Then Continue For
-            bHasMissing = Single.IsNaN(afHigh(nBar)) Or afHigh(nBar) <= Single.MinValue Or afHigh(nBar) >= Single.MaxValue
-            bHasMissing = bHasMissing Or Single.IsNaN(afLow(nBar)) Or afLow(nBar) <= Single.MinValue Or afLow(nBar) >= Single.MaxValue
-
             'Calculate anchor price
             If (mnAnchor = enuScopeAnchor.enuOpen) Then
                 fPrice = oDP.Open(nBar)
@@ -982,6 +979,9 @@ Partial Public Class CTradeScope
                 nPriceRec = nBar
             End If
 
+            bHasMissing = Single.IsNaN(afHigh(nPriceRec + mnOutlook)) Or afHigh(nPriceRec + mnOutlook) <= Single.MinValue Or afHigh(nPriceRec + mnOutlook) >= Single.MaxValue
+            bHasMissing = bHasMissing Or Single.IsNaN(afLow(nPriceRec + mnOutlook)) Or afLow(nPriceRec + mnOutlook) <= Single.MinValue Or afLow(nPriceRec + mnOutlook) >= Single.MaxValue
+
             'Calculate relative range
             Select Case mnPriceUnit
                 Case enuPriceUnit.enuATR
@@ -989,6 +989,8 @@ Partial Public Class CTradeScope
                     If (fATR > 0) Then
                         afNewData(0, nRecord) = (afHigh(nPriceRec + mnOutlook) - fPrice) / fATR
                         afNewData(1, nRecord) = (afLow(nPriceRec + mnOutlook) - fPrice) / fATR
+                    Else
+                        bHasMissing = True
                     End If
                 Case enuPriceUnit.enuPercent
                     If (fPrice > 0) Then
