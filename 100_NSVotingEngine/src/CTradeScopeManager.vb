@@ -105,7 +105,7 @@ Imports System.IO
                 oDP2 = oDP.GetDP(enuDPConfirmation.None, enuPeriodicity.Daily, 1)
             End If
             Dim nCheckRec As Integer
-            If nRec > 0 Then
+            If nRec >= 0 Then
                 If oDP.Periodicity = enuPeriodicity.Daily AndAlso oDP.Compression = 1 Then
                     nCheckRec = nRec
                 Else
