@@ -1354,15 +1354,20 @@ Public Class CVotingSignals
         ' Each stored flag is both requested and present. FromBinary loads them into mbHasVote,
         ' mbHasTracks and mbHasFilters, so a reloaded object claims only the parts that were
         ' saved.
-        oBin.Write(bVoteLine AndAlso mbHasVote)
-        oBin.Write(bScores AndAlso mbHasVote)
-        oBin.Write(bSystemTracks AndAlso mbHasTracks)
-        oBin.Write(bVotedFilter AndAlso mbHasFilters)
-        oBin.Write(bFilterTracks AndAlso mbHasFilters)
+        Dim bSaveVote As Boolean = bVoteLine AndAlso mbHasVote
+        Dim bSaveScores As Boolean = bScores AndAlso mbHasVote
+        Dim bSaveTracks As Boolean = bSystemTracks AndAlso mbHasTracks
+        Dim bSaveVotedFilter As Boolean = bVotedFilter AndAlso mbHasFilters
+        Dim bSaveFilterTracks As Boolean = bFilterTracks AndAlso mbHasFilters
+        oBin.Write(bSaveVote)
+        oBin.Write(bSaveScores)
+        oBin.Write(bSaveTracks)
+        oBin.Write(bSaveVotedFilter)
+        oBin.Write(bSaveFilterTracks)
         oBin.Write(mcolSignals.Count)
         For n = 0 To mcolSignals.Count - 1
             tSignals = CType(mcolSignals.GetByIndex(n), TypeSignals)
-            tSignals.ToBinary(oBin, oDP, bVoteLine, bSystemTracks, bVotedFilter, bFilterTracks, bScores, oConditionsMgr)
+            tSignals.ToBinary(oBin, oDP, bSaveVote, bSaveTracks, bSaveVotedFilter, bSaveFilterTracks, bSaveScores, oConditionsMgr)
         Next
         ' nDepth limits how many child levels are saved. At 0 a child count of 0 is written and
         ' the reloaded object has no children. Each child repeats the date table.
@@ -1623,9 +1628,9 @@ Public Class CVotingSignals
                 Next
             End If
 
-            ' The voted filter, scores, sources and AI info are copied record for record from
-            ' nStartRec to nEndRec. The track and vote-line splices find their own start from the
-            ' signals.
+            ' The voted filter and scores are copied record for record from nStartRec to nEndRec,
+            ' then the sources and AI info follow the merged vote line's signals in that range. The
+            ' track and vote-line splices find their own start from the signals.
             tVotedFilter.Merge(tSourceSignals.tVotedFilter, nStartRec, nEndRec, bOverwriteEntireSection)
             tVoteLine.Merge(tSourceSignals.tVoteLine, nStartRec, nEndRec, bOverwriteEntireSection, True, nSrcStartRec, nDstStartRec)
             MergeScoresV1(tSourceSignals, nStartRec, nEndRec)
@@ -1841,11 +1846,19 @@ Public Class CVotingSignals
             If tSourceSignals.asSources Is Nothing OrElse tSourceSignals.asSources.Length = 0 Then
                 ReDim asSources(-1)
             Else
-                If asSources Is Nothing OrElse asSources.Length <> tSourceSignals.asSources.Length Then
-                    ReDim asSources(tSourceSignals.asSources.Length - 1)
+                If asSources Is Nothing OrElse asSources.Length <> tVoteLine.nNumSignals Then
+                    ReDim asSources(tVoteLine.nNumSignals - 1)
                 End If
-                Array.Copy(tSourceSignals.asSources, nStartRec, asSources, nStartRec, nCount)
+                For n As Integer = 0 To tVoteLine.nNumSignals - 1
+                    If tVoteLine.anRec(n) >= nStartRec AndAlso tVoteLine.anRec(n) <= nEndRec Then
+                        Dim nSrc As Integer = Array.BinarySearch(tSourceSignals.tVoteLine.anRec, tVoteLine.anRec(n))
+                        If nSrc >= 0 AndAlso nSrc < tSourceSignals.asSources.Length Then
+                            asSources(n) = tSourceSignals.asSources(nSrc)
+                        End If
+                    End If
+                Next
             End If
+            nNumSources = asSources.Length
         End Sub
 
         ''' <summary>
@@ -1862,11 +1875,19 @@ Public Class CVotingSignals
             If tSourceSignals.aoAIInfo Is Nothing OrElse tSourceSignals.aoAIInfo.Length = 0 Then
                 ReDim aoAIInfo(-1)
             Else
-                If aoAIInfo Is Nothing OrElse aoAIInfo.Length <> tSourceSignals.aoAIInfo.Length Then
-                    ReDim aoAIInfo(tSourceSignals.aoAIInfo.Length - 1)
+                If aoAIInfo Is Nothing OrElse aoAIInfo.Length <> tVoteLine.nNumSignals Then
+                    ReDim aoAIInfo(tVoteLine.nNumSignals - 1)
                 End If
-                Array.Copy(tSourceSignals.aoAIInfo, nStartRec, aoAIInfo, nStartRec, nCount)
+                For n As Integer = 0 To tVoteLine.nNumSignals - 1
+                    If tVoteLine.anRec(n) >= nStartRec AndAlso tVoteLine.anRec(n) <= nEndRec Then
+                        Dim nSrc As Integer = Array.BinarySearch(tSourceSignals.tVoteLine.anRec, tVoteLine.anRec(n))
+                        If nSrc >= 0 AndAlso nSrc < tSourceSignals.aoAIInfo.Length Then
+                            aoAIInfo(n) = tSourceSignals.aoAIInfo(nSrc)
+                        End If
+                    End If
+                Next
             End If
+            nNumAIInfo = aoAIInfo.Length
         End Sub
 
         ''' <summary>
@@ -2140,11 +2161,11 @@ Public Class CVotingSignals
             End If
 
             If Me.anLongScore IsNot Nothing Then
-                ReDim anLongScore(Me.anLongScore.Length)
+                ReDim anLongScore(Me.anLongScore.Length - 1)
                 Me.anLongScore.CopyTo(anLongScore, 0)
             End If
             If Me.anShortScore IsNot Nothing Then
-                ReDim anShortScore(Me.anShortScore.Length)
+                ReDim anShortScore(Me.anShortScore.Length - 1)
                 Me.anShortScore.CopyTo(anShortScore, 0)
             End If
             Return nStartRec + nNumRec
@@ -2345,7 +2366,9 @@ Public Class CVotingSignals
                 tVoteLine.CalcSignalStats(nRec, nSigRec, bAllStrategies, bLastEntryRec, oOrder, tStats)
             End If
 
-            tStats.dSignalDate = oDP.Date(nRec)
+            If oDP IsNot Nothing Then
+                tStats.dSignalDate = oDP.Date(nRec)
+            End If
 
             ' nAdvCutoff is carried through only when an order is found. Otherwise it and adv end
             ' at 0.
@@ -2904,14 +2927,18 @@ Public Class CVotingSignals
             Me.anSig = anSig
             Me.anRec = anRec
             Me.atPatternInfo = atPatternInfo
-            ReDim anLongScore(anLongScores.GetLength(0))
-            For n = 0 To anLongScores.GetLength(0) - 1
-                anLongScore(n) = anLongScores(n)
-            Next
-            ReDim anShortScore(anShortScores.GetLength(0))
-            For n = 0 To anShortScores.GetLength(0) - 1
-                anShortScore(n) = anShortScores(n)
-            Next
+            If anLongScores IsNot Nothing Then
+                ReDim anLongScore(anLongScores.GetLength(0) - 1)
+                For n = 0 To anLongScores.GetLength(0) - 1
+                    anLongScore(n) = anLongScores(n)
+                Next
+            End If
+            If anShortScores IsNot Nothing Then
+                ReDim anShortScore(anShortScores.GetLength(0) - 1)
+                For n = 0 To anShortScores.GetLength(0) - 1
+                    anShortScore(n) = anShortScores(n)
+                Next
+            End If
             nColor = 0
         End Sub
 
@@ -3343,8 +3370,8 @@ Public Class CVotingSignals
 
             If nNumSig <> anSigTo.Length Then
                 ReDim Preserve anSigTo(nNumSig - 1), anRecTo(nNumSig - 1)
-                nNumSignals = nNumSig
             End If
+            nNumSignals = nNumSig
             Me.anSig = anSigTo
             Me.anRec = anRecTo
         End Sub
@@ -3418,7 +3445,7 @@ Public Class CVotingSignals
                         tStats.sigOP = SIG_TRADING_LONG
                     End If
                 ElseIf nRec = nDPRec Then
-                    If (nSig And &HF0000) = &H3000000 Then
+                    If (nSig And &HF000000) = &H3000000 Then
                         tStats.sigOP = 1
                     Else
                         tStats.sigOP = &H1000
@@ -3432,7 +3459,7 @@ Public Class CVotingSignals
                         tStats.sigOP = SIG_TRADING_SHORT
                     End If
                 ElseIf nRec = nDPRec Then
-                    If (nSig And &HF0000) = &H3000000 Then
+                    If (nSig And &HF000000) = &H3000000 Then
                         tStats.sigOP = 2
                     Else
                         tStats.sigOP = &H2000
@@ -3496,7 +3523,7 @@ Public Class CVotingSignals
                     End If
                     tStats.SigType = 1
                 ElseIf nRec = nDPRec Then
-                    If (nSig And &HF0000) = &H3000000 Then
+                    If (nSig And &HF000000) = &H3000000 Then
                         tStats.sig = 1
                     Else
                         tStats.sig = &H1000
@@ -3512,7 +3539,7 @@ Public Class CVotingSignals
                     End If
                     tStats.SigType = -1
                 ElseIf nRec = nDPRec Then
-                    If (nSig And &HF0000) = &H3000000 Then
+                    If (nSig And &HF000000) = &H3000000 Then
                         tStats.sig = 2
                     Else
                         tStats.sig = &H2000
@@ -3528,7 +3555,7 @@ Public Class CVotingSignals
                     tStats.SigType = -1
                 ElseIf (nSig And &H10000) = &H10000 Then
                     tStats.sig = 1
-                    tStats.SigType = -1
+                    tStats.SigType = 1
                 ElseIf (nSig And &H20000) = &H20000 Then
                     tStats.sig = 2
                     tStats.SigType = -1
@@ -3894,7 +3921,7 @@ Public Class CVotingSignals
                                     Continue For
                                 End If
                             End If
-                            For n1 As Integer = nPrevSign + 1 To nCurrentRec
+                            For n1 As Integer = nPrevSign + 1 To Math.Min(nCurrentRec, oDPTo.NumRec - 1)
                                 abLongDst(n1) = abLongs(n)
                                 abShortDst(n1) = abShorts(n)
                             Next
@@ -3928,6 +3955,7 @@ Public Class CVotingSignals
             End If
             If tSourceFilter.nNumRec = 0 Then
                 ReDim Preserve abLongs(-1), abShorts(-1)
+                nNumRec = 0
                 Return
             End If
 
