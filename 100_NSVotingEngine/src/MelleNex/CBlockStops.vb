@@ -158,7 +158,7 @@ Partial Public Class CBlockStops
                 End With
                 ' Each leg's profit includes that leg's own entry and exit commissions.
                 tProfit.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP1.ProfitData, oOrder.aoOrderTradePlan(0).fCommissions + oOrder.aoOrderTradePlan(2).fCommissions, CType(IIf(oOrder.bLong, enuSigSign.Long, enuSigSign.Short), enuSigSign), oOrder.nEntryRec, oOrder.aoOrderTradePlan(0).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(2).fPrice)
-                tProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions, CType(IIf(oOrder.bLong, enuSigSign.Long, enuSigSign.Short), enuSigSign), oOrder.nEntryRec, oOrder.aoOrderTradePlan(1).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(3).fPrice)
+                tProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions, CType(IIf(oOrder.bLong, enuSigSign.Short, enuSigSign.Long), enuSigSign), oOrder.nEntryRec, oOrder.aoOrderTradePlan(1).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(3).fPrice)
                 ' The capital base per leg is price times PriceFactor for FX, the margin when
                 ' UseMargin is set, and otherwise the entry price.
                 If oDP.PairDP1.ProfitData.SymbolType = enuSymbolType.FX Then
