@@ -160,7 +160,7 @@ Namespace Global.NSVotingEngine
                 If Len(msSymbol) > 0 Then
                     sTimeframe = ", "
                 End If
-                sTimeframe &= TL("Current %1", {CStr(IIf(mnTimeframe > 0, " +", " -")) & mnTimeframe.ToString})
+                sTimeframe &= TL("Current %1", {CStr(IIf(mnTimeframe > 0, " +", " ")) & mnTimeframe.ToString})
             End If
 
             sReturn &= vbCrLf & msSymbol & sTimeframe
@@ -238,9 +238,16 @@ Namespace Global.NSVotingEngine
                 oADOConnection = New CADOConnection(oADOConn)
             End If
             ' A connection handed in by the caller may already be open.
-            If oADOConnection.State = ConnectionState.Closed Then oADOConnection.Open()
-            bCreated = CreateAllTables(oADOConnection)
-            ValidateTables(oADOConnection)
+            Try
+                If oADOConnection.State = ConnectionState.Closed Then oADOConnection.Open()
+                bCreated = CreateAllTables(oADOConnection)
+                ValidateTables(oADOConnection)
+            Catch
+                oADOConnection.Close()
+                oADOConnection.Dispose()
+                oIni.Dispose()
+                Throw
+            End Try
             bChanged = UpdateSystems(oADOConnection, bCreated)
             ' A reconciliation that changed results stamps a new settings date.
             If bChanged Then
@@ -637,7 +644,7 @@ Namespace Global.NSVotingEngine
                     sSystem = tSystemInfo.oSystem.Name
                     eSystemClass = tSystemInfo.oSystem.Class
                     For param = 0 To oSignals.NumTracks(nPeriodicity, nCompression) - 1
-                        Call oSignals.TrackSignals(oDP.Periodicity, oDP.Compression, CShort(param), sTrackName, False, False, CType(0, enuPeriodicity), 0, Nothing, Nothing, Nothing, 0)
+                        Call oSignals.TrackSignals(nPeriodicity, nCompression, CShort(param), sTrackName, False, False, CType(0, enuPeriodicity), 0, Nothing, Nothing, Nothing, 0)
                         If sName = sTrackName Then
                             ' Retrieve statistics
                             oSignals.TrackStatistics(nPeriodicity, nCompression, CShort(param), tSettings.dBTEndDate, tStatistics)
@@ -676,6 +683,7 @@ Namespace Global.NSVotingEngine
             If sRowTrack <> "" Then sRowTrack = "Backtest Results:" & vbCrLf & "NL     PL     NS     PS     HR%    P%     DAYS   APR%" & vbCrLf & sRowTrack
             oFrm = New FrmSystemAssistant(sTitle, Nothing, sSystem, sPeriod, sDescription, sParameters, sRowTrack, True, eSystemClass)
             oFrm.ShowDialog()
+            oFrm.Dispose()
 
         End Sub
         ''' <summary>
@@ -1025,8 +1033,8 @@ Namespace Global.NSVotingEngine
                                             End If
                                         End If
                                     End If
-                                    If afParams Is Nothing Then afParams = tSystemInfo.afDefParam
                                 End If
+                                If afParams Is Nothing Then afParams = tSystemInfo.afDefParam
                                 colSaveParams.Add(tSystemInfo.sName, afParams)
                             End If
                             ' Records the parameters used for this period, date, system and symbol
