@@ -508,7 +508,7 @@ Namespace Global.NSVotingEngine
     ''' them.
     ''' </summary>
     Public Overrides Sub GetParameterList(colList As SortedList)
-        colList.Add("VoteMethod", enuFieldType.FieldTypeListFixed)
+        colList.Add("Symbol Based", enuFieldType.FieldTypeListFixed)
         colList.Add("Long Segment Top", enuFieldType.FieldTypeListFixed)
         colList.Add("Long Cutoff Top", enuFieldType.FieldTypeListFloat)
         colList.Add("Long Segment Bottom", enuFieldType.FieldTypeListFixed)
