@@ -153,6 +153,7 @@ Public Class CDSSMarketFilterManager
         Dim oMarketFilter As CDSSMarketFilter
 
         For Each sFile As String In asMFFiles
+            If String.Equals(Path.GetFileName(sFile), "Settings" & MARKET_FILTER_FILE_EXTENSION, StringComparison.OrdinalIgnoreCase) Then Continue For
             oMarketFilter = New CDSSMarketFilter
             oMarketFilter.Load(sFile)
             mcolMarketFilters.Add(oMarketFilter.Name, oMarketFilter)
@@ -194,8 +195,8 @@ Public Class CDSSMarketFilterManager
 
     ''' <summary>
     ''' Copies the folder to a "_Backup_" subfolder, replacing any earlier backup. It then deletes
-    ''' every filter file and writes the stored filters again, so files of removed or renamed
-    ''' filters disappear.
+    ''' every filter file except the settings file and those of read-only filters, and writes the
+    ''' other stored filters again, so files of removed or renamed filters disappear.
     ''' </summary>
     Public Sub Save()
         Dim sBackupDir As String = msPath & "_Backup_"
@@ -231,11 +232,18 @@ Public Class CDSSMarketFilterManager
     Private Sub DeleteAllMarketFilterFiles()
         Dim asFiles As String() = Directory.GetFiles(msPath, "*" & MARKET_FILTER_FILE_EXTENSION)
 
-        ' Kill raises an error when no file matches the pattern, so it is called only when files
-        ' exist.
+        ' Nothing is deleted when no file matches the pattern.
         If asFiles.Length = 0 Then Return
 
-        Kill(msPath & "*" & MARKET_FILTER_FILE_EXTENSION)
+        Dim oKeepFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        oKeepFiles.Add("Settings" & MARKET_FILTER_FILE_EXTENSION)
+        For Each oMarketFilter As CDSSMarketFilter In mcolMarketFilters.Values
+            If oMarketFilter.IsReadOnly Then oKeepFiles.Add(oMarketFilter.Name & MARKET_FILTER_FILE_EXTENSION)
+        Next
+
+        For Each sFile As String In asFiles
+            If Not oKeepFiles.Contains(Path.GetFileName(sFile)) Then File.Delete(sFile)
+        Next
     End Sub
 
     Private Sub ReplacedMarketFilterFiles()
