@@ -139,6 +139,7 @@ Public Class CDSSSignalRankManager : Implements IDisposable
 
 		'load the Signal Ranks
 		For Each sRankfile As String In sFiles
+			If String.Equals(System.IO.Path.GetFileName(sRankfile), "Settings.sr.txt", StringComparison.OrdinalIgnoreCase) Then Continue For
 			Dim oSignalRank = New CDSSSignalRank()
 			oSignalRank.Load(sRankfile)
 			mcolSignalRanks.Add(oSignalRank.Name, oSignalRank)
@@ -205,6 +206,7 @@ Public Class CDSSSignalRankManager : Implements IDisposable
                 oSignalRank.Save(msPath & oSignalRank.Name & SIGNAL_RANK_FILE_EXTENSION)
             End If
         Next
+        SaveSettings(msPath & "Settings.sr.txt")
     End Sub
 
     Private Sub DeleteAllSignalRankFiles()
