@@ -181,7 +181,7 @@ Partial Public Class CEquity
                     'save data to saved results
                     AutomaticATS_SaveAutoResults(oMethod, bRightEdge, CITSMethod.enuAutoOptimizeFor.enuSymbolStrategy, True, colScalarStats)
                 End If
-                AutomaticATS_SelectFinalCombinations_StrategySymbol(oMethod, oMethodTempSym, colScalarStats, oDPManager, oSignalWatch, colDPs, oParameters, aoSimEquityOrders, dOptimalFOrig, bAnyOptimizations, oResultsFile, oLogFile, oScalarFile, colParam, bSetMethod)
+                AutomaticATS_SelectFinalCombinations_StrategySymbol(oMethod, oMethodTempSym, colScalarStats, oDPManager, oSignalWatch, colDPs, oParameters, aoEquityOrdersOrig, dOptimalFOrig, bAnyOptimizations, oResultsFile, oLogFile, oScalarFile, colParam, bSetMethod)
                 AutomaticATS_GenerateFinalReport_StrategySymbol(oMethod, colScalarStats)
                 goProcess.ProcessMajor = modLocalize.TL("ATM3: Testing Symbol/Strategies completed.")
             Else
@@ -244,7 +244,7 @@ Partial Public Class CEquity
         Finally
             goProcess.LockProcessMajor = False
         End Try
-        goProcess.ProcessMajor = modLocalize.TL("%1: Saving automatic results completed.")
+        goProcess.ProcessMajor = modLocalize.TL("%1: Saving automatic results completed.", oMethod.Name)
     End Sub
 
     Private Function AutomaticATS_LoadAutoResults(ByVal oMethod As CITSMethod, ByVal bRightEdge As Boolean, ByVal nOptimizeFor As CITSMethod.enuAutoOptimizeFor) As SortedList(Of Date, List(Of CScalarStatInfo))
@@ -274,6 +274,7 @@ Partial Public Class CEquity
             oScalarStatList.Add(oScalarStat)
             oRSResults.MoveNext()
         End While
+        oRSResults.Close()
 
         Return colScalarStats
     End Function
