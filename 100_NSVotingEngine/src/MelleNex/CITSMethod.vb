@@ -226,11 +226,15 @@ Public Class CITSMethod
 
 		For nIndex As Integer = 0 To moListMarketStates.Count - 1
 			If String.Compare(moListMarketStates(nIndex).Name, sMarketStateName, True) = 0 Then
+				moColMarketStates.Remove(moListMarketStates(nIndex).Name)
 				moListMarketStates.RemoveAt(nIndex)
-				moColMarketStates.Remove(sMarketStateName)
 				Exit For
 			End If
 		Next
+		For nIndex As Integer = 0 To moListMarketStates.Count - 1
+			moListMarketStates(nIndex).Index = nIndex
+		Next
+		BuildParametersList()
 
 	End Sub
 
@@ -990,7 +994,7 @@ Public Class CITSMethod
 				Using loFileStream = New StreamWriter(loStream)
 					Save(loFileStream, bForce, bKeepStrategiesSettings)
 					' Save flushes the XML writer, so the buffer is read only after that call.
-					CEquity.SaveMethodDefinitionToProfile(msName, Text.Encoding.ASCII.GetString(loStream.GetBuffer()))
+					CEquity.SaveMethodDefinitionToProfile(msName, Text.Encoding.ASCII.GetString(loStream.ToArray()))
 				End Using
 			End Using
 
@@ -1080,9 +1084,10 @@ Public Class CITSMethod
 
         Catch oEx As Exception
 
-            ' Write errors are logged and not rethrown, so callers cannot tell a failed write from
+            ' Write errors are logged and then rethrown, so callers can tell a failed write from
             ' a successful one.
             LogError(oEx, Err.Number, Err.Description, True)
+            Throw
 
         Finally
 
