@@ -372,7 +372,7 @@ Namespace Global.NSVotingEngine
 
         Public Overrides Property Selected() As Boolean
             Get
-                Selected = mnSelect
+                Selected = mbSelected
             End Get
             Set(ByVal Value As Boolean)
                 Dim bSelChanged As Boolean
@@ -400,13 +400,13 @@ Namespace Global.NSVotingEngine
             Dim tSettings As TypeSignalSettings
 
             If LoadSettings(oSettings, nType, tSettings, mdtStops, mdtParameters) Then
+                ConvertSettings(tSettings, mtSettings)
                 If moDP IsNot Nothing And mbRealSignal Then
                     mfX1 = ConvertDateToTBO(mtSettings.dX1)
                     mfY1 = mtSettings.fY1
                     CalcDeviceCoords()
                 End If
 
-                ConvertSettings(tSettings, mtSettings)
                 mbRealSignal = True
                 If UpdateStops(False) And moPicture IsNot Nothing Then moPicture.GraphChange(Me)
 
@@ -1306,6 +1306,7 @@ Namespace Global.NSVotingEngine
         Private Function GetIntersectPointsOnlyLine12InChartArea(ByRef afAreaX() As Single, ByRef aFAreaY() As Single, _
                         ByRef afX() As Single, ByRef afY() As Single, _
                         ByRef afIX() As Single, ByRef afIY() As Single, ByRef n As Integer) As Boolean
+            n = 0
             If IntersectLeftBorderAndLine12(afAreaX, aFAreaY, afX, afY, afIX, afIY, n) Then
                 n = n + 1
                 If IntersectRightBorderAndLine12(afAreaX, aFAreaY, afX, afY, afIX, afIY, n) Then
@@ -1959,6 +1960,7 @@ Namespace Global.NSVotingEngine
             dlg = New frmSignalWithStopsSettings
             dlg.Initialize(Me, moPicture, CBlockStops.enumExitExecution.enuStopMarket, enuCalculationType.enuRealTime, dtStops, dtParameters, ds)
             Dim DialogRes As DialogResult = dlg.ShowDialog()
+            dlg.Dispose()
 
             If DialogRes = DialogResult.OK Then
                 'Replace old data with new data
@@ -2638,7 +2640,7 @@ Namespace Global.NSVotingEngine
 
             ' Add a new row
             oRow = mdtStops.NewRow
-            oRow.Item("Stop") = PelviLix.modDBUtils.SQLFixup(oStop.Name)
+            oRow.Item("Stop") = oStop.Name
             oRow.Item("Enabled") = bEnable
             oRow.Item("Optimize") = False
             oRow.Item("Unit") = oStop.Unit
@@ -2662,7 +2664,7 @@ Namespace Global.NSVotingEngine
             For i = 0 To oStop.NumParameters - 1
                 oRow = mdtParameters.NewRow
 
-                oRow.Item("Stop") = PelviLix.modDBUtils.SQLFixup(oStop.Name)
+                oRow.Item("Stop") = oStop.Name
                 oRow.Item("Parameter") = CStr(i)
                 oRow.Item("ParameterName") = PelviLix.modDBUtils.SQLFixup(oStop.ParameterName(i))
                 oRow.Item("Optimize") = oStop.ParameterOptimized(i)
