@@ -385,7 +385,7 @@ Partial Public Class CStrategyManager
 							If i_split.Contains(aoStrategies(i).UniqueID) Then
 
 								' superior rank?
-								If anChildRec(nVoteRec) = 2 Then
+								If anChildRec(anVotedRec(nVoteRec)) = 2 Then
 									nSRank = CType(anL_ABV(i)(anVotedRec(nVoteRec)), Integer)
 								Else
 									nSRank = CType(an_ABV(i)(anVotedRec(nVoteRec)), Integer)
@@ -499,7 +499,11 @@ Partial Public Class CStrategyManager
 								If oStopSig.aoOrderTradePlan(0).dDate > oStopSig.aoOrderTradePlan(oStopSig.aoOrderTradePlan.Length - 1).dDate Then
 									bEntryOK = False
 								ElseIf nLastExitRec > 0 Then
-									If oStopSig.aoOrderTradePlan(0).dDate <= aoSLOrders(nLastExitRec - 1).aoOrderTradePlan(aoSLOrders(nLastExitRec - 1).aoOrderTradePlan.Length - 1).dDate Then
+									If aoSLOrders(nLastExitRec - 1).aoOrderTradePlan Is Nothing Then
+										If oStopSig.aoOrderTradePlan(0).dDate <= aoSLOrders(nLastExitRec - 1).dExitDate Then
+											bEntryOK = False
+										End If
+									ElseIf oStopSig.aoOrderTradePlan(0).dDate <= aoSLOrders(nLastExitRec - 1).aoOrderTradePlan(aoSLOrders(nLastExitRec - 1).aoOrderTradePlan.Length - 1).dDate Then
 										bEntryOK = False
 									End If
 								End If
