@@ -46,6 +46,7 @@ Public Class CVotingTree
         ' The parentheses pass sPassWord by value, even if CIni takes it ByRef.
         Dim oIni As New CIni(sPath, sIniTable, (sPassWord), oDB)
         Dim sTopLevelSection As String
+        Try
 
         ' Runs before reading, so a Setup value it clears is what gets loaded below.
         CheckVersion(sPath, oIni)
@@ -62,7 +63,9 @@ Public Class CVotingTree
         msSetup = oIni.LoadData("General", "Setup", "")
         msTemplate = oIni.LoadData("General", "Template", "")
 
-        oIni.Dispose()
+        Finally
+            oIni.Dispose()
+        End Try
     End Sub
 
     Public Sub Save(ByVal sPath As String, ByVal sIniTable As String)
