@@ -26,6 +26,8 @@ Friend Class frmBlockGASignalsProbe
     Dim msSymbol As String
     Dim msGroup As String
     Dim manDisabledGenes() As Integer
+    ' AIResults index of each row of mdtGenes, in the order the rows were added.
+    Dim manAIIndex As New System.Collections.Generic.List(Of Integer)
 
 
     ''' <summary>
@@ -331,6 +333,7 @@ Friend Class frmBlockGASignalsProbe
                     drv("Max") = sMax
                     drv("Bin Req") = sRuleReq
                     drv.EndEdit()
+                    manAIIndex.Add(nRow)
                 End If
 
                 'increment the row counter
@@ -492,9 +495,15 @@ Friend Class frmBlockGASignalsProbe
         End If
     End Sub
 
+    Private Function AIResultIndex(ByVal nViewRow As Integer) As Integer
+        Return manAIIndex(mdtGenes.Rows.IndexOf(mdvGenes(nViewRow).Row))
+    End Function
+
     Private Sub mnuGeneRanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuGeneRanges.Click
-        Dim oBinInfo As New frmBlockGASignalsProbeBins(moProbe.AIResults(tdbChromosome.Bookmark).SystemBased, moProbe.AIResults(tdbChromosome.Bookmark).BoolOperator, moProbe.AIResults(tdbChromosome.Bookmark).Bins)
+        Dim nAI As Integer = AIResultIndex(CInt(tdbChromosome.Bookmark))
+        Dim oBinInfo As New frmBlockGASignalsProbeBins(moProbe.AIResults(nAI).SystemBased, moProbe.AIResults(nAI).BoolOperator, moProbe.AIResults(nAI).Bins)
         oBinInfo.ShowDialog()
+        oBinInfo.Dispose()
     End Sub
 
     Private Sub tdbChromosome_DoubleClick(ByVal Sender As Object, ByVal e As EventArgs) Handles tdbChromosome.DoubleClick
@@ -509,8 +518,10 @@ Friend Class frmBlockGASignalsProbe
             tdbChromosome.SelectedRows.Add(tdbChromosome.RowContaining(pMouse.Y))
             tdbChromosome.Bookmark = tdbChromosome.RowContaining(pMouse.Y)
 
-            binInfo = New frmBlockGASignalsProbeBins(moProbe.AIResults(tdbChromosome.Bookmark).SystemBased, moProbe.AIResults(tdbChromosome.Bookmark).BoolOperator, moProbe.AIResults(tdbChromosome.Bookmark).Bins)
+            Dim nAI As Integer = AIResultIndex(CInt(tdbChromosome.Bookmark))
+            binInfo = New frmBlockGASignalsProbeBins(moProbe.AIResults(nAI).SystemBased, moProbe.AIResults(nAI).BoolOperator, moProbe.AIResults(nAI).Bins)
             binInfo.ShowDialog()
+            binInfo.Dispose()
         End If
     End Sub
 
@@ -562,6 +573,7 @@ Friend Class frmBlockGASignalsProbe
             'Show results of the query in a scatter plot
             Dim scatterForm As New frmBlockGASignalsScatter(oDT, moProbe.LongSig)
             scatterForm.ShowDialog()
+            scatterForm.Dispose()
         End If
 
         'Cleanup
