@@ -146,7 +146,7 @@ Friend Class ctlAdvisorFiltering
         End If
 
         ' CInt rounds before the range check, so "100.4" becomes 100 and passes.
-        Dim nValue As Integer = CInt(txtMinAdvisor.Text)
+        Dim nValue As Integer = CInt(Math.Max(-1, Math.Min(101, CDbl(txtMinAdvisor.Text))))
         If nValue < 0 Or nValue > 100 Then
             MsgBox(TL("The advisor cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
             Exit Function
