@@ -330,8 +330,8 @@ Partial Friend Class ctlBlockConfirmationProbe
             dBTDate = oDP.Date(nFirstRec + k)
             ' Header text doubles as the DataTable column name, which must be unique. No two bars
             ' in the window may format to the same text.
-            sDate = dBTDate.ToString("t")
-            ' Intraday bars are labelled by short time, daily bars by short date.
+            sDate = dBTDate.ToString("g")
+            ' Non-daily bars are labelled by short date and time, daily bars by short date.
             If nPeriodicity <> CallaRo.enuPeriodicity.Day Then
                 moSystemsData.Columns.Add(CallaRo.modLocalize.TL(sDate), System.Type.GetType("System.Int32"))
             Else
