@@ -579,7 +579,7 @@ Friend Class ctlBlockSystemTesting
 
         If (Me.tdbSystems.SelectedRows.Count = 1) Then
             nRow = tdbSystems.SelectedRows.Item(0)
-            mdvParameters.RowFilter = "Name='" & SQLFixup(tdbSystems.Columns("System").CellText(nRow)) & "'"
+            mdvParameters.RowFilter = "Name='" & SQLFixup(tdbSystems.Columns("Name").CellText(nRow)) & "'"
             GetFlags()
         Else
             ' With no single system selected, the parameter grid is filtered to an empty name.
