@@ -49,11 +49,15 @@ Friend Class ctlBlockSystemTestingProbe
 
         tdbSystems.Splits(0).DisplayColumns(1).OwnerDraw = True
 
-        oStr = oInfo.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
-        moLongImage = Image.FromStream(oStr)
+        If moLongImage Is Nothing Then
+            oStr = oInfo.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
+            moLongImage = Image.FromStream(oStr)
+        End If
 
-        oStr = oInfo.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
-        moShortImage = Image.FromStream(oStr)
+        If moShortImage Is Nothing Then
+            oStr = oInfo.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
+            moShortImage = Image.FromStream(oStr)
+        End If
 
     End Sub
 
