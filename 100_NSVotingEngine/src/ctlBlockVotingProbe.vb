@@ -39,7 +39,7 @@ Partial Friend Class ctlBlockVotingProbe
 
     ''' <summary>
     ''' This fills the grid, counts, rule texts and icons for one bar. Each call binds a new
-    ''' DataTable and reloads the images.
+    ''' DataTable. The images are loaded on the first call and reused after that.
     ''' </summary>
     Friend Sub SetupVoteProbe(tVotingProbe As tVotingProbe, oDP As CallaRo.CNSDPBase, nRec As Integer, nTolerance As Integer, nVoteMethod As CBlockVoting.enuVoteMethod, fVotePct As Single,
                               nConflictRes As CBlockVoting.enuConflictResolution, fConflictPct As Single)
@@ -88,6 +88,8 @@ Partial Friend Class ctlBlockVotingProbe
 
         ' The names must include the resource namespace. If a name is not found the stream is
         ' Nothing, and Image.FromStream throws.
+        If moShortImage IsNot Nothing Then Exit Sub
+
         oStream = oResource.GetType.Assembly.GetManifestResourceStream("NSVotingEngineResource.Check.ico")
         moCheckImage = Image.FromStream(oStream)
 
@@ -190,6 +192,8 @@ Partial Friend Class ctlBlockVotingProbe
         ElseIf tVotingProbe.nVoteMethodSig = enuSigSign.Nothing And (tVotingProbe.nLongs <> 0 Or tVotingProbe.nShorts <> 0) Then
             'We have seed data but no Long or Short signals
             picVotingMethod.Image = moXImage
+        Else
+            picVotingMethod.Image = Nothing
         End If
     End Sub
 
@@ -226,6 +230,8 @@ Partial Friend Class ctlBlockVotingProbe
         ElseIf tVotingProbe.nConflictResSig = enuSigSign.Nothing And tVotingProbe.nVoteMethodSig <> enuSigSign.Nothing Then
             'We have Long and/or Short signals to start with but no Long or Short signals
             picConflictResolution.Image = moXImage
+        Else
+            picConflictResolution.Image = Nothing
         End If
     End Sub
 
