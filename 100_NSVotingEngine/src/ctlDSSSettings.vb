@@ -94,9 +94,9 @@ Public Class ctlDSSSettings
                     goProfile.DSSSettings.SignalRank = CType(oView(0)("Name"), String)
                 End If
             Else
-                ' With no ranking ticked, the flag is assigned here rather than combined, from
-                ' whether the profile still names a ranking; the stored name is left as it is.
-                mbIsDirty = goProfile.DSSSettings.SignalRank <> String.Empty
+                ' With no ranking ticked, the flag is combined with whether the profile still
+                ' names a ranking; the stored name is left as it is.
+                mbIsDirty = mbIsDirty Or goProfile.DSSSettings.SignalRank <> String.Empty
             End If
 
         End Using
@@ -193,7 +193,7 @@ Public Class ctlDSSSettings
 
     Private Sub btnAddSignalRank_Click(sender As Object, e As EventArgs) Handles btnAddSignalRank.Click
 
-        Dim frm As New frmDSSSignalRank
+        Using frm As New frmDSSSignalRank
         frm.Text = TL("Add Signal Rank") 'Set dialog caption
         frm.SignalRankEdit = Nothing
 
@@ -205,17 +205,19 @@ Public Class ctlDSSSettings
         oSignalRank.Save(CDSSSignalRankManager.Instance.GetSignalRankFileName(oSignalRank.Name))
         CDSSSignalRankManager.Instance.AddSignalRank(oSignalRank)
         CDSSSignalRankManager.Instance.Compile()
-        AddSignalRankRow(oSignalRank, Me.tdbSignalRanks.RowCount = 1)
+        AddSignalRankRow(oSignalRank, mdtSignalRanks.Rows.Count = 0)
         UpdateUI()
+        End Using
 
     End Sub
 
     Private Sub btnEditSignlRank_Click(sender As Object, e As EventArgs) Handles btnEditSignalRank.Click
 
-        Dim frm As New frmDSSSignalRank
+        Using frm As New frmDSSSignalRank
 
         'Set the currently selected signal rank
         'Individual settings
+        If Me.tdbSignalRanks.SelectedRows.Count = 0 Then Exit Sub
         Dim nRow As Integer = Me.tdbSignalRanks.RowBookmark(Me.tdbSignalRanks.SelectedRows(0))
         Dim sName As String = Me.tdbSignalRanks.Columns("Name").CellText(nRow)
         Dim oSignalRank As CDSSSignalRank = Nothing
@@ -246,6 +248,7 @@ Public Class ctlDSSSettings
         CDSSSignalRankManager.Instance.Compile()
 
         UpdateUI()
+        End Using
 
     End Sub
 
@@ -331,7 +334,7 @@ Public Class ctlDSSSettings
         frm.FillMarketFilterFromUI(frm.MarketFilterEdit)
 
         ' Update our main filters since the original object and the temporary one are not the same object
-        LoadMarketFiltersGrid(nRow, TIIf(bChecked, sName, String.Empty))
+        LoadMarketFiltersGrid(nRow, TIIf(bChecked, frm.MarketFilterEdit.Name, String.Empty))
 
         'Save the changes made to the edited signal rank object
         frm.MarketFilterEdit.Save(CDSSMarketFilterManager.Instance.GetMarketFilterFileName(frm.MarketFilterEdit.Name))
