@@ -304,9 +304,9 @@ Friend Class ctlPutProtection
             Return False
         End If
 
-        ' CInt is used here for a level stored as a decimal, so fractional text such as "2.5" is
+        ' CSng is used here for a level stored as a decimal, so fractional text such as "2.5" is
         ' accepted.
-        If IsNumeric(Me.txtPutResumeLevel.Text) = False OrElse CInt(Me.txtPutResumeLevel.Text) < 0 Then
+        If IsNumeric(Me.txtPutResumeLevel.Text) = False OrElse CSng(Me.txtPutResumeLevel.Text) < 0 Then
             MsgBox(TL("Resume Level must be a positive number!"), MsgBoxStyle.Exclamation, "Put Protection")
             Return False
         End If
