@@ -62,7 +62,7 @@ Partial Class ctlStrategyFlowChart
         Me.pnlFlowChart.AutoScrollMargin = New System.Drawing.Size(40, 40)
         Me.pnlFlowChart.BackColor = System.Drawing.Color.White
         Me.pnlFlowChart.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.pnlFlowChart.Location = New System.Drawing.Point(3, -37)
+        Me.pnlFlowChart.Location = New System.Drawing.Point(3, ORIG_LINE_SPACING_X + 32)
         Me.pnlFlowChart.Name = "pnlFlowChart"
         Me.pnlFlowChart.Size = New System.Drawing.Size(709, 444)
         Me.pnlFlowChart.TabIndex = 1
