@@ -88,9 +88,11 @@ Friend Class frmAISystemSelection
                         End If
                     Next
                 End If
+            Else
+                bIsError = Not IsNumeric(sText.Trim())
             End If
         Else
-            bIsError = Not PelviLix.CGrid.ValidateGridData(eventArgs, mdtParameters.Columns(sColumnName).DataType, sText)
+            bIsError = Not PelviLix.CGrid.ValidateGridData(eventArgs, GetType(Single), sText)
         End If
 
         ' Reset old value if we have invalid data:
@@ -227,7 +229,8 @@ Friend Class frmAISystemSelection
         Dim fvData As New DataView(mdtParameters)
 
         sSystem = cmbSystems.Text
-        nTolerance = CInt(txtTolerance.Text)
+        ' Blank tolerance text, which ValidateInput lets through, counts as 0.
+        If Len(Trim(txtTolerance.Text)) > 0 Then nTolerance = CInt(txtTolerance.Text) Else nTolerance = 0
 
         ' A symbol that was never set is returned as "".
         If msSymbol Is Nothing Then
@@ -283,7 +286,7 @@ Friend Class frmAISystemSelection
                 ' Each pass expands only the first parameter still marked as a range. Every system
                 ' from the previous pass gets one copy per value low, low+step, ... up to high.
                 ' For example, "1:3:1" then "10:20:5" gives 3 systems, then 3 × 3 = 9.
-                For ID = 0 To aoSystems(nPos).NumParameters - 1
+                For ID = 0 To oSystem.NumParameters - 1
                     nIndex = 0
                     If abRange(ID) = True Then
 
@@ -312,10 +315,11 @@ Friend Class frmAISystemSelection
 
                                 ' Just to prevent the user from going crazy
                                 If nIndex > 100 Then
+                                    aoSystems = aoTempSystems
                                     Exit Sub
                                 End If
 
-                                fValue = fValue + afInc(ID)
+                                fValue = CSng(CDec(fValue) + CDec(afInc(ID)))
                             Loop While fValue <= afHigh(ID)
 
                         Next nPos
