@@ -210,10 +210,10 @@ Friend Class frmBlockConsensusProbe
 
                 ' convert the result
                 nAIResult = 0
-                ' NaN, infinities and the exact Single extremes leave nAIResult at 0. That reads
-                ' as "False" or "No Signal" below.
+                ' NaN, infinities and values outside the Integer range leave nAIResult at 0. That
+                ' reads as "False" or "No Signal" below.
                 If Not Single.IsNaN(nAIValue) Then
-                    If nAIValue > Single.MinValue And nAIValue < Single.MaxValue Then
+                    If nAIValue > Integer.MinValue And nAIValue < Integer.MaxValue Then
                         nAIResult = CInt(nAIValue)
                     End If
                 End If
