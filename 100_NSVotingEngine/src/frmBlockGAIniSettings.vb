@@ -120,12 +120,13 @@ Public Class frmBlockGAIniSettings
         GA.mfGeneReduction_MinDeltaFitnessPerc = CInt(txtMinDeltaFitnessPercent.Text) / 100.0!
         GA.mbGeneReduction_Log = chkDumpGeneOutput.Checked
 
+        Dim sDeletionMethod As String = cmbDeletionMethod.Text
         cmbDeletionMethod.Items.Clear()
         cmbDeletionMethod.Items.Add("Used/Iteration")
         cmbDeletionMethod.Items.Add("Delta Fitness")
 
         GA.mfAutoInputs_ExploratoryPercent = CInt(txtExploratoryPercent.Text) / 100.0!
-        Select Case cmbDeletionMethod.Text.ToLower
+        Select Case sDeletionMethod.ToLower
             Case "used/iteration"
                 GA.mbAutoInputs_DeleteByUsedStatistic = True
             Case "delta fitness"
