@@ -422,7 +422,7 @@ Partial Friend Class frmBlockGASignals
 																									txtConsecutiveBars.TextChanged, _
 																									chkCombineHits.CheckedChanged, _
 																									optFilterAny.CheckedChanged, optFilterAll.CheckedChanged
-        If mdelAddParam Is Nothing Then Exit Sub
+        If mdelAddParam IsNot Nothing Then Exit Sub
         mbDirty = True
     End Sub
 
