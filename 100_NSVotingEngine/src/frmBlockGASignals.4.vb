@@ -276,7 +276,7 @@ Partial Friend Class frmBlockGASignals
 	Private Sub SuppressKeyPressEvent(sender As Object, e As KeyEventArgs) Handles txtDiscretization.KeyDown, _
 		txtMutation.KeyDown, txtPopSize.KeyDown, txtNumRules.KeyDown, txtIterations.KeyDown, txtHitRate.KeyDown, _
 		txtMinHits.KeyDown, txtProfit.KeyDown, txtAPR.KeyDown, txtReInitialize.KeyDown, txtMinGenes.KeyDown, txtMinProfit.KeyDown, _
-		txtBarsPriorTo.KeyDown, txtUniqueness.KeyDown, txtMaxHits.KeyDown, txtConsecutiveBars.KeyDown, txtLastDate.KeyDown
+		txtBarsPriorTo.KeyDown, txtUniqueness.KeyDown, txtMaxHits.KeyDown, txtConsecutiveBars.KeyDown, txtLastDate.KeyDown, txtMaxGenes.KeyDown
 		If mdelAddParam Is Nothing Then Exit Sub
 		e.SuppressKeyPress = True
 	End Sub
