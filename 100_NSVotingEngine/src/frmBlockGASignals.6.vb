@@ -195,6 +195,16 @@ Partial Friend Class frmBlockGASignals
     If chkMaxHits.Checked Then
 
       ' 'Max Hits' follows the same count-or-percentage rules as 'Min Hits'.
+      If Not IsNumeric(txtMaxHits.Text.Replace("%", "").Trim) Then
+
+        MsgBox(TL("The 'Max Hits' value needs to be a numeric value!"), _
+               MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _
+               BLOCK)
+
+        ValidateInput = False : GoTo hValidateInput
+
+      End If
+
       If txtMaxHits.Text.Contains("%") Then
 
         rValue = txtMaxHits.Text.Replace("%", "").Trim
@@ -657,6 +667,7 @@ hValidateInput:
   ''' </summary>
   Function ConvertBooleansToTypeInputCopy(ByVal oIndicators As List(Of String)) As TypeInputCopy()
     Dim oBinaries As TypeInputCopy() = ConvertIndicatorsToTypeInputCopy(oIndicators)
+    If oBinaries Is Nothing Then Return Nothing
 
     For i As Integer = 0 To oBinaries.Length - 1
       oBinaries(i).nType = enuAIMeasurementType.enuAIBinaryConstant
