@@ -87,6 +87,7 @@ Public Class frmBlockGASignalsAssistant
             Else
                 If g.MeasureString(RTrim(sSubText), oLabel.Font).Width > fAreaWidth Then
                     'if there is a not dividable word that is longer than the complete width
+                    If sLine <> "" Then iLines += 1
                     sNewLine = ""
 
                     For iIndex1 = 0 To sSubText.Length - 1
