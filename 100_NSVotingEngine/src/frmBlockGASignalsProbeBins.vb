@@ -118,6 +118,8 @@ Public Class frmBlockGASignalsProbeBins
 
   Dim moLongImage As Image
   Dim moShortImage As Image
+  Dim moLongStream As System.IO.Stream
+  Dim moShortStream As System.IO.Stream
 
   Private Sub SetupSystemGridDrawing(ByRef tdbGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid)
     Dim oRes As New NSVotingEngineResource.VotingEngineResource
@@ -130,10 +132,19 @@ Public Class frmBlockGASignalsProbeBins
     ' The name must match the embedded resource exactly; otherwise no stream is returned and
     ' loading the image fails.
     oResStream = oRes.GetType.Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
+    moLongStream = oResStream
     moLongImage = Image.FromStream(oResStream)
 
     oResStream = oRes.GetType.Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
+    moShortStream = oResStream
     moShortImage = Image.FromStream(oResStream)
+  End Sub
+
+  Private Sub frmBlockGASignalsProbeBins_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+    If moLongImage IsNot Nothing Then moLongImage.Dispose()
+    If moShortImage IsNot Nothing Then moShortImage.Dispose()
+    If moLongStream IsNot Nothing Then moLongStream.Dispose()
+    If moShortStream IsNot Nothing Then moShortStream.Dispose()
   End Sub
 
 	Protected Overrides Sub TranslateForm()
