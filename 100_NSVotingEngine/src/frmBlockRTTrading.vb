@@ -264,7 +264,7 @@ Friend Class frmBlockRTTrading
 		
 		' In pick mode any new selection is undone by restoring the entry for mnTimeFrame, which
 		' is 1-based.
-		cmbTimeframe.SelectedIndex = mnTimeFrame - 1
+		cmbTimeframe.SelectedIndex = Math.Min(Math.Max(mnTimeFrame, 1), 3) - 1
 	End Sub
 	
 	Private Sub tbTimeframe_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbTimeframe.MouseUp
@@ -376,25 +376,25 @@ Friend Class frmBlockRTTrading
 	
 	Private Function ValidateInput() As Boolean
 		
-		' AndAlso skips CInt when the text is not numeric, where it would throw. IsNumeric accepts
-		' decimals and CInt rounds them: "23.4" passes as 23, while "23.6" becomes 24 and is
+		' AndAlso skips CDbl when the text is not numeric, where it would throw. IsNumeric accepts
+		' decimals and they are rounded as CInt does: "23.4" passes as 23, while "23.6" becomes 24 and is
 		' rejected. These checks run whether or not Time Controls is ticked.
-		If Not (IsNumeric(txtStartHour.Text) AndAlso CInt(txtStartHour.Text) >= 0 AndAlso CInt(txtStartHour.Text) <= 23) Then
+		If Not (IsNumeric(txtStartHour.Text) AndAlso Math.Round(CDbl(txtStartHour.Text)) >= 0 AndAlso Math.Round(CDbl(txtStartHour.Text)) <= 23) Then
 			MsgBox(CallaRo.modLocalize.TL("The Start Hour needs to be a numeric value between 0 and 23!",  New System.Object(-1) {}), MsgBoxStyle.Exclamation, CallaRo.modLocalize.TL("Invalid Start Hour",  New System.Object(-1) {}))
 			Return False
 		End If
 		
-		If Not (IsNumeric(txtStartMinute.Text) AndAlso CInt(txtStartMinute.Text) >= 0 AndAlso CInt(txtStartMinute.Text) <= 59) Then
+		If Not (IsNumeric(txtStartMinute.Text) AndAlso Math.Round(CDbl(txtStartMinute.Text)) >= 0 AndAlso Math.Round(CDbl(txtStartMinute.Text)) <= 59) Then
 			MsgBox(CallaRo.modLocalize.TL("The Start Minute needs to be a numeric value between 0 and 59!",  New System.Object(-1) {}), MsgBoxStyle.Exclamation, CallaRo.modLocalize.TL("Invalid Start Minute",  New System.Object(-1) {}))
 			Return False
 		End If
 		
-		If Not (IsNumeric(txtEndHour.Text) AndAlso CInt(txtEndHour.Text) >= 0 AndAlso CInt(txtEndHour.Text) <= 23) Then
+		If Not (IsNumeric(txtEndHour.Text) AndAlso Math.Round(CDbl(txtEndHour.Text)) >= 0 AndAlso Math.Round(CDbl(txtEndHour.Text)) <= 23) Then
 			MsgBox(CallaRo.modLocalize.TL("The End Hour needs to be a numeric value between 0 and 23!",  New System.Object(-1) {}), MsgBoxStyle.Exclamation, CallaRo.modLocalize.TL("Invalid End Hour",  New System.Object(-1) {}))
 			Return False
 		End If
 		
-		If Not (IsNumeric(txtEndMinute.Text) AndAlso CInt(txtEndMinute.Text) >= 0 AndAlso CInt(txtEndMinute.Text) <= 59) Then
+		If Not (IsNumeric(txtEndMinute.Text) AndAlso Math.Round(CDbl(txtEndMinute.Text)) >= 0 AndAlso Math.Round(CDbl(txtEndMinute.Text)) <= 59) Then
 			MsgBox(CallaRo.modLocalize.TL("The End Minute needs to be a numeric value between 0 and 59!",  New System.Object(-1) {}), MsgBoxStyle.Exclamation, CallaRo.modLocalize.TL("Invalid End Minute",  New System.Object(-1) {}))
 			Return False
 		End If
