@@ -618,8 +618,8 @@ Friend Class frmBlockScore
                         lstDate.Items.Add(dTemp.ToString)
                     Next dTemp
                 End If
-                If Me.lstDate.SelectedItem Is Nothing Then
-                    ' With no selection, the last date in the list is used.
+                If Not Me.lstDate.Items.Contains(mdDate.ToString) Then
+                    ' If the passed date is not listed, the last date in the list is used.
                     If Me.lstDate.Items.Count > 0 Then mdDate = CDate(Me.lstDate.Items(Me.lstDate.Items.Count - 1))
                 End If
                 Me.lstDate.SelectedItem = mdDate.ToString
@@ -696,8 +696,8 @@ Friend Class frmBlockScore
 
         nTargetType = mnTargetType
         bRetrain = mbRetrain
-        fLongCutoff = CSng(txtLongCutoff.Text)
-        fShortCutoff = CSng(txtShortCutoff.Text)
+        If Len(Trim(txtLongCutoff.Text)) > 0 Then fLongCutoff = CSng(txtLongCutoff.Text)
+        If IsNumeric(Trim(txtShortCutoff.Text)) Then fShortCutoff = CSng(txtShortCutoff.Text)
         bShowLong = mbShowLong
 
         oLongNN = moLongNN
@@ -705,7 +705,7 @@ Friend Class frmBlockScore
 
         sSelectedSymbol = msSymbol
 
-        nIgnoreSamples = CInt(txtIgnore.Text)
+        If Len(Trim(txtIgnore.Text)) > 0 Then nIgnoreSamples = CInt(txtIgnore.Text)
 
         sVBATargetLong = msVBATargetLong
         sVBATargetShort = msVBATargetShort
