@@ -223,6 +223,8 @@ Friend Class frmBlockScoreAnalysis
         ReDim mafLongMaxScore(mcolInputs.Count)
         ReDim mafShortMinScore(mcolInputs.Count)
         ReDim mafShortMaxScore(mcolInputs.Count)
+        mbLongAnalyzed = False
+        mbShortAnalyzed = False
 
         Dim oDB As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
         oDB.Open()
@@ -580,7 +582,7 @@ Friend Class frmBlockScoreAnalysis
         If mbShowLong = optLongs.Checked Then Exit Sub
         mbShowLong = optLongs.Checked
 
-        ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, enuAIType.Neural, False, True, mbShowLong, CBool(IIf(mbShowLong, mbLongReset, mbShortReset)), False, Nothing, Nothing)
+        ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, enuAIType.Neural, False, True, mbShowLong, CBool(IIf(mbShowLong, mbLongReset, mbShortReset)), False, Nothing, Nothing)
         ctlAIEditor1.EnableCopyPaste = (mbLongReset And mbShortReset)
 
         If mbInitialized Then
@@ -928,8 +930,7 @@ Friend Class frmBlockScoreAnalysis
                 oDB = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
                 oDB.Open()
 
-                ' Whether the grid table exists is read before it is dropped below; nDbIndex is
-                ' only set when it existed.
+                ' Whether the grid table exists is read before it is dropped below.
                 bTable3Exists = oDB.TableExists(sDataTable)
                 bTable4Exists = oDB.TableExists(sGridTable)
 
@@ -960,7 +961,10 @@ Friend Class frmBlockScoreAnalysis
 
                 ' A network down to one input keeps its last data column.
                 If nInput > 1 Then
-                    If bTable4Exists Then nDbIndex = GetInputIndex(matInputs, nRemoveInput, mbShowLong) - 1
+                    nDbIndex = GetInputIndex(matInputs, nRemoveInput, mbShowLong) - 1
+                    For nIndex2 = 0 To nIndex1 - 1
+                        If anInputList(nIndex2) < nRemoveInput Then nDbIndex = nDbIndex - 1
+                    Next
 
                     If bTable3Exists Then
                         ' Shifts every later column one place left, then drops the last. With
@@ -1361,7 +1365,10 @@ Friend Class frmBlockScoreAnalysis
 
         Dim sTitle As String = TL("NN Post-Training Analysis")
 
-        If txtNumSamples.Text.Length = 0 Then nNumSamples = 100000
+        If txtNumSamples.Text.Length = 0 Then
+            nNumSamples = 100000
+            Return True
+        End If
         If Not IsNumeric(txtNumSamples.Text) OrElse CSng(txtNumSamples.Text) <= 0 Then
             MsgBox(TL("The 'Number of Samples' value needs to be a positive numeric value!"), MsgBoxStyle.Exclamation, sTitle)
             Return False
