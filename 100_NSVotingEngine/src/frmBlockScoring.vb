@@ -254,16 +254,19 @@ Friend Class frmBlockScoring
                                                 "Persist Security Info=False;" & _
                                                 "Data Source=" & msPath)
         oConn.Open()
+        Try
+            ' These five tables make up one trained network. Each long table (-L suffix) is copied to
+            ' its short counterpart (-S suffix) under the same unique ID.
+            CopyTable(oConn, msUniqueID & "_Winputhidden-L", msUniqueID & "_Winputhidden-S")
+            CopyTable(oConn, msUniqueID & "_Whiddenhidden-L", msUniqueID & "_Whiddenhidden-S")
+            CopyTable(oConn, msUniqueID & "_Whiddenoutput-L", msUniqueID & "_Whiddenoutput-S")
+            CopyTable(oConn, msUniqueID & "_Grid-L", msUniqueID & "_Grid-S")
+            CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
 
-        ' These five tables make up one trained network. Each long table (-L suffix) is copied to
-        ' its short counterpart (-S suffix) under the same unique ID.
-        CopyTable(oConn, msUniqueID & "_Winputhidden-L", msUniqueID & "_Winputhidden-S")
-        CopyTable(oConn, msUniqueID & "_Whiddenhidden-L", msUniqueID & "_Whiddenhidden-S")
-        CopyTable(oConn, msUniqueID & "_Whiddenoutput-L", msUniqueID & "_Whiddenoutput-S")
-        CopyTable(oConn, msUniqueID & "_Grid-L", msUniqueID & "_Grid-S")
-        CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
-
-        oConn.Close()
+        Finally
+            oConn.Close()
+            oConn.Dispose()
+        End Try
     End Sub
     Public Overloads Sub Initialize(ByVal sPath As String, _
                                         ByVal sUniqueID As String, _
