@@ -408,12 +408,26 @@ Friend Class frmBlockStops
 
         oIndicator = CVotingEngineLib.CreateIndicatorObject(gcolAllIndicators("Highest High Price"))
 
-        ' One row per indicator parameter, indexed from 0 and stored under the indicator's own
+        ' The two TimeBoundary rows take indices 0 and 1, as the block's new tables hold them.
+        For iParam = 0 To 1
+            oRow = mdvEntryParameters.AddNew
+            oRow("EntryRule") = "TimeBoundary"
+            oRow("Parameter") = iParam
+            oRow("ParameterName") = IIf(iParam = 0, "Minutes After Open", "Minutes Before Close")
+            oRow("Optimize") = False
+            oRow("MinValue") = 0
+            oRow("MaxValue") = 90
+            oRow("Increment") = 10
+            oRow("DefaultValue") = 0
+            oRow.EndEdit()
+        Next iParam
+
+        ' One row per indicator parameter, indexed from 2 and stored under the indicator's own
         ' name as EntryRule.
         For iParam = 0 To oIndicator.NumParameters - 1
             oRow = mdvEntryParameters.AddNew
             oRow("EntryRule") = oIndicator.Name
-            oRow("Parameter") = iParam
+            oRow("Parameter") = iParam + 2
             oRow("ParameterName") = oIndicator.ParameterName(iParam)
             oRow("Optimize") = oIndicator.ParameterOptimized(iParam)
             oRow("MinValue") = oIndicator.ParameterMinValue(iParam)
@@ -424,10 +438,10 @@ Friend Class frmBlockStops
         Next iParam
 
         ' The Time Limit row takes the next index. For example, an indicator with 2 parameters
-        ' uses 0 and 1, and Time Limit gets 2.
+        ' uses 2 and 3, and Time Limit gets 4.
         oRow = mdvEntryParameters.AddNew
         oRow("EntryRule") = oIndicator.Name
-        oRow("Parameter") = oIndicator.NumParameters
+        oRow("Parameter") = oIndicator.NumParameters + 2
         oRow("ParameterName") = "Time Limit"
         oRow("Optimize") = False
         oRow("MinValue") = 1
@@ -435,6 +449,8 @@ Friend Class frmBlockStops
         oRow("Increment") = 1
         oRow("DefaultValue") = 5
         oRow.EndEdit()
+
+        optEntryCheckedChanged(Nothing, EventArgs.Empty)
     End Sub
 
     Private Sub ResetReEntryParameters()
@@ -479,6 +495,8 @@ Friend Class frmBlockStops
         oRow("Increment") = 1
         oRow("DefaultValue") = 5
         oRow.EndEdit()
+
+        mdvReEntryParameters.RowFilter = IIf(optReentryReenter.Checked Or optReentryReverse.Checked, "", "ReEntryRule='blah'")
     End Sub
 
     ''' <summary>
