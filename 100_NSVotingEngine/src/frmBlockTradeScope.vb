@@ -241,34 +241,39 @@ Friend Class frmBlockTradeScope
         'This Function validates the form and returns true if all fields contain acceptable values
         '   if a field is not acceptable, an error message is displayed
 
-        If Not IsNumeric(txtLongSegmentTop.Text) OrElse CInt(txtLongSegmentTop.Text) < 0 Then
+        If Not IsNumeric(txtLongSegmentTop.Text) OrElse IsOutsideInteger(txtLongSegmentTop.Text) OrElse CInt(txtLongSegmentTop.Text) < 0 Then
             ' Segment counts may be zero, min samples must be at least one, and cutoffs must lie
             ' between 0 and 100 inclusive.
             MsgBox(TL("The Long Segments Up value needs to be a numeric value greater than or equal to zero!"), MsgBoxStyle.Exclamation)
         ElseIf Not IsNumeric(txtLongCutoffTop.Text) OrElse CSng(txtLongCutoffTop.Text) < 0 OrElse CSng(txtLongCutoffTop.Text) > 100 Then
             MsgBox(TL("The Long Top Cutoff value needs to be a number between 0 and 100!"), MsgBoxStyle.Exclamation)
-        ElseIf Not IsNumeric(txtLongSegmentBottom.Text) OrElse CInt(txtLongSegmentBottom.Text) < 0 Then
+        ElseIf Not IsNumeric(txtLongSegmentBottom.Text) OrElse IsOutsideInteger(txtLongSegmentBottom.Text) OrElse CInt(txtLongSegmentBottom.Text) < 0 Then
             MsgBox(TL("The Long Segments Down value needs to be a numeric value greater than or equal to zero!"), MsgBoxStyle.Exclamation)
         ElseIf Not IsNumeric(txtLongCutoffBottom.Text) OrElse CSng(txtLongCutoffBottom.Text) < 0 OrElse CSng(txtLongCutoffBottom.Text) > 100 Then
             MsgBox(TL("The Long Bottom Cutoff value needs to be a number between 0 and 100!"), MsgBoxStyle.Exclamation)
-        ElseIf Not IsNumeric(txtLongMinSamples.Text) OrElse CInt(txtLongMinSamples.Text) < 1 Then
+        ElseIf Not IsNumeric(txtLongMinSamples.Text) OrElse IsOutsideInteger(txtLongMinSamples.Text) OrElse CInt(txtLongMinSamples.Text) < 1 Then
             MsgBox(TL("The Long Min Samples value needs to be a numeric value greater than or equal to one!"), MsgBoxStyle.Exclamation)
 
-        ElseIf Not IsNumeric(txtShortSegmentBottom.Text) OrElse CInt(txtShortSegmentBottom.Text) < 0 Then
+        ElseIf Not IsNumeric(txtShortSegmentBottom.Text) OrElse IsOutsideInteger(txtShortSegmentBottom.Text) OrElse CInt(txtShortSegmentBottom.Text) < 0 Then
             MsgBox(TL("The Short Segments Down value needs to be a numeric value greater than or equal to zero!"), MsgBoxStyle.Exclamation)
         ElseIf Not IsNumeric(txtShortCutoffBottom.Text) OrElse CSng(txtShortCutoffBottom.Text) < 0 OrElse CSng(txtShortCutoffBottom.Text) > 100 Then
             MsgBox(TL("The Short Bottom Cutoff value needs to be a number between 0 and 100!"), MsgBoxStyle.Exclamation)
-        ElseIf Not IsNumeric(txtShortSegmentTop.Text) OrElse CInt(txtShortSegmentTop.Text) < 0 Then
+        ElseIf Not IsNumeric(txtShortSegmentTop.Text) OrElse IsOutsideInteger(txtShortSegmentTop.Text) OrElse CInt(txtShortSegmentTop.Text) < 0 Then
             MsgBox(TL("The Short Segments Up value needs to be a numeric value greater than or equal to one!"), MsgBoxStyle.Exclamation)
         ElseIf Not IsNumeric(txtShortCutoffTop.Text) OrElse CSng(txtShortCutoffTop.Text) < 0 OrElse CSng(txtShortCutoffTop.Text) > 100 Then
             MsgBox(TL("The Short Top Cutoff value needs to be a number between 0 and 100!"), MsgBoxStyle.Exclamation)
-        ElseIf Not IsNumeric(txtShortMinSamples.Text) OrElse CInt(txtShortMinSamples.Text) < 1 Then
+        ElseIf Not IsNumeric(txtShortMinSamples.Text) OrElse IsOutsideInteger(txtShortMinSamples.Text) OrElse CInt(txtShortMinSamples.Text) < 1 Then
             MsgBox(TL("The Short Min Samples value needs to be a numeric value greater than or equal to one!"), MsgBoxStyle.Exclamation)
 
         Else
             'all fields contain acceptable values
             Return True
         End If
+    End Function
+
+    Private Function IsOutsideInteger(ByVal sText As String) As Boolean
+        Dim dValue As Double = CDbl(sText)
+        Return dValue > Integer.MaxValue OrElse dValue < Integer.MinValue
     End Function
 #End Region
 
