@@ -73,8 +73,8 @@ Public Class frmDSSMarketFilter
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         ' The Click handler runs before the modal dialog closes, so the result is known when
-        ' FormClosing checks mbErrors. The flag stays True until a later OK passes or Cancel
-        ' clears it.
+        ' FormClosing checks mbErrors. The flag stays True until a later OK passes, or Save As or
+        ' Cancel clears it.
         mbErrors = Not ValidateUserInput()
     End Sub
 
@@ -110,6 +110,7 @@ Public Class frmDSSMarketFilter
 
         ' Save As reports Cancel to the caller, because the new filter comes from the event rather
         ' than from an OK save.
+        mbErrors = False
         DialogResult = Windows.Forms.DialogResult.Cancel
         Close()
     End Sub
@@ -289,6 +290,7 @@ Public Class frmDSSMarketFilter
         Dim oFrm As New CALMEVIA.frmFormulaBuilder
         InitializeFormulaBuilder(oFrm, True)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
 
     End Sub
