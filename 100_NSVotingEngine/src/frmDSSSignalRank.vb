@@ -170,7 +170,7 @@ Public Class frmDSSSignalRank
             Return
         End If
 
-        If CDSSMarketFilterManager.Instance.ContainsMarketFilter(sName) Then
+        If CDSSSignalRankManager.Instance.ContainsSignalRank(sName) Then
             MsgBox(TL("Signal rank %1 already exists.", sName), MsgBoxStyle.Exclamation, TL("Existing Signal Rank"))
             Return
         End If
