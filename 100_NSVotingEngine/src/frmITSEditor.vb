@@ -34,6 +34,8 @@ Public Class frmITSEditor
         If goGlobals Is Nothing Then Exit Sub
 
         goGlobals.goIni.RestoreFormPosition(Me, New Point(400, 200), Me.Size)
+        ' The checkbox is loaded from the stored setting once, when the form loads.
+        Me.chkSetPortSimTradesinFL.Checked = CITSManager.Instance.UsePortSimTradesInATColumns
         Me.Initialize()
     End Sub
 
@@ -141,6 +143,7 @@ Public Class frmITSEditor
 
 		If frmNewMethod.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
 			frmNewMethod.Dispose()
+			frmEditMethod.Dispose()
 			Exit Sub
 		End If
 		sName = frmNewMethod.txtName.Text.Trim
@@ -156,6 +159,7 @@ Public Class frmITSEditor
 		itsMethod = CITSManager.Instance(sName)
 		frmEditMethod.InitMethod(itsMethod, mbITSEntitled, True)
 		frmEditMethod.ShowDialog()
+		frmEditMethod.Dispose()
 
 		MethodsChanged = True
 	End Sub
@@ -198,7 +202,7 @@ Public Class frmITSEditor
 		'initialize the form before you instantiate common utils.
 		'need to make sure based on entitlement user has a right to change data in the grid.
 		frmEdit.InitMethod(itsMethod, mbITSEntitled, False)
-		Me.MethodsChanged = (frmEdit.ShowDialog = System.Windows.Forms.DialogResult.OK)
+		Me.MethodsChanged = Me.MethodsChanged Or (frmEdit.ShowDialog = System.Windows.Forms.DialogResult.OK)
 		If frmEdit.SavedAsClicked Then
 			' Save As creates another method, so the table and view are rebuilt so the new name
 			' can be found and selected.
@@ -209,6 +213,7 @@ Public Class frmITSEditor
 			moGridITS.SelectRow(itemP)
 			moGridITS.MoveSelectedRowIntoView(itemP)
 		End If
+		frmEdit.Dispose()
 	End Sub
 
 #End Region
@@ -230,9 +235,6 @@ Public Class frmITSEditor
 	End Sub
 
 	Public Sub Initialize()
-		' This overwrites the checkbox with the stored setting. Any unsaved tick is lost whenever
-		' Initialize runs again.
-		Me.chkSetPortSimTradesinFL.Checked = CITSManager.Instance.UsePortSimTradesInATColumns
 		LoadData(mdtMethodsITS)
 		' Bound first: the grid has the columns InitGrids locks only once bound (no saved layout here)
 		InitData()
