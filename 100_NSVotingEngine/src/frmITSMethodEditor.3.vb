@@ -189,7 +189,7 @@ Partial Public Class frmITSMethodEditor
 
         End If
 
-        tdbFilterParameters.Splits(0).DisplayColumns("ParameterName").Locked = True
+        tdbRankerParameters.Splits(0).DisplayColumns("ParameterName").Locked = True
 
         If moGridSimMethodParameters Is Nothing Then
             moGridSimMethodParameters = New CGrid(tdbSimMethodParameters, CGrid.enuMultiSelect.RowSelect, False)
