@@ -32,9 +32,9 @@ Partial Public Class frmITSMethodEditor
 
         Call InitializeMarketStateFormulaBuilder(oFrm, sMarketStateName, _
             txtMarketStateCondition.Text, txtMarketStateSymbol.Text)
-        ' The dialog is modal. Its results arrive through the OK handler, and setting oFrm to
-        ' Nothing only drops the local reference.
+        ' The dialog is modal. Its results arrive through the OK handler.
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
     End Sub
 
