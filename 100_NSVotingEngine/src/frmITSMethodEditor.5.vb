@@ -634,6 +634,7 @@ Partial Public Class frmITSMethodEditor
         sName = CType(tdbRankers.Columns("Ranker").CellValue(i), String)
         InitializeRankerFormulaBuilder(oFrm, sName, txtRankerLongCondition.Text, True)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
 
     End Sub
@@ -648,6 +649,7 @@ Partial Public Class frmITSMethodEditor
         sName = CType(tdbRankers.Columns("Ranker").CellValue(i), String)
         InitializeRankerFormulaBuilder(oFrm, sName, txtRankerShortCondition.Text, False)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
 
     End Sub
