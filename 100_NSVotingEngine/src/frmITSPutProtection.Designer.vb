@@ -696,7 +696,7 @@ Partial Class frmITSPutProtection
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.CancelButton = Me.cmdOK
+        Me.CancelButton = Me.cmdCancel
         Me.ClientSize = New System.Drawing.Size(474, 481)
         Me.Controls.Add(Me.tabSettings)
         Me.Controls.Add(Me.cmdOK)
