@@ -139,7 +139,7 @@ Public Class frmITSPutProtection
             optMarketStateStrategySymbolIntersection.Checked = oMethod.AutoOptimizeFor = CITSMethod.enuAutoOptimizeFor.enuIntersectMarketStateStrategySymbol
             ' Runs after the option buttons' CheckedChanged handlers, so this line sets the final
             ' Enabled state during loading.
-            chkOnlyUseStrategyOncePerInterval.Enabled = oMethod.AutoOptimizeFor = CITSMethod.enuAutoOptimizeFor.enuMarketStateStrategy
+            chkOnlyUseStrategyOncePerInterval.Enabled = oMethod.AutoOptimizeFor = CITSMethod.enuAutoOptimizeFor.enuMarketStateStrategy OrElse oMethod.AutoOptimizeFor = CITSMethod.enuAutoOptimizeFor.enuMarketStateStrategySymbol
             chkAutoDetectTopCombinations.Visible = CIni.LoadStringBooleanFromIni(AppPath() & "\ATM.ini", "Test", "Automatic", False)
             ' Any value other than percent selects index 1, "Pairs".
             cmbTopOptionSymbolStrategy.SelectedIndex = If(oMethod.AutoTopOptionSymbolStrategy = CITSMethod.enuAutoTopOption.enuPercent, 0, 1)
