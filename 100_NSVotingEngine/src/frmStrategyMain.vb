@@ -195,6 +195,7 @@ Friend Class frmStrategyMain
            Dim oReports As EvmeRen.frmReportSetup = New EvmeRen.frmReportSetup
            oReports.Initialize(msProfilePath, CtlStrategyFlowChart.ProfileName, New String() {CtlStrategyFlowChart.StrategyName}, CtlStrategyFlowChart.TimeframesCollection, New TypeAnalyzeSettings)
            oReports.ShowDialog()
+           oReports.Dispose()
        End Sub
        ''' <summary>
        ''' The form title is passed along with each probe step.
