@@ -42,6 +42,7 @@ Friend Class frmSystemSelection
 
     Public Sub Initialize(dtExistingSystems As DataTable, bIncludePriceSystems As Boolean, sTitle As String, sDescriptionCaption As String, sDescriptionToolTip As String)
         mdtExistingSystems = dtExistingSystems
+        Me.Text = sTitle
         lblDescription.Text = sDescriptionCaption
         ToolTip1.SetToolTip(txtDescription, sDescriptionToolTip)
 
@@ -63,7 +64,7 @@ Friend Class frmSystemSelection
 
     Public Sub GetValues(ByRef sSystem As String, ByRef sDescription As String)
         sSystem = cmbSystems.Text
-        sDescription = txtDescription.Text
+        sDescription = Trim(txtDescription.Text)
     End Sub
     Private Function ValidateInput() As Boolean
         Dim sDescription As String
