@@ -108,6 +108,10 @@ Friend Class frmTradeScopeNew
 
 
         ' Copy the "template" TradeScope to the new file.
+        If cmbTradeScopeBase.SelectedItem Is Nothing Then
+            MsgBox(TL("Select a TradeScope to base the new TradeScope on."), MsgBoxStyle.Exclamation, TL("New TradeScope"))
+            Exit Sub
+        End If
         sTemplateTradeScope = modAppUtils.UserAppPath & "\TradeScope\" & cmbTradeScopeBase.SelectedItem.ToString & ".otd"
         ' Copy does not overwrite; if the file appeared after the existence check it throws.
         System.IO.File.Copy(sTemplateTradeScope, sTradeScopeFileName)
