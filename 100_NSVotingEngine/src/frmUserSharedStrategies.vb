@@ -92,6 +92,8 @@ Public Class frmUserSharedStrategies
             tdbStrategies.Row = If(tdbStrategies.Row > 0, tdbStrategies.Row - 1, 0)
             tdbStrategies.SelectedRows.Add(tdbStrategies.Row)
             cmdDelete.Enabled = goSecurity.CustomerNumber = SelectedCustNum() OrElse mbAdmin
+        Else
+            cmdDelete.Enabled = False
         End If
     End Sub
 
