@@ -203,9 +203,10 @@ Friend Class frmVotingAdvisor
                 End If
                 oLabel.Height = oLabel.Height * (1 + oLabel.PreferredWidth \ oLabel.Width)
                 Me.Controls.Add(oLabel)
-                ' This overwrites the condition height, so the row height is the larger of the
-                ' security and date heights.
-                nMaxHeight = oLabel.Height
+                ' The row height is the largest of the condition, security and date heights.
+                If oLabel.Height > nMaxHeight Then
+                    nMaxHeight = oLabel.Height
+                End If
 
                 '	Date.
                 oLabel = New System.Windows.Forms.Label
