@@ -164,12 +164,13 @@ Public Module modSDK
 							colPaths.Add(sPath, nCount)
 						End If
 					Else
+						If System.IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then System.IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
 						System.IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
 					End If
 				End If
 			End If
 			sPath = Dir()
-			bExcludeMZ1 = ExcludeMZ1(sDir, sPath, colPaths, True, False)
+			bExcludeMZ1 = bExcludeMZ1 Or ExcludeMZ1(sDir, sPath, colPaths, True, False)
 		Loop 
 	End Sub
 	
@@ -443,8 +444,12 @@ Public Module modSDK
 				For ncounter = 0 To nCount - 1
 					oIndicator = CVotingEngineLib.CreatePlottableObject(sPath, sNames(ncounter))
 					gcolAllIndicators.Remove(oIndicator.Name)
+					If CStr(gcolAllIndicatorsByShortName.Item(oIndicator.ShortName)) = sNames(ncounter) Then gcolAllIndicatorsByShortName.Remove(oIndicator.ShortName)
 					gcolAllIndicatorsPath.Remove(sNames(ncounter))
+					Dim oLoaded As CallaRo.CPlottableBase = Nothing
+					If gcolAllIndicatorObjects.TryGetValue(oIndicator.Name, oLoaded) Then oLoaded.Dispose()
 					gcolAllIndicatorObjects.Remove(oIndicator.Name)
+					oIndicator.Dispose()
 				Next 
 			End If
 		Catch ex As Exception
