@@ -79,11 +79,11 @@ Public Class CStops_WCIFlat
         Dim fCCI() As Single
         Dim n As Integer
         Dim nCCILen As Integer
-        Dim lStart As Integer = Math.Max(lEntryRec + 1, nCCILen * 2)
         ' Cushion is in CCI points and is compared with the CCI high minus the CCI low.
         fCushion = Me.ParameterValue(2)
         nCCILen = Me.ParameterValue(0)
         If nCCILen < 2 Then Exit Sub
+        Dim lStart As Integer = Math.Max(lEntryRec + 1, nCCILen * 2)
         Dim fHigh() As Single = oDP.ArrHigh
         Dim fLow() As Single = oDP.ArrLow
         Dim fClose() As Single = oDP.ArrClose
