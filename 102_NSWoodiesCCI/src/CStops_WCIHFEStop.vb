@@ -90,7 +90,7 @@ Public Class CStops_WCIHFEStop
         Dim lStart As Integer = Math.Max(lEntryRec + 1, nCCILen * 2)
         ' CCI covers the 2*length-1 bars before entry, clamped at bar 0, through the current exit
         ' bar.
-        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - lEntryRec + 2 * nCCILen, fHigh, fLow, fClose, nCCILen, fCCI)
+        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - Math.Max(0, lEntryRec - (2 * nCCILen - 1)) + 1, fHigh, fLow, fClose, nCCILen, fCCI)
         If bLong Then
             For n = lStart To tExitInfo.nExitBar
                 ' With a previous CCI of 230, Extreme 200 and Magnitude 10, the trade exits when
