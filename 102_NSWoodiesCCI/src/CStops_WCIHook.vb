@@ -80,7 +80,7 @@ Public Class CStops_WCIHook
         Dim lStart As Integer = Math.Max(lEntryRec + 1, nCCILen * 2)
         ' CCI covers the 2*length-1 bars before entry, clamped at bar 0, so the value at the entry
         ' bar exists.
-        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - lEntryRec + 2 * nCCILen, fHigh, fLow, fClose, nCCILen, fCCI)
+        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - Math.Max(0, lEntryRec - (2 * nCCILen - 1)) + 1, fHigh, fLow, fClose, nCCILen, fCCI)
         Dim fHigherHigh As Single
         Dim fLowerLow As Single
         ' Both extremes are seeded from CCI at the entry bar, so a drop below the entry value
