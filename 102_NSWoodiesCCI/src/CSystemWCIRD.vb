@@ -156,7 +156,7 @@ Public Class CSystemWCIRD
 			' Requires a rising bar, and an origin peak dated after nStartCalcRec so that seeded
 			' pivots are excluded.
 			bBuy1 = bBuy1 And afCCI(nInZone) > afCCI(nInZone - 1) And nPeak2 > nStartCalcRec
-			bBuy2 = bBuy2 And afCCI(nInZone) > afCCI(nInZone - 1) And nPeak1 > nStartCalcRec
+			bBuy2 = bBuy2 And afCCI(nInZone) > afCCI(nInZone - 1) And nPeak2 > nStartCalcRec
 
 			' Mirror of the buys: peaks replace troughs, signs are swapped, and the origin trough
 			' must be below the negative origin threshold.
@@ -164,7 +164,7 @@ Public Class CSystemWCIRD
 			bSell2 = nIndex = 1 And fInMidBrk > fPeak1 And afCCI(nInZone) + fExitMagnitude < fInMidBrk And fInMidBrk < fInnerThreshold And fPeak1 < fInnerThreshold And bShortArmed And fTrough2 < -fOriginThreshold And fPeak1 > -fInnerThreshold And fInMidBrk > -fInnerThreshold And nInZone - nTrough2 < nLookback
 
 			bSell1 = bSell1 And afCCI(nInZone) < afCCI(nInZone - 1) And nTrough2 > nStartCalcRec
-			bSell2 = bSell2 And afCCI(nInZone) < afCCI(nInZone - 1) And nTrough1 > nStartCalcRec
+			bSell2 = bSell2 And afCCI(nInZone) < afCCI(nInZone - 1) And nTrough2 > nStartCalcRec
 
 			' The ElseIf order allows at most one signal per bar, with buys checked before sells.
 			If bBuy1 = True Then
