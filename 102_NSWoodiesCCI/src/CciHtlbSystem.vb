@@ -155,10 +155,10 @@ Public Class CciHtlbSystem
 			If afCCI(nTrueRange) > afCCI(nTrueRange - 1) And afCCI(nTrueRange) > afBullBumpHeight(1) And bTLTrigger Then
 
 				fMax = afBullBumpHeight(1)
-				nMaxBumpCount = nBumpCount * 2
+				nMaxBumpCount = nBumpCount * 2 + 1
 
 				' Walk older highs until one exceeds the current CCI. fMax is the highest high
-				' passed, and nMaxBumpCount is where the walk stopped, or 2n if no high is higher.
+				' passed, and nMaxBumpCount is where the walk stopped, or 2n+1 if no high is higher.
 				For nJ = 2 To nBumpCount * 2
 
 					If afCCI(nTrueRange) < afBullBumpHeight(nJ) Then
@@ -206,7 +206,7 @@ Public Class CciHtlbSystem
 
 				fMin = afBearBumpHeight(1)
 
-				nMaxBumpCount = nBumpCount * 2
+				nMaxBumpCount = nBumpCount * 2 + 1
 
 				For nJ = 2 To nBumpCount * 2
 
