@@ -158,6 +158,7 @@ Public Class CBlockNSP41
             ' it to False.
             mbDirty = (bValue = mbAllowShorts) = False
         End If
+        frmTmp.Dispose()
 
     End Function
 
