@@ -884,6 +884,7 @@ Imports CallaRo
 
                 frmAssist = New FrmSystemAssistant(sTitle, Nothing, sTrackName, "", "", sDescr, "", False, enuSystemClass.enuRegular)
                 frmAssist.ShowDialog()
+                frmAssist.Dispose()
                 Exit Sub
             End If
         Next
