@@ -3717,11 +3717,11 @@ tagErr:
             oToFilter.bOptimize = oFromFilter.bOptimize
 
             If bWithVBADelegate Then
-                If Not oFromFilter.oLongVBAFunc Is Nothing Then
-                    oFromFilter.oLongVBAFunc.Dispose()
+                If Not oToFilter.oLongVBAFunc Is Nothing AndAlso oToFilter.oLongVBAFunc IsNot oFromFilter.oLongVBAFunc Then
+                    oToFilter.oLongVBAFunc.Dispose()
                 End If
-                If Not oFromFilter.oShortVBAFunc Is Nothing Then
-                    oFromFilter.oShortVBAFunc.Dispose()
+                If Not oToFilter.oShortVBAFunc Is Nothing AndAlso oToFilter.oShortVBAFunc IsNot oFromFilter.oShortVBAFunc Then
+                    oToFilter.oShortVBAFunc.Dispose()
                 End If
                 oToFilter.oLongVBAFunc = oFromFilter.oLongVBAFunc
                 oToFilter.oShortVBAFunc = oFromFilter.oShortVBAFunc
