@@ -750,7 +750,7 @@ Partial Public Class CEquity
                 AutomaticATS_SetMarketState(oClone, sMarketState)
                 oClone.IsProfileCustom = True
                 oClone.SetLastModified(Now())
-                oClone.Compile(True, sError)
+                If Not oClone.Compile(True, sError) Then Continue For
                 For Each sStrategy As String In modUtilityMain.goProfile.GetEnabledStrategies()
                     If goProcess.ProcessIsCanceled Then Exit Sub
                     goProcess.ProcessMajor = TL("Running '%1-%2' for strategy %3...", oMethod.Name, sMarketState, sStrategy)
