@@ -82,9 +82,9 @@ Public Class CSimulationOptimalF
             End If
 
 
-            ' The headroom is the full investment minus what is already invested. It can be
-            ' negative when more is already invested than the full investment.
-            dABSInvestment = dInvestment - oEquityRunDetails.dABSInvested
+            ' The headroom is the full investment minus what is already invested, but never
+            ' less than zero.
+            dABSInvestment = Math.Max(0.0, dInvestment - oEquityRunDetails.dABSInvested)
 
 
             ' The smaller of the two wins. Example: full 15000 with 10000 invested gives 5000.
