@@ -412,7 +412,7 @@ Partial Public Class CEquity
         Dim dAdjustmentRatio As Single = 1
         If oEquity.RunMethodRightEdgeEx(oMethod, CallaRo.modMain.goIOTDPMgr, oSignalWatch,
             dMarketDate, goGlobals.MainPeriodicity, goGlobals.MainCompression, goGlobals.MainPeriodicity, goGlobals.MainCompression, False, bNewSignals, bPendingSignals,
-            goBrokerManager.DefaultBroker.DefaultAccount.CurrentEquity, goBrokerManager.DefaultBroker.DefaultAccount.CurrentCash, goBrokerManager.DefaultBroker.DefaultAccount.TotalPositionsValue, bUseDollarEquity, fPercEquityToUse, fDollarEquityToUse,
+            goBrokerManager.DefaultBroker.AccountCollection(sAccountName).CurrentEquity, goBrokerManager.DefaultBroker.AccountCollection(sAccountName).CurrentCash, goBrokerManager.DefaultBroker.AccountCollection(sAccountName).TotalPositionsValue, bUseDollarEquity, fPercEquityToUse, fDollarEquityToUse,
             dictOpenPositions, listClosingOrders, listOpeningOrders,
             dEffectiveExposure, dCashLoaned, dQtyNetLeverage, dAdjustmentRatio, oStringBuilder) Then
 
