@@ -296,6 +296,7 @@ Public Module modSDK
 							colPaths.Add(sPath, nCount)
 						End If
 					Else
+						If System.IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then System.IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
 						System.IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
 					End If
 				End If
@@ -388,6 +389,7 @@ Public Module modSDK
 							colPaths.Add(sPath, nCount)
 						End If
 					Else
+						If System.IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then System.IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
 						System.IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
 					End If
 				End If
@@ -627,6 +629,7 @@ Public Module modSDK
 						colPaths.Add(sPath, nCount)
 					End If
 				Else
+					If System.IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then System.IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
 					System.IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
 				End If
 			End If
