@@ -562,7 +562,7 @@ Partial Public Class CStrategyManager
                 bEnabled = oStrategyIni.LoadData("TimeFrameEnabled_" & sStrategy, alsItems.GetKey(lIndex), False)
                 ' Writes only changed flags into the profile INI; profile keys absent from the
                 ' strategy are not removed.
-                If bEnabled <> goProfileIni.LoadData("TimeFrameEnabled_" & sStrategy, alsItems.GetKey(lIndex), False) Then
+                If bEnabled <> goProfileIni.LoadData("TimeFrameEnabled_" & sStrategy, alsItems.GetKey(lIndex), Not bEnabled) Then
                     goProfileIni.SaveData("TimeFrameEnabled_" & sStrategy, alsItems.GetKey(lIndex), bEnabled)
                 End If
             Next
