@@ -108,6 +108,39 @@ Public Class StrategiesTests
         Assert.Subset(New HashSet(Of String)(asOwn), New HashSet(Of String)(asVoted))
     End Sub
 
+    ' The manager's vote with "all strategies" (acAll), outside the learning passes, runs every
+    ' strategy as "all using" does: one child per strategy and the vote's signals
+    <Fact>
+    Public Sub TheManagerVotesEveryStrategyUnderAllStrategies()
+        Dim sBars As String = StartTests.BarFile(Swings(120))
+        Dim oDP As CDP = Start.modStrategies.LoadBars(sBars)
+        File.Delete(sBars)
+        Dim oVote As Object = Start.modStrategies.StrategyManager(oDP)
+        Dim tSettings As TypeAnalyzeSettings = Start.modStrategies.AnalyzeSettings(oDP)
+        Dim oSymbol As New PelviLix.CSymbol
+        Dim oSignals As CVotingSignalsBase = Nothing
+        oSymbol.Initialize(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, "Start")
+        oVote.AddStrategy(NewStrategy(MV2C, SYSTEMS), True)
+        oVote.AddStrategy(NewStrategy(STOC, SYSTEMS), True)
+        tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.acAll
+        oVote.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, tSettings, oSymbol, Nothing, oSignals, Nothing)
+        Assert.Equal(2, oSignals.NumChildSignals)
+        Assert.True(oSignals.NumVotedSignals(oDP.Periodicity, oDP.Compression) > 0)
+    End Sub
+
+    ' A strategy enabled in the profile but not loaded by the manager is no AI strategy
+    <Fact>
+    Public Sub AnEnabledStrategyThatIsNotLoadedIsNoAIStrategy()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oVote As Object = Start.modStrategies.StrategyManager(StartTests.LoadBars({100}))
+        oVote.EnableStrategy(sName)
+        Try
+            Assert.False(CBool(oVote.IsAIStrategy(sName)))
+        Finally
+            oVote.DisableStrategy(sName)
+        End Try
+    End Sub
+
     ' "Expectancy" on the orders: a trade is kept only where the hit rate of the trades before it
     ' reaches the minimum (in percent); the first trades, with none before them, go
     <Fact>
