@@ -87,6 +87,15 @@ Public Class StrategiesTests
         Next
     End Sub
 
+    ' A system to optimise that has no optimum stored for the bars runs, on the plain analysis pass,
+    ' on its defaults: as the same system not optimised
+    <Fact>
+    Public Sub ASystemToOptimiseWithNoStoredOptimumRunsOnItsDefaults()
+        Dim afClose() As Single = Swings(120)
+        Dim colOptimize As SortedList = Setting("Systems1", Setting("MV2-C", Setting("Enabled", True, "Optimize", True)))
+        Assert.Equal(RunStrategies(afClose, NewStrategy(MV2C, SYSTEMS)), RunStrategies(afClose, NewStrategy(colOptimize, SYSTEMS)))
+    End Sub
+
     <Fact>
     Public Sub TheManagerRunsEachStrategyAsAloneAndVotesThem()
         Dim afClose() As Single = Swings(120)
