@@ -916,6 +916,7 @@ Partial Public Class frmITSMethodEditor
 
         Call InitializeFilterFormulaBuilder(oFrm, sFilterName, txtFilterLongCondition.Text, True)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
     End Sub
 
@@ -935,6 +936,7 @@ Partial Public Class frmITSMethodEditor
 
         Call InitializeFilterFormulaBuilder(oFrm, sFilterName, txtFilterShortCondition.Text, False)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
     End Sub
 
