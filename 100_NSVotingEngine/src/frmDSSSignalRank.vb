@@ -187,6 +187,7 @@ Public Class frmDSSSignalRank
         End If
 
         ' Closing with Cancel means a caller that saves only on OK does not save a second time.
+        mbErrors = False
         DialogResult = Windows.Forms.DialogResult.Cancel
         Close()
     End Sub
