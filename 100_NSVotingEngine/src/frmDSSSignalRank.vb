@@ -226,6 +226,7 @@ Public Class frmDSSSignalRank
         ' the long or the short formula.
         InitializeFormulaBuilder(oFrm, sender Is btnEditTrueRankingFormula)
         oFrm.ShowDialog()
+        oFrm.Dispose()
         oFrm = Nothing
     End Sub
 
