@@ -280,7 +280,7 @@ Public Class ctlDSSSettings
 
     Private Sub btnAddMarketFilter_Click(sender As Object, e As EventArgs) Handles btnAddMarketFilter.Click
 
-        Dim frm As New frmDSSMarketFilter
+        Using frm As New frmDSSMarketFilter
         frm.Text = TL("Add Market Balance") 'Set dialog caption
         frm.MarketFilterEdit = Nothing
 
@@ -295,12 +295,13 @@ Public Class ctlDSSSettings
         ' below the cutoff, or 0 when none is ticked. Example: ticked priorities 1 and 3 give 4.
         AddMarketFilterRow(oMarketFilter, GetNextMarketFilterPriority(), True)
         UpdateUI()
+        End Using
 
     End Sub
 
     Private Sub btnEditMarketFilter_Click(sender As Object, e As EventArgs) Handles btnEditMarketFilter.Click
 
-        Dim frm As New frmDSSMarketFilter
+        Using frm As New frmDSSMarketFilter
 
         'Set the currently selected strategy strength filter
         'Individual settings
@@ -343,6 +344,7 @@ Public Class ctlDSSSettings
         'We need to recompile
         CDSSMarketFilterManager.Instance.Compile()
         UpdateUI()
+        End Using
 
     End Sub
 
