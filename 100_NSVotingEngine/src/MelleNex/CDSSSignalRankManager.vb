@@ -199,8 +199,8 @@ Public Class CDSSSignalRankManager : Implements IDisposable
 
         DeleteAllSignalRankFiles()
 
-        ' Every rank file was deleted just above, so only ranks still in the list get a file
-        ' again.
+        ' Every rank file but those of read-only ranks was deleted just above, so only ranks still
+        ' in the list get a file again.
         For Each oSignalRank As CDSSSignalRank In mcolSignalRanks.Values
             If oSignalRank.IsReadOnly = False Then
                 oSignalRank.Save(msPath & oSignalRank.Name & SIGNAL_RANK_FILE_EXTENSION)
@@ -212,10 +212,14 @@ Public Class CDSSSignalRankManager : Implements IDisposable
     Private Sub DeleteAllSignalRankFiles()
         Dim colFiles() As String
         colFiles = System.IO.Directory.GetFiles(msPath, "*" & SIGNAL_RANK_FILE_EXTENSION)
-        ' Kill throws when no file matches the pattern, hence the length check.
-        If colFiles.Length <> 0 Then
-            Kill(msPath & "*" & SIGNAL_RANK_FILE_EXTENSION)
-        End If
+        ' Read-only ranks are not written again by Save, so their files are kept.
+        Dim oKeepFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        For Each oSignalRank As CDSSSignalRank In mcolSignalRanks.Values
+            If oSignalRank.IsReadOnly Then oKeepFiles.Add(oSignalRank.Name & SIGNAL_RANK_FILE_EXTENSION)
+        Next
+        For Each sFile As String In colFiles
+            If Not oKeepFiles.Contains(Path.GetFileName(sFile)) Then File.Delete(sFile)
+        Next
     End Sub
 
     Private Sub ReplaceSignalRankFiles()
