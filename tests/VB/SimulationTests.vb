@@ -114,6 +114,23 @@ Public Class SimulationTests
         End Try
     End Sub
 
+    ' The method editor's Delete of the first of two market states (named here in other letters,
+    ' "first"): the method keeps the second state alone, first in its list, and that state's
+    ' parameters alone, under the state's prefix
+    <Fact>
+    Public Sub DeletingAMarketStateLeavesTheMethodTheOtherStateAndItsParameters()
+        StartTests.FindPlugins()
+        Dim oMethod As New NSVotingEngine.CITSMethod("T" & Guid.NewGuid().ToString("N").Substring(0, 8), NSVotingEngine.CITSMethod.enuITSMethodType.enuITS)
+        For Each sState As String In {"First:FixedTradeSize", "Second:PercentOfEquity"}
+            oMethod.AddMarketState(New NSVotingEngine.CITSMarketState(sState.Split(":"c)(0), oMethod, NSVotingEngine.CITSManager.Instance.AllocationMethods.First(Function(o) o.GetType().Name = "CSimulation" & sState.Split(":"c)(1)).Clone(True)))
+        Next
+        oMethod.DeleteMarketState("first")
+        Dim oSecond As NSVotingEngine.CITSMarketState = oMethod.MarketStates.Single()
+        Assert.Null(oMethod.GetMarketState("First"))
+        Assert.Equal(0, oSecond.Index)
+        Assert.Equal(Enumerable.Range(0, oSecond.NumParameters).Select(Function(n) "Second-" & oSecond.ParameterName(n)), Enumerable.Range(0, oMethod.NumParameters).Select(Function(n) oMethod.ParameterName(n)))
+    End Sub
+
     ' A new method as the ITS editor's Add Method makes it (frmITSAddMethod: one market state "Default"
     ' of Fixed Trade Size, its strategies the portfolio simulation's settings, All Strategies by
     ' default) trades the strategy it is run with, 100 shares each
