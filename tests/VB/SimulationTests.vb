@@ -131,6 +131,20 @@ Public Class SimulationTests
         Assert.Equal(Enumerable.Range(0, oSecond.NumParameters).Select(Function(n) "Second-" & oSecond.ParameterName(n)), Enumerable.Range(0, oMethod.NumParameters).Select(Function(n) oMethod.ParameterName(n)))
     End Sub
 
+    ' A sub-ranker with a short formula alone, on a parameter of its own: the short script that it
+    ' saves for its method declares the parameter ahead of the formula
+    <Fact>
+    Public Sub ASubRankersShortScriptDeclaresItsParameters()
+        StartTests.FindPlugins()
+        Dim sMethod As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oRanker As New NSVotingEngine.CITSSubRanker("Rank", sMethod) With {.ShortsFormula = "Close * Length"}
+        oRanker.AddParam("Length")
+        Assert.True(oRanker.SaveScript(sMethod, "Default"))
+        Dim sScript As String = File.ReadAllText(CALMEVIA.CIDE.GetScriptFile(CallaRo.enumVBAScriptType.enuITSSubRankCondition, sMethod, oRanker.ShortsFunctionName))
+        CALMEVIA.CIDE.DeleteProject(CallaRo.enuVBACompileProject.enuITSMethod, sMethod)
+        Assert.Contains("#Param ""Length"", 12", sScript)
+    End Sub
+
     ' A new method as the ITS editor's Add Method makes it (frmITSAddMethod: one market state "Default"
     ' of Fixed Trade Size, its strategies the portfolio simulation's settings, All Strategies by
     ' default) trades the strategy it is run with, 100 shares each
