@@ -88,7 +88,7 @@ Public Class CStops_WCIFlat
         Dim fLow() As Single = oDP.ArrLow
         Dim fClose() As Single = oDP.ArrClose
         ' Any failed indicator call returns before bActive is set, so the exit stays inactive.
-        If oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - lEntryRec + 2 * nCCILen, fHigh, fLow, fClose, nCCILen, fCCI) = False Then Exit Sub
+        If oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - Math.Max(0, lEntryRec - (2 * nCCILen - 1)) + 1, fHigh, fLow, fClose, nCCILen, fCCI) = False Then Exit Sub
         ' These are the rolling highest and lowest CCI over nCount bars, from the entry bar
         ' through the exit bar.
         If oIndicators.indHighestHigh(lEntryRec, tExitInfo.nExitBar - lEntryRec + 1, fCCI, nCount, fCCIHigh) = False Then Exit Sub

@@ -81,9 +81,9 @@ Public Class CStops_WCITCCIintoCCI
         ' covers TCCI warm-up.
         Dim lStart As Integer = Math.Max(lEntryRec + 1, nCCILen * 2)
         tExitInfo.bActive = True
-        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - lEntryRec + 2 * nCCILen, fHigh, fLow, fClose, nCCILen, fCCI)
+        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - Math.Max(0, lEntryRec - (2 * nCCILen - 1)) + 1, fHigh, fLow, fClose, nCCILen, fCCI)
         ' Both series use the same bar window, so the same index refers to the same bar in each.
-        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - lEntryRec + 2 * nCCILen, fHigh, fLow, fClose, nTCCILen, fTCCI)
+        oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILen - 1)), tExitInfo.nExitBar - Math.Max(0, lEntryRec - (2 * nCCILen - 1)) + 1, fHigh, fLow, fClose, nTCCILen, fTCCI)
         If bLong Then
             For n = lStart To tExitInfo.nExitBar
                 ' On the previous bar TCCI was above CCI and CCI was positive; now TCCI is at or
