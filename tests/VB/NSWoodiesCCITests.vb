@@ -73,6 +73,14 @@ Public Class NSWoodiesCCITests
     End Sub
 
     <Fact>
+    Public Sub RDTakesNoOriginFromTheSeededPivot()
+        ' Origin Threshold 20, under the 30 seeded on bar 27 for a start at -10: a trough of -30, a
+        ' high of 10 and a lower low of -40, then the rise of 2 off it, is no buy, for the only peak
+        ' before them (the origin) is the seeded one
+        Assert.Empty(RunOnBars("NSWoodiesCCI.CSystemWCIRD", CciBars("0:-10,2:-30,4:0,5:10,8:-40,11:-25,14:-25"), "14", "10", "2", "50", "20", "30"))
+    End Sub
+
+    <Fact>
     Public Sub HorizontalTrendlineBreak()
         ' Highs 30 and 28 (within the cushion 10 of each other, under the inner 50): the CCI rises
         ' over the higher, 30, on bar 63 (20 to 40)
