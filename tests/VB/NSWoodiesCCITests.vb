@@ -88,6 +88,13 @@ Public Class NSWoodiesCCITests
     End Sub
 
     <Fact>
+    Public Sub HorizontalTrendlineBreakCountsTheOldestHighPassed()
+        ' Pivots on Line 1: highs 20 (bar 33) and -10 (bar 37) between lows of -60, -70 and -65; the
+        ' CCI leaps from -25 over both to 25 on bar 41, breaking the line under the older, 20
+        Assert.Equal({"41 2024-02-11 Long"}, RunOnBars("NSWoodiesCCI.CciHtlbSystem", CciBars("0:-40,2:-60,4:-20,5:20,6:-25,7:-70,8:-30,9:-10,10:-50,11:-65,12:-25,13:25,15:20"), "14", "30", "10", "50", "1"))
+    End Sub
+
+    <Fact>
     Public Sub ShamuAndZeroLineRejectAfterAFallFromAnExtreme()
         ' Down through 120 from 150 to 10: Shamu sells the zigzag near zero, a rise to 30 and a fall
         ' of 15 from it (bar 41); the zero line reject buys the rise of 15 off the low (bar 39)
