@@ -129,7 +129,7 @@ Friend Class frmBlockGA
         oGA = moGA
         sVBATargetLong = msVBATargetLong
         sVBATargetShort = msVBATargetShort
-        dSelectedDate = dtpDate.Value.Date
+        If dtpDate.Enabled Then dSelectedDate = dtpDate.Value.Date
     End Sub
 
     Private Sub UpdateControls()
