@@ -450,6 +450,7 @@ Imports NSConsensusMatrixSolver.CMatrix
       End If
       If oConn.State = ConnectionState.Closed Then oConn.Open()
 
+      Try
       CheckVersion(oIni, oConn)
       CreateAllTables(oConn, oIni)
       ValidateTables(oConn)
@@ -465,6 +466,12 @@ Imports NSConsensusMatrixSolver.CMatrix
          mdSettingsDate = Now
          oIni.SaveData("General", "SettingsDate", mdSettingsDate)
       End If
+      Catch
+         oConn.Close()
+         oConn.Dispose()
+         oIni.Dispose()
+         Throw
+      End Try
 
       oIni.Dispose()
       oConn.Close()

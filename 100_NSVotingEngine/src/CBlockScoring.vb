@@ -635,6 +635,7 @@ Public Class CBlockScoring
             oADONetConn.Open()
         End If
 
+        Try
         ' Order matters. Version conversion must run before tables are created and validated,
         ' because it creates or reshapes tables in older layouts. ValidateTables raises on any
         ' schema mismatch.
@@ -660,6 +661,12 @@ Public Class CBlockScoring
             mdSettingsDate = Now()
             oIni.SaveData("General", "SettingsDate", mdSettingsDate)
         End If
+        Catch
+            oADONetConn.Close()
+            oADONetConn.Dispose()
+            oIni.Dispose()
+            Throw
+        End Try
 
         oIni.Dispose()
 
