@@ -255,6 +255,7 @@ Partial Public Class CBlockStops
 
         frmAssistant = New FrmSystemAssistant(sTitle, Nothing, sStatusLine, "", "", sStopDescription, "", False, enuSystemClass.General)
         frmAssistant.ShowDialog()
+        frmAssistant.Dispose()
 
     End Sub
 
