@@ -782,6 +782,19 @@ Public Class CVotingEngineLib
         Return CreatePlottableObjectWithUserSettings(sProgID, bHeatmap, bMarketVision)
     End Function
 
+    ''' <summary>
+    ''' Shows a probe's icon from a resource stream, releasing the stream and the image it replaces.
+    ''' </summary>
+    Friend Shared Sub SetProbeImage(ByVal oPicture As System.Windows.Forms.PictureBox, ByVal oStream As IO.Stream)
+        Dim oOld As System.Drawing.Image = oPicture.Image
+        Using oStream
+            Using oImage As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
+                oPicture.Image = New System.Drawing.Bitmap(oImage)
+            End Using
+        End Using
+        If oOld IsNot Nothing Then oOld.Dispose()
+    End Sub
+
     Public Shared Function CreateIndicatorObject(ByVal sProgID As String) As CallaRo.CIndicatorBase
         Dim oIndi As CallaRo.CIndicatorBase = Nothing
         Dim sPath As String

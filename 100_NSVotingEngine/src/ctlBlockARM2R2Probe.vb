@@ -53,28 +53,18 @@ Friend Class ctlBlockARM2R2Probe
         If nSigSign = PelviLix.modSignals.enuSigSign.Long_Sig Then
             rsr = New NSVotingEngineResource.VotingEngineResource()
             stream = rsr.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
-            SetProbeImage(stream)
+            CVotingEngineLib.SetProbeImage(picArm2R2, stream)
         ElseIf nSigSign = PelviLix.modSignals.enuSigSign.Short_Sig Then
             rsr = New NSVotingEngineResource.VotingEngineResource()
             stream = rsr.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
-            SetProbeImage(stream)
+            CVotingEngineLib.SetProbeImage(picArm2R2, stream)
         ElseIf nVotedSignal <> PelviLix.modSignals.enuSigSign.N_A_Sig Then
             ' X marks a voted signal with no match at this record. When there is neither a signal
             ' nor a vote, the picture is left as it was.
             rsr = New NSVotingEngineResource.VotingEngineResource()
             stream = rsr.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.X.ico")
-            SetProbeImage(stream)
+            CVotingEngineLib.SetProbeImage(picArm2R2, stream)
         End If
-    End Sub
-
-    Private Sub SetProbeImage(ByVal stream As System.IO.Stream)
-        Dim oOld As Image = picArm2R2.Image
-        Using stream
-            Using oImage As Image = Image.FromStream(stream)
-                picArm2R2.Image = New Bitmap(oImage)
-            End Using
-        End Using
-        If oOld IsNot Nothing Then oOld.Dispose()
     End Sub
 
     '**********************************************************************

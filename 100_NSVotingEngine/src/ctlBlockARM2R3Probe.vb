@@ -52,27 +52,17 @@ Friend Class ctlBlockARM2R3Probe
       If nSignal = enuSigSign.eLong Then
          Dim oVotingEngineResource As New NSVotingEngineResource.VotingEngineResource
          Dim oStream As IO.Stream = oVotingEngineResource.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
-         SetProbeImage(oStream)
+         CVotingEngineLib.SetProbeImage(picARM2R3, oStream)
       ElseIf nSignal = enuSigSign.eShort Then
          Dim oVotingEngineResource As New NSVotingEngineResource.VotingEngineResource
          Dim oStream As IO.Stream = oVotingEngineResource.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
-         SetProbeImage(oStream)
+         CVotingEngineLib.SetProbeImage(picARM2R3, oStream)
       ElseIf nVotedSignal <> 0 Then
          Dim oVotingEngineResource As New NSVotingEngineResource.VotingEngineResource
          Dim oStream As IO.Stream = oVotingEngineResource.GetType().Assembly.GetManifestResourceStream("NSVotingEngineResource.X.ico")
-         SetProbeImage(oStream)
+         CVotingEngineLib.SetProbeImage(picARM2R3, oStream)
       End If
 
-   End Sub
-
-   Private Sub SetProbeImage(oStream As IO.Stream)
-      Dim oOld As System.Drawing.Image = picARM2R3.Image
-      Using oStream
-         Using oImage As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
-            picARM2R3.Image = New System.Drawing.Bitmap(oImage)
-         End Using
-      End Using
-      If oOld IsNot Nothing Then oOld.Dispose()
    End Sub
 #End Region
 End Class

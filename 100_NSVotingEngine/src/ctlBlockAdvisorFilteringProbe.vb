@@ -58,21 +58,11 @@ Friend Class ctlBlockAdvisorFilteringProbe
         If eSignalSign = enuSigSign.Long Then
             Dim resources As New NSVotingEngineResource.VotingEngineResource
             Dim Stream As System.IO.Stream = resources.GetType.Assembly.GetManifestResourceStream("NSVotingEngineResource.Long.ico")
-            SetProbeImage(Stream)
+            CVotingEngineLib.SetProbeImage(picAdvisorCutoff, Stream)
         ElseIf eSignalSign = enuSigSign.Short Then
             Dim resources As New NSVotingEngineResource.VotingEngineResource
             Dim Stream As System.IO.Stream = resources.GetType.Assembly.GetManifestResourceStream("NSVotingEngineResource.Short.ico")
-            SetProbeImage(Stream)
+            CVotingEngineLib.SetProbeImage(picAdvisorCutoff, Stream)
         End If
-    End Sub
-
-    Private Sub SetProbeImage(ByVal Stream As System.IO.Stream)
-        Dim oOld As System.Drawing.Image = picAdvisorCutoff.Image
-        Using Stream
-            Using oImage As System.Drawing.Image = System.Drawing.Image.FromStream(Stream)
-                picAdvisorCutoff.Image = New System.Drawing.Bitmap(oImage)
-            End Using
-        End Using
-        If oOld IsNot Nothing Then oOld.Dispose()
     End Sub
 End Class
