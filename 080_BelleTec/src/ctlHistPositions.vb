@@ -809,8 +809,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Country] = '" & SQLFixup(oPosition.Country) & _
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
-            " AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & _
-            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & _
+            " AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.EntryDate) & _
+            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & _
             "' AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         If dvPosition.Count = 0 Then
@@ -868,8 +868,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Country] = '" & SQLFixup(oPosition.Country) & _
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
-            " AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & _
-            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & _
+            " AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.EntryDate) & _
+            "' AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & _
             "' AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         If dvPosition.Count > 0 Then
@@ -914,8 +914,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Country] = '" & SQLFixup(oPosition.Country) & _
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
-            " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & "' ", "").ToString() & _
-            IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString & _
+            " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.EntryDate) & "' ", "").ToString() & _
+            IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & "'", "").ToString & _
             " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         dvTransactions.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & _
@@ -923,8 +923,8 @@ Partial Friend Class ctlHistPositions
         "' AND [Country] = '" & SQLFixup(oPosition.Country) & _
         "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
         "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
-        " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & "' ", "").ToString() & _
-        IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & "'", "").ToString & _
+        " " & IIf(oPosition.EntryDate > #1/1/1970#, "AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", oPosition.EntryDate) & "' ", "").ToString() & _
+        IIf(oPosition.ExitDate > #1/1/1970#, "AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", oPosition.ExitDate) & "'", "").ToString & _
         " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         'turn off child grid
@@ -1055,8 +1055,8 @@ Partial Friend Class ctlHistPositions
             "' AND [Country] = '" & SQLFixup(oPosition.Country) & _
             "' AND [Exchange] = '" & SQLFixup(oPosition.Exchange) & _
             "' AND [SymbolType] = " & CStr(oPosition.SymbolType) & _
-            " AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.EntryDate)) & _
-            "' AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", CDate(oPosition.ExitDate)) & _
+            " AND [Entry Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", oPosition.EntryDate) & _
+            "' AND [Exit Date] = '" & String.Format(mdtTransactions.Locale, "{0:o}", oPosition.ExitDate) & _
             "' AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         ' Transactions are replaced rather than merged, because the transactions table has no
