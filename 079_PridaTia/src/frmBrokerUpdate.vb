@@ -39,7 +39,7 @@ Friend Class frmBrokerUpdate
     ''' This runs every time the form is activated. Separate-host accounts edit host, port and
     ''' client ID; all other accounts edit user ID and password.
     ''' </summary>
-    Private Sub frmBrokerAdd_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
+    Private Sub frmBrokerUpdate_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
         'enable/disable controls as appopriate:
         txtUserID.Enabled = Not mbSeperateHost
         lblUserID.Enabled = txtUserID.Enabled
@@ -59,7 +59,7 @@ Friend Class frmBrokerUpdate
     ''' Enter goes through the same validation as the Update button, so a failed check keeps the
     ''' dialog open.
     ''' </summary>
-    Private Sub frmBrokerageSettings_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmBrokerUpdate_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyCode = Keys.Enter Then
             If ValidateInput() Then DialogResult = DialogResult.OK : Me.Close()
         End If
