@@ -23,7 +23,7 @@ Public Class frmAccountSelect
 		Me.DialogResult = System.Windows.Forms.DialogResult.OK
 	End Sub
 
-	Private Sub frmCash_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+	Private Sub frmAccountSelect_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		If e.KeyCode = Keys.Enter Then
 			Me.DialogResult = System.Windows.Forms.DialogResult.OK
 		End If

@@ -126,7 +126,7 @@ Public Class frmNewPosition
         End If
     End Sub
 
-    Private Sub frmTemplate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmNewPosition_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
             ' Pressing Enter takes the same validated path as the OK button.
             If ValidateInput() = True Then

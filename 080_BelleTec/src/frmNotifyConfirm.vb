@@ -22,7 +22,7 @@ Public Class frmNotifyConfirm
 
 #Region " Form Events "
 
-    Private Sub frmNotificationList_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmNotifyConfirm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim oCIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
 
         ' The current location and size are passed along with the form to RestoreFormPosition.
@@ -39,7 +39,7 @@ Public Class frmNotifyConfirm
     ''' state intact. Only after Shutdown sets mbShutdown does the close go through, and then the
     ''' control's state and the form position are saved.
     ''' </summary>
-    Private Sub frmNotificationList_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmNotifyConfirm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' we need to intercept a regular close, it should be hidden
         e.Cancel = Not mbShutdown
         If Not e.Cancel Then
@@ -53,7 +53,7 @@ Public Class frmNotifyConfirm
         End If
     End Sub
 
-    Private Sub frmNotificationList_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub frmNotifyConfirm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         ' The hidden label is anchored on all four sides, so it grows with the form. The runtime
         ' control is sized from it on each resize.

@@ -51,7 +51,7 @@ Public Class frmOrderSetup
         Me.Close()
     End Sub
 
-	Private Sub frmAccountSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+	Private Sub frmOrderSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		If e.KeyCode = Keys.Enter Then
             If ValidateInput() Then
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
