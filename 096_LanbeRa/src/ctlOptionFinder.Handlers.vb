@@ -185,7 +185,7 @@ Partial Public Class ctlOptionFinder
 
     End Sub
 
-    Private Sub tdbtdbPrices_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tdbPrices.MouseUp
+    Private Sub tdbPrices_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tdbPrices.MouseUp
 
         If e.Button <> Windows.Forms.MouseButtons.Right Then Exit Sub
         mnuPrices.Show(sender, New Point(e.X, e.Y))

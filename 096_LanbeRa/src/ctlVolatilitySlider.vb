@@ -243,12 +243,12 @@ Friend Class ctlVolatilitySlider
     ''' <summary>
     ''' The device scale depends on the control size.
     ''' </summary>
-    Private Sub ctlProfitCurves_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
+    Private Sub ctlVolatilitySlider_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
         DetermineScales()
         Refresh()
     End Sub
 
-    Private Sub ctlProfitCurves_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub ctlVolatilitySlider_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         DrawCurves(e.Graphics)
     End Sub
 

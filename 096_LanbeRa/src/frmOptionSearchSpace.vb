@@ -67,7 +67,7 @@ Friend Class frmOptionSearchSpace
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
-    Private Sub frmOptionFinderFilters_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmOptionSearchSpace_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Dim sError As String
         ' Pressing Enter works like Save: validate, then close with OK or show the error.
         If e.KeyCode = Keys.Enter Then

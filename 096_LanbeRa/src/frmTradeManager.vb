@@ -851,7 +851,7 @@ Public Class frmTradeManager
 
 #Region " Event Handlers "
 
-    Private Sub frmTradePlanManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmTradeManager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim oIni As CIni
 
@@ -867,7 +867,7 @@ Public Class frmTradeManager
 
     End Sub
 
-    Private Sub frmTradePlanManager_FormClosing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.FormClosing
+    Private Sub frmTradeManager_FormClosing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.FormClosing
 
         ' A running finder blocks a user close, but not a shutdown.
         e.Cancel = (Not mbShutdown AndAlso mnTradeArea = enuArea.enuAreaOptionFinder AndAlso ctlOptionFinder.RunningFinder)

@@ -43,7 +43,7 @@ Public Class frmVirtualConfig
         oINI.Dispose()
     End Sub
 
-    Private Sub frmTemplateManager_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub frmVirtualConfig_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         Dim oINI As CIni
 
         ' Save window's position
