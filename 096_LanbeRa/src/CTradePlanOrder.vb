@@ -158,8 +158,7 @@ Public Class CTradePlanOrder
 #End Region
 
     Public Function Clone() As ITradePlanOrder Implements ITradePlanOrder.Clone
-        Dim oClone As CTradePlanOrder = CType(MemberwiseClone(), CTradePlanOrder)
-        Return oClone
+        Return CType(MemberwiseClone(), CTradePlanOrder)
     End Function
 
     ''' <summary>
