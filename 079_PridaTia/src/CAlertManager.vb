@@ -712,7 +712,7 @@ Public Class CAlertManager
 
         oPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
 
-        'TFS8103 - Trendline alerts working on 1 min don't trigger on 5 min bars 
+        'Trendline alerts working on 1 min don't trigger on 5 min bars 
         If oPeriod.BasePeriodicity = enuPeriodicity.Intraday Then
             oTradePeriod = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, _
                                                     nPeriodicity, nCompression, _
