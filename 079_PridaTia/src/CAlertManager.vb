@@ -701,7 +701,7 @@ Public Class CAlertManager
         Dim bNewInd As Boolean = True
         Dim sSignalAlertKey As String
         Dim sIndicatorAlertKey As String
-        Dim sDate As Date
+        Dim dtTradeDate As Date
         Dim oTradePeriod As CallaRo.INSTradePeriodPC
         Dim oPeriod As CPeriod
         Dim bMustFreeDO As Boolean = False
@@ -737,19 +737,19 @@ Public Class CAlertManager
 
         ' The trade period chosen above decides which bar "now" falls in, and so when the signal
         ' and indicator dedupe keys change.
-        sDate = oTradePeriod.MakeTradeDate(Now)
+        dtTradeDate = oTradePeriod.MakeTradeDate(Now)
 
         sSignalKey = CAlertUtil.SignalKey(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
 
         'find last alerted signals
         If mcolSignalAlert.ContainsKey(sSignalKey) Then
             'if it's the same signal id and the same day then don't repeat it, as we could already have alerted it
-            sSignalAlertKey = CStr(nCurrentSignalEnum) + "_" + sDate.ToString
+            sSignalAlertKey = CStr(nCurrentSignalEnum) + "_" + dtTradeDate.ToString
             bNewSignal = mcolSignalAlert(sSignalKey) <> sSignalAlertKey
         End If
 
         If mcolIndicatorAlert.ContainsKey(sSignalKey) Then
-            sIndicatorAlertKey = sDate.ToString
+            sIndicatorAlertKey = dtTradeDate.ToString
             bNewInd = mcolIndicatorAlert(sSignalKey) <> sIndicatorAlertKey
         End If
 
@@ -779,9 +779,9 @@ Public Class CAlertManager
 
                 'store the most recent notified signal
                 If mcolSignalAlert.ContainsKey(sSignalKey) Then
-                    mcolSignalAlert.Item(sSignalKey) = CStr(nCurrentSignalEnum) + "_" + sDate.ToString
+                    mcolSignalAlert.Item(sSignalKey) = CStr(nCurrentSignalEnum) + "_" + dtTradeDate.ToString
                 Else
-                    mcolSignalAlert.Add(sSignalKey, CStr(nCurrentSignalEnum) + "_" + sDate.ToString)
+                    mcolSignalAlert.Add(sSignalKey, CStr(nCurrentSignalEnum) + "_" + dtTradeDate.ToString)
                 End If
             End If
 
@@ -802,9 +802,9 @@ Public Class CAlertManager
                 End If
                 'store the most recent notified Ind
                 If mcolIndicatorAlert.ContainsKey(sSignalKey) Then
-                    mcolIndicatorAlert.Item(sSignalKey) = sDate.ToString
+                    mcolIndicatorAlert.Item(sSignalKey) = dtTradeDate.ToString
                 Else
-                    mcolIndicatorAlert.Add(sSignalKey, sDate.ToString)
+                    mcolIndicatorAlert.Add(sSignalKey, dtTradeDate.ToString)
                 End If
             End If
 
