@@ -206,7 +206,7 @@ Public Class ctlTradeOrders
         Dim oStep As ITradeStep
         Dim oCondition As ITradeCondition
         Dim n As Integer
-        Dim fSign As Boolean
+        Dim bLong As Boolean
         Dim dEntryPrice As Double
         Dim nStepStartRec As Integer
         Dim nEndRec As Integer
@@ -239,9 +239,9 @@ Public Class ctlTradeOrders
                     If oCondition IsNot Nothing Then
                         'Get the trade entry signs for this condition: Long or short.
                         If oTradePlan.UnderlyerLegID() >= 0 Then
-                            fSign = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), nStep) >= 0.0!
+                            bLong = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), nStep) >= 0.0!
                         Else
-                            fSign = oTradePlan.LongSide
+                            bLong = oTradePlan.LongSide
                         End If
                         'Get the step start record.
                         nStepStartRec = CTradePlanUtils.GetStepStartRec(oStep, oDP)
@@ -249,7 +249,7 @@ Public Class ctlTradeOrders
                         'Get the trade entry price.
                         dEntryPrice = oTradePlan.GetRecentOrderLevel(oTradePlan.UnderlyerLegID(), oDP, nEndRec)
                         'Get the entry condition level if it exists.
-                        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, fSign, nStepStartRec, nEndRec, dEntryPrice)
+                        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, bLong, nStepStartRec, nEndRec, dEntryPrice)
                         For n = 0 To oCondition.Orders().Count - 1
                             CreateOrderRow(oTradePlan, oSymbol, oDP, nStep, nCondition, n, nStepStartRec, nEndRec, dEntryPrice, fVirtualLevel, nRow)
                         Next
@@ -318,7 +318,7 @@ Public Class ctlTradeOrders
 
         Dim oStep As ITradeStep
         Dim oCondition As ITradeCondition
-        Dim fSign As Boolean
+        Dim bLong As Boolean
         Dim lblSum As Label
         Dim lblQuoteSum As Label
         Dim lblCashSum As Label
@@ -339,12 +339,12 @@ Public Class ctlTradeOrders
         dEntryPrice = oTradePlan.GetRecentOrderLevel(oTradePlan.UnderlyerLegID(), oDP, nEndRec)
         'Get the trade entry signs for this condition: Long or short.
         If oTradePlan.UnderlyerLegID() >= 0 Then
-            fSign = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
+            bLong = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
         Else
-            fSign = oTradePlan.LongSide
+            bLong = oTradePlan.LongSide
         End If
         'Get the entry condition level if it exists.
-        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, fSign, nStepStartRec, nEndRec, dEntryPrice)
+        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, bLong, nStepStartRec, nEndRec, dEntryPrice)
 
         lblSum = CType(tlpOrders.Controls("lblTotal"), Label)
         lblQuoteSum = CType(tlpOrders.Controls("lblTotalQuote"), Label)
@@ -400,7 +400,7 @@ Public Class ctlTradeOrders
         Dim oStep As ITradeStep
         Dim oCondition As ITradeCondition
         Dim oTPOrder As ITradePlanOrder
-        Dim fSign As Boolean
+        Dim bLong As Boolean
         Dim dEntryPrice As Double
         Dim nStepStartRec As Integer
         Dim nEndRec As Integer
@@ -470,12 +470,12 @@ Public Class ctlTradeOrders
 
         'Get the trade entry signs for this condition: Long or short.
         If oTradePlan.UnderlyerLegID() >= 0 Then
-            fSign = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
+            bLong = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
         Else
-            fSign = oTradePlan.LongSide
+            bLong = oTradePlan.LongSide
         End If
         'Get the entry condition level if it exists.
-        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, fSign, nStepStartRec, nEndRec, dEntryPrice)
+        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, bLong, nStepStartRec, nEndRec, dEntryPrice)
         ' Passing a label's Text property to a ByRef parameter makes Visual Basic copy the value
         ' back into the property when the call returns. That is how GetOrderDetails writes
         ' straight into these labels.
@@ -518,7 +518,7 @@ Public Class ctlTradeOrders
         Dim lblOrderRoute As Label
         Dim lblOrderTIF As Label
         Dim lblOrderStatus As Label
-        Dim fSign As Boolean
+        Dim bLong As Boolean
         Dim dEntryPrice As Double
         Dim nStepStartRec As Integer
         Dim nEndRec As Integer
@@ -712,12 +712,12 @@ Public Class ctlTradeOrders
                         dEntryPrice = oTradePlan.GetRecentOrderLevel(oTradePlan.UnderlyerLegID(), oDP, nEndRec)
                         'Get the trade entry signs for this condition: Long or short.
                         If oTradePlan.UnderlyerLegID() >= 0 Then
-                            fSign = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
+                            bLong = oTradePlan.GetExpectedLegQuantity(oTradePlan.UnderlyerLegID(), mnStep) >= 0.0!
                         Else
-                            fSign = oTradePlan.LongSide
+                            bLong = oTradePlan.LongSide
                         End If
                         'Get the entry condition level if it exists.
-                        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, fSign, nStepStartRec, nEndRec, dEntryPrice)
+                        fVirtualLevel = CTradePlanUtils.GetConditionLevel(oCondition, aoPositions, oDP, oIndicatorLib, bLong, nStepStartRec, nEndRec, dEntryPrice)
                         GetOrderTotals(oCondition, oSymbol, oDP, oTradePlan.InitialQuantity, nStepStartRec, nEndRec, dEntryPrice, fVirtualLevel, lblSumQuote.Text, lblSumNet.Text, lblCombinedOrderType.Text, lblCombinedLast.Text, lblCombinedBid.Text, lblCombinedAsk.Text, lblLimitPrice.Text, lblOrderRoute.Text, lblOrderTIF.Text, lblOrderStatus.Text)
                     End If
                 End If

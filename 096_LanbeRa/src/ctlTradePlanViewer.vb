@@ -95,18 +95,18 @@ Partial Friend Class ctlTradePlanViewer
 	Private Sub tdbTradePlan_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs) Handles tdbTradePlan.FetchCellStyle
 		Dim nStep As Integer = CInt(tdbTradePlan.Columns("StepNumber").CellValue(e.Row))
 		Dim nCondition As Integer = CInt(tdbTradePlan.Columns("ConditionNumber").CellValue(e.Row))
-		Dim sv As enuValidationError
-		Dim sOrders As Boolean
-		Dim sNext As Boolean
+		Dim nValidationError As enuValidationError
+		Dim bOrders As Boolean
+		Dim bNext As Boolean
 
-		sOrders = StrComp(e.Column.DataColumn.DataField, "ORDERSSUMMARY", CompareMethod.Text) = 0
-		sNext = StrComp(e.Column.DataColumn.DataField, "NEXT", CompareMethod.Text) = 0
+		bOrders = StrComp(e.Column.DataColumn.DataField, "ORDERSSUMMARY", CompareMethod.Text) = 0
+		bNext = StrComp(e.Column.DataColumn.DataField, "NEXT", CompareMethod.Text) = 0
 
 		If nCondition >= 0 Then
-			' The host fills sv through the ByRef argument. Only OrdersSummary and Next have
+			' The host fills nValidationError through the ByRef argument. Only OrdersSummary and Next have
 			' FetchStyle set, and step rows are never validated.
-			RaiseEvent OnValidateCondition(nStep, nCondition, sv, "")
-			If (sOrders And sv = enuValidationError.enuOrdersInvalid) Or (sNext And sv = enuValidationError.enuNextInvalid) Then
+			RaiseEvent OnValidateCondition(nStep, nCondition, nValidationError, "")
+			If (bOrders And nValidationError = enuValidationError.enuOrdersInvalid) Or (bNext And nValidationError = enuValidationError.enuNextInvalid) Then
 				e.CellStyle.BackColor = INVALIDCOLOR
 			End If
 		End If

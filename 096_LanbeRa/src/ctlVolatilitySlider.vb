@@ -62,15 +62,15 @@ Friend Class ctlVolatilitySlider
     Private Sub CalculateIV(nRec As Integer)
         Dim InsiderLib As New GartaRa.CIndicatorLib
         Dim i As Integer
-        Dim nDate As Date
+        Dim dtDate As Date
 
         If moDP Is Nothing OrElse moDP.NumRec <= 0 Then
             Exit Sub
         End If
 
         ' A negative result from FindRecordByDate means the window starts at the first record.
-        nDate = moDP.Date(nRec).AddDays(-90)
-        mnLeftRec = moDP.FindRecordByDate(nDate)
+        dtDate = moDP.Date(nRec).AddDays(-90)
+        mnLeftRec = moDP.FindRecordByDate(dtDate)
         If mnLeftRec < 0 Then mnLeftRec = 0
         mnRightRec = nRec
 

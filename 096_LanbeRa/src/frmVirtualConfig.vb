@@ -144,14 +144,14 @@ Public Class frmVirtualConfig
         Dim oIni As New CIni(CDBUtils.BrokerageDBPath(), CDBUtils.INITableName())
         Dim nRowIndex As Integer
         Dim sName As String
-        Dim nShow As Boolean
+        Dim bShow As Boolean
 
         ' Walks the table rather than the view, so rows hidden by "Show Selected" are saved too.
         For nRowIndex = 0 To mdtVirtuals.Rows.Count - 1
             sName = CStr(mdtVirtuals.Rows(nRowIndex)("StopName"))
-            nShow = CBool(mdtVirtuals.Rows(nRowIndex)("Show"))
+            bShow = CBool(mdtVirtuals.Rows(nRowIndex)("Show"))
 
-            oIni.SaveData(String.Format("{0}_{1}", "Virtuals", sName), "Show", nShow)
+            oIni.SaveData(String.Format("{0}_{1}", "Virtuals", sName), "Show", bShow)
         Next nRowIndex
 
         ' Cleanup
