@@ -567,7 +567,7 @@ Partial Public Class ctlOptionFinder
         ' No selection, or a stale row index beyond the filtered view, leaves the display
         ' unchanged.
         If tdbPlans.SelectedRows.Count <= 0 Then Exit Sub
-        Dim oMatch As Boolean   'default false
+        Dim bMatch As Boolean   'default false
         Dim nRow = tdbPlans.SelectedRows(0)
 
         If nRow < 0 OrElse nRow >= mdvPlans.Count Then Exit Sub
@@ -598,15 +598,15 @@ Partial Public Class ctlOptionFinder
                         If oPrevious.Count = oOptionResult.Positions.Count Then
                             For lPositionIndex As Integer = 0 To oOptionResult.Positions.Count - 1
                                 Dim oPosition As CPositionInfo = oOptionResult.Positions(lPositionIndex)
-                                oMatch = oPosition.SymbolType = oPrevious(lPositionIndex).SymbolType
-                                If oMatch Then
+                                bMatch = oPosition.SymbolType = oPrevious(lPositionIndex).SymbolType
+                                If bMatch Then
                                     If oPosition.SymbolType = enuSymbolType.Opt Then
-                                        oMatch = oPosition.Contract.Symbol = oPrevious(lPositionIndex).Contract.Symbol
+                                        bMatch = oPosition.Contract.Symbol = oPrevious(lPositionIndex).Contract.Symbol
                                     Else
-                                        oMatch = oPosition.Symbol = oPrevious(lPositionIndex).Symbol
+                                        bMatch = oPosition.Symbol = oPrevious(lPositionIndex).Symbol
                                     End If
                                 End If
-                                If oMatch = False Then Exit For
+                                If bMatch = False Then Exit For
                             Next
                         End If
                     End If
@@ -614,9 +614,9 @@ Partial Public Class ctlOptionFinder
             End If
             ''Selection will be cleared
             tdbPositions.SelectedRows.Clear()
-            ' oMatch stays False when counts differ, no result exists, or both lists are empty, so
+            ' bMatch stays False when counts differ, no result exists, or both lists are empty, so
             ' any of these falls back to row 0.
-            If oMatch Then
+            If bMatch Then
                 moGridPositions.SelectRow(nCurPosition)
             Else
                 moGridPositions.SelectRow(0)

@@ -140,7 +140,7 @@ Friend Class ctlVolatilitySlider
         Dim GPath As Drawing2D.GraphicsPath
         Dim apt() As PointF
         Dim nRec As Integer
-        Dim oDate As Date
+        Dim dtDate As Date
         Dim sTemp As String
         Dim tSize As SizeF
         Dim sglFloatX As Single
@@ -187,10 +187,10 @@ Friend Class ctlVolatilitySlider
 
         ' A gridline and month name go at the first record of each new month; the starting month
         ' gets none.
-        oDate = moDP.Date(mnLeftRec)
+        dtDate = moDP.Date(mnLeftRec)
         For nRec = mnLeftRec To mnRightRec
-            If moDP.Date(nRec).Month <> oDate.Month Then
-                oDate = moDP.Date(nRec)
+            If moDP.Date(nRec).Month <> dtDate.Month Then
+                dtDate = moDP.Date(nRec)
 
                 sTemp = Format(moDP.Date(nRec), "MMM")
                 CUtility.ScaleCoordinates(mtUserScale, False, mtDevScale, False, nRec, 0, sglFloatX, sglFloatY)
