@@ -686,13 +686,13 @@ Public Class CBlockSystemRanking
         ' rate 70, APR 20, average per trade 5, 2 signals and 6 active systems.
         mnRateBy = CType(oIni.LoadData("General", "RateSystemsBy", CInt(mnDefaultRateBy)), enuSystemRate)
         mnFilterBy = CType(oIni.LoadData("General", "FilterSystemsBy", CInt(mnDefaultFilterBy)), enuSystemFilter)
-        mfMinHitRate = CType(oIni.LoadData("General", "MinHitRate", CSng(70)), Single)
-        mfMinAPR = CType(oIni.LoadData("General", "MinAPR", CSng(20)), Single)
-        mfMinAvgPerTrade = CType(oIni.LoadData("General", "MinAvgPerTrade", CSng(5)), Single)
+        mfMinHitRate = oIni.LoadData("General", "MinHitRate", CSng(70))
+        mfMinAPR = oIni.LoadData("General", "MinAPR", CSng(20))
+        mfMinAvgPerTrade = oIni.LoadData("General", "MinAvgPerTrade", CSng(5))
         ' MinSignals and MaxActive are read as Short, so stored values must fit in 16 bits.
-        mnMinSignals = CType(oIni.LoadData("General", "MinSignals", CShort(2)), Short)
-        mbLimitSystems = CType(oIni.LoadData("General", "LimitSystems", CBool(mbDefaultLimitSystems)), Boolean)
-        mnMaxActive = CType(oIni.LoadData("General", "MaxActive", CShort(6)), Short)
+        mnMinSignals = oIni.LoadData("General", "MinSignals", CShort(2))
+        mbLimitSystems = oIni.LoadData("General", "LimitSystems", mbDefaultLimitSystems)
+        mnMaxActive = oIni.LoadData("General", "MaxActive", CShort(6))
         mdSettingsDate = oIni.LoadData("General", "SettingsDate", #1/1/1970#)
     End Sub
 

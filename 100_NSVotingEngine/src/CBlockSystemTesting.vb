@@ -864,8 +864,8 @@ Namespace Global.NSVotingEngine
 
             oIniBefore = New CIni
             SaveINISettings(oIniBefore)
-            dtSysCopy = CType(mdtSystems.Copy, DataTable)
-            dtParamCopy = CType(mdtParameters.Copy, DataTable)
+            dtSysCopy = mdtSystems.Copy
+            dtParamCopy = mdtParameters.Copy
             dsDataCopy = CADOConnection.ConnectTables("Systems", dtSysCopy, "Name", dtParamCopy, "Name")
             oCtl.Initialize(sPath, msUniqueID, mbUsedForConfirmation, dtSysCopy, dtParamCopy, msSymbol, mnTimeframe, bEnableAlignTimeframes, bHigherTimeframesPresent, mnHigherTimeframesMethod, moStopNBar, moStopNPP, mbReversingSignals, mnOptimizeBy, mnAcceptableSignals, delAddParam)
             oConn.Dispose()

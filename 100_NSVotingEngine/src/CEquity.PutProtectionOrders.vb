@@ -385,7 +385,7 @@ Partial Public Class CEquity
                     Next
 
                     'Store the protection level for index and the price of the underlyer for next portSim iteration
-                    oEquityRunDetails.fLastProtectionLevel = CSng(fProtectionLevel)
+                    oEquityRunDetails.fLastProtectionLevel = fProtectionLevel
                 End If
             End If
 
