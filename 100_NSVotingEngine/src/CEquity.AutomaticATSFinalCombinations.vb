@@ -70,7 +70,7 @@ Partial Public Class CEquity
         nTopOptionCount = 0
         For i = 0 To colSortedStats.Count - 1
           If Single.IsNaN(colSortedStats(i).StatValue) Then Continue For
-          If colSortedStats(i).StatValue >= oMethod.AutoScoreCutoff Then nTopOptionCount += 1 '  166097
+          If colSortedStats(i).StatValue >= oMethod.AutoScoreCutoff Then nTopOptionCount += 1
         Next
       Else
         nTopOptionCount = colSortedStats.Count
@@ -217,7 +217,7 @@ Partial Public Class CEquity
         nTopOptionCount = 0
         For i = 0 To colSortedStats.Count - 1
           If Single.IsNaN(colSortedStats(i).StatValue) Then Continue For
-          If colSortedStats(i).StatValue >= oMethod.AutoScoreCutoff Then nTopOptionCount += 1 '  166097
+          If colSortedStats(i).StatValue >= oMethod.AutoScoreCutoff Then nTopOptionCount += 1
         Next
       Else
         nTopOptionCount = colSortedStats.Count

@@ -195,7 +195,6 @@ Partial Public Class CEquity
         End Try
     End Sub
 
-    '22206-start
     Private Sub AutomaticATS_SaveAutoResults(ByVal oMethod As CITSMethod, ByVal bRightEdge As Boolean, ByVal nOptimizeFor As CITSMethod.enuAutoOptimizeFor, ByVal bClearPrevious As Boolean, ByVal colScalarStats As SortedList(Of Date, List(Of CScalarStatInfo)))
         Dim sSQL As String
         Dim nCount As Integer
@@ -278,7 +277,6 @@ Partial Public Class CEquity
 
         Return colScalarStats
     End Function
-    '22206-end
 
     Private Function RunSimplePortfolioSimulation(ByVal oParameters As CEquityParameters, ByVal arrMarketStateFlags(,,) As Short, ByVal adSimDates() As Date, ByVal oDPManager As IOTDPMgr, ByVal oSignalWatch As IOTSignalWatch, ByVal colDPs As SortedList(Of String, CNSDPBase), ByVal oMarketState As CITSMarketState, ByVal oListAlocationMethods As List(Of CSimulationMethodBase), ByVal sStrategy As String, ByVal oEquityDetails As CEquityRunDetails, ByVal aoEquityOrders() As CEquityOrder, ByVal colTradesByTradeId As SortedList(Of Integer, CEquityOrder()), ByRef aoTrades() As CTradeInfo, ByRef colTradesByTradeIdForStats As SortedList(Of Integer, CEquityOrder()), ByVal oLogFile As StreamWriter) As Boolean
         Dim colInitialFocusList As New SortedList(Of Integer, Double)

@@ -261,7 +261,7 @@ Partial Public Class CEquity
                 oPrevMarketState = oCurMarketState
 
             Else
-                'CHG020113: Close the open positions at the end of the back testing period.
+                'Close the open positions at the end of the back testing period.
                 If oMethod.AutomaticATS AndAlso oEquityDetails.dCurrentDate < oParameters.dBTEndDate AndAlso oEquityDetails.dNextDate >= oParameters.dBTEndDate Then
 
                     ' This runs on the date whose window reaches dBTEndDate, that is current <
@@ -630,7 +630,7 @@ Partial Public Class CEquity
                                                      aoEquityOrders,
                                                      sLogInfo)
 
-                    'CHG010713: Optimize exit by removing already processed exit orders
+                    'Optimize exit by removing already processed exit orders
                     ResortOrders(oEquityDetails.dCurrentDate,
                              dCurDate,
                              oCurMarketState.Name,
@@ -647,7 +647,7 @@ Partial Public Class CEquity
                 ' from zero.
                 oEquityDetails.nEquityIndex = 0
 
-                'CHG031709: Check for a valid market state before processing the orders.
+                'Check for a valid market state before processing the orders.
                 If oCurMarketState Is Nothing Then Continue For
 
                 If Not bProcess Then
@@ -665,7 +665,7 @@ Partial Public Class CEquity
 
                         Dim bIsTransaction As Boolean
 
-                        'CHG040112: Decide whether or not the next order should be processed.
+                        'Decide whether or not the next order should be processed.
                         If oMethod.AutomaticATS AndAlso aoEquityOrders(oEquityDetails.nEquityIndex).dDate > oParameters.dBTEndDate AndAlso Not aoEquityOrders(oEquityDetails.nEquityIndex).bExit Then
                             ' With AutomaticATS, an order dated after dBTEndDate that is not an
                             ' exit runs only if the automatic optimization enabled it for this
@@ -750,7 +750,6 @@ Partial Public Class CEquity
                         ' An order's key leaves the pending market-state exits as soon as the loop
                         ' reaches it, whether or not it was executed.
                         If colMarketStateExits.Count > 0 Then
-                            'CHG060714
                             sKey = GetKey(aoEquityOrders(oEquityDetails.nEquityIndex), True, False)
                             If colMarketStateExits.ContainsKey(sKey) Then colMarketStateExits.Remove(sKey)
                         End If
