@@ -500,7 +500,7 @@ Friend Class frmBlockGASignalsProbe
     End Function
 
     Private Sub mnuGeneRanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuGeneRanges.Click
-        Dim nAI As Integer = AIResultIndex(CInt(tdbChromosome.Bookmark))
+        Dim nAI As Integer = AIResultIndex(tdbChromosome.Bookmark)
         Dim oBinInfo As New frmBlockGASignalsProbeBins(moProbe.AIResults(nAI).SystemBased, moProbe.AIResults(nAI).BoolOperator, moProbe.AIResults(nAI).Bins)
         oBinInfo.ShowDialog()
         oBinInfo.Dispose()
@@ -518,7 +518,7 @@ Friend Class frmBlockGASignalsProbe
             tdbChromosome.SelectedRows.Add(tdbChromosome.RowContaining(pMouse.Y))
             tdbChromosome.Bookmark = tdbChromosome.RowContaining(pMouse.Y)
 
-            Dim nAI As Integer = AIResultIndex(CInt(tdbChromosome.Bookmark))
+            Dim nAI As Integer = AIResultIndex(tdbChromosome.Bookmark)
             binInfo = New frmBlockGASignalsProbeBins(moProbe.AIResults(nAI).SystemBased, moProbe.AIResults(nAI).BoolOperator, moProbe.AIResults(nAI).Bins)
             binInfo.ShowDialog()
             binInfo.Dispose()
