@@ -96,7 +96,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotFullLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single)
-        AddMark("PlotFullLine", CInt(lStartRecord), "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
+        AddMark("PlotFullLine", lStartRecord, "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
     End Sub
 
     Public Overrides Sub PlotFullMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As enuLineStyle, ByRef anLineWidth() As Short, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single)
@@ -140,11 +140,11 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotPriceLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
-        AddMark("PlotPriceLine", CInt(lStartRecord), "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
+        AddMark("PlotPriceLine", lStartRecord, "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
     End Sub
 
     Public Overrides Sub PlotPriceLineEx(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal nStartBarPos As enuBarPos, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal nEndBarPos As enuBarPos, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
-        AddMark("PlotPriceLineEx", CInt(lStartRecord), "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
+        AddMark("PlotPriceLineEx", lStartRecord, "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
     End Sub
 
     Public Overrides Sub PlotPriceLineExEx(ByVal fStartRecord As Single, ByVal fStartValue As Single, ByVal fEndRecord As Single, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
@@ -188,7 +188,7 @@ Public Class CChartPlot
     End Sub
 
     Public Overrides Sub PlotVolumeLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
-        AddMark("PlotVolumeLine", CInt(lStartRecord), "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
+        AddMark("PlotVolumeLine", lStartRecord, "{0}={1} to {2}={3}", lStartRecord, fStartValue, lEndRecord, fEndValue)
     End Sub
 
     Public Overrides Sub PlotVolumePolyLine(ByRef anRecords() As Integer, ByRef afValues() As Single, ByVal nNumValues As Integer, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
