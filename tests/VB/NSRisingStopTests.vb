@@ -13,7 +13,7 @@ Public Class NSRisingStopTests
         Dim tLong As INorriVo.TypeExitInfo = NSSwing13Tests.ExitOf("NSRisingStop.CRisingStop", afFlat, True, 2, 1, 0.25, 3)
         Assert.True(tLong.bActive)
         Assert.Equal(6, tLong.nExitBar)
-        Assert.Equal(enuStops.Stop320, tLong.nSigExit)
+        Assert.Equal(enuStops.enuStopUserDefined, tLong.nSigExit)
         ' A short: 102 falling 0.5 a bar, the high of 101 passes 100.5 on bar 6
         Assert.Equal(6, NSSwing13Tests.ExitOf("NSRisingStop.CRisingStop", afFlat, False, 2, 1, 0.25, 3).nExitBar)
         ' No ATR periods: the stop stays out

@@ -69,7 +69,7 @@ Public Class NSSqueezeTraderTests
         Assert.Equal(4, NSSwing13Tests.ExitOf("NSSqueezeTrader.CStopSqueeze", afClose, False, 3, 2, 1, 0, 1).nExitBar)
         ' Only while the momentum is on the short side of 100: it stays over 100, so no exit
         Dim tShort As INorriVo.TypeExitInfo = NSSwing13Tests.ExitOf("NSSqueezeTrader.CStopSqueeze", afClose, False, 3, 2, 1, 1, 1)
-        Assert.Equal(0, CInt(tShort.nSigExit))
+        Assert.Equal(enuStops.enuStopNone, tShort.nSigExit)
         Assert.Equal(7, tShort.nExitBar)
     End Sub
 

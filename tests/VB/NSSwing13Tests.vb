@@ -35,7 +35,7 @@ Public Class NSSwing13Tests
         Dim tLong As INorriVo.TypeExitInfo = ExitOf("NSSwing13.CStopSwing13", afClose, True, 2)
         Assert.True(tLong.bActive)
         Assert.Equal(8, tLong.nExitBar)
-        Assert.Equal(CType(320, enuStops), tLong.nSigExit)
+        Assert.Equal(enuStops.enuStopUserDefined, tLong.nSigExit)
         ' A short taken at bar 8: 93 < 95.2 on bar 10
         Assert.Equal(10, ExitOf("NSSwing13.CStopSwing13", afClose, False, 8).nExitBar)
         ' No position (entry at bar 0): no exit
