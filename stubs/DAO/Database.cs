@@ -64,7 +64,7 @@ namespace dao
                 string t = Jet.Unbracket(n);
                 if (IsTable(t)) return Recordset.ForTable(this, t, type == 0 ? (int)RecordsetTypeEnum.dbOpenTable : type, opts);
                 if (Links.ContainsKey(t))
-                    return Recordset.ForSql(this, "SELECT * FROM " + Jet.Q(t), null, type == 0 || type == 1 ? (int)RecordsetTypeEnum.dbOpenDynaset : type, opts | (int)RecordsetOptionEnum.dbReadOnly);
+                    return Recordset.ForSql(this, "SELECT * FROM " + Jet.Q(t), null, type == 0 || type == (int)RecordsetTypeEnum.dbOpenTable ? (int)RecordsetTypeEnum.dbOpenDynaset : type, opts | (int)RecordsetOptionEnum.dbReadOnly);
                 var q = QueryDefs.Find(t);
                 if (q != null) return q.OpenRecordset(type == 0 ? null : (object)type, Options);
                 throw Jet.Error(3078, "The database engine cannot find the input table or query '" + Name + "'.");

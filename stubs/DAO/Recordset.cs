@@ -241,7 +241,7 @@ namespace dao
             dirty = null;
         }
 
-        public void Update(int UpdateType = 1, bool Force = false)
+        public void Update(int UpdateType = (int)UpdateTypeEnum.dbUpdateRegular, bool Force = false)
         {
             if (editMode == EditModeEnum.dbEditNone) throw Jet.Error(3020, "Update or CancelUpdate without AddNew or Edit.");
             var cols = new List<string>();
