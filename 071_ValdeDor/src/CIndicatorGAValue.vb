@@ -145,14 +145,14 @@ Public Class CIndicatorGAValue
             ' Reaching this point means InitGABlock succeeded, so moGABlock is set and Statistic
             ' holds parameter 0.
             Select Case moGABlock.Statistic
-                Case enuGAStatisticType.PerformanceValue, enuGAStatisticType.ReturnWhiteSpaceFix, enuGAStatisticType.ReturnWhiteSpaceFixLev, enuGAStatisticType.AdjustedPerformance, enuGAStatisticType.AdjustedPerformanceLev, enuGAStatisticType.Neurogenetic
+                Case enuGAStatisticType.RuleAccuracy, enuGAStatisticType.ProfitPerRule, enuGAStatisticType.APR, enuGAStatisticType.HitRate, enuGAStatisticType.Excursion, enuGAStatisticType.DaysPerTrade
                     ' Signals arrive as Shorts scaled by 10^iDivisor. With a divisor of 2, 12345
                     ' plots as 123.45, and with 5 it plots as 0.12345. Statistics not listed use
                     ' 10^0 = 1 and plot unscaled.
                     iDivisor = 2
-                Case enuGAStatisticType.PerformanceHourly
+                Case enuGAStatisticType.StandardDeviation
                     iDivisor = 3
-                Case enuGAStatisticType.ProfitFactor, enuGAStatisticType.ProfitFactorLev
+                Case enuGAStatisticType.SignalToNoise, enuGAStatisticType.WildersRisk
                     iDivisor = 5
                 Case Else
                     iDivisor = 0

@@ -13,21 +13,21 @@ Friend Module modMain
 
     ''' <summary>
     ''' The GA Signals block's rule statistics (its Statistic, as the block numbers them when it
-    ''' scores a bar), under the names GA Value gives them: those the block scales by 100 (rule
+    ''' scores a bar): those the block scales by 100 (rule
     ''' accuracy, profit a rule, APR, hit rate, excursion, days in trade), by 1000 (the standard
     ''' deviation) and by 100000 (signal to noise, Wilder's risk). The others (active genes, matches,
     ''' rule number; -1, the number of matching rules) are not scaled.
     ''' </summary>
     Friend Enum enuGAStatisticType
-        PerformanceValue = 0
-        ReturnWhiteSpaceFix = 1
-        ReturnWhiteSpaceFixLev = 2
-        AdjustedPerformance = 3
-        ProfitFactor = 4
-        ProfitFactorLev = 5
-        AdjustedPerformanceLev = 6
-        Neurogenetic = 7
-        PerformanceHourly = 10
+        RuleAccuracy = 0
+        ProfitPerRule = 1
+        APR = 2
+        HitRate = 3
+        SignalToNoise = 4
+        WildersRisk = 5
+        Excursion = 6
+        DaysPerTrade = 7
+        StandardDeviation = 10
     End Enum
 
 End Module
