@@ -154,9 +154,9 @@ Public Class frmMatrixRun
         Dim nLongCases As Integer
         Dim nShortCases As Integer
         Dim bMining As Boolean
-        Dim argafDataSet3(,) As Single
-        Dim argabDataSet3(,) As Boolean
-        Dim argafTarget3() As Single
+        Dim afResizedDataSet(,) As Single
+        Dim abResizedDataSet(,) As Boolean
+        Dim afResizedTarget() As Single
 
         ' In data-mining mode the certainty frame is hidden and the form shrinks by its height.
         If oLongMatrix IsNot Nothing AndAlso oLongMatrix.DataMining Then
@@ -197,16 +197,16 @@ Public Class frmMatrixRun
 
                     If nLongSamples > 0 Then
                         moMatrix_Message("Resizing Data Set for Long Matrix.", " ")
-                        nLongCases = moMatrix.ResizeDataSet(afLongDataSet, abLongDataSet, afLongTarget, argafDataSet3, argabDataSet3, argafTarget3, nLongSamples, moMatrix.MaxSamples, sUniqueID, True)
+                        nLongCases = moMatrix.ResizeDataSet(afLongDataSet, abLongDataSet, afLongTarget, afResizedDataSet, abResizedDataSet, afResizedTarget, nLongSamples, moMatrix.MaxSamples, sUniqueID, True)
                         ' Statistics are mined only when they cannot be loaded. bMining then also
                         ' goes to SaveMatrix.
                         bMining = Not moMatrix.LoadMatrixStatistics(True, sUniqueID, sSymbol)
                         If bMining Then
                             moMatrix_Message("Data Mining for Long Matrix.", " ")
-                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, argabDataSet3, nLongCases, anLongInputTypes, sUniqueID, True, sSymbol)
+                            moMatrix.CreateGrid(afResizedDataSet, afResizedTarget, abResizedDataSet, nLongCases, anLongInputTypes, sUniqueID, True, sSymbol)
                         End If
                         moMatrix_Message("Training for Long Matrix.", " ")
-                        RunMatrix(sUniqueID, argafDataSet3, argabDataSet3, argafTarget3, mafCertaintyLong, True, sSymbol, bCheckConvergence, anLongInputTypes, bMining)
+                        RunMatrix(sUniqueID, afResizedDataSet, abResizedDataSet, afResizedTarget, mafCertaintyLong, True, sSymbol, bCheckConvergence, anLongInputTypes, bMining)
                     End If
 
                     ctlMatrixSettings1.Terminate()
@@ -235,16 +235,16 @@ Public Class frmMatrixRun
 
                     If nShortSamples > 0 Then
                         moMatrix_Message("Resizing Data Set for Short Matrix.", " ")
-                        nShortCases = moMatrix.ResizeDataSet(afShortDataSet, abShortDataSet, afShortTarget, argafDataSet3, argabDataSet3, argafTarget3, nShortSamples, moMatrix.MaxSamples, sUniqueID, False)
+                        nShortCases = moMatrix.ResizeDataSet(afShortDataSet, abShortDataSet, afShortTarget, afResizedDataSet, abResizedDataSet, afResizedTarget, nShortSamples, moMatrix.MaxSamples, sUniqueID, False)
                         ' Statistics are mined only when they cannot be loaded. bMining then also
                         ' goes to SaveMatrix.
                         bMining = Not moMatrix.LoadMatrixStatistics(False, sUniqueID, sSymbol)
                         If bMining Then
                             moMatrix_Message("Data Mining for Short Matrix.", " ")
-                            moMatrix.CreateGrid(argafDataSet3, argafTarget3, argabDataSet3, nShortCases, anShortInputTypes, sUniqueID, False, sSymbol)
+                            moMatrix.CreateGrid(afResizedDataSet, afResizedTarget, abResizedDataSet, nShortCases, anShortInputTypes, sUniqueID, False, sSymbol)
                         End If
                         moMatrix_Message("Training Short Matrix.", " ")
-                        RunMatrix(sUniqueID, argafDataSet3, argabDataSet3, argafTarget3, mafCertaintyShort, False, sSymbol, bCheckConvergence, anShortInputTypes, bMining)
+                        RunMatrix(sUniqueID, afResizedDataSet, abResizedDataSet, afResizedTarget, mafCertaintyShort, False, sSymbol, bCheckConvergence, anShortInputTypes, bMining)
                     End If
 
                     ctlMatrixSettings1.Terminate()
