@@ -42,9 +42,9 @@ namespace MibeVio
         {
             // Open the host for Windows clients: its endpoint (binary messages over TCP on this machine, 10MB
             // messages) is BrivaNo.exe.config's, for Mono's WCF has no named pipes (nor AddDefaultEndpoints).
-            m_namedPipeHost = new ServiceHost(new MibeVioServer(this));
+            m_clientHost = new ServiceHost(new MibeVioServer(this));
 
-            m_namedPipeHost.Open();
+            m_clientHost.Open();
 
             // Open a WebServices host for web clients (a web service host: Mono's plain ServiceHost with the web
             // binding leaves an ambient transaction on the thread, which every later database connection joins).
@@ -65,10 +65,10 @@ namespace MibeVio
             {
                 this.DisconnectAllClients();
 
-                if (m_namedPipeHost.State == CommunicationState.Opened ||
-                    m_namedPipeHost.State == CommunicationState.Opening)
+                if (m_clientHost.State == CommunicationState.Opened ||
+                    m_clientHost.State == CommunicationState.Opening)
                 {
-                    m_namedPipeHost.Close();
+                    m_clientHost.Close();
                 }
 
                 if (m_webHost.State == CommunicationState.Opened ||
@@ -85,7 +85,7 @@ namespace MibeVio
         void IDisposable.Dispose()
         {
             this.Stop();
-            ((IDisposable)m_namedPipeHost).Dispose();
+            ((IDisposable)m_clientHost).Dispose();
             ((IDisposable)m_webHost).Dispose();
         }
 
@@ -95,14 +95,14 @@ namespace MibeVio
         /// </summary>
         public void Initialize()
         {
-            OTDataMgr.Instance.Initialize(m_namedPipeHost.SingletonInstance as IDataProvider, EngineSettings.UseOmniData);
+            OTDataMgr.Instance.Initialize(m_clientHost.SingletonInstance as IDataProvider, EngineSettings.UseOmniData);
         }
 
         public bool TrainingRequestDetected
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingRequestDetected);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingRequestDetected);
             }
         }
 
@@ -110,7 +110,7 @@ namespace MibeVio
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingProfile);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingProfile);
             }
         }
 
@@ -118,7 +118,7 @@ namespace MibeVio
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingPeriodicity);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingPeriodicity);
             }
         }
 
@@ -126,7 +126,7 @@ namespace MibeVio
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingCompression);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingCompression);
             }
         }
 
@@ -134,7 +134,7 @@ namespace MibeVio
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingStartDate);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingStartDate);
             }
         }
 
@@ -142,85 +142,85 @@ namespace MibeVio
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainingEndDate);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).TrainingEndDate);
             }
         }
 
         public void ResetTrainingFlags()
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).ResetTrainingFlags();
+            ((MibeVioServer)m_clientHost.SingletonInstance).ResetTrainingFlags();
         }
 
         public int RunningClientID
         {
             get
             {
-                return (((MibeVioServer)m_namedPipeHost.SingletonInstance).RunningClientID);
+                return (((MibeVioServer)m_clientHost.SingletonInstance).RunningClientID);
             }
             set
             {
-                ((MibeVioServer)m_namedPipeHost.SingletonInstance).RunningClientID = value;
+                ((MibeVioServer)m_clientHost.SingletonInstance).RunningClientID = value;
             }
         }
 
         public void ResetSignalsCache(bool resetCachedSymbols)
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).ResetSignalsCache(resetCachedSymbols);
+            ((MibeVioServer)m_clientHost.SingletonInstance).ResetSignalsCache(resetCachedSymbols);
         }
 
         public int Connect(int prevClientId, enuProductId productId, string productVersion, int clientWindowHandle)
         {
-            return (((MibeVioServer)m_namedPipeHost.SingletonInstance).Connect(prevClientId, productId, productVersion, clientWindowHandle));
+            return (((MibeVioServer)m_clientHost.SingletonInstance).Connect(prevClientId, productId, productVersion, clientWindowHandle));
         }
 
 
         public enuNorverixStatus GetStatus()
         {
-            return (((MibeVioServer)m_namedPipeHost.SingletonInstance).GetStatus());
+            return (((MibeVioServer)m_clientHost.SingletonInstance).GetStatus());
         }
 
         public void Disconnect(int clientId)
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).Disconnect(clientId);
+            ((MibeVioServer)m_clientHost.SingletonInstance).Disconnect(clientId);
         }
 
         public void DisconnectAllClients()
         {
-            if (m_namedPipeHost != null && m_namedPipeHost.SingletonInstance != null)
+            if (m_clientHost != null && m_clientHost.SingletonInstance != null)
             {
-                ((MibeVioServer)m_namedPipeHost.SingletonInstance).DisconnectAllClients();
+                ((MibeVioServer)m_clientHost.SingletonInstance).DisconnectAllClients();
             }
         }
 
         public int GetProfiles(ref string[] profiles)
         {
-            return (((MibeVioServer)m_namedPipeHost.SingletonInstance).GetProfiles(ref profiles));
+            return (((MibeVioServer)m_clientHost.SingletonInstance).GetProfiles(ref profiles));
         }
 
         public int GetSignals(int clientId, string symbol, string profile, string strategy, enuPeriodicity periodicity, short compression,
                               int firstIndex, int lastIndex, bool forceRefresh, DateTime[] dates, float[] open, float[] high, float[] low, float[] close, float[] volume, ref float[] values)
         {
-            return (((MibeVioServer)m_namedPipeHost.SingletonInstance).GetSignals(clientId, symbol, profile, strategy, periodicity, compression, firstIndex, lastIndex, forceRefresh,
+            return (((MibeVioServer)m_clientHost.SingletonInstance).GetSignals(clientId, symbol, profile, strategy, periodicity, compression, firstIndex, lastIndex, forceRefresh,
                                                                                    dates, open, high, low, close, volume, ref values));
         }
 
         public void UsingSymbol(int clientId, string symbol, string profile, string strategy, enuPeriodicity periodicity, short compression, int firstIndex, int lastIndex, DateTime[] dates,
                                 float[] open, float[] high, float[] low, float[] close, float[] volume, bool useForTraining)
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).UsingSymbol(clientId, symbol, profile, strategy, periodicity, compression, firstIndex, lastIndex, dates,
+            ((MibeVioServer)m_clientHost.SingletonInstance).UsingSymbol(clientId, symbol, profile, strategy, periodicity, compression, firstIndex, lastIndex, dates,
                                                                             open, high, low, close, volume, useForTraining);
         }
 
         public void TrainData(int clientId, string symbol, string profile, string strategy, enuPeriodicity periodicity, short compression, int firstIndex, int lastIndex, DateTime[] dates,
                               float[] open, float[] high, float[] low, float[] close, float[] volume)
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).TrainData(clientId, symbol, profile, strategy, periodicity, compression,
+            ((MibeVioServer)m_clientHost.SingletonInstance).TrainData(clientId, symbol, profile, strategy, periodicity, compression,
                                                                           firstIndex, lastIndex, dates, open, high, low, close, volume);
         }
 
         public void BroadcastMessage(int message)
         {
-            ((MibeVioServer)m_namedPipeHost.SingletonInstance).BroadcastMessage(message);
+            ((MibeVioServer)m_clientHost.SingletonInstance).BroadcastMessage(message);
         }
 
         #endregion
@@ -2345,7 +2345,7 @@ namespace MibeVio
 
         #region Private members
 
-        private ServiceHost m_namedPipeHost;
+        private ServiceHost m_clientHost;
         private ServiceHost m_webHost;
 
         #endregion

@@ -12,7 +12,7 @@ namespace MibeVio
     /// The engine process BrivaNo.exe: its start, which the folder lacks, written for this project from its
     /// callers. It reads its settings (UserAppPath\BrivaNo.INI), sets up what the host program set up for the
     /// engine (globals, progress, the trade-period manager on AppPath\Database\ExchangeInfo.otd), starts the
-    /// engine's services (the named-pipe service for PelriTec.dll, the REST endpoint of BrivaNo.exe.config),
+    /// engine's services (the service for PelriTec.dll, the REST endpoint of BrivaNo.exe.config),
     /// then the signals engine, and runs until it is asked to end (Ctrl+C or SIGINT).
     /// </summary>
     public static class Program
