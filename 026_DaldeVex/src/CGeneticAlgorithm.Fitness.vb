@@ -558,9 +558,9 @@ Partial Public Class CGeneticAlgorithm
         Dim oSymbols As New SortedList(Of String, String)
         Dim oHits As SortedList(Of Int32, Int32) = New SortedList(Of Int32, Int32)
         Dim anHits As List(Of Int32) = New List(Of Int32)
-        Dim prGB As CChromosome = New CChromosome(bLong)
-        prGB.Genes = New Int32(nNumGenes) {}
-        If oRules Is Nothing OrElse oRules.Count = 0 Then Return prGB
+        Dim oCombinedRule As CChromosome = New CChromosome(bLong)
+        oCombinedRule.Genes = New Int32(nNumGenes) {}
+        If oRules Is Nothing OrElse oRules.Count = 0 Then Return oCombinedRule
         aoNewHits = FindHits(oRules.ToArray, Nothing, True, True, oDataSet, nNumGenes, mbDontCare, mnConstraintMinNumActiveGenes, mnDiscretization)
         For nRuleIndex As Int32 = 0 To oRules.Count - 1
             For Each nHit As Int32 In aoNewHits(nRuleIndex)
@@ -570,10 +570,10 @@ Partial Public Class CGeneticAlgorithm
             Next
         Next
         anHits = FilterInTrade(New List(Of Int32)(oHits.Values), oDataSet)
-        CalculateFitnessByIndividual(prGB, Nothing, False, True, False, _
+        CalculateFitnessByIndividual(oCombinedRule, Nothing, False, True, False, _
             anHits, oDataSet, nNumGenes, mnECMaxPositions, False, dStartDate, dEndDate)
 
-        Return prGB
+        Return oCombinedRule
     End Function
 
     ''' <summary>
