@@ -1193,8 +1193,7 @@ Partial Public Class CGeneticAlgorithm
       ' changes whenever the list grows.
       Return mlistSymbols.Count
     Else
-      Dim nID As Integer = mlistSymbols(sSymbol)
-      Return nID
+      Return mlistSymbols(sSymbol)
     End If
   End Function
 
