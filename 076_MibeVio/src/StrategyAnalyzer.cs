@@ -542,9 +542,7 @@ namespace MibeVio
                 return null;
             }
 
-            CBlockTradePlans blockTradePlans = sysMain.GetTradePlansBlock();
-
-            return blockTradePlans;
+            return sysMain.GetTradePlansBlock();
         }
 
         public CStrategyManager GetStrategyManager(string profileName)
