@@ -131,12 +131,12 @@ namespace MibeVio
             {
                 if (nCompileType == enuVBACompileProject.VBA_Indicators)
                 {
-                    string dummyPath = modAppUtils.UserAppPath + @"\VBA";
+                    string vbaPath = modAppUtils.UserAppPath + @"\VBA";
 
-                    if (!System.IO.Directory.Exists(dummyPath))
-                        System.IO.Directory.CreateDirectory(dummyPath);
+                    if (!System.IO.Directory.Exists(vbaPath))
+                        System.IO.Directory.CreateDirectory(vbaPath);
 
-                    string indicatorsPath = dummyPath + @"\Indicators";
+                    string indicatorsPath = vbaPath + @"\Indicators";
 
                     if (!System.IO.Directory.Exists(indicatorsPath))
                         System.IO.Directory.CreateDirectory(indicatorsPath);

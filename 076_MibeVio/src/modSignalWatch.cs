@@ -458,7 +458,7 @@ namespace MibeVio
         {
         }
 
-        bool IOTSignalWatch.OpenProfile(string sProfileName, bool bBypassQueue, bool bSuppressWarnings, bool dummy)
+        bool IOTSignalWatch.OpenProfile(string sProfileName, bool bBypassQueue, bool bSuppressWarnings, bool bAskAutoTrade)
         {
             throw new NotImplementedException();
         }
