@@ -386,24 +386,24 @@ Public Class CWebComm
             If result.IsCompleted Then
 
                 Dim nNumItems As Integer, i As Integer
-                Dim asSymbol() As String = Nothing
-                Dim asExchangeName() As String = Nothing
+                Dim asCountry() As String = Nothing
+                Dim asExchange() As String = Nothing
                 Dim anSymbolType() As Short = Nothing
-                Dim asCompanyName() As String = Nothing
+                Dim asSymbol() As String = Nothing
                 Dim anPeriodicity() As Short = Nothing
                 Dim anCompression() As Short = Nothing
 
                 nNumItems = moGaltaTo.EndGetOmniDataCorrections(result, dMostRecendPostedDate,
-                    asSymbol, asExchangeName, anSymbolType, asCompanyName, anPeriodicity, anCompression)
+                    asCountry, asExchange, anSymbolType, asSymbol, anPeriodicity, anCompression)
 
-                Dim nNewList As New List(Of CDataCorrection)(nNumItems)
+                Dim colCorrections As New List(Of CDataCorrection)(nNumItems)
 
                 For i = 0 To nNumItems - 1
-                    nNewList.Add(New CDataCorrection(asSymbol(i), asExchangeName(i), CType(anSymbolType(i), CallaRo.enuSymbolType),
-                        asCompanyName(i), CType(anPeriodicity(i), CallaRo.enuPeriodicity), anCompression(i)))
+                    colCorrections.Add(New CDataCorrection(asCountry(i), asExchange(i), CType(anSymbolType(i), CallaRo.enuSymbolType),
+                        asSymbol(i), CType(anPeriodicity(i), CallaRo.enuPeriodicity), anCompression(i)))
                 Next
 
-                Return nNewList
+                Return colCorrections
 
             End If
 
