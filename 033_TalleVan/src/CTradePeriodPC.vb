@@ -337,7 +337,7 @@ Partial Friend Class CTradePeriodPC
 		Dim oNotify As PelviLix.ITradePeriodNotify
 		For Each oNotify In mcolNotify
 			If Not (oNotify Is Nothing) Then
-				oNotify.NotifyChange(CType(Me, INSTradePeriodPC), nMessage, mnPeriodicity, mnCompression)
+				oNotify.NotifyChange(Me, nMessage, mnPeriodicity, mnCompression)
 			End If
 		Next
 	End Sub
