@@ -31,9 +31,9 @@ Public Class CSystemTXMP
 		Dim afMinDefaults() As Single = {5}
 		Dim afMaxDefaults() As Single = {21}
 		Dim afStepDefaults() As Single = {4}
-		Dim abBonanza() As Boolean = {True}
-		Dim afBonanzaMin() As Single = {3}
-		Dim afBonanzaMax() As Single = {100}
+		Dim abOptimize() As Boolean = {True}
+		Dim afDisplayMin() As Single = {3}
+		Dim afDisplayMax() As Single = {100}
 
 		' Initialize this system
 		InitializeSystem(enuSystemClass.Momentum)
@@ -41,9 +41,9 @@ Public Class CSystemTXMP
 		InitializeDisplaySettings(cNUM_LINES, Nothing, acLineColor, aenLineStyle)
 		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
 				afParamDefaults)
-		InitializeParameterDisplaySettings(afBonanzaMin, afBonanzaMax)
+		InitializeParameterDisplaySettings(afDisplayMin, afDisplayMax)
 		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
-				abBonanza)
+				abOptimize)
 	End Sub
 
 	Public Overrides ReadOnly Property AdvisorText As String

@@ -38,9 +38,9 @@ Public Class CSystemVAPB
 		Dim afMinDefaults() As Single = {5, 25}
 		Dim afMaxDefaults() As Single = {13, 125}
 		Dim afStepDefaults() As Single = {4, 25}
-		Dim abBonanza() As Boolean = {True, True}
-		Dim afBonanzaMin() As Single = {3, 10}
-		Dim afBonanzaMax() As Single = {100, 150}
+		Dim abOptimize() As Boolean = {True, True}
+		Dim afDisplayMin() As Single = {3, 10}
+		Dim afDisplayMax() As Single = {100, 150}
 
 		' Initialize this system
 		InitializeSystem(enuSystemClass.VolumeBO)
@@ -49,9 +49,9 @@ Public Class CSystemVAPB
 		InitializeDisplaySettings(cNUM_LINES, Nothing, acLineColor, aenLineStyle)
 		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
 				afParamDefaults)
-		InitializeParameterDisplaySettings(afBonanzaMin, afBonanzaMax)
+		InitializeParameterDisplaySettings(afDisplayMin, afDisplayMax)
 		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
-				abBonanza)
+				abOptimize)
 	End Sub
 
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer

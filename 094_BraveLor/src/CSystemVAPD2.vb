@@ -31,7 +31,7 @@ Public Class CSystemVAPD2
 		Dim afMinDefaults() As Single = {5, 0, 0}
 		Dim afMaxDefaults() As Single = {21, 1, 1}
 		Dim afStepDefaults() As Single = {4, 1, 1}
-		Dim abBonanza() As Boolean = {True, False, False}
+		Dim abOptimize() As Boolean = {True, False, False}
 
 		' Initialize this system
 		InitializeSystem(enuSystemClass.Divergence)
@@ -41,7 +41,7 @@ Public Class CSystemVAPD2
 		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
 				afParamDefaults)
 		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
-				abBonanza)
+				abOptimize)
 	End Sub
 
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer

@@ -32,9 +32,9 @@ Public Class CSystemVAPTB2
 		Dim afMinDefaults() As Single = {5, 2, 5}
 		Dim afMaxDefaults() As Single = {21, 4, 21}
 		Dim afStepDefaults() As Single = {4, 1, 4}
-		Dim abBonanza() As Boolean = {True, False, True}
-		Dim afBonanzaMin() As Single = {3, 2, 3}
-		Dim afBonanzaMax() As Single = {100, 5, 100}
+		Dim abOptimize() As Boolean = {True, False, True}
+		Dim afDisplayMin() As Single = {3, 2, 3}
+		Dim afDisplayMax() As Single = {100, 5, 100}
 
 		' Initialize this system
 		InitializeSystem(enuSystemClass.VolumeBO)
@@ -43,9 +43,9 @@ Public Class CSystemVAPTB2
 		InitializeDisplaySettings(cNUM_LINES, Nothing, acLineColor, aenLineStyle)
 		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
 				afParamDefaults)
-		InitializeParameterDisplaySettings(afBonanzaMin, afBonanzaMax)
+		InitializeParameterDisplaySettings(afDisplayMin, afDisplayMax)
 		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
-				abBonanza)
+				abOptimize)
 	End Sub
 
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer

@@ -33,9 +33,9 @@ Public Class CSystemVOLC
 		Dim afMinDefaults() As Single = {5, 0, 3}
 		Dim afMaxDefaults() As Single = {20, 3, 9}
 		Dim afStepDefaults() As Single = {5, 1, 2}
-		Dim abBonanza() As Boolean = {True, True, False}
-		Dim afBonanzaMin() As Single = {1, 0, 3}
-		Dim afBonanzaMax() As Single = {100, 5, 100}
+		Dim abOptimize() As Boolean = {True, True, False}
+		Dim afDisplayMin() As Single = {1, 0, 3}
+		Dim afDisplayMax() As Single = {100, 5, 100}
 
 		' Initialize this system
 		InitializeSystem(enuSystemClass.Volume)
@@ -43,9 +43,9 @@ Public Class CSystemVOLC
 		InitializeDisplaySettings(cNUM_LINES, Nothing, acLineColor, aenLineStyle)
 		InitializeParameters(cNUM_PARAMS, acParamNames, aenParamTypes, _
 				afParamDefaults)
-		InitializeParameterDisplaySettings(afBonanzaMin, afBonanzaMax)
+		InitializeParameterDisplaySettings(afDisplayMin, afDisplayMax)
 		InitializeOptimization(afMinDefaults, afMaxDefaults, afStepDefaults, _
-				abBonanza)
+				abOptimize)
 	End Sub
 
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
