@@ -12,7 +12,7 @@ Public Class CSystemCCIC
 	Inherits CSystemBase
 
 	Public Sub New()
-		Const cle As String = "Crossings from above +100 to the downside constitute a short and crossings " &
+		Const cDESCRIPTION As String = "Crossings from above +100 to the downside constitute a short and crossings " &
 		 "from below -100 to the upside constitute a long.  The period used for CCI and crossover levels " &
 		 "can be optimized."
 
@@ -48,7 +48,7 @@ Public Class CSystemCCIC
 		afScaleMaxValue(0) = 100.0F
 
 		Call InitializeSystem(enuSystemClass.Peakbreeder)
-		Call InitializeDescription("Commodity Channel Index Crossover", "CCI-C", cle)
+		Call InitializeDescription("Commodity Channel Index Crossover", "CCI-C", cDESCRIPTION)
 		Call InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 		Call InitializeParameters(1, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeParameterDisplaySettings(afScaleMinValue, afScaleMaxValue)

@@ -7,7 +7,7 @@ Public Class CSystemCCID
 	Inherits CallaRo.CSystemBase
 
 	Public Sub New()
-		Const cle As String = "The CCI-D system generates buy and sell signals when the Commodity Channel Index " &
+		Const cDESCRIPTION As String = "The CCI-D system generates buy and sell signals when the Commodity Channel Index " &
 		 "diverges from price.  Buy signals are generated when the price makes lower valleys while CCI makes " &
 		 "higher valleys.  Sell signals are generated when the price makes higher peaks while CCI makes lower peaks."
 
@@ -24,7 +24,7 @@ Public Class CSystemCCID
 		Dim abOptimize() As Boolean = {True, False, False}
 
 		Call InitializeSystem(enuSystemClass.Divergence)
-		Call InitializeDescription("Commodity Channel Index Divergence", "CCI-D", cle)
+		Call InitializeDescription("Commodity Channel Index Divergence", "CCI-D", cDESCRIPTION)
 		Call InitializeDisplaySettings(3, arrPlotNames, plColor, plStyle)
 		Call InitializeParameters(3, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)

@@ -14,7 +14,7 @@ Public Class CSystemCCIP
 	Inherits CSystemBase
 
 	Public Sub New()
-		Const cle As String = "The Commodity Channel Index is an oscillator based on the average price " &
+		Const cDESCRIPTION As String = "The Commodity Channel Index is an oscillator based on the average price " &
 		 "over n periods.  The CCI-P system generates buy and sell signals when the CCI oscillator " &
 		 "moves above 100 and below -100, then reverses to form a pk."
 
@@ -48,7 +48,7 @@ Public Class CSystemCCIP
 		afScaleMaxValue(0) = 100.0F
 
 		Call InitializeSystem(enuSystemClass.Peakbreeder)
-		Call InitializeDescription("Commodity Channel Index Peaks", "CCI-P", cle)
+		Call InitializeDescription("Commodity Channel Index Peaks", "CCI-P", cDESCRIPTION)
 		Call InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 		Call InitializeParameters(1, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeParameterDisplaySettings(afScaleMinValue, afScaleMaxValue)

@@ -13,7 +13,7 @@ Public Class CSystemCHAD
 	Inherits CSystemBase
 
 	Public Sub New()
-		Const cle As String = "The CHA-D system generates buy and sell signals when the Chaikin oscillator " &
+		Const cDESCRIPTION As String = "The CHA-D system generates buy and sell signals when the Chaikin oscillator " &
 		"diverges from price.  Buy signals are generated when the price makes lower valleys while the " &
 		"oscillator makes higher valleys.  Sell signals are generated when the price makes higher peaks " &
 		"while the oscillator makes lower peaks."
@@ -54,7 +54,7 @@ Public Class CSystemCHAD
 		Dim abOptimize(1) As Boolean
 
 		Call InitializeSystem(enuSystemClass.Position)
-		Call InitializeDescription("Chaikin Level Divergence", "CHA-D", cle)
+		Call InitializeDescription("Chaikin Level Divergence", "CHA-D", cDESCRIPTION)
 		Call InitializeDisplaySettings(3, arrPlotNames, plColor, plStyle)
 		Call InitializeParameters(2, asParamNames, aeParamTypes, afDefaultValues)
 		Call InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)

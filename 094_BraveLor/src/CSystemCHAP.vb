@@ -12,7 +12,7 @@ Public Class CSystemCHAP
 	Inherits CSystemBase
 
 	Public Sub New()
-		Const cle As String = "The Chaikin oscillator combines price moves with volume to generate peaks " &
+		Const cDESCRIPTION As String = "The Chaikin oscillator combines price moves with volume to generate peaks " &
 		"and valleys at points of extreme price moves on heavy volume.  The CHA-P system generates buy " &
 		"and sell signals when the oscillator creates a peak or valley above and below a given threshold, " &
 		"which is always above 500."
@@ -30,7 +30,7 @@ Public Class CSystemCHAP
 		Dim afStepValues() As Single = {500.0F}
 		Dim abOptimize() As Boolean = {True}
 		MyBase.InitializeSystem(enuSystemClass.Peakbreeder)
-		Call MyBase.InitializeDescription("Chaikin Level Peaks", "CHA-P", cle)
+		Call MyBase.InitializeDescription("Chaikin Level Peaks", "CHA-P", cDESCRIPTION)
 		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 		Call MyBase.InitializeParameters(1, asParamNames, aeParamTypes, afDefaultValues)
 		Call MyBase.InitializeOptimization(afMinValues, afMaxValues, afStepValues, abOptimize)

@@ -12,7 +12,7 @@ Public Class CSystemCNBH
 
 	Public Sub New()
 		MyBase.New()
-		Const cle As String = "A Belt-Hold Line is formed by a large body connected to a tail that moves " &
+		Const cDESCRIPTION As String = "A Belt-Hold Line is formed by a large body connected to a tail that moves " &
 		"in the direction of the range for the day.  The pattern is formed if a market opens low, moves " &
 		"higher, then retraces slightly before the end of the day.  In Quorvex's implementation, the " &
 		"Belt-Hold generates signals when it is seen, regardless of apparent trend direction."
@@ -20,7 +20,7 @@ Public Class CSystemCNBH
 		plColor(0) = Drawing.Color.Green
 		Dim plStyle(0) As enuLineStyle
 		Call MyBase.InitializeSystem(enuSystemClass.Candle)
-		Call MyBase.InitializeDescription("Candle Pattern: Belt Hold", "CN-BH", cle)
+		Call MyBase.InitializeDescription("Candle Pattern: Belt Hold", "CN-BH", cDESCRIPTION)
 		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 	End Sub
 

@@ -12,7 +12,7 @@ Public Class CSystemCNCA
 
 	Public Sub New()
 		MyBase.New()
-		Const cle As String = "The Counter-Attack Line forms when a market opens in the same direction " &
+		Const cDESCRIPTION As String = "The Counter-Attack Line forms when a market opens in the same direction " &
 		"of as a move, often on a gap, then pulls back to the approximate level of the prior day's " &
 		"close.  The market is said to be counter attacking the previous move.  The two candles are " &
 		"different colors.  The CN-CA system generates signals whenever seen."
@@ -20,7 +20,7 @@ Public Class CSystemCNCA
 		plColor(0) = Drawing.Color.Green
 		Dim plStyle(0) As enuLineStyle
 		Call MyBase.InitializeSystem(enuSystemClass.Candle)
-		Call MyBase.InitializeDescription("Candle Pattern: Counter Attack", "CN-CA", cle)
+		Call MyBase.InitializeDescription("Candle Pattern: Counter Attack", "CN-CA", cDESCRIPTION)
 		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 	End Sub
 

@@ -12,7 +12,7 @@ Public Class CSystemCNDS
 
 	Public Sub New()
 		MyBase.New()
-		Const cle As String = "A Doji Star occurs when the close is appoximately equal to the open, " &
+		Const cDESCRIPTION As String = "A Doji Star occurs when the close is appoximately equal to the open, " &
 		"creating the star pattern.  Stars appearing at the ends of a trend can indicate indecision in " &
 		"the market.  The Star pattern generates a buy signal when it appears above a previous day's " &
 		"candle after an intermediate uptrend, and a sell sigal when it appears below the previous day's " &
@@ -21,7 +21,7 @@ Public Class CSystemCNDS
 		plColor(0) = Drawing.Color.Green
 		Dim plStyle(0) As enuLineStyle
 		Call MyBase.InitializeSystem(enuSystemClass.Candle)
-		Call MyBase.InitializeDescription("Candle Pattern: Doji Star", "CN-DS", cle)
+		Call MyBase.InitializeDescription("Candle Pattern: Doji Star", "CN-DS", cDESCRIPTION)
 		Call MyBase.InitializeDisplaySettings(1, Nothing, plColor, plStyle)
 	End Sub
 
