@@ -14,7 +14,7 @@ Public Class CSystemRSIC
     Public Sub New()
         MyBase.New()
 
-        Dim szDesc2 As String
+        Dim sDescription As String
         Dim pColor(0) As System.Drawing.Color
         Dim pStyle(0) As enuLineStyle
         Dim szParamCap(2) As String
@@ -27,7 +27,7 @@ Public Class CSystemRSIC
         Dim afDispMin(2) As Single
         Dim afDispMax(2) As Single
 
-        szDesc2 = "This system trades when the Relative Strength Indicator crosses " & _
+        sDescription = "This system trades when the Relative Strength Indicator crosses " & _
         "through +30 to the upside (long) and +70 to the downside (short). " & _
         " The levels and periods for the RSI calculation can be optimized."
 
@@ -66,7 +66,7 @@ Public Class CSystemRSIC
         afDispMax(2) = 95
 
         Call InitializeSystem(enuSystemClass.TimingSystem)
-        Call InitializeDescription("Relative Strength Index Crossover", "RSI-C", szDesc2)
+        Call InitializeDescription("Relative Strength Index Crossover", "RSI-C", sDescription)
         Call InitializeDisplaySettings(1, Nothing, pColor, pStyle, Nothing)
         Call InitializeParameters(3, szParamCap, pParamType, afParamDefault)
         Call InitializeParameterDisplaySettings(afDispMin, afDispMax, Nothing, Nothing, Nothing, Nothing)

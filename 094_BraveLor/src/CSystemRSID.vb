@@ -14,7 +14,7 @@ Public Class CSystemRSID
     Public Sub New()
         MyBase.New()
 
-        Dim szDesc2 As String = "This system trades when the Relative Strength Index diverges from price: " & _
+        Dim sDescription As String = "This system trades when the Relative Strength Index diverges from price: " & _
         "long when the price makes lower valleys while the RSI makes higher valleys, short when the price " & _
         "makes higher peaks while the RSI makes lower peaks."
         Dim pColor() As System.Drawing.Color = {System.Drawing.Color.DarkGray, System.Drawing.Color.DarkGray, System.Drawing.Color.Cyan}
@@ -29,7 +29,7 @@ Public Class CSystemRSID
         Dim afOptimize() As Boolean = {True, False, False}
 
         Call InitializeSystem(enuSystemClass.Divergence)
-        Call InitializeDescription("Relative Strength Index Divergence", "RSI-D", szDesc2)
+        Call InitializeDescription("Relative Strength Index Divergence", "RSI-D", sDescription)
         Call InitializeDisplaySettings(3, szLineName, pColor, pStyle, Nothing)
         Call InitializeParameters(3, szParamCap, pParamType, afParamDefault)
         Call InitializeOptimization(afOptMin, afOptMax, afOptStep, afOptimize)

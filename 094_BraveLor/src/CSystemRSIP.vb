@@ -13,7 +13,7 @@ Public Class CSystemRSIP
     Public Sub New()
         MyBase.New()
 
-        Dim szDesc2 As String
+        Dim sDescription As String
         Dim pColor(0) As System.Drawing.Color
         Dim pStyle(0) As enuLineStyle
         Dim szParamCap(2) As String
@@ -26,7 +26,7 @@ Public Class CSystemRSIP
         Dim afDispMin(2) As Single
         Dim afDispMax(2) As Single
 
-        szDesc2 = "The Relative Strength Index is an oscillator that measures " & _
+        sDescription = "The Relative Strength Index is an oscillator that measures " & _
                   "price strength relative to the last n periods.  The RSI-P system " & _
                   "generates buy and sell signals when the oscillator crosses the " & _
                   "upper and lower thresholds, then reverses direction."
@@ -66,7 +66,7 @@ Public Class CSystemRSIP
         afDispMax(2) = 95
 
         Call InitializeSystem(enuSystemClass.TimingSystem)
-        Call InitializeDescription("Relative Strength Index Peaks", "RSI-P", szDesc2)
+        Call InitializeDescription("Relative Strength Index Peaks", "RSI-P", sDescription)
         Call InitializeDisplaySettings(1, Nothing, pColor, pStyle, Nothing)
         Call InitializeParameters(3, szParamCap, pParamType, afParamDefault)
         Call InitializeParameterDisplaySettings(afDispMin, afDispMax, Nothing, Nothing, Nothing, Nothing)

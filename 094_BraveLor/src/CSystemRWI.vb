@@ -13,7 +13,7 @@ Public Class CSystemRWI
     Public Sub New()
         MyBase.New()
 
-        Dim szDesc2 As String
+        Dim sDescription As String
         Dim pColor(1) As System.Drawing.Color
         Dim pStyle(1) As enuLineStyle
         Dim szParamCap(1) As String
@@ -26,7 +26,7 @@ Public Class CSystemRWI
         Dim afDispMin(1) As Single
         Dim afDispMax(1) As Single
 
-        szDesc2 = "Random Walk calculates a range of price movement that " & _
+        sDescription = "Random Walk calculates a range of price movement that " & _
                   "would be expected if such movement were purely random.  When" & _
                   " price moves past this level it can be assumed to be trending in that " & _
                   "direction and the system will issue a signal.  The RWI system continues " & _
@@ -60,7 +60,7 @@ Public Class CSystemRWI
         afDispMax(1) = 100
 
         Call InitializeSystem(enuSystemClass.HybridSystem)
-        Call InitializeDescription("Random Walk Index", "RWI-B", szDesc2)
+        Call InitializeDescription("Random Walk Index", "RWI-B", sDescription)
         Call InitializeDisplaySettings(2, Nothing, pColor, pStyle, Nothing)
         Call InitializeParameters(2, szParamCap, pParamType, afParamDefault)
         Call InitializeParameterDisplaySettings(afDispMin, afDispMax, Nothing, Nothing, Nothing, Nothing)
