@@ -237,8 +237,8 @@ Partial Friend Class frmPatternsCPRM3
 				nPatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge
 		End Select
 
-		If CBool(IsNumeric(txtBarsToRun.Text)) Then nBarsToRun = CInt(txtBarsToRun.Text)
-		If Not (CBool(IsNumeric(txtRightEdge.Text))) Then	' If the box is empty, keep the current value
+		If IsNumeric(txtBarsToRun.Text) Then nBarsToRun = CInt(txtBarsToRun.Text)
+		If Not (IsNumeric(txtRightEdge.Text)) Then	' If the box is empty, keep the current value
 		ElseIf CInt(txtRightEdge.Text) < 1 Then	' If the box contains a number below 1, keep the current value
 		Else	' If the box has a number, use it. 
 			nRightEdge = CInt(txtRightEdge.Text)
@@ -256,27 +256,27 @@ Partial Friend Class frmPatternsCPRM3
 		' The minimum count accepts zero and up. Minimum profit per trade and minimum APR accept
 		' any number, negatives included. Minimum hit rate must be at least 0, and maximum
 		' drawdown must be above 0.
-		If Not ((CBool(IsNumeric(txtMinNum.Text)))) Then
+		If Not ((IsNumeric(txtMinNum.Text))) Then
 		ElseIf CInt(txtMinNum.Text) < 0 Then
 		Else
 			nMinPatterns = CInt(txtMinNum.Text)
 		End If
 
-		If CBool(IsNumeric(txtMinPPT.Text)) Then
+		If IsNumeric(txtMinPPT.Text) Then
 			fMinPPT = CSng(txtMinPPT.Text)
 		End If
 
-      If CBool(IsNumeric(txtMinHR.Text)) Then
+      If IsNumeric(txtMinHR.Text) Then
          If CSng(txtMinHR.Text) >= 0.00 Then
             fMinHR = CSng(txtMinHR.Text)
          End If
       End If
 
-      If CBool(IsNumeric(txtMinAPR.Text)) Then
+      If IsNumeric(txtMinAPR.Text) Then
          fMinAPR = CSng(txtMinAPR.Text)
       End If
 
-      If CBool(IsNumeric(txtMaxADD.Text)) Then
+      If IsNumeric(txtMaxADD.Text) Then
          If CSng(txtMaxADD.Text) > 0.00 Then
             fMaxADD = CSng(txtMaxADD.Text)
          End If
