@@ -150,8 +150,8 @@ Public Class CSystemRWI
             Dim sMin As Single
 
             'Set up information for Sub-plot on price chart
-            afMinArray = oIndicators.indMinArray(lStartRec, CInt(nRecCount), afRWIHiVals, afRWILoVals)
-            afMaxArray = oIndicators.indMaxArray(lStartRec, CInt(nRecCount), afRWIHiVals, afRWILoVals)
+            afMinArray = oIndicators.indMinArray(lStartRec, nRecCount, afRWIHiVals, afRWILoVals)
+            afMaxArray = oIndicators.indMaxArray(lStartRec, nRecCount, afRWIHiVals, afRWILoVals)
 
             'Plot
             istart = modSystemSignals.GetStartIndex(afMinArray)
