@@ -329,11 +329,11 @@ Public Class CPatternSaucer
             With tPositivePatterns(n)
                 GetExtremes(oDP, .nStartRec, .nEndRec, fMax, fMin, nX1, nX2)
                 ReDim anX(2)
-                anX(0) = CInt(.nStartRec)
+                anX(0) = .nStartRec
                 ' CInt and the implicit index conversion below both round half to even, so they
                 ' pick the same middle bar. Example: 10 and 15 give 12.5, which becomes 12.
                 anX(1) = CInt((.nStartRec + .nEndRec) / 2)
-                anX(2) = CInt(.nEndRec)
+                anX(2) = .nEndRec
 
                 ReDim afY(2)
                 afY(0) = oDP.Low(.nStartRec)
