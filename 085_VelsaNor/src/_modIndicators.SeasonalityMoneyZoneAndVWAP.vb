@@ -14,9 +14,9 @@ Partial Public Module _modIndicators
 
 		' Integer arguments are widened to Single. Values above 16,777,216 (2^24) would lose
 		' precision, which period counts do not reach.
-		Dim g_NoParams As Single() = New Single() {nCCIPeriods, nTrendPeriods, nLSMAPeriods, nTCCIPeriods}
+		Dim afParams As Single() = New Single() {nCCIPeriods, nTrendPeriods, nLSMAPeriods, nTCCIPeriods}
 
-		Return PluginData("Woodies CCI", False, g_NoParams)
+		Return PluginData("Woodies CCI", False, afParams)
 
 	End Function
 
@@ -30,9 +30,9 @@ Partial Public Module _modIndicators
 
 		' The level goes in slot 0 and slot 1 is always -1. Levels other than 6 pass through
 		' unchanged.
-		Dim g_NoParams As Single() = New Single() {nLevel, -1}
+		Dim afParams As Single() = New Single() {nLevel, -1}
 
-		Return IndicatorData("NSIndi.CFloorPivot", False, g_NoParams)
+		Return IndicatorData("NSIndi.CFloorPivot", False, afParams)
 
 	End Function
 
@@ -44,9 +44,9 @@ Partial Public Module _modIndicators
 		If nLevel = 6 Then nLevel = 0
 
 		' Same layout as FloorPivot: the level is first, then a fixed -1.
-		Dim g_NoParams As Single() = New Single() {nLevel, -1}
+		Dim afParams As Single() = New Single() {nLevel, -1}
 
-		Return IndicatorData("NSIndi.CFloorPivotDaily", False, g_NoParams)
+		Return IndicatorData("NSIndi.CFloorPivotDaily", False, afParams)
 
 	End Function
 
@@ -134,7 +134,7 @@ Partial Public Module _modIndicators
 		' CInt(True) is -1 in VB, so multiplying by -1 turns the flag into 1 for True and 0 for
 		' False. The trailing 0 only fills slot 3, whose real value is the string set further
 		' down.
-		Dim g_NoParams As Single() = New Single() {nYearStart, nYearEnd, CSng(CInt(bMarketRelative) * -1), 0}
+		Dim afParams As Single() = New Single() {nYearStart, nYearEnd, CSng(CInt(bMarketRelative) * -1), 0}
 		Dim bSuccess As Boolean = True
 		Dim elem As CIndicatorBase
 		Dim sIndicator As String
@@ -155,10 +155,10 @@ Partial Public Module _modIndicators
 
 			'get the params array initialized
 			For I = 0 To elem.NumParameters - 1
-				' The loop reads g_NoParams by the plugin's own parameter count, so the plugin
+				' The loop reads afParams by the plugin's own parameter count, so the plugin
 				' must declare no more than four parameters. A plugin with more would index past
 				' the array. With fewer, the trailing values are just not passed.
-				elem.ParameterValue(I) = g_NoParams(I)
+				elem.ParameterValue(I) = afParams(I)
 			Next I
 
 			' This runs after the numeric loop, so slot 3 first receives the 0 placeholder and
@@ -229,7 +229,7 @@ Partial Public Module _modIndicators
 		' nSeasonality arrives as Single, so both enuSeasonalityPeriodicity and
 		' enuSeasonalityFloatingPeriod callers convert into it implicitly under Option Strict Off.
 		' The flag becomes 1 or 0 as in the first helper.
-		Dim g_NoParams As Single() = New Single() {nSeasonality, nSeasonalLookback, CSng(CInt(bMarketRelative) * -1), 0}
+		Dim afParams As Single() = New Single() {nSeasonality, nSeasonalLookback, CSng(CInt(bMarketRelative) * -1), 0}
 		Dim bSuccess As Boolean = True
 		Dim elem As CIndicatorBase
 		Dim sIndicator As String
@@ -247,8 +247,8 @@ Partial Public Module _modIndicators
 
 			'get the params array initialized
 			For I = 0 To elem.NumParameters - 1
-				' Same bound as above: NumParameters above four would read past g_NoParams.
-				elem.ParameterValue(I) = g_NoParams(I)
+				' Same bound as above: NumParameters above four would read past afParams.
+				elem.ParameterValue(I) = afParams(I)
 			Next I
 
 			' Same rule as the first seasonality helper: slot 3 gets 0 from the loop, then the
@@ -277,7 +277,7 @@ Partial Public Module _modIndicators
 
 		' This helper takes three numeric slots and no reference symbol, so no
 		' ParameterValueString is written. The plugin must declare at most three parameters.
-		Dim g_NoParams As Single() = New Single() {CInt(nSeasonality), nSeasonalLookback, nCorrelationPeriods}
+		Dim afParams As Single() = New Single() {CInt(nSeasonality), nSeasonalLookback, nCorrelationPeriods}
 
 		Dim bSuccess As Boolean = True
 		Dim elem As CIndicatorBase
@@ -296,8 +296,8 @@ Partial Public Module _modIndicators
 
 			'get the params array initialized
 			For I = 0 To elem.NumParameters - 1
-				' NumParameters above three would read past g_NoParams.
-				elem.ParameterValue(I) = g_NoParams(I)
+				' NumParameters above three would read past afParams.
+				elem.ParameterValue(I) = afParams(I)
 			Next I
 
 			If CType(elem, CIndicatorBase).GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
