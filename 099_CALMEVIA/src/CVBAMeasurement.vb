@@ -276,7 +276,7 @@ Public NotInheritable Class CVBAMeasurement
 
         If TransformAll(oDP, oIndicators, afValues) Then
             ' The same array is passed as the values and the scaling bounds.
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afValues, System.Drawing.ColorTranslator.ToWin32(DirectCast(LineColor(0), System.Drawing.Color)), LineStyle(0), LineWidth(0), afValues, afValues)
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afValues, System.Drawing.ColorTranslator.ToWin32(LineColor(0)), LineStyle(0), LineWidth(0), afValues, afValues)
             oPlot.PlotFullScaleAuto(afValues, afValues)
         End If
     End Sub
