@@ -31,7 +31,7 @@ Imports CallaRo
                 ArrayIntegerData = CopyArray(manWeekDPRecs)
             Case Else
                 'Invalid argument
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Function
 
@@ -47,7 +47,7 @@ Imports CallaRo
 
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -77,7 +77,7 @@ Imports CallaRo
                 Case Is < 6 : Return mnWeekRecs
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -91,7 +91,7 @@ Imports CallaRo
             Case 4 : ArraySingleData = CopyArray(mafMax)
             Case Else
                 'Invalid argument
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Function
 
@@ -223,10 +223,10 @@ Imports CallaRo
 
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
@@ -237,7 +237,7 @@ Imports CallaRo
                     IntegerData = manWeekDPRecs(lRec)
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(ByVal Value As Integer)
@@ -246,7 +246,7 @@ Imports CallaRo
                     manWeekDPRecs(lRec) = Value
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
@@ -272,19 +272,19 @@ Imports CallaRo
     Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
     Public Overrides Property ParameterValue(ByVal nIndex As Integer) As Single
         Get
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Single)
             If nIndex <> 0 Then
                 'invalid argument
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
             End If
         End Set
     End Property
@@ -292,7 +292,7 @@ Imports CallaRo
     Public Overrides ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
         Get
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -302,7 +302,7 @@ Imports CallaRo
                 manWeekDPRecs = CopyArray(anData)
             Case Else
                 'Invalid argument
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Sub
 
@@ -315,12 +315,12 @@ Imports CallaRo
             Case 4 : mafMax = CopyArray(afData)
             Case Else
                 'Invalid argument
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Sub
 
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As CallaRo.tTrendLine)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property SingleData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Single
@@ -333,7 +333,7 @@ Imports CallaRo
                 Case 4 : Return mafMax(lRec)
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(ByVal Value As Single)
@@ -345,7 +345,7 @@ Imports CallaRo
                 Case 4 : mafMax(lRec) = Value
                 Case Else
                     'Invalid argument
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
@@ -361,13 +361,13 @@ Imports CallaRo
 
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As tTrendLine
         'Invalid parameter
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
         Get
             'Invalid parameter
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -381,12 +381,12 @@ Imports CallaRo
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CallaRo.CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CallaRo.CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
         'Invalid parameter
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
         'Invalid parameter
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides ReadOnly Property UpdateOrder() As Integer
@@ -397,33 +397,33 @@ Imports CallaRo
 
     Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
         'Invalid parameter
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
         'Invalid parameter
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Property StringValue(ByVal nParam As Integer) As String
         Get
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As String)
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
         Get
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Boolean)
             'invalid argument
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

@@ -54,7 +54,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Case 0
                     ParameterName = "Number of Periods"
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -67,7 +67,7 @@ Public NotInheritable Class CCalc_DPMedian
                     ' number.
                     ParameterValue = mnNumPeriods
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(ByVal fValue As Single)
@@ -78,7 +78,7 @@ Public NotInheritable Class CCalc_DPMedian
                     ' the Short range raises an OverflowException.
                     mnNumPeriods = fValue
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
@@ -90,7 +90,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Case 0
                     ParameterValueDefault = 14
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -106,7 +106,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Case 0
                     ArrayName = "Median"
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -117,7 +117,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Case 0
                     ArrayNumRec = mlNumRec
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -143,7 +143,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Return CType(mafMedian.Clone(), Single())
 
             Case Else
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Function    'ArraySingleData
 
@@ -153,7 +153,7 @@ Public NotInheritable Class CCalc_DPMedian
                 mafMedian = CopyArray(afData)
                 If mafMedian Is Nothing Then mlNumRec = 0 Else mlNumRec = mafMedian.Length
             Case Else
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Sub
 
@@ -165,7 +165,7 @@ Public NotInheritable Class CCalc_DPMedian
                     ' Reading before any array is set fails, because mafMedian is still Nothing.
                     SingleData = mafMedian(lRec)
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(ByVal Value As Single)
@@ -173,7 +173,7 @@ Public NotInheritable Class CCalc_DPMedian
                 Case 0
                     mafMedian(lRec) = Value
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
@@ -183,33 +183,33 @@ Public NotInheritable Class CCalc_DPMedian
     ''' same error.
     ''' </summary>
     Public Overrides Function ArrayIntegerData(ByVal nArrayIndex As Integer) As Integer()
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function    'ArrayIntegerData
 
     Public Overrides Sub SetArrayIntegerData(ByVal nArrayIndex As Short, ByRef anData() As Integer)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property IntegerData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Integer
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Integer)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As CallaRo.tTrendLine
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As CallaRo.tTrendLine)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As CallaRo.tTrendLine
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -237,11 +237,11 @@ Public NotInheritable Class CCalc_DPMedian
     End Sub
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CallaRo.CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CallaRo.CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides ReadOnly Property UpdateOrder As Integer
@@ -252,54 +252,54 @@ Public NotInheritable Class CCalc_DPMedian
 
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function    'ArrayDateData
 
     Public Overrides Property StringValue(ByVal nParam As Integer) As String
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As String)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Boolean)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DateValue(ByVal nParam As Integer) As Date
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Date)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Double)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

@@ -49,7 +49,7 @@ Public NotInheritable Class CCalc_DPSWLevels
             Case Else
                 ' &H80004001 is the not-implemented HRESULT, raised for every index or feature
                 ' this indicator does not provide.
-                Err.Raise(&H80004001)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Function
 
@@ -65,7 +65,7 @@ Public NotInheritable Class CCalc_DPSWLevels
                 Case 3
                     Return "Lower Level"
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -94,7 +94,7 @@ Public NotInheritable Class CCalc_DPSWLevels
             If nArrayIndex < 4 Then
                 Return mnRecs
             Else
-                Err.Raise(&H80004001)
+                Err.Raise(E_NOTIMPL)
             End If
         End Get
     End Property
@@ -107,7 +107,7 @@ Public NotInheritable Class CCalc_DPSWLevels
             Case 3
                 Return mafLowerLvl
             Case Else
-                Err.Raise(&H80004001)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Function
 
@@ -141,7 +141,7 @@ Public NotInheritable Class CCalc_DPSWLevels
                 Case 2
                     Return manUseLowerLvl(lRec)
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Get
@@ -152,7 +152,7 @@ Public NotInheritable Class CCalc_DPSWLevels
                 Case 2
                     manUseLowerLvl(lRec) = Value
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Set
@@ -179,27 +179,27 @@ Public NotInheritable Class CCalc_DPSWLevels
 
     Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
     Public Overrides Property ParameterValue(ByVal nIndex As Integer) As Single
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Single)
             ' Index 0 is accepted and ignored. Any other index raises the not-implemented HRESULT.
             Select Case nIndex
                 Case 0
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
 
     Public Overrides ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -213,7 +213,7 @@ Public NotInheritable Class CCalc_DPSWLevels
             Case 2
                 manUseLowerLvl = anData.Clone
             Case Else
-                Err.Raise(&H80004001)
+                Err.Raise(E_NOTIMPL)
         End Select
 
     End Sub
@@ -226,7 +226,7 @@ Public NotInheritable Class CCalc_DPSWLevels
             Case 3
                 mafLowerLvl = afData.Clone
             Case Else
-                Err.Raise(&H80004001)
+                Err.Raise(E_NOTIMPL)
         End Select
 
 
@@ -234,7 +234,7 @@ Public NotInheritable Class CCalc_DPSWLevels
 
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As CallaRo.tTrendLine)
 
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
 
     End Sub
 
@@ -246,7 +246,7 @@ Public NotInheritable Class CCalc_DPSWLevels
                 Case 3
                     Return mafLowerLvl(lRec)
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Get
@@ -257,7 +257,7 @@ Public NotInheritable Class CCalc_DPSWLevels
                 Case 3
                     mafLowerLvl(lRec) = Value
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Set
@@ -273,12 +273,12 @@ Public NotInheritable Class CCalc_DPSWLevels
     End Property
 
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As CallaRo.tTrendLine
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As CallaRo.tTrendLine
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -293,13 +293,13 @@ Public NotInheritable Class CCalc_DPSWLevels
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CallaRo.CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CallaRo.CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
 
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
 
     End Sub
 
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
 
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
 
     End Function
 
@@ -312,57 +312,57 @@ Public NotInheritable Class CCalc_DPSWLevels
 
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub SetArrayDateData(nArrayIndex As Short, ByRef adData() As Date)
 
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
 
     End Sub
 
     Public Overrides Function ArrayDateData(nArrayIndex As Integer) As Date()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
     Public Overrides Property StringValue(nParam As Integer) As String
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As String)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property BooleanValue(nParam As Integer) As Boolean
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Boolean)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DateValue(nParam As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DoubleValue(nParam As Integer) As Double
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Double)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

@@ -70,7 +70,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           Return "Number of Periods"
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
           Return ""
       End Select
     End Get
@@ -84,7 +84,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           ParameterValue = mnNumPeriods
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Get
     Set(ByVal fValue As Single)
@@ -94,7 +94,7 @@ Public NotInheritable Class CCalc_DPVolatility
           ' Short range raise an OverflowException.
           mnNumPeriods = CShort(fValue)
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Set
   End Property
@@ -107,7 +107,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           ParameterValueDefault = 14
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Get
   End Property
@@ -127,7 +127,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           Return "Volatility"
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
           Return ""
       End Select
     End Get
@@ -140,7 +140,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           ArrayNumRec = mlNumRec
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Get
   End Property
@@ -170,7 +170,7 @@ Public NotInheritable Class CCalc_DPVolatility
           Return DirectCast(mafVolatility.Clone, Single())
         End If
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Select
   End Function
@@ -183,7 +183,7 @@ Public NotInheritable Class CCalc_DPVolatility
         ' with a NullReferenceException.
         mafVolatility = DirectCast(afData.Clone, Single())
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Select
   End Sub
 
@@ -199,7 +199,7 @@ Public NotInheritable Class CCalc_DPVolatility
           ' read before any series exists, throws.
           SingleData = mafVolatility(lRec)
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Get
     Set(ByVal Value As Single)
@@ -207,7 +207,7 @@ Public NotInheritable Class CCalc_DPVolatility
         Case 0
           mafVolatility(lRec) = Value
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Set
   End Property
@@ -216,30 +216,30 @@ Public NotInheritable Class CCalc_DPVolatility
   ' they won't be called since there is no integer array.
   Public Overrides Function ArrayIntegerData(ByVal nArrayIndex As Integer) As Integer()
     ' The only output array is Single, so every integer accessor raises an error.
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Function
   Public Overrides Sub SetArrayIntegerData(ByVal nArrayIndex As Short, ByRef anData() As Integer)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
   Public Overrides Property IntegerData( _
         ByVal nArrayIndex As Short, _
         ByVal lRec As Integer _
       ) As Integer
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As Integer)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   '..... .TrendLineData() -
   Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As tTrendLine
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Function
 
   Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As tTrendLine)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   Public Overrides ReadOnly Property TrendLineDataByRecord( _
@@ -247,7 +247,7 @@ Public NotInheritable Class CCalc_DPVolatility
         ByVal lRec As Integer _
       ) As tTrendLine
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
   End Property
 
@@ -298,7 +298,7 @@ Public NotInheritable Class CCalc_DPVolatility
         ByRef atBoxes() As CallaRo.CPNFBox, _
         ByRef nNumBoxes As Integer, _
         ByRef afData()() As Single)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   '..... .WildersPivotData() -
@@ -313,7 +313,7 @@ Public NotInheritable Class CCalc_DPVolatility
         ByRef afHighPivot() As Single, _
         ByRef bSignalOK As Boolean _
       ) As Boolean
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Function
 
   '..... .UpdateOrder() -
@@ -333,58 +333,58 @@ Public NotInheritable Class CCalc_DPVolatility
           ByVal nArrayIndex As Short, _
           ByVal lRec As Integer) As Date
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal dDate As Date)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   '..... .SetArrayDateData()
   Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   '..... .ArrayDateData()
   Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Function
 
   '=========================== NAMED PARAMETERS ===========================
 
   Public Overrides Property StringValue(ByVal nParam As Integer) As String
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As String)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As Boolean)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   Public Overrides Property DateValue(ByVal nParam As Integer) As Date
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As Date)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As Double)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 

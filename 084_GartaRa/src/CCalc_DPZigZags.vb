@@ -87,7 +87,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     ' This reports the Intermediate default (7), whatever term is currently set.
                     Return GetTermDefaultPeriods(enuTerm.Intermediate)
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -106,7 +106,7 @@ Public NotInheritable Class CCalc_DPZigZags
                 Case 1
                     Return "Valleys"
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
                     Return ""
             End Select
         End Get
@@ -137,7 +137,7 @@ Public NotInheritable Class CCalc_DPZigZags
             Case 1
                 Return CopyArray(manZZV)
             Case Else
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
                 Return Nothing
         End Select
     End Function
@@ -149,7 +149,7 @@ Public NotInheritable Class CCalc_DPZigZags
             Case 1
                 manZZV = CopyArray(anData)
             Case Else
-                Err.Raise(-2147467263)
+                Err.Raise(E_NOTIMPL)
         End Select
     End Sub
 
@@ -164,7 +164,7 @@ Public NotInheritable Class CCalc_DPZigZags
                 Case 1
                     Return manZZV(lRec)
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(ByVal Value As Integer)
@@ -174,49 +174,49 @@ Public NotInheritable Class CCalc_DPZigZags
                 Case 1
                     manZZV(lRec) = Value
                 Case Else
-                    Err.Raise(-2147467263)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Set
     End Property
 
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As tTrendLine
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As tTrendLine)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
             Return Nothing
         End Get
     End Property
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Function ArraySingleData(ByVal nArrayIndex As Integer) As Single()
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Sub SetArraySingleData(ByVal nArrayIndex As Short, ByRef afData() As Single)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property SingleData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Single
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Single)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
@@ -273,56 +273,56 @@ Public NotInheritable Class CCalc_DPZigZags
 
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
     Public Overrides Property StringValue(ByVal nParam As Integer) As String
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
             Return ""
         End Get
         Set(ByVal Value As String)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Boolean)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DateValue(ByVal nParam As Integer) As Date
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Date)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
         Get
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Double)
-            Err.Raise(-2147467263)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

@@ -117,7 +117,7 @@ Public NotInheritable Class CCalc_EquityCurve
         Case 2 : Return "Percent Invested"
         Case 3 : Return "Option Hedge"
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
           Return Nothing
       End Select
     End Get
@@ -154,7 +154,7 @@ Public NotInheritable Class CCalc_EquityCurve
       Case 2 : Return CType(mafPercentInvested.Clone, Single())
       Case 3 : Return CType(mafOptionHedge.Clone, Single())
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Select
   End Function
@@ -182,7 +182,7 @@ Public NotInheritable Class CCalc_EquityCurve
           mafOptionHedge = CType(CopyArray(afData), Single())
         End If
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Select
   End Sub
 
@@ -197,7 +197,7 @@ Public NotInheritable Class CCalc_EquityCurve
         Case 1 : Return mafEquity(nRec)
         Case 2 : Return mafPercentInvested(nRec)
         Case 3 : Return mafOptionHedge(nRec)
-        Case Else : Err.Raise(-2147467263)
+        Case Else : Err.Raise(E_NOTIMPL)
       End Select
     End Get
     Set(ByVal fValue As Single)
@@ -205,41 +205,41 @@ Public NotInheritable Class CCalc_EquityCurve
         Case 1 : mafEquity(nRec) = fValue
         Case 2 : mafPercentInvested(nRec) = fValue
         Case 3 : mafOptionHedge(nRec) = fValue
-        Case Else : Err.Raise(-2147467263)
+        Case Else : Err.Raise(E_NOTIMPL)
       End Select
     End Set
   End Property
 
   Public Overrides Function ArrayIntegerData(ByVal nArrayIndex As Integer) As Integer()
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
     Return Nothing
   End Function
 
   Public Overrides Sub SetArrayIntegerData(ByVal nArrayIndex As Short, ByRef anData() As Integer)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   Public Overrides Property IntegerData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Integer
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
     Set(ByVal Value As Integer)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Set
   End Property
 
   Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As tTrendLine
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
     Return Nothing
   End Function
 
   Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As tTrendLine)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
     End Get
   End Property
 
@@ -267,11 +267,11 @@ Public NotInheritable Class CCalc_EquityCurve
   End Sub
 
   Public Overrides Sub PointAndFigureData(ByRef atColumns() As CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
   End Sub
 
   Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
-    Err.Raise(-2147467263)
+    Err.Raise(E_NOTIMPL)
     Return Nothing
   End Function
 
@@ -288,7 +288,7 @@ Public NotInheritable Class CCalc_EquityCurve
         Case 0
           Return madDateRange(nRec)
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Get
     Set(ByVal dDate As Date)
@@ -296,7 +296,7 @@ Public NotInheritable Class CCalc_EquityCurve
         Case 0
           madDateRange(nRec) = dDate
         Case Else
-          Err.Raise(-2147467263)
+          Err.Raise(E_NOTIMPL)
       End Select
     End Set
   End Property
@@ -310,7 +310,7 @@ Public NotInheritable Class CCalc_EquityCurve
           madDateRange = CType(CopyArray(adData), Date())
         End If
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
     End Select
   End Sub
 
@@ -319,7 +319,7 @@ Public NotInheritable Class CCalc_EquityCurve
       Case 0
         Return CType(madDateRange.Clone(), Date())
       Case Else
-        Err.Raise(-2147467263)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Select
   End Function
@@ -334,7 +334,7 @@ Public NotInheritable Class CCalc_EquityCurve
           Return msMethodName
 
         Case Else
-          Call Err.Raise(-2147467263)
+          Call Err.Raise(E_NOTIMPL)
 
       End Select
     End Get
@@ -344,7 +344,7 @@ Public NotInheritable Class CCalc_EquityCurve
           msMethodName = sValue
 
         Case Else
-          Call Err.Raise(-2147467263)
+          Call Err.Raise(E_NOTIMPL)
 
       End Select
     End Set
@@ -367,7 +367,7 @@ Public NotInheritable Class CCalc_EquityCurve
           Return mbDisplayHedgeLevel
 
         Case Else
-          Call Err.Raise(-2147467263)
+          Call Err.Raise(E_NOTIMPL)
 
       End Select
     End Get
@@ -383,7 +383,7 @@ Public NotInheritable Class CCalc_EquityCurve
           mbDisplayHedgeLevel = bValue
 
         Case Else
-          Call Err.Raise(-2147467263)
+          Call Err.Raise(E_NOTIMPL)
 
       End Select
     End Set
@@ -391,22 +391,22 @@ Public NotInheritable Class CCalc_EquityCurve
 
   Public Overrides Property DateValue(ByVal nParam As Integer) As Date
     Get
-      Call Err.Raise(-2147467263)
+      Call Err.Raise(E_NOTIMPL)
 
     End Get
     Set(ByVal Value As Date)
-      Call Err.Raise(-2147467263)
+      Call Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
 
   Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
     Get
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
 
     End Get
     Set(ByVal Value As Double)
-      Err.Raise(-2147467263)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property

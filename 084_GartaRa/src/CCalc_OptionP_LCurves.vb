@@ -225,37 +225,37 @@ Public NotInheritable Class CCalc_OptionP_LCurves     'Calculates Profit/Loss cu
 
     Public Overrides Function ArrayIntegerData(ByVal nArrayIndex As Integer) As Integer()
         'No integer arrays handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Sub SetArrayIntegerData(ByVal nArrayIndex As Short, ByRef anData() As Integer)
         'No integer arrays handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property IntegerData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Integer
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Integer)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As tTrendLine
         'No TrendLine arrays handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As tTrendLine)
         'No TrendLine arrays handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As tTrendLine
         Get
             'No TrendLine arrays handled by this indicator
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
@@ -269,7 +269,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves     'Calculates Profit/Loss cu
         End Get
         Set(ByVal Value As Boolean)
             'Not used
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
@@ -280,58 +280,58 @@ Public NotInheritable Class CCalc_OptionP_LCurves     'Calculates Profit/Loss cu
         End Get
         Set(ByVal Value As Date)
             'Not used
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
         'No Date data used by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
 
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
         'No Date data used by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Double)
             'Not used
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
         'Point and Figure Array Data not handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
         'Wilder's Pivot Array Data not handled by this indicator
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Property StringValue(ByVal nParam As Integer) As String
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
             Return ""
         End Get
         Set(ByVal Value As String)
             'Not used
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

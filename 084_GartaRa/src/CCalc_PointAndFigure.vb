@@ -87,7 +87,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                 Case Else
                     ' Indexes outside enuPNFParam raise E_NOTIMPL (&H80004001), as do the members
                     ' this calculation does not support.
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -104,7 +104,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                 Case enuPNFParam.enuNumBarsToRun
                     Return mnNumBarsToRun
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
         Set(fValue As Single)
@@ -119,7 +119,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                 Case enuPNFParam.enuNumBarsToRun
                     mnNumBarsToRun = CInt(fValue)
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Set
@@ -137,7 +137,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                 Case enuPNFParam.enuNumBarsToRun
                     Return -1
                 Case Else
-                    Err.Raise(&H80004001)
+                    Err.Raise(E_NOTIMPL)
             End Select
         End Get
     End Property
@@ -154,7 +154,7 @@ Public NotInheritable Class CCalc_PointAndFigure
     End Sub
 
     Public Overrides Function WildersPivotData(nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Function ArrayType(nArrayIndex As Integer) As enumCalculationArrayType
@@ -192,19 +192,19 @@ Public NotInheritable Class CCalc_PointAndFigure
 
     Public Overrides Property DateData(nArrayIndex As Short, lRec As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Sub SetArrayDateData(nArrayIndex As Short, ByRef adData() As Date)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Function ArrayDateData(nArrayIndex As Integer) As Date()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
@@ -234,95 +234,95 @@ Public NotInheritable Class CCalc_PointAndFigure
 
     Public Overrides ReadOnly Property ArrayNumRec(nArrayIndex As Short) As Integer
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
     Public Overrides Function ArraySingleData(nArrayIndex As Integer) As Single()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
     Public Overrides Sub SetArraySingleData(nArrayIndex As Short, ByRef afData() As Single)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property SingleData(nArrayIndex As Short, lRec As Integer) As Single
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Single)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Function ArrayIntegerData(nArrayIndex As Integer) As Integer()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
         Return Nothing
     End Function
 
     Public Overrides Sub SetArrayIntegerData(nArrayIndex As Short, ByRef anData() As Integer)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides Property IntegerData(nArrayIndex As Short, lRec As Integer) As Integer
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal fData As Integer)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Function TrendLineData(bUpper As Boolean, lTrendLineRec As Integer) As tTrendLine
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
 
     Public Overrides Sub SetTrendLineData(bUpper As Boolean, lTrendLineRec As Integer, ByRef nData As tTrendLine)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
 
     Public Overrides ReadOnly Property TrendLineDataByRecord(bUpper As Boolean, lRec As Integer) As tTrendLine
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
 
 
     Public Overrides Property StringValue(nParam As Integer) As String
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As String)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property BooleanValue(nParam As Integer) As Boolean
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Boolean)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
     Public Overrides Property DateValue(nParam As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
 
     Public Overrides Property DoubleValue(nParam As Integer) As Double
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(value As Double)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

@@ -157,28 +157,28 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     ''' This indicator exposes only one Single array, so every other data kind raises E_NOTIMPL.
     ''' </summary>
     Public Overrides Function ArrayIntegerData(ByVal nArrayIndex As Integer) As Integer()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
     Public Overrides Sub SetArrayIntegerData(ByVal nArrayIndex As Short, ByRef anData() As Integer)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
     Public Overrides Property IntegerData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Integer
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Integer)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Function TrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer) As CallaRo.tTrendLine
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
     Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As CallaRo.tTrendLine)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
     Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As CallaRo.tTrendLine
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
     End Property
     ''' <summary>
@@ -232,10 +232,10 @@ Public NotInheritable Class CCalc_SimpleMovAvg
         Return oCalc
     End Function
     Public Overrides Sub PointAndFigureData(ByRef atColumns() As CallaRo.CPNFColumn, ByRef nNumColumns As Integer, ByRef atBoxes() As CallaRo.CPNFBox, ByRef nNumBoxes As Integer, ByRef afData()() As Single)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
     Public Overrides Function WildersPivotData(ByVal nRec As Integer, ByRef nPivotType As Integer, ByRef fNewPivot As Single, ByRef nNewPivotBar As Integer, ByRef anLowBar() As Integer, ByRef afLowPivot() As Single, ByRef anHighBar() As Integer, ByRef afHighPivot() As Single, ByRef bSignalOK As Boolean) As Boolean
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
     Public Overrides ReadOnly Property UpdateOrder() As Integer
         Get
@@ -244,48 +244,48 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     End Property
     Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal dDate As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Sub SetArrayDateData(ByVal nArrayIndex As Short, ByRef adData() As Date)
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Sub
     Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
-        Err.Raise(&H80004001)
+        Err.Raise(E_NOTIMPL)
     End Function
     Public Overrides Property StringValue(ByVal nParam As Integer) As String
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As String)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Boolean)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Property DateValue(ByVal nParam As Integer) As Date
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Date)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
         Get
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Get
         Set(ByVal Value As Double)
-            Err.Raise(&H80004001)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 

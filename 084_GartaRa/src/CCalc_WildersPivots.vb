@@ -159,7 +159,7 @@ Public NotInheritable Class CCalc_WildersPivots
       ' INSENSITIVE, you cannot use reserved words like "plot" or "and" or "enum").
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
          Return ""
       End Get
    End Property
@@ -173,7 +173,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '    Single Trend Line
       '    Point and Figure
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Function
 
    Public Overrides ReadOnly Property ArrayNumRec(ByVal nArrayIndex As Short) As Integer
@@ -190,7 +190,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Integer Data -- Get
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
       Return Nothing
    End Function
 
@@ -198,7 +198,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Integer Data -- Set
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Sub
 
    Public Overrides Property IntegerData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Integer
@@ -206,10 +206,10 @@ Public NotInheritable Class CCalc_WildersPivots
       ' Integer Data -- By Record
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal Value As Integer)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 
@@ -217,14 +217,14 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Trend Line Data
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Function
 
    Public Overrides Sub SetTrendLineData(ByVal bUpper As Boolean, ByVal lTrendLineRec As Integer, ByRef nData As CallaRo.tTrendLine)
       '
       ' Trend Line Data
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Sub
 
    Public Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As CallaRo.tTrendLine
@@ -232,7 +232,7 @@ Public NotInheritable Class CCalc_WildersPivots
       ' Trend Line Data
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
    End Property
 
@@ -244,7 +244,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       '  Point And Figure Column Colors
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Sub
 
    ''' <summary>
@@ -286,7 +286,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Single Data -- Get
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
       Return Nothing
    End Function
 
@@ -294,7 +294,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Single Data -- Set
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Sub
 
    Public Overrides Property SingleData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Single
@@ -302,10 +302,10 @@ Public NotInheritable Class CCalc_WildersPivots
       ' Single Data -- By Record
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal Value As Single)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 
@@ -482,7 +482,7 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Periods Default Per Term
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Function
 
    Public Overrides Property DateData(ByVal nArrayIndex As Short, ByVal lRec As Integer) As Date
@@ -490,10 +490,10 @@ Public NotInheritable Class CCalc_WildersPivots
       ' Date Data -- By Record
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal dDate As Date)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 
@@ -501,14 +501,14 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       ' Date Data -- Set
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
    End Sub
 
    Public Overrides Function ArrayDateData(ByVal nArrayIndex As Integer) As Date()
       '
       ' Date Data -- Get
       '-------------------------------------------------------------------------------*
-      Err.Raise(&H80004001)
+      Err.Raise(E_NOTIMPL)
       Return Nothing
    End Function
 
@@ -516,11 +516,11 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
          Return ""
       End Get
       Set(ByVal Value As String)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 
@@ -528,10 +528,10 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal Value As Boolean)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 
@@ -539,20 +539,20 @@ Public NotInheritable Class CCalc_WildersPivots
       '
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal Value As Date)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
    Public Overrides Property DoubleValue(ByVal nParam As Integer) As Double
       '
       '-------------------------------------------------------------------------------*
       Get
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Get
       Set(ByVal Value As Double)
-         Err.Raise(&H80004001)
+         Err.Raise(E_NOTIMPL)
       End Set
    End Property
 End Class
