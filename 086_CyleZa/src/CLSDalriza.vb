@@ -143,13 +143,13 @@ Partial Public Class CLSDalriza
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_SymbolExists(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
+    Private ReadOnly Property ICyleZa_IsInstalled(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
         Get
             Return True
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_MasterFile(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
+    Private ReadOnly Property ICyleZa_FullPath(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
         Get
             Return msSymDataDBPath
         End Get

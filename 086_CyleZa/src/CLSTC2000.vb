@@ -126,7 +126,7 @@ Partial Public Class CLSTC2000
 		End Get
 	End Property
 
-	Private ReadOnly Property ICyleZa_IsValidSymbol(ByVal nSymbolType As CallaRo.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements CallaRo.ICyleZa.IsInstalled
+	Private ReadOnly Property ICyleZa_IsInstalled(ByVal nSymbolType As CallaRo.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements CallaRo.ICyleZa.IsInstalled
 		Get
 
 			' The fuzzy answer only checks that the vendor classes are registered and creates
@@ -134,35 +134,35 @@ Partial Public Class CLSTC2000
 			If bFuzzyAnswer Then
 				Select Case nSymbolType
 					Case CallaRo.enuSymbolType.OT_STOCK, CallaRo.enuSymbolType.OT_OPTION
-						ICyleZa_IsValidSymbol = ObjectRegistered(PROGID_TC2000STOCKS)
+						ICyleZa_IsInstalled = ObjectRegistered(PROGID_TC2000STOCKS)
 					Case CallaRo.enuSymbolType.OT_MARKETINDEX
-						ICyleZa_IsValidSymbol = ObjectRegistered(PROGID_TC2000FUNDS)
+						ICyleZa_IsInstalled = ObjectRegistered(PROGID_TC2000FUNDS)
 					Case CallaRo.enuSymbolType.OT_ALLSYMBOLS
-						ICyleZa_IsValidSymbol = ObjectRegistered(PROGID_TC2000STOCKS) Or ObjectRegistered(PROGID_TC2000FUNDS)
+						ICyleZa_IsInstalled = ObjectRegistered(PROGID_TC2000STOCKS) Or ObjectRegistered(PROGID_TC2000FUNDS)
 					Case Else
-						ICyleZa_IsValidSymbol = False
+						ICyleZa_IsInstalled = False
 				End Select
 			Else
 				Call Initialize()
 
 				Select Case nSymbolType
 					Case CallaRo.enuSymbolType.OT_STOCK, CallaRo.enuSymbolType.OT_OPTION
-						ICyleZa_IsValidSymbol = Not moStocks Is Nothing
+						ICyleZa_IsInstalled = Not moStocks Is Nothing
 					Case CallaRo.enuSymbolType.OT_MARKETINDEX
-						ICyleZa_IsValidSymbol = Not moFunds Is Nothing
+						ICyleZa_IsInstalled = Not moFunds Is Nothing
 					Case CallaRo.enuSymbolType.OT_ALLSYMBOLS
-						ICyleZa_IsValidSymbol = Not moStocks Is Nothing Or Not moFunds Is Nothing
+						ICyleZa_IsInstalled = Not moStocks Is Nothing Or Not moFunds Is Nothing
 					Case Else
-						ICyleZa_IsValidSymbol = False
+						ICyleZa_IsInstalled = False
 				End Select
 			End If
 		End Get
 	End Property
 
-	Private ReadOnly Property ICyleZa_FileExists(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short) As String Implements CallaRo.ICyleZa.FullPath
+	Private ReadOnly Property ICyleZa_FullPath(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As CallaRo.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short) As String Implements CallaRo.ICyleZa.FullPath
 		Get
 			' No file is checked; the vendor name is returned for any input.
-			ICyleZa_FileExists = ICyleZa_VendorName
+			ICyleZa_FullPath = ICyleZa_VendorName
 		End Get
 	End Property
 

@@ -745,9 +745,9 @@ Public Class CLSMetaStock
         End Get
     End Property
 
-    Private ReadOnly Property ICyleZa_HasSymbols(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
+    Private ReadOnly Property ICyleZa_IsInstalled(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements ICyleZa.IsInstalled
         Get
-            ICyleZa_HasSymbols = True
+            ICyleZa_IsInstalled = True
         End Get
     End Property
 
@@ -755,7 +755,7 @@ Public Class CLSMetaStock
     ''' Returns the symbol's data file (.dat for master, .mwd for xmaster). When the symbol is not
     ''' found, the folder path itself is returned.
     ''' </summary>
-    Private ReadOnly Property ICyleZa_Path(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
+    Private ReadOnly Property ICyleZa_FullPath(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements ICyleZa.FullPath
         Get
             Dim bXMaster As Boolean
             Dim nIndex As Int16
@@ -771,7 +771,7 @@ Public Class CLSMetaStock
                 End If
             Else
 
-                ICyleZa_Path = sPath
+                ICyleZa_FullPath = sPath
             End If
 
         End Get
