@@ -296,10 +296,10 @@ Public Class COrders
                 ' The entry must have executed. The exit must have executed too, unless
                 ' bSaveUpToRightEdge keeps still-open orders. The nested test then drops orders
                 ' whose exit bar comes before the entry bar.
-                If oOrderCurrent.nEntryExecution <> 0 AndAlso (bSaveUpToRightEdge OrElse Not oOrderCurrent.nExitExecution = 0) Then 'See CR 1003.
+                If oOrderCurrent.nEntryExecution <> 0 AndAlso (bSaveUpToRightEdge OrElse Not oOrderCurrent.nExitExecution = 0) Then
 
                     ' Is this order not closed yet?
-                    If oOrderCurrent.nExitRec >= oOrderCurrent.nEntryRec Then 'See CR 1473.
+                    If oOrderCurrent.nExitRec >= oOrderCurrent.nEntryRec Then
                         If PelviLix.modUtilityMain.goGlobals.AutoTesting Then
                             ' In auto-testing, an order that is open across the last back-test bar
                             ' is skipped and belongs to neither period.
@@ -1674,7 +1674,6 @@ Public Class COrders
         Return dBestAlpha
     End Function
 
-    ' Begin Life of Strategy Bug 20130704 UniqueFunctions
     Public Function OptimalAlpha(ByVal sSymbol As String, _
      ByVal dMinDate As Date, _
      ByVal dMaxDate As Date, _
@@ -1691,7 +1690,6 @@ Public Class COrders
         GeometryMeanF(sSymbol, dMinDate, dMaxDate, nOrderType, dBestAlpha)
         Return dBestAlpha
     End Function
-    ' End Life of Strategy Bug 20130704 UniqueFunctions
 
     Public Function AverageAPROffProfitPct( _
      ByVal sSymbol As String, _
@@ -3486,7 +3484,6 @@ Public Class COrders
         Return GeometryMeanF(aoOrderData, fBestAlpha)
     End Function
 
-    ' Begin Life of Strategy Bug 20130704 UniqueFunctions
     Private Function GeometryMeanF( _
      ByVal sSymbol As String, _
      ByVal dMinDate As Date, _
@@ -3515,7 +3512,6 @@ Public Class COrders
         ' orders are matched on entry date only.
         Return GeometryMeanF(aoOrderData, fBestAlpha)
     End Function
-    ' End Life of Strategy Bug 20130704 UniqueFunctions
 
     Private Function GeometryMeanF(ByVal aoOrderData() As COrderData, ByRef fBestAlpha As Single) As Single
         Dim tOrderData As COrderData
