@@ -1426,8 +1426,7 @@ Partial Public Class CIDE
     Dim nIndexOfVBA As Integer = InStr(sFullPath, "\VBA\", CompareMethod.Text) - 1
     Dim sFirstFunctionTest As String = sFullPath.Substring(nIndexOfVBA + VBA_DIRECTORY.Length, _
                                                            nLastIndexOf - nIndexOfVBA - VBA_DIRECTORY.Length)
-    Dim sRightParsedScriptPath As String = sFullPath.Replace(sFirstFunctionTest, VBA_TEMPDIRECTORY)
-    Return sRightParsedScriptPath
+    Return sFullPath.Replace(sFirstFunctionTest, VBA_TEMPDIRECTORY)
   End Function
 
   ''' <summary>

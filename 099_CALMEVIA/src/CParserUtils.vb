@@ -2973,8 +2973,7 @@ Public Class CParserUtils
 
 
         ' The end bound is exclusive: ("i", "0", "n") gives "For i =  0 To n-1".
-        Dim sHead As String = "For " & sLoopvar & " =  " & sStart & " To " & sEnd & "-1"
-        Return sHead
+        Return "For " & sLoopvar & " =  " & sStart & " To " & sEnd & "-1"
 
     End Function
 
