@@ -173,8 +173,7 @@ Public Class CPatternSupportResistance3
         Dim slForming As SortedList = New SortedList
         If oDP.NumRec <= 4 Then Return Nothing
         RunPatterns(0, oDP.NumRec - 1, oDP, oIndicatorLib, Nothing, Nothing, slPattern, slForming)
-        Dim atData As TypePatternData() = modCommonPattern.GetData(slPattern)
-        Return atData
+        Return modCommonPattern.GetData(slPattern)
     End Function
     Public Overrides Sub PlotAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, oPlot As CSystemPlotBase)
         Dim slP As SortedList = New SortedList
