@@ -12,7 +12,7 @@ Public Class CSystemVAPB
 	''' Serves both as the signal threshold (+50 and -50) and as the fixed tick marks of the
 	''' indicator scale.
 	''' </summary>
-	Private Const BONANZA_VAL As Integer = 50
+	Private Const BREAKOUT_LEVEL As Integer = 50
 
 	Public Sub New()
 		Const cDESCRIPTION As String = _
@@ -118,8 +118,8 @@ Public Class CSystemVAPB
 			ReDim afUpper(lEndRec)
 
 			For lIndex = lStartRec To lEndRec
-				afLower(lIndex) = -BONANZA_VAL
-				afUpper(lIndex) = BONANZA_VAL
+				afLower(lIndex) = -BREAKOUT_LEVEL
+				afUpper(lIndex) = BREAKOUT_LEVEL
 			Next
 
 			afLower = oIndicators.indMinArray(lStartRec + lPeriods, _
@@ -139,14 +139,14 @@ Public Class CSystemVAPB
 
 			' Load up fixed tick marks along the left axis.
 
-			afX(0) = -BONANZA_VAL + 0
-			afXStrings(0) = CStr(-BONANZA_VAL + 0)
+			afX(0) = -BREAKOUT_LEVEL + 0
+			afXStrings(0) = CStr(-BREAKOUT_LEVEL + 0)
 
 			afX(1) = 0
 			afXStrings(1) = CStr(0)
 
-			afX(2) = BONANZA_VAL
-			afXStrings(2) = CStr(BONANZA_VAL)
+			afX(2) = BREAKOUT_LEVEL
+			afXStrings(2) = CStr(BREAKOUT_LEVEL)
 
 			' Also reflect Min and Max, unless Min/Max outside range of fixed
 			' values.
@@ -194,13 +194,13 @@ Public Class CSystemVAPB
 		Do While x <= lEndRec
 			' Any bar above +50 resets the up counter, whether it signals or not. After a reset at
 			' bar 99, the next crossing signals no earlier than bar 200 (counter 101 > 100).
-			If afVAPB(x) > BONANZA_VAL Then
+			If afVAPB(x) > BREAKOUT_LEVEL Then
 				If lUpBars > lDays Then
 					oSignals.AddSignalToPlot(enuSignals.Buy, x, afVAPB(x), _
 							enuPCDChartZone.LowerIndicator0)
 				End If
 				lUpBars = 0
-			ElseIf afVAPB(x) < -BONANZA_VAL Then
+			ElseIf afVAPB(x) < -BREAKOUT_LEVEL Then
 				If lDownBars > lDays Then
 					oSignals.AddSignalToPlot(enuSignals.Sell, x, afVAPB(x), _
 							enuPCDChartZone.LowerIndicator0)
