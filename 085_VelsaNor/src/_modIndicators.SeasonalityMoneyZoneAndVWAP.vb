@@ -167,7 +167,7 @@ Partial Public Module _modIndicators
 			elem.ParameterValueString(3) = sRefSymbol
 			' On True, whatever nData holds after the call becomes the result. nAutoData and
 			' bShowAutoData are passed but not used afterwards.
-			If CType(elem, CIndicatorBase).GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
+			If elem.GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
 				' Only the successful result goes through CleanData. The zero-filled array on the
 				' failure path is returned as is.
 				GartaRa.CIndicatorLib.CleanData(nData)
@@ -254,7 +254,7 @@ Partial Public Module _modIndicators
 			' Same rule as the first seasonality helper: slot 3 gets 0 from the loop, then the
 			' reference symbol as a string. The plugin must declare at most four parameters.
 			elem.ParameterValueString(3) = sRefSymbol
-			If CType(elem, CIndicatorBase).GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
+			If elem.GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
 				GartaRa.CIndicatorLib.CleanData(nData)
 				PluginDataSeasonalityTwo = nData
 				Exit Function
@@ -300,7 +300,7 @@ Partial Public Module _modIndicators
 				elem.ParameterValue(I) = afParams(I)
 			Next I
 
-			If CType(elem, CIndicatorBase).GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
+			If elem.GetEntryFilterData(SymbolData, New GartaRa.CIndicatorLib, nData, nAutoData, bShowAutoData) = True Then
 				GartaRa.CIndicatorLib.CleanData(nData)
 				PluginDataSeasonalCorrelationTwo = nData
 				Exit Function
