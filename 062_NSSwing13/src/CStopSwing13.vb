@@ -31,7 +31,7 @@ Public Class CStopSwing13 : Inherits CStopBase
 		Dim abOptParamFix(-1) As Boolean
 		Dim abShowParam(-1) As Boolean
 
-		Call InitializeStop(False, True, CType(1, enuPriceUnit), False, False, False, CType(2, INorriVo.enuEntryCalcOptions), False)
+		Call InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, False, False, INorriVo.enuEntryCalcOptions.enuEntry, False)
 		Call InitializeDescription("Swing-13 Stop", "Swing-13 Stop", sHELP_TEXT, "Swing-13")
 		Call InitializeDisplaySettings(asDefParamsName.Length, asDefParamsName, acolDefLineColor, aenumLineStyle, anLineWidth)
 		Call InitializeParameters(asParamsName.Length, asParamsName, aenumParamType, afDefParm)
@@ -96,7 +96,7 @@ Public Class CStopSwing13 : Inherits CStopBase
 					' is evaluated once when the loop starts.
 					tExitInfo.nExitBar = lBar
 
-					tExitInfo.nSigExit = CType(320, enuStops)
+					tExitInfo.nSigExit = enuStops.enuStopUserDefined
 
 					Exit For
 
@@ -116,7 +116,7 @@ Public Class CStopSwing13 : Inherits CStopBase
 
 					tExitInfo.nExitBar = lBar
 
-					tExitInfo.nSigExit = CType(320, enuStops)
+					tExitInfo.nSigExit = enuStops.enuStopUserDefined
 
 					Exit For
 

@@ -192,13 +192,13 @@ Public Class CSystemSwing13 : Inherits CSystemBase
 			' arms one. Rule 1 fires on the first upturn below fLevel1: -10 then -8 fires with
 			' levels -9 and 9.
 			If (bRule1 = True) AndAlso (fPrevValue < fLevel1) AndAlso (afDest(lRec) > fPrevValue) Then
-				Call oSignals.AddSignalToPlot(enuSignals.ecsExitLong, lRec, afDest(lRec), CType(-2, enuPCDChartZone))
+				Call oSignals.AddSignalToPlot(enuSignals.ecsExitLong, lRec, afDest(lRec), enuPCDChartZone.enuChartZoneSystemPlot)
 				nPrevSignal = enuSignals.ecsExitLong
 				bRule1 = False
 				bRule2 = True
 			ElseIf (bRule2 = True) AndAlso (fPrevValue > fLevel2) AndAlso (afDest(lRec) < fPrevValue) Then
 				' Each signal disarms its own rule and arms the opposite one.
-				Call oSignals.AddSignalToPlot(enuSignals.ecsExitShort, lRec, afDest(lRec), CType(-2, enuPCDChartZone))
+				Call oSignals.AddSignalToPlot(enuSignals.ecsExitShort, lRec, afDest(lRec), enuPCDChartZone.enuChartZoneSystemPlot)
 				nPrevSignal = enuSignals.ecsExitShort
 				bRule1 = True
 				bRule2 = False
