@@ -19,7 +19,7 @@ Public Class CSystemWCIGhost : Inherits CallaRo.CSystemBase
       Dim aeLineColor() As Color = {Color.Black, Color.Green, Color.Red}
       Dim aeLineStyle(2) As CallaRo.enuLineStyle
       Dim aiThickness() As Short = {1S, 2S, 2S}
-      Dim aeParamTypes() As CallaRo.enuParamType = {CallaRo.enuParamType.Integer, CType(1, CallaRo.enuParamType), CallaRo.enuParamType.Integer, CallaRo.enuParamType.Integer}
+      Dim aeParamTypes() As CallaRo.enuParamType = {CallaRo.enuParamType.Integer, CallaRo.enuParamType.Integer, CallaRo.enuParamType.Integer, CallaRo.enuParamType.Integer}
       Dim afDefaults() As Single = {14.0F, 10.0F, 10.0F, 50.0F}
       Dim afDisplayLow() As Single = {2.0F, 10.0F, 2.0F, 0.0F}
       Dim afDisplayHigh() As Single = {100.0F, 300.0F, 100.0F, 100.0F}

@@ -225,7 +225,7 @@ Module modTLBSystemUtils
             If nIndexEndOfPattern = nLastIndex Then
                 'skip since there is already a signal for this BAR of this orientation
             Else
-                oSignals.AddSignalToPlot(tEvent, nIndexEndOfPattern, afInd(nIndexEndOfPattern), CType(-2, enuPCDChartZone))
+                oSignals.AddSignalToPlot(tEvent, nIndexEndOfPattern, afInd(nIndexEndOfPattern), enuPCDChartZone.enuChartZoneSystemPlot)
                 nLastIndex = nIndexEndOfPattern
             End If
         Next
