@@ -310,10 +310,10 @@ Public Class CStops_FixedLossPivotPoint
             ' Long stops sit the cushion below the pivot low and short stops sit it above the
             ' pivot high, both rounded to the tick size. Example: pivot low 95 and 2 ATR with an
             ' ATR of 1.25 give 92.5.
-            fStop = RoundLevel(CType(fPP - fPPDistance, Single), oDP.TickSize)
+            fStop = RoundLevel(fPP - fPPDistance, oDP.TickSize)
         Else
             fPP = oDP.High(nPP)
-            fStop = RoundLevel(CType(fPP + fPPDistance, Single), oDP.TickSize)
+            fStop = RoundLevel(fPP + fPPDistance, oDP.TickSize)
         End If
 
         Return fStop

@@ -182,7 +182,7 @@ Public Class CStops_FixedProfit
             mafParamValue(0) = 100 * fDistFromEntry / fEntryValue
         ElseIf mnUnit = CallaRo.enuPriceUnit.PIP AndAlso oDP.SymbolType = CallaRo.enuSymbolType.Currency Then
             ' Example: a distance of 0.0030 with a pip of 0.0001 gives 30.
-            mafParamValue(0) = CType(fDistFromEntry / CType(oDP.ProfitData.Pip, Single), Single)
+            mafParamValue(0) = fDistFromEntry / CType(oDP.ProfitData.Pip, Single)
         Else
             ' This branch covers points, and also PIP for symbols that are not currencies.
             mafParamValue(0) = fDistFromEntry

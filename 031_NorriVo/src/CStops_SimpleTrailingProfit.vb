@@ -123,8 +123,7 @@ Public Class CStops_SimpleTrailingProfit
   ''' negative cushion.
   ''' </summary>
   Private Function GetCushion(ByVal lEntry As Integer, ByVal lEnd As Integer, ByRef fEntryValue As Single, ByVal fStopLevel As Single, ByVal bLong As Boolean) As Single
-    Dim fStop As Single = IIf(bLong, fEntryValue - fStopLevel, fStopLevel - fEntryValue)
-    Return fStop
+    Return IIf(bLong, fEntryValue - fStopLevel, fStopLevel - fEntryValue)
   End Function
 
   ''' <summary>
