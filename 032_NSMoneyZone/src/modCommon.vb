@@ -323,9 +323,9 @@ Friend Module modCommon
                 afCushionValue, fSystemLevel, bReversalSystem) Then
                 For j = 0 To anARMRec.Length - 1
                     If bLong Then
-                        oSignals.AddSignalToPlot(CType(CallaRo.enuSignals.Long, CallaRo.enuSignals), anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
+                        oSignals.AddSignalToPlot(CallaRo.enuSignals.Long, anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
                     Else
-                        oSignals.AddSignalToPlot(CType(CallaRo.enuSignals.Short, CallaRo.enuSignals), anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
+                        oSignals.AddSignalToPlot(CallaRo.enuSignals.Short, anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
                     End If
                     If bPlot Then
                         AddPlotLine(anARMRec(j), anSignalRec(j), afCushionValue(j), afSupResX, afSignalX, anSupResBox, _
@@ -354,9 +354,9 @@ Friend Module modCommon
                 afNewSystemLevels, afCushionValue, fSystemLevel, bReversalSystem) Then
             For j = 0 To anARMRec.Length - 1
                 If bLong Then
-                    oSignals.AddSignalToPlot(CType(CallaRo.enuSignals.Long, CallaRo.enuSignals), anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
+                    oSignals.AddSignalToPlot(CallaRo.enuSignals.Long, anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
                 Else
-                    oSignals.AddSignalToPlot(CType(CallaRo.enuSignals.Short, CallaRo.enuSignals), anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
+                    oSignals.AddSignalToPlot(CallaRo.enuSignals.Short, anSignalRec(j), oDP.Close(anSignalRec(j)), CallaRo.enuPCDChartZone.PriceZone)
                 End If
                 If bPlot Then
                     AddPlotLine(anARMRec(j), anSignalRec(j), afCushionValue(j), afSupResX, afSignalX, anSupResBox, _
