@@ -245,7 +245,7 @@ Module modPatternSystemUtils
         oPlotEx.PlotPriceSignals(oSignalsEx)
 
         ' oSignals is ByRef, so the caller gets back the object that was plotted.
-        oSignals = CType(oSignalsEx, CSignalsBase)
+        oSignals = oSignalsEx
 
     End Sub
 End Module
