@@ -98,7 +98,7 @@ Public Class CTBIndicator
         ' At least as many records as the period are needed, since the seed bar is at period - 1.
         If oDP.NumRec < Me.mafParamValue(0) Then Exit Sub
 
-        If Me.indTBIndicator(0, oDP.NumRec, CType(oDP, CallaRo.CNSDPBase), Me.mafParamValue(0), alTBIndicator) Then
+        If Me.indTBIndicator(0, oDP.NumRec, oDP, Me.mafParamValue(0), alTBIndicator) Then
             oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, alTBIndicator, Me.manLineColor(0), Me.manLineStyle(0), Me.manLineWidth(0))
         End If
 
@@ -119,7 +119,7 @@ Public Class CTBIndicator
         ElseIf oDP.NumRec < Me.mafParamValue(0) Then
             bRc = False
         Else
-            bRc = Me.indTBIndicator(0, oDP.NumRec, CType(oDP, CallaRo.CNSDPBase), Me.mafParamValue(0), afLongIndicator)
+            bRc = Me.indTBIndicator(0, oDP.NumRec, oDP, Me.mafParamValue(0), afLongIndicator)
             ' The same line serves as long and short filter, and the copy keeps the two arrays
             ' independent.
             afShortIndicator = afLongIndicator.Clone()
