@@ -86,7 +86,7 @@ Public Class CSystemPATVOL5
 
         ' The display lines are taken from the pattern, so the system's line settings match what
         ' the pattern draws.
-        nNumLines = CType(moPattern, CallaRo.CPlottableBase).NumLines
+        nNumLines = moPattern.NumLines
         ReDim asLineNames(nNumLines - 1)
         ReDim aoLineColors(nNumLines - 1)
         ReDim anLineStyles(nNumLines - 1)
@@ -99,8 +99,8 @@ Public Class CSystemPATVOL5
 
         'system names
         sSystemName = "CPS5: Volume Pattern"
-        sSystemShort = "PAT5-" & CType(moPattern, CallaRo.CPlottableBase).ShortName
-        sSystemDesc = CType(moPattern, CallaRo.CPlottableBase).Description & "  The " & sSystemShort & " system fires signals when volume patterns are recognized."
+        sSystemShort = "PAT5-" & moPattern.ShortName
+        sSystemDesc = moPattern.Description & "  The " & sSystemShort & " system fires signals when volume patterns are recognized."
         Call MyBase.InitializeSystem(CallaRo.enuSystemClass.Pattern)
         Call MyBase.InitializeDescription(sSystemName, sSystemShort, sSystemDesc)
         Call InitializeParameters(nNumParameters, asParamNames, anParamTypes, afParamMins)
@@ -133,7 +133,7 @@ Public Class CSystemPATVOL5
         Dim sPatternCode As String = ""
         Dim nPatternPower As CallaRo.enuPatternPower
 
-        asPatterns = CType(moPattern, CallaRo.CPatternBase).GetAllPatternCodes
+        asPatterns = moPattern.GetAllPatternCodes
 
         ' At 0 the code stays empty, which IsSignal treats as "any pattern". A value n maps to
         ' asPatterns(n - 1).
@@ -165,13 +165,13 @@ Public Class CSystemPATVOL5
         ' use the chosen colours, styles and widths.
         For i = 0 To Me.NumLines - 1
 
-            CType(moPattern, CallaRo.CPatternBase).LineColor(i) = Me.LineColor(i)
-            CType(moPattern, CallaRo.CPatternBase).LineStyle(i) = Me.LineStyle(i)
-            CType(moPattern, CallaRo.CPatternBase).LineWidth(i) = Me.LineWidth(i)
+            moPattern.LineColor(i) = Me.LineColor(i)
+            moPattern.LineStyle(i) = Me.LineStyle(i)
+            moPattern.LineWidth(i) = Me.LineWidth(i)
 
         Next
 
-        asPatterns = CType(moPattern, CallaRo.CPatternBase).GetAllPatternCodes
+        asPatterns = moPattern.GetAllPatternCodes
 
         If Me.ParameterValue(0) > 0 Then
             sPatternCode = asPatterns(CInt(Me.ParameterValue(0)) - 1)

@@ -22,9 +22,9 @@ Friend Module modPatternTermSystemInit
         Dim anValueCount() As Integer = {saPatterns.Length + 1, 0, 0, 0, 0}
         Dim anValues()() As Integer = {Enumerable.Range(0, saPatterns.Length + 1).ToArray(), Nothing, Nothing, Nothing, Nothing}
         Dim saValueNames()() As String = {New String() {"0 - All"}.Concat(saPatterns.Select(Function(s, i) (i + 1).ToString & " - " & oPattern.PatternDescriptionFromCode(s).ToString)).ToArray(), Nothing, Nothing, Nothing, Nothing}
-        Dim nLines As Integer = CType(oPattern, CPlottableBase).NumLines
+        Dim nLines As Integer = oPattern.NumLines
 
-        oSystem.InitializeDescription(sName, sShortName, CType(oPattern, CPlottableBase).Description & "  The " & sShortName & " system fires signals when " & sPatterns & " patterns are recognized.")
+        oSystem.InitializeDescription(sName, sShortName, oPattern.Description & "  The " & sShortName & " system fires signals when " & sPatterns & " patterns are recognized.")
         oSystem.InitializeParameters(5, {"Pattern", "Short Term", "Medium Term", "Long Term", "Strength"}, _
             {enuParamType.ePPTList, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.ePPTInteger}, {0, 1, 1, 1, 1})
         oSystem.InitializeDisplaySettings(nLines, Enumerable.Range(0, nLines).Select(Function(i) oPattern.LineName(i)).ToArray(), _
