@@ -101,7 +101,7 @@ namespace ValidTrendLine
     public double get_Error_Renamed(enuPolyOrder nOrder, int lBars, int lPoint, float fData)
     {
       // Squared residual scaled by S2 + E2; nothing here guards against a zero denominator.
-      return (Math.Pow(Convert.ToDouble(Value(nOrder, lBars, lPoint) - fData), 2.0) / Convert.ToDouble(madblCoefS2[(int)nOrder, lBars] + madblCoefE2[(int)nOrder, lBars]));
+      return (Math.Pow(Value(nOrder, lBars, lPoint) - fData, 2.0) / (madblCoefS2[(int)nOrder, lBars] + madblCoefE2[(int)nOrder, lBars]));
     }
 
     public double Value(enuPolyOrder nOrder, int lBars, int lPoint)
