@@ -98,7 +98,7 @@ namespace NSSnapAnalyzer
                 return false;
             CallaRo.CNSDPBase DP;
             // An empty or null parameter falls back to $SPX.
-            string sSymbol = Convert.ToString(this.get_ParameterValueString(0));
+            string sSymbol = this.get_ParameterValueString(0);
             if ((sSymbol == null) || sSymbol.Length == 0)
                 sSymbol = "$SPX";
             // Unlike the group lookup, the index is requested with the chart symbol's own country.
