@@ -96,7 +96,7 @@ namespace NSPairTrader
 			bool ValidParameters = default;
 			// Fewer than two periods cannot give a correlation; PlotIndicator also refuses such a
 			// period at run time.
-			if (Convert.ToSingle(this.get_ParameterValue(0)) < 2)
+			if (this.get_ParameterValue(0) < 2)
 			{
 				sErrorDescription = "Period must be greater than one (1).";
 			}
