@@ -82,12 +82,12 @@ namespace NSTradeScope
 			for (iBar = 0; iBar <= oDP.NumRec - 1; iBar ++)
 			{
 				// Range arrays fix every bar to 0..100 for the plot and for the auto scale.
-				afNaN[iBar] = System.Convert.ToSingle(0);
-				afNull[iBar] = System.Convert.ToSingle(100);
+				afNaN[iBar] = 0f;
+				afNull[iBar] = 100f;
 			}
 			
-			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afLongIndicator, ArrLineColor[0], (enuLineStyle)(ArrLineStyle[0]), ArrLineWidth[0], ref afNaN, ref afNull);
-			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afShortIndicator, ArrLineColor[1], (enuLineStyle)(ArrLineStyle[1]), ArrLineWidth[1], ref afNaN, ref afNull);
+			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afLongIndicator, ArrLineColor[0], ArrLineStyle[0], ArrLineWidth[0], ref afNaN, ref afNull);
+			oPlot.PlotFullIndicator(0, oDP.NumRec - 1, ref afShortIndicator, ArrLineColor[1], ArrLineStyle[1], ArrLineWidth[1], ref afNaN, ref afNull);
 			oPlot.PlotFullScaleAuto(ref afNaN, ref afNull);
 		}
 		
@@ -109,7 +109,7 @@ namespace NSTradeScope
 			afLongIndicator = new float[oDP.NumRec];
 			afShortIndicator = new float[oDP.NumRec];
 			// Parameter 0 is passed as a flag: any nonzero value means true.
-			if (!(oTradeScope.GetResultsHistorical((COTDPBase)(object)oDP, !(mafParamValue[0] == System.Convert.ToSingle(0)), ref aoResults))) return false;
+			if (!(oTradeScope.GetResultsHistorical((COTDPBase)oDP, !(mafParamValue[0] == 0f), ref aoResults))) return false;
 			
 			// Bars 0 and 1 are never filled and stay 0. A null result for a bar also leaves it at
 			// 0.
@@ -227,7 +227,7 @@ namespace NSTradeScope
 
 			// The signal array also fills both range arguments, so the scale follows the bias
 			// values themselves.
-			oPlot.PlotFullHistogram(0, oDP.NumRec - 1, 0, ref afSignalLine, ArrLineColor[0], (enuLineStyle)(ArrLineStyle[0]), ArrLineWidth[0], ref afSignalLine, ref afSignalLine);
+			oPlot.PlotFullHistogram(0, oDP.NumRec - 1, 0, ref afSignalLine, ArrLineColor[0], ArrLineStyle[0], ArrLineWidth[0], ref afSignalLine, ref afSignalLine);
 			oPlot.PlotFullScaleAuto(ref afSignalLine, ref afSignalLine);
 		}
 		
@@ -253,7 +253,7 @@ namespace NSTradeScope
 			oTradeScope.InitializeIndicator();
 			
 			afSignalLine = new float[oDP.NumRec];
-			if (!(oTradeScope.GetResultsHistorical((COTDPBase)(object)oDP, !(mafParamValue[0] == System.Convert.ToSingle(0)), ref aoResults))) return false;
+			if (!(oTradeScope.GetResultsHistorical((COTDPBase)oDP, !(mafParamValue[0] == 0f), ref aoResults))) return false;
 			
 			for (iBar = 2; iBar <= oDP.NumRec - 1; iBar ++)
 			{
@@ -261,8 +261,8 @@ namespace NSTradeScope
 				if (!(oResult is null))
 				{
 					nCount = oResult.Probabilities.Length;
-					fAverageXSell = System.Convert.ToSingle(0);
-					fAverageXBuy = System.Convert.ToSingle(0);
+					fAverageXSell = 0f;
+					fAverageXBuy = 0f;
 					nCountBuy = 0;
 					nCountSell = 0;
 					for (iProbability = 0; iProbability <= nCount - 1; iProbability ++)
