@@ -181,7 +181,7 @@ namespace NSVATS
                 oPlot.PlotFullScaleAuto(ref afDisplayLow, ref afDisplayHigh);
 
                 //add signals to plot
-                oPlot.PlotFullSignals((CSignalsExBase)(object)oSignals, ref afTSI, ref afTSI);
+                oPlot.PlotFullSignals((CSignalsExBase)oSignals, ref afTSI, ref afTSI);
             }
         }
     }

@@ -179,7 +179,7 @@ namespace NSVATS
                 // The scale comes from the fixed display bounds, not from the TSI values.
                 oPlot.PlotFullScaleAuto(ref afDisplayLow, ref afDisplayHigh);
                 //add signals to plot
-                oPlot.PlotFullSignals((CSignalsExBase)(object)oSignals, ref afTSI, ref afTSI);
+                oPlot.PlotFullSignals((CSignalsExBase)oSignals, ref afTSI, ref afTSI);
             }
         }
     }
