@@ -150,7 +150,7 @@ namespace QUATEVEX
             };
             // Relies on the data provider also being a COTDPBase; any other provider type throws
             // here.
-            CCalculationsBase oCalc = ((COTDPBase)(object)oDP).GetDPCalculation(enuDPCalculationType.MOVINGAVG, enuTerm.SHORT_TERM, ref afCalcParams);
+            CCalculationsBase oCalc = ((COTDPBase)oDP).GetDPCalculation(enuDPCalculationType.MOVINGAVG, enuTerm.SHORT_TERM, ref afCalcParams);
 
             afMovAvg = oCalc.ArraySingleData(0);
         }
