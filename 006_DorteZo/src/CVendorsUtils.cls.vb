@@ -393,7 +393,7 @@ Public Class CVendorsUtils
                                                   , ByVal nSymbolType As enuSymbolType _
                                                   , ByRef asNirvSymbols() As String _
                                                   ) As Boolean
-        'ParIs!58409 Comtrade Symbol contains '/' at the beginning, which is a Dalriza Symbol convention and should be removed
+        'Comtrade Symbol contains '/' at the beginning, which is a Dalriza Symbol convention and should be removed
         If nVendorID = 14 Then
             If sVendorSymbolBase.StartsWith("/") Then
                 sVendorSymbolBase = sVendorSymbolBase.Substring(1)
