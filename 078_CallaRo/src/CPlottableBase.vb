@@ -880,7 +880,6 @@ Public MustInherit Class CPlottableBase
 		' Without display settings, the display ranges share the optimisation arrays. A later
 		' SetParameterMinValue or SetParameterMaxValue then also moves the displayed limits.
 		If mbParamDisplaySet = False Then
-			'neu, Fehler 9739
 			mafMinDisplayValue = afParamMinValue
 			mafMaxDisplayValue = afParamMaxValue
 		End If
