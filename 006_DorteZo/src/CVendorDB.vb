@@ -1793,13 +1793,11 @@ Public Class CVendorDB
         Static s_sPuts() As String = {"M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X"}
         Dim sMonthCode As String
         Dim sStrike As String
-        Dim sSymbol As String
 
         sMonthCode = If(bCall, s_sCalls(dExpirationDate.Month - 1), s_sPuts(dExpirationDate.Month - 1))
         sStrike = String.Format("{0:000.00}", fStrikePrice).Replace(".", String.Empty)
 
-        sSymbol = "/" & sOptionRoot & sMonthCode & String.Format("{0:00}{1:00}", dExpirationDate.Day, dExpirationDate.Year - 2000) & sStrike & ".U"
-        Return sSymbol
+        Return "/" & sOptionRoot & sMonthCode & String.Format("{0:00}{1:00}", dExpirationDate.Day, dExpirationDate.Year - 2000) & sStrike & ".U"
 
     End Function
 
