@@ -87,11 +87,9 @@ Public Class CNSP35System
     End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Int32
-        Dim nEquityPos As Int32
 
         ' 200 bars matches the longest lookback, the 200-bar EMA.
-        nEquityPos = 200
-        Return nEquityPos
+        Return 200
     End Function
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CallaRo.CNSDPBase, ByVal oSignals As CallaRo.CSignalsBase, ByVal oIndicators As CallaRo.CIndicatorLibBase)
