@@ -69,9 +69,7 @@ Public Class CSystemVortexSpread : Inherits CSystemBase
   ''' Warmup is the largest Periods value allowed, so for the default range it is 100 bars.
   ''' </summary>
   Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Int32
-    Dim lPeriod As Int32
-    lPeriod = CInt(afMaxParm(0))
-    Return lPeriod
+    Return CInt(afMaxParm(0))
   End Function
   Public Overrides Sub CreateSignals(ByVal lStartRec As Int32, ByVal lEndRec As Int32, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
     'If generating a plot, call DynamicSystems.CreatePlot, else
