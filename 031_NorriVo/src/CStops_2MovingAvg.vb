@@ -415,7 +415,6 @@ Public Class CStops_2MovingAvg
                                ByVal bLong As Boolean, _
                                ByRef bActive As Boolean) As Single
       Dim lBarNum As Integer
-      Dim fDiff As Single
       Dim afPosHigh() As Single
       Dim afPosLow() As Single
       Dim fPrevMovingAvg As Single
@@ -460,8 +459,7 @@ Public Class CStops_2MovingAvg
          End If
       Next lBarNum
 
-      fDiff = IIf(bLong, fPrevMovingAvg - fStopLevel, fStopLevel - fPrevMovingAvg)
-      Return fDiff
+      Return IIf(bLong, fPrevMovingAvg - fStopLevel, fStopLevel - fPrevMovingAvg)
    End Function
 
    ''' <summary>
