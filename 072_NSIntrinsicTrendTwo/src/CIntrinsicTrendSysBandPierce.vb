@@ -55,11 +55,9 @@ Public Class CIntrinsicTrendSysBandPierce
     End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Dim nMax As Integer
 
         ' Maxima of 10 and 100 give a warmup of 100 bars.
-        nMax = Math.Max(CInt(afMaxParam(0)), CInt(afMaxParam(2)))
-        Return nMax
+        Return Math.Max(CInt(afMaxParam(0)), CInt(afMaxParam(2)))
     End Function
 
     Private Sub RunSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean)
