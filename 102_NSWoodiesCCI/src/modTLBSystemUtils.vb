@@ -180,7 +180,7 @@ Module modTLBSystemUtils
         bProblem = bProblem Or CType(tPattern.oBlob, CPatternTrendlines.CBlob).bHasError
 
         Dim nX1, nX2 As Integer
-        Dim fY1, fY2, fY3 As Single
+        Dim fY1, fY2 As Single
         Dim dSlope, dYIntercept As Double
 
         If bProblem Then
@@ -197,8 +197,7 @@ Module modTLBSystemUtils
         'find the slope that gets us to the pivot
         CLeastSquares.PointSlope(nX1, fY1, nX2, fY2, dSlope, dYIntercept, 0.0F)
         'setup the 3rd point and find it's value. 
-        fY3 = CSng(CLeastSquares.Value(dSlope, dYIntercept, nX3))
-        Return fY3
+        Return CSng(CLeastSquares.Value(dSlope, dYIntercept, nX3))
     End Function
     ''' <summary>
     ''' Marks one signal per result at its end bar, using the indicator value there. Results whose
