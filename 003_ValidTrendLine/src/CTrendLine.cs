@@ -113,8 +113,6 @@ namespace ValidTrendLine
 
     public double Slope(enuPolyOrder nOrder, int lBars, int lPoint)
     {
-      double Slope_functionReturnValue;
-
       double lfTemp1;
       double lfTemp2;
       double lfSlope = 0;
@@ -149,23 +147,17 @@ namespace ValidTrendLine
         lfSlope = 0.0;
       }
 
-      Slope_functionReturnValue = lfSlope;
-
-      return Slope_functionReturnValue;
+      return lfSlope;
     }
 
     public bool IsGoodFit(enuPolyOrder nOrder, int lBars)
     {
-      bool IsGoodFit_functionReturnValue;
-      IsGoodFit_functionReturnValue = madblCoefR2[(int)nOrder, lBars] >= mfRSquared;
-      return IsGoodFit_functionReturnValue;
+      return madblCoefR2[(int)nOrder, lBars] >= mfRSquared;
     }
 
     // Returns 0 if no value found
     public int BestR2(enuPolyOrder nOrder, int nMin, int nMax)
     {
-      int BestR2_functionReturnValue = default(int);
-
       int lBest = 0;
       int i;
       double lfBest = 0;
@@ -179,9 +171,7 @@ namespace ValidTrendLine
         }
       }
 
-      BestR2_functionReturnValue = lBest;
-
-      return BestR2_functionReturnValue;
+      return lBest;
     }
 
     public bool IsMonotonic(int lBars)
@@ -435,17 +425,13 @@ namespace ValidTrendLine
 
     private bool IsZero(double fArg)
     {
-      bool IsZero_functionReturnValue;
-      IsZero_functionReturnValue = Math.Abs(fArg) < mfALMOST_ZERO;
-      return IsZero_functionReturnValue;
+      return Math.Abs(fArg) < mfALMOST_ZERO;
     }
 
     private bool IsGoodIndex(int lBars)
     {
-      bool IsGoodIndex_functionReturnValue;
       // Valid lengths run from 1 to mlSize; index 0 of the arrays is unused.
-      IsGoodIndex_functionReturnValue = lBars >= 1 & lBars <= mlSize;
-      return IsGoodIndex_functionReturnValue;
+      return lBars >= 1 & lBars <= mlSize;
     }
 
     private void ZeroData()
