@@ -45,10 +45,10 @@ Public Module modSystemSignals
                 'do nothing as either does not have a valid value to compare, with the associated bar date
             ElseIf afData1(l) > afData2(l) AndAlso afData1(l - 1) <= afData2(l - 1) Then
                 oSignals.AddSignalToPlot(enuSignals.Long, l, 0)                  ' create a Legend for the signals
-                oSignals.AddSignalToPlot(enuSignals.Long, l, afData1(l), -2)     ' create the Signal, on the Indicator
+                oSignals.AddSignalToPlot(enuSignals.Long, l, afData1(l), enuPCDChartZone.enuChartZoneSystemPlot)     ' create the Signal, on the Indicator
             ElseIf afData1(l) < afData2(l) AndAlso afData1(l - 1) >= afData2(l - 1) Then
                 oSignals.AddSignalToPlot(enuSignals.Short, l, 0)
-                oSignals.AddSignalToPlot(enuSignals.Short, l, afData1(l), -2)
+                oSignals.AddSignalToPlot(enuSignals.Short, l, afData1(l), enuPCDChartZone.enuChartZoneSystemPlot)
             End If
 
         Next l
@@ -91,14 +91,14 @@ Public Module modSystemSignals
             If nXovrDirection = 1 Then
                 If (afData1(l) - afData2(l)) > (afVol(l) * fBound) Then
                     oSignals.AddSignalToPlot(enuSignals.Long, l, 0)  ' create a Legend for the signals
-                    oSignals.AddSignalToPlot(enuSignals.Long, l, afData1(l), -2)  ' create the Signal, on the Indicator
+                    oSignals.AddSignalToPlot(enuSignals.Long, l, afData1(l), enuPCDChartZone.enuChartZoneSystemPlot)  ' create the Signal, on the Indicator
                     ' Disarm so one cross yields at most one signal.
                     nXovrDirection = 0
                 End If
             ElseIf nXovrDirection = 2 Then
                 If (afData1(l) - afData2(l)) < (-afVol(l) * fBound) Then
                     oSignals.AddSignalToPlot(enuSignals.Short, l, 0)
-                    oSignals.AddSignalToPlot(enuSignals.Short, l, afData1(l), -2)
+                    oSignals.AddSignalToPlot(enuSignals.Short, l, afData1(l), enuPCDChartZone.enuChartZoneSystemPlot)
                     nXovrDirection = 0
                 End If
             End If
@@ -199,7 +199,7 @@ Public Module modSystemSignals
                             If fSlopeIndic < -fSlopeTolIndic Then
                                 If fSlopePrice > fSlopeTolClose Then
                                     oSignals.AddSignalToPlot(enuSignals.Short, l, 0)
-                                    oSignals.AddSignalToPlot(enuSignals.Short, l, afIndicator(l), -2)
+                                    oSignals.AddSignalToPlot(enuSignals.Short, l, afIndicator(l), enuPCDChartZone.enuChartZoneSystemPlot)
                                     If bPlot Then
                                         oPlot.PlotFullLine(lPrevPeak, afIndicator(lPrevPeak), lCurrPeak, afIndicator(lCurrPeak), anLineColor(1), anLineStyle(1), anLineWidth(1), afMin, afMax)
                                         oPlot.PlotPriceLine(lPrevPeak, afPrice(lPrevPeak), lCurrPeak, afPrice(lCurrPeak), anLineColor(1), anLineStyle(1), anLineWidth(1))
@@ -234,7 +234,7 @@ Public Module modSystemSignals
                             If fSlopeIndic > fSlopeTolIndic Then
                                 If fSlopePrice < -fSlopeTolClose Then
                                     oSignals.AddSignalToPlot(enuSignals.Long, l, 0)
-                                    oSignals.AddSignalToPlot(enuSignals.Long, l, afIndicator(l), -2)
+                                    oSignals.AddSignalToPlot(enuSignals.Long, l, afIndicator(l), enuPCDChartZone.enuChartZoneSystemPlot)
                                     If bPlot Then
                                         oPlot.PlotFullLine(lPrevValley, afIndicator(lPrevValley), lCurrValley, afIndicator(lCurrValley), anLineColor(1), anLineStyle(1), anLineWidth(1), afMin, afMax)
                                         oPlot.PlotPriceLine(lPrevValley, afPrice(lPrevValley), lCurrValley, afPrice(lCurrValley), anLineColor(1), anLineStyle(1), anLineWidth(1))
@@ -362,7 +362,7 @@ Public Module modSystemSignals
                                     oPlot.PlotFullLine(lLastPeak, afIndicator(lLastPeak), anPeaks(l), afIndicator(anPeaks(l)), anLineColor(nLineIndex + 1), anLineStyle(nLineIndex + 1), anLineWidth(nLineIndex + 1), afMin, afMax)
                                 End If
                                 oSignals.AddSignalToPlot(enuSignals.Short, l, 0)
-                                oSignals.AddSignalToPlot(enuSignals.Short, l, afIndicator(l), -2)
+                                oSignals.AddSignalToPlot(enuSignals.Short, l, afIndicator(l), enuPCDChartZone.enuChartZoneSystemPlot)
                             End If
                         End If
                     End If
@@ -382,7 +382,7 @@ Public Module modSystemSignals
                                     oPlot.PlotFullLine(lLastValley, afIndicator(lLastValley), anValleys(l), afIndicator(anValleys(l)), anLineColor(nLineIndex + 1), anLineStyle(nLineIndex + 1), anLineWidth(nLineIndex + 1), afMin, afMax)
                                 End If
                                 oSignals.AddSignalToPlot(enuSignals.Long, l, 0)
-                                oSignals.AddSignalToPlot(enuSignals.Long, l, afIndicator(l), -2)
+                                oSignals.AddSignalToPlot(enuSignals.Long, l, afIndicator(l), enuPCDChartZone.enuChartZoneSystemPlot)
                             End If
                         End If
                     End If
@@ -415,14 +415,14 @@ Public Module modSystemSignals
                 If afData(l) > fBound(l) Then
                     If fBound(l) <> 0 Then ' an indicator cannot have 0 as Boundary
                         oSignals.AddSignalToPlot(enuSignals.Long, l, 0)  ' create a Legend for the signals
-                        oSignals.AddSignalToPlot(enuSignals.Long, l, afData(l), -2)  ' create the Signal, on the Indicator
+                        oSignals.AddSignalToPlot(enuSignals.Long, l, afData(l), enuPCDChartZone.enuChartZoneSystemPlot)  ' create the Signal, on the Indicator
                     End If
                 End If
             ElseIf afData(l) < 0 AndAlso afData(l - 1) > 0 Then
                 If afData(l) < -fBound(l) Then
                     If -fBound(l) <> 0 Then ' an indicator cannot have 0 as Boundary
                         oSignals.AddSignalToPlot(enuSignals.Short, l, 0)  'Generate Short Signal
-                        oSignals.AddSignalToPlot(enuSignals.Short, l, afData(l), -2)
+                        oSignals.AddSignalToPlot(enuSignals.Short, l, afData(l), enuPCDChartZone.enuChartZoneSystemPlot)
                     End If
                 End If
             End If
