@@ -106,7 +106,7 @@ Public Class CStopCTX1
         If Not (oIndicators.indRelStrengthIndex(0, lNumRec, afClose, nRSIlength, afRSI)) Then Exit Sub
 
         ' The scan never starts before bar nRSIlength.
-        If lEntryRec < nRSIlength Then lEntryRec = CInt(nRSIlength)
+        If lEntryRec < nRSIlength Then lEntryRec = nRSIlength
 
         ' This is set before the scan, so the stop is active even when no bar qualifies and
         ' nExitBar is left unchanged.
