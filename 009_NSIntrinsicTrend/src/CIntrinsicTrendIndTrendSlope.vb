@@ -229,9 +229,9 @@ Public Class CIntrinsicTrendIndTrendSlope
             ElseIf (nID - nPivot > nPeriods) Then
                 ' Example with Periods 5: a centre of 100 five bars back and 103 now gives
                 ' 100*3/(5*100) = 0.6 percent per bar.
-                afSlope(nID) = 100 * CSng(afCenter(nID) - afCenter(nID - nPeriods)) / (CSng(nPeriods) * CSng(afCenter(nID - nPeriods)))
+                afSlope(nID) = 100 * (afCenter(nID) - afCenter(nID - nPeriods)) / (CSng(nPeriods) * afCenter(nID - nPeriods))
             ElseIf (afCenter(nPivot) > 0) Then
-                afSlope(nID) = 100 * CSng(afCenter(nID) - afCenter(nPivot)) / (CSng(nID - nPivot) * CSng(afCenter(nPivot)))
+                afSlope(nID) = 100 * (afCenter(nID) - afCenter(nPivot)) / (CSng(nID - nPivot) * afCenter(nPivot))
             Else
                 afSlope(nID) = 0
             End If
