@@ -90,8 +90,8 @@ Public Class CSysHarmonicPatterns
 
     ' Parameter layout: 0 is pivot sense, 1 is ATR periods, 2 is the ATR multiple for the trigger,
     ' and 3 to 8 are pattern switches.
-    Dim fATRMult As Single = CSng(mafParamValue(2))
-    Dim fSense As Single = CSng(mafParamValue(0))
+    Dim fATRMult As Single = mafParamValue(2)
+    Dim fSense As Single = mafParamValue(0)
     Dim nATRPeriods As Integer = CInt(mafParamValue(1))
 
     Dim i As Integer
