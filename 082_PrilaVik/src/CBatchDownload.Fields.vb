@@ -1,4 +1,4 @@
-' Written for this project from the callers in CBatchDownload.2-.8 and frmBatchDownload: the
+' Written for this project from the callers in the other CBatchDownload files and frmBatchDownload: the
 ' batch download's state (what DownloadBatch was asked for, the active download, the history
 ' update's thread and stage), the transfer and history-update states, the delegate of its
 ' DownloadStatus event, and the fields of its nested state classes.

@@ -143,7 +143,7 @@ Partial Public Class CBatchDownload
     End Sub
     Partial Private Class CDownloadStatus
     End Class
-#If False Then ' A repeat of CBatchDownload.6.vb's CMultiBars, which is built (see README)
+#If False Then ' A repeat of CBatchDownload.QuotesAndStatus.vb's CMultiBars, which is built (see README)
     Partial Private Class CMultiBars
         Public Sub New(ByVal tSymbol As TypeSymbol, ByVal nCapacity As Integer)
             mtSymbol = tSymbol

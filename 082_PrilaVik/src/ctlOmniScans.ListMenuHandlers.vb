@@ -1,6 +1,6 @@
 ' Written for this project from their callers: the menu and button handlers that
-' ctlOmniScans.ctl.2.vb joins with AddHandler (lists and folders: add, delete, clone, rename,
-' export, import, backup, restore, convert), the criteria-rule helpers of ctlOmniScans.3.vb
+' ctlOmniScans.PropertiesAndTree.vb joins with AddHandler (lists and folders: add, delete, clone, rename,
+' export, import, backup, restore, convert), the criteria-rule helpers of ctlOmniScans.SortAndUpdateInterval.vb
 ' (OnAddCriteriaRule, CriteriaRuleUpdated, DisplayCompileErrors) and the panes of the selected
 ' list's start lists and rules. Each does its work through the symbol-list manager
 ' (goSymbolListManager) and shows the lists again.
