@@ -21,8 +21,8 @@ Partial Public Class CClientDatabase
     ' The version of the database (DBInfo, as DatabaseVersion reads it) is kept as it is: the
     ' schema changes come from the server's packages (UpdateDatabaseDefinition)
     Private Sub CheckVersion()
-        moDBVersion = New Version(CStr(moIni.LoadData("DBInfo", "DatabaseVersion", moVersion_27.ToString())))
-        moOSVersion = New Version(CStr(moIni.LoadData("DBInfo", "OmniScanVersion", moOSVersion_1.ToString())))
+        moDBVersion = New Version(moIni.LoadData("DBInfo", "DatabaseVersion", moVersion_27.ToString()))
+        moOSVersion = New Version(moIni.LoadData("DBInfo", "OmniScanVersion", moOSVersion_1.ToString()))
     End Sub
 
     ''' <summary>Loads the symbols table into memory (SymbolsTable); bDatabases also opens the databases again</summary>
