@@ -240,12 +240,12 @@ Partial Public Class CSymbolListManager
 	End Function
 	
 	Private Function BackupSymbolLists(ByVal oFolderColl As CSymbolListFolderCollection, ByVal bManual As Boolean) As Boolean
-		Dim sBackupData_Renamed As String = ""
+		Dim sBackupData As String = ""
 		Dim sOTLFilePath As String = ""
 		Dim sWriter As StreamWriter
 		
 		' If the export fails, any earlier backup file is left as it was.
-		If Not CreateXMLListDefinition(sBackupData_Renamed, oFolderColl) Then
+		If Not CreateXMLListDefinition(sBackupData, oFolderColl) Then
 			NSMsgBox("The OmniScan lists failed to export correctly." & vbCrLf & vbCrLf & "OmniScan List backup was not performed.", MsgBoxStyle.Exclamation, "OmniScan Backup")
 			BackupSymbolLists = False
 			Exit Function
@@ -258,7 +258,7 @@ Partial Public Class CSymbolListManager
 			sWriter = New StreamWriter(sOTLFilePath)
 			Try
 				' backup for first time
-				sWriter.Write(sBackupData_Renamed)
+				sWriter.Write(sBackupData)
 				sWriter.Flush()
 			Finally
 				sWriter.Close()
@@ -304,12 +304,12 @@ Partial Public Class CSymbolListManager
 	End Function
 	
 	Private Function SaveXMLListDefinition(ByVal sXMLListDefinition As String, ByVal sDefaultFileName As String, ByVal bEncode As Boolean) As Boolean
-		Dim sOTLFilePath_Renamed As String = ""
+		Dim sOTLFilePath As String = ""
 		
 		' A cancelled dialog returns False and writes nothing.
-		If GetSaveFileName(sOTLFilePath_Renamed, GetOmniScanApplicationDataPath, sDefaultFileName) Then
+		If GetSaveFileName(sOTLFilePath, GetOmniScanApplicationDataPath, sDefaultFileName) Then
 			Dim sWriter As StreamWriter
-			sWriter = New StreamWriter(sOTLFilePath_Renamed)
+			sWriter = New StreamWriter(sOTLFilePath)
 			Try
 				sWriter.Write(sXMLListDefinition)
 				sWriter.Flush()

@@ -152,6 +152,6 @@ Imports CALMEVIA
     ''' </summary>
     Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer,
                                                                            ByVal wParam As Integer,
-                                                                           ByVal Int32 As Integer) As Integer
+                                                                           ByVal lParam As Integer) As Integer
 
 End Class
