@@ -81,8 +81,8 @@ Public Module modTypeLibUtils
         If GetCLSID(sProgID, tGUID) Then
             Try
                 oObject = CreateObject(sProgID)
-            Catch error_Renamed As System.Exception
-                Dim excep As System.Exception = error_Renamed
+            Catch ex As System.Exception
+                Dim excep As System.Exception = ex
                 Err.Clear()
                 modOTError.Log("SafeCreateObject; Error while creating object: '" & sProgID & "'")
             End Try
@@ -100,8 +100,8 @@ Public Module modTypeLibUtils
         If GetCLSID(sProgID, tGUID) Then
             Try
                 oObject = GetObject(sPath, sProgID)
-            Catch error_Renamed As System.Exception
-                Dim excep As System.Exception = error_Renamed
+            Catch ex As System.Exception
+                Dim excep As System.Exception = ex
                 Err.Clear()
                 modOTError.Log("SafeGetObject; Error while creating object: '" & sPath & "' ; '" & sProgID & "'")
             End Try
