@@ -82,7 +82,6 @@ Public Module modTypeLibUtils
             Try
                 oObject = CreateObject(sProgID)
             Catch ex As System.Exception
-                Dim excep As System.Exception = ex
                 Err.Clear()
                 modOTError.Log("SafeCreateObject; Error while creating object: '" & sProgID & "'")
             End Try
@@ -101,7 +100,6 @@ Public Module modTypeLibUtils
             Try
                 oObject = GetObject(sPath, sProgID)
             Catch ex As System.Exception
-                Dim excep As System.Exception = ex
                 Err.Clear()
                 modOTError.Log("SafeGetObject; Error while creating object: '" & sPath & "' ; '" & sProgID & "'")
             End Try
