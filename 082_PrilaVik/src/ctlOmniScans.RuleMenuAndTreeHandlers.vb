@@ -1,5 +1,5 @@
-' Written for this project: the handlers of ctlOmniScans' menus, tree and panels that no file joined
-' (../shared/EVENTS.md), from the names of the controls and the members the class has for them:
+' Written for this project: the handlers of ctlOmniScans' menus, tree and panels that no file joined,
+' from the names of the controls and the members the class has for them:
 ' the criteria rules of the selected list (add, edit, delete, move: the list saved and analysed
 ' again), its start lists, the list selected in the tree shown, the menus' items shown for the node
 ' they pop up on, the library's rules, moving a list, the tree's check boxes (a list analysed or
