@@ -114,8 +114,8 @@ Partial Public Class CClientDatabase
         If oRow Is Nothing Then Return False
         tInfo.tSymbol = New TypeSymbol(CStr(oRow("Symbol")), CStr(ScreenForNull(oRow("Country"), msCountry)), CStr(ScreenForNull(oRow("Exchange"), "")), CType(ScreenForNull(oRow("Type"), mnType), enuSymbolType))
         tInfo.tSymbol.sName = CStr(ScreenForNull(oRow("Name"), ""))
-        tInfo.dStartDate = CDate(ScreenForNull(oRow("StartDate"), #1/1/1900#))
-        tInfo.dEndDate = CDate(ScreenForNull(oRow("EndDate"), #1/1/1900#))
+        tInfo.dStartDate = CDate(ScreenForNull(oRow("StartDate"), INVALID_DATE))
+        tInfo.dEndDate = CDate(ScreenForNull(oRow("EndDate"), INVALID_DATE))
         tInfo.tLastBar.SetQuote(CSng(ScreenForNull(oRow("Open"), 0.0)), CSng(ScreenForNull(oRow("High"), 0.0)), CSng(ScreenForNull(oRow("Low"), 0.0)), CSng(ScreenForNull(oRow("Close"), 0.0)), CSng(ScreenForNull(oRow("Volume"), 0.0)))
         tInfo.fPrevClose = CSng(ScreenForNull(oRow("PrevClose"), 0.0))
         ' The sector, group and subgroup ids as GetSymbols reads them: Zacks' or Morningstar's, by the globals' choice
@@ -142,7 +142,7 @@ Partial Public Class CClientDatabase
     ''' <summary>The symbol's dates and last bar after its history was saved</summary>
     Public Function SetHistoryInfo(ByVal sSymbol As String, ByVal tInfo As TypeHistoryInfo, ByVal bRefresh As Boolean) As Boolean
         Dim n As Integer
-        If tInfo.dStartDate > #1/1/1900# Then
+        If tInfo.dStartDate > INVALID_DATE Then
             n = ExecuteParams("UPDATE [Symbols] SET StartDate = ?, EndDate = ?, [Open] = ?, High = ?, Low = ?, [Close] = ?, Volume = ?, PrevClose = ? WHERE Symbol = ?",
                               tInfo.dStartDate, tInfo.dEndDate, tInfo.tLastBar.fOpen, tInfo.tLastBar.fHigh, tInfo.tLastBar.fLow, tInfo.tLastBar.fClose, tInfo.tLastBar.fVolume, tInfo.fPrevClose, sSymbol)
         Else
