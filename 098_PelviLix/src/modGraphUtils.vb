@@ -248,8 +248,8 @@ Public Module modGraphUtils
 		End If
 	End Function
 
-	Public Function DisTypePoints(ByRef p1 As TypePoint, ByRef p2 As TypePoint) As Single
-		DisTypePoints = System.Math.Sqrt(System.Math.Abs(((p2.dX - p1.dX) ^ 2) + (p2.dY - p1.dY) ^ 2))
+	Public Function DistanceBetweenPoints(ByRef p1 As TypePoint, ByRef p2 As TypePoint) As Single
+		DistanceBetweenPoints = System.Math.Sqrt(System.Math.Abs(((p2.dX - p1.dX) ^ 2) + (p2.dY - p1.dY) ^ 2))
 	End Function
 
 	Public Function IntersectLineLine(ByRef tyA1 As TypePoint, ByRef tyA2 As TypePoint, ByRef tyB1 As TypePoint, _
@@ -394,7 +394,7 @@ Public Module modGraphUtils
 
 			For nIdx = 0 To 3
 				If (abIntersect(nIdx)) Then
-					dDist = DisTypePoints(tyP1, atyPointInt(nIdx))
+					dDist = DistanceBetweenPoints(tyP1, atyPointInt(nIdx))
 
 					If (dDist < dMinDist) Then
 						dMinDist = dDist
@@ -417,7 +417,7 @@ Public Module modGraphUtils
 
 			For nIdx = 0 To 3
 				If (abIntersect(nIdx) And (nNumInt = 1 Or Not (nIdx = nInitOnRect))) Then
-					dDist = DisTypePoints(tyP2, atyPointInt(nIdx))
+					dDist = DistanceBetweenPoints(tyP2, atyPointInt(nIdx))
 
 					If (dDist < dMinDist) Then
 						dMinDist = dDist
