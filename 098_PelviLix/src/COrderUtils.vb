@@ -1330,7 +1330,7 @@ Public Class COrderUtils
         nRec = oDP.FindRecordByDate(dDate)
         ' A date before the first record (and after 1/1/1970) maps to record 0. Any other miss
         ' returns whatever the series lookup gave.
-        If nRec < 0 And CDate(dDate) > #1/1/1970# And oDP.Date(0) >= CDate(dDate) Then
+        If nRec < 0 And dDate > #1/1/1970# And oDP.Date(0) >= dDate Then
             'specified date is older than the first record found in the available data; thus, use the first record
             nRec = 0
         End If
