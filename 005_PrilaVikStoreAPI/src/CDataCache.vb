@@ -72,7 +72,7 @@ Public Class CDataCache
             aCopy = Array.CreateInstance(afValues.GetValue(0).GetType(), afValues.Length)
             afValues.CopyTo(aCopy, 0)
         Else
-            aCopy = CType(afValues, System.Array)
+            aCopy = afValues
         End If
         ' Hashtable.Add raises ArgumentException if the key already exists, so use UpdateItem
         ' to replace a value.
