@@ -667,7 +667,7 @@ Public Class CDistributionConn
             mbConnected = True
          End SyncLock
       Else
-         Throw GetException(New CPriviNix(CType(eError, enuGardaRix), String.Format("Logon into Distribution server (Mode={0}) failed: {1}", CInt(mnEODMode), CPriviNix.ErrorCodeToString(CType(eError, enuGardaRix)))))
+         Throw GetException(New CPriviNix(eError, String.Format("Logon into Distribution server (Mode={0}) failed: {1}", CInt(mnEODMode), CPriviNix.ErrorCodeToString(eError))))
       End If
    End Sub
    Private Sub Logout()
