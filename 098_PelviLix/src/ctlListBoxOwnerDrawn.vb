@@ -56,11 +56,11 @@ Partial Public Class ctlListBoxOwnerDrawn
         Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, New Font(Me.Font, nFontStyle), oColor, New String() {sText1, sText2}))
     End Sub
     Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal nFontStyle As System.Drawing.FontStyle, ByVal fFontSize As Single, ByVal oColor As System.Drawing.Color) Implements CallaRo.IOTListBoxOwnerDrawn.Add
-        Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, New Font(Me.Font.FontFamily, fFontSize, nFontStyle), CType(oColor, Color), New String() {sText1, sText2}))
+        Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, New Font(Me.Font.FontFamily, fFontSize, nFontStyle), oColor, New String() {sText1, sText2}))
     End Sub
     Overloads Sub Add(ByVal sText1 As String, ByVal sText2 As String, ByVal oFont As System.Drawing.Font, ByVal oColor As System.Drawing.Color) Implements CallaRo.IOTListBoxOwnerDrawn.Add
         ' The caller keeps ownership of oFont; the row disposes only its clone.
-        Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, CType(oFont.Clone, Font), CType(oColor, Color), New String() {sText1, sText2}))
+        Me.lstOwnerDrawn.Items.Add(New CListBoxOwnerDrawn(CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn.Data, CType(oFont.Clone, Font), oColor, New String() {sText1, sText2}))
     End Sub
 
     ''' <summary>
@@ -97,7 +97,7 @@ Partial Public Class ctlListBoxOwnerDrawn
         End Sub
         Public Sub New(ByVal nType As CallaRo.IOTListBoxOwnerDrawn.enuOwnerDrawn, ByVal oFont As Font, ByVal oColor As Color, ByVal asText() As String)
             mnType = nType
-            moFont = CType(oFont, Font)
+            moFont = oFont
             moColor = oColor
             masText = asText
         End Sub

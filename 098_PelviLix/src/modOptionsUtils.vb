@@ -698,7 +698,7 @@ Public Module modOptionsUtils
 
     'USE DAILY PRICE IF AVAILABLE
     If oDP.Periodicity = enuPeriodicity.enuFDS_CONTINUOUS AndAlso oDP.Compression = 1 Then
-      oDP1 = CType(oDP, CNSDPBase)
+      oDP1 = oDP
       nDailyRec = nRec
     Else
       oDP1 = CType(oDP.GetDP(enuDPConfirmation.enuFDS_CONTINOUS_UNCONFIRMED, enuPeriodicity.enuFDS_CONTINUOUS, 1), CNSDPBase)
