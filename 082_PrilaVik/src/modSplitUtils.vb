@@ -169,10 +169,10 @@ Module modSplitUtils
          End If
 
          If bDividends Then
-            afOpen(i) -= CSng(fSplitRatio)
-            afHigh(i) -= CSng(fSplitRatio)
-            afLow(i) -= CSng(fSplitRatio)
-            afClose(i) -= CSng(fSplitRatio)
+            afOpen(i) -= fSplitRatio
+            afHigh(i) -= fSplitRatio
+            afLow(i) -= fSplitRatio
+            afClose(i) -= fSplitRatio
          Else
             afOpen(i) *= fSplitRatio
             afHigh(i) *= fSplitRatio
@@ -206,10 +206,10 @@ Module modSplitUtils
          tQuote.fLow -= fSplitRatio
          tQuote.fClose -= fSplitRatio
       Else
-         tQuote.fOpen *= CSng(fSplitRatio)
-         tQuote.fHigh *= CSng(fSplitRatio)
-         tQuote.fLow *= CSng(fSplitRatio)
-         tQuote.fClose *= CSng(fSplitRatio)
+         tQuote.fOpen *= fSplitRatio
+         tQuote.fHigh *= fSplitRatio
+         tQuote.fLow *= fSplitRatio
+         tQuote.fClose *= fSplitRatio
          tQuote.fVolume = CSng(tQuote.fVolume / fSplitRatio)
       End If
    End Sub
