@@ -315,13 +315,13 @@ Public Class CSymbol
         mrsPaths.Seek("=", nPathIndex)
         If mrsPaths.NoMatch Then
             mrsPaths.AddNew()
-            mrsPaths.Fields("[Index]").Value = CShort(nPathIndex)
+            mrsPaths.Fields("[Index]").Value = nPathIndex
             mrsPaths.Fields("[Path]").Value = sPathName
             mrsPaths.Fields("[Count]").Value = 0
             mrsPaths.Update(dao.UpdateCriteriaEnum.dbUpdateRegular)
             mbInPaths = True
         End If
-        SetDBField("source", CShort(nPathIndex))
+        SetDBField("source", nPathIndex)
 
 
     End Sub

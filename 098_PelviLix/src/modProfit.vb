@@ -755,7 +755,7 @@ Public Module modProfit
                 '       for now, shoud branch down into GetOrderPts for the specific case of entry with end of PS
                 '           and if not do the old fashioned stuff
                 ' criteria for order to be included in the profit analysis:
-                If aoOrders(nOrder).nEntryRec >= CInt(nStartRec) Then
+                If aoOrders(nOrder).nEntryRec >= nStartRec Then
                     ' open position gets reflected in the last traded price of the high and low trigger variables acc.
 
                     ' calculate points!
