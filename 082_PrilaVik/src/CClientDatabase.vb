@@ -451,8 +451,7 @@ Partial Public Class CClientDatabase
 
     Public Property JustSetForPartialDownload() As Boolean
         Get
-            Dim bJustSetForPartialDownload As Boolean = moIni.LoadData("DBInfo", "JustSetForPartialDownload", False)
-            Return bJustSetForPartialDownload
+            Return moIni.LoadData("DBInfo", "JustSetForPartialDownload", False)
         End Get
         Set(ByVal value As Boolean)
             moIni.SaveData("DBInfo", "JustSetForPartialDownload", value)

@@ -2991,8 +2991,7 @@ Public Class COneHistoryFile
             Dim bType As Byte, nBarsOffset As Integer
             ' 12 + 2 + 16 + 1 + 4 = 35 bytes per symbol record. This matches what ToBinary writes
             ' when every string fits its width.
-            Dim nSize As Integer = SYM_LEN + COUNTRY_LEN + EXCHANGE_LEN + Len(bType) + Len(nBarsOffset)
-            Return nSize
+            Return SYM_LEN + COUNTRY_LEN + EXCHANGE_LEN + Len(bType) + Len(nBarsOffset)
         End Function
 
         'Service to calculate the total size of data (including the number of bars)
