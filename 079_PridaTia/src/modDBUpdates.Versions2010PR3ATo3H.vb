@@ -216,16 +216,16 @@ Partial Module modDBUpdates
         oWriter.Write(oTradePlan.TradePlanBase)
         ' This placeholder keeps the slot that the reader skips. The value in the old data is
         ' lost.
-        oWriter.Write(CBool(False)) '(B 1043)
-        oWriter.Write(oTradePlan.Started) '(B 1043)
-        oWriter.Write(oTradePlan.Completed) '(B 1043)
+        oWriter.Write(CBool(False))
+        oWriter.Write(oTradePlan.Started)
+        oWriter.Write(oTradePlan.Completed)
         oWriter.Write(oTradePlan.StartDate.ToOADate())
         oWriter.Write(oTradePlan.CompletedDate.ToOADate())
-        oWriter.Write(oTradePlan.CurrentStep)        '(B 1002)
+        oWriter.Write(oTradePlan.CurrentStep)
         oWriter.Write(oTradePlan.PreviousStep)
         oWriter.Write(oTradePlan.InitialQuantity)
         ' This placeholder fills the slot skipped on read, written as 0.
-        oWriter.Write(CDbl(0))  '(B 1035)
+        oWriter.Write(CDbl(0))
         oWriter.Write(oTradePlan.Steps.Count)
 
         For Each oTradeStep In oTradePlan.Steps
@@ -264,8 +264,8 @@ Partial Module modDBUpdates
 
         Dim oTradeCondition As CallaRo.ITradeCondition
 
-        oWriter.Write(CSng(0))  '(B 1035)
-        oWriter.Write(CBool(False)) '(B 1043)
+        oWriter.Write(CSng(0))
+        oWriter.Write(CBool(False))
         oWriter.Write(oTradeStep.Started)
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate())
@@ -303,7 +303,7 @@ Partial Module modDBUpdates
 
         oTradeCondition.ConditionType = CType(oReader.ReadInt16(), CallaRo.ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16(), CallaRo.ITradeCondition.enuVirtualType)
-        oReader.ReadBoolean() '(B 1043)
+        oReader.ReadBoolean()
 
         If oTradeCondition.ConditionType = CallaRo.ITradeCondition.enuConditionType.TradeConditionEntryStop Or _
            oTradeCondition.ConditionType = CallaRo.ITradeCondition.enuConditionType.TradeConditionStopsEntryStop Then
@@ -317,7 +317,7 @@ Partial Module modDBUpdates
         If oTradeCondition.ConditionType = CallaRo.ITradeCondition.enuConditionType.TradeConditionStops Or _
            oTradeCondition.ConditionType = CallaRo.ITradeCondition.enuConditionType.TradeConditionStopsEntryStop Then
 
-            If oTradeCondition.VirtualType = CallaRo.ITradeCondition.enuVirtualType.StopVirtualTime Then '(B 1011)
+            If oTradeCondition.VirtualType = CallaRo.ITradeCondition.enuVirtualType.StopVirtualTime Then
 
                 ' Names are stored with a one-byte length, so they hold at most 255 characters.
                 ' ReadChars counts characters in the reader's encoding, not bytes.
@@ -345,13 +345,13 @@ Partial Module modDBUpdates
                         ' parameter at the same position, ignoring case. A reordered or renamed
                         ' parameter keeps the stop's own value, but its bytes are still consumed.
                         If StrComp(sParameterName, oTradeCondition.Stop.ParameterName(lIdx2), CompareMethod.Text) = 0 Then _
-                            oTradeCondition.Stop.ParameterValue(lIdx2) = sParameterValue '(B 1018)
+                            oTradeCondition.Stop.ParameterValue(lIdx2) = sParameterValue
 
                     Next lIdx2
 
                     oTradeCondition.Stop.EntryCalcOption = oReader.ReadInt32
-                    oTradeCondition.Stop.UseClosePrice = oReader.ReadBoolean '(B 1035)
-                    oTradeCondition.Stop.Unit = oReader.ReadInt16 '(B 1039)
+                    oTradeCondition.Stop.UseClosePrice = oReader.ReadBoolean
+                    oTradeCondition.Stop.Unit = oReader.ReadInt16
 
                 Else
 
@@ -381,8 +381,8 @@ Partial Module modDBUpdates
                     Next lIdx2
 
                     oReader.ReadInt32()
-                    oReader.ReadBoolean() '(B 1035)
-                    oReader.ReadInt16() '(B 1039)
+                    oReader.ReadBoolean()
+                    oReader.ReadInt16()
 
                 End If
 
