@@ -411,7 +411,7 @@ Partial Public Class CBatchDownload
                         ' resets that status under the same condition.
                         If manSymbolType(nSymbolType) = enuSymbolType.enuStock Then
                             If gbOmniScanEntitled Then
-                                ' F12512 - Handle the case when a partial UPDATE happened
+                                ' Handle the case when a partial UPDATE happened
                                 If goDBCD.IsDatabaseSetForPartialBatchDownload("US", manSymbolType(nSymbolType)) = False Then
                                     If bData = False Then
                                         If goGlobals.DownloadCurrentFundamentals Then
@@ -435,8 +435,8 @@ Partial Public Class CBatchDownload
                                 TraceInfo("Updating history for {0}, OmniScans={1}...", manSymbolType(nSymbolType).ToString, gbOmniScanEntitled)
                                 UpdateHistoryForSymbolType("US", manSymbolType(nSymbolType), bData, bAnalyzeSymbolLists, bSelectesScansOnly, gbOmniScanEntitled, adHistoryProgressMinutes(nSymbolType), madLastUpdatedDate(nSymbolType))
                                 TraceInfo("Update history for {0} complete.", manSymbolType(nSymbolType).ToString)
-                                ' F13459 - Updated EOD entitlement. And we assume that if we got here, we got OmniScans
-                                ' F13487 - The EOD entitlement propagation has changed.
+                                ' Updated EOD entitlement. And we assume that if we got here, we got OmniScans
+                                ' The EOD entitlement propagation has changed.
                                 goDBCD.IsEntitledForOmniScan(GetOmniScanProductName, "US", manSymbolType(nSymbolType)) = gbOmniScanEntitled
                                 ' Set only when the stock update returns normally, which keeps the
                                 ' plain update below from running a second time. If it throws, the

@@ -364,7 +364,7 @@ Partial Public Class CSymbolListManager
 		'**************************************************************************
 		'** Routine : Get a filename to save OmniScan Config file
 		'**
-		'** Trace   : A000100809 651 Upgraded to VB.NET
+		'** Trace   : Upgraded to VB.NET
 		'**************************************************************************
 		Dim dlgSave As New SaveFileDialog()
 		

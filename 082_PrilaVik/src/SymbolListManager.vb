@@ -11,12 +11,12 @@ Imports PelviLix.modADOUtils
 Imports VeltaDor
 Imports CALMEVIA
 Imports NSIndicators
-Imports System.IO 'BZ1316
+Imports System.IO
 
 Partial Public Class CSymbolListManager
 
     'Supported Timeframes
-    Private mcolTimeframes As SortedList(Of CPeriod, CPeriod) 'BZ911AC5
+    Private mcolTimeframes As SortedList(Of CPeriod, CPeriod)
 
 #Region "Create / Destroy"
 #End Region
@@ -34,7 +34,7 @@ Partial Public Class CSymbolListManager
     ''' refreshes the SortedList of Timeframes supported by this instance of OmniScan
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub UpdateTimeframesCollection() 'BZ911AC5
+    Private Sub UpdateTimeframesCollection()
         mcolTimeframes.Clear()
         For Each lFolder As CSymbolListFolder In Folders
             For Each lList As CSymbolList In lFolder.Lists
@@ -68,7 +68,7 @@ Partial Public Class CSymbolListManager
         fdField.Required = bRequired
         ' Date defaults given as strings are converted to US format first; every other default
         ' is passed through unchanged.
-        If nType = dao.DataTypeEnum.dbDate And TypeOf (oDefaultValue) Is String Then : fdField.DefaultValue = modDBUtils.DateStringToUS(CStr(oDefaultValue)) 'BZ569
+        If nType = dao.DataTypeEnum.dbDate And TypeOf (oDefaultValue) Is String Then : fdField.DefaultValue = modDBUtils.DateStringToUS(CStr(oDefaultValue))
         Else : fdField.DefaultValue = oDefaultValue : End If
         ' Size only applies to text fields; nSize is ignored for every other type.
         If (nType = dao.DataTypeEnum.dbText) Then
@@ -179,7 +179,7 @@ Partial Public Class CSymbolListManager
         End If
     End Sub
 
-    'BZ1091 - BatchDownload UI (backend)
+    'BatchDownload UI (backend)
     'NOTE: Callback function when using Callback mode
     Private Sub SetProgressOverall(progressForm As frmBatchDownload, nProgress As Integer)
         ' With no form attached, progress and status updates do nothing.
@@ -188,7 +188,7 @@ Partial Public Class CSymbolListManager
         End If
     End Sub
 
-    'BZ1091 - BatchDownload UI (backend)
+    'BatchDownload UI (backend)
     'NOTE: Callback function when using Callback mode
     Private Sub SetStatusMessage(progressForm As frmBatchDownload, sMessage As String)
         If Not progressForm Is Nothing Then
@@ -207,7 +207,7 @@ End Class
 
 '#######################################################################################
 
-Public Class CTechnicalScans 'BZ911AC5, BZ1100041
+Public Class CTechnicalScans
     Private mbInitialized As Boolean
     Private mbCacheFileInitialized As Boolean
     Private mnSymbolType As CallaRo.enuSymbolType
@@ -235,7 +235,7 @@ Public Class CTechnicalScans 'BZ911AC5, BZ1100041
 #End Region
 
 #Region "Constants"
-    Public Enum enuScanFormulaType 'BZ1100041
+    Public Enum enuScanFormulaType
         enuInvalid = 0
         enuTechnicalFormula = 1
         enuFloatArray = 2

@@ -194,7 +194,7 @@ Public Class ctlNSDefineCriteria
                 If oOmniField.IsNumeric AndAlso (String.Compare(oOmniField.sName, "PREVCLOSE", True) <> 0) Then
                     'Do not show master sector numbers
                     If (oOmniField.sName.Length < 8) OrElse (String.Compare(oOmniField.sName.Substring(0, 8), "MGSECTOR", True) <> 0) Then
-                        'STRY0016060 - Fundamental Range Finder & ranking field selection
+                        'Fundamental Range Finder & ranking field selection
                         sScale = GetScale(nMultiplier, nPrecision, oOmniField.decMin, oOmniField.decMax)
 
                         cboFundamentalFields.Items.Add(oOmniField.sName & sScale)
@@ -216,12 +216,12 @@ Public Class ctlNSDefineCriteria
         End If
 
     End Sub
-    'STRY0016060 Function to get the scale for defined field for the selected index, set the multiplier and precision and label the currency in millions
+    'Function to get the scale for defined field for the selected index, set the multiplier and precision and label the currency in millions
     Private Function GetScale(ByRef nMultiplier As Integer, ByRef nPrecision As Integer, decMinValue As Decimal, decMaxValue As Decimal) As String
         Dim decTemp As Decimal
         Dim sTemp As String
 
-        'STRY0017178 - defaulting everything to 3 decimal places
+        'defaulting everything to 3 decimal places
         nPrecision = 3
         nMultiplier = 1
         decTemp = decMaxValue
@@ -235,7 +235,7 @@ Public Class ctlNSDefineCriteria
                 sTemp = " (millions)"
 
             Case decTemp < 1000
-                ' ALL DEFAULT TO THREE DECIMALS (STRY0017178)
+                ' ALL DEFAULT TO THREE DECIMALS
                 nPrecision = 3
                 sTemp = ""
 
