@@ -263,7 +263,7 @@ Public Class CPatternManager
         Dim nFirstRecToReturn As Integer
         Dim bAnyNewPatterns As Boolean
 
-        'VP 3155 Validates the correct symbol before each pattern search
+        'Validates the correct symbol before each pattern search
         nFirstRecToReturn = 0
         ' Results formed before the last mnMaxBars+1 bars are discarded. With 400 bars and
         ' mnMaxBars 250, the first kept bar is 400-1-250 = 149.
@@ -285,7 +285,6 @@ Public Class CPatternManager
             ' patterns whose LibraryID they are authorised for.
             oPattern = matPatternInfo(nPattern).Pattern
 
-            'VP 1461
             'Only analyze enabled patterns and patterns for which the user is licensed
             If matPatternInfo(nPattern).bEnabled AndAlso
                     ((oPattern.CPRM3 AndAlso goSecurity.AuthorizedCPRM3()) OrElse
@@ -396,13 +395,13 @@ Public Class CPatternManager
     Private Function CompareResults(ByVal atResults1() As CPatternBase.TypePatternResult, ByVal atResults2() As CPatternBase.TypePatternResult) As Integer
         Dim nIndex As Integer
         Dim nCompare As Integer
-        'VP 3156 Pattern results objects are not getting evaluated as Nothing.
+        'Pattern results objects are not getting evaluated as Nothing.
         If atResults1 Is Nothing And atResults2 Is Nothing Then
             Return 0
         ElseIf (atResults1 Is Nothing) Xor (atResults2 Is Nothing) Then
             Return 1
         Else
-            'VP 3160 invalid cast exception when RangeBound of Pattern is active.
+            'invalid cast exception when RangeBound of Pattern is active.
             nCompare = atResults1.Length.CompareTo(atResults2.Length)
             If nCompare <> 0 Then
                 Return nCompare
@@ -525,7 +524,6 @@ Public Class CPatternManager
             Exit Sub
         End If
 
-        'VP 3155
         If mnPatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityNone Then Exit Sub
 
         ' An nEndRec past the data is clamped to the last bar.
@@ -548,7 +546,7 @@ Public Class CPatternManager
         ' ValidFinalPattern.
         atResults = moResults.LoadResults(oDP.Date(nStartRec), oDP.Date(nEndRec), enuPatternPower.enuPriceStrong, oDP)
         If atResults IsNot Nothing AndAlso atResults.Length > 0 Then
-            'VP 3155 If patterns are not ordered by the date, the final strength which is last set is overwriting the
+            'If patterns are not ordered by the date, the final strength which is last set is overwriting the
             'results for the Plot. Starting iteration over atResults from end to start so that its set based on the pattern strength precedence.
             'Stronger pattern is plotted. 
             For nPatternType = enuPatternPower.enuPriceStrong To enuPatternPower.enuPriceReversalWeak
@@ -683,7 +681,6 @@ Public Class CPatternManager
         End If
         moDisplaySettings = New CNSDisplaySettings(oINI)
 
-        'VP 1461
         mnAssistantVisibility = oINI.LoadData("Patterns", "AssistantVisibility", CInt(mnAssistantVisibility))
 
         ' Without the patterns or CPRM3 licence, the stored PatternVisibility is ignored and
@@ -692,7 +689,7 @@ Public Class CPatternManager
             mnPatternVisibility = oINI.LoadData("Patterns", "PatternVisibility", CInt(mnPatternVisibility))
             mnRightEdge = oINI.LoadData("Patterns", "RightEdge", mnRightEdge)
         Else
-            'VP 1461 Default user settings for CPRM4 unauthorized processor/user to highest details case.
+            'Default user settings for CPRM4 unauthorized processor/user to highest details case.
             mnPatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge
             mnRightEdge = oINI.LoadData("Patterns", "RightEdge", mnRightEdge)
         End If
@@ -831,7 +828,7 @@ Public Class CPatternManager
 
             frmPatternsCPRM3.Dispose()
         ElseIf goSecurity.AuthorizedPatterns() Then
-            'VP 3325 reviewed code in the above if block. Reusing it here.
+            'reviewed code in the above if block. Reusing it here.
             Dim frmPatterns As frmPatterns
             frmPatterns = New frmPatterns
             Call frmPatterns.Initialize(msSettingsPath, matPatternInfo, mnAssistantVisibility,
@@ -843,7 +840,6 @@ Public Class CPatternManager
                                             mbFibonacciMT, mbFibonacciLT)
             frmPatterns.Dispose()
         Else
-            'VP 1461
             'Add the UI for the not CRPM4 user.
             Dim frmPatterns As frmPatternsNoPRCM
             frmPatterns = New frmPatternsNoPRCM
@@ -965,7 +961,7 @@ Public Class CPatternManager
             ' Without the CPRM3 licence, built-in CPRM3 patterns take their enabled flag from the
             ' file, defaulting to False, rather than from the dialog.
             oCPatternBase = CType(matPatternInfo(nPattern).oPlotInfo.Plottable, CPatternBase)
-            'VP 1461 Set all patterns which are disabled by the CPRM3 user back to enabled since they needn't be
+            'Set all patterns which are disabled by the CPRM3 user back to enabled since they needn't be
             'toggled off for the CPRM4 user.
             If oCPatternBase.CPRM3 And Not goSecurity.AuthorizedCPRM3 And Not matPatternInfo(nPattern).bCustom Then
                 matPatternInfo(nPattern).bEnabled = oIni.LoadData("Patterns_" & oCPatternBase.Name, "Enabled", False)
@@ -1138,7 +1134,7 @@ Public Class CPatternManager
         Dim sPatternCodes() As String
 
 
-        ' Count the number of enabled patterns.  VP 1957
+        ' Count the number of enabled patterns.
         mnNumPatternsEnabled = 0
         ' Only extra CPRM5 auth user
         If goSecurity.AuthorizedCPRM5 Then
@@ -1422,7 +1418,7 @@ Public Class CPatternManager
             'NOTE:  Can not reset the CPRM3 colors
             Return False
         End If
-        'VP 1775 if the settings are not CPRM3 but the current symbol chosen is being analyzed for CPRM3, 
+        'if the settings are not CPRM3 but the current symbol chosen is being analyzed for CPRM3, 
         'delete all the prior CPRM3 results so that for every CPRM3 class, analysis is redone for to be deleted symbol.
         sKeyToCRI = CResultSymbolMgr.MakeKey(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
         moResults.SymbolIndex = moResults.GetSymbolIndex(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
@@ -1437,7 +1433,6 @@ Public Class CPatternManager
             End If
         End If
 
-        'VP 3155
         If (oDP.NumRec - 1 - nStartRec) > mnMaxBars Then
             nStartRec = oDP.NumRec - 1 - mnMaxBars
         End If
@@ -1593,7 +1588,6 @@ Public Class CPatternManager
                 atPatternResult(nPattern).fWDD = atExitData(nPattern).fWDD
             Next
         Catch oEx As Exception
-            'T101301 in NSC CPatternAnalyzer
             Throw oEx
         Finally
 
