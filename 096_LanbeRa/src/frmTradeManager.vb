@@ -18,14 +18,14 @@ Public Class frmTradeManager
 
     Private Const HEIGHT_EXPANDED As Short = 850                                '##ALERT: This needs to match ctlTradePlan.Height - Refer to modAppGlobals.HEIGHT_EXPANDED for explanation.
 
-    Private moOTUtility As CallaRo.IOTUtility                                  '##REASON01 - Will need to pass this down to 1) Add condition 2) Add stop 3) Set limit
+    Private moOTUtility As CallaRo.IOTUtility                                  'Will need to pass this down to 1) Add condition 2) Add stop 3) Set limit
     Private moDP As CallaRo.CNSDPBase
     Private moSymbol As CallaRo.LandeBex
     Private moTradePlan As CallaRo.ITradePlan
     Private moCustomPlan As CallaRo.ITradePlan
     Private moStartPlan As ITradePlan
     Private moOrderSupport As CallaRo.IOrderSupport
-    Private mcolStops As SortedList                                             '##STOPOBJ - Will need to pass this down to 1) Add stop 2) Set limit
+    Private mcolStops As SortedList                                             'Will need to pass this down to 1) Add stop 2) Set limit
 
     Private mbCopyLongPlan As Boolean
 
@@ -378,7 +378,7 @@ Public Class frmTradeManager
                 moUpdatingOptionableComplete = New System.Threading.ManualResetEvent(True)
                 ' OptionChainUpdateInterval is in seconds, e.g. 30 gives 30000 ms. A Windows Forms
                 ' Timer rejects an Interval below 1, so a setting of 0 throws here.
-                tmrUpdateChain.Interval = goGlobals.OptionChainUpdateInterval * 1000             '##OPTIONOP - Seconds to milliseconds
+                tmrUpdateChain.Interval = goGlobals.OptionChainUpdateInterval * 1000             'Seconds to milliseconds
                 tmrUpdateChain.Enabled = True
                 mdChainLastUpdated = moDP.OptionData.MostRecentQuoteTime
             End If
@@ -594,7 +594,7 @@ Public Class frmTradeManager
         oTradePlan.SymbolType = moTradePlan.SymbolType
         oTradePlan.Periodicity = moTradePlan.Periodicity
         oTradePlan.Compression = moTradePlan.Compression
-        oTradePlan.TPExchange = moTradePlan.TPExchange               '##EXCHANGETP
+        oTradePlan.TPExchange = moTradePlan.TPExchange
 
         'for option finder trades, we set the initial quantity to 100 in the trade manager explicitly
         If bOptionFinder Then
@@ -1248,7 +1248,7 @@ Public Class frmTradeManager
                 Case enuArea.enuAreaTradeSummary
                     nClientWidth = mnTPEditorWidth
                     nClientHeight = 425
-                Case enuArea.enuAreaOptionFinder            '##44O #OPSAPI
+                Case enuArea.enuAreaOptionFinder
                     nClientWidth = mnTPEditorWidth + 60
                     nClientHeight = 850
                 Case Else
