@@ -750,7 +750,6 @@ Public Class CSymbol
 
     Public Function UpdatePriceFactorByTypical(ByVal dPriceFactor As Double, ByVal dTypicalPrice As Double, ByVal fClose As Single) As Double
 
-        'TFS47910
         'Compare with data vendor data prior to updating this function.
 
         Dim dRoundPrice As Double

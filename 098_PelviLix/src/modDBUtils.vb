@@ -420,7 +420,6 @@ Public Module modDBUtils
 	End Function
 
 	'Rounds a date to seconds
-	'LESSON 1067 PART 6
 	Public Function RoundDateToSeconds(ByVal dDate As Date) As Date
 		' Cuts off the fraction of a second without carrying it. The result's DateTimeKind is
 		' Unspecified.
@@ -428,7 +427,6 @@ Public Module modDBUtils
 	End Function
 
 	'Makes sure the table name doesn't meddle with SQL statements
-	'LESSON 1758 PART 4
 	Public Function SafeTableName(ByVal sTableName As String) As String
 		' Characters are only removed, never escaped, so two different names can end up the same.
 		' Nothing makes this throw.
@@ -453,7 +451,6 @@ Public Module modDBUtils
 		End If
 	End Function
 
-	'Added from Lesson 688 Chapter 3 "Generation and Deletion..."
 	'Converts a VB.NET 1.1 date from a DB field into a VB.NET date
 	Public Function DateStringToNS(ByVal sNSDate As String) As Date
 		Dim nYear As Integer
@@ -472,7 +469,6 @@ Public Module modDBUtils
 		Return New Date(nYear, nMonth, nDay)
 	End Function
 
-	'LESSON 1067 PART 6
 	Public Sub BuildSQLColumnList(ByVal asSourceCols As String(), ByVal asDestCols As String(), ByVal asTables As String(), ByVal bSameColumns As Boolean, ByVal bTempTables As Boolean, ByRef sColumnList As String)
 		Dim nCol As Integer
 		Dim nTbl As Integer
@@ -526,7 +522,6 @@ Public Module modDBUtils
 		sColumnList = sColumnList.Substring(0, sColumnList.Length - 1)
 	End Sub
 
-	'LESSON 1784
 	Public Sub BuildSQLColumnList(ByVal drcSelectRows As DataRowCollection, ByVal anColumnPosn As Integer(), ByVal asColumnKey As String(), ByVal bTempTables As Boolean, ByRef sColumnList As String)
 		Dim nRow As Integer
 		Dim nCol As Integer
@@ -563,7 +558,6 @@ Public Module modDBUtils
 		sColumnList = sColumnList.Substring(0, sColumnList.Length - 1)
 	End Sub
 
-	'LESSON 1789
 	Public Sub BuildSQLColumnListEx(ByVal colColumns As DataColumnCollection, ByVal asColumnKey As String(), ByRef sColumnList As String)
 		Dim asColumnName As String
 		Dim colColumn As DataColumn
@@ -597,7 +591,6 @@ Public Module modDBUtils
 
 	'Build a sql order select stmt based on the tables specified
 	'The table(s) added are used to feed an Order
-	'LESSON 1068 PART 5
 	Public Function BuildOrderSelectQuery(ByVal asTables As String(), ByVal sColumnList As String, ByVal sFunKey As String, ByVal sFilterCondition As String, ByVal sOrderCondition As String, ByRef sOrderStmt As String) As Boolean
 		' Each table is inner-joined to the one listed before it on sFunKey. Filter and order text
 		' go in as given. An empty column list becomes *.
@@ -629,7 +622,6 @@ Public Module modDBUtils
 
 	'Build a sql select stmt based on the tables specified
 	'The table(s) added are used to feed a series of management classes for a user
-	'LESSON 1067 PART 6
 	Public Function BuildSelectQuery(ByVal asTables As String(), ByVal asTablesLeftJoin As String(), ByVal sColumnList As String, ByVal sFunKey As String, ByVal sFilterCond As String, ByRef sSQL As String) As Boolean
 		Dim sFrom As String = String.Empty
 		Dim i As Integer
@@ -668,7 +660,6 @@ Public Module modDBUtils
 		Return True
 	End Function
 
-	'LESSON 1067 PART 6
 	Public Function IsKeyColumn(ByVal sColumnName As String, ByVal asKeyList As String()) As Boolean
 		Dim i As Integer
 		For i = 0 To asKeyList.Length - 1
@@ -676,7 +667,7 @@ Public Module modDBUtils
 		Next
 	End Function
 
-	'LESSON 1983 PART 27: Added Description and DDefaultValue
+	'Added Description and DDefaultValue
 	<CLSCompliant(False)>
 	Public Sub SetDBFieldDescription(ByVal fldField As dao.Field, ByVal sDescription As String)
 		Dim pProp As DAO.Property
@@ -696,7 +687,6 @@ Public Module modDBUtils
 
 	End Sub
 
-	'LESSON 1083 PART 7
 	<CLSCompliant(False)>
 	Public Function DAOTableExists(ByVal oDB As DAO.Database, ByVal sTable As String) As Boolean
 		Dim i As Integer
@@ -709,7 +699,7 @@ Public Module modDBUtils
 		Next
 	End Function
 
-	'LESSON 2133 PART 15: Changed the signature to correctly match DAO field count to VB index
+	'Changed the signature to correctly match DAO field count to VB index
 	<CLSCompliant(False)>
 	Public Function DAOFieldExists(ByVal oDB As DAO.Database, ByVal sTable As String, ByVal sField As String) As Boolean
 		Dim i As Integer
@@ -732,7 +722,6 @@ Public Module modDBUtils
 		Next
 	End Function
 
-	'LESSON 1083 PART 7
 	<CLSCompliant(False)>
 	Public Sub DAOCreateField(ByVal oDB As DAO.Database, ByVal sTable As String, ByVal sField As String, ByVal nType As DAO.DataTypeEnum, ByVal bRequired As Boolean, ByVal oDefaultValue As Object)
 		Dim oTD As DAO.TableDef
@@ -751,10 +740,8 @@ Public Module modDBUtils
 		oTD.Fields.Append(oFld)
 
 	End Sub
-	'LESSON 1983 PART 27
 	<CLSCompliant(False)>
 	Public Sub CreateDBFieldText(ByVal tbTable As DAO.TableDef, ByVal sName As String, ByVal nSize As Integer, ByVal bRequired As Boolean, ByVal sDefaultValue As String)
-		'LESSON 1155 PART 2
 		Dim fldField As DAO.Field
 
 		fldField = tbTable.CreateField(sName, dao.DataTypeEnum.dbText)
@@ -765,7 +752,6 @@ Public Module modDBUtils
 
 		tbTable.Fields.Append(fldField)
 	End Sub
-	'LESSON 1979 PART 28: 
 	<CLSCompliant(False)>
 	Public Sub CreateDBField(ByVal tbTable As DAO.TableDef, ByVal sName As String, ByVal nType As dao.DataTypeEnum, ByVal bRequired As Boolean, ByVal oDefaultValue As Object)
 		Dim fldField As DAO.Field
@@ -782,7 +768,6 @@ Public Module modDBUtils
 		tbTable.Fields.Append(fldField)
 	End Sub
 
-	'LESSON 2030 PART 11
 	<CLSCompliant(False)>
 	Public Sub DAOCreateLinkedTable(ByVal oDB As DAO.Database, ByVal sLocalTable As String, ByVal sRemoteTable As String, ByVal sDataBasePath As String)
 		Dim tbTableLink As DAO.TableDef
@@ -797,7 +782,6 @@ Public Module modDBUtils
 		tbTableLink.SourceTableName = sRemoteTable
 		oDB.TableDefs.Append(tbTableLink)
 
-		'LESSON 1674 PART 20.5
 		tbTableLink = Nothing
 	End Sub
 
@@ -824,10 +808,8 @@ Public Module modDBUtils
 		Return tbTable
 	End Function
 
-	'LESSON 2378 PART 19
 	<CLSCompliant(False)>
 	Public Sub DAOCopyField(ByVal rsDest As dao.Recordset, ByVal rsSource As dao.Recordset, ByVal sDestField As String, ByVal sSourceField As String)
-		'LESSON 0626 PART 2
 		If rsSource.Fields.Item(sSourceField).Type = DAO.DataTypeEnum.dbText Then
 			Dim s As String
 			' Text longer than the destination's Size is cut to fit.
@@ -845,7 +827,6 @@ Public Module modDBUtils
 		End If
     End Sub
 
-    'LESSON 2378 PART 20
     <CLSCompliant(False)>
     Public Sub DAOCopyFields(ByVal rsSrc As dao.Recordset, ByVal rsDst As dao.Recordset)
         Dim fldField As dao.Field
@@ -861,7 +842,6 @@ Public Module modDBUtils
         ds.TableDefs.Item(sTableName).Fields(sFieldName).AllowZeroLength = bAllowZero
     End Sub
 
-    'LESSON 1416
     <CLSCompliant(False)>
     Public Sub CreatePrimaryKey(ByRef db As dao.Database, ByVal sTableName As String, ByRef asFields As String())
         Dim i As Integer
@@ -881,7 +861,7 @@ Public Module modDBUtils
 
     End Sub
 
-    'LESSON 2017 PART 1: moved all routines in here to avoid creating another file.
+    'moved all routines in here to avoid creating another file.
 
     Public Function StringScreenForNull(ByVal rd As OleDbDataReader, ByVal nOrdinal As Integer, ByVal sDefaultValue As String) As String
         If rd.IsDBNull(nOrdinal) Then
@@ -896,7 +876,6 @@ Public Module modDBUtils
         Return StringScreenForNull(rd, rd.GetOrdinal(sField), sDefaultValue)
     End Function
 
-    'LESSON 1254 PART 2
     Public Function DateScreenForNull(ByVal rd As OleDbDataReader, ByVal nOrdinal As Integer, ByVal dDefaultValue As Date) As Date
         If rd.IsDBNull(nOrdinal) Then
             Return dDefaultValue
@@ -908,7 +887,6 @@ Public Module modDBUtils
         Return DateScreenForNull(rd, rd.GetOrdinal(sField), dDefaultValue)
     End Function
 
-    'LESSON 1054 PART 2
     Public Function Int32ScreenForNull(ByVal rd As OleDbDataReader, ByVal nOrdinal As Integer, ByVal nDefaultValue As Integer) As Integer
         If rd.IsDBNull(nOrdinal) Then
             Return nDefaultValue
@@ -931,7 +909,6 @@ Public Module modDBUtils
         Return Int16ScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
     End Function
 
-    'LESSON 1531 PART 7
     Public Function DoubleScreenForNull(ByVal rd As OleDbDataReader, ByVal nOrdinal As Integer, ByVal nDefaultValue As Double) As Double
         If rd.IsDBNull(nOrdinal) Then
             Return nDefaultValue
@@ -943,7 +920,6 @@ Public Module modDBUtils
         Return DoubleScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
     End Function
 
-    'LESSON 2030 PART 6
     Public Function SingleScreenForNull(ByVal rd As OleDbDataReader, ByVal nOrdinal As Integer, ByVal nDefaultValue As Single) As Single
         If rd.IsDBNull(nOrdinal) Then
             Return nDefaultValue
@@ -955,7 +931,6 @@ Public Module modDBUtils
         Return SingleScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
     End Function
 
-    'LESSON 0495 PART 4
     Public Function DecimalScreenForNull(ByVal rd As SqlClient.SqlDataReader, ByVal nOrdinal As Integer, ByVal nDefaultValue As Decimal) As Decimal
         If rd.IsDBNull(nOrdinal) Then
             Return nDefaultValue
