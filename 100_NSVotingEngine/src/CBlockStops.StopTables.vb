@@ -21,7 +21,7 @@ Partial Public Class CBlockStops
 #Region "Database Methods"
 
     Private Sub ValidateTables(ByVal oConn As CADOConnection)
-        'F0138, F0148 Changed string size to WChar, 255
+        'Changed string size to WChar, 255
         Dim bTestPassed As Boolean
         ' And, not AndAlso, is used so every check runs. The schema fails if any single check
         ' fails.
@@ -141,7 +141,7 @@ Partial Public Class CBlockStops
         Dim dvStops As DataView
         Dim dvStopParams As DataView
 
-        'F0175 Redesigned this subroutine because it was too slow
+        'Redesigned this subroutine because it was too slow
         Dim rsStops As OleDb.OleDbDataReader
         Dim oStop As CStopBase
         Dim bNewlyAdd As Boolean
@@ -150,9 +150,9 @@ Partial Public Class CBlockStops
         Dim sValue As String
         Dim i As Integer
         Dim nIndex As Integer
-        Dim bParamsChanged As Boolean 'F0202
+        Dim bParamsChanged As Boolean
 
-        'F0267, if we're not newly creating...
+        'if we're not newly creating...
         If Not bNewlyCreating Then
             'Delete any stops in the database that aren't in gcolAllStops
             rsStops = oConnection.GetDataReader("SELECT [Stop], Enabled FROM [" & msUniqueID & "_Stops] ORDER BY Stop ASC")
@@ -162,7 +162,7 @@ Partial Public Class CBlockStops
                 ' parameters. Deleting an enabled one reports a change, because the active exits
                 ' differ.
                 If Not gcolAllStops.ContainsKey(sKey) Then
-                    'F0202 if deleting an enabled stop
+                    'if deleting an enabled stop
                     If rsStops.GetBoolean(1) Then bParamsChanged = True
                     modOTError.Log("Deleting stop: '" & sKey & "'")
                     oConnection.ExecuteNonQuery("DELETE * FROM [" & msUniqueID & "_Stops] WHERE [Stop]='" & modDBUtils.SQLFixup(sKey) & "'")
@@ -172,10 +172,10 @@ Partial Public Class CBlockStops
             rsStops.Close()
             rsStops = Nothing
 
-            'F0267 Clean up the parameters table of any rows with invalid stop names
+            'Clean up the parameters table of any rows with invalid stop names
             nIndex = oConnection.ExecuteNonQuery("DELETE FROM [" & msUniqueID & "_Parameters] WHERE [Stop] NOT IN (SELECT [Stop] FROM [" & msUniqueID & "_Stops])")
             
-            'F0202  do not remove anything here. let it happen later in the cycle regardless.
+            'do not remove anything here. let it happen later in the cycle regardless.
             If nIndex > 0 Then
                 bParamsChanged = True
             End If
@@ -186,7 +186,6 @@ Partial Public Class CBlockStops
             AddRulesToTables(oConnection) 'Populate the entry rules tables
         End If
 
-        'F0175
         'Open recordsets
         dtStops = oConnection.GetDataTable("SELECT * FROM [" & msUniqueID & "_Stops] ORDER BY Stop ASC", msUniqueID & "_Stops")
 
@@ -200,7 +199,7 @@ Partial Public Class CBlockStops
 
         'Update existing stops, add missing stops
         If Not bNewlyCreating Then
-            'F0202 repair a mismatch between parameter counts for stops in the database
+            'repair a mismatch between parameter counts for stops in the database
             'and stops in the dll. This could be caused by add/remove of parameters.  
             For i = 0 To dtStops.Rows.Count - 1
                 ' Every remaining row has a key in gcolAllStops, because the deletion pass above
@@ -243,13 +242,13 @@ Partial Public Class CBlockStops
             sValue = CStr(gcolAllStops.GetByIndex(i))
 
             oStop = CVotingEngineLib.CreateStopObject(sValue)
-            'F0186 test for fixed loss existence
+            'test for fixed loss existence
             If bNewlyCreating Then
                 'if we're adding a new fixed loss stop to an existing strategy, enable it
                 bNewlyAdd = bNewlyCreating And (StrComp(oStop.Name, "Fixed Loss Stop", CompareMethod.Text) = 0 Or StrComp(oStop.Name, "Eights Stop", CompareMethod.Text) = 0)
                 AddStopToTable(oConnection, oStop, bNewlyAdd)
                 AddStopParametersToTable(oConnection, oStop, oStop.Name)
-                'F0175 changed search method
+                'changed search method
             Else
                 ' Find only works because dvStops was sorted on Stop above, and it returns -1 when
                 ' the key is absent. Stops found this way are new on an existing strategy and are
@@ -265,7 +264,7 @@ Partial Public Class CBlockStops
             oStop.Dispose()
         Next i
 
-        'F0175 cleanup
+        'cleanup
         dtStops.Clear()
         dtStops.Dispose()
         dtStops = Nothing
@@ -382,7 +381,7 @@ Partial Public Class CBlockStops
         sSQL = "DELETE * FROM [" & msUniqueID & "_ReEntryParameters]"
         oConnection.ExecuteNonQuery(sSQL)
 
-        ' F0136 increase default n-times to 3
+        ' increase default n-times to 3
         sSQL = "INSERT INTO [" & msUniqueID & "_ReEntryParameters] " & _
                 "([ReEntryRule], [Parameter], [ParameterName], [Optimize], [MinValue], [MaxValue], [Increment], [DefaultValue]) " & _
                 "VALUES ('" & modDBUtils.SQLFixup("ReEntry") & "', " & 0 & ", '" & modDBUtils.SQLFixup("N-Times") & "', " & _
@@ -394,7 +393,7 @@ Partial Public Class CBlockStops
         oConnection.ExecuteNonQuery(sSQL)
 
 
-        ' F0136 add max loss
+        ' add max loss
         sSQL = "INSERT INTO [" & msUniqueID & "_ReEntryParameters] " & _
                 "([ReEntryRule], [Parameter], [ParameterName], [Optimize], [MinValue], [MaxValue], [Increment], [DefaultValue]) " & _
                 "VALUES ('" & modDBUtils.SQLFixup("ReEntry") & "', " & 1 & ", '" & modDBUtils.SQLFixup("Max Loss") & "', " & _
@@ -405,7 +404,7 @@ Partial Public Class CBlockStops
                 modDBUtils.NumericToUS(1) & ")"
         oConnection.ExecuteNonQuery(sSQL)
 
-        ' F0136 move timelimit to 2
+        ' move timelimit to 2
         sSQL = "INSERT INTO [" & msUniqueID & "_ReEntryParameters] " & _
                 "([ReEntryRule], [Parameter], [ParameterName], [Optimize], [MinValue], [MaxValue], [Increment], [DefaultValue]) " & _
                 "VALUES ('" & modDBUtils.SQLFixup("ReEntry") & "', " & 2 & ", '" & modDBUtils.SQLFixup("Time Limit") & "', " & _
@@ -426,7 +425,6 @@ Partial Public Class CBlockStops
         Dim sSQL As String
         Dim nParam As Integer
 
-        'F0188
         sSQL = "DELETE FROM [" & msUniqueID & "_Parameters] WHERE [Stop]='" & modDBUtils.SQLFixup(sName) & "'"
         ' Existing rows for this stop are cleared first, so inserts with the same (Stop,
         ' Parameter) key cannot collide.
@@ -545,7 +543,7 @@ Partial Public Class CBlockStops
 
     Private Sub InitStop(ByVal drStop As DataRow, ByVal sProgID As String, ByRef oStop As CStopBase, ByRef oStopInfo As TypeStopInfo)
         'Initialize the stop.
-        'F0104 - changed signature to return info object
+        'changed signature to return info object
         oStop = CVotingEngineLib.CreateStopObject(sProgID)
         ' Stored integers are cast straight back to the enums written by AddStopToTable.
         oStop.Unit = CType(drStop.Item("Unit"), enuPriceUnit)

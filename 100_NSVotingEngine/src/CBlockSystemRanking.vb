@@ -9,8 +9,7 @@ Public Class CBlockSystemRanking
 	Implements ISerializable
 
 	'****
-	'LIST IN SYMPHONY: Analyze.#001
-	'#3 Rank signals
+	'Rank signals
 	Friend Enum enuSystemRate
 		''' <summary>
 		''' Values start at 1, so enuNone is 5. They are saved as integers in the settings, and
@@ -468,8 +467,7 @@ Public Class CBlockSystemRanking
 	Public Overrides Sub Analyze(ByVal oDP As CallaRo.CNSDPBase, ByVal nPeriodicity As CallaRo.enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As CallaRo.TypeAnalyzeSettings, ByVal oSymbol As CallaRo.LandeBex, ByVal oResult As CallaRo.CVotingResultBase, ByRef oSignals As CallaRo.CVotingSignalsBase, ByRef anScoreLong() As Short, ByRef anScoreShort() As Short)
 
 		'****
-		'LIST IN SYMPHONY: Analyze.#001
-		'#3 Rank signals
+		'Rank signals
 		'****
 
 		If oSignals Is Nothing Then
@@ -507,8 +505,7 @@ Public Class CBlockSystemRanking
     Private Sub AnalyzePC(ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings)
 
         '****
-        'LIST IN SYMPHONY: Analyze.#001
-        '#3 Rank signals
+        'Rank signals
 
         '****
         If oSignals.NumChildSignals = 0 Then
@@ -735,8 +732,7 @@ Public Class CBlockSystemRanking
     End Sub
 
     '****
-    'LIST IN SYMPHONY: Analyze.#001
-    '#3 Rank signals
+    'Rank signals
     '****
     Private Structure TypeSortSignals
         Implements IComparer

@@ -71,7 +71,7 @@ Partial Public Class CBlockTradePlans
                 ' fill is added. This call must therefore stay ahead of the quantity update below.
                 CalculateTradeStats(oPosition, oPosition.nLastOrderRec, nRec, oPosition.fLastOrderPrice, dFillPriceUnderlying, oData.oOTDP.ArrTBO, oData.oDP.ProfitData, oData.tCommissions, oData.oOTDP.ArrTBO(nRec) - oData.oOTDP.ArrTBO(oPosition.nLastOrderRec), oData.nNumBarsPerYear)
             Else
-                oData.oStrategyOrder.fEntryValue = dFillPriceUnderlying 'M-0355
+                oData.oStrategyOrder.fEntryValue = dFillPriceUnderlying
             End If
             oPosition.fPrevOrderPrice = oPosition.fLastOrderPrice
             oPosition.fLastOrderPrice = dFillPriceUnderlying
@@ -86,7 +86,7 @@ Partial Public Class CBlockTradePlans
             'check need to insert exit order
             If Math.Abs(oPosition.fClosableQuantity) <= MIN_QUANTITY Then
                 If oData.oDP.Period.Calculated Then oData.oStrategyOrder.nExitRec = oData.oDP.FindRecordByDate(CUtility.RoundDateToSecond(dCurrentDate)) Else oData.oStrategyOrder.nExitRec = nRec
-                oData.oStrategyOrder.fExitValue = dFillPriceUnderlying 'M-0355
+                oData.oStrategyOrder.fExitValue = dFillPriceUnderlying
             End If
 
             ' Every leg is appended, whether it opens, adds to or closes the position.
@@ -369,7 +369,7 @@ Partial Public Class CBlockTradePlans
                 ' A market order with a stop offset is ready at once, without waiting for the next
                 ' bar.
                 If oOrder.StopOffset > 0 Then
-                    'M-0339 (apply only if user selects "Cross Level" when entering the order)
+                    '(apply only if user selects "Cross Level" when entering the order)
                     bRetVal = True
                 Else
                     If nCurrentRec >= nUseableRec + 1 Then bRetVal = True
@@ -503,7 +503,7 @@ Partial Public Class CBlockTradePlans
             dCurrDate = oDP.CloseDate(nCurrRec)
 
             'Disallow OnEntry_NonPersistent stop orders to persist beyond the 1st day
-            'M-0403. allow the order until it's triggered.
+            'allow the order until it's triggered.
             'this should be the same logic used in the IOT trade plan blocks order processing code
             If Not bMultileg Then
                 If goGlobals.Mode <> enuMode.TradeStation AndAlso goGlobals.Mode <> enuMode.MultiCharts Then
@@ -646,7 +646,7 @@ Partial Public Class CBlockTradePlans
                     '11/2/2007 - This was changed to calculate (or not) an orders stop. The old code actually adjusted the stop levels.
                     'This code was in addition to what is done outside of this routine.
                     dStopPrice = CSng(oOrder.StopOffset)
-                    'fix (for new fill mode) M-0338
+                    'fix (for new fill mode)
                     If nCurrentRec = nLastOrderRec AndAlso dEntry <> 0 Then fTmpOpen = dEntry
                 End If
             Case IOrder.enuOrderType.Stop_Offset__OnEntry_NonPersistent

@@ -489,7 +489,6 @@ Partial Public Class CStrategyManager
             If StrComp(Path.GetExtension(sFile), ".ots", vbTextCompare) = 0 Then
                 ' *** care only about real strategy extension - not just same pre-extension string
                 ReDim Preserve asAllPaths(lAllCtr)
-                ' *** SDK-1659 comp-3
                 sName = Path.GetFileNameWithoutExtension(sFile)
                 ' Names over 34 characters, or with leading or trailing spaces, are logged and
                 ' skipped; hidden XPS strategies are skipped silently. The 34 limit also bounds

@@ -290,7 +290,7 @@ Public Class frmBlockExpectancy
     Handles chkMinHitRate.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             ' The third array entry is the field name and the first two are left Nothing. Checkbox
             ' fields are passed as kBool. Every call passes the trailing False, 0, 0, 0 unchanged.
@@ -308,7 +308,7 @@ Public Class frmBlockExpectancy
     Handles numMinHitRate.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             ' The numeric fields, including the integer trade and bar counts, are all passed as
             ' kSingle.
@@ -326,7 +326,7 @@ Public Class frmBlockExpectancy
     Handles numTradesHitRate.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "NumTradesHitRate"}, _
                                 enuFieldType.kSingle, _
@@ -342,7 +342,7 @@ Public Class frmBlockExpectancy
     Handles numMaxBarsHitRate.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MaxBarsHitRate"}, _
                                 enuFieldType.kSingle, _
@@ -358,7 +358,7 @@ Public Class frmBlockExpectancy
     Handles chkMinAvgAPR.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinAvgAPREnabled"}, _
                                 enuFieldType.kBool, _
@@ -373,7 +373,7 @@ Public Class frmBlockExpectancy
     Handles numMinAvgAPR.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinAvgAPR"}, _
                                 enuFieldType.kSingle, _
@@ -389,7 +389,7 @@ Public Class frmBlockExpectancy
     Handles numTradesAvgAPR.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "NumTradesAvgAPR"}, _
                                 enuFieldType.kSingle, _
@@ -405,7 +405,7 @@ Public Class frmBlockExpectancy
     Handles numMaxBarsAvgAPR.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MaxBarsAvgAPR"}, _
                                 enuFieldType.kSingle, _
@@ -421,7 +421,7 @@ Public Class frmBlockExpectancy
     Handles chkMinAvgPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinAvgPPTEnabled"}, _
                                 enuFieldType.kBool, _
@@ -436,7 +436,7 @@ Public Class frmBlockExpectancy
     Handles numMinAvgPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinAvgPPT"}, _
                                 enuFieldType.kSingle, _
@@ -452,7 +452,7 @@ Public Class frmBlockExpectancy
     Handles numTradesAvgPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "NumTradesAvgPPT"}, _
                                 enuFieldType.kSingle, _
@@ -468,7 +468,7 @@ Public Class frmBlockExpectancy
     Handles numMaxBarsAvgPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MaxBarsAvgPPT"}, _
                                 enuFieldType.kSingle, _
@@ -484,7 +484,7 @@ Public Class frmBlockExpectancy
     Handles chkMinPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinPPTEnabled"}, _
                                 enuFieldType.kBool, _
@@ -499,7 +499,7 @@ Public Class frmBlockExpectancy
     Handles numMinPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MinPPT"}, _
                                 enuFieldType.kSingle, _
@@ -515,7 +515,7 @@ Public Class frmBlockExpectancy
     Handles numTradesPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "NumTradesPPT"}, _
                                 enuFieldType.kSingle, _
@@ -531,7 +531,7 @@ Public Class frmBlockExpectancy
     Handles numMaxBarsPPT.MouseUp
 
         ' If we are in UserVote or TradeState, and we have a valid delegate,
-        ' add params to the strategy.  Note: story 2368 - MLIB_1745 - need to add all fields
+        ' add params to the strategy.  Note: need to add all fields
         If IsNothing(mdelAddParam) = False Then
             mdelAddParam.Invoke(New String() {Nothing, Nothing, "MaxBarsPPT"}, _
                                 enuFieldType.kSingle, _

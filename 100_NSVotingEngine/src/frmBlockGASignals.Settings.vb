@@ -341,7 +341,7 @@ Partial Friend Class frmBlockGASignals
 
         oGA.FrequencyDomain = chkFrequencyDomain.Checked
 
-        ' NEW STUFF IN 1869 - BUG #4213
+        ' NEW STUFF IN 1869
 
         oGA.mbTraining_EnableValidation = chkInternalValidation.Checked
         oGA.mnDataSetValidationMethod = mnDataSetValidationMethod
