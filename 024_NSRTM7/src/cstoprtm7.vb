@@ -87,7 +87,7 @@ Public Class CStopRTM7
                If afClose(lRec) > afMovAvg(lRec) Then
                    tExitInfo.nExitBar = lRec
                    ' The first qualifying bar wins because of Exit For.
-                   tExitInfo.nSigExit = enuStops.Asfi7
+                   tExitInfo.nSigExit = enuStops.enuStopUserDefined
                    Exit For
                End If
            Next lRec
@@ -96,7 +96,7 @@ Public Class CStopRTM7
                ' This mirrors the long case: a close equal to the average does not exit.
                If afClose(lRec) < afMovAvg(lRec) Then
                    tExitInfo.nExitBar = lRec
-                   tExitInfo.nSigExit = enuStops.Asfi7
+                   tExitInfo.nSigExit = enuStops.enuStopUserDefined
                    Exit For
                End If
            Next lRec

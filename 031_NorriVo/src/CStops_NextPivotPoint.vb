@@ -125,12 +125,12 @@ Public Class CStops_NextPivotPoint
                 ' high at 120 and a low at 118, the exit bar is 118.
                 If (nHigh > lEntryRec And nHigh < tExitInfo.nExitBar) Then
                     tExitInfo.nExitBar = nHigh
-                    tExitInfo.nSigExit = enuStops.StoNextPP
+                    tExitInfo.nSigExit = enuStops.enuStopNextPivot
                 End If
 
                 If (nLow > lEntryRec And nLow < tExitInfo.nExitBar) Then
                     tExitInfo.nExitBar = nLow
-                    tExitInfo.nSigExit = enuStops.StoNextPP
+                    tExitInfo.nSigExit = enuStops.enuStopNextPivot
                 End If
 
                 Exit For                ' trade ends with the first of the two

@@ -182,7 +182,7 @@ Public Class CStops_ProfitPivotPoint
             For nRec = lEntryRec To nEndRec
                 If afHigh(nRec) >= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = nRec
-                    tExitInfo.nSigExit = enuStops.StoPiPoPo
+                    tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                     Exit Sub
                 End If
             Next nRec
@@ -190,7 +190,7 @@ Public Class CStops_ProfitPivotPoint
             For nRec = lEntryRec To nEndRec
                 If afLow(nRec) <= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = nRec
-                    tExitInfo.nSigExit = enuStops.StoPiPoPo
+                    tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                     Exit For
                 End If
             Next nRec

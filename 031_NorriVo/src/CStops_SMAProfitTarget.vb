@@ -101,7 +101,7 @@ Public Class CStops_SMAProfitTarget
             For nRec = lEntryRec To tExitInfo.nExitBar
                 If afClose(nRec) > afMovAvg(nRec) Then
                     tExitInfo.nExitBar = nRec
-                    tExitInfo.nSigExit = enuStops.StoSMAPT
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     Exit Sub
                 End If
             Next nRec
@@ -110,7 +110,7 @@ Public Class CStops_SMAProfitTarget
             For nRec = lEntryRec To tExitInfo.nExitBar
                 If afClose(nRec) < afMovAvg(nRec) Then
                     tExitInfo.nExitBar = nRec
-                    tExitInfo.nSigExit = enuStops.StoSMAPT
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     Exit For
                 End If
             Next nRec

@@ -126,7 +126,7 @@ Public Class CStops_TimeBoundary
                     System.Diagnostics.Debug.Assert(oDP.Date(nTLRec) >= dTLClose)
                 End If
                 tExitInfo.nExitBar = nTLRec
-                tExitInfo.nSigExit = enuStops.StoTimeBnd
+                tExitInfo.nSigExit = enuStops.enuStopTimeBoundary
                 Exit For
             End If
         Next nRec

@@ -84,11 +84,11 @@ Public Class CRisingStop
             If bLong And afLow(lRec) < RisingStop(lRec - 1) And RisingStop(lRec - 1) > 0 And lEntryRec > 0 Then
                 ' When the stop is never hit, the incoming exit bar is kept.
                 tExitInfo.nExitBar = lRec
-                tExitInfo.nSigExit = enuStops.Stop320
+                tExitInfo.nSigExit = enuStops.enuStopUserDefined
                 Exit For
             ElseIf Not bLong And afHigh(lRec) > RisingStop(lRec - 1) And RisingStop(lRec - 1) > 0 And lEntryRec > 0 Then
                 tExitInfo.nExitBar = lRec
-                tExitInfo.nSigExit = enuStops.Stop320
+                tExitInfo.nSigExit = enuStops.enuStopUserDefined
                 Exit For
             End If
         Next

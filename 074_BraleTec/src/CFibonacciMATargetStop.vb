@@ -70,7 +70,7 @@ Public Class CFibonacciMATargetStop
                     ' Exit Signal
                     tExitInfo.nExitBar = nCurRec
                     ' The exit is reported under the fixed profit target code.
-                    tExitInfo.nSigExit = enuStops.Stop104_FixedProfitTarget
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     Exit Sub
                 End If
             Next
@@ -80,7 +80,7 @@ Public Class CFibonacciMATargetStop
                 If afClose(nCurRec) < afMovAvg(nCurRec) Then
                     ' Exit Signal
                     tExitInfo.nExitBar = nCurRec
-                    tExitInfo.nSigExit = enuStops.Stop104_FixedProfitTarget
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     Exit For
                 End If
             Next

@@ -119,7 +119,7 @@ namespace QUATEVEX
                     if (afClose[lRec] > afMovAvg[lRec])
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }
@@ -132,7 +132,7 @@ namespace QUATEVEX
                     if (afClose[lRec] < afMovAvg[lRec])
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }

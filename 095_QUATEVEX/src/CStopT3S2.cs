@@ -171,7 +171,7 @@ namespace QUATEVEX
                     if (afRSI[lRec] > 100.0f - fRSILevel)
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }
@@ -186,7 +186,7 @@ namespace QUATEVEX
                     if (afRSI[lRec] < fRSILevel)
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }

@@ -124,7 +124,7 @@ namespace QUATEVEX
                     if (afRSI[lRec] > 65.0f)
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }
@@ -139,7 +139,7 @@ namespace QUATEVEX
                     if (afRSI[lRec] < 35.0f)
                     {
                         tExitInfo.nExitBar = lRec;
-                        tExitInfo.nSigExit = enuStops.STOP_SIGNAL1;
+                        tExitInfo.nSigExit = enuStops.enuStopUserDefined;
                         break;
                     }
                 }

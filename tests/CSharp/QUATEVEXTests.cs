@@ -22,7 +22,7 @@ public class QUATEVEXTests
         float[] afClose = { 100, 99, 98, 97, 96, 95, 94, 95, 97, 96, 93 };
         INorriVo.TypeExitInfo tLong = StartRun.ExitOf("QUATEVEX.CStopT3S1", afClose, true, 2);
         Assert.Equal(8, tLong.nExitBar);
-        Assert.Equal(enuStops.STOP_SIGNAL1, tLong.nSigExit);
+        Assert.Equal(enuStops.enuStopUserDefined, tLong.nSigExit);
         Assert.Equal(10, StartRun.ExitOf("QUATEVEX.CStopT3S1", afClose, false, 8).nExitBar);
     }
 

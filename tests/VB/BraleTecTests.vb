@@ -69,7 +69,7 @@ Public Class BraleTecTests
         Dim afClose() As Single = {100, 99, 98, 97, 96, 95, 94, 95, 97, 96, 93}
         Dim tLong As INorriVo.TypeExitInfo = NSSwing13Tests.ExitOf("BraleTec.CFibonacciMATargetStop", afClose, True, 2)
         Assert.Equal(8, tLong.nExitBar)
-        Assert.Equal(enuStops.Stop104_FixedProfitTarget, tLong.nSigExit)
+        Assert.Equal(enuStops.enuStopFixedProfit, tLong.nSigExit)
         Assert.Equal(10, NSSwing13Tests.ExitOf("BraleTec.CFibonacciMATargetStop", afClose, False, 8).nExitBar)
     End Sub
 
