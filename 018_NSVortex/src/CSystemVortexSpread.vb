@@ -29,7 +29,7 @@ Public Class CSystemVortexSpread : Inherits CSystemBase
     asParamNames(0) = "Periods"
     asParamNames(1) = "LongLevel"
     asParamNames(2) = "ShortLevel"
-    aenParamTypes(0) = enuParamType.Integer_Renamed
+    aenParamTypes(0) = enuParamType.enuParamTypeInteger
     afParamDefault(0) = 4
     ' Defaults put LongLevel at or below ShortLevel, within the ranges -1..0 and 0..1.
     afParamDefault(1) = -0.5

@@ -30,7 +30,7 @@ Public Class CSystemVortexX : Inherits CSystemBase
     aiLineWidth(0) = 1
     aiLineWidth(1) = 1
     asParamNames(0) = "Periods"
-    aenParamTypes(0) = enuParamType.Integer_Renamed
+    aenParamTypes(0) = enuParamType.enuParamTypeInteger
     afParamDefault(0) = 20
     afParamMin(0) = 4
     afParamMax(0) = 56

@@ -34,7 +34,7 @@ Public Class CVortex : Inherits CIndicatorBase
     aiLineWidth(1) = 1
 
     asParamNames(0) = "Periods"
-    aenParamTypes(0) = enuParamType.Integer_Renamed
+    aenParamTypes(0) = enuParamType.enuParamTypeInteger
     afParamDefault(0) = 20
 
     afParamMin(0) = 4

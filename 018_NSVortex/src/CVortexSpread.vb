@@ -29,7 +29,7 @@ Public Class CVortexSpread : Inherits CIndicatorBase
     aiLineWidth(0) = 1
 
     asParamNames(0) = "Periods"
-    aenParamTypes(0) = enuParamType.Integer_Renamed
+    aenParamTypes(0) = enuParamType.enuParamTypeInteger
     afParamDefault(0) = 4
 
     afParamMin(0) = 1

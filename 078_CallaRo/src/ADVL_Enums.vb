@@ -199,7 +199,6 @@ Public Enum enuParamType
     INPUT_TEXT_POSITIVE = enuParamTypeFloat
     Int = enuParamTypeInteger
     [Integer] = enuParamTypeInteger
-    Integer_Renamed = enuParamTypeInteger
     IntegerEnum = enuParamTypeEnum
     IntegerNumber = enuParamTypeInteger
     IntegerType = enuParamTypeInteger
