@@ -130,7 +130,6 @@ Public Enum enumVBAScriptType
     neuStrategy = enuSystem
     neuSystem = enuSystem
     object_SystemID = enuSystem
-    OptionFince = enuOptionTarget
     PatternSystem = enuSystem
     SDK = enuSystem
     SignalRank = enuDSSSignalRankFunc

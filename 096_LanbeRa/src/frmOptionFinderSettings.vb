@@ -679,10 +679,10 @@ Friend Class frmOptionFinderSettings
 
         If mbOptionFinder Then
             ' Clears any script already saved under this name before the new body is saved.
-            CIDE.DeleteScript(sVBAName, enumVBAScriptType.OptionFince, sListName)
+            CIDE.DeleteScript(sVBAName, enumVBAScriptType.enuOptionTarget, sListName)
             ' The formula must be a single expression. For example "Close * 1.05" is stored as
             ' "Return Close * 1.05".
-            sFileName = CIDE.SaveScript(enumVBAScriptType.OptionFince, sListName, sVBAName, "Return " & sFormula, True)
+            sFileName = CIDE.SaveScript(enumVBAScriptType.enuOptionTarget, sListName, sVBAName, "Return " & sFormula, True)
             CIDE.GetInstance.Compile(enuVBACompileProject.OptionFinder, sListName, False, False, False, False, Date.MinValue, sFailedFiles)
         Else
             ' In strategy mode the script list is the project name, not "OptionTargets".
@@ -705,7 +705,7 @@ Friend Class frmOptionFinderSettings
             If mbOptionFinder Then
                 ' The failing scripts are removed from the same list and script type they were
                 ' saved to.
-                CALMEVIA.CIDE.DeleteFailedScripts(oBadScripts, enumVBAScriptType.OptionFince, sListName)
+                CALMEVIA.CIDE.DeleteFailedScripts(oBadScripts, enumVBAScriptType.enuOptionTarget, sListName)
             Else
                 CALMEVIA.CIDE.DeleteFailedScripts(oBadScripts, enumVBAScriptType.BuyToCloseTargetFormula, sListName)
             End If
