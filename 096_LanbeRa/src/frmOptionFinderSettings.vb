@@ -691,7 +691,7 @@ Friend Class frmOptionFinderSettings
             Else
                 CIDE.DeleteScript(sVBAName, enumVBAScriptType.BuyToCloseTargetFormula, sListName)
                 sFileName = CIDE.SaveScript(enumVBAScriptType.BuyToCloseTargetFormula, sListName, sVBAName, "Return " & sFormula, True)
-                CIDE.GetInstance.Compile(enuVBACompileProject.BicTargets, sListName, False, False, False, False, Date.MinValue, sFailedFiles)
+                CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileOptionTargets, sListName, False, False, False, False, Date.MinValue, sFailedFiles)
             End If
         End If
 
