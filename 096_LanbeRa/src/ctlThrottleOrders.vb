@@ -235,7 +235,7 @@ Partial Friend Class ctlThrottleOrders
         CGrid.InitGrid(tdbOrders)
         CGrid.LoadGrid(oINI, tdbOrders, vDefaults)
 
-        moGridOrders = New CGrid(tdbOrders, CGrid.enuMultiSelect.ListOnchange, False)
+        moGridOrders = New CGrid(tdbOrders, CGrid.enuMultiSelect.enuMultiSelectSimple, False)
         moGridOrders.PageOneRow = True
         AddHandler moGridOrders.SelectionChanged, AddressOf moGridOrders_SelectionChanged
 

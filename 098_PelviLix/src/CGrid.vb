@@ -807,12 +807,11 @@ Public Class CGrid
         ExtendedSelect = enuMultiSelectExtended
         ' Other names (079's alerts grids; its flxMultiSelectSimple is 100's above)
         flxMultiSelectExtended = enuMultiSelectExtended
-        ' 096's grids: one row a click (One, Single, SingleSelect, ListOnchange), and the cell-edited
+        ' 096's grids: one row a click (One, Single, SingleSelect), and the cell-edited
         ' grids of the plan editor, whose selection the grid does not change (SingleCell)
         One = enuMultiSelectSimple
         [Single] = enuMultiSelectSimple
         SingleSelect = enuMultiSelectSimple
-        ListOnchange = enuMultiSelectSimple
         SingleCell = enuMultiSelectNoModify
     End Enum
 
