@@ -1962,7 +1962,7 @@ NoLoadNet:
          Case enuTargetType.enuExcursion
             afTarget(nRec) = Excursion(bLong, nRec, nBarsInTrade, nClosingPrice, oDP)
 
-         Case enuTargetType.ENuWildersRiskToRewardect
+         Case enuTargetType.enuWildersRisk
             afTarget(nRec) = WildersRisk(bLong, nRec, nBarsInTrade, oDP)
 
          Case enuTargetType.enuTargetVBA
