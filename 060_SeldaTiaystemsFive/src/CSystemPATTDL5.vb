@@ -53,9 +53,9 @@ Public Class CSystemPATTDL5
 
         nPatternTerm = 0
         ' Each nonzero flag adds its term value. With all three flags at 0 the term stays 0.
-        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED
-        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_POSITIVE
-        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_NEGATIVE
+        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermShort
+        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermMedium
+        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermLong
 
         nPatternSTR = ParameterValue(4)
         ' The Single parameter is rounded to Integer, half to even, so 2.5 becomes strength 2.
@@ -87,9 +87,9 @@ Public Class CSystemPATTDL5
         If ParameterValue(0) > 0 Then nPatternType = saPatterns(CInt(ParameterValue(0)) - 1)
 
         nPatternTerm = 0
-        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED
-        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_POSITIVE
-        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.NOT_DEFINED_NEGATIVE
+        If ParameterValue(1) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermShort
+        If ParameterValue(2) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermMedium
+        If ParameterValue(3) <> 0 Then nPatternTerm += enuPatternTerm.enuPatternTermLong
 
         nPatternSTR = ParameterValue(4)
         oStrength = nPatternSTR

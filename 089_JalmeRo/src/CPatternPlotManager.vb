@@ -34,10 +34,6 @@ Public Class CPatternPlotManager
 		_All = enuPatternTermSML
 		All = enuPatternTermSML
 		AllTerms = enuPatternTermSML
-		' The term switches of 060's systems, one bit a term (its Fibonacci system adds 1, 2 and 4 for them)
-		NOT_DEFINED = enuPatternTermShort
-		NOT_DEFINED_POSITIVE = enuPatternTermMedium
-		NOT_DEFINED_NEGATIVE = enuPatternTermLong
 	End Enum
 #End Region
 
