@@ -534,7 +534,6 @@ Public Interface IOptionFinderSettings
     Expiration = enuExpiration
     Point = enuPoint
     PointPrice = enuPoint
-    ProximAttr = enuPoint
     Range = enuRange
   End Enum
 

@@ -117,7 +117,7 @@ Public Class COptionFinderSettings
         mfGainTotalValueMax = Single.MaxValue
         mfGainUnitMin = Single.MinValue
         mfGainUnitMax = Single.MaxValue
-        mnTargetType = IOptionFinderSettings.enuOptionTargetType.ProximAttr
+        mnTargetType = IOptionFinderSettings.enuOptionTargetType.enuPoint
         msPointPrice = "ATR(14)"
         msPointTime = "10"
         msPointLoss = "-ATR(14)"
@@ -318,7 +318,7 @@ Public Class COptionFinderSettings
         mfGainUnitMin = oIni.LoadData(
                                 Of Single)(SECTION_SETTINGS, "GainUnitMin", Single.MinValue)
         ' 0S is a Short literal converted to Integer 0. A stored or default 0 maps to the enum
-        ' member with value 0, which the constructor's ProximAttr need not equal.
+        ' member with value 0, enuPoint, the constructor's default too.
         mnTargetType = CType(oIni.LoadData(
                     Of Integer)(SECTION_SETTINGS, "OptionTargetType", 0S),
                     IOptionFinderSettings.enuOptionTargetType)
