@@ -8,7 +8,7 @@ Module modSystemSignals
     Public Const SIG_LONG = 1
     Public Const SIG_SHORT = 2
     Public Const MINDAYS = 5
-    Public Const BONANZA_VAL = 50
+    Public Const BREAKOUT_LEVEL = 50
     Public Const MFI_MIDPOINT As Single = 50
     Public Const DEFAULT_DPZ As Single = 25
 
