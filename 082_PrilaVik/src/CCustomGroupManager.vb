@@ -25,7 +25,7 @@ Public Class CCustomGroupManager
         ' other manager.
         msDefCountry = "US"
         msDefExchange = "NASDAQ"
-        mnDefSymbolType = enuSymbolType.tpString
+        mnDefSymbolType = enuSymbolType.enuSymbolTypeStock
     End Sub
     '---------------------------------------------------------------------------
     Public Property DefaultCountry() As String

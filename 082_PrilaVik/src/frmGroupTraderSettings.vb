@@ -158,7 +158,7 @@ Public Class frmGroupTraderSettings
 
                 If GetSymbolInfo(stSymbols(i).sCountry, stSymbols(i).sSymbol, tSymbolInfo) Then
                     ' Groups are matched by type; funds by the Fund bit in the class flags.
-                    If tSymbolInfo.tSymbol.nType = enuSymbolType.Group1 OrElse (tSymbolInfo.tSymbol.nClass And enuClass.Fund) = enuClass.Fund Then
+                    If tSymbolInfo.tSymbol.nType = enuSymbolType.enuSymbolTypeGroup OrElse (tSymbolInfo.tSymbol.nClass And enuClass.Fund) = enuClass.Fund Then
                         ' Counts every group or fund found, even one with no components, so it can
                         ' differ from the rows written.
                         nNumCompSymbols += 1
@@ -170,7 +170,7 @@ Public Class frmGroupTraderSettings
                                 ' Zero values are written as empty fields, and others are rounded
                                 ' to 2 places, e.g. 0.8567 becomes 0.86. Weight is always empty
                                 ' for groups.
-                                oWriter.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6}", stSymbols(i).sSymbol, nNumComponents, oComponents(n).Symbol, IIf(oComponents(n).GCorr = 0.0, String.Empty, Math.Round(oComponents(n).GCorr, 2).ToString), IIf(oComponents(n).GBeta = 0.0, String.Empty, Math.Round(oComponents(n).GBeta, 2).ToString), IIf(oComponents(n).GRelStr = 0.0, String.Empty, Math.Round(oComponents(n).GRelStr, 2).ToString), IIf(tSymbolInfo.tSymbol.nType = enuSymbolType.Group1, String.Empty, Math.Round(oComponents(n).Weight, 2).ToString)))
+                                oWriter.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6}", stSymbols(i).sSymbol, nNumComponents, oComponents(n).Symbol, IIf(oComponents(n).GCorr = 0.0, String.Empty, Math.Round(oComponents(n).GCorr, 2).ToString), IIf(oComponents(n).GBeta = 0.0, String.Empty, Math.Round(oComponents(n).GBeta, 2).ToString), IIf(oComponents(n).GRelStr = 0.0, String.Empty, Math.Round(oComponents(n).GRelStr, 2).ToString), IIf(tSymbolInfo.tSymbol.nType = enuSymbolType.enuSymbolTypeGroup, String.Empty, Math.Round(oComponents(n).Weight, 2).ToString)))
                             Next n
                         End If
                     End If
