@@ -117,7 +117,7 @@ Public Class CPatternFibonacci
             mafParamValue(5) = CSng(0.1 * (ii + 1))
             afCalcParameters(1) = mafParamValue(5)
 
-            oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
+            oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.enuTermMedium, afCalcParameters)
             oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
             If nNumCol = 0 And nNumBox = 0 Then Continue For
 
@@ -150,17 +150,17 @@ Public Class CPatternFibonacci
                     If ThreeEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
                         ' The last argument is the start bar again. ConfirmLong and ConfirmShort
                         ' use its low or high as the level that cancels the pattern.
-                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term0,
+                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermShort,
                                       nPatternDir, anPnFMapColumns(nRec),
                                       CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then nNumPatterns += 1
 
                     ElseIf FourEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
-                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term1,
+                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermMedium,
                                       nPatternDir, anPnFMapColumns(nRec),
                                       CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then nNumPatterns += 1
 
                     ElseIf FiveEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
-                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term2,
+                        If AddPattern(atPatternData, atResults, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermLong,
                                       nPatternDir, anPnFMapColumns(nRec),
                                       CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then nNumPatterns += 1
 
@@ -195,7 +195,7 @@ Public Class CPatternFibonacci
             afCalcParameters(1) = mafParamValue(5)
 
             Dim nPatternStartRec As Integer, nPatternDir As enuSignalSign, nFirstBox As Integer
-            oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
+            oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.enuTermMedium, afCalcParameters)
             oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
             If nNumCol = 0 And nNumBox = 0 Then Continue For
 
@@ -217,17 +217,17 @@ Public Class CPatternFibonacci
                     nRec = .nPriceIndex
                     nPatternStartRec = CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)
                     If ThreeEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
-                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term0, nPatternDir, nFirstLevelIndex,
+                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermShort, nPatternDir, nFirstLevelIndex,
                                       CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then
                             nNumPatterns += 1
                         End If
                     ElseIf FourEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
-                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term1, nPatternDir, nFirstLevelIndex,
+                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermMedium, nPatternDir, nFirstLevelIndex,
                                             CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then
                             nNumPatterns += 1
                         End If
                     ElseIf FiveEights(atPnFBoxes, nFirstRec, nFirstLevelIndex, nBoxes) Then
-                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.Term2, nPatternDir, nFirstLevelIndex,
+                        If AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nPatternStartRec, nRec, enuTerm.enuTermLong, nPatternDir, nFirstLevelIndex,
                                       CInt(atPnFBoxes(Math.Max(nFirstRec - nBoxes - nFirstLevelIndex, 0)).nPriceIndex)) Then
                             nNumPatterns += 1
                         End If
@@ -253,7 +253,7 @@ Public Class CPatternFibonacci
         Dim atPnFColumns() As CPNFColumn
         Dim atPnFBoxes() As CPNFBox
 
-        oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
+        oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.enuTermMedium, afCalcParameters)
         oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
         If nNumCol = 0 And nNumBox = 0 Then Return
 
@@ -298,7 +298,7 @@ Public Class CPatternFibonacci
         mafParamValue(5) = CSng(CInt(Mid(tResult.sPatternKey, 6, CInt(IIf(bShort, 2, 1)))) * 0.1 + 0.1)
         afCalcParameters(1) = mafParamValue(5)
 
-        oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, afCalcParameters)
+        oCalculations = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.enuTermMedium, afCalcParameters)
         oCalculations.PointAndFigureData(atPnFColumns, nNumCol, atPnFBoxes, nNumBox, afBoxVal)
         If nNumCol = 0 And nNumBox = 0 Then Return
 
@@ -351,13 +351,13 @@ Public Class CPatternFibonacci
             ' The letter and measurement 0 come from the ratio that matched: 3/8 gives S/0, 1/2
             ' gives M/1, 5/8 gives L/2. .nTerm is set separately from the length.
             Select Case nTerm
-                Case enuTerm.Term0
+                Case enuTerm.enuTermShort
                     .sPatternCode &= "S"
                     atResults(nNumPatterns).afMeasurements(0) = 0
-                Case enuTerm.Term1
+                Case enuTerm.enuTermMedium
                     .sPatternCode &= "M"
                     atResults(nNumPatterns).afMeasurements(0) = 1
-                Case enuTerm.Term2
+                Case enuTerm.enuTermLong
                     .sPatternCode &= "L"
                     atResults(nNumPatterns).afMeasurements(0) = 2
             End Select
@@ -376,15 +376,15 @@ Public Class CPatternFibonacci
             End Select
             nLength = .nEndRec - .nStartRec
 
-            ' Grading by length: 16 bars or fewer is Term0, 33 or more is Term2. For example 20
-            ' bars gives Term1.
+            ' Grading by length: 16 bars or fewer is enuTermShort, 33 or more is enuTermLong. For example 20
+            ' bars gives enuTermMedium.
             Select Case True
                 Case nLength <= 16
-                    .nTerm = enuTerm.Term0
+                    .nTerm = enuTerm.enuTermShort
                 Case nLength >= 33
-                    .nTerm = enuTerm.Term2
+                    .nTerm = enuTerm.enuTermLong
                 Case Else
-                    .nTerm = enuTerm.Term1
+                    .nTerm = enuTerm.enuTermMedium
             End Select
 
             ' The limits are inclusive: mafParamValue(8) is the minimum length and
