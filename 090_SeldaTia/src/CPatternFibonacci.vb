@@ -402,7 +402,7 @@ Public Class CPatternFibonacci
             ' The confirmation bars come first, followed by one digit of box count capped at 9.
             ' For example 3 bars and 12 boxes give "39".
             .sTimeCode = CStr(nConfBars) & CStr(Math.Min(nNumBoxes, 9))
-            .nType = enuPatternType.Term1
+            .nType = enuPatternType.enuPatternFormed
 
             atResults(nNumPatterns).afMeasurements(1) = nLength
             atResults(nNumPatterns).afMeasurements(2) = nConfBars
