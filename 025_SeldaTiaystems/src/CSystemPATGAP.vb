@@ -143,7 +143,7 @@ Public Class CSystemPATGAP
         ' wrong pattern parameters.
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -170,7 +170,7 @@ Public Class CSystemPATGAP
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -206,7 +206,7 @@ Public Class CSystemPATGAP
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)

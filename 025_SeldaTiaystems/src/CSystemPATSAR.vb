@@ -156,7 +156,7 @@ Public Class CSystemPATSAR
         ' parameters.
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) = True Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -195,7 +195,7 @@ Public Class CSystemPATSAR
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) = True Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -226,7 +226,7 @@ Public Class CSystemPATSAR
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) = True Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)

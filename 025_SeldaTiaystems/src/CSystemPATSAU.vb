@@ -137,7 +137,7 @@ Public Class CSystemPATSAU
         ' parameters.
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -164,7 +164,7 @@ Public Class CSystemPATSAU
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)
@@ -198,7 +198,7 @@ Public Class CSystemPATSAU
         nPm = 0
         For nParm = 0 To moPattern.NumParameters - 1
             If moPattern.ParameterEditable(nParm) Then
-                If moPattern.ParameterType(nParm) = enuParamType.gn_DOUBLE Then
+                If moPattern.ParameterType(nParm) = enuParamType.enuParamTypeString Then
                     moPattern.ParameterValueString(nParm) = ParameterValueString(nPm)
                 Else
                     moPattern.ParameterValue(nParm) = ParameterValue(nPm)

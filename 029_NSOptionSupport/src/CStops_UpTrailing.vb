@@ -13,7 +13,7 @@ Public Class CStops_UpTrailing : Inherits CStops_SimpleTrailingProfit
         InitializeDisplaySettings(1, Nothing, New Color() {Color.Purple}, New enuLineStyle() {Nothing}, Nothing, Nothing)
         ' These arrays are parallel, with index 0 Cushion, 1 ATR Periods and 2 Time Limit, so
         ' every array below must keep that order and a length of 3.
-        InitializeParameters(3, New String() {"Cushion", "ATR Periods", "Time Limit"}, New enuParamType() {enuParamType.cndPercent_1, enuParamType.cndLength, enuParamType.cndLength}, New Single() {1.0, 14.0, 0})
+        InitializeParameters(3, New String() {"Cushion", "ATR Periods", "Time Limit"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.cndLength, enuParamType.cndLength}, New Single() {1.0, 14.0, 0})
 
         ' Optimization grid: Cushion runs 1 to 3 by 0.5 and ATR Periods 6 to 22 by 4, giving 5
         ' values each; bOptimize leaves Time Limit out.
