@@ -985,7 +985,7 @@ Public Class CLSMetaStock
         Dim nIndex As Int16
         Dim bXMaster As Boolean
 
-        If nPeriodicity = enuPeriodicity.nCI Then
+        If nPeriodicity = enuPeriodicity.enuPeriodInvalid Then
             ICyleZa_LoadData = 0
             Exit Function
         End If
@@ -1032,7 +1032,7 @@ Public Class CLSMetaStock
         Dim bXMaster As Boolean
         Dim nIndex As Int32
 
-        If nPeriodicity = enuPeriodicity.nCI Then
+        If nPeriodicity = enuPeriodicity.enuPeriodInvalid Then
             ICyleZa_SaveData = -1
             Exit Function
         End If

@@ -1297,7 +1297,7 @@ Public Class CProfile
                     sngBar = 65 * goVote(nIndex).Compression
                 Case enuPeriodicity.TR_YEARLY
                     sngBar = (52 * 5) * goVote(nIndex).Compression
-                Case enuPeriodicity.NTB_BREAK_EVEN To enuPeriodicity.ONE_MINUTE
+                Case enuPeriodicity.enuPeriodHeikinAshi To enuPeriodicity.ONE_MINUTE
                     sngBar = 1
                 Case Else
                     sngBar = 1
