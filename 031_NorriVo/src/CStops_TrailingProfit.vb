@@ -120,7 +120,7 @@ Public Class CStops_TrailingProfit
                 ' fEntryValue set upstream
             Case enuEntryCalcOptions.SameDayOpen
                 fEntryValue = oDP.Open(lEntryRec)
-            Case enuEntryCalcOptions.NextDayOpen
+            Case enuEntryCalcOptions.enuClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
             Case enuEntryCalcOptions.WorstCase ' worst case
                 If bLong Then
@@ -228,7 +228,7 @@ Public Class CStops_TrailingProfit
                 ' fEntryValue set upstream
             Case enuEntryCalcOptions.SameDayOpen
                 fEntryValue = oDP.Open(lEntryRec)
-            Case enuEntryCalcOptions.NextDayOpen
+            Case enuEntryCalcOptions.enuClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
             Case enuEntryCalcOptions.WorstCase ' worst case
                 If bLong Then
@@ -282,7 +282,7 @@ Public Class CStops_TrailingProfit
                 ' fEntryValue set upstream
             Case enuEntryCalcOptions.SameDayOpen
                 fEntryValue = oDP.Open(lEntryRec)
-            Case enuEntryCalcOptions.NextDayOpen
+            Case enuEntryCalcOptions.enuClose
                 fEntryValue = oDP.Close(lEntryRec - 1)
             Case enuEntryCalcOptions.WorstCase ' worst case
                 If bLong Then
@@ -416,7 +416,7 @@ Public Class CStops_TrailingProfit
                     ' fEntryValue set upstream
                 Case enuEntryCalcOptions.SameDayOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case enuEntryCalcOptions.NextDayOpen
+                Case enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
                 Case enuEntryCalcOptions.WorstCase   ' worst case
                     If bLongEntry Then

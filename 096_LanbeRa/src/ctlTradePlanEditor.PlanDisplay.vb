@@ -244,7 +244,7 @@ Partial Public Class ctlTradePlanEditor
     Else 'OmniScript
       drOptionsRow = mdtStopOptionsBase.NewRow
       drOptionsRow("StopName") = "OmniScript"
-      drOptionsRow("EntryCalcOption") = CallaRo.INorriVo.enuEntryCalcOptions.eObsolete3
+      drOptionsRow("EntryCalcOption") = CallaRo.INorriVo.enuEntryCalcOptions.enuOpen
       drOptionsRow("UseClose") = False
       drOptionsRow("UseInitialOrderLevel") = False
       drOptionsRow("UseThreshold") = False
@@ -284,7 +284,7 @@ Partial Public Class ctlTradePlanEditor
     drRow = mdtStopOptionsBase.NewRow
 
     drRow("StopName") = oStop.Name
-    drRow("EntryCalcOption") = CallaRo.INorriVo.enuEntryCalcOptions.eObsolete3
+    drRow("EntryCalcOption") = CallaRo.INorriVo.enuEntryCalcOptions.enuOpen
     drRow("UseClose") = oStop.UseClosePrice
     drRow("UseInitialOrderLevel") = False
     drRow("UseThreshold") = True

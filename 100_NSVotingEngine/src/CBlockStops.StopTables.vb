@@ -526,7 +526,7 @@ Partial Public Class CBlockStops
                 oStop = CVotingEngineLib.CreateStopObject(sStopProgID)
                 ' These settings are fixed here, not read from the Stops table.
                 oStop.Unit = enuPriceUnit.Price
-                oStop.EntryCalcOption = enuEntryCalcOptions.enuOptions_option1
+                oStop.EntryCalcOption = enuEntryCalcOptions.enuEntry
                 oStop.UseClosePrice = True  'Always use close prices for pivot points.
                 oStopInfo = New TypeStopInfo(oStop)
                 oStopInfo.bEnabled = True
