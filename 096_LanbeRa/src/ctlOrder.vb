@@ -421,9 +421,9 @@ Public Class ctlOrder
 
         cmbOptionITM.SelectedIndex = 0
 
-        ' The stop and limit combos get the same direction list, from Up through Cls0ATRCls0 in
+        ' The stop and limit combos get the same direction list, from Up through enuBelowFairValue in
         ' enum order.
-        For nDir = enuOffsetDirection.Up To enuOffsetDirection.Cls0ATRCls0
+        For nDir = enuOffsetDirection.Up To enuOffsetDirection.enuBelowFairValue
             cmbStopOffsets.Items.Add(COrderUtils.OffsetDirectionToString(nDir))
             cmbLimitOffsets.Items.Add(COrderUtils.OffsetDirectionToString(nDir))
         Next
