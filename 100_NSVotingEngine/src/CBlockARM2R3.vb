@@ -451,12 +451,12 @@ Imports PelviLix
 
         ' Each term's StochK calculation supplies two data sets. Set 0 feeds the P pivots and set
         ' 1 the V pivots.
-        anShortPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuShortTerm, afEmpty).ArrayIntegerData(0)
-        anMediumPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuMediumTerm, afEmpty).ArrayIntegerData(0)
-        anLongPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuLongTerm, afEmpty).ArrayIntegerData(0)
-        anShortVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuShortTerm, afEmpty).ArrayIntegerData(1)
-        anMediumVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuMediumTerm, afEmpty).ArrayIntegerData(1)
-        anLongVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalcStochK, enuTerm.enuLongTerm, afEmpty).ArrayIntegerData(1)
+        anShortPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuShortTerm, afEmpty).ArrayIntegerData(0)
+        anMediumPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuMediumTerm, afEmpty).ArrayIntegerData(0)
+        anLongPPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuLongTerm, afEmpty).ArrayIntegerData(0)
+        anShortVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuShortTerm, afEmpty).ArrayIntegerData(1)
+        anMediumVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuMediumTerm, afEmpty).ArrayIntegerData(1)
+        anLongVPivots = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuLongTerm, afEmpty).ArrayIntegerData(1)
 
         For i = 0 To tTrack.nNumSignals - 1
             lRec = tTrack.anRec(i)
