@@ -917,9 +917,9 @@ Public Class CSystemAdaptADX
                 If afPlusDIP(nRec) > afMinusDIP(nRec) Then
                     ' +DI above −DI gives a buy; a tie or −DI above gives a sell. The marker is
                     ' drawn 3 above the level.
-                    oSignals.AddSignalToPlot(enuSignals.Buy, nRec, (fLevel + 3), enuPCDChartZone.ZoneMinus2)
+                    oSignals.AddSignalToPlot(enuSignals.Buy, nRec, (fLevel + 3), enuPCDChartZone.enuChartZoneSystemPlot)
                 Else
-                    oSignals.AddSignalToPlot(enuSignals.Sell, nRec, (fLevel + 3), enuPCDChartZone.ZoneMinus2)
+                    oSignals.AddSignalToPlot(enuSignals.Sell, nRec, (fLevel + 3), enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             End If
         Next

@@ -70,7 +70,7 @@ Module modSystemSignals
                 oSignals.AddSignalToPlot(enuSignals.TurnUp, _
                                                 lRec, _
                                                 afIndicator(lRec), _
-                                                enuPCDChartZone.cZone3)
+                                                enuPCDChartZone.enuChartZoneVolumePlot)
 
                 nLastSignal = enuSignals.TurnUp
 
@@ -91,7 +91,7 @@ Module modSystemSignals
                 oSignals.AddSignalToPlot(enuSignals.TurnDown, _
                                                 lRec, _
                                                 afIndicator(lRec), _
-                                                enuPCDChartZone.cZone3)
+                                                enuPCDChartZone.enuChartZoneVolumePlot)
 
                 nLastSignal = enuSignals.TurnDown
 
@@ -346,13 +346,13 @@ Module modSystemSignals
                                     Call oSignals.AddSignalToPlot(enuSignals.TurnUp, _
                                                               lRec, _
                                                               afIndicator(lPeaks), _
-                                                              enuPCDChartZone.cZone3)
+                                                              enuPCDChartZone.enuChartZoneVolumePlot)
                                 Else
 
                                     Call oSignals.AddSignalToPlot(enuSignals.TurnDown, _
                                                               lRec, _
                                                               afIndicator(lPeaks), _
-                                                              enuPCDChartZone.cZone3)
+                                                              enuPCDChartZone.enuChartZoneVolumePlot)
 
                                 End If
 
@@ -440,13 +440,13 @@ Module modSystemSignals
                                     Call oSignals.AddSignalToPlot(enuSignals.TurnDown, _
                                                               lRec, _
                                                               afIndicator(lValleys), _
-                                                              enuPCDChartZone.cZone3)
+                                                              enuPCDChartZone.enuChartZoneVolumePlot)
                                 Else
 
                                     Call oSignals.AddSignalToPlot(enuSignals.TurnUp, _
                                                           lRec, _
                                                           afIndicator(lValleys), _
-                                                          enuPCDChartZone.cZone3)
+                                                          enuPCDChartZone.enuChartZoneVolumePlot)
 
                                 End If
 

@@ -84,9 +84,9 @@ Public Class CSystemClassicSqueeze
 				' Breakouts are compared with the channel ending on the previous bar, so the
 				' current bar's own high or low cannot block them.
 				If afClose(i) > afHighest(i - 1) Then
-					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZone1)
+					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZonePricePlot)
 				ElseIf afClose(i) < afLowest(i - 1) Then
-					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZone1)
+					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZonePricePlot)
 				End If
 			End If
 		Next i

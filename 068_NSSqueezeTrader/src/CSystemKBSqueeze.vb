@@ -107,9 +107,9 @@ Public Class CSystemKBSqueeze
 				' Direction follows the centred momentum average, and zero or below counts as
 				' short.
 				If afMomentumSMA(i) > 0 Then
-					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZone1)
+					oSignals.AddSignalToPlot(enuLong, i, afClose(i), enuChartZonePricePlot)
 				Else
-					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZone1)
+					oSignals.AddSignalToPlot(enuShort, i, afClose(i), enuChartZonePricePlot)
 				End If
 			End If
 
