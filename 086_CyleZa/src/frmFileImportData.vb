@@ -552,7 +552,7 @@ Public Class frmFileImportData
         cmbTimeZone.Items.Insert(i, New PelviLix.modAppUtils.ListItem(enuNSTimeZone.UNKNOWN_TIMEZONE, "(Use Global Setting)"))
         i = i + 1
 
-        For nTimeZone = enuNSTimeZone.ACT To enuNSTimeZone.SGT
+        For nTimeZone = enuNSTimeZone.enuTZFirst To enuNSTimeZone.enuTZLast
             sName = moTradePeriodMgr.TimeZoneMgr.GetTimeZoneDisplayName(nTimeZone)
             If sName.Length > 0 Then
                 cmbTimeZone.Items.Insert(i, New PelviLix.modAppUtils.ListItem(nTimeZone, sName))
