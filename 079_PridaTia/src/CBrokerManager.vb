@@ -1277,7 +1277,7 @@ Public Class CBrokerManager
 
 	Private ReadOnly Property IOTVBAScriptNotify_Priority() As enumNotifyPriority Implements IOTVBAScriptNotify.VBAScriptNotifyPriority
 		Get
-			Return enumNotifyPriority.Level3
+			Return enumNotifyPriority.enuHighest1
 		End Get
 	End Property
 
