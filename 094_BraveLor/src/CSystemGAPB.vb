@@ -29,7 +29,7 @@ Public Class CSystemGAPB
         Dim afOptimizeIncrement As Single() = {0.5, 0.1, 2}
         Dim abCanOptimize As Boolean() = {False, True, False}
 
-        InitializeSystem(enuSystemClass.System2)
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
         InitializeDescription("Gap Breakout", "GAP-B", sDescription)
         InitializeDisplaySettings(lnumSystemLines, Nothing, alLineColor, aenLineStyle, Nothing)
         InitializeParameters(lnumParameters, asParameterLabels, aenParameterTypes, afParameterValues)
