@@ -673,13 +673,13 @@ Partial Public Class CBlockGASignals
 
             oInput = colInputs.Item(nInput)
 
-            If oInput.nType = enuAIMeasurementType.mnuSymbolID Then
+            If oInput.nType = enuAIMeasurementType.enuSymbol Then
                 nID = moGeneticAlgorithm.SymbolID(oDP.Symbol)
 
                 For nRec = nStartRec To nEnd
                     afData(nInput, nRec) = nID
                 Next
-            ElseIf oInput.nType = enuAIMeasurementType.mnuGroupID Then
+            ElseIf oInput.nType = enuAIMeasurementType.enuGroup Then
                 nID = moGeneticAlgorithm.GroupID(sGroup)
 
                 For nRec = nStartRec To nEnd
