@@ -296,22 +296,22 @@ Public Class frmIDE
 
     Private Sub mnuFileNewIndicator_Click(sender As Object, e As EventArgs) Handles mnuFileNewIndicator.Click, mnuPopupNewIndicator.Click
         SaveCode(False)
-        CreateNewFile(enumVBAScriptType.neuIndicator)
+        CreateNewFile(enumVBAScriptType.enuIndicator)
     End Sub
 
     Private Sub mnuFileNewSystem_Click(sender As Object, e As EventArgs) Handles mnuFileNewSystem.Click, mnuPopupNewSystem.Click
         SaveCode(False)
-        CreateNewFile(enumVBAScriptType.neuSystem)
+        CreateNewFile(enumVBAScriptType.enuSystem)
     End Sub
 
     Private Sub mnuFileNewStop_Click(sender As Object, e As EventArgs) Handles mnuFileNewStop.Click, mnuPopupNewStop.Click
         SaveCode(False)
-        CreateNewFile(enumVBAScriptType.neuStop)
+        CreateNewFile(enumVBAScriptType.enuStop)
     End Sub
 
     Private Sub mnuFileNewMeasurement_Click(sender As Object, e As EventArgs) Handles mnuFileNewMeasurement.Click, mnuPopupNewMeasurement.Click
         SaveCode(False)
-        CreateNewFile(enumVBAScriptType.neuMeasurement)
+        CreateNewFile(enumVBAScriptType.enuMeasurement)
     End Sub
 
     ''' <summary>
@@ -706,20 +706,20 @@ Public Class frmIDE
 
                 LoadCode(sBasePath & oNode.Parent.Text & "\" & oNode.Text)
 
-            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuOrder, oNode.Parent.Text) & "\" & oNode.Text) Then
+            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, oNode.Parent.Text) & "\" & oNode.Text) Then
 
-                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuOrder, oNode.Parent.Text) & "\" & oNode.Text)
+                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, oNode.Parent.Text) & "\" & oNode.Text)
                 moTextEditorControl.Enabled = False
                 msSelectedNode = oNode.Text
 
-            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuStrategy, oNode.Parent.Text) & "\" & oNode.Text) Then
+            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuSystem, oNode.Parent.Text) & "\" & oNode.Text) Then
 
-                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuStrategy, oNode.Parent.Text) & "\" & oNode.Text)
+                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuSystem, oNode.Parent.Text) & "\" & oNode.Text)
                 moTextEditorControl.Enabled = False
 
-            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuList, oNode.Parent.Text) & "\" & oNode.Text) Then
+            ElseIf File.Exists(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuFilter, oNode.Parent.Text) & "\" & oNode.Text) Then
 
-                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.neuList, oNode.Parent.Text) & "\" & oNode.Text)
+                LoadCode(sBasePath & CIDE.GetScriptDirectory(enumVBAScriptType.enuFilter, oNode.Parent.Text) & "\" & oNode.Text)
                 moTextEditorControl.Enabled = False
 
             Else
@@ -849,9 +849,9 @@ Public Class frmIDE
 
         If bAuthorizedPro Then
             ' add the default directories
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.neuIndicator, "").Substring(1))
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.neuSystem, "").Substring(1))
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.neuStop, "").Substring(1))
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuIndicator, "").Substring(1))
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuSystem, "").Substring(1))
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuStop, "").Substring(1))
         End If
 
         ' we want to add all the directories at the root of the directory to the tool.
@@ -860,7 +860,7 @@ Public Class frmIDE
         asFolder = System.IO.Directory.GetDirectories(sBase)
         For i = 0 To asFolder.Length - 1
             bIgnore = False
-            For nSubType = enumVBAScriptType.neuIndicator To enumVBAScriptType.neuLast
+            For nSubType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuEndEnum
                 ' A folder is skipped when it equals a script-type folder, equals the Temp folder,
                 ' or is a parent of a script-type folder. Once bIgnore is True it stays True for
                 ' the rest of the inner loop, so one match is enough. All comparisons ignore case.
@@ -1149,11 +1149,11 @@ Public Class frmIDE
         oScriptType = CIDE.DetermineScriptType(sPath)
 
         'Sort lists and strategies into folders based on project
-        If oScriptType = enumVBAScriptType.neuList Then
+        If oScriptType = enumVBAScriptType.enuFilter Then
             oNode = FindNode(TreeView1.Nodes, "Lists")
             If oNode Is Nothing Then oNode = TreeView1.Nodes.Add("Lists")
             oNode = oNode.Nodes.Add(sDir)
-        ElseIf oScriptType = enumVBAScriptType.neuOrder Or oScriptType = enumVBAScriptType.neuStrategy Then
+        ElseIf oScriptType = enumVBAScriptType.enuTradePlans Or oScriptType = enumVBAScriptType.enuSystem Then
             oNode = FindNode(TreeView1.Nodes, "Strategies")
             If oNode Is Nothing Then oNode = TreeView1.Nodes.Add("Strategies")
             ' Strategies and orders are grouped by the folder two levels up: for
@@ -1618,7 +1618,7 @@ Public Class frmIDE
 
         ' now save
         ' Create a blank script and save it
-        If nScriptType <> enumVBAScriptType.neuMeasurement OrElse StrComp(sProject, CIDE.GetScriptDirectory(enumVBAScriptType.neuMeasurement, ""), CompareMethod.Text) <> 0 Then
+        If nScriptType <> enumVBAScriptType.enuMeasurement OrElse StrComp(sProject, CIDE.GetScriptDirectory(enumVBAScriptType.enuMeasurement, ""), CompareMethod.Text) <> 0 Then
             ' Scripts start with their type directive and a blank line; only a measurement created
             ' in the measurement folder starts empty.
             moTextEditorControl.Text = CIDE.GetScriptDirective(nScriptType) + ControlChars.CrLf + ControlChars.CrLf
@@ -1627,7 +1627,7 @@ Public Class frmIDE
         End If
 
         ' Indicators also start with a Return line.
-        If nScriptType = enumVBAScriptType.neuIndicator Then
+        If nScriptType = enumVBAScriptType.enuIndicator Then
             moTextEditorControl.Text = moTextEditorControl.Text + "Return 0     ' Return the value calculated by the indicator" + ControlChars.CrLf
         End If
 

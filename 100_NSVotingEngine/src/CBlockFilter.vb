@@ -1036,7 +1036,7 @@ Imports CallaRo
         sParamsCode = AddParametersIntoScript(tParamsList, sScript)
 
         If Not sScript.StartsWith("'") Then
-            sFullName = SaveScript(sFullName, sScript, sParamsCode, enumVBAScriptType.XFILT, IO.Path.GetFileNameWithoutExtension(msStrategyPath), True, bLong)
+            sFullName = SaveScript(sFullName, sScript, sParamsCode, enumVBAScriptType.enuFilter, IO.Path.GetFileNameWithoutExtension(msStrategyPath), True, bLong)
             ' The name SaveScript returns is recorded so that the deletion in SaveScripts keeps
             ' it.
             If Not colExceptFiles.Contains(sFullName) Then colExceptFiles.Add(sFullName)
@@ -1789,7 +1789,7 @@ Imports CallaRo
 
                 If sStrategy IsNot Nothing AndAlso sStrategy.Length <> 0 Then
                     If Not sScript.Trim.StartsWith("'") Then
-                        oFilterInfo.sLongPath = SaveScript(sShortName, sScript, sParamsCode, enumVBAScriptType.XXFILTXX, sStrategy, False, True)
+                        oFilterInfo.sLongPath = SaveScript(sShortName, sScript, sParamsCode, enumVBAScriptType.enuFilter, sStrategy, False, True)
                         oFilterInfo.oLongVBAFunc = New CVBAFilter(oFilterInfo.sLongPath)
                     End If
                 End If
@@ -1801,7 +1801,7 @@ Imports CallaRo
 
                 If sStrategy IsNot Nothing AndAlso sStrategy.Length <> 0 Then
                     If Not sScript.Trim.StartsWith("'") Then
-                        oFilterInfo.sShortPath = SaveScript(sShortName, sScript, sParamsCode, enumVBAScriptType.XXFILTXX, sStrategy, False, False)
+                        oFilterInfo.sShortPath = SaveScript(sShortName, sScript, sParamsCode, enumVBAScriptType.enuFilter, sStrategy, False, False)
                         oFilterInfo.oShortVBAFunc = New CVBAFilter(oFilterInfo.sShortPath)
                     End If
                 End If
@@ -3452,7 +3452,7 @@ tagErr:
             If sScript.Length > 0 Then
                 sParamsCode = AddParametersIntoScript(oParamsList, sScript)
                 If Not sScript.Trim.StartsWith("'") Then
-                    asPaths(nCount) = SaveScript(sName, sScript, sParamsCode, enumVBAScriptType.XXFILTXX, sStrategy, True, bLong)
+                    asPaths(nCount) = SaveScript(sName, sScript, sParamsCode, enumVBAScriptType.enuFilter, sStrategy, True, bLong)
                 End If
             End If
         Next

@@ -331,7 +331,7 @@ Friend Class frmBlockFilter
                 Dim sScript As String = ConditionText(sFilter, bLong)
                 If sScript.Trim.Length = 0 OrElse sScript.StartsWith("'") Then Continue For
                 Dim sName As String = CALMEVIA.CIDE.ScriptNameFix(msNameRoot & sFilter).Trim & If(bLong, "_Long", "_Short")
-                CBlockFilter.SaveScript(sName, sScript, sParamsCode, enumVBAScriptType.XFILT, sStrategy, True, bLong)
+                CBlockFilter.SaveScript(sName, sScript, sParamsCode, enumVBAScriptType.enuFilter, sStrategy, True, bLong)
             Next
         Next
         Dim sErrors As String = Nothing
