@@ -129,7 +129,7 @@ Public Class CStopRatioLoss
       For lLoop = lEntryRec To tExitInfo.nExitBar
         If pArray(lLoop) <= tExitInfo.fCurrentLossLevel Then
           tExitInfo.nExitBar = lLoop
-          tExitInfo.nSigExit = enuStops.acrProfit
+          tExitInfo.nSigExit = enuStops.enuStopFixedLoss
           Exit Sub
         End If
       Next lLoop
@@ -142,7 +142,7 @@ Public Class CStopRatioLoss
       For lLoop = lEntryRec To tExitInfo.nExitBar
         If pArray(lLoop) >= tExitInfo.fCurrentLossLevel Then
           tExitInfo.nExitBar = lLoop
-          tExitInfo.nSigExit = enuStops.acrProfit
+          tExitInfo.nSigExit = enuStops.enuStopFixedLoss
           Exit For
         End If
       Next lLoop
