@@ -93,7 +93,6 @@ Public Enum enuPCDPalette
     enuPCDPaletteGreen = enuPalSigLong
     enuPCDPaletteLightGray = enuPalGridlines
     enuPCDPaletteRed = enuPalSigShort
-    GeneralCol2 = enuPalGridlines
     Grid = enuPalGridlines
     Indicator = enuPalGridlines
     kFullScaleCustom = enuPalGridlines

@@ -67,7 +67,7 @@ Public NotInheritable Class CVolatilityBreakout
                 asLevel(2) = CStr(0)
                 asLevel(3) = CStr(-0.5)
                 Call oPlot.PlotFullScaleCustom(5, afLevel, asLevel, afIND, afIND,
-                    False, oPlot.Palette(CallaRo.enuPCDPalette.GeneralCol2))
+                    False, oPlot.Palette(CallaRo.enuPCDPalette.enuPalGridlines))
             End If
         End With
     End Sub
