@@ -82,8 +82,8 @@ Public Class CBinaryData
     Private mnLength As Integer
     Private mnDataTypeMask As Short
     ''' <summary>
-    ''' Bytes available to the current FromBinary call, from nStartIndex to the end of the
-    ''' input. CheckReadRange tests against this value.
+    ''' Bytes available to the current FromBinary call: from nStartIndex to the end of the
+    ''' input, then the declared length once it is read. CheckReadRange tests against this value.
     ''' </summary>
     Private mnReadLength As Integer
 #End Region
@@ -1200,8 +1200,8 @@ Public Class CBinaryData
         End If
 
         pTempInput = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nMaxLen)
-        ' Bounds checks cover all bytes from nStartIndex to the end, not only the declared
-        ' length.
+        ' Bounds checks cover the bytes from nStartIndex to the end until the declared length
+        ' is read, and then that length.
         mnReadLength = nMaxLen
         Try
             System.Runtime.InteropServices.Marshal.Copy(abyNewData, 0, pTempInput, nMaxLen)
@@ -1213,6 +1213,7 @@ Public Class CBinaryData
                 Return 0
             End If
             mnLength = nLenOfData
+            mnReadLength = nLenOfData
             nOffset += LEN_INT
 
             'Retrieve object type

@@ -576,4 +576,12 @@ Public Class PrilaVikTests
         Assert.Equal(Date.MinValue, PrilaVik.CFileDatabase.FileToDate("2024A105.qts"))
     End Sub
 
+    ' A packet that declares 7 bytes, its header alone, but holds an Int section after them is
+    ' refused as malformed, for it would be written back into a buffer of the declared size
+    <Fact>
+    Public Sub PacketWhoseSectionsRunPastItsDeclaredLengthIsRefused()
+        Dim aby() As Byte = {7, 0, 0, 0, 1, 4, 0, 1, 1, 5, 0, 0, 0}
+        Assert.Throws(Of ArgumentException)(Function() New PrilaVik.CBinaryData(aby, 0))
+    End Sub
+
 End Class
