@@ -90,7 +90,7 @@ Partial Public Class CBatchDownload
         Dim afOpenInt() As Single
         Dim nNumRowsInvalid As Integer
 
-        Dim moConverter As ICyleZa
+        Dim moConverter As ICyleZa = New CyleZa.CLSMetaStock
 
         Dim frmBatch As New frmBatchDownload
         Try
@@ -141,6 +141,7 @@ Partial Public Class CBatchDownload
             ' progress.
             If LoadHistory(tExportSymbol, Date.MaxValue, Integer.MaxValue, atBars, nNumBars) Then
                 sOutputDir = sMetaStockPath & "\" & CFileDatabase.SymbolToPath(tExportSymbol.sSymbol)
+                Directory.CreateDirectory(sOutputDir)
 
                 ConvertBarsToArrays(atBars, nNumBars, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
 

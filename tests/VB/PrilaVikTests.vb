@@ -584,4 +584,19 @@ Public Class PrilaVikTests
         Assert.Throws(Of ArgumentException)(Function() New PrilaVik.CBinaryData(aby, 0))
     End Sub
 
+    ' Export to MetaStock writes a downloaded symbol's bars into the MetaStock folder of its first
+    ' letter, and run takes them back from there: the closes 10 to 14 that the server gave
+    <Fact>
+    Public Sub ExportedSymbolRunsFromItsMetaStockFolder()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt"), sExport As String = Path.Combine(msFolder, "MetaStock"), oOut As New StringWriter
+        File.WriteAllLines(sList, {msSymbol})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        Dim oBatch As New PrilaVik.CBatchDownload
+        oBatch.Initialize(Path.Combine(StartTests.AppFolder(), "OmniData"), "OMNIDATA_USER", "OMNIDATA_PASSWORD", False)
+        Dim tSymbol As New tSymbol With {.sSymbol = msSymbol, .sCountry = "US", .sExchange = "", .nSymbolType = enuSymbolType.STOCK, .sName = "Test Corp"}
+        oBatch.ExportDataToMetastock(IntPtr.Zero, sExport, enuProfileMode.enuEOD, {enuSymbolType.STOCK}, 1, False, {tSymbol}, 1)
+        Start.modStart.Run("GartaRa.CSimpleMovAvg", Path.Combine(sExport, msSymbol.Substring(0, 1), msSymbol), {"3"}, oOut)
+        Assert.Equal("4 2024-01-05 13", oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Last())
+    End Sub
+
 End Class
