@@ -213,11 +213,10 @@ Partial Public Class CFileDatabase
     End Function
 
     ''' <summary>
-    ''' This uses the same folder and extension as GetSQLCommandsFileName, so both return the same
-    ''' name for the same date.
+    ''' This uses the same folder as GetSQLCommandsFileName, with an extension of its own.
     ''' </summary>
     Public Shared Function GetFileCommandsFileName(ByVal sRootPath As String, ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date) As String
-        Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & SQLCMD_EXT
+        Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & FILECMD_EXT
     End Function
     Public Function GetFileCommandsFileName(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date) As String
         Return GetFileCommandsFileName(msRootPath, sCountry, nType, dDate)

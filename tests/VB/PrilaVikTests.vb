@@ -599,4 +599,14 @@ Public Class PrilaVikTests
         Assert.Equal("4 2024-01-05 13", oOut.ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Last())
     End Sub
 
+    ' The file database names a day's file commands and its SQL commands apart: the file commands
+    ' by their own extension, the one their listing looks for
+    <Fact>
+    Public Sub FileAndSQLCommandsOfADayHaveFilesOfTheirOwn()
+        Dim oDB As PrilaVik.CFileDatabase = PrilaVik.modDataGlobal.goDBCD
+        Dim sFileCommands As String = oDB.GetFileName(PrilaVik.enuFileType.enuFileCommands, "US", enuSymbolType.STOCK, #1/5/2024#, False)
+        Assert.NotEqual(oDB.GetFileName(PrilaVik.enuFileType.enuSQLCommands, "US", enuSymbolType.STOCK, #1/5/2024#, False), sFileCommands)
+        Assert.EndsWith(PrilaVik.CFileDatabase.FILECMD_EXT, sFileCommands)
+    End Sub
+
 End Class
