@@ -141,8 +141,9 @@ Public Class CThreadPool
 
     Public Shared Sub AddThread(ByVal oThread As CThread)
 
-        ' Starting happens before the lock is taken, and an already running thread is added as-is.
-        If oThread.Thread Is Nothing OrElse oThread.Thread.ThreadState = ThreadState.Unstarted Then
+        ' Starting happens before the lock is taken. An already running thread, or one with no native
+        ' thread yet, is added as-is.
+        If oThread.Thread IsNot Nothing AndAlso oThread.Thread.ThreadState = ThreadState.Unstarted Then
             oThread.StartThread()
         End If
 
@@ -156,7 +157,7 @@ Public Class CThreadPool
 
     Public Shared Sub AddThread(ByVal oThread As CThread, ByVal oParams As Object)
 
-        If oThread.Thread Is Nothing OrElse oThread.Thread.ThreadState = ThreadState.Unstarted Then
+        If oThread.Thread IsNot Nothing AndAlso oThread.Thread.ThreadState = ThreadState.Unstarted Then
             oThread.StartThread(oParams)
         End If
 

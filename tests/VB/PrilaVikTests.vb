@@ -609,4 +609,12 @@ Public Class PrilaVikTests
         Assert.EndsWith(PrilaVik.CFileDatabase.FILECMD_EXT, sFileCommands)
     End Sub
 
+    ' A thread made by its name alone has no thread to start yet: the pool takes it as it is
+    <Fact>
+    Public Sub ThreadMadeByNameAloneIsAddedToThePool()
+        Dim oThread As New PrilaVik.CThread("", "Named only", False)
+        Assert.Null(Record.Exception(Sub() PrilaVik.CThreadPool.AddThread(oThread)))
+        Assert.Null(oThread.Thread)
+    End Sub
+
 End Class
