@@ -216,7 +216,7 @@ Partial Public Class CIndicatorLib
         If nPeriods1 < 0 Then Exit Function
         If nPeriods2 < 0 Then Exit Function
 
-        If indTimeSeriesForecast(nStartBar, nEndBar - (nStartBar + 1) + 1, _
+        If indTimeSeriesForecast(nStartBar, nEndBar, _
          nPeriods1, afClose, afSelected) Then
 
             For x = nStartBar + 1 To nEndBar

@@ -402,6 +402,15 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub ForecastOscillatorFromALaterStartBar()
+        ' Over 2 bars the forecast is the line through the last two closes led on a bar, 2 C - C
+        ' before; from bar 2, the first forecast is at bar 3 (11) and the oscillator at bar 4
+        Dim afFO() As Single = Nothing, afTrigger() As Single = Nothing
+        Assert.True(moLib.indForecastOscillator(2, 6, 2, 2, New Single() {10, 11, 13, 12, 14, 15, 17}, afFO, afTrigger))
+        AssertValues({0, 0, 0, 0, 300 / 14.0F, -100 / 15.0F, 100 / 17.0F}, afFO)
+    End Sub
+
+    <Fact>
     Public Sub PivotPointsOfOneBarFindEveryTurn()
         ' Periods 1 (which the check lets through) is a count of bars, the calculation's Bars term:
         ' each turn of the highs and lows, confirmed by the next bar (the last, bar 4's low)
