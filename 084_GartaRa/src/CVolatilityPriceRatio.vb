@@ -9,7 +9,7 @@ Public NotInheritable Class CVolatilityPriceRatio
     Inherits CallaRo.CIndicatorBase
 
     Public Sub New()
-        Call InitializeIndicator(CallaRo.enuIndicatorType.iVolume)
+        Call InitializeIndicator(CallaRo.enuIndicatorType.iOscillator)
         Call MyBase.InitializeDescription( _
             "Volatility Price Ratio", _
             "VTY_PRICE", _

@@ -411,6 +411,11 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub VolatilityPriceRatioIsAnOscillatorNotAVolumeIndicator()
+        Assert.Equal(enuIndicatorType.enuIndicatorTypeOscillator, New CVolatilityPriceRatio().IndicatorType)
+    End Sub
+
+    <Fact>
     Public Sub PivotPointsOfOneBarFindEveryTurn()
         ' Periods 1 (which the check lets through) is a count of bars, the calculation's Bars term:
         ' each turn of the highs and lows, confirmed by the next bar (the last, bar 4's low)
