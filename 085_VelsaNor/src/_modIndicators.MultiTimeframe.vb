@@ -328,12 +328,9 @@ Partial Public Module _modIndicators
                 For iRecDst = 0 To oDPDest.NumRec - 1
                     nRet = CStrategyBlockUtils.ConvertRecord(oDPDest, oDPSource, iRecDst,
                                                              False, iRecSrc)
-                    ' No matching record: the previous slot's value is carried on; slot 0 keeps 0.
-                    If nRet < 0 Then
-                        If iRecDst > 0 Then
-                            afSignalsCurrent(iRecDst) = afSignalsCurrent(iRecDst - 1)
-                        End If
-                    Else
+                    ' No matching chart bar: nothing is written, as the fill below already carries
+                    ' the last matched value on; chart bars before the first match keep 0.
+                    If nRet >= 0 Then
                         ' Fills from nRet to the end, so a later record overwrites the tail; e.g.
                         ' record 1 converting to nRet = 5 sets bars 5 onward until a later record
                         ' starts further on.
