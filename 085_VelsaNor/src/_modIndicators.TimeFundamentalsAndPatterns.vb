@@ -482,7 +482,7 @@ Partial Module _modIndicators
     <CProperty("PATCNS", "SeldaTiaystemsSeven.CSystemPATCON7", "Patterns", , "Consolidation Pattern", , enuLongsShorts.Long)> _
     Public Function PatternConsolidation(ByVal nType As Integer, ByVal nMode As Integer, _
                 ByVal fMinWidth As Single, ByVal fMaxWidth As Single, ByVal nMinLength As Integer, _
-                ByVal nMaxLength As Integer, ByVal fAnchorDistance As Integer, _
+                ByVal nMaxLength As Integer, ByVal fAnchorDistance As Single, _
                 ByVal fMinAspectRatio As Single, ByVal fMaxAspectRatio As Single, _
                 ByVal nConfirmBars As Integer, ByVal nStrength As Integer) As Single()
         Return SystemAsIndicatorData("PAT7-CNS", _

@@ -91,6 +91,38 @@ Public Class VelsaNorTests
         Assert.Equal(afExpected, afSignals)
     End Sub
 
+    ' A consolidation pattern system of 11 parameters (none in the build) that keeps the anchor
+    ' distance it is handed
+    Private Class CConsolidationSystem
+        Inherits CSystemBase
+        Public Shared fAnchorDistance As Single
+        Public Sub New()
+            InitializeParameters(11, Enumerable.Range(1, 11).Select(Function(n) "P" & n).ToArray(), Enumerable.Repeat(enuParamType.Float, 11).ToArray(), New Single(10) {})
+        End Sub
+        Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+        End Sub
+        Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+            fAnchorDistance = ParameterValue(6)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub TheConsolidationPatternGetsAFractionalAnchorDistanceAsGiven()
+        PushBars(mafClose)
+        Dim colSystems As Collections.SortedList = CType(GetType(CLanguageLib).GetField("mcolSystemsByShortName", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.SortedList)
+        Dim delCreate As DelegateCreatePlottable = modMain.gdelCreatePlottable
+        colSystems("PAT7-CNS") = "Test.CConsolidationSystem"
+        modMain.gdelCreatePlottable = Function(s) If(s = "Test.CConsolidationSystem", New CConsolidationSystem, delCreate(s))
+        Try
+            _modIndicators.PatternConsolidation(0, 0, 1, 2, 5, 50, 1.5, 0.5, 2, 1, 1)
+            Assert.Equal(1.5F, CConsolidationSystem.fAnchorDistance)
+        Finally
+            _modMain._PopObjects()
+            modMain.gdelCreatePlottable = delCreate
+            colSystems.Remove("PAT7-CNS")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub APluginThatIsNotThereFlagsTheScriptAndGivesZeros()
         PushBars(mafClose)
