@@ -9,7 +9,7 @@ Friend Class frmResults
     Private mbInit As Boolean
     Private msSettingsPath As String
 
-    Private mdtStatistics As DataTable         'Hold Table of Patterns & Statistics
+    Private mdtStatistics As New DataTable     'Hold Table of Patterns & Statistics
     Private mdvStatistics As DataView          'Hold View of Patterns & Statistics
     Private WithEvents moGridStatistics As CGrid
 
@@ -69,7 +69,7 @@ Friend Class frmResults
         Next
 
         ' With no patterns or no results, the grid is neither initialised nor bound, and
-        ' mdtStatistics stays Nothing.
+        ' mdtStatistics stays empty.
         If matPatternInfo Is Nothing OrElse matPatternInfo.Length = 0 Then
             Exit Sub
         End If
@@ -95,9 +95,9 @@ Friend Class frmResults
         Dim bLongEnabled As Boolean = False
         Dim c As CSubPatternSettings
 
-        ' Needs mdtStatistics, which exists only if Initialize got as far as SetupData. Patterns
-        ' left out of the grid because they are disabled keep their settings, since no row matches
-        ' them.
+        ' mdtStatistics has rows only if Initialize got as far as SetupData; without them every
+        ' pattern keeps its settings. Patterns left out of the grid because they are disabled keep
+        ' their settings, since no row matches them.
         For Each t In matPatternInfo
             With t
 

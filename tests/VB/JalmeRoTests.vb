@@ -141,6 +141,24 @@ Public Class JalmeRoTests
         Assert.Equal(nBars, oEngine.MaxBarsToRun)
     End Sub
 
+    ' The statistics form (the CPRM5 report button's) on patterns that have no results yet: OK
+    ' hands the settings back as they were
+    <Fact>
+    Public Sub TheStatisticsFormWithoutResultsHandsTheSettingsBackOnOK()
+        Dim atPatterns() As JalmeRo.CPatternSettings = NewEngine().GetEnabledPatternInfo()
+        Dim oAssembly As Reflection.Assembly = GetType(JalmeRo.CPatternManager).Assembly
+        Dim fnState As Func(Of JalmeRo.CPatternSettings(), String()) = Function(a) a.SelectMany(Function(t) t.colSubPatterns.Values).Select(Function(c) c.Name & " " & String.Join(" ", {"Enabled", "PatternTerm"}.Select(Function(s) GetType(JalmeRo.CSubPatternSettings).GetProperty(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)))).ToArray()
+        Dim asBefore() As String = fnState(atPatterns)
+        Assert.NotEmpty(asBefore)
+        Using oForm As Form = CType(Activator.CreateInstance(oAssembly.GetType("JalmeRo.frmResults")), Form)
+            Dim oResults As Object = Activator.CreateInstance(GetType(SortedList(Of ,)).MakeGenericType(GetType(String), oAssembly.GetType("JalmeRo.CPatternResults+TypePatternStatResults").MakeArrayType()))
+            oForm.GetType().GetMethod("Initialize", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oForm, {Path.Combine(msFolder, "Database", "PatternSettings.otd"), atPatterns, oResults})
+            Dim aoArgs() As Object = {Nothing}
+            oForm.GetType().GetMethod("GetValues").Invoke(oForm, aoArgs)
+            Assert.Equal(asBefore, fnState(CType(aoArgs(0), JalmeRo.CPatternSettings())))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub PatternSystemsGetTheirStrengthsFromTheClassificationsByThePatternsDefaults()
         ' The candles' defaults: hits 1, 3, 6, 8, 10 and profits 0, 1, 2, 4, 5 for the levels 1 to 5
