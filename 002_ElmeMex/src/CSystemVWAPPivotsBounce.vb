@@ -157,7 +157,7 @@ Partial Public Class CSystemVWAPPivotsBounce
                         If bLong Then
                             oSignals.AddSignalToPlot(enuSignals.BuySignal, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
                         Else
-                            oSignals.AddSignalToPlot(enuSignals.ExitShortSignal, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
+                            oSignals.AddSignalToPlot(enuSignals.Short, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
                         End If
 
                         ' keep track if we need to plot this VWAP
@@ -190,7 +190,7 @@ Partial Public Class CSystemVWAPPivotsBounce
                 If bLong Then
                     oSignals.AddSignalToPlot(enuSignals.BuySignal, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
                 Else
-                    oSignals.AddSignalToPlot(enuSignals.ExitShortSignal, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
+                    oSignals.AddSignalToPlot(enuSignals.Short, anSignalRec(nSignal), oDP.Close(anSignalRec(nSignal)), enuPCDChartZone.enmPriceChartZone)
                 End If
 
                 ' keep track if we need to plot this VWAP
