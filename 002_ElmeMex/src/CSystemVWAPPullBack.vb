@@ -98,7 +98,7 @@ Public Class CSystemVWAPPullBack
                     ' short signal
                 ElseIf (afVWAPValue(nRec) > afLowerBand2(nRec)) AndAlso ((oDP.High(nRec) > afLowerBand1(nRec)) AndAlso (oDP.Close(nRec) < afLowerBand1(nRec))) Or _
                     (afVWAPValue(nRec) > afLowerBand2(nRec)) AndAlso ((oDP.High(nRec) > afVWAP(nRec)) AndAlso (oDP.Close(nRec) < afVWAP(nRec))) Then
-                    oSignals.AddSignal(enuSignals.ExitShortSignal, nRec)
+                    oSignals.AddSignal(enuSignals.Short, nRec)
                 End If
             Else
                 afVWAPValue(nRec) = 0
