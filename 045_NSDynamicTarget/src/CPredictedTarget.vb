@@ -127,7 +127,7 @@ Public Class CPredictedTarget
       For lLoop = lEntryRec To tExitInfo.nExitBar
         If pArray(lLoop) >= tExitInfo.fCurrentProfitLevel Then
           tExitInfo.nExitBar = lLoop
-          tExitInfo.nSigExit = enuStops.enuStopFixedLoss
+          tExitInfo.nSigExit = enuStops.enuStopFixedProfit
           Exit Sub
         End If
       Next lLoop
@@ -141,7 +141,7 @@ Public Class CPredictedTarget
       For lLoop = lEntryRec To tExitInfo.nExitBar
         If pArray(lLoop) <= tExitInfo.fCurrentProfitLevel Then
           tExitInfo.nExitBar = lLoop
-          tExitInfo.nSigExit = enuStops.enuStopFixedLoss
+          tExitInfo.nSigExit = enuStops.enuStopFixedProfit
           Exit For
         End If
       Next lLoop

@@ -22,6 +22,14 @@ Public Class NSDynamicTargetTests
     End Sub
 
     <Fact>
+    Public Sub PredictedTargetExitIsAProfitExit()
+        ' Closes 100 up 1 a bar, long from bar 5 (105): no target ahead, the contingency 2 ATRs (of 2) above, 109, reached on bar 8
+        Dim tExit As CallaRo.INorriVo.TypeExitInfo = NSSwing13Tests.ExitOf("NSDynamicTarget.CPredictedTarget", Enumerable.Range(100, 12).Select(Function(n) CSng(n)).ToArray(), True, 5, 1, 3, 1, 0, 2, 2, 2)
+        Assert.Equal(8, tExit.nExitBar)
+        Assert.Equal(CallaRo.enuStops.enuStopFixedProfit, tExit.nSigExit)
+    End Sub
+
+    <Fact>
     Public Sub RatioLossOppositeTheTarget()
         ' Ratio 1: as far below the entry (106) as the target (107) is above it, 105, not reached
         Dim asLines() As String = RunRows("NSDynamicTarget.CStopRatioLoss", moBars, masPivots.Concat({"1", "2", "entry=18"}).ToArray())
