@@ -564,7 +564,7 @@ Public Class CSpectrumIndicator
                 ' 6.14 and row 50 is period 13. The same expression appears for fMaxPeriod below
                 ' and for fLine in CreatePlot, and all three must stay in step.
                 dAngleSpeed = 1 / (oParam.mnMinPeriod + nRow * (oParam.mnMaxPeriod - oParam.mnMinPeriod) / oParam.mnLines)
-                For nParam = 1 To oParam.mnParamCount - 1
+                For nParam = 1 To oParam.mnParamCount
                     dSumReal += adParameters(nParam - 1) * System.Math.Cos(6.28 * dAngleSpeed * nParam)
                     dSumImaginary += adParameters(nParam - 1) * System.Math.Sin(6.28 * dAngleSpeed * nParam)
                 Next nParam

@@ -99,6 +99,17 @@ Public Class NSAdvancedCycleTraderTests
     End Sub
 
     <Fact>
+    Public Sub SpectrumTakesEveryFittedCoefficient()
+        ' A sine of 9 bars, window 20, 10 coefficients: the strongest of the trial periods 6, 6.04 ... 9.96 is 9
+        Dim oSpectrum As New NSAdvancedCycleTrader.CSpectrumIndicator
+        oSpectrum.ParameterValue(0) = 20
+        oSpectrum.ParameterValue(1) = 10
+        Dim afPeriod() As Single = Nothing, afSame() As Single = Nothing
+        Assert.True(oSpectrum.GetEntryFilterData(StartTests.LoadBars(Closes(40, Function(n) CSng(100 + 10 * Math.Sin(2 * Math.PI * n / 9)))), Nothing, afPeriod, afSame, False))
+        Assert.Equal(9, afPeriod(39), 2)
+    End Sub
+
+    <Fact>
     Public Sub SpectrumFitsOnlyWeightedClosesAndAShortWindow()
         ' A window of 19 bars for 20 parameters leaves the fit singular: it is lifted as a near
         ' singular one is, so every bar still gets a colour
