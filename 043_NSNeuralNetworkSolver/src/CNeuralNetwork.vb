@@ -2432,7 +2432,8 @@ Imports CallaRo
 
 		ReDim afDeltaHidden(mnNumHiddenNeurons - 1)
 		ReDim afDeltaGradConnIH(mnNumInputs, mnNumHiddenNeurons - 1)
-		ReDim afDeltaOutput(mnNumHiddenNeurons)
+		ReDim afDeltaOutput(CType(IIf(mbExtraLayer, mnNumHiddenNeuronsTwo, mnNumHiddenNeurons), Integer))
+		If mbExtraLayer Then ReDim afDeltaGradConnHH(mnNumHiddenNeurons, mnNumHiddenNeuronsTwo - 1)
 
 		nNumRecs = afTarget.Length
 
@@ -2455,8 +2456,7 @@ Imports CallaRo
 			End If
 
 			If mbExtraLayer Then
-				ReDim afDeltaGradConnHH(mnNumHiddenNeurons, mnNumHiddenNeuronsTwo - 1)
-				ReDim afDeltaOutput(mnNumHiddenNeuronsTwo)
+				ReDim afDeltaHidden(mnNumHiddenNeurons - 1)
 				ReDim afDeltaHiddenTwo(mnNumHiddenNeuronsTwo - 1)
 
 				For nFromNode = 0 To mnNumHiddenNeuronsTwo - 1

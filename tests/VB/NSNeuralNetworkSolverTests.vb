@@ -310,6 +310,24 @@ Public Class NSNeuralNetworkSolverTests
     End Sub
 
     <Fact>
+    Public Sub ExtraLayerBatchStepTakesEveryRecordAlike()
+        ' Two inputs, two hidden layers of two neurons, fixed weights; one batch epoch over two samples gives the
+        ' same network whichever sample comes first
+        Dim asGrid() As String = {"Perf"}.Concat(Enumerable.Range(0, CNeuralNetwork.GRID_POINTS + 1).Select(Function(n) "Bound" & n)).ToArray()
+        Dim fnTrained = Function(afData(,) As Single, afTarget() As Single) As Double
+                            Dim oNN As New CNeuralNetwork With {.Inputs = 2, .HiddenNeurons = 2, .HiddenNeuronsTwo = 2, .ExtraLayer = True, .Global = True,
+                                .Epochs = 1, .LearningRate = 0.5, .Adaptive = False, .Momentum = 0, .MaxError = 5, .OutlierStDev = 5}
+                            oNN.InitializeNetwork()
+                            Assert.True(oNN.LoadNetwork(Table({"H1", "H2"}, {0.5, -0.3}, {0.2, 0.8}, {0.1, -0.2}), Table({"H1", "H2"}, {0.7, -0.4}, {-0.6, 0.9}, {0.05, 0.1}),
+                                                        Table({"OUT"}, {1.2}, {-0.8}, {0.3}), Table(asGrid, {0, 0}, {0, 0}, {0, 0}), Nothing, Nothing, Nothing, Today, 0))
+                            Dim afCertainty() As Single = Nothing, nEpochs As Integer
+                            Assert.False(oNN.PerformBatchTrain(afData, afTarget, Nothing, Nothing, Nothing, Nothing, afCertainty, Nothing, Nothing, nEpochs, False, True, ID, Nothing, Today, 0))
+                            Return oNN.RunNetwork({0.5F, 0.5F, 0})
+                        End Function
+        Assert.Equal(fnTrained({{0.2F, 0.9F}, {0.8F, 0.3F}}, {1, 0}), fnTrained({{0.8F, 0.3F}, {0.2F, 0.9F}}, {0, 1}), 6)
+    End Sub
+
+    <Fact>
     Public Sub BatchTrainingStopsAtConvergenceOnlyWhereAskedTo()
         Dim afSamples(,) As Single = Nothing, afTarget() As Single = Nothing
         Split(Samples(Function(a, b) a > b), afSamples, afTarget)
