@@ -565,13 +565,15 @@ Public MustInherit Class CPatternBase
         End Function
 
         ''' <summary>
-        ''' The length prefix is one byte, so only strings of at most 255 characters fit. The
-        ''' prefix counts characters, while the writer's encoding decides how many bytes they
-        ''' take.
+        ''' The length prefix is one byte, so only the first 255 characters of a longer string are
+        ''' written. The prefix counts characters, while the writer's encoding decides how many
+        ''' bytes they take.
         ''' </summary>
         Private Sub StringToBinary(ByVal sString As String, ByVal oBin As IO.BinaryWriter)
-            oBin.Write(CType(sString.Length, Byte))
-            oBin.Write(sString.ToCharArray)
+            Dim nLen As Integer = Math.Min(sString.Length, 255)
+
+            oBin.Write(CType(nLen, Byte))
+            oBin.Write(sString.ToCharArray(0, nLen))
         End Sub
 
         ''' <summary>

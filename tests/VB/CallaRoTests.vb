@@ -145,6 +145,21 @@ Public Class CallaRoTests
     End Sub
 
     <Fact>
+    Public Sub APatternResultWithADescriptionOver255CharactersIsSavedAndReadBack()
+        Dim tResult As New CPatternBase.TypePatternResult With {.sPatternName = "Gap", .sPatternKey = "G1", .sDescription = New String("d"c, 300), .fWDD = 4.5}
+        Dim oStream As New MemoryStream()
+        tResult.InitializeBinaryWrite()
+        tResult.ToBinary(New BinaryWriter(oStream))
+        oStream.Position = 0
+        Dim tBack As New CPatternBase.TypePatternResult
+        tBack.FromBinary(New BinaryReader(oStream))
+        ' The one-byte length prefix holds the first 255 characters
+        Assert.Equal(New String("d"c, 255), tBack.sDescription)
+        Assert.Equal(4.5, tBack.fWDD)
+        Assert.Equal(oStream.Length, oStream.Position)
+    End Sub
+
+    <Fact>
     Public Sub EnumParameterSetByNameKeepsItsValue()
         ' The level list runs 6, 0, -1, 1, 2, 3, 4, 5, -2, -3, -4, -5: "Support2" is -3, at position 9
         Dim oIndicator As New GartaRa.CFloorPivotDaily
