@@ -325,6 +325,15 @@ Imports QuariRex
                                        " [UserID]    TEXT(255) NOT NULL, " & _
                                        " [Password]  TEXT(255) NOT NULL, " & _
                                        " [Default]   BIT NOT NULL, " & _
+                                       " [Timeout]   SHORT, " & _
+                                       " [Host]      TEXT(255), " & _
+                                       " [Port]      SHORT, " & _
+                                       " [ClientID]  SHORT, " & _
+                                       " [MaxLeverage] SINGLE, " & _
+                                       " [ForexSpotCode] TEXT(255), " & _
+                                       " [ForexContributor] TEXT(255), " & _
+                                       " [PrimaryExchange] TEXT(255), " & _
+                                       " [DefaultCurrency] TEXT(255), " & _
                                        "Primary Key ([Name]))"
          moBrokerageDB.ExecuteNonQuery(sSql)
       End If

@@ -130,6 +130,25 @@ Public Class PridaTiaTests
         Assert.Equal({"A1", "B1"}, Manager().DefaultBroker.AccountCollection.Accounts.Select(Function(o) o.AccountName).OrderBy(Function(s) s).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AnAccountSavedInAFreshBrokersTableIsReadBackWithItsConnectionSettings()
+        ' A brokerage database without the Brokers table, which the broker settings make
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        oDB.Execute("DROP TABLE [Brokers]")
+        oDB.Close()
+        Manager()
+        ' An account as the settings dialog saves it (frmBrokerageSettings.SetRow)
+        Dim sUser As String = Convert.ToBase64String(PelviLix.modCommGlobal.EncryptTripleDES("me"))
+        oDB = PelviLix.modUtility.goDBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        oDB.Execute("INSERT INTO [Brokers] ([Name], [Broker], [UserID], [Password], [Default], [Host], [Port], [ClientID], [Timeout], [MaxLeverage], " &
+                    "[ForexSpotCode], [ForexContributor], [PrimaryExchange], [DefaultCurrency]) VALUES ('Mine', 'Paper', '" & sUser & "', '" & sUser & "', False, '', 0, 0, 30, 2, 'Default', 'Default', '', '')")
+        oDB.Close()
+        Dim sError As String = ""
+
+        ' The switch reads the account's settings (CBrokerSettings.GetBrokerInfo)
+        Assert.True(Manager().SetDefaultBroker("Mine", True, sError), sError)
+    End Sub
+
     ''' <summary>Runs a call during which each visible window of type T is closed (hidden, as the broker keeps it); a call still waiting 5 seconds on is ended: False</summary>
     Private Shared Function EndsOnceClosed(Of T As Form)(ByVal oCall As Action) As Boolean
         Dim nTicks As Integer
