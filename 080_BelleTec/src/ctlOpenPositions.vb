@@ -1414,7 +1414,7 @@ Friend Class ctlOpenPositions
         Dim oFind As DataView
         Dim nRow As Integer
         Dim dEntryDate As Date
-        Dim dTotalCost As Double = 0
+        Dim oTotalCost As New Dictionary(Of DataRow, Double)
 
         ' Totals are rebuilt from zero on every call, so running this twice in a row gives the
         ' same result. AddOpenPosition does exactly that, through UpdateGrouping and then
@@ -1448,7 +1448,9 @@ Friend Class ctlOpenPositions
                 oFind.RowFilter = "[Account Name] = '" & SQLFixup(mdtPositions.Rows(nRow).Item("Account Name")) & "' AND [Grouping] = '" & SQLFixup(sGrouping) & "'"
                 If oFind.Count > 0 Then
                     oFind(0).Item("CurrentPLDollar") = CDbl(oFind(0).Item("CurrentPLDollar")) + CDbl(mdtPositions.Rows(nRow).Item("CurrentPLDollar"))
-                    dTotalCost += Math.Abs(CDbl(mdtPositions.Rows(nRow).Item("Investment")))
+                    ' Each group's percent is its own P/L over its own positions' cost.
+                    oTotalCost(oFind(0).Row) = If(oTotalCost.ContainsKey(oFind(0).Row), oTotalCost(oFind(0).Row), 0) + Math.Abs(CDbl(mdtPositions.Rows(nRow).Item("Investment")))
+                    If oTotalCost(oFind(0).Row) <> 0 Then oFind(0).Item("CurrentPLPercent") = CDbl(oFind(0).Item("CurrentPLDollar")) / oTotalCost(oFind(0).Row)
 
                     ' CLng rounds to the nearest whole number, so a quantity within half a share
                     ' of zero counts as neither long nor short. Example: a group with quantity 100
@@ -1468,8 +1470,6 @@ Friend Class ctlOpenPositions
                     If dEntryDate < CDate(oFind(0).Item("Entry Date")) Then oFind(0).Item("Entry Date") = dEntryDate
                 End If
             Next nRow
-
-            If dTotalCost <> 0 Then oFind(0).Item("CurrentPLPercent") = CDbl(oFind(0).Item("CurrentPLDollar")) / dTotalCost
         Finally
             If oFind Is Nothing = False Then oFind.Dispose()
         End Try

@@ -162,6 +162,23 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub OptionGroupsEachShowTheirOwnPercent()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+        Find(Of RadioButton)(oForm, "optDisplayOptions").Checked = True
+        ' Two option positions on two underliers (100 on 1000, -50 on 500), then a stock of no group
+        For Each oValues As Object() In {New Object() {"AAA", enuSymbolType.enuSymbolTypeOption, 100.0, 1000.0}, New Object() {"BBB", enuSymbolType.enuSymbolTypeOption, -50.0, 500.0}, New Object() {"CCC", enuSymbolType.enuStock, 10.0, 100.0}}
+            Dim oPosition As IPosition = New CPosition
+            oPosition.AccountName = "A1" : oPosition.Symbol = CStr(oValues(0)) & "1" : oPosition.Country = "US" : oPosition.Exchange = "NASDAQ" : oPosition.SymbolType = CType(oValues(1), enuSymbolType)
+            oPosition.UnderlyerSymbol = CStr(oValues(0)) : oPosition.UnderlyerCountry = "US" : oPosition.UnderlyerExchange = "NASDAQ" : oPosition.UnderlyerSymbolType = enuSymbolType.enuStock
+            oPosition.EntryDate = #3/4/2024# : oPosition.AggregateQuantity = 1 : oPosition.CurrentPL = CDbl(oValues(2)) : oPosition.Investment = CDbl(oValues(3))
+            CType(oForm, IPositionEventsNotify).PositionAdded(oPosition)
+        Next
+
+        Dim oView As Data.DataView = CType(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOPGrouping").DataSource, Data.DataView)
+        Assert.Equal({"AAA 0.1", "BBB -0.1"}, oView.Cast(Of Data.DataRowView)().Select(Function(o) CStr(o("Grouping")) & " " & CStr(o("CurrentPLPercent"))).OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub EquityCurveShowsTheAccountsStatistics()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Dim oAccount As IAccount = Start.modBrokerage.Broker().DefaultAccount
