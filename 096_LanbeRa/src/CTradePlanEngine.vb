@@ -335,8 +335,8 @@ Public Class COptionSearchSettings
     End Function
 
     ''' <summary>
-    ''' The list is replaced only when its count or any item differs. Dirty is assigned rather than
-    ''' combined, so an unchanged list sets Dirty back to False even if a setter had set it earlier.
+    ''' The list is replaced only when its count or any item differs. Dirty is combined with Or, so
+    ''' an unchanged list keeps a change that a setter made earlier.
     ''' </summary>
     Private Sub UpdateEquivalencies(listEquivalencies As List(Of IOptionSearchEquivalency)) Implements IOptionSearchSettings.UpdateEquivalencies
         Dim nCompare As Integer = listEquivalencies.Count.CompareTo(mlistEquivalencies.Count)
@@ -352,12 +352,12 @@ Public Class COptionSearchSettings
             ' kept.
             mlistEquivalencies.AddRange(listEquivalencies)
         End If
-        mbDirty = (Not nCompare = 0)
+        mbDirty = mbDirty Or (Not nCompare = 0)
     End Sub
 
     ''' <summary>
     ''' Same rules as UpdateEquivalencies: replacement happens only on a difference, and Dirty
-    ''' reflects this call alone.
+    ''' keeps any earlier change.
     ''' </summary>
     Private Sub UpdateDistances(listDistances As List(Of IOptionSearchDistance)) Implements IOptionSearchSettings.UpdateDistances
         Dim nCompare As Integer = listDistances.Count.CompareTo(mlistDistances.Count)
@@ -371,7 +371,7 @@ Public Class COptionSearchSettings
             mlistDistances.Clear()
             mlistDistances.AddRange(listDistances)
         End If
-        mbDirty = (Not nCompare = 0)
+        mbDirty = mbDirty Or (Not nCompare = 0)
     End Sub
 
     Public ReadOnly Property Dirty As Boolean Implements IOptionSearchSettings.Dirty

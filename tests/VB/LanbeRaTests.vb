@@ -371,4 +371,14 @@ Public Class LanbeRaTests
         Assert.Equal({"OTM=100", "ATM=300", "ITM=700"}, RunFinder(oDP, listTemplates, IOptionSearchSettings.enuOptionSearchObjective.enuMargin, "Margin"))
     End Sub
 
+    <Fact>
+    Public Sub SearchSettingsChangedAndGivenTheirListsBackUnchangedStayChanged()
+        ' The search space's OK: the lowest ranked first, the same (empty) lists handed back
+        Dim oSettings As IOptionSearchSettings = New COptionSearchSettings
+        oSettings.Highest = False
+        oSettings.UpdateEquivalencies(New List(Of IOptionSearchEquivalency))
+        oSettings.UpdateDistances(New List(Of IOptionSearchDistance))
+        Assert.True(oSettings.Dirty)
+    End Sub
+
 End Class
