@@ -14,6 +14,7 @@ Public Class frmEditCondition
   Private WithEvents moTextEditorControl As Editor.TextEditorControl
   Private mnStep As Integer
   Private mnCondition As Integer
+  Private msVBARule As String
 #End Region
 
 #Region "Overrides"
@@ -112,6 +113,7 @@ Public Class frmEditCondition
     mnStep = nStep
     mnCondition = nCondition
     moCondition = oCondition
+    msVBARule = oCondition.VBARule
     mdelConditionUpdated = delConditionUpdated
 
     InitStopParamsData()
@@ -262,13 +264,15 @@ Public Class frmEditCondition
     Dim sErrorText As String = Nothing
     Dim bCompileSuccessful As Boolean
 
-    ' On failure VBARule keeps its previous value and the compiler's error text is shown.
+    ' On failure VBARule goes back to its previous value and the compiler's error text is shown.
     bCompileSuccessful = CVBAUtils.CompileScript(mnStep, mnCondition, sScriptText, sErrorText)
 
     If Not bCompileSuccessful Then
+      moCondition.VBARule = msVBARule
       MsgBox(TL("A compiler error was encountered with your VBA Script: '%1'", sErrorText), MsgBoxStyle.Information, TL("VBA Compiler Error"))
     Else
       moCondition.VBARule = sScriptText
+      msVBARule = sScriptText
     End If
 
   End Sub

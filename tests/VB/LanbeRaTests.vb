@@ -381,4 +381,33 @@ Public Class LanbeRaTests
         Assert.True(oSettings.Dirty)
     End Sub
 
+    <Fact>
+    Public Sub ConditionEditorsApplyOfAScriptThatDoesNotCompileKeepsTheRuleItHad()
+        Dim oCondition As ITradeCondition = New CTradeCondition
+        oCondition.VirtualType = ITradeCondition.enuVirtualType.VBAScript : oCondition.VBARule = "Close > 102"
+        Dim sShown As String = ""
+        ' The compiler's error box, closed as it shows
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oBox As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Text = "VBA Compiler Error").ToList
+                                        sShown = oBox.Text : oBox.Close()
+                                    Next
+                                End Sub
+        Using oForm As New frmEditCondition
+            oForm.Initialize(0, 0, oCondition, Nothing)
+            oForm.Show()
+            Application.DoEvents()
+            FindControls(Of Editor.TextEditorControl)(oForm).Single().Text = "(Close > 102"
+            oTimer.Start()
+            CType(oForm.Controls.Find("cmdApplyVBA", True).Single(), Button).PerformClick()
+            oTimer.Stop()
+        End Using
+        Assert.Equal("VBA Compiler Error", sShown)
+        Assert.Equal("Close > 102", oCondition.VBARule)
+    End Sub
+
+    Private Shared Function FindControls(Of T As Control)(ByVal oParent As Control) As IEnumerable(Of T)
+        Return oParent.Controls.Cast(Of Control).SelectMany(Function(c) If(TypeOf c Is T, {CType(c, T)}, FindControls(Of T)(c)))
+    End Function
+
 End Class
