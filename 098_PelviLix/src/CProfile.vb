@@ -372,9 +372,9 @@ Public Class CProfile
             Return msDescription
         End Get
         Set(sDescription As String)
+            Initialize(False)
             msDescription = sDescription
 
-            Initialize(False)
             moIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sDescription)
         End Set
     End Property

@@ -235,4 +235,13 @@ Public Class PelviLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ProfileKeepsADescriptionSetBeforeItsSettingsAreRead()
+        If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+        Using oProfile As New CProfile With {.ProfileDatabase = TempFile(".otp")}
+            oProfile.Description = "Swing stocks"
+            Assert.Equal("Swing stocks", oProfile.Description)
+        End Using
+    End Sub
+
 End Class
