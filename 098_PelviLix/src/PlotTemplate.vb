@@ -69,10 +69,9 @@ Public Class CPlotTemplate
     ''' <param name="oPlottable">A Plottable object</param>
     ''' <param name="sProgID">An program ID object</param>
     Public Sub Initialize(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As INSPlottable, ByVal sProgID As String, ByVal nSubProgId As Integer, ByVal nTabIndex As Integer)
-        ' msProgName is not touched here, so a name already derived from an earlier ProgID is
-        ' kept.
         mnType = nType
         msProgID = sProgID
+        msProgName = Nothing
         moPlottable = oPlottable
         mnPlotArea = nPlotArea
         mnTabIndex = nTabIndex
@@ -104,13 +103,13 @@ Public Class CPlotTemplate
         End Get
         Set(ByVal sProgID As String)
             msProgID = sProgID
+            msProgName = Nothing
         End Set
     End Property
 
     Public Property ProgName As String
         Get
-            ' The name is derived once and then cached. A later ProgID change does not update it
-            ' unless the setter is used.
+            ' The name is derived once and then cached until ProgID is set again.
             If msProgName Is Nothing Then
                 If msProgID Is Nothing = False Then
                     ' The text after the first dot is used, so "A.B.C" gives "B.C". Without a dot

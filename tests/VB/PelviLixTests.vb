@@ -244,4 +244,13 @@ Public Class PelviLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PlotTemplateNamesItsCurrentProgram()
+        Dim oTemplate As New CPlotTemplate(enuPlotType.enuPlotPattern)
+        oTemplate.ProgID = "Patterns.CDoubleTop"
+        Assert.Equal("CDoubleTop", oTemplate.ProgName)
+        oTemplate.ProgID = "Patterns.CHeadAndShoulders"
+        Assert.Equal("CHeadAndShoulders", oTemplate.ProgName)
+    End Sub
+
 End Class
