@@ -46,8 +46,8 @@ Public Module modFileUtils
     End Sub
 
     ''' <summary>
-    ''' sExtension filters directory names as well as file names, so a subdirectory whose name does
-    ''' not end with it is not recursed into.
+    ''' sExtension filters file names only; with bRecursive every subdirectory is copied, its files
+    ''' filtered alike.
     ''' </summary>
     Public Sub CopyDirectory(ByVal sSrc As String, ByVal bErrorIfSrcNotFound As Boolean, _
        ByVal sDst As String, ByVal bErrorIfDstFound As Boolean, _
@@ -76,7 +76,7 @@ Public Module modFileUtils
         ' gather the list of files and folders in the source directory
         Dim sEntry As String
         For Each sEntry In Directory.GetFileSystemEntries(sSrc)
-            If sEntry.EndsWith(sExtension) Then
+            If sEntry.EndsWith(sExtension) OrElse Directory.Exists(sEntry) Then
                 If Directory.Exists(sEntry) Then
                     ' this entry is a subdirectory; recursively copy that subdirectory
                     If bRecursive Then

@@ -253,4 +253,15 @@ Public Class PelviLixTests
         Assert.Equal("CHeadAndShoulders", oTemplate.ProgName)
     End Sub
 
+    <Fact>
+    Public Sub FilteredCopyGoesIntoSubfolders()
+        Dim sSrc As String = TempFile(""), sDst As String = TempFile("")
+        Directory.CreateDirectory(Path.Combine(sSrc, "Daily"))
+        File.WriteAllText(Path.Combine(sSrc, "Daily", "MSFT.csv"), "1")
+        File.WriteAllText(Path.Combine(sSrc, "Daily", "notes.txt"), "1")
+        modFileUtils.CopyDirectory(sSrc, True, sDst, False, True, modFileUtils.enuOverwriteMode.enuAlwaysOverwrite, ".csv")
+        Assert.True(File.Exists(Path.Combine(sDst, "Daily", "MSFT.csv")))
+        Assert.False(File.Exists(Path.Combine(sDst, "Daily", "notes.txt")))
+    End Sub
+
 End Class
