@@ -2268,7 +2268,6 @@ NoLoadNet:
       Dim afPredictionLong(), afPredictionShort() As Single               'Predictions by long and short traders
       Dim bChildSignals As Boolean                                        'Child may not have signals for the cycle regarding concensus signal
       Dim bForecastLong, bForecastShort As Boolean
-      Dim aoProbeLong(), aoProbeShort() As PelviLix.CAIProbe
       Dim anSignals() As Integer
                                                                           '<ZERO-based array>
       Dim anTemp() As Integer
@@ -2393,12 +2392,18 @@ NoLoadNet:
                If IsVotedRec(oProbe.Rec, anTemp, anSignals, bLongFirst) Then
                   oProbe.LongSig = bLongFirst
                   nSignalProbe = CType(IIf(oProbe.LongSig, enuSignals.enuBuySignal, enuSignals.enuShortSignal), enuSignals)
+                  '*** The probe takes the inputs of its side at the probed record, as the matrix scored them
+                  Dim afInputs(PelviLix.CountInputs(mcolInputs, oProbe.LongSig) - 1) As Single
+                  Dim abInputs(PelviLix.CountInputs(mcolInputs, oProbe.LongSig) - 1) As Boolean
+                  If afData IsNot Nothing AndAlso PerformRescale(Nothing, afData, abData, oProbe.LongSig, oProbe.Rec, afInputs, abInputs) Then
+                     For nIndex = 0 To afInputs.Length - 1
+                        oProbe.AIResults.Add(False, afInputs(nIndex), abInputs(nIndex))
+                     Next nIndex
+                  End If
                   If bForecastLong AndAlso oProbe.LongSig Then
-                     oProbe = aoProbeLong(oProbe.Rec)
                      fPrediction = afPredictionLong(oProbe.Rec)
                      nScoreProbe = CInt(anScoreLong.GetValue(oProbe.Rec))
                   ElseIf bForecastShort Then
-                     oProbe = aoProbeShort(oProbe.Rec)
                      fPrediction = afPredictionShort(oProbe.Rec)
                      nScoreProbe = CInt(anScoreShort.GetValue(oProbe.Rec))
                   End If
