@@ -319,7 +319,7 @@ Partial Public Class CStrategyManager
         oStrategiesIni.Dispose()
 
         oStrategiesIni = New CIni(sStrategyPath, "Ini")
-        If Not CStrategyMain.GetStrategyInfo(oStrategiesIni, bMechanical, bMultiSymbol, bPortfolioTest, False) Then
+        If Not CStrategyMain.GetStrategyInfo(oStrategiesIni, bMechanical, bNonOptimized, bPortfolioTest, False) Then
         End If
         oStrategiesIni.Dispose()
 

@@ -150,6 +150,14 @@ Public Class StrategiesTests
         End Try
     End Sub
 
+    ' A strategy whose blocks have nothing to optimise ("Expectancy" alone) is saved non-optimised,
+    ' and the manager reads it so from the file
+    <Fact>
+    Public Sub AStrategyWithNothingToOptimiseIsNonOptimized()
+        Dim sFile As String = NewStrategy(New SortedList, "NSVotingEngine.CBlockExpectancy")
+        Assert.True(CBool(Start.modStrategies.StrategyManager(StartTests.LoadBars({100})).IsNonOptimizedStrategy(sFile)))
+    End Sub
+
     ' "Expectancy" on the orders: a trade is kept only where the hit rate of the trades before it
     ' reaches the minimum (in percent); the first trades, with none before them, go
     <Fact>
