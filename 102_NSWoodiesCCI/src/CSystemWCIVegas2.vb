@@ -130,22 +130,23 @@ Public Class CSystemWCIVegas2
             Dim bRoundShort As Boolean
 
             ' The break must come after CCI has moved back off its extreme, after a curvature run
-            ' longer than nRoundBars, and inside an open window.
+            ' longer than nRoundBars, and inside an open window. A break below the low of the window
+            ' opened from +threshold is bearish, and a break above the high of the mirror window bullish.
             bRoundLong = (bOriginReached And nRoundDuration > nRoundBars) And (fWCI(pMax) < fRoundPrice) And (nTrendDuration > 0)
             bRoundShort = (bOriginReached And nRoundDuration > nRoundBars) And (fWCI(pMax) > fRoundPrice) And (nTrendDuration < 0)
 
             If bRoundLong = True Then
-                oSignals.AddSignal(enuSignals.VegB, pMax)
+                oSignals.AddSignal(enuSignals.VegS, pMax)
                 If bPlot = True Then
-                    oSignals.AddSignalToPlot(enuSignals.VegB, pMax, 0, enuPCDChartZone.czSystem)
+                    oSignals.AddSignalToPlot(enuSignals.VegS, pMax, 0, enuPCDChartZone.czSystem)
                     oPlot.PlotFullLine(nRoundEnd - 1, fRoundPrice, pMax, fRoundPrice, anColor(2), anStyle(2), anWidth(2), fHighestHistMin, fLowestHistMin)
                 End If
                 ' Closing the window allows at most one signal per crossing.
                 nTrendDuration = 0
             ElseIf bRoundShort = True Then
-                oSignals.AddSignal(enuSignals.VegS, pMax)
+                oSignals.AddSignal(enuSignals.VegB, pMax)
                 If bPlot = True Then
-                    oSignals.AddSignalToPlot(enuSignals.VegS, pMax, 0, enuPCDChartZone.czSystem)
+                    oSignals.AddSignalToPlot(enuSignals.VegB, pMax, 0, enuPCDChartZone.czSystem)
                     oPlot.PlotFullLine(nRoundEnd - 1, fRoundPrice, pMax, fRoundPrice, anColor(1), anStyle(1), anWidth(1), fHighestHistMin, fLowestHistMin)
                 End If
                 nTrendDuration = 0

@@ -103,10 +103,11 @@ Public Class NSWoodiesCCITests
     End Sub
 
     <Fact>
-    Public Sub VegasTakesTheFallBelowARoundedLow()
+    Public Sub VegasSellsTheFallBelowARoundedLow()
         ' Down through 150, rounding (each step 5 less steep) to a low of 65 and up to 80, then 50:
-        ' under the low after more than 3 bars of rounding
-        Assert.Equal({"43 2024-02-13 Long"}, RunOnBars("NSWoodiesCCI.CSystemWCIVegas2", CciBars("0:0,1:50,2:100,3:155,4:200,5:170,6:140,7:115,8:95,9:80,10:70,11:65,12:65,13:70,14:80,15:50,16:40")))
+        ' under the low after more than 3 bars of rounding, a bearish break; the mirror a bullish one
+        Assert.Equal({"43 2024-02-13 Short"}, RunOnBars("NSWoodiesCCI.CSystemWCIVegas2", CciBars("0:0,1:50,2:100,3:155,4:200,5:170,6:140,7:115,8:95,9:80,10:70,11:65,12:65,13:70,14:80,15:50,16:40")))
+        Assert.Equal({"43 2024-02-13 Long"}, RunOnBars("NSWoodiesCCI.CSystemWCIVegas2", CciBars("0:0,1:-50,2:-100,3:-155,4:-200,5:-170,6:-140,7:-115,8:-95,9:-80,10:-70,11:-65,12:-65,13:-70,14:-80,15:-50,16:-40")))
     End Sub
 
     <Fact>
