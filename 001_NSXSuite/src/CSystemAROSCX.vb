@@ -167,20 +167,28 @@ Public Class CSystemAROSCX
 
         'Create signals
         Dim lRec As Integer
+        ' The value before each bar, for the crossings. Not a Number on the first bar, so that bar
+        ' crosses nothing.
+        Dim sinPrevious As Single = Single.NaN
         ' The first bar is the first oscillator value, lStartRec + lPeriod. For example, start 0 and
         ' period 6 give bar 6.
         For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
-            If sinAroonOscillator(lRec) <= singleLowLevel Then
-                ' The Buy marker is drawn 10 above the value. For example, -100 puts it at -90,
-                ' inside the -100..100 grid.
+            If sinPrevious <= singleLowLevel And sinAroonOscillator(lRec) > singleLowLevel Then
+                ' Crossing above the low level goes long (a short reverses). The Buy marker is
+                ' drawn 10 above the value. For example, -90 puts it at -80.
                 oSignals.AddSignalToPlot(enuSignals.Buy, lRec, sinAroonOscillator(lRec) + 10)
-            ElseIf sinAroonOscillator(lRec) >= singleHighLevel Then
-                ' The Sell marker is drawn 10 below the value. For example, 100 puts it at 90. It
-                ' is added only when the Buy test failed.
+            ElseIf sinPrevious > singleLowLevel And sinAroonOscillator(lRec) <= singleLowLevel Then
+                ' Crossing below the low level goes short (a long reverses). The Sell marker is
+                ' drawn 10 below the value. For example, -100 puts it at -110.
                 oSignals.AddSignalToPlot(enuSignals.Sell, lRec, sinAroonOscillator(lRec) - 10)
+            ElseIf sinPrevious > singleHighLevel And sinAroonOscillator(lRec) <= singleHighLevel And oSignals.LastSignal = enuSignals.Buy Then
+                ' Crossing below the high level exits an open long. A short needs no exit at the
+                ' high level: the crossing above the low level on the way up has already left it.
+                oSignals.AddSignal(enuSignals.[Exit], lRec)
             End If
+            sinPrevious = sinAroonOscillator(lRec)
 
             'Two fake values - these values will not be used, but required by CIndicator 
             sinArGridLow(lRec) = -100

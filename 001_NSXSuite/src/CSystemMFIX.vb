@@ -174,19 +174,26 @@ Public Class CSystemMFIX
 
         'Create signals
         Dim lRec As Integer
+        ' The value before each bar, for the crossings. Not a Number on the first bar, so that bar
+        ' crosses nothing.
+        Dim sinPrevious As Single = Single.NaN
         ' The first bar checked is the first money flow index, lStartRec + lPeriod. For example,
         ' start 0 and period 6 give bar 6.
         For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
-            If sinMoneyFlowIndex(lRec) <= singleLowLevel Then
-                ' Every bar at or below the low level adds a Buy. The low test runs first, so a
-                ' bar meeting both levels gets only Buy.
+            If sinPrevious <= singleLowLevel And sinMoneyFlowIndex(lRec) > singleLowLevel Then
+                ' Crossing above the low level goes long (a short reverses).
                 oSignals.AddSignalToPlot(enuSignals.Buy, lRec, sinMoneyFlowIndex(lRec))
-            ElseIf sinMoneyFlowIndex(lRec) >= singleHighLevel Then
-                ' A Sell is added at or above the high level, and only when the Buy test failed.
+            ElseIf sinPrevious > singleLowLevel And sinMoneyFlowIndex(lRec) <= singleLowLevel Then
+                ' Crossing below the low level goes short (a long reverses).
                 oSignals.AddSignalToPlot(enuSignals.Sell, lRec, sinMoneyFlowIndex(lRec))
+            ElseIf sinPrevious > singleHighLevel And sinMoneyFlowIndex(lRec) <= singleHighLevel And oSignals.LastSignal = enuSignals.Buy Then
+                ' Crossing below the high level exits an open long. A short needs no exit at the
+                ' high level: the crossing above the low level on the way up has already left it.
+                oSignals.AddSignal(enuSignals.[Exit], lRec)
             End If
+            sinPrevious = sinMoneyFlowIndex(lRec)
 
             'Two fake values - these values will not be used, but required by CIndicator 
             sinArGridLow(lRec) = 0

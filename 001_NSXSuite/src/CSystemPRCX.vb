@@ -158,19 +158,26 @@ Public Class CSystemPRCX
 
         'Create signals
         Dim lRec As Integer
+        ' The value before each bar, for the crossings. Not a Number on the first bar, so that bar
+        ' crosses nothing.
+        Dim sinPrevious As Single = Single.NaN
         ' Signals start at the first rate of change, lStartRec + lPeriod. For example, start 0 and
         ' period 4 give bar 4.
         For lRec = lStartRec + lPeriod To lEndRec
 
             'Store values to be plotted
-            If sinIndicator(lRec) <= singleLowLevel Then
-                ' Every bar at or below the low level adds a Buy. Buy is tested first, so it wins
-                ' when the levels overlap.
+            If sinPrevious <= singleLowLevel And sinIndicator(lRec) > singleLowLevel Then
+                ' Crossing above the low level goes long (a short reverses).
                 oSignals.AddSignalToPlot(enuSignals.Buy, lRec, sinIndicator(lRec))
-            ElseIf sinIndicator(lRec) >= singleHighLevel Then
-                ' Sell is added only at or above the high level when the Buy test failed.
+            ElseIf sinPrevious > singleLowLevel And sinIndicator(lRec) <= singleLowLevel Then
+                ' Crossing below the low level goes short (a long reverses).
                 oSignals.AddSignalToPlot(enuSignals.Sell, lRec, sinIndicator(lRec))
+            ElseIf sinPrevious > singleHighLevel And sinIndicator(lRec) <= singleHighLevel And oSignals.LastSignal = enuSignals.Buy Then
+                ' Crossing below the high level exits an open long. A short needs no exit at the
+                ' high level: the crossing above the low level on the way up has already left it.
+                oSignals.AddSignal(enuSignals.[Exit], lRec)
             End If
+            sinPrevious = sinIndicator(lRec)
 
         Next lRec
 

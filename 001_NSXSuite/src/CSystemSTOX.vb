@@ -166,18 +166,25 @@ Public Class CSystemSTOX
 
         'Create signals
         Dim lRec As Integer
+        ' The value before each bar, for the crossings. Not a Number on the first bar, so that bar
+        ' crosses nothing.
+        Dim sinPrevious As Single = Single.NaN
         ' Starts at the first slow %D. For example, start 0 with K 14 and D 3 gives bar 17.
         For lRec = lStartRec + lKPeriod + 2 * lDPeriod - 3 To lEndRec
 
             'Store values to be plotted
-            If sinPctD(lRec) <= singleLowLevel Then
-                ' Every bar at or below the low level adds a Buy. Buy is tested first, so it wins
-                ' when the levels overlap.
+            If sinPrevious <= singleLowLevel And sinPctD(lRec) > singleLowLevel Then
+                ' Crossing above the low level goes long (a short reverses).
                 oSignals.AddSignalToPlot(enuSignals.Buy, lRec, sinPctD(lRec))
-            ElseIf sinPctD(lRec) >= singleHighLevel Then
-                ' Sell is added at or above the high level, only when the Buy test failed.
+            ElseIf sinPrevious > singleLowLevel And sinPctD(lRec) <= singleLowLevel Then
+                ' Crossing below the low level goes short (a long reverses).
                 oSignals.AddSignalToPlot(enuSignals.Sell, lRec, sinPctD(lRec))
+            ElseIf sinPrevious > singleHighLevel And sinPctD(lRec) <= singleHighLevel And oSignals.LastSignal = enuSignals.Buy Then
+                ' Crossing below the high level exits an open long. A short needs no exit at the
+                ' high level: the crossing above the low level on the way up has already left it.
+                oSignals.AddSignal(enuSignals.[Exit], lRec)
             End If
+            sinPrevious = sinPctD(lRec)
 
             'Two fake values - these values will not be used, but required by CIndicator 
             sinArGridLow(lRec) = 0

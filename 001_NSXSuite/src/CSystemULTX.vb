@@ -164,19 +164,26 @@ Public Class CSystemULTX
 
         'Create signals
         Dim lRec As Integer
+        ' The value before each bar, for the crossings. Not a Number on the first bar, so that bar
+        ' crosses nothing.
+        Dim sinPrevious As Single = Single.NaN
         ' Starts at the first oscillator value, after the longest period. For example, start 0 with
         ' 7, 14 and 28 gives bar 28.
         For lRec = lStartRec + Math.Max(lPeriod1, Math.Max(lPeriod2, lPeriod3)) To lEndRec
 
             'Store values to be plotted
-            If sinUltimateOscillator(lRec) <= singleLowLevel Then
-                ' Every bar at or below the low level adds a Buy. Buy is checked first, so it wins
-                ' when the levels overlap.
+            If sinPrevious <= singleLowLevel And sinUltimateOscillator(lRec) > singleLowLevel Then
+                ' Crossing above the low level goes long (a short reverses).
                 oSignals.AddSignalToPlot(enuSignals.Buy, lRec, sinUltimateOscillator(lRec))
-            ElseIf sinUltimateOscillator(lRec) >= singleHighLevel Then
-                ' Sell is added at or above the high level, only when the Buy test failed.
+            ElseIf sinPrevious > singleLowLevel And sinUltimateOscillator(lRec) <= singleLowLevel Then
+                ' Crossing below the low level goes short (a long reverses).
                 oSignals.AddSignalToPlot(enuSignals.Sell, lRec, sinUltimateOscillator(lRec))
+            ElseIf sinPrevious > singleHighLevel And sinUltimateOscillator(lRec) <= singleHighLevel And oSignals.LastSignal = enuSignals.Buy Then
+                ' Crossing below the high level exits an open long. A short needs no exit at the
+                ' high level: the crossing above the low level on the way up has already left it.
+                oSignals.AddSignal(enuSignals.[Exit], lRec)
             End If
+            sinPrevious = sinUltimateOscillator(lRec)
 
             'Two fake values - these values will not be used, but required by CIndicator 
             sinArGridLow(lRec) = 0
