@@ -606,29 +606,29 @@ PCError:
             Case 1
                 Return enuNSTimeZone.cnsTZBerlin
             Case 2
-                Return enuNSTimeZone.cnsTZTeheran
+                Return enuNSTimeZone.enuTZGTB
             Case 3
                 Return enuNSTimeZone.cnsTZMoscow
             Case 4
-                Return enuNSTimeZone.cnsTZMadras
+                Return enuNSTimeZone.enuTZArabian
             Case 5
-                Return enuNSTimeZone.cnsTZAlmaty
+                Return enuNSTimeZone.enuTZWestAsia
             Case 6
-                Return enuNSTimeZone.cnsTZBangkok
+                Return enuNSTimeZone.enuTZCentralAsia
             Case 7
-                Return enuNSTimeZone.cnsTZBeijing
+                Return enuNSTimeZone.cnsTZBangkok
             Case 8
-                Return enuNSTimeZone.cnsTZTokyo
+                Return enuNSTimeZone.cnsTZBeijing
             Case 9
-                Return enuNSTimeZone.cnsTZSydney
+                Return enuNSTimeZone.cnsTZTokyo
             Case 10
-                Return enuNSTimeZone.cnsTZMagadan
+                Return enuNSTimeZone.cnsTZSydney
             Case 11
-                Return enuNSTimeZone.cnsTZWellington
+                Return enuNSTimeZone.cnsTZMagadan
             Case 12
-                Return enuNSTimeZone.cnsTZGMTOffset13
+                Return enuNSTimeZone.cnsTZWellington
             Case 13
-                Return enuNSTimeZone.cnsTZGMTOffset14
+                Return enuNSTimeZone.cnsTZGMTOffset13
             Case Else
                 Return -1
         End Select

@@ -77,6 +77,16 @@ Public Class TalleVanTests
     End Sub
 
     <Fact>
+    Public Sub LegacyHourOffsetGivesAZoneOfThatOffset()
+        ' The zone that a row of the old layout (an hour offset, no zone id) is given: 9:00 in January
+        ' at +2, +4 and +8 is 7:00, 5:00 and 1:00 UTC
+        Dim oMgr As ITradePeriodMgr = ManagerWith()
+        For Each nOffset As Short In {2S, 4S, 8S}
+            Assert.Equal(#1/2/2024 9:00:00 AM#.AddHours(-nOffset), oMgr.ConvertDate(#1/2/2024 9:00:00 AM#, oMgr.DefaultTimeZoneId(nOffset), enuNSTimeZone.enuTZGreenwich, True))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub WeeklyAndMonthlyProfilesGroupByTheTradePeriod()
         ' Friday 2023-03-31, Saturday April 1 (a day of March's last trading week), Monday April 3
         StartTests.FindPlugins()
