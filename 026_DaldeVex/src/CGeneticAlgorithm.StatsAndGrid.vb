@@ -243,9 +243,10 @@ NextGene:
     End Sub
 
     ''' <summary>
-    ''' Rewrites the disabled flags for one side from an explicit list of gene numbers.
+    ''' Rewrites the disabled flags for one side from an explicit list of gene numbers (in dynamic
+    ''' mode those of dDate alone).
     ''' </summary>
-    Public Sub SaveDisabledGenes(ByVal atGenes() As modAITypes.TypeInput, ByVal bLong As Boolean, ByVal anDisabled() As Integer)
+    Public Sub SaveDisabledGenes(ByVal atGenes() As modAITypes.TypeInput, ByVal bLong As Boolean, ByVal anDisabled() As Integer, ByVal dDate As Date)
         'Find all disabled genes based on the AutoDisable preference and save them to the disabled table.
         Dim sSQL As String
         Dim e As Integer
@@ -260,13 +261,14 @@ NextGene:
         '----------------------------------------------------------------------------------------------------------------------------
         '----------------------------------------------------------------------------------------------------------------------------
         sTable = msName & If(bLong, LONG_DISABLEDGENES_TABLE, SHORT_DISABLEDGENES_TABLE)
-        CreateDisabledGenesTable(bLong)
+        If mbDynamic AndAlso db.TableExists(sTable) Then db.ExecuteNonQuery("DELETE FROM [" & sTable & "] WHERE [Date] = #" & modDBUtils.DateFormatToUS(dDate) & "#") Else CreateDisabledGenesTable(bLong)
         ' A null or empty list writes no rows at all, so no gene is marked in either state.
         If anDisabled IsNot Nothing AndAlso anDisabled.Length > 0 Then
             For e = 1 To atGenes.Length - 1
                 'Update the disabled genes table.
                 nGene = atGenes(e).nNumber
                 sFields = modDBUtils.NumericToUS(nGene) & ","
+                If mbDynamic Then sFields &= "#" & modDBUtils.DateFormatToUS(dDate) & "#, "
                 sFields &= If(anDisabled.Contains(nGene), "True", "False")
                 sSQL = "INSERT INTO [" & sTable & "] VALUES(" & sFields & ")"
                 db.ExecuteNonQuery(sSQL)

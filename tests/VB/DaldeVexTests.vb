@@ -226,6 +226,24 @@ Public Class DaldeVexTests
         Assert.Equal({0.0F, 0.0F, 2.0F}, {afGrid(1, 0), afGrid(1, 3), afGrid(2, 0)})
     End Sub
 
+    ' A dynamic GA keeps the disabled genes a period each: the lists saved for two periods read back each
+    ' its own
+    <Fact>
+    Public Sub DisabledGenesAreSavedForTheirPeriod()
+        Dim colGenes As Collection = Nothing
+        Dim oGA As CGeneticAlgorithm = MakeGA(0, colGenes)
+        Dim atGenes() As TypeInput = {New TypeInput}.Concat(colGenes.Cast(Of TypeInput)).ToArray()
+        Dim anDisabled() As Integer = Nothing
+
+        oGA.Dynamic = True
+        oGA.SaveDisabledGenes(atGenes, True, {2}, #6/28/2024#)
+        oGA.SaveDisabledGenes(atGenes, True, {1, 3}, #12/31/2024#)
+        oGA.DisabledGenes(#6/28/2024#, True, anDisabled)
+        Assert.Equal({2}, anDisabled)
+        oGA.DisabledGenes(#12/31/2024#, True, anDisabled)
+        Assert.Equal({1, 3}, anDisabled)
+    End Sub
+
     ' A dynamic GA re-tests the rules of an earlier period on the new period's samples: the rule the
     ' samples were made with survives into the new period's rules, one the samples never pay fails
     <Fact>
