@@ -261,7 +261,14 @@ NextGene:
         '----------------------------------------------------------------------------------------------------------------------------
         '----------------------------------------------------------------------------------------------------------------------------
         sTable = msName & If(bLong, LONG_DISABLEDGENES_TABLE, SHORT_DISABLEDGENES_TABLE)
-        If mbDynamic AndAlso db.TableExists(sTable) Then db.ExecuteNonQuery("DELETE FROM [" & sTable & "] WHERE [Date] = #" & modDBUtils.DateFormatToUS(dDate) & "#") Else CreateDisabledGenesTable(bLong)
+        If mbDynamic AndAlso db.TableExists(sTable) Then
+            Using oCmd As New OleDb.OleDbCommand("DELETE FROM [" & sTable & "] WHERE [Date] = ?", db.Connection)
+                oCmd.Parameters.AddWithValue("?", dDate)
+                oCmd.ExecuteNonQuery()
+            End Using
+        Else
+            CreateDisabledGenesTable(bLong)
+        End If
         ' A null or empty list writes no rows at all, so no gene is marked in either state.
         If anDisabled IsNot Nothing AndAlso anDisabled.Length > 0 Then
             For e = 1 To atGenes.Length - 1

@@ -227,7 +227,7 @@ Public Class DaldeVexTests
     End Sub
 
     ' A dynamic GA keeps the disabled genes a period each: the lists saved for two periods read back each
-    ' its own
+    ' its own, a period saved again its new list
     <Fact>
     Public Sub DisabledGenesAreSavedForTheirPeriod()
         Dim colGenes As Collection = Nothing
@@ -238,8 +238,9 @@ Public Class DaldeVexTests
         oGA.Dynamic = True
         oGA.SaveDisabledGenes(atGenes, True, {2}, #6/28/2024#)
         oGA.SaveDisabledGenes(atGenes, True, {1, 3}, #12/31/2024#)
+        oGA.SaveDisabledGenes(atGenes, True, {3}, #6/28/2024#)
         oGA.DisabledGenes(#6/28/2024#, True, anDisabled)
-        Assert.Equal({2}, anDisabled)
+        Assert.Equal({3}, anDisabled)
         oGA.DisabledGenes(#12/31/2024#, True, anDisabled)
         Assert.Equal({1, 3}, anDisabled)
     End Sub
