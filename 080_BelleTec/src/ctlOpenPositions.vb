@@ -1264,6 +1264,8 @@ Friend Class ctlOpenPositions
                 Me.tdbOPTransactions.ResumeLayout()
             End Try
         End If
+        ' Groups are rebuilt so the account's groups disappear with its positions.
+        UpdateGrouping()
     End Sub
 
 

@@ -179,6 +179,20 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub AccountRemovedTakesItsOptionGroupsAlong()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+        Find(Of RadioButton)(oForm, "optDisplayOptions").Checked = True
+        Dim oPosition As IPosition = New CPosition
+        oPosition.AccountName = "A1" : oPosition.Symbol = "AAA1" : oPosition.Country = "US" : oPosition.Exchange = "NASDAQ" : oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption
+        oPosition.UnderlyerSymbol = "AAA" : oPosition.UnderlyerCountry = "US" : oPosition.UnderlyerExchange = "NASDAQ" : oPosition.UnderlyerSymbolType = enuSymbolType.enuStock
+        oPosition.EntryDate = #3/4/2024# : oPosition.AggregateQuantity = 1
+        CType(oForm, IPositionEventsNotify).PositionAdded(oPosition)
+        CType(oForm, IAccountEventsNotify).AccountRemoved(Start.modBrokerage.Broker().DefaultAccount)
+
+        Assert.Equal(0, CType(Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOPGrouping").DataSource, Data.DataView).Count)
+    End Sub
+
+    <Fact>
     Public Sub EquityCurveShowsTheAccountsStatistics()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Dim oAccount As IAccount = Start.modBrokerage.Broker().DefaultAccount
