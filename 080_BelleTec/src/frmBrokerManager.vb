@@ -330,7 +330,7 @@ Public Class frmBrokerManager
     Private Sub tabBrokerAreas_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tabBrokerAreas.SelectedIndexChanged
         ' Selecting the equity tab recalculates equity for the account in the combo box; selecting
         ' the history tab moves focus into that list.
-        If tabBrokerAreas.SelectedIndex = 6 Then 'open the equity curve tab
+        If tabBrokerAreas.SelectedTab Is tpEquityCurveInfo Then 'open the equity curve tab
             Dim sAccountName As String = cmbAccount.SelectedItem.ToString
 
             goMouse.Busy()

@@ -193,6 +193,21 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub EquityTabOfAVirtualPaperBrokerRecalculatesEquity()
+        ' A virtual broker's window has no cash tab
+        Dim oForm As New BelleTec.frmBrokerManager
+        oForm.Initialize(True, False, False, False, Start.modBrokerage.Broker(), Start.modBrokerage.Broker().TradePlanManager, Nothing, 0)
+        oForm.AccountsAdded(Start.modBrokerage.Broker().AccountCollection)
+        Shown(oForm)
+        Dim oOut As New StringWriter
+        Start.modBrokerage.PrintEvents(oForm, oOut)
+        Find(Of TabControl)(oForm, "tabBrokerAreas").SelectedTab = Find(Of TabPage)(oForm, "tpEquityCurveInfo")
+        Application.DoEvents()
+
+        Assert.Equal("OnCalculateEquity A1" & Environment.NewLine, oOut.ToString())
+    End Sub
+
+    <Fact>
     Public Sub EquityCurveShowsTheAccountsStatistics()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Dim oAccount As IAccount = Start.modBrokerage.Broker().DefaultAccount
