@@ -1050,6 +1050,7 @@ Public Class CBinaryData
     ''' discarded here.
     ''' </summary>
     Public Sub New(ByRef abyData() As Byte, ByVal nStartIndex As Integer)
+        mnLength = LEN_HEADER
         FromBinary(abyData, nStartIndex)
     End Sub
 

@@ -617,4 +617,11 @@ Public Class PrilaVikTests
         Assert.Null(oThread.Thread)
     End Sub
 
+    ' A packet too short to hold its length leaves the object empty: it writes nothing back
+    <Fact>
+    Public Sub PacketTooShortForItsLengthWritesNothingBack()
+        Dim aby() As Byte = {7, 0, 0, 0}
+        Assert.Null(New PrilaVik.CBinaryData(aby, 0).ToBinary())
+    End Sub
+
 End Class
