@@ -566,7 +566,7 @@ Partial Public Class CFileDatabase
 
   Public Function LoadFundamentals(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
     Dim sFunData As String = Nothing
-    LoadFundamentals(sCountry, nType, dDate, sFunData)
+    Return LoadFundamentals(sCountry, nType, dDate, sFunData)
   End Function
 
   Public Function LoadFundamentals(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef sFunData As String) As Boolean

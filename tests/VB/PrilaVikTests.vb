@@ -624,4 +624,17 @@ Public Class PrilaVikTests
         Assert.Null(New PrilaVik.CBinaryData(aby, 0).ToBinary())
     End Sub
 
+    ' A day's fundamentals file, saved, is reported loaded by the file-type loader
+    <Fact>
+    Public Sub SavedFundamentalsOfADayAreLoaded()
+        Dim oDB As PrilaVik.CFileDatabase = PrilaVik.modDataGlobal.goDBCD, sFile As String = oDB.GetFundamentalsFileName("US", enuSymbolType.STOCK, #1/2/1990#)
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        oDB.SaveFundamentals("US", enuSymbolType.STOCK, #1/2/1990#, msSymbol & ",1")
+        Try
+            Assert.True(oDB.LoadData(PrilaVik.enuFileType.enuFundamental, "US", enuSymbolType.STOCK, #1/2/1990#, False, False, Nothing))
+        Finally
+            File.Delete(sFile)
+        End Try
+    End Sub
+
 End Class
