@@ -300,15 +300,14 @@ Partial Public Class CSymbolListManager
     ''' </summary>
     Public Function GetDataPointValue(ByVal adDataPoints() As Double, ByVal decValue As Decimal) As Double
 
-        ' nPoint and decPercent are taken from decValue before the 0 to 100 limits below are
-        ' applied.
-        Dim nPoint As Integer = CInt(Fix(decValue))
-        Dim decPercent As Decimal = decValue - Fix(decValue)
+        ' decValue is held to 0 to 100 before nPoint and decPercent are taken from it.
         If (decValue < 0) Then
             decValue = 0
         ElseIf (decValue > 100) Then
             decValue = 100
         End If
+        Dim nPoint As Integer = CInt(Fix(decValue))
+        Dim decPercent As Decimal = decValue - Fix(decValue)
         If adDataPoints Is Nothing Then Return decValue
 
         If (decPercent > 0) Then

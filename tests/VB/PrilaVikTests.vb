@@ -637,4 +637,12 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A range bound above 100 or below 0 reads the field's last or first data point
+    <Fact>
+    Public Sub RangeBoundOutsideZeroToHundredReadsTheEndPoint()
+        Dim adPoints() As Double = Enumerable.Range(0, 101).Select(Function(n) n * 2.0).ToArray()
+        Dim oMgr As PrilaVik.CSymbolListManager = PrilaVik.modPrilaVikMain.goSymbolListManager
+        Assert.Equal({200.0, 0.0}, {oMgr.GetDataPointValue(adPoints, 150D), oMgr.GetDataPointValue(adPoints, -5D)})
+    End Sub
+
 End Class
