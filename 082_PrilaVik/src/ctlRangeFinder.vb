@@ -605,7 +605,7 @@ Public Class ctlRangeFinder
     ''' A click outside the slider pictures jumps the nearer bound to the clicked percentile. It
     ''' does not start a drag.
     ''' </summary>
-    Private Sub ControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub ControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
         'Determine which slider should be moved by default.
         ' If they click in the top 1/2 of the control, select

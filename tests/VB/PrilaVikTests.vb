@@ -645,4 +645,14 @@ Public Class PrilaVikTests
         Assert.Equal({200.0, 0.0}, {oMgr.GetDataPointValue(adPoints, 150D), oMgr.GetDataPointValue(adPoints, -5D)})
     End Sub
 
+    ' A click on the range finder moves a bound and updates the range once
+    <Fact>
+    Public Sub ClickOnTheRangeFinderUpdatesTheRangeOnce()
+        Dim oFinder As New PrilaVik.ctlRangeFinder, nUpdates As Integer
+        oFinder.Initialize()
+        AddHandler oFinder.RangeUpdated, Sub() nUpdates += 1
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oFinder, {New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0)})
+        Assert.Equal(1, nUpdates)
+    End Sub
+
 End Class
