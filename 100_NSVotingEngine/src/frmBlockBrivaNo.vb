@@ -11,8 +11,8 @@ Public Class frmBlockBrivaNo
     chkTrain.Checked = bTrain
   End Sub
   Public Sub GetValues(ByRef sProfile As String, ByRef bTrain As Boolean)
-    ' Throws if nothing is selected, as happens when sProfile was not among asProfiles.
-    sProfile = lstProfiles.SelectedItem.ToString
+    ' With nothing selected, as when sProfile was not among asProfiles, the profile is empty.
+    sProfile = lstProfiles.Text
     bTrain = chkTrain.Checked
   End Sub
 

@@ -233,4 +233,25 @@ Public Class VotingScreensTests
         Assert.Equal("Please enter a name.", sWarning)
     End Sub
 
+    ' BrivaNo's settings dialog given a profile that the service's list lacks (none selected), OK:
+    ' its values are no profile (an empty name) and the train box as it was set
+    <Fact>
+    Public Sub TheBrivaNoDialogWithNoProfileSelectedGivesAnEmptyProfile()
+        Dim aoValues() As Object = Nothing
+        StartTests.FindPlugins()
+        OnForms([Step]("frmBlockBrivaNo", Sub(f)
+                                                 Dim sProfile As String = Nothing, bTrain As Boolean
+                                                 f.Initialize({"A", "B"}, "C", True)
+                                                 Try
+                                                     f.GetValues(sProfile, bTrain)
+                                                     aoValues = {sProfile, bTrain}
+                                                 Catch ex As Exception
+                                                     aoValues = {ex.GetType().Name}
+                                                 End Try
+                                                 Control(f, "cmdOk").PerformClick()
+                                             End Sub))
+        Start.modStart.Show("NSVotingEngine.frmBlockBrivaNo")
+        Assert.Equal({"", True}, aoValues)
+    End Sub
+
 End Class
