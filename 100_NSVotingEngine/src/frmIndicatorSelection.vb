@@ -55,9 +55,11 @@ Friend Class frmIndicatorSelection
         Me.cmbIndicators.Items.Clear()
 
         For iIndex As Integer = 0 To gcolAllIndicators.Count - 1
-            Me.cmbIndicators.Items.Add(gcolAllIndicators.GetKey(iIndex))
+            If bIncludePriceIndicators OrElse CType(gcolAllIndicatorObjects(CStr(gcolAllIndicators.GetKey(iIndex))), VelsaNor.CIndicatorWrapper).IndicatorType <> CallaRo.enuIndicatorType.enuIndicatorTypePriceBased Then
+                Me.cmbIndicators.Items.Add(gcolAllIndicators.GetKey(iIndex))
+            End If
         Next
-        ' With an empty collection nothing is selected and GetValues returns an empty indicator.
+        ' With no indicator listed nothing is selected and GetValues returns an empty indicator.
         If Me.cmbIndicators.Items.Count > 0 Then
             Me.cmbIndicators.SelectedIndex = 0
         End If

@@ -254,4 +254,20 @@ Public Class VotingScreensTests
         Assert.Equal({"", True}, aoValues)
     End Sub
 
+    ' The indicator selection asked to leave price indicators out (Initialize's False) lists the
+    ' engine's indicators (CCI among them) but not those of the price (Close Price)
+    <Fact>
+    Public Sub TheIndicatorSelectionWithoutPriceIndicatorsListsNoPriceIndicator()
+        Dim asListed() As String = Nothing
+        StartTests.FindPlugins()
+        OnForms([Step]("frmIndicatorSelection", Sub(f)
+                                                       f.Initialize(Nothing, False, "Indicator", "Name:", "")
+                                                       asListed = CType(Control(f, "cmbIndicators"), ComboBox).Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray()
+                                                       Control(f, "cmdCancel").PerformClick()
+                                                   End Sub))
+        Start.modStart.Show("NSVotingEngine.frmIndicatorSelection")
+        Assert.Contains("CCI", asListed)
+        Assert.DoesNotContain("Close Price", asListed)
+    End Sub
+
 End Class
