@@ -316,33 +316,34 @@ Module modSplitUtils
    End Function
 
    Public Function RatioToString(ByVal fRatio As Single) As String
-         ' Checks run in order and the windows overlap, so the first match decides. Ratios at or
-         ' below 0.1 or at or above 1.059 come back as plain numbers, e.g. 2 gives "2".
-         If Math.Abs(fRatio - 0.5) < 0.1 Then
+         ' Checks run in order and the first match decides, but no window holds a ratio checked
+         ' after it, so each listed ratio gets its own label, e.g. 0.375 gives "8:3". Ratios in no
+         ' window come back as plain numbers, e.g. 2 gives "2".
+         If Math.Abs(fRatio - 0.5) < 0.05 Then
             Return "2:1"
          End If
 
-         If Math.Abs(fRatio - 0.333) < 0.1 Then
+         If Math.Abs(fRatio - 0.333) < 0.02 Then
             Return "3:1"
          End If
 
-         If Math.Abs(fRatio - 0.666) < 0.1 Then
+         If Math.Abs(fRatio - 0.666) < 0.03 Then
             Return "3:2"
          End If
 
-         If Math.Abs(fRatio - 0.8) < 0.1 Then
+         If Math.Abs(fRatio - 0.8) < 0.05 Then
             Return "5:4"
          End If
 
-         If Math.Abs(fRatio - 0.25) < 0.15 Then
+         If Math.Abs(fRatio - 0.25) < 0.04 Then
             Return "4:1"
          End If
 
-         If Math.Abs(fRatio - 0.6) < 0.15 Then
+         If Math.Abs(fRatio - 0.6) < 0.03 Then
             Return "5:3"
          End If
 
-         If Math.Abs(fRatio - 0.375) < 0.15 Then
+         If Math.Abs(fRatio - 0.375) < 0.02 Then
             Return "8:3"
          End If
 

@@ -567,6 +567,13 @@ Public Class PrilaVikTests
         Assert.Equal({0, 0, 0, 0}, {oSplits.nNumSplits, oSplitCopy.nNumSplits, oCorrections.nNumCorrections, oCorrectionCopy.nNumCorrections})
     End Sub
 
+    ' Split ratios written as text: 4:1, 8:3 and 5:3 as such, as ParseRatio reads them, not as 3:1 or 3:2
+    <Fact>
+    Public Sub SplitRatiosAreWrittenAsTheirOwnLabels()
+        Dim oRatioToString As Reflection.MethodInfo = GetType(PrilaVik.CNSDataLib).Assembly.GetType("PrilaVik.modSplitUtils").GetMethod("RatioToString")
+        Assert.Equal({"4:1", "8:3", "5:3", "3:1", "3:2"}, {0.25F, 0.375F, 0.6F, 0.33333334F, 0.6666667F}.Select(Function(f) CStr(oRatioToString.Invoke(Nothing, {f}))))
+    End Sub
+
     ' The file database reads a date from a file name of eight digits (yyyyMMdd) and none from a
     ' shorter or undated name, which listings skip
     <Fact>
