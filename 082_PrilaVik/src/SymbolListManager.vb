@@ -286,7 +286,7 @@ Public Class CTechnicalScans
             If bLoadCacheFile Then InitializeCacheFile()
         End If
         ' Without goDPMgr, mbInitialized stays False, so each Evaluate call runs Initialize
-        ' again.
+        ' again and fails, for LoadDPData has no profile to load into.
         If Not goDPMgr Is Nothing Then
             ' The symbol given here is replaced by SetSymbol in LoadDPData before any bars are
             ' added; only the daily, compression 1 period set here stays.
@@ -458,6 +458,9 @@ Public Class CTechnicalScans
         Dim nNumBarsLoaded As Integer
         Dim atBars() As TypeBar
         Dim dtRunDate As DateTime
+
+        ' Initialize makes no profile without goDPMgr, so there is none to load into.
+        If moDP Is Nothing Then Return False
 
         ' A fixed market date or lab mode pins the run date to OT_Now instead of the wall
         ' clock.

@@ -262,6 +262,31 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' The same rule with no data manager to make the scans' profile: no symbol passes, and the scan
+    ' ends without a null reference
+    <Fact>
+    Public Sub TechnicalScanWithNoDataManagerPassesNoSymbol()
+        Dim sList As String = Path.Combine(msFolder, "symbols.txt"), oDPMgr As IOTDPMgr = PrilaVik.modPrilaVikMain.goDPMgr
+        File.WriteAllLines(sList, New String() {})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        ' Bars up to the database's last date that the scans take, closes rising to 159
+        Dim oClientDB As PrilaVik.CClientDatabase = PrilaVik.modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.STOCK)
+        Dim dLast As Date = oClientDB.LastOmniScanEntitledDate.Date
+        File.WriteAllLines(Path.Combine(msFolder, msSymbol & "U.csv"), Enumerable.Range(0, 20).Select(Function(n) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd},{1},{2},{3},{1},1000", dLast.AddDays(n - 19), 140 + n, 141 + n, 139 + n)))
+        File.WriteAllLines(sList, {msSymbol & "U"})
+        Start.modStart.RunCommand({"download", sList}, New StringWriter)
+        File.Delete(Path.Combine(StartTests.AppFolder(), "OmniData", "US", "Stocks.osd"))
+        Dim oFolder As PrilaVik.CSymbolListFolder = PrilaVik.modPrilaVikMain.goSymbolListManager.AddFolder(Nothing)
+        PrilaVik.modPrilaVikMain.goDPMgr = Nothing
+        Try
+            Assert.Empty(ListSymbols(ScanList(oFolder, "C > 150", 0D, 0D)))
+        Finally
+            PrilaVik.modPrilaVikMain.goDPMgr = oDPMgr
+            PrilaVik.modPrilaVikMain.goSymbolListManager.DeleteFolder(oFolder, True)
+            oClientDB.DeleteSymbol(New PrilaVik.TypeSymbol(msSymbol & "U", "US", "", enuSymbolType.STOCK))
+        End Try
+    End Sub
+
     ' A list exported to the file typed into the save dialog, and imported from it through the
     ' open dialog, comes back as another list of the folder with its rule
     <Fact>
