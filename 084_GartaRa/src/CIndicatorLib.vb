@@ -213,6 +213,9 @@ Partial Public Class CIndicatorLib
 		
 		ReDim Preserve afBearPower(lStartRec + lNumRec - 1)
 		iRetValue = indExpMovAvg(lStartRec, lNumRec, afClose, lPeriods, afEMA)
+		If Not iRetValue Then
+			Return False
+		End If
 		
 		' Call shared object dll
 		iRetValue = indBearPowerCPP(afLow(lStartRec), afEMA(lStartRec), afBearPower(lStartRec), lNumRec)
@@ -401,6 +404,9 @@ Partial Public Class CIndicatorLib
 		
 		ReDim Preserve afBullPower(lStartRec + lNumRec - 1)
 		iRetValue = indExpMovAvg(lStartRec, lNumRec, afClose, lPeriods, afEMA)
+		If Not iRetValue Then
+			Return False
+		End If
 		
 		' Call shared object dll
 		iRetValue = indBullPowerCPP(afHigh(lStartRec), afEMA(lStartRec), afBullPower(lStartRec), lNumRec)

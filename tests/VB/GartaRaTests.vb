@@ -193,6 +193,9 @@ Public Class GartaRaTests
         Assert.False(moLib.indBollingerBands(0, 5, mafClose, 5, 2, afOut, afOut, afOut, afOut))
         Assert.False(moLib.indWildersVolatility(0, 5, mafHigh, mafLow, mafClose, 5, afOut))
         Assert.False(moLib.indStochastic(0, 5, mafHigh, mafLow, mafClose, 5, 2, 2, afOut, afD))
+        ' Closes shorter than the bars asked for: their average fails, and so do the powers
+        Assert.False(moLib.indBearPower(0, 5, mafLow, New Single() {9, 10, 11}, 2, afOut))
+        Assert.False(moLib.indBullPower(0, 5, mafHigh, New Single() {9, 10, 11}, 2, afOut))
     End Sub
 
     <Fact>
