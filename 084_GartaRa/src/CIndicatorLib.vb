@@ -848,7 +848,7 @@ Partial Public Class CIndicatorLib
 			' When the sum of changes is 0, the ratio from the previous bar is reused (0 before
 			' any is computed).
 			If afSmoothing(I) <> 0 Then
-				fEfficiencyRatio = ((afPrice(I) - afPrice(I - nEffPeriods))) / (afSmoothing(I))
+				fEfficiencyRatio = (System.Math.Abs(afPrice(I) - afPrice(I - nEffPeriods))) / (afSmoothing(I))
 			End If
 			nSC = (fEfficiencyRatio * (nFastSC - nSlowSC)) + nSlowSC
 			' Squaring the constant means the fast and slow constants above give about 0.444 at

@@ -257,6 +257,10 @@ Public Class GartaRaTests
         ' seeded with the close of bar 1. Bar 2: efficiency (13-10)/(1+2) = 1, constant
         ' (2/3)^2, 11 + 4/9 * 2 = 107/9; bars 3, 4: efficiency 1/3, constant (5/9)^2
         AssertValues({FLT_FLOOR, 11, 107 / 9.0F, 8692 / 729.0F, 741902 / 59049.0F}, Plotted("CMovingAverageAdaptive", {10, 11, 13, 12, 14}, "3", "2", "2", "3")(0))
+        ' The same closes turned over (24 less each) fall just as efficiently: the average turns over too
+        Dim afAMA() As Single = Nothing
+        Assert.True(moLib.indMovingAverageAdaptive(0, 5, New Single() {14, 13, 11, 12, 10}, 2, 3, 2, afAMA))
+        AssertValues({FLT_FLOOR, 13, 24 - 107 / 9.0F, 24 - 8692 / 729.0F, 24 - 741902 / 59049.0F}, afAMA)
         ' Envelope of the highs and the lows averaged over 2, 10 % out, moved on by 1 bar: the highs'
         ' averages 11.5, 13, 13.5 and the lows' 9.5, 11, 11.5 from bar 2
         Dim colLines As List(Of Single()) = Plotted("CMovingAverageEnvelope", {10, 11, 13, 12, 14}, "1", "2", "2", "10", "10", "1")
