@@ -951,7 +951,7 @@ Partial Public Class CLSCSV
         nIndex1 = sLine.IndexOf("""")
         nIndex2 = sLine.IndexOf("""", nIndex1 + 1)
         nIndex3 = sLine.IndexOf(sSeparator)
-        If nIndex1 <> -1 And nIndex2 <> -1 And nIndex2 < nIndex3 Then
+        If nIndex1 <> -1 And nIndex2 <> -1 And nIndex1 < nIndex3 Then
             Return (sLine.IndexOf(sSeparator, nIndex2 + 1))
         Else
             ' -1 means no separator is left, and GetNextField then takes the rest of the line as

@@ -214,6 +214,25 @@ Public Class CyleZaTests
         Directory.Delete(Path.GetDirectoryName(sFile), True)
     End Sub
 
+    ' A row's fields are read in order: a separator inside quotes stays in its field (here a name
+    ' column that the import does not keep)
+    <Theory>
+    <InlineData("2024-01-02,""Acme, Inc"",10,11,9,10.5,100,7", "10 11 9 10.5 100 7")>
+    Public Sub ImportReadsQuotedAndEmptyFields(ByVal sRow As String, ByVal sBar As String)
+        Dim sFile As String = Path.Combine(NewFolder(), "Q.csv")
+        File.WriteAllLines(sFile, {"Date,Name,Open,High,Low,Close,Volume,OpenInt", sRow})
+        Dim asMessages As New List(Of String), asBars() As String = Nothing
+        WithImportSettings(",", "Windows Format", Sub() WithForms(Sub() asBars = Data("CyleZa.CLSCSV", sFile, "Q"), Function(oForm) False, asMessages))
+        If sBar = "" Then
+            Assert.Empty(asBars)
+            Assert.Equal("Invalid Value", Assert.Single(asMessages))
+        Else
+            Assert.Empty(asMessages)
+            Assert.Equal({Machine(#1/2/2024#) & " " & sBar}, asBars)
+        End If
+        Directory.Delete(Path.GetDirectoryName(sFile), True)
+    End Sub
+
     ' The program's own symbol database: made from its empty database of the current version where
     ' it is missing, a symbol's bars saved, loaded back and deleted; bars saved from a stored date on
     ' replace the stored ones from there and add the later ones
