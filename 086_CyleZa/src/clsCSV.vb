@@ -964,7 +964,7 @@ Partial Public Class CLSCSV
         Dim sTmp As String
 
         If nDelimiter = 0 Then
-            sTmp = sLine.Substring(1)
+            sTmp = ""
         ElseIf nDelimiter = -1 Then
             sTmp = sLine
         Else
