@@ -660,7 +660,7 @@ Public Class CLSCSI
             Select Case mnConvertionFactor
                 Case -1
                     ' Last digit in eighths. Example: 1234 gives 123 + 4/8 = 123.5.
-                    fReturn = (fValue \ 10) + CSng(CLng(fValue) Mod 10 / 8) ' using integer division. valid for 10 and 1/10
+                    fReturn = (fValue \ 10) + CSng((CLng(fValue) Mod 10) / 8) ' using integer division. valid for 10 and 1/10
                 Case -2
                     ' Last two digits in sixteenths. Example: 10312 gives 103 + 12/16 = 103.75.
                     fReturn = (fValue \ 100) + (fFractValue / 16)

@@ -324,19 +324,22 @@ Public Class CyleZaTests
         Directory.Delete(sFolder, True)
     End Sub
 
-    ' A CSI folder: its QMASTER (64 bytes a symbol) and F<n>.dta (a 32-byte header, 32 bytes a bar)
-    <Fact>
-    Public Sub CsiReadsTheMasterAndDailyBars()
+    ' A CSI folder: its QMASTER (64 bytes a symbol) and F<n>.dta (a 32-byte header, 32 bytes a bar);
+    ' prices in hundredths (factor 2), or in tenths with the last digit in eighths (factor -1)
+    <Theory>
+    <InlineData(" 2", "10 11 9 10.5", "10 11 9 665.86")>
+    <InlineData("-1", "100 110 90 105", "100 110 90 6658.75")>
+    Public Sub CsiReadsTheMasterAndDailyBars(ByVal sFactor As String, ByVal sPrices1 As String, ByVal sPrices2 As String)
         Dim sFolder As String = NewFolder()
         Using oMaster As New BinaryWriter(File.Create(Path.Combine(sFolder, "QMASTER")))
             oMaster.Write(New Byte(3) {}) : oMaster.Write(Text("Test Corp", 20)) : oMaster.Write(Text("D", 1)) : oMaster.Write(Text("", 4))
-            oMaster.Write(Text(" 2", 2)) : oMaster.Write(New Byte(4) {}) : oMaster.Write(Text("", 2)) : oMaster.Write(Text("S", 1)) : oMaster.Write(Text("", 1))
+            oMaster.Write(Text(sFactor, 2)) : oMaster.Write(New Byte(4) {}) : oMaster.Write(Text("", 2)) : oMaster.Write(Text("S", 1)) : oMaster.Write(Text("", 1))
             oMaster.Write(New Byte(4) {}) : oMaster.Write(Text("TST", 6)) : oMaster.Write(Text("0", 1)) : oMaster.Write(0S) : oMaster.Write(New Byte(9) {})
         End Using
         Using oData As New BinaryWriter(File.Create(Path.Combine(sFolder, "F0000001.dta")))
             oData.Write(Mbf(3)) : oData.Write(New Byte(19) {}) : oData.Write(Text("0", 1)) : oData.Write(New Byte(6) {})
-            ' Tuesday, Saturday (not a trading day: skipped) and Wednesday; prices in cents, the
-            ' close of the last bar 65536 + 1000 cents through its extended bits (bits 0-1)
+            ' Tuesday, Saturday (not a trading day: skipped) and Wednesday; prices in the factor's
+            ' units, the close of the last bar 65536 + 1050 through its extended bits (bits 0-1)
             For Each t As Tuple(Of Date, Integer, Integer) In {Tuple.Create(#1/2/2024#, 2, 0), Tuple.Create(#1/6/2024#, 6, 0), Tuple.Create(#1/3/2024#, 3, 1)}
                 oData.Write(MbfDate(t.Item1)) : oData.Write(CByte(t.Item2))
                 oData.Write(1000US) : oData.Write(1100US) : oData.Write(900US) : oData.Write(1050US) : oData.Write(0US) : oData.Write(0US)
@@ -344,7 +347,7 @@ Public Class CyleZaTests
             Next
         End Using
         Assert.Equal({"TST Test Corp"}, Data("CyleZa.CLSCSI", sFolder))
-        Assert.Equal({"2024-01-02 00:00 10 11 9 10.5 75536 5", "2024-01-03 00:00 10 11 9 665.86 75536 5"}, Data("CyleZa.CLSCSI", sFolder, "TST"))
+        Assert.Equal({"2024-01-02 00:00 " & sPrices1 & " 75536 5", "2024-01-03 00:00 " & sPrices2 & " 75536 5"}, Data("CyleZa.CLSCSI", sFolder, "TST"))
         Directory.Delete(sFolder, True)
     End Sub
 
