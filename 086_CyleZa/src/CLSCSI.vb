@@ -668,7 +668,7 @@ Public Class CLSCSI
                     ' Last two digits in thirty-seconds. Example: 10316 gives 103 + 16/32 = 103.5.
                     fReturn = (fValue \ 100) + (fFractValue / 32)
                 Case -4
-                    fReturn = (fValue \ 100) + (fFractValue / 63)
+                    fReturn = (fValue \ 100) + (fFractValue / 64)
             End Select
         End If
         CSIApplyConversionFactor = fReturn

@@ -325,10 +325,12 @@ Public Class CyleZaTests
     End Sub
 
     ' A CSI folder: its QMASTER (64 bytes a symbol) and F<n>.dta (a 32-byte header, 32 bytes a bar);
-    ' prices in hundredths (factor 2), or in tenths with the last digit in eighths (factor -1)
+    ' prices in hundredths (factor 2), in tenths with the last digit in eighths (factor -1), or in
+    ' units with the last two digits in sixty-fourths (factor -4)
     <Theory>
     <InlineData(" 2", "10 11 9 10.5", "10 11 9 665.86")>
     <InlineData("-1", "100 110 90 105", "100 110 90 6658.75")>
+    <InlineData("-4", "10 11 9 10.78125", "10 11 9 666.3438")>
     Public Sub CsiReadsTheMasterAndDailyBars(ByVal sFactor As String, ByVal sPrices1 As String, ByVal sPrices2 As String)
         Dim sFolder As String = NewFolder()
         Using oMaster As New BinaryWriter(File.Create(Path.Combine(sFolder, "QMASTER")))
