@@ -125,7 +125,7 @@ Partial Public Class ctlCmbPC
                     oPeriod = GetSelectedPeriod()
                     ' GetSelectedPeriod matches SelectedItem against the text form chosen by
                     ' mbShort, so the selection must be read before the flag flips. ReloadPeriods
-                    ' then lists every period in the new form and reselects it.
+                    ' then lists the periods in the new form and reselects it.
                     mbShort = Value
                     ReloadPeriods(oPeriod)
                     RaiseEvent ShortChanged()
@@ -250,6 +250,7 @@ Partial Public Class ctlCmbPC
         Dim oMember As CPeriod
         Items.Clear()
         For Each oMember In mcolPeriods.Values
+            If Not (mbShowAll Or oMember.Analyze) Then Continue For
             If mbShort Then
                 Items.Add(oMember.ShortDescription)
             Else
@@ -385,8 +386,9 @@ Partial Public Class ctlCmbPC
                 SetPeriod(oPeriod)
             Else
                 ' Add reloads the list and restores the old selection, so the new period is
-                ' selected afterwards.
-                Add(oPeriod)
+                ' selected afterwards. It is marked Analyze so that the list shows it with ShowAll
+                ' off too.
+                Add(oPeriod, True)
                 SetPeriod(oPeriod)
             End If
         End If

@@ -245,6 +245,19 @@ Public Class PelviLixTests
     End Sub
 
     <Fact>
+    Public Sub PeriodBoxListsOnlyAnalyzedPeriodsUnlessShowAll()
+        Using oBox As New ctlCmbPC
+            oBox.Add(New CPeriod(enuPeriodicity.enuPeriodMinutes, 5), True)
+            oBox.Add(New CPeriod(enuPeriodicity.enuPeriodMinutes, 15), False)
+            Assert.Equal({"5 MINUTES"}, oBox.Items.Cast(Of String)())
+            oBox.ShowAll = True
+            Assert.Equal(2, oBox.Items.Count)
+            oBox.ShowAll = False
+            Assert.Equal(1, oBox.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PlotTemplateNamesItsCurrentProgram()
         Dim oTemplate As New CPlotTemplate(enuPlotType.enuPlotPattern)
         oTemplate.ProgID = "Patterns.CDoubleTop"
