@@ -470,7 +470,7 @@ Public Class CProfile
             Return moIni.LoadData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", True)
         End Get
         Set(bValue As Boolean)
-            goProfileIni.SaveData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", bValue)
+            moIni.SaveData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", bValue)
         End Set
     End Property
 

@@ -245,6 +245,17 @@ Public Class PelviLixTests
     End Sub
 
     <Fact>
+    Public Sub ProfileKeepsItsPortfolioSimulationSetting()
+        If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+        Using oProfile As New CProfile With {.ProfileDatabase = TempFile(".otp")}
+            ' Reading the description opens the profile's ini
+            Assert.Equal("", oProfile.Description)
+            oProfile.RunPortfolioSimulation = False
+            Assert.False(oProfile.RunPortfolioSimulation)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PeriodBoxListsOnlyAnalyzedPeriodsUnlessShowAll()
         Using oBox As New ctlCmbPC
             oBox.Add(New CPeriod(enuPeriodicity.enuPeriodMinutes, 5), True)
