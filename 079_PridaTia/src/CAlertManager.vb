@@ -839,6 +839,7 @@ Public Class CAlertManager
                 tSymbolInfo.sCountry = sCountry
                 tSymbolInfo.sExchange = sExchange
                 tSymbolInfo.nSymbolType = nSymbolType
+                tSymbolInfo.sGroup = oRTData.Group
 
                 ProcessAlertsForPatterns(oRTData, tSymbolInfo, atPatternInfo, nPeriodicity, nCompression)
             Finally

@@ -472,6 +472,62 @@ Public Class PridaTiaTests
         Assert.Equal({1, 1, 0}, {oA.Trades, oB.Trades, oC.Trades})
     End Sub
 
+    <Fact>
+    Public Sub AGroupPatternAlertFiresOnAPatternOfASymbolOfItsGroup()
+        ' The shell's data server (XYZ is of the group MG1) and its pattern power, which the start does not make
+        Dim oOldServer As IDataServer = CallaRo.modMain.goIDataServer, oOldCallback As IOTProcessCallback = PelviLix.modUtilityMain.goOTProcessCallback
+        CallaRo.modMain.goIDataServer = New CAnswers(Of IDataServer)("GetDataReference", New CAnswers(Of IOTRTData)("get_Group", "MG1").Proxy).Proxy
+        PelviLix.modUtilityMain.goOTProcessCallback = New CAnswers(Of IOTProcessCallback)("GetPatternPower", enuPatternPower.enuPatternPower1).Proxy
+        If CALMEVIA.CIDE.GetInstance() Is Nothing Then CALMEVIA.modGlobals.goIDE = New CALMEVIA.CIDE
+        ' A daily alert on the pattern DJ in the group MG1, in the alerts' table that the alert manager makes
+        Dim sDB As String = Path.Combine(msUserAppPath, "Alerts.otd"), oManager As IBrokerManager = Manager()
+        Dim oAlerts As New PridaTia.CAlertManager(oManager.DataManager, oManager.AnalyzeManager, oManager.OTUtility, sDB)
+        oAlerts.Dispose()
+        Dim oDB As dao.Database = PelviLix.modUtility.goDBEngine().OpenDatabase(sDB)
+        oDB.Execute("INSERT INTO [Alerts] ([Symbol], [Country], [Periodicity], [Compression], [RTField], [Status], [GTC], [AlertType], [AlertPatterns]) VALUES ('MG1', 'US', " &
+                    CInt(enuPeriodicity.Daily) & ", 1, " & CInt(IAlertManager.enuAlertType.PatternsGroup) & ", 0, True, 0, 'DJ')")
+        oDB.Close()
+        oAlerts = New PridaTia.CAlertManager(oManager.DataManager, oManager.AnalyzeManager, oManager.OTUtility, sDB)
+        Dim atPatterns(5) As TypePatternInfo
+        atPatterns(1) = New TypePatternInfo With {.sShortName = "DJ", .nStrength = enuPatternPower.enuPatternPower3, .dDate = #3/4/2024#}
+        Try
+            ' The analysis reports the pattern DJ on XYZ
+            CType(oManager.AnalyzeManager, INSAnalyzeNotify).NotifyPattern("XYZ", "US", "", enuSymbolType.enuStock, enuPeriodicity.Daily, 1, "", atPatterns)
+        Finally
+            oAlerts.Dispose()
+            CallaRo.modMain.goIDataServer = oOldServer
+            PelviLix.modUtilityMain.goOTProcessCallback = oOldCallback
+        End Try
+
+        ' The alert fired on XYZ: its hit is stored beside it
+        oDB = PelviLix.modUtility.goDBEngine().OpenDatabase(sDB)
+        Assert.Equal(1, CInt(oDB.OpenRecordset("SELECT COUNT(*) FROM [Alerts] WHERE [Symbol] = 'XYZ' AND [Status] = 1").Fields(0).Value))
+        oDB.Close()
+    End Sub
+
+    ''' <summary>A stand-in of the shell's interface T: each member named answers its value, any other its type's default</summary>
+    Private Class CAnswers(Of T)
+        Inherits Runtime.Remoting.Proxies.RealProxy
+        Private ReadOnly mcolAnswers As New Dictionary(Of String, Object)
+        Public Sub New(ByVal ParamArray aoNamesAndValues() As Object)
+            MyBase.New(GetType(T))
+            For n As Integer = 0 To aoNamesAndValues.Length - 1 Step 2
+                mcolAnswers.Add(CStr(aoNamesAndValues(n)), aoNamesAndValues(n + 1))
+            Next
+        End Sub
+        Public ReadOnly Property Proxy As T
+            Get
+                Return CType(GetTransparentProxy(), T)
+            End Get
+        End Property
+        Public Overrides Function Invoke(ByVal oMessage As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
+            Dim oCall As Runtime.Remoting.Messaging.IMethodCallMessage = CType(oMessage, Runtime.Remoting.Messaging.IMethodCallMessage)
+            Dim oValue As Object = Nothing, oReturn As Type = CType(oCall.MethodBase, Reflection.MethodInfo).ReturnType
+            If Not mcolAnswers.TryGetValue(oCall.MethodName, oValue) AndAlso oReturn.IsValueType AndAlso oReturn IsNot GetType(Void) Then oValue = Activator.CreateInstance(oReturn)
+            Return New Runtime.Remoting.Messaging.ReturnMessage(oValue, oCall.Args, oCall.ArgCount, oCall.LogicalCallContext, oCall)
+        End Function
+    End Class
+
     Private Class CTradesListener
         Implements IOTDataNotifyTicks
         Public Trades As Integer
