@@ -452,7 +452,7 @@ Partial Friend Module modDBUpdates
       dExioCommission = oReader.ReadDouble
       dSlippage = oReader.ReadDouble
 
-      Dim tCommissions As New CallaRo.ICommissions
+      Dim tCommissions As CallaRo.ICommissions = New PelviLix.CCommissions
       ' The stored entry and exit commissions are merged into one stock commission by averaging,
       ' e.g. entry 10 and exit 6 give 8. Every other commission field below is a fixed default,
       ' not read from the stream.

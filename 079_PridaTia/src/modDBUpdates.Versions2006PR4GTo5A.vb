@@ -295,7 +295,7 @@ Partial Module modDBUpdates
         Dim nStockCommisssionSellPrevious As Double
         Dim nStockCommisssionBuyPrevious As Double
         Dim nStockCommisssionSell As Double
-        Dim oCommissions As ICommissions
+        Dim oCommissions As ICommissions = New PelviLix.CCommissions
         Dim nTransactions As Integer
         Dim ixTransactions As Integer
         Dim dDate As Date

@@ -273,7 +273,7 @@ Partial Module modDBUpdates
         Dim oAccount As IAccount
         Dim noj As Integer
         Dim nNumTrans As Integer
-        Dim oCommissions As ICommissions
+        Dim oCommissions As ICommissions = New PelviLix.CCommissions
 
         oAccount = New CAccount
         oAccount.AccountName = CBinaryUtils.StringFromBinary(oReader)
@@ -495,7 +495,7 @@ Partial Module modDBUpdates
         Dim oAccount As IAccount
         Dim noj As Integer
         Dim nNumTrans As Integer
-        Dim oCommissions As ICommissions
+        Dim oCommissions As ICommissions = New PelviLix.CCommissions
 
         oAccount = New CAccount
         oAccount.AccountName = CBinaryUtils.StringFromBinary(oReader)
