@@ -351,7 +351,8 @@ Imports QuariRex
 
    ''' <summary>
    ''' Writes through a second connection opened from the same connection string. The delete comes
-   ''' first, so afterwards the table holds exactly the rows of dtBrokers.
+   ''' first, so afterwards the table holds exactly the rows of dtBrokers. Both run in one
+   ''' transaction, so a failed write leaves the table as it was.
    ''' </summary>
    Private Sub SaveBrokers(ByVal dtBrokers As DataTable)
       Dim BrokerageDB As New CADOConnection
@@ -360,13 +361,18 @@ Imports QuariRex
       If moBrokerageDB Is Nothing Then Return
 
       BrokerageDB.Open(moBrokerageDB.Connection.ConnectionString)
+      Dim oTransaction As OleDbTransaction = BrokerageDB.Connection.BeginTransaction()
 
       Try
          Dim sSql As String = "Delete From [Brokers]"
-         BrokerageDB.ExecuteNonQuery(sSql)
+         BrokerageDB.ExecuteNonQuery(sSql, oTransaction)
 
          sSql = "Select * From [Brokers]"
-         BrokerageDB.Update(CADOConnection.CopyAdd(dtBrokers), sSql)
+         BrokerageDB.Update(CADOConnection.CopyAdd(dtBrokers), sSql, oTransaction)
+         oTransaction.Commit()
+      Catch
+         oTransaction.Rollback()
+         Throw
       Finally
          BrokerageDB.Close()
          BrokerageDB.Dispose()
