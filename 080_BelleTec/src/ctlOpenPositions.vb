@@ -1050,7 +1050,7 @@ Friend Class ctlOpenPositions
         oRowPos.Item("CurrentPLDollar") = oPosition.CurrentPL
         oRowPos.Item("Investment") = oPosition.Investment
         oRowPos.Item("CurrentPLPercent") = oPosition.CurrentPLPercent
-        oRowPos.Item("ManagerID") = oPosition.ManagerID
+        oRowPos.Item("ManagerID") = If(oPosition.ManagerID Is Nothing, String.Empty, oPosition.ManagerID)
         oRowPos.Item("Memo") = oPosition.Memo
         ' Same Source resolution as in AddOpenPositions, except that the position manager is
         ' looked up by ManagerID.

@@ -135,6 +135,26 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub PositionAddedWithNoManagerIsClosedAndEdited()
+        Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
+        Dim oOut As New StringWriter
+        Start.modBrokerage.PrintEvents(oForm, oOut)
+        Dim oPosition As IPosition = New CPosition
+        oPosition.AccountName = "A1" : oPosition.Symbol = "IBM" : oPosition.Country = "US" : oPosition.Exchange = "NYSE" : oPosition.SymbolType = enuSymbolType.enuStock
+        oPosition.EntryDate = #3/4/2024# : oPosition.AggregateQuantity = 1 : oPosition.ManagerID = Nothing
+        CType(oForm, IPositionEventsNotify).PositionAdded(oPosition)
+
+        ' Its row selected, the menu's Close and Edit hand it on, with no manager
+        Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Find(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oForm, "tdbOpenPositions")
+        oGrid.SelectedRows.Clear()
+        oGrid.SelectedRows.Add(CType(oGrid.DataSource, Data.DataView).Cast(Of Data.DataRowView)().ToList().FindIndex(Function(o) CStr(o("Symbol")) = "IBM"))
+        For Each sMenu As String In {"mnuPositionsClose", "mnuPositionsEdit"}
+            CType(oGrid.Parent.GetType().GetProperty(sMenu, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oGrid.Parent), MenuItem).PerformClick()
+        Next
+        Assert.Equal("OnClosePosition A1  IBM US NYSE 1" & Environment.NewLine & "OnEditPosition A1 IBM False" & Environment.NewLine, oOut.ToString())
+    End Sub
+
+    <Fact>
     Public Sub EditOrderIsOfferedBesideCancelForAPaperBroker()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Find(Of TabControl)(oForm, "tabBrokerAreas").SelectedTab = Find(Of TabPage)(oForm, "tpOpenOrderInfo")
