@@ -328,9 +328,9 @@ Public Class frmBrokerManager
     End Sub
 
     Private Sub tabBrokerAreas_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tabBrokerAreas.SelectedIndexChanged
-        ' Selecting the equity tab recalculates equity for the account in the combo box; selecting
-        ' the history tab moves focus into that list.
-        If tabBrokerAreas.SelectedTab Is tpEquityCurveInfo Then 'open the equity curve tab
+        ' Selecting the equity tab recalculates equity for the account in the combo box, if one is
+        ' selected; selecting the history tab moves focus into that list.
+        If tabBrokerAreas.SelectedTab Is tpEquityCurveInfo AndAlso cmbAccount.SelectedIndex >= 0 Then 'open the equity curve tab
             Dim sAccountName As String = cmbAccount.SelectedItem.ToString
 
             goMouse.Busy()

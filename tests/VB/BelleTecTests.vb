@@ -228,6 +228,21 @@ Public Class BelleTecTests
     End Sub
 
     <Fact>
+    Public Sub EquityTabWithNoAccountChosenRecalculatesNothing()
+        ' An account added to the open window refills the accounts' box with none chosen
+        Dim oForm As BelleTec.frmBrokerManager = Shown(Start.modBrokerage.BrokerManager())
+        Dim oAccount As IAccount = New CAccount
+        oAccount.AccountName = "B2"
+        oForm.AccountAdded(oAccount)
+        Dim oOut As New StringWriter
+        Start.modBrokerage.PrintEvents(oForm, oOut)
+        Find(Of TabControl)(oForm, "tabBrokerAreas").SelectedTab = Find(Of TabPage)(oForm, "tpEquityCurveInfo")
+        Application.DoEvents()
+
+        Assert.Equal("", oOut.ToString())
+    End Sub
+
+    <Fact>
     Public Sub EquityCurveShowsTheAccountsStatistics()
         Dim oForm As Form = Shown(Start.modBrokerage.BrokerManager())
         Dim oAccount As IAccount = Start.modBrokerage.Broker().DefaultAccount
