@@ -74,8 +74,6 @@ Partial Public Class CGeneticAlgorithm
                     nLongSignals += aChromLong(nIndex).Hits
                 Next nIndex
             End If
-            ' When genes are supplied, this ends True whatever TableExists returned.
-            bLong = True
         End If
 
         sTableName = msName + SHORT_RULES_TABLE
@@ -88,7 +86,6 @@ Partial Public Class CGeneticAlgorithm
                     nShortSignals += aChromShort(nIndex).Hits
                 Next nIndex
             End If
-            bShort = True
         End If
 
         dbPriceData.Close() : dbPriceData.Dispose()

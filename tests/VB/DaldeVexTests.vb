@@ -176,6 +176,18 @@ Public Class DaldeVexTests
         Assert.Equal(1.0F, fThreshold)
     End Sub
 
+    ' Checked with the genes, a knowledge base of long rules alone has a long rules table and no short one
+    <Fact>
+    Public Sub KnowledgeBaseOfLongRulesAloneHasNoShortRules()
+        Dim colGenes As Collection = Nothing
+        Dim oGA As CGeneticAlgorithm = MakeGA(0, colGenes)
+        Dim bLong As Boolean, bShort As Boolean
+
+        oGA.SaveRules(True, {New CChromosome(True) With {.Genes = {4, 0, -1}, .Profit = 3, .Hits = 12, .NumActiveGenes = 2}}, 0, 3, Date.MinValue, Date.MinValue, True)
+        oGA.CheckKBs(colGenes, New CGeneticAlgorithm.TypeGALookup, Date.MinValue, "", "", 0, bLong, 0, 0, bShort, 0, 0, 0)
+        Assert.Equal({True, False}, {bLong, bShort})
+    End Sub
+
     ' Tuned constraints are saved with the knowledge base, loaded back for a resumed run over the
     ' untuned ones, which stay the floor that RestoreConstraints returns to
     <Fact>
