@@ -225,10 +225,16 @@ Public Class CIndicatorGARules
         Dim aiLongSignals() As Short
         Dim aiShortSignals() As Short
 
+        ' The block may be shared through the cache with GA Value indicators of other
+        ' statistics, so Statistic is set, for rule counts, and the block analyzed under the
+        ' block's lock.
         If InitGABlock() Then
-            moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, _
-                0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, _
-                aiLongSignals, aiShortSignals)
+            SyncLock moGABlock
+                moGABlock.Statistic = -1
+                moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, _
+                    0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, _
+                    aiLongSignals, aiShortSignals)
+            End SyncLock
         End If
 
         If aiLongSignals Is Nothing OrElse aiShortSignals Is Nothing Then
@@ -317,9 +323,6 @@ Public Class CIndicatorGARules
             Else
                 moGABlock = CType(oGA, NSVotingEngine.CBlockGASignals)
             End If
-
-            ' Statistic is set on every call, for a cached block as well as a freshly loaded one.
-            moGABlock.Statistic = -1
         Finally
             ' The lock is released in Finally, so a throwing LoadSettings still frees it.
             rwls.ExitWriteLock()

@@ -2,8 +2,8 @@ Imports CallaRo
 Imports PelviLix
 
 ''' <summary>
-''' Plots scaled long and short values from a GA Signals block. InitGABlock reads parameter 0 as the
-''' statistic, 1 as the calculation, 2 as the ID and 3 as the strategy name.
+''' Plots scaled long and short values from a GA Signals block. GetEntryFilterData reads parameter 0
+''' as the statistic and 1 as the calculation, InitGABlock 2 as the ID and 3 as the strategy name.
 ''' </summary>
 Public Class CIndicatorGAValue
     Inherits CIndicatorBase
@@ -132,19 +132,26 @@ Public Class CIndicatorGAValue
         Dim iDivisor As Integer
 
         ' If InitGABlock fails, Analyze is skipped, both signal arrays stay Nothing, and the
-        ' function returns False.
+        ' function returns False. The block may be shared through the cache with indicators of
+        ' other settings, so this indicator's statistic and calculation are applied and the block
+        ' analyzed under the block's lock. CInt rounds to the nearest whole number, with halves
+        ' going to even.
         If InitGABlock() Then
-            moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, _
-                0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, _
-                aiLongSignals, aiShortSignals)
+            SyncLock moGABlock
+                moGABlock.Statistic = CInt(Me.ParameterValue(0))
+                moGABlock.Calculation = CInt(Me.ParameterValue(1))
+                moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, _
+                    0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, _
+                    aiLongSignals, aiShortSignals)
+            End SyncLock
         End If
 
         If aiLongSignals Is Nothing OrElse aiShortSignals Is Nothing Then
             Return False
         Else
-            ' Reaching this point means InitGABlock succeeded, so moGABlock is set and Statistic
-            ' holds parameter 0.
-            Select Case moGABlock.Statistic
+            ' Reaching this point means InitGABlock succeeded and the block was analyzed with
+            ' parameter 0 as its statistic.
+            Select Case CInt(Me.ParameterValue(0))
                 Case enuGAStatisticType.RuleAccuracy, enuGAStatisticType.ProfitPerRule, enuGAStatisticType.APR, enuGAStatisticType.HitRate, enuGAStatisticType.Excursion, enuGAStatisticType.DaysPerTrade
                     ' Signals arrive as Shorts scaled by 10^iDivisor. With a divisor of 2, 12345
                     ' plots as 123.45, and with 5 it plots as 0.12345. Statistics not listed use
@@ -233,12 +240,6 @@ Public Class CIndicatorGAValue
             Else
                 moGABlock = CType(oTmp, NSVotingEngine.CBlockGASignals)
             End If
-
-            ' These are applied on every call after the block is obtained, because
-            ' GetEntryFilterData picks the divisor from Statistic. CInt rounds to the nearest
-            ' whole number, with halves going to even.
-            moGABlock.Statistic = CInt(Me.ParameterValue(0))
-            moGABlock.Calculation = CInt(Me.ParameterValue(1))
 
         Finally
             ' The lock is released in Finally, even if loading throws.
