@@ -668,6 +668,21 @@ namespace MibeVio
 
                     strategy = fullStrategyName;
 
+                    // The bars firstIndex to lastIndex are taken on their own: the data profile, the
+                    // dates searched and the result arrays count from the first of them, as values does.
+                    int rangeStart = firstIndex;
+                    if (firstIndex > 0)
+                    {
+                        dates = dates.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        open = open.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        high = high.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        low = low.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        close = close.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        volume = volume.Skip(firstIndex).Take(lastIndex - firstIndex + 1).ToArray();
+                        lastIndex -= firstIndex;
+                        firstIndex = 0;
+                    }
+
                     DateTime firstDate = dates[firstIndex];
                     DateTime lastDate = dates[lastIndex];
                     float currentPrice = close[lastIndex];
@@ -737,7 +752,7 @@ namespace MibeVio
                                 analyzeSettings.UserGAFilters = new Dictionary<string, CGAUserFilter>(StringComparer.CurrentCultureIgnoreCase);
                                 foreach (var userFilter in gaFilters.Values)
                                 {
-                                    if (userFilter.MatchesData(firstDate, lastDate, firstIndex, lastIndex))
+                                    if (userFilter.MatchesData(firstDate, lastDate, rangeStart + firstIndex, rangeStart + lastIndex))
                                     {
                                         string gaUserFilterDescr = userFilter.Strategy + ";" + userFilter.GABlockId + ";" + userFilter.Direction;
 
