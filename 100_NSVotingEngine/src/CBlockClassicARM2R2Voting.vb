@@ -38,16 +38,18 @@ Public Class CBlockClassicARM2R2Voting
                       ByVal oContext As System.Runtime.Serialization.StreamingContext)
         moVote = CType(oData.GetValue("moVote", GetType(CBlockVoting)), CBlockVoting)
         moARM2R2 = CType(oData.GetValue("moARM2R2", GetType(CBlockARM2R2)), CBlockARM2R2)
+        UniqueID = oData.GetString("msUniqueID")
         SynchronizeVoteProperties()
     End Sub
 
     <Security.Permissions.SecurityPermission(Security.Permissions.SecurityAction.Demand, SerializationFormatter:=True)> _
     Protected Sub GetObjectData(ByVal oData As System.Runtime.Serialization.SerializationInfo, _
                       ByVal oContext As System.Runtime.Serialization.StreamingContext)
-        ' Fixed keys and declared types; renaming either key stops stored blocks from being read
+        ' Fixed keys and declared types; renaming any key stops stored blocks from being read
         ' back.
         oData.AddValue("moVote", moVote, GetType(CBlockVoting))
         oData.AddValue("moARM2R2", moARM2R2, GetType(CBlockARM2R2))
+        oData.AddValue("msUniqueID", msUniqueID)
     End Sub
 
     ''' <summary>

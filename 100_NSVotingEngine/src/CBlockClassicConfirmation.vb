@@ -33,15 +33,17 @@ Public Class CBlockClassicConfirmation
 
 #Region " Serialization routines "
     Protected Sub New(oData As Runtime.Serialization.SerializationInfo, oContext As Runtime.Serialization.StreamingContext)
-        ' These keys must match the ones written in GetObjectData. Only the two inner blocks are
-        ' read back.
+        ' These keys must match the ones written in GetObjectData. The two inner blocks are read
+        ' back, then the block's ID, which they share.
         moSystems = oData.GetValue("moSystems", GetType(CBlockSystemTesting))
         moConfirmation = oData.GetValue("moConfirmation", GetType(CBlockConfirmation))
+        UniqueID = oData.GetString("msUniqueID")
     End Sub
     <SecurityPermission(SecurityAction.Demand, SerializationFormatter:=True)> _
     Protected Sub GetObjectData(oData As Runtime.Serialization.SerializationInfo, oContext As Runtime.Serialization.StreamingContext) Implements ISerializable.GetObjectData
         oData.AddValue("moSystems", moSystems, GetType(CBlockSystemTesting))
         oData.AddValue("moConfirmation", moConfirmation, GetType(CBlockConfirmation))
+        oData.AddValue("msUniqueID", msUniqueID)
     End Sub
 #End Region
 

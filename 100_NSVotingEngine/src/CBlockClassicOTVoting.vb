@@ -25,15 +25,17 @@ Imports System.Data.OleDb
 
 	<SecurityPermission(SecurityAction.Demand, SerializationFormatter:=True)>
 	Protected Sub GetObjectData(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext) Implements ISerializable.GetObjectData
-		' The keys "moVote" and "moAdvisorFilter" must match the ones read in the deserialization
+		' The keys "moVote", "moAdvisorFilter" and "msUniqueID" must match the ones read in the deserialization
 		' constructor, or stored blocks will no longer load.
 		oData.AddValue("moVote", moVote, GetType(CBlockVoting))
 		oData.AddValue("moAdvisorFilter", moAdvisorFilter, GetType(CBlockAdvisorFiltering))
+		oData.AddValue("msUniqueID", msUniqueID)
 	End Sub
 
 	Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
 		moVote = CType(oData.GetValue("moVote", GetType(CBlockVoting)), CBlockVoting)
 		moAdvisorFilter = CType(oData.GetValue("moAdvisorFilter", GetType(CBlockAdvisorFiltering)), CBlockAdvisorFiltering)
+		UniqueID = oData.GetString("msUniqueID")
 		' The filter's VoteMethod and Tolerance are copied from the vote block here, so any values
 		' stored in the filter itself are overwritten.
 		SynchronizeVoteProperties()

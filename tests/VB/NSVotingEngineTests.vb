@@ -36,4 +36,20 @@ Public Class NSVotingEngineTests
         Assert.InRange((oLoaded.SettingsDate - oSaved.SettingsDate).TotalSeconds, -1.0, 1.0)
     End Sub
 
+    ' The composite blocks copied through their own serialization (GetObjectData and the restoring
+    ' constructor) keep their unique ID, which their two inner blocks share
+    <Fact>
+    Public Sub CompositeBlocksKeepTheirUniqueIDThroughSerialization()
+        StartTests.FindPlugins()
+        Dim oFormatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        For Each oBlock As CStrategyBlockBase In {New NSVotingEngine.CBlockClassicARM2R2Voting, New NSVotingEngine.CBlockClassicARM2R3Voting, New NSVotingEngine.CBlockClassicOTVoting}
+            oBlock.UniqueID = oBlock.Name() & "1"
+            Using oStream As New MemoryStream
+                oFormatter.Serialize(oStream, oBlock)
+                oStream.Position = 0
+                Assert.Equal(oBlock.Name() & "1", CType(oFormatter.Deserialize(oStream), CStrategyBlockBase).UniqueID)
+            End Using
+        Next
+    End Sub
+
 End Class
