@@ -119,9 +119,9 @@ Public Class frmDSSMarketFilter
         ' Reached with mbErrors set only after a failed OK. Clearing the flag lets FormClosing
         ' allow the close.
         If mbErrors Then
-            'restore timrule to a valid state
+            'restore the market filters to a valid state
             mbErrors = False
-            CDSSSignalRankManager.Instance.Compile()
+            CDSSMarketFilterManager.Instance.Compile()
         End If
     End Sub
 #End Region

@@ -270,4 +270,40 @@ Public Class VotingScreensTests
         Assert.DoesNotContain("Close Price", asListed)
     End Sub
 
+    ' The market balance form on a stored filter, Save with a formula that does not compile (the
+    ' compile error answered), then Cancel: the market filters are compiled again from the stored
+    ' ones, so their project compiles
+    <Fact>
+    Public Sub CancelAfterAFailedSaveRestoresTheMarketFilters()
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8), sErrors As String = Nothing
+        StartTests.FindPlugins()
+        NSVotingEngine.CDSSSignalRankManager.Instance.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\SignalRanks")
+        Dim oFilters As NSVotingEngine.CDSSMarketFilterManager = NSVotingEngine.CDSSMarketFilterManager.Instance
+        oFilters.Load(PelviLix.modAppUtils.UserAppPath & "\DSS\MarketBalance")
+        Dim oFilter As New NSVotingEngine.CDSSMarketFilter(sName) With {.Formula = "Close", .MaxLongs = 2, .Symbol = ""}
+        oFilter.Save(oFilters.GetMarketFilterFileName(sName))
+        oFilters.AddMarketFilter(oFilter)
+        Try
+            OnForms([Step]("frmDSSMarketFilter", Sub(f)
+                                                        Control(f, "txtName").Text = sName
+                                                        Control(f, "txtSymbol").Text = "X"
+                                                        Control(f, "txtMaxLongs").Text = "1"
+                                                        Control(f, "txtMaxShorts").Text = "1"
+                                                        CType(Control(f, "pnlVBAFormula"), Control).Controls(0).Text = "Close +"
+                                                        Control(f, "btnOK").PerformClick()
+                                                        Control(f, "btnCancel").PerformClick()
+                                                        f.Close()
+                                                    End Sub),
+                    [Step]("MessageBoxForm", Sub(f) f.Close()))
+            Start.modStart.Show("NSVotingEngine.frmDSSMarketFilter")
+            Assert.True(CALMEVIA.CIDE.GetInstance.Compile(CallaRo.enuVBACompileProject.ProjectMarketFilters, "", False, False, False, False, Now, sErrors), sErrors)
+        Finally
+            oFilters.RemoveMarketFilter(sName)
+            For Each sScript As String In Directory.GetFiles(Path.Combine(StartTests.AppFolder(), "VBA"), "__" & sName & "*", SearchOption.AllDirectories)
+                File.Delete(sScript)
+            Next
+            oFilters.Compile()
+        End Try
+    End Sub
+
 End Class
