@@ -2986,8 +2986,8 @@ Public Class CBlockScoring
         Dim bScoreShort As Boolean
         Dim anVotedLongRec() As Integer
         Dim anVotedLongSig() As Integer
-        Dim anProbeSignals() As CAIProbe
-        Dim anProbeShortSignals() As CAIProbe
+        Dim anSignalTypes() As Integer
+        Dim nInput As Integer
         Dim aoOrders() As COrderStrategy
         Dim aoFilteredOrders() As COrderStrategy = Nothing
 
@@ -3166,13 +3166,20 @@ Public Class CBlockScoring
                 If IsVotedRec(oProbe.Rec, anVotedLongSig, anVotedLongRec, bFilteredLong) Then
                     oProbe.LongSig = bFilteredLong
                     nSignalProbe = IIf(oProbe.LongSig, enuSignals.LongEntry, enuSignals.ShortEntry)
+                    '*** The probe takes the inputs of its side at the probed record, as uploaded for scoring
+                    If Not afData Is Nothing Then
+                        anSignalTypes = GetSignalTypes(mcolInputs)
+                        For nInput = 1 To mcolInputs.Count
+                            If anSignalTypes(nInput) = enuAISignalType.Neutral Or CBool(IIf(oProbe.LongSig, anSignalTypes(nInput) = enuAISignalType.Long, anSignalTypes(nInput) = enuAISignalType.Short)) Then
+                                oProbe.AIResults.Add(False, afData(nInput, oProbe.Rec))
+                            End If
+                        Next nInput
+                    End If
 
                     If bScoreLong AndAlso oProbe.LongSig Then
-                        oProbe = anProbeSignals(oProbe.Rec)
                         fPrediction = afLongScore(oProbe.Rec)
                         nScoreProbe = anScoreLong.GetValue(oProbe.Rec)
                     ElseIf bScoreShort Then
-                        oProbe = anProbeShortSignals(oProbe.Rec)
                         fPrediction = afShortScore(oProbe.Rec)
                         nScoreProbe = anScoreShort.GetValue(oProbe.Rec)
                     End If
