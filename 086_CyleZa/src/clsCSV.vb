@@ -971,7 +971,9 @@ Partial Public Class CLSCSV
             sTmp = sLine.Substring(0, nDelimiter)
         End If
 
-        If sTmp.Length = 0 Then Return sTmp
+        ' An empty field still has its separator removed below; only an empty rest of line returns
+        ' here.
+        If sTmp.Length = 0 AndAlso nDelimiter = -1 Then Return sTmp
 
         ' With a tab separator, spaces and tabs are left alone because tab itself is significant.
         If sDelimiter <> vbTab Then

@@ -215,10 +215,11 @@ Public Class CyleZaTests
     End Sub
 
     ' A row's fields are read in order: a separator inside quotes stays in its field (here a name
-    ' column that the import does not keep), and an empty field stays empty, so a missing volume is
-    ' told of and not taken from the next field
+    ' column that the import does not keep), and an empty field stays empty, so the fields after it
+    ' are read and a missing volume is told of and not taken from the next field
     <Theory>
     <InlineData("2024-01-02,""Acme, Inc"",10,11,9,10.5,100,7", "10 11 9 10.5 100 7")>
+    <InlineData("2024-01-02,,10,11,9,10.5,100,7", "10 11 9 10.5 100 7")>
     <InlineData("2024-01-02,Acme,10,11,9,10.5,,7", "")>
     Public Sub ImportReadsQuotedAndEmptyFields(ByVal sRow As String, ByVal sBar As String)
         Dim sFile As String = Path.Combine(NewFolder(), "Q.csv")
