@@ -476,8 +476,9 @@ Public Class PridaTiaTests
     Public Sub AGroupPatternAlertFiresOnAPatternOfASymbolOfItsGroup()
         ' The shell's data server (XYZ is of the group MG1) and its pattern power, which the start does not make
         Dim oOldServer As IDataServer = CallaRo.modMain.goIDataServer, oOldCallback As IOTProcessCallback = PelviLix.modUtilityMain.goOTProcessCallback
-        CallaRo.modMain.goIDataServer = New CAnswers(Of IDataServer)("GetDataReference", New CAnswers(Of IOTRTData)("get_Group", "MG1").Proxy).Proxy
-        PelviLix.modUtilityMain.goOTProcessCallback = New CAnswers(Of IOTProcessCallback)("GetPatternPower", enuPatternPower.enuPatternPower1).Proxy
+        Dim oGroup As Object = New QuariRexTests.COptionDataOfTest(GetType(IOTRTData), New Dictionary(Of String, Object) From {{"get_Group", "MG1"}}).GetTransparentProxy()
+        CallaRo.modMain.goIDataServer = CType(New QuariRexTests.COptionDataOfTest(GetType(IDataServer), New Dictionary(Of String, Object) From {{"GetDataReference", oGroup}}).GetTransparentProxy(), IDataServer)
+        PelviLix.modUtilityMain.goOTProcessCallback = CType(New QuariRexTests.COptionDataOfTest(GetType(IOTProcessCallback), New Dictionary(Of String, Object) From {{"GetPatternPower", enuPatternPower.enuPatternPower1}}).GetTransparentProxy(), IOTProcessCallback)
         If CALMEVIA.CIDE.GetInstance() Is Nothing Then CALMEVIA.modGlobals.goIDE = New CALMEVIA.CIDE
         ' A daily alert on the pattern DJ in the group MG1, in the alerts' table that the alert manager makes
         Dim sDB As String = Path.Combine(msUserAppPath, "Alerts.otd"), oManager As IBrokerManager = Manager()
@@ -504,29 +505,6 @@ Public Class PridaTiaTests
         Assert.Equal(1, CInt(oDB.OpenRecordset("SELECT COUNT(*) FROM [Alerts] WHERE [Symbol] = 'XYZ' AND [Status] = 1").Fields(0).Value))
         oDB.Close()
     End Sub
-
-    ''' <summary>A stand-in of the shell's interface T: each member named answers its value, any other its type's default</summary>
-    Private Class CAnswers(Of T)
-        Inherits Runtime.Remoting.Proxies.RealProxy
-        Private ReadOnly mcolAnswers As New Dictionary(Of String, Object)
-        Public Sub New(ByVal ParamArray aoNamesAndValues() As Object)
-            MyBase.New(GetType(T))
-            For n As Integer = 0 To aoNamesAndValues.Length - 1 Step 2
-                mcolAnswers.Add(CStr(aoNamesAndValues(n)), aoNamesAndValues(n + 1))
-            Next
-        End Sub
-        Public ReadOnly Property Proxy As T
-            Get
-                Return CType(GetTransparentProxy(), T)
-            End Get
-        End Property
-        Public Overrides Function Invoke(ByVal oMessage As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
-            Dim oCall As Runtime.Remoting.Messaging.IMethodCallMessage = CType(oMessage, Runtime.Remoting.Messaging.IMethodCallMessage)
-            Dim oValue As Object = Nothing, oReturn As Type = CType(oCall.MethodBase, Reflection.MethodInfo).ReturnType
-            If Not mcolAnswers.TryGetValue(oCall.MethodName, oValue) AndAlso oReturn.IsValueType AndAlso oReturn IsNot GetType(Void) Then oValue = Activator.CreateInstance(oReturn)
-            Return New Runtime.Remoting.Messaging.ReturnMessage(oValue, oCall.Args, oCall.ArgCount, oCall.LogicalCallContext, oCall)
-        End Function
-    End Class
 
     Private Class CTradesListener
         Implements IOTDataNotifyTicks
