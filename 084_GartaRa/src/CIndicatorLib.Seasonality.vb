@@ -456,7 +456,7 @@ Partial Public Class CIndicatorLib
             ' year adds nothing. The year holding the first record never contributes.
             If nRec1 > 0 Then
                 nRec2 = Array.BinarySearch(adArrDate, New Date(adArrDate(nRec1).Year, 12, 31, 23, 59, 59))
-                If nRec2 < 0 Then nRec2 = Not nRec2 - 1
+                If nRec2 < 0 Then nRec2 = (Not nRec2) - 1
                 If nRec2 >= oDP.NumRec Then nRec2 = oDP.NumRec - 1
                 For i = nRec1 To nRec2
                     If adSeasonalityPerYear(i) = FLT_FLOOR Then adSeasonalityPerYear(i) = 0

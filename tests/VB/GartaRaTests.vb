@@ -502,6 +502,25 @@ Public Class GartaRaTests
         AssertValues({0.5, 1, 1.5, 2, 2.5}, Plotted(asOutput, 5)(0))
     End Sub
 
+    ' Bars over two year ends whose Dec 31 is no bar, closes 100 | 125 150 75 | 150 75 90 45: changes
+    ' +25 +20 -50 in 2025, +100 -50 +20 -50 in 2026
+    Private Shared Function YearEndBars() As CDP
+        StartTests.FindPlugins()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "Y" & Guid.NewGuid().ToString("N") & ".csv")
+        Dim afClose() As Single = {100, 125, 150, 75, 150, 75, 90, 45}
+        File.WriteAllLines(sFile, {"2024-12-30", "2025-01-02", "2025-06-02", "2025-12-30", "2026-01-02", "2026-01-05", "2026-01-06", "2026-01-07"}.Select(Function(s, n) String.Format("{0},{1},{1},{1},{1},1000", s, afClose(n))))
+        Dim oDP As CDP = New Start.CBarFileDPMgr(Path.GetTempPath()).LoadBarFile(sFile)
+        File.Delete(sFile)
+        Return oDP
+    End Function
+
+    <Fact>
+    Public Sub SeasonalityPerDayTakesOnlyTheYearsOwnBars()
+        Dim afPerDay() As Single = Nothing
+        Assert.True(moLib.SeasonalityPerDay(YearEndBars(), 2025, 2025, afPerDay))
+        AssertValues({25, 20, -50, 0, 0}, afPerDay.Take(5).ToArray())
+    End Sub
+
     <Fact>
     Public Sub BetaIsTakenAgainstTheReferenceSymbolGiven()
         ' REF.csv beside the bar file, given as the reference symbol (a string parameter) in place of
