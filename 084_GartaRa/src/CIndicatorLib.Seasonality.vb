@@ -523,7 +523,7 @@ Partial Public Class CIndicatorLib
             nRec1 = Array.BinarySearch(adArrDate, New Date(j, 1, 1))
             If nRec1 < 0 Then nRec1 = Not nRec1
             nRec2 = Array.BinarySearch(adArrDate, New Date(adArrDate(nRec1).Year, 12, 31, 23, 59, 59))
-            If nRec2 < 0 Then nRec2 = Not nRec2 - 1
+            If nRec2 < 0 Then nRec2 = (Not nRec2) - 1
             If nRec2 >= oDP.NumRec Then nRec2 = oDP.NumRec - 1
             For i = nRec1 To nRec2
                 If i - nRec1 < adSeasonalityPerDay.Length Then

@@ -522,6 +522,15 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub CumulativeSeasonalityCompoundsEachYearsBarsOnly()
+        ' Per day over 2025 and 2026: 62.5, -15, -15, -50. Not reset each year, 2026 goes on from
+        ' 2025's last value: 1.625 x 0.85 x 0.85 x 1.625 ...
+        Dim afSeasonality() As Single = Nothing
+        Assert.True(moLib.Seasonality(YearEndBars(), 2025, 2026, False, True, afSeasonality))
+        AssertValues({0, 62.5, 38.125, 17.406, 90.785, 62.167, 37.842, -31.079}, afSeasonality)
+    End Sub
+
+    <Fact>
     Public Sub BetaIsTakenAgainstTheReferenceSymbolGiven()
         ' REF.csv beside the bar file, given as the reference symbol (a string parameter) in place of
         ' $SPX: the closes' returns are twice REF's (+100%, -50% against +50%, -25%), a beta of 2
