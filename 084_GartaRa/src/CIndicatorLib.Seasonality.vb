@@ -693,7 +693,7 @@ Partial Public Class CIndicatorLib
                 dSegEnd = dEnd
             End If
             nRec2 = Array.BinarySearch(adArrDate, dSegEnd)
-            If nRec2 < 0 Then nRec2 = Not nRec2 - 1
+            If nRec2 < 0 Then nRec2 = (Not nRec2) - 1
             If nRec2 >= oDP.NumRec Then nRec2 = oDP.NumRec - 1
 
             If oDPReference Is Nothing Then

@@ -531,6 +531,14 @@ Public Class GartaRaTests
     End Sub
 
     <Fact>
+    Public Sub MonthlySeasonalitySegmentEndsAtItsLastBar()
+        ' December 2025, whose last trade date (Dec 31) is no bar, holds only its -50 of Dec 30
+        Dim afSeasonality() As Single = Nothing
+        Assert.True(moLib.Seasonality2(YearEndBars(), enuSeasonalityFloatingPeriod.fiftyDays, enuPeriodicity.DAY, 1, -1, #12/1/2025#, #12/31/2025#, True, False, afSeasonality))
+        AssertValues({-50}, afSeasonality.Where(Function(f) f <> 0).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub BetaIsTakenAgainstTheReferenceSymbolGiven()
         ' REF.csv beside the bar file, given as the reference symbol (a string parameter) in place of
         ' $SPX: the closes' returns are twice REF's (+100%, -50% against +50%, -25%), a beta of 2
