@@ -529,7 +529,10 @@ Partial Public Class CLSCSV
         ElseIf sFormat.ToUpper.StartsWith("M") Then
             'US format MM/dd/yyyy
             If mEN_US Is Nothing Then mEN_US = New CultureInfo("en-US")
-            Date.TryParse(sDate, mEN_US, DateTimeStyles.None, dDate)
+            If Date.TryParse(sDate, mEN_US, DateTimeStyles.None, dDate) = False Then
+                MsgBox(TL("The date field " & sDate & " is not a valid date format"), MsgBoxStyle.Information, TL("Invalid Date Format"))
+                Return False
+            End If
         End If
 
         Return True

@@ -193,21 +193,23 @@ Public Class CyleZaTests
     End Sub
 
     ' The date formats of the import's settings: six digits are yymmdd (years under 70 in the 2000s)
-    ' or ddmmyy; a date that does not fit the format is told of and nothing is imported
+    ' or ddmmyy, and a US format is month first; a date that does not fit the format is told of (the
+    ' message named) and nothing is imported
     <Theory>
     <InlineData("YYMMDD", "240102", "2024-01-02")>
     <InlineData("YYMMDD", "690102", "2069-01-02")>
     <InlineData("YYMMDD", "700102", "1970-01-02")>
     <InlineData("DDMMYY", "020124", "2024-01-02")>
-    <InlineData("YYYYMMDD", "240102", "")>
+    <InlineData("YYYYMMDD", "240102", "Format Not Supported")>
+    <InlineData("MM/DD/YYYY", "13/02/2024", "Invalid Date Format")>
     Public Sub ImportReadsTheDateFormatOfItsSettings(ByVal sFormat As String, ByVal sDate As String, ByVal sExpected As String)
         Dim sFile As String = Path.Combine(NewFolder(), "D.csv")
         File.WriteAllLines(sFile, {"Date,Open,High,Low,Close,Volume", sDate & ",10,11,9,10.5,100"})
         Dim asMessages As New List(Of String), asBars() As String = Nothing
         WithImportSettings(",", sFormat, Sub() WithForms(Sub() asBars = Data("CyleZa.CLSCSV", sFile, "D"), Function(oForm) False, asMessages))
-        If sExpected = "" Then
+        If Not IsDate(sExpected) Then
             Assert.Empty(asBars)
-            Assert.Equal("Format Not Supported", Assert.Single(asMessages))
+            Assert.Equal(sExpected, Assert.Single(asMessages))
         Else
             Assert.Equal({Machine(Date.Parse(sExpected)) & " 10 11 9 10.5 100 0"}, asBars)
         End If
