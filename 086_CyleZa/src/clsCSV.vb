@@ -828,6 +828,8 @@ Partial Public Class CLSCSV
         Next
 
         ReadAllFields(0, sSeparator, sLine, asTmpFields)
+        ' Each file's header keeps its own columns, not those of the file parsed before it.
+        moValidField.Clear()
 
         For nIndex = 0 To mnFieldCount - 1
             If IsValidField(asTmpFields(nIndex)(0)) Then

@@ -145,6 +145,41 @@ Public Class CyleZaTests
         Directory.Delete(Path.GetDirectoryName(sFile), True)
     End Sub
 
+    ' The import form's folder import reads each file by its own header, here two files whose text
+    ' columns stand elsewhere
+    <Fact>
+    Public Sub ImportFormImportsEachFileOfAFolderByItsHeader()
+        Dim sFolder As String = NewFolder()
+        File.WriteAllLines(Path.Combine(sFolder, "A.csv"), {"Date,Open,High,Low,Close,Volume,Name,Sector,Notes", "2024-01-02,10,11,9,10.5,100,Acme,Tech,none"})
+        File.WriteAllLines(Path.Combine(sFolder, "B.csv"), {"Name,Sector,Notes,Date,Open,High,Low,Close,Volume", "Acme,Tech,none,2024-01-03,11,12,10,11.5,200"})
+        Dim asMessages As New List(Of String), oOut As New StringWriter, oConsole As TextWriter = Console.Out
+        StartTests.FindPlugins()
+        Console.SetOut(oOut)
+        Try
+            WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportData"),
+                      Function(oForm)
+                          If Not TypeOf oForm Is CyleZa.frmFileImportData Then Return False
+                          Find(Of TextBox)(oForm, "txtSymbol").Text = "DIR"
+                          Find(Of ComboBox)(oForm, "cmbPeriodicity").SelectedItem = "Daily"
+                          Find(Of RadioButton)(oForm, "optMultipleFiles").Checked = True
+                          Find(Of TextBox)(oForm, "txtDirectoryName").Text = sFolder
+                          Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = False
+                          Dim oZones As ComboBox = Find(Of ComboBox)(oForm, "cmbTimeZone")
+                          oZones.SelectedItem = oZones.Items.Cast(Of PelviLix.modAppUtils.ListItem)().First(Function(o) CInt(o.oData) = Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr.SystemTimeZone)
+                          oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOk").PerformClick))
+                          Return True
+                      End Function, asMessages)
+        Finally
+            Console.SetOut(oConsole)
+            Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+                oIni.SaveData("FileImport", "SingleFile", True)
+            End Using
+        End Try
+        Assert.Empty(asMessages)
+        Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine, oOut.ToString())
+        Directory.Delete(sFolder, True)
+    End Sub
+
     ' The advanced settings (show) are kept for the imports that follow: here a file of | fields,
     ' yyyymmdd dates and no header, read under the default header the settings give
     <Fact>
