@@ -794,7 +794,7 @@ Public Class CLSCSI
         sFiles = System.IO.Directory.GetFiles(sPath)
 
         'get an example of any data file in the path
-        Do Until sFiles(i).IndexOf("F") >= 0
+        Do Until i = UBound(sFiles) OrElse Path.GetFileName(sFiles(i)).IndexOf("F") >= 0
             i += 1
         Loop
 

@@ -364,7 +364,8 @@ Public Class CyleZaTests
 
     ' A CSI folder: its QMASTER (64 bytes a symbol) and F<n>.dta (a 32-byte header, 32 bytes a bar);
     ' prices in hundredths (factor 2), in tenths with the last digit in eighths (factor -1), or in
-    ' units with the last two digits in sixty-fourths (factor -4)
+    ' units with the last two digits in sixty-fourths (factor -4); without its data file a symbol has no
+    ' bars
     <Theory>
     <InlineData(" 2", "10 11 9 10.5", "10 11 9 665.86")>
     <InlineData("-1", "100 110 90 105", "100 110 90 6658.75")>
@@ -388,6 +389,8 @@ Public Class CyleZaTests
         End Using
         Assert.Equal({"TST Test Corp"}, Data("CyleZa.CLSCSI", sFolder))
         Assert.Equal({"2024-01-02 00:00 " & sPrices1 & " 75536 5", "2024-01-03 00:00 " & sPrices2 & " 75536 5"}, Data("CyleZa.CLSCSI", sFolder, "TST"))
+        File.Delete(Path.Combine(sFolder, "F0000001.dta"))
+        Assert.Empty(Data("CyleZa.CLSCSI", sFolder, "TST"))
         Directory.Delete(sFolder, True)
     End Sub
 
