@@ -752,8 +752,8 @@ Partial Public Class CEquity
             ' keeps fMax. fDelta is negative when the goal ranks the lower-equity end better,
             ' which also stops the search. A value of zero or less turns this test off, leaving
             ' only the width check to end the recursion. To continue, the min moves to the
-            ' midpoint rounded by CInt, e.g. [10, 20] becomes [15, 20], so the parameter is
-            ' stepped in whole numbers and the max run is reused.
+            ' midpoint, e.g. [10, 20] becomes [15, 20] and [0.2, 0.6] becomes [0.4, 0.6], and
+            ' the max run is reused.
             If (oMarketState.BisectionConvergencePerc > 0) AndAlso (fDelta < oMarketState.BisectionConvergencePerc) Then
                 ' It has either gone into decreased performance, or is not performing that much
                 ' more than a simpler (with fewer iterations used in the indicator calculation)
@@ -766,7 +766,7 @@ Partial Public Class CEquity
                                                oMarketState, _
                                                nParam, _
                                                fInc, _
-                                               CInt(fMin + (fMax - fMin) / 2), _
+                                               fMin + (fMax - fMin) / 2, _
                                                Nothing, _
                                                Nothing, _
                                                fMax, _
@@ -793,9 +793,8 @@ Partial Public Class CEquity
             ' iteration value from one binary level to the next deeper binary search level.
             fDelta = (oEquityRunMin.dCurrentEquity - oEquityRunMax.dCurrentEquity) / oEquityRunMax.dCurrentEquity
 
-            ' Mirror of the upward case: the max moves down to the CInt midpoint, e.g. [10, 20]
-            ' becomes [10, 15], and the min run is reused. CInt rounds halves to even, so [10, 15]
-            ' would next give 12 rather than 13.
+            ' Mirror of the upward case: the max moves down to the midpoint, e.g. [10, 20]
+            ' becomes [10, 15], and the min run is reused.
             If (oMarketState.BisectionConvergencePerc > 0) AndAlso (fDelta < oMarketState.BisectionConvergencePerc) Then
                 ' It has either gone into decreased performance, or is not performing that much
                 ' more than a simpler (with fewer iterations used in the indicator calculation)
@@ -811,7 +810,7 @@ Partial Public Class CEquity
                                                fMin, _
                                                oEquityRunMin, _
                                                oStatsMin, _
-                                               CInt(fMax - (fMax - fMin) / 2), _
+                                               fMax - (fMax - fMin) / 2, _
                                                Nothing, _
                                                Nothing, _
                                                oDPManager, _
