@@ -156,7 +156,7 @@ Partial Public Class CEquity
 
             If oPutProtection.ResumeTrading AndAlso ProtectionLevelBackOnTrack(oEquityRunDetails.dCurrentDate, oMethod, oParameters, oPutProtection, oEquityRunDetails.fLastProtectionSymbolPrice, fProtectionSymbolPrice, bHistoricalSimulation, oLogFile) Then
                 'Reuse comments in protection report to explain that trading resumed after protection level has been violated
-                oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
+                If oReportFile IsNot Nothing Then oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
                     fProtectionSymbolPrice, oEquityRunDetails.fLastProtectionSymbolPrice, 0, String.Empty, _
                     0, 0, _
                     Round(oEquityRunDetails.dABSInvested, 2), 0, _
@@ -486,11 +486,12 @@ Partial Public Class CEquity
 
     ''' <summary>
     ''' Uses the same twelve columns as WritePutProtectionReportEntry, with zeros where no position
-    ''' data applies.
+    ''' data applies. Nothing is written when oReportFile is Nothing.
     ''' </summary>
     Private Sub WritePutProtectionReportComment(ByVal oReportFile As StreamWriter, ByVal oEquityRunDetails As CEquityRunDetails, _
                                                 ByVal sOptionContract As String, ByVal sAdjustmentCode As String, ByVal sComments As String)
 
+        If oReportFile Is Nothing Then Exit Sub
         oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
                                           0, 0, 0, _
                                           OptionContractDescriptionShort(sOptionContract), _
@@ -573,8 +574,8 @@ Partial Public Class CEquity
     ''' <summary>
     ''' Prices closing and opening protection orders together. Opening orders left without a price
     ''' are removed from listOpeningOrders; closing orders without one fall back to the entry price.
-    ''' oLogFile and oReportFile are written without a Nothing check, so both are needed whenever a
-    ''' price may be missing.
+    ''' oLogFile and oReportFile are written only where the run has them (the optimization runs have
+    ''' neither).
     ''' </summary>
     Private Sub UpdatePutProtectionOrderPrices(ByVal listOpeningOrders As List(Of CEquityOrder), _
                                             ByVal listClosingOrders As List(Of CEquityOrder), _
@@ -613,13 +614,13 @@ Partial Public Class CEquity
 
             sMessage = String.Format("Couldn't get a price for opening order for {0} on {1} - position not entered or adjusted !!!",
                                      OptionContractDescriptionShort(oOpenOrder.oTradeOnSymbolX.sSymbol), oOpenOrder.dDate.ToShortDateString)
-            oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
+            If oReportFile IsNot Nothing Then oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
                                  0, oEquityRunDetails.fLastProtectionLevel, 0, _
                                  OptionContractDescriptionShort(oOpenOrder.oTradeOnSymbolX.sSymbol), 0, 0, _
                                  Round(oEquityRunDetails.dABSInvested, 2), 0, _
                                     Round(CSng(oEquityRunDetails.afEquity(oEquityRunDetails.nRunDetailIndex)), 0), "E", sMessage)
 
-            oLogFile.WriteLine(sMessage)
+            If oLogFile IsNot Nothing Then oLogFile.WriteLine(sMessage)
 
             listOpeningOrders.Remove(oOpenOrder)
         Next
@@ -647,8 +648,8 @@ Partial Public Class CEquity
                 OptionContractDescriptionShort(oCloseOrder.oTradeOnSymbolX.sSymbol), oCloseOrder.dDate.ToShortDateString)
             End If
 
-            oLogFile.WriteLine(sMessage)
-            oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
+            If oLogFile IsNot Nothing Then oLogFile.WriteLine(sMessage)
+            If oReportFile IsNot Nothing Then oReportFile.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}", oEquityRunDetails.dCurrentDate.ToShortDateString, _
                                               0, oEquityRunDetails.fLastProtectionLevel, 0, _
                                               OptionContractDescriptionShort(oCloseOrder.oTradeOnSymbolX.sSymbol), 0, 0, _
                                               Round(oEquityRunDetails.dABSInvested, 2), 0, _
