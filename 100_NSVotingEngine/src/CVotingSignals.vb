@@ -2685,6 +2685,8 @@ Public Class CVotingSignals
             Dim asSource As String
             Dim ao As COrderStrategy
             Dim nScore As Short
+            Dim nPos As Long
+            Dim anSavedRec() As Integer
 
             nPeriodicity = CType(oBin.ReadInt16, enuPeriodicity)
             nCompression = oBin.ReadInt16
@@ -2696,12 +2698,17 @@ Public Class CVotingSignals
             tStats.FTLength = oBin.ReadInt32
 
             If bVoteLine Then
+                ' The sources run parallel to the saved signals, so the vote line is read once on
+                ' its saved records first: source n is kept when signal n's record is.
+                nPos = oBin.BaseStream.Position
+                anSavedRec = New CVotingSignals.TypeTrack(oBin, adOriginalDates, adOriginalDates).anRec
+                oBin.BaseStream.Position = nPos
                 tVoteLine = New CVotingSignals.TypeTrack(oBin, adOriginalDates, adActualDates)
                 nNumSources = oBin.ReadInt32
                 ReDim asSources(nNumSources - 1)
                 nCount = 0
                 For n = 0 To nNumSources - 1
-                    nSource = ConvertDPRecord(n, adOriginalDates, adActualDates)
+                    nSource = ConvertDPRecord(anSavedRec(n), adOriginalDates, adActualDates)
                     asSource = CResultsMgr.StringFromBinary(oBin)
                     If nSource >= 0 Then
                         asSources(nCount) = asSource

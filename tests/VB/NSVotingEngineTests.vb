@@ -52,4 +52,24 @@ Public Class NSVotingEngineTests
         Next
     End Sub
 
+    ' Saved voted signals read back on data that lacks one of their bars keep each remaining
+    ' signal's source (the strategy it came from), not the source of the signal at its index
+    <Fact>
+    Public Sub SavedSignalsKeepTheirSourcesWhenABarIsMissing()
+        Dim oDP As CallaRo.CDP = StartTests.LoadBars({1, 2, 3, 4, 5, 6, 7, 8, 9, 10})
+        Dim oSaved As New NSVotingEngine.CVotingSignals("S", True, False, False, 0)
+        oSaved.SetVoteLine(oDP.Periodicity, oDP.Compression, 10, 3, {1, 2, 1}, {2, 5, 8}, Nothing, Nothing, Nothing)
+        oSaved.SetVoteLineSource(oDP.Periodicity, oDP.Compression, 3, {"A", "B", "C"})
+        Using oStream As New MemoryStream
+            oSaved.ToBinary(New BinaryWriter(oStream), oDP, True, False, False, False, False, 0, Nothing)
+            oStream.Position = 0
+            ' The bars without bar 2, where signal A was
+            Dim adActual() As Date = Enumerable.Range(0, 10).Where(Function(n) n <> 2).Select(Function(n) oDP.Date(n)).ToArray()
+            Dim oLoaded As New NSVotingEngine.CVotingSignals(New BinaryReader(oStream), adActual, Nothing)
+            Dim asSource() As String = Nothing
+            Assert.Equal(2, oLoaded.VotedSignalsSource(oDP.Periodicity, oDP.Compression, asSource))
+            Assert.Equal({"B", "C"}, asSource)
+        End Using
+    End Sub
+
 End Class
