@@ -1085,6 +1085,9 @@ Imports CallaRo
         bIgnore = False
         'Rename some names
         sFilterName = oBuildingBlockHelper.FindTheMissingFunctions(sFilterName)
+        ' A type that names no indicator is called by its own name.
+        sLongName = sFilterName
+        sShortName = sFilterName
 
         If gcolAllIndicators.Contains(sFilterName) Then  'A single Indicator  
             sClassName = CStr(gcolAllIndicators(sFilterName))

@@ -72,4 +72,33 @@ Public Class NSVotingEngineTests
         End Using
     End Sub
 
+    ' A filter block of a strategy in the 2005 layout is converted on its load: a filter whose type
+    ' is no indicator here gets conditions on its own type, not on the filter's before it
+    <Fact>
+    Public Sub AConvertedFilterOfAnUnknownTypeKeepsItsOwnName()
+        StartTests.FindPlugins()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "S" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".ots")
+        Using oIni As New PelviLix.CIni(sFile, "Filter1")
+            oIni.SaveData("General", "StrategyVersion", "2005 R2E")
+        End Using
+        Using oConn As New PelviLix.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=" & sFile)
+            oConn.Open()
+            oConn.ExecuteNonQuery("CREATE TABLE [Filter1_Filters] ([Name] TEXT(255) NOT NULL, [Filter] TEXT(255) NOT NULL, [Enabled] BIT NOT NULL, [Optimize] BIT NOT NULL, Primary Key ([Name]))")
+            oConn.ExecuteNonQuery("CREATE TABLE [Filter1_Parameters] ([Name] TEXT(255) NOT NULL, [ParameterName] TEXT(255) NOT NULL, [Parameter] INT NOT NULL, [Optimize] BIT NOT NULL, [MinValue] SINGLE NOT NULL, [MaxValue] SINGLE NOT NULL, [Increment] SINGLE NOT NULL, [DefaultValue] SINGLE NOT NULL)")
+            oConn.ExecuteNonQuery("CREATE TABLE [Filter1_Conditions] ([Name] TEXT(255) NOT NULL, [ConditionNum] INT NOT NULL, [bLong] BIT NOT NULL, [Indicator] TEXT(255) NOT NULL, [IndicatorFloat] SINGLE NOT NULL, [Operator] TEXT(255) NOT NULL, [Value] TEXT(255) NOT NULL, [ValueFloat] SINGLE NOT NULL, [NumBarsAgo] INT NOT NULL)")
+            For Each asFilter As String() In {New String() {"A", "Relative Strength Index", "Periods", "14"}, New String() {"B", "Gone", "Length", "5"}}
+                oConn.ExecuteNonQuery(String.Format("INSERT INTO [Filter1_Filters] VALUES ('{0}', '{1}', True, False)", asFilter(0), asFilter(1)))
+                oConn.ExecuteNonQuery(String.Format("INSERT INTO [Filter1_Parameters] VALUES ('{0}', '{1}', 0, False, 1, 50, 1, {2})", asFilter(0), asFilter(2), asFilter(3)))
+                oConn.ExecuteNonQuery(String.Format("INSERT INTO [Filter1_Conditions] VALUES ('{0}', 0, True, 'Indicator', 0, '>', 'Float', 50, 0)", asFilter(0)))
+            Next
+        End Using
+        Dim oBlock As New NSVotingEngine.CBlockFilter With {.UniqueID = "Filter1"}
+        oBlock.LoadSettings(sFile, "", "", "")
+        Using oConn As New PelviLix.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=" & sFile)
+            oConn.Open()
+            Assert.Equal("Gone(Length) > 50", CStr(oConn.GetDataTable("SELECT * FROM [Filter1_Conditions06] WHERE Name = 'B'", "C").Rows(0).Item("Expression")))
+        End Using
+        File.Delete(sFile)
+    End Sub
+
 End Class
