@@ -3171,7 +3171,7 @@ Imports CallaRo
 
 
 	''' <summary>
-	''' Returns the targets of Use = 1 rows whose input falls in (BinLow, BinHigh], sorted
+	''' Returns the targets of Use = 1 rows whose input falls in [BinLow, BinHigh], sorted
 	''' ascending. Equal bounds match exactly, and an infinite bound drops that side of the
 	''' test.
 	''' </summary>
@@ -3213,7 +3213,7 @@ Imports CallaRo
 		If fBinLow = fBinHigh Then
 			sSQL = sSQL & " AND Input" & nVariable & " = " & fBinHigh
 		Else
-			If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " > " & fBinLow
+			If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " >= " & fBinLow
 			If Not Single.IsPositiveInfinity(fBinHigh) Then sSQL = sSQL & " AND Input" & nVariable & " <= " & fBinHigh
 		End If
 

@@ -379,6 +379,8 @@ Public Class NSNeuralNetworkSolverTests
         With oNN.matVariableStats(1)
             Assert.Equal(Enumerable.Repeat(10, 10).ToArray(), .anSamples)
             Assert.Equal({0.0F, 9.0F, 2.0F, 1.0F, 3.0F}, {.afBinLow(0), .afBinHigh(0), .afAvg(0), .afMin(0), .afMax(0)})
+            ' its deviation taken over all its 10 samples, the one at its low bound (0) too
+            Assert.Equal(CSng(Math.Sqrt(10 / 9)), .afStDev(0), 5)
             Assert.Equal({90.0F, 99.0F}, {.afBinLow(9), .afBinHigh(9)})
         End With
     End Sub
