@@ -1134,7 +1134,7 @@ Imports CallaRo
 							' this session. Bin numbers are stored 1-based.
 							For nBin = 0 To manBins(nInput) - 1
 								sInsert = NumericToUS(nBin + 1) & ", " & AddNecessaryFields(sSymbol, dEndDate, nIndividual)
-								sInsert = sInsert & matVariableStats(nInput).afAvg(nBin) & ", " & matVariableStats(nInput).afMax(nBin) & ", " & matVariableStats(nInput).afMin(nBin) & ", " & matVariableStats(nInput).afBinHigh(nBin) & ", " & matVariableStats(nInput).afBinLow(nBin) & ", " & matVariableStats(nInput).afMedian(nBin) & ", " & matVariableStats(nInput).afQuartileDown(nBin) & ", " & matVariableStats(nInput).afQuartileUp(nBin) & ", " & matVariableStats(nInput).afStDev(nBin) & ", " & matVariableStats(nInput).anSamples(nBin)
+								sInsert = sInsert & NumericToUS(matVariableStats(nInput).afAvg(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afMax(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afMin(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afBinHigh(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afBinLow(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afMedian(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afQuartileDown(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afQuartileUp(nBin)) & ", " & NumericToUS(matVariableStats(nInput).afStDev(nBin)) & ", " & matVariableStats(nInput).anSamples(nBin)
 								sSQL = "INSERT INTO [" & sTable & "] VALUES(" & sInsert & ")"
 								oConn.ExecuteNonQuery(sSQL)
 							Next nBin
@@ -3211,10 +3211,10 @@ Imports CallaRo
 		' condition needs WHERE.
 		sSQL = sSQL & IIf(sWhereStatement.Length = 0, " WHERE ", " AND ") & "USE = 1"
 		If fBinLow = fBinHigh Then
-			sSQL = sSQL & " AND Input" & nVariable & " = " & fBinHigh
+			sSQL = sSQL & " AND Input" & nVariable & " = " & NumericToUS(fBinHigh)
 		Else
-			If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " >= " & fBinLow
-			If Not Single.IsPositiveInfinity(fBinHigh) Then sSQL = sSQL & " AND Input" & nVariable & " <= " & fBinHigh
+			If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " >= " & NumericToUS(fBinLow)
+			If Not Single.IsPositiveInfinity(fBinHigh) Then sSQL = sSQL & " AND Input" & nVariable & " <= " & NumericToUS(fBinHigh)
 		End If
 
 		' The ascending order is what lets the caller read quartiles by position.

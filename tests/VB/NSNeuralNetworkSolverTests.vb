@@ -362,10 +362,17 @@ Public Class NSNeuralNetworkSolverTests
         Dim oNN As CNeuralNetwork = Network(True)
         oNN.DataMining = True
         Dim anTypes() As Integer = {1, 3}
-        Using oRun As New frmNNRun
-            oRun.Show()
-            oRun.Run(ID, Nothing, Nothing, oNN, Network(True), anTypes, anTypes, True)
-        End Using
+        ' Trained and saved under a locale that writes a decimal comma
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Using oRun As New frmNNRun
+                oRun.Show()
+                oRun.Run(ID, Nothing, Nothing, oNN, Network(True), anTypes, anTypes, True)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
 
         Dim bData, bRegression As Boolean
         Assert.True(oNN.LoadNetwork(True, ID, Nothing, Today, 0, anTypes, bData, bRegression))
