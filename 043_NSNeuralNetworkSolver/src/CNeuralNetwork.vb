@@ -3621,7 +3621,7 @@ Imports CallaRo
 		For n = 0 To lEndRec
 			If anSignals(n) = CType(IIf(bLong, enuSignals.enuLong, enuSignals.enuShort), Short) Then
 				For nInput = 0 To mnNumInputs - 1
-					afInputs(nInput) = CType(IIf(bLong, afDataSetLong(nSampleNum, nInput), afDataSetShort(nSampleNum, nInput)), Single)
+					afInputs(nInput) = If(bLong, afDataSetLong(nSampleNum, nInput), afDataSetShort(nSampleNum, nInput))
 				Next nInput
 				If bLong Then
 					afOutputIndiLong(n) = CType(RunNetwork(afInputs), Single)

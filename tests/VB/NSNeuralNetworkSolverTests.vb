@@ -310,6 +310,17 @@ Public Class NSNeuralNetworkSolverTests
     End Sub
 
     <Fact>
+    Public Sub PlotOutputOfTheLongsNeedsNoShortSamples()
+        ' One input, one hidden neuron, the hyperbolic tangent: output = 1.5 tanh(2 x - 1) + 0.25 on each long bar, 0 elsewhere
+        Dim asGrid() As String = {"Perf"}.Concat(Enumerable.Range(0, CNeuralNetwork.GRID_POINTS + 1).Select(Function(n) "Bound" & n)).ToArray()
+        Dim oNN As New CNeuralNetwork With {.Inputs = 1, .HiddenNeurons = 1, .Global = True}
+        Assert.True(oNN.LoadNetwork(Table({"H1"}, {2}, {-1}), Nothing, Table({"OUT"}, {1.5}, {0.25}), Table(asGrid, {0, 0}, {0, 0}), Nothing, Nothing, Nothing, Today, 0))
+        Dim afOutput(2) As Single
+        oNN.CalculatePlotOutput(True, 2, {CShort(enuSignals.enuSignalsLong), 0, CShort(enuSignals.enuSignalsLong)}, {0, 0}, {{0.75F}, {0.25F}}, Nothing, afOutput, Nothing)
+        Assert.Equal({CSng(0.25 + 1.5 * Math.Tanh(0.5)), 0, CSng(0.25 + 1.5 * Math.Tanh(-0.5))}, afOutput)
+    End Sub
+
+    <Fact>
     Public Sub ExtraLayerBatchStepTakesEveryRecordAlike()
         ' Two inputs, two hidden layers of two neurons, fixed weights; one batch epoch over two samples gives the
         ' same network whichever sample comes first
