@@ -180,10 +180,10 @@ Private Shared Sub RegLine(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal
            ' 3, 5 at x 8, 9, 10: (3*85 - 27*9) / (3*245 - 27*27) = 12 / 6 = 2.
            Dim lIndex As Integer
            Dim lCount As Integer
-           Dim fSumX As Single
-           Dim fSumY As Single
-           Dim fSumXY As Single
-           Dim fSumXX As Single
+           Dim fSumX As Double
+           Dim fSumY As Double
+           Dim fSumXY As Double
+           Dim fSumXX As Double
            Dim bFirstPass As Boolean
 
 			  ' Sized to lEnd + 1 so callers index by record. Entries through lStart + lPeriod
@@ -200,7 +200,7 @@ Private Shared Sub RegLine(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal
 						   fSumX = fSumX + (lIndex - lCount)
 						   fSumY = fSumY + afValues(lIndex - lCount)
 						   fSumXY = fSumXY + (lIndex - lCount) * afValues(lIndex - lCount)
-						   fSumXX = fSumXX + (lIndex - lCount) * (lIndex - lCount)
+						   fSumXX = fSumXX + CDbl(lIndex - lCount) * (lIndex - lCount)
 						Next lCount
 					Else
   ' Use incrementals 
@@ -209,10 +209,10 @@ Private Shared Sub RegLine(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal
 					   ' adding the current one.
 					   fSumY = fSumY - afValues(lIndex - lPeriod) + afValues(lIndex)
 					   fSumXY = fSumXY - (lIndex - lPeriod) * afValues(lIndex - lPeriod) + lIndex * afValues(lIndex)
-					   fSumXX = fSumXX - (lIndex - lPeriod) * (lIndex - lPeriod) + lIndex * lIndex
+					   fSumXX = fSumXX - CDbl(lIndex - lPeriod) * (lIndex - lPeriod) + CDbl(lIndex) * lIndex
 					End If
   ' The slope 
-					afSlope(lIndex) = (lPeriod * fSumXY - fSumX * fSumY) / (lPeriod * fSumXX - fSumX * fSumX)
+					afSlope(lIndex) = CSng((lPeriod * fSumXY - fSumX * fSumY) / (lPeriod * fSumXX - fSumX * fSumX))
 				 End If
 			  Next lIndex
 		   End Sub

@@ -36,6 +36,9 @@ Public Class NSFVETests
         Dim afVolume() As Single = Run(8, 1000).Concat({3000.0F}).ToArray()
         Assert.Equal({"9 2024-01-10 Long"}, RunRows("NSFVE.CFVEDSystem", Bars(afSteps, afVolume), "3", "3"))
         Assert.Equal({"9 2024-01-10 Short"}, RunRows("NSFVE.CFVEDSystem", Bars(afSteps.Select(Function(f) -f).ToArray(), afVolume), "3", "3"))
+        ' The same after 4850 flat bars: the slopes' sums over record numbers in the thousands still
+        ' give Long
+        Assert.Equal({"4859 2037-04-21 Long"}, RunRows("NSFVE.CFVEDSystem", Bars(Run(4850, 0).Concat(afSteps).ToArray(), Run(4850, 1000).Concat(afVolume).ToArray()), "3", "3"))
     End Sub
 
 End Class
