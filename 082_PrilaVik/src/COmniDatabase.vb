@@ -498,9 +498,9 @@ Public MustInherit Class COmniDatabase
 			oWriter.WriteLine("Version=2005.1")
 
 			For i As Integer = 0 To oRow.Table.Columns.Count - 1
-				' Exclusion matches by substring, ignoring case. With "ID,DATEPOSTED", a column
-				' named "DATE" is also skipped.
-				If sExceptColumns.IndexOf(oRow.Table.Columns.Item(i).ColumnName.ToUpper)<0 Then
+				' Exclusion matches whole names, ignoring case. With "ID,DATEPOSTED", a column named
+				' "DATE" is kept.
+				If Not System.Text.RegularExpressions.Regex.IsMatch(sExceptColumns, "(?<!\w)" & System.Text.RegularExpressions.Regex.Escape(oRow.Table.Columns.Item(i).ColumnName.ToUpper) & "(?!\w)") Then
 					tDataType = oRow.Table.Columns.Item(i).DataType
 					sHeader &= oRow.Table.Columns.Item(i).ColumnName
 					If (tDataType Is GetType(System.DateTime)) Then
@@ -530,7 +530,7 @@ Public MustInherit Class COmniDatabase
 		' Add record (applicable to splits dividends versions 2005.1)
 		Dim sDataLine As String = ""
 		For i As Integer = 0 To oRow.Table.Columns.Count - 1
-			If sExceptColumns.IndexOf(oRow.Table.Columns.Item(i).ColumnName.ToUpper) < 0 Then
+			If Not System.Text.RegularExpressions.Regex.IsMatch(sExceptColumns, "(?<!\w)" & System.Text.RegularExpressions.Regex.Escape(oRow.Table.Columns.Item(i).ColumnName.ToUpper) & "(?!\w)") Then
 				If Not IsDBNull(oRow.Item(oRow.Table.Columns.Item(i).ColumnName)) Then
 					tDataType = oRow.Table.Columns.Item(i).DataType
 					If (tDataType Is GetType(System.DateTime)) Then

@@ -669,6 +669,25 @@ Public Class PrilaVikTests
         End Try
     End Sub
 
+    ' A day's corporate actions leave out the excepted columns alone: DATE stays beside the
+    ' excepted DATEPOSTED, in the header and in the record
+    <Fact>
+    Public Sub CorporateActionsKeepAColumnNamedWithinAnExceptedOne()
+        Dim oDB As PrilaVik.CFileDatabase = PrilaVik.modDataGlobal.goDBCD, sFile As String = oDB.GetCorporateActionsFileName("US", enuSymbolType.STOCK, #1/2/1990#), sData As String = Nothing
+        Dim oTable As New System.Data.DataTable
+        oTable.Columns.Add("SYMBOL", GetType(String))
+        oTable.Columns.Add("DATE", GetType(Date))
+        oTable.Columns.Add("DATEPOSTED", GetType(Date))
+        oTable.Rows.Add(msSymbol, #1/2/1990#, #1/3/1990#)
+        oDB.SaveCorporateActionsRecord("US", enuSymbolType.STOCK, #1/2/1990#, oTable.Rows(0), "ID,DATEPOSTED")
+        Try
+            Assert.True(oDB.LoadCorporateActions("US", enuSymbolType.STOCK, #1/2/1990#, sData))
+            Assert.Equal({"Version=2005.1", "SYMBOL:S:-1|DATE:D", msSymbol & "|01/02/1990"}, sData.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        Finally
+            File.Delete(sFile)
+        End Try
+    End Sub
+
     ' A range bound above 100 or below 0 reads the field's last or first data point
     <Fact>
     Public Sub RangeBoundOutsideZeroToHundredReadsTheEndPoint()
