@@ -327,6 +327,7 @@ Public Class CProfile
         End Get
         Set
             moIni.SaveData(PROFILE_SECT_GLOBAL, "UsingZacksGroups", Value)
+            mbUsingZacksGroups = Value
         End Set
     End Property
 
