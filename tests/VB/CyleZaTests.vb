@@ -117,28 +117,12 @@ Public Class CyleZaTests
     Public Sub ImportFormImportsTheFileItNames()
         Dim sFile As String = Path.Combine(NewFolder(), "IN.csv")
         File.WriteAllLines(sFile, {"Date,Open,High,Low,Close,Volume", "2024-01-03,11,12,10,11.5,200", "2024-01-02,10,11,9,10.5,100"})
-        Dim asMessages As New List(Of String), oOut As New StringWriter, oConsole As TextWriter = Console.Out
-        StartTests.FindPlugins()
-        Console.SetOut(oOut)
-        Try
-            WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportData"),
-                      Function(oForm)
-                          If Not TypeOf oForm Is CyleZa.frmFileImportData Then Return False
-                          Find(Of TextBox)(oForm, "txtSymbol").Text = "IMP"
-                          Find(Of ComboBox)(oForm, "cmbPeriodicity").SelectedItem = "Daily"
-                          Find(Of TextBox)(oForm, "txtFileName").Text = sFile
-                          Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = True
-                          Dim oZones As ComboBox = Find(Of ComboBox)(oForm, "cmbTimeZone")
-                          oZones.SelectedItem = oZones.Items.Cast(Of PelviLix.modAppUtils.ListItem)().First(Function(o) CInt(o.oData) = Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr.SystemTimeZone)
-                          oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOk").PerformClick))
-                          Return True
-                      End Function, asMessages)
-        Finally
-            Console.SetOut(oConsole)
-        End Try
-        Assert.Empty(asMessages)
         ' Sorted by date; the machine's own zone chosen, so the times stay
-        Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine, oOut.ToString())
+        Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine,
+                     ImportThroughForm("IMP", Sub(oForm)
+                                                  Find(Of TextBox)(oForm, "txtFileName").Text = sFile
+                                                  Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = True
+                                              End Sub))
         Dim sExport As String = Directory.GetFiles(Path.Combine(PelviLix.modAppUtils.UserAppPath, "ImportData"), "IMP (*).CSV").Single()
         Assert.Equal("DATETIME,OPEN,HIGH,LOW,CLOSE,VOLUME", File.ReadLines(sExport).First())
         File.Delete(sExport)
@@ -152,6 +136,24 @@ Public Class CyleZaTests
         Dim sFolder As String = NewFolder()
         File.WriteAllLines(Path.Combine(sFolder, "A.csv"), {"Date,Open,High,Low,Close,Volume,Name,Sector,Notes", "2024-01-02,10,11,9,10.5,100,Acme,Tech,none"})
         File.WriteAllLines(Path.Combine(sFolder, "B.csv"), {"Name,Sector,Notes,Date,Open,High,Low,Close,Volume", "Acme,Tech,none,2024-01-03,11,12,10,11.5,200"})
+        Try
+            Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine,
+                         ImportThroughForm("DIR", Sub(oForm)
+                                                      Find(Of RadioButton)(oForm, "optMultipleFiles").Checked = True
+                                                      Find(Of TextBox)(oForm, "txtDirectoryName").Text = sFolder
+                                                      Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = False
+                                                  End Sub))
+        Finally
+            Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
+                oIni.SaveData("FileImport", "SingleFile", True)
+            End Using
+        End Try
+        Directory.Delete(sFolder, True)
+    End Sub
+
+    ' Fills the import form (show) with the symbol, Daily, the machine's own zone and what oFiles
+    ' sets, presses OK and gives back what was printed; no message may be shown
+    Private Shared Function ImportThroughForm(ByVal sSymbol As String, ByVal oFiles As Action(Of Form)) As String
         Dim asMessages As New List(Of String), oOut As New StringWriter, oConsole As TextWriter = Console.Out
         StartTests.FindPlugins()
         Console.SetOut(oOut)
@@ -159,11 +161,9 @@ Public Class CyleZaTests
             WithForms(Sub() Start.modStart.Show("CyleZa.frmFileImportData"),
                       Function(oForm)
                           If Not TypeOf oForm Is CyleZa.frmFileImportData Then Return False
-                          Find(Of TextBox)(oForm, "txtSymbol").Text = "DIR"
+                          Find(Of TextBox)(oForm, "txtSymbol").Text = sSymbol
                           Find(Of ComboBox)(oForm, "cmbPeriodicity").SelectedItem = "Daily"
-                          Find(Of RadioButton)(oForm, "optMultipleFiles").Checked = True
-                          Find(Of TextBox)(oForm, "txtDirectoryName").Text = sFolder
-                          Find(Of CheckBox)(oForm, "chkCombineFiles").Checked = False
+                          oFiles(oForm)
                           Dim oZones As ComboBox = Find(Of ComboBox)(oForm, "cmbTimeZone")
                           oZones.SelectedItem = oZones.Items.Cast(Of PelviLix.modAppUtils.ListItem)().First(Function(o) CInt(o.oData) = Start.CBarFileDPMgr.TradePeriodMgr().TimeZoneMgr.SystemTimeZone)
                           oForm.BeginInvoke(New Action(AddressOf Find(Of Button)(oForm, "cmdOk").PerformClick))
@@ -171,14 +171,10 @@ Public Class CyleZaTests
                       End Function, asMessages)
         Finally
             Console.SetOut(oConsole)
-            Using oIni As New PelviLix.CIni(PelviLix.modAppUtils.UserAppPath & "\OT.otd", "Ini")
-                oIni.SaveData("FileImport", "SingleFile", True)
-            End Using
         End Try
         Assert.Empty(asMessages)
-        Assert.Equal("2024-01-02 00:00 10 11 9 10.5 100 0" & Environment.NewLine & "2024-01-03 00:00 11 12 10 11.5 200 0" & Environment.NewLine, oOut.ToString())
-        Directory.Delete(sFolder, True)
-    End Sub
+        Return oOut.ToString()
+    End Function
 
     ' The advanced settings (show) are kept for the imports that follow: here a file of | fields,
     ' yyyymmdd dates and no header, read under the default header the settings give
